@@ -340,7 +340,7 @@ namespace FenviVan.MelvaTix.IxreTia
                         NcNode node =
                             new NcTree().Root.CreateBeamNode(true,
                                 ResourceHelper.GetString("strRafter"),
-                                mat2, eAxisPosture.eTopMiddle, beamAxis.Dir.Length, width,
+                                mat2, eAxisPosture.VERTICAL_SIDE, beamAxis.Dir.Length, width,
                                 height, 1);
                         if (node != null)
                         {
@@ -707,7 +707,7 @@ namespace FenviVan.MelvaTix.IxreTia
                         ridgeArgs.dBackCut = crease.RafterRidgeCutProjection;
                         ridgeArgs.dDrillDia = 0;
                         ridgeArgs.iLocation = paraSaw.RL;
-                        ridgeArgs.refPage = eRefPageTyp.eTop;
+                        ridgeArgs.refPage = eRefPageTyp.Top;
 
                         var mo = ridgeArgs.New_CNC();
                         var nodeHdl = n.CNC_PlaceMachineOperation(mo, ridgeArgs.locPt);

@@ -29,7 +29,34 @@ namespace Torvolio.CyNcStruct
 		ePage4Side	= 9,
 		Front		= 10,
 		Cross		= 11,
-		none		= 12
+		none		= 12,
+		/// <summary>Pages the first commit's beam, roof, bar and CAM classes name; each has its own value.</summary>
+		Auto		= 13,
+		Begin		= 14,
+		None		= 15,
+		BahnLast	= 16,
+		BahnFirst	= 17,
+		END			= 18,
+		RIGHT		= 19,
+		LEFT		= 20,
+		START		= 21,
+		UNKNOWN		= 22,
+		Top			= 23,
+		LOWER_EDGE	= 24,
+		Rib			= 25,
+		eBeam		= 26,
+		eYZ			= 27,
+		CrossCut	= 28,
+		WorkingPlan	= 29,
+		left		= 30,
+		center		= 31,
+		ePT_NCR_BP	= 32,
+		ePT_NCR_ML	= 33,
+		TopLeftBack	= 34,
+		NC_PAGE_XY	= 35,
+		NC_PAGE_XZ	= 36,
+		/// <summary>The bottom page: the first commit's house lap joints (036 MiviLio/NcStruct/CAM/HouseLapJoints/ParaBeamEndLap.cs) copy their default BOTTOM page with "//bottum referenced construction element".</summary>
+		BOTTOM		= eBottom
 	}
 
 	/// <summary>
@@ -56,7 +83,31 @@ namespace Torvolio.CyNcStruct
 		/// <summary>(8) Right midlle</summary>
 		eRightMiddle=8,
 		/// <summary>(9) named by the first commit's steel girder tool; its own value</summary>
-		calcLine=9
+		calcLine=9,
+		/// <summary>Postures the first commit's beam, bar, roof structure and cornice classes name; each has its own value.</summary>
+		EndHead3=10,
+		CENTER=11,
+		PositivX=12,
+		eVertical=13,
+		Height=14,
+		ePosOben=15,
+		eUPosture=16,
+		VERTICAL_SIDE=17,
+		TopCenter=18,
+		Horizontale=19,
+		WE=20,
+		eAP_XPY=21,
+		Center=22,
+		POSTURE_RECT=23,
+		POSTURE_CIRCULAR=24,
+		POSTURE_PLATE_3_FF=25,
+		eYHorizEdge=26,
+		eXHorizEdge=27,
+		eZHorizEdge=28,
+		eXHorizEdgeInv=29,
+		eYHorizEdgeInv=30,
+		/// <summary>eZHorizEdge: the roof structure's replacement beam is made with Vertical in 036 MelvaTix/IxreTia/RoofStaticalStructure.7.cs (MakeNcNode) and with eZHorizEdge in its copy in 060 ad/B.cs (CreateReplacementBeam).</summary>
+		Vertical=eZHorizEdge
 	}
 
 	/// <summary>
@@ -71,7 +122,11 @@ namespace Torvolio.CyNcStruct
 		/// <summary>
 		/// (1) change (preferably) the parameter of solids (with/without changing the type of solids)
 		/// </summary>
-		eChangeParameter
+		eChangeParameter,
+		/// <summary>
+		/// (2) named by the first commit's roof shape (restricted generation levels); its own value
+		/// </summary>
+		eNcGenLevelNone
 	}
 	
 	/// <summary>

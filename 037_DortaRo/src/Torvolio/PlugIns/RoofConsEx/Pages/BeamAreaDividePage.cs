@@ -82,7 +82,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
 		private bool TrussFlagSet(BeamDivideProperties rbd)
 		{
 			return FlagSet.AnyFlagsSet(rbd.ManuelStatus,
-				(int)ComponentManuelFlags.geometrical);
+				(int)ComponentManuelFlags.ManuelDivide_Truss);
 		}
 
 		/// <summary>
@@ -173,7 +173,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
 
 					if (chkManuelEleOverride.Checked)
 					{
-						rbd.ManuelStatus |= (int)ComponentManuelFlags.geometrical;
+						rbd.ManuelStatus |= (int)ComponentManuelFlags.ManuelDivide_Truss;
 					}
 					else
 					{
@@ -272,10 +272,10 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
 				switch (tabindex)
 				{
 					case 0:
-						res = rbd.ChangeDividerType(eDivideType.between_invariable);
+						res = rbd.ChangeDividerType(eDivideType.Invariable);
 						break;
 					case 1:
-						res = rbd.ChangeDividerType(eDivideType.between_variable);
+						res = rbd.ChangeDividerType(eDivideType.VarFree);
 						break;
 				}
 
