@@ -92,7 +92,6 @@ namespace Torvolio.CyNcStruct
 		Height=14,
 		ePosOben=15,
 		eUPosture=16,
-		VERTICAL_SIDE=17,
 		TopCenter=18,
 		Horizontale=19,
 		WE=20,
@@ -107,7 +106,9 @@ namespace Torvolio.CyNcStruct
 		eXHorizEdgeInv=29,
 		eYHorizEdgeInv=30,
 		/// <summary>eZHorizEdge: the roof structure's replacement beam is made with Vertical in 036 MelvaTix/IxreTia/RoofStaticalStructure.7.cs (MakeNcNode) and with eZHorizEdge in its copy in 060 ad/B.cs (CreateReplacementBeam).</summary>
-		Vertical=eZHorizEdge
+		Vertical=eZHorizEdge,
+		/// <summary>eZHorizEdge: the rafters are made with VERTICAL_SIDE in 036 MelvaTix/IxreTia/RoofStaticalStructure.2.cs and with eZHorizEdge in the same code of 060 ad/B.cs (both typed 10006).</summary>
+		VERTICAL_SIDE=eZHorizEdge
 	}
 
 	/// <summary>

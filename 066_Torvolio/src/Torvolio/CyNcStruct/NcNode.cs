@@ -965,8 +965,8 @@ namespace Torvolio.CyNcStruct
 			switch (posture)
 			{
 				case eAxisPosture.eTopLeft: fy = -1; fz = -1; break;
-				// VERTICAL_SIDE: the roof structure raises that rafter's axis so "the top of the cross-section reaches the roof plane".
-				case eAxisPosture.eTopMiddle: case eAxisPosture.VERTICAL_SIDE: fz = -1; break;
+				// VERTICAL_SIDE (eZHorizEdge): the roof structure raises that rafter's axis so "the top of the cross-section reaches the roof plane".
+				case eAxisPosture.eTopMiddle: case eAxisPosture.eZHorizEdge: fz = -1; break;
 				case eAxisPosture.eTopRight: fy = 1; fz = -1; break;
 				case eAxisPosture.eBottomLeft: fy = -1; fz = 1; break;
 				case eAxisPosture.eBottomMiddle: fz = 1; break;
