@@ -334,27 +334,27 @@ namespace Torvolio.ZenlaFen
                 {
                     if (t.Key == "MoveSelection" || t.Key == "MoveSelectionPoint")
                     {
-                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.Move));
+                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.BasicModifyAble));
                     }
                     else if (t.Key == "RotateSelectionViewPlane" || t.Key == "RotateSelectionPointViewPlane") // rotate in view-plane
                     {
-                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.RotateInViewPlane));
+                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.RotateViewPlaneAble));
                     }
                     else if (t.Key == "RotateSelectionXAxis" || t.Key == "RotateSelectionXPointAxis")  // rotate about x-axis
                     {
-                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.RotateX));
+                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.RotateXAble));
                     }
                     else if (t.Key == "RotateSelectionYAxis" || t.Key == "RotateSelectionYPointAxis")  // rotate about y-axis
                     {
-                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.RotateY));
+                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.RotateYAble));
                     }
                     else if (t.Key == "RotateSelectionZAxis" || t.Key == "RotateSelectionZPointAxis")  // rotate about z-axis
                     {
-                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.RotateZ));
+                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.RotateZAble));
                     }
                     else if (t.Key == "DrawingPriorityMax" || t.Key == "DrawingPriorityMin" || t.Key == "DrawingPriorityUp" || t.Key == "DrawingPriorityDown")
                     {
-                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.ChangeDrawingPriority));
+                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.PriorityAble));
                     }
                     else if (t.Key == "GroupObjects")
                     {
@@ -370,16 +370,16 @@ namespace Torvolio.ZenlaFen
                     {
                         // Tools tested against a count of one appear only when exactly one object
                         // is selected.
-                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.Copy) && selObjs != null && selObjs.Count == 1);
+                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.CopyAble) && selObjs != null && selObjs.Count == 1);
                     }
                     else if (t.Key == "CopySelectionPoint")
                     {
                         // Both flags must be set; either one alone hides the tool.
-                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.Move) && FlagSet.AnyFlagsSet(mods, Modifications.Copy));
+                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.BasicModifyAble) && FlagSet.AnyFlagsSet(mods, Modifications.DynamicCutPoint));
                     }
                     else if (t.Key == "AssignProperties")
                     {
-                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.AssignProperties) && selObjs != null && selObjs.Count == 1);
+                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.AssignPropertiesAble) && selObjs != null && selObjs.Count == 1);
                     }
                     else if (t.Key == "MirrorAxis")
                     {

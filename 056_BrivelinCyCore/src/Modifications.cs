@@ -73,6 +73,23 @@ namespace Torvolio.CyCore
 		// from the list of Document.GetSelectedObjectsModifications, whose mirroring is MirrorByAxis | MirrorByPlane
 		MirrorAble = Mirror,
 		CanBeMirrored = Mirror,
+		// the other buttons of 003 MDIParent.2.cs UpdateModificationHowButtons read the same list (056 Document.cs
+		// GetSelectedObjectsModifications sets only these bits): move (MoveSelection), rotate in the view plane and
+		// about x/y/z (its comments), drawing priority, copy (MultiCopySelection), assign properties
+		BasicModifyAble = Move,
+		RotateViewPlaneAble = RotateInViewPlane,
+		RotateXAble = RotateX,
+		RotateYAble = RotateY,
+		RotateZAble = RotateZ,
+		PriorityAble = ChangeDrawingPriority,
+		CopyAble = Copy,
+		AssignPropertiesAble = AssignProperties,
+		// CopySelectionPoint tests BasicModifyAble && DynamicCutPoint in 003 MDIParent.2.cs where its copy
+		// 002_BrivelinZenlaFen/src/MDIParent.4.cs tests the move flag && the copy flag of MultiCopySelection
+		DynamicCutPoint = CopyAble,
+		// 060 Torvolio/CaltaRa/Elements/Wiring/BaseWire.cs IsMutableBy tests NON_GEOMETRIC where its copy
+		// 060 Brivelin/CyAEC/Elements/Wiring/BaseWire.cs tests TransformMask (the same condition on the wire's ends)
+		NON_GEOMETRIC = TransformMask,
 		Resized = Resize,
 		// the modifications that act across several objects at once (distributing them, a stretch that carries on
 		// to the neighbours), and those that change an object's outline

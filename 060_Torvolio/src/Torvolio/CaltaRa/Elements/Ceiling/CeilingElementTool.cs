@@ -230,7 +230,7 @@ namespace Torvolio.CaltaRa.Elements.Ceiling
 		protected internal void UpdateToggleOffsets()
 		{
 			ResetToggleOffsets();
-			cursoringObject.AddToggleOffsets(toggleOffsets, Modifications.AssignProperties);
+			cursoringObject.AddToggleOffsets(toggleOffsets, Modifications.NON_GEOMETRIC);
 		}
 
 		/// <summary>

@@ -178,7 +178,7 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 			if (props != null)
 			{
 				if (!props.AutoAdjustSourcePos && !props.AutoAdjustTargetPos &&
-					FlagSet.AnyFlagsSet(modification, Modifications.AssignProperties))
+					FlagSet.AnyFlagsSet(modification, Modifications.NON_GEOMETRIC))
 				{
 					return true;
 				}
