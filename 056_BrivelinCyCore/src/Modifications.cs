@@ -56,6 +56,12 @@ namespace Torvolio.CyCore
 		// story copy) asks (Modifications)4 || (Modifications)8 and the parent of 12
 		CopyPaste = MoveX,
 		Duplicate = MoveY,
+		// 014 CopyBuildingTool.cs filters its objects to copy the same way with IsMutableBy(eTransform | ePaste) ||
+		// IsMutableBy(eCreation | eDeletion) and the parent of all four (4, 8 and 12 in AECManager.4.cs)
+		eTransform = MoveX,
+		ePaste = MoveX,
+		eCreation = MoveY,
+		eDeletion = MoveY,
 		Move = MoveX | MoveY | MoveZ,
 		Movable = Move,
 		// 036 BaseDormerShape.GetMutationTool offers the dormer's move tool for Resize | Location, which

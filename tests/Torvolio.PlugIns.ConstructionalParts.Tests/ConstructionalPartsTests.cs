@@ -237,6 +237,36 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>"Copy building" of the building category: after its dialog, a click places the copy; a new building
+        /// gets a copy of each drawn wall (the tool copies the objects that the story copy's filter takes).</summary>
+        [Fact]
+        public void CopyBuildingCopiesTheWallsToANewBuilding()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                foreach (Vector3 corner in new[] { new Vector3(0, 0, 0), new Vector3(6, 0, 0), new Vector3(6, 4, 0), new Vector3(0, 4, 0), new Vector3(0, 0, 0) })
+                    ProgramWindow.Point(corner.x, corner.y);
+                ProgramWindow.Key(view, Keys.Escape);
+                Torvolio.CaltaRa.Model.BEnvironment env = Torvolio.CaltaRa.AECManager.GetEnvironment(CyApp.ActiveDocument);
+                List<BaseWall> drawn = Inserted<BaseWall>(view);
+
+                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                PopupMenuTool categories = (PopupMenuTool)bars.Toolbars["Modification"].Tools["ModificationCategories"];
+                ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Edit building tool name")).Checked = true;
+                Assert.Single(ProgramWindow.Answering(form => ProgramWindow.Confirm(form),
+                    () => window.InvokeToolClickEvent(ResourceHelper.GetGuid("EditBuildingHow6").ToString())));
+                ProgramWindow.Point(10, 20);
+
+                Assert.Equal(2, env.Buildings.Count);
+                List<BaseWall> copies = env.CurrentBuilding.Stories.Cast<Torvolio.CaltaRa.Model.BStory>()
+                    .SelectMany(story => story.Foils.BaseObjectList.Cast<BFoil>()).SelectMany(f => f.BaseObjectList.Cast<object>().OfType<BaseWall>()).ToList();
+                Assert.Equal(4, drawn.Count);
+                Assert.Equal(drawn.Count, copies.Count);
+            });
+        }
+
         /// <summary>"Mirror building" of the building category: two points give the mirror axis; the building's walls
         /// then lie mirrored about it, their outlines in the plan too.</summary>
         [Fact]

@@ -455,9 +455,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 							{
 								continue;
 							}
-							if (baseObject2.IsMutableBy(Modifications.Transform | Modifications.Copy) || baseObject2.IsMutableBy(Modifications.None | Modifications.Delete))
+							if (baseObject2.IsMutableBy(Modifications.eTransform | Modifications.ePaste) || baseObject2.IsMutableBy(Modifications.eCreation | Modifications.eDeletion))
 							{
-								if (baseObject2.GetMutationParent(Modifications.None | Modifications.Delete | Modifications.Copy | Modifications.Transform) == null)
+								if (baseObject2.GetMutationParent(Modifications.eCreation | Modifications.eDeletion | Modifications.ePaste | Modifications.eTransform) == null)
 								{
 									objectsToCopy.Add(baseObject2);
 								}
