@@ -237,8 +237,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
-        /// <summary>"Copy building" of the building category: after its dialog, a click places the copy; a new building
-        /// gets a copy of each drawn wall (the tool copies the objects that the story copy's filter takes).</summary>
+        /// <summary>"Copy building" of the building category: after its dialog, a click in the plan places the building's
+        /// outline centre there; a new building gets a copy of each drawn wall (the objects that the story copy's filter
+        /// takes), moved by the click's offset.</summary>
         [Fact]
         public void CopyBuildingCopiesTheWallsToANewBuilding()
         {
@@ -251,19 +252,24 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 ProgramWindow.Key(view, Keys.Escape);
                 Torvolio.CaltaRa.Model.BEnvironment env = Torvolio.CaltaRa.AECManager.GetEnvironment(CyApp.ActiveDocument);
                 List<BaseWall> drawn = Inserted<BaseWall>(view);
+                Vector3 centre = new Vector3(env.CurrentBuilding.CurrentStory.GetOutlineContour().GetCenter());
 
                 UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
                 PopupMenuTool categories = (PopupMenuTool)bars.Toolbars["Modification"].Tools["ModificationCategories"];
                 ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Edit building tool name")).Checked = true;
                 Assert.Single(ProgramWindow.Answering(form => ProgramWindow.Confirm(form),
                     () => window.InvokeToolClickEvent(ResourceHelper.GetGuid("EditBuildingHow6").ToString())));
-                ProgramWindow.Point(10, 20);
+                Building.CopyBuildingTool tool = Assert.IsType<Building.CopyBuildingTool>(CyApp.ActiveDocument.ToolStack.Peek());
+                Click(view, ((ViewMap2D)view.ViewMap).WCtoDC(new Vector3(10, 20, 0)));
 
                 Assert.Equal(2, env.Buildings.Count);
                 List<BaseWall> copies = env.CurrentBuilding.Stories.Cast<Torvolio.CaltaRa.Model.BStory>()
                     .SelectMany(story => story.Foils.BaseObjectList.Cast<BFoil>()).SelectMany(f => f.BaseObjectList.Cast<object>().OfType<BaseWall>()).ToList();
                 Assert.Equal(4, drawn.Count);
                 Assert.Equal(drawn.Count, copies.Count);
+                Assert.True(tool.Translation.GetDistanceTo(new Vector3(10 - centre.x, 20 - centre.y, 0)) < 0.5, "moved by " + tool.Translation);
+                for (int i = 0; i < drawn.Count; i++)
+                    AssertNear(drawn[i].CenterLine.p1 + tool.Translation, copies[i].CenterLine.p1);
             });
         }
 
