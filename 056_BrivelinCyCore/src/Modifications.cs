@@ -56,6 +56,12 @@ namespace Torvolio.CyCore
 		// story copy) asks (Modifications)4 || (Modifications)8 and the parent of 12
 		CopyPaste = MoveX,
 		Duplicate = MoveY,
+		// 014 CopyBuildingTool.cs filters its objects to copy the same way with IsMutableBy(eTransform | ePaste) ||
+		// IsMutableBy(eCreation | eDeletion) and the parent of all four (4, 8 and 12 in AECManager.4.cs)
+		eTransform = MoveX,
+		ePaste = MoveX,
+		eCreation = MoveY,
+		eDeletion = MoveY,
 		Move = MoveX | MoveY | MoveZ,
 		Movable = Move,
 		// 036 BaseDormerShape.GetMutationTool offers the dormer's move tool for Resize | Location, which
@@ -73,6 +79,23 @@ namespace Torvolio.CyCore
 		// from the list of Document.GetSelectedObjectsModifications, whose mirroring is MirrorByAxis | MirrorByPlane
 		MirrorAble = Mirror,
 		CanBeMirrored = Mirror,
+		// the other buttons of 003 MDIParent.2.cs UpdateModificationHowButtons read the same list (056 Document.cs
+		// GetSelectedObjectsModifications sets only these bits): move (MoveSelection), rotate in the view plane and
+		// about x/y/z (its comments), drawing priority, copy (MultiCopySelection), assign properties
+		BasicModifyAble = Move,
+		RotateViewPlaneAble = RotateInViewPlane,
+		RotateXAble = RotateX,
+		RotateYAble = RotateY,
+		RotateZAble = RotateZ,
+		PriorityAble = ChangeDrawingPriority,
+		CopyAble = Copy,
+		AssignPropertiesAble = AssignProperties,
+		// CopySelectionPoint tests BasicModifyAble && DynamicCutPoint in 003 MDIParent.2.cs where its copy
+		// 002_BrivelinZenlaFen/src/MDIParent.4.cs tests the move flag && the copy flag of MultiCopySelection
+		DynamicCutPoint = CopyAble,
+		// 060 Torvolio/CaltaRa/Elements/Wiring/BaseWire.cs IsMutableBy tests NON_GEOMETRIC where its copy
+		// 060 Brivelin/CyAEC/Elements/Wiring/BaseWire.cs tests TransformMask (the same condition on the wire's ends)
+		NON_GEOMETRIC = TransformMask,
 		Resized = Resize,
 		// the modifications that act across several objects at once (distributing them, a stretch that carries on
 		// to the neighbours), and those that change an object's outline
