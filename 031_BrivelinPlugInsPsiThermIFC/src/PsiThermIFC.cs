@@ -294,7 +294,7 @@ namespace Brivelin.PlugIns.PsiThermIFC
                     CyDialogDefaultsEventArgs ev = new CyDialogDefaultsEventArgs(page);
                     // Uses the user-level category, with the second argument letting the indexer
                     // create it if it is missing.
-                    string category = settingsProp.GetCategoryName(CyConfigCategoryType.DefaultDialogData);
+                    string category = settingsProp.GetCategoryName(CyConfigCategoryType.UserConfig);
                     ev.ConfigCategory = GlobalConfig.Categories[category, true];
 
                     // write the default values to the registry for the eckband save properties

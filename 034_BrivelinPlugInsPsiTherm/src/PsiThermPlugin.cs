@@ -338,7 +338,7 @@ namespace Brivelin.PlugIns.PsiTherm
                     PsiDetailPage dlgPage = new PsiDetailPage();
                     dlgPage.SetDataReference(psiProps);
                     CyDialogDefaultsEventArgs cyDlgDefArgs = new CyDialogDefaultsEventArgs(dlgPage);
-                    string sCategName = dlgPage.Data.GetCategoryName(CyConfigCategoryType.DefaultDialogData);
+                    string sCategName = dlgPage.Data.GetCategoryName(CyConfigCategoryType.User);
                     // The second indexer argument is passed as true; the category is looked up by
                     // the name from the page data.
                     cyDlgDefArgs.ConfigCategory = Torvolio.PrilaZo.GlobalConfig.Categories[sCategName, true];

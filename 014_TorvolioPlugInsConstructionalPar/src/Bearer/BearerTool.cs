@@ -38,7 +38,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
       {
         wallProps = new BaseWallProperties(typeof(BaseBearer), (int)wallType, true);
         CyDialogDefaultsEventArgs wallDefaultsArgs = new CyDialogDefaultsEventArgs();
-        wallDefaultsArgs.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.DefaultDialogData, wallProps)];
+        wallDefaultsArgs.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.DefaultDialogValues, wallProps)];
         wallProps.ReadDefaults(wallDefaultsArgs);
       }
       // A bearer needs at least one material so the page's material list and selector have an
@@ -53,7 +53,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
       {
         layoutProps = new BaseLayoutProperties(typeof(BaseBearer), (int)wallType, true);
         CyDialogDefaultsEventArgs layoutDefaultsArgs = new CyDialogDefaultsEventArgs();
-        layoutDefaultsArgs.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.DefaultDialogData, layoutProps)];
+        layoutDefaultsArgs.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.DefaultDialogValues, layoutProps)];
         layoutProps.ReadDefaults(layoutDefaultsArgs);
       }
       layoutProps.Materials.InstantiateVisuMaterials(true);

@@ -420,7 +420,7 @@ namespace ArConImport {
 					wallProps = new BaseWallProperties(typeof(BaseWall), (int)type, true);
 					CyDialogDefaultsEventArgs args = new CyDialogDefaultsEventArgs();
 					args.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(
-						CyConfigCategoryType.DefaultDialogData, wallProps)];
+						CyConfigCategoryType.Properties, wallProps)];
 					wallProps.ReadDefaults(args);
 				}
 

@@ -27,7 +27,7 @@ namespace Torvolio.PlugIns.SolarPlants.Export
         internal PartsListExportProps()
         {
             var dos = new CyDialogDefaultsEventArgs();
-            dos.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.DefaultDialogData, this)];
+            dos.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.SettingType, this)];
             //Defaults übergeben und evtl. vorsichtshalber Dialogdaten initialisieren, wenn es keine Default gibt
             if (!ReadDefaults(dos))
             {

@@ -1202,7 +1202,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
         {
             Torvolio.CyGUI.Base.CyDialogDefaultsEventArgs eventArgs = new Torvolio.CyGUI.Base.CyDialogDefaultsEventArgs();
             eventArgs.ConfigCategory = Torvolio.PrilaZo.GlobalConfig.Categories[
-                Torvolio.PrilaZo.GlobalConfig.GetCategoryName(Torvolio.PrilaZo.Configuration.CyConfigCategoryType.DefaultDialogData, partsList), true];
+                Torvolio.PrilaZo.GlobalConfig.GetCategoryName(Torvolio.PrilaZo.Configuration.CyConfigCategoryType.InAppType, partsList), true];
 
             this.partsList.WriteDefaults(eventArgs);
         }

@@ -519,7 +519,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
             // prototype. The true argument is passed with the lookup.
             CyDialogDefaultsEventArgs eConfig = new CyDialogDefaultsEventArgs();
 
-            eConfig.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.DefaultDialogData, mPartsListProps), true];
+            eConfig.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.LIST_PROTOTYPE, mPartsListProps), true];
 
             mPartsListProps.WriteDefaults(eConfig);
 

@@ -189,7 +189,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 			// Stores the current parts-list prices as defaults under the SolarPlants configuration
 			// category for this parts list.
 			args.ConfigCategory = CyUtil.GlobalConfig.Categories[CyUtil.GlobalConfig.GetCategoryName
-				(CyUtil.Configuration.CyConfigCategoryType.DefaultDialogData, this.partsList), true];
+				(CyUtil.Configuration.CyConfigCategoryType.SolarPlants, this.partsList), true];
 			this.partsList.WriteDefaults(args);
 		}
 

@@ -82,7 +82,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
         /// </summary>
         private void btnDefault_Click(object sender, EventArgs e)
         {
-            string categoryName = GlobalConfig.GetCategoryName(CyConfigCategoryType.DefaultDialogData, ParentPolyAreaTool.AreaProps);
+            string categoryName = GlobalConfig.GetCategoryName(CyConfigCategoryType.Properties, ParentPolyAreaTool.AreaProps);
             CyConfigCategory category = GlobalConfig.Categories[categoryName, true];
             if (category != null)
             {

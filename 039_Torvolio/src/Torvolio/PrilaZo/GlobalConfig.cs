@@ -836,6 +836,10 @@ namespace Torvolio.PrilaZo
             switch (type)
             {
                 case CyConfigCategoryType.DefaultDialogData:
+                case CyConfigCategoryType.Dialog: case CyConfigCategoryType.DefaultDialogValues: case CyConfigCategoryType.Properties:
+                case CyConfigCategoryType.storyElementPropertiesDefaults: case CyConfigCategoryType.AEC: case CyConfigCategoryType.User:
+                case CyConfigCategoryType.UserConfig: case CyConfigCategoryType.SolarPlants: case CyConfigCategoryType.SettingType:
+                case CyConfigCategoryType.LIST_PROTOTYPE: case CyConfigCategoryType.InAppType:
                     // Without an object type the name is "DefaultDialogData<sep><data type full
                     // name>". With one, the object type and subtype are inserted between them. For
                     // example, subtype 3 gives "...<sep>ObjType<subsep>3<sep>DataType".

@@ -350,7 +350,7 @@ if (xRoofElement == null)
                 {
                     xPropertyBase = new BaseWallProperties(typeof(BaseWall), (int)eWallType, true);
                     CyDialogDefaultsEventArgs eventArg = new CyDialogDefaultsEventArgs();
-                    eventArg.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.DefaultDialogData, xPropertyBase)];
+                    eventArg.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.AEC, xPropertyBase)];
                     xPropertyBase.ReadDefaults(eventArg);
 
                 }
@@ -366,7 +366,7 @@ if (xRoofElement == null)
                 {
                     xBaseLayoutProperties = new BaseLayoutProperties(typeof(BaseWall), (int)eWallType, true);
                     CyDialogDefaultsEventArgs eventArg = new CyDialogDefaultsEventArgs();
-                    eventArg.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.DefaultDialogData, xBaseLayoutProperties)];
+                    eventArg.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.AEC, xBaseLayoutProperties)];
                     xBaseLayoutProperties.ReadDefaults(eventArg);
 
                 }

@@ -34,6 +34,19 @@ namespace Torvolio.PrilaZo.Configuration
         UNDEFINED,
         UserClient,
         GlobalPlugInSettings,
-        ObjectConvert
+        ObjectConvert,
+        // named by the dialog defaults that pages and tools read and write; GlobalConfig.GetCategoryName
+        // keeps them in the DefaultDialogData categories, where these defaults are stored
+        Dialog,
+        DefaultDialogValues,
+        Properties,
+        storyElementPropertiesDefaults,
+        AEC,
+        User,
+        UserConfig,
+        SolarPlants,
+        SettingType,
+        LIST_PROTOTYPE,
+        InAppType
     }
 }

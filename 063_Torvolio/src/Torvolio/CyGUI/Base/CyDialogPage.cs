@@ -870,7 +870,7 @@ namespace Torvolio.CyGUI.Base
 			{
 				// The category is created if it is missing, so the provider always gets a section
 				// to write to.
-				string catName = dialogData.GetCategoryName(CyConfigCategoryType.DefaultDialogData);
+				string catName = dialogData.GetCategoryName(CyConfigCategoryType.Dialog);
 				e.ConfigCategory = GlobalConfig.Categories[catName, true];
 				defaultsProvider.WriteDefaults(e);
 				dialogData.OnWrittenDefaults(e);

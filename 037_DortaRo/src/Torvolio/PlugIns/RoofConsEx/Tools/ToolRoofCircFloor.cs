@@ -241,7 +241,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools {
 
         CyDialogDefaultsEventArgs args = new CyDialogDefaultsEventArgs();
         args.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(
-            CyConfigCategoryType.DefaultDialogData, wallProperties)];
+            CyConfigCategoryType.storyElementPropertiesDefaults, wallProperties)];
 
         wallProperties.ReadDefaults(args);
       }
@@ -256,7 +256,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools {
 
         CyDialogDefaultsEventArgs args = new CyDialogDefaultsEventArgs();
         args.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(
-            CyConfigCategoryType.DefaultDialogData, layoutProperties)];
+            CyConfigCategoryType.storyElementPropertiesDefaults, layoutProperties)];
 
         layoutProperties.ReadDefaults(args);
       }
