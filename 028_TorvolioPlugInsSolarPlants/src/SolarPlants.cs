@@ -447,7 +447,7 @@ namespace Torvolio.PlugIns.SolarPlants
             SolarPartsListExportTask task = new SolarPartsListExportTask(handler, reportSettingsDialog, baseSolarData);
             if (reportSettingsDialog.ShowDialog((IWin32Window)Application.MDIParent) == DialogResult.OK)
             {
-                task.Write(ExportMode.Printer);
+                task.Write(ExportMode.WriteAll);
             }
         }
 

@@ -45,7 +45,7 @@ namespace Torvolio.PlugIns.RoofConstruction {
       // Builds the list before asking for the file, so data errors surface before any file is
       // created.
       this.genericExportList = GetTimberList(exportData);
-      if (exportMode == ExportMode.Printer)
+      if (exportMode == ExportMode.File)
         if (this.GetExportFile() == false)
           return ExportError.CannotCreateFile;
       return base.Write(exportMode);

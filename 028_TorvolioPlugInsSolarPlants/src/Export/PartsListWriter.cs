@@ -154,7 +154,7 @@ namespace Torvolio.PlugIns.SolarPlants.Export
 
             // The file prompt only comes up for report export with SelectExportFile on. Cancelling
             // it aborts the whole export.
-            if ((exportMode == ExportMode.Printer) &&
+            if ((exportMode == ExportMode.ExportReport) &&
                 partsListProps.SelectExportFile &&
                 !GetExportFile())
                 return ExportError.Abort;

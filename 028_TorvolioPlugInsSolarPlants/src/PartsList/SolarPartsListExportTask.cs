@@ -19,7 +19,8 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
 
         internal ExportError Write(ExportMode exportMode)
         {
-            return writer.Write(exportMode);
+            // the task writes all plants as the report export, the mode its writer asks for the file in
+            return writer.Write(exportMode == ExportMode.WriteAll ? ExportMode.ExportReport : exportMode);
         }
     }
 }

@@ -23,7 +23,7 @@ namespace QuantitySurveyReporting
 
             // In export (printer) mode with PrintDoc set, the export file must be resolved first, or the
             // write stops with an error.
-            if (reportDataFacades.PrintDoc && exportMode == ExportMode.Printer && !this.GetExportFile())
+            if (reportDataFacades.PrintDoc && exportMode == ExportMode.OneToOne && !this.GetExportFile())
             {
                 return ExportError.ExportFileNotExisting;
             }

@@ -249,7 +249,7 @@ namespace Torvolio.PlugIns.ItemList2D.Export
 
             // Only the export (printer) mode asks for the export file here. Without one, the write stops before
             // any output.
-            if (exportMode == ExportMode.Printer)
+            if (exportMode == ExportMode.Silent)
             {
                 if (!GetExportFile())
                     return ExportError.ExportFileNotSet;

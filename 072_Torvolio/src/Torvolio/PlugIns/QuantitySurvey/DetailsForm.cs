@@ -300,7 +300,7 @@ namespace Torvolio.PlugIns.QuantitySurvey
             // OK. Cancel leaves nothing written.
             if (data.ShowDialog() == DialogResult.OK)
             {
-                reportWriter.Write(Torvolio.CyCore.Export.ExportMode.Printer);
+                reportWriter.Write(Torvolio.CyCore.Export.ExportMode.ShowDialog);
             }
         }
 

@@ -597,7 +597,7 @@ namespace Torvolio.PlugIns.QuantitySurvey
 			// confirms.
 			QuantitySurveyListReportWriter repWriter = new QuantitySurveyListReportWriter( reportData, true );
 			if (reportData.ShowDialog() == DialogResult.OK)
-				repWriter.Write( ExportMode.Printer);
+				repWriter.Write( ExportMode.Printformat);
 		}
 
 		private static void ExportFacadesToExcel( List< BuildingFacadesCollectionItem > facadeProperties )
@@ -611,7 +611,7 @@ namespace Torvolio.PlugIns.QuantitySurvey
 			QuantitySurveyReportWriterFacades repWriter = new QuantitySurveyReportWriterFacades( reportData, true );
 
 			if (reportData.ShowDialog() == DialogResult.OK)
-				repWriter.Write( ExportMode.Printer);
+				repWriter.Write( ExportMode.Printformat);
 		}
 
 		private static void ExportRoofsToExcel(List<RoofInformationItemCollection> roofInformationItemCollectionList)
@@ -623,7 +623,7 @@ namespace Torvolio.PlugIns.QuantitySurvey
 			};
 			QuantitySurveyReportWriterRoofs repWriter = new QuantitySurveyReportWriterRoofs(data, true);
 			if(data.ShowDialog() == DialogResult.OK)
-				repWriter.Write(ExportMode.Printer);
+				repWriter.Write(ExportMode.Printformat);
 		}
 		#endregion
 

@@ -168,7 +168,7 @@ namespace Torvolio.PlugIns.Quantities.Export
             genericExportList = exportList;
             // Only a real export asks for a target file; cancelling that dialog stops before
             // anything is written.
-            if (exportMode == ExportMode.Printer && !GetExportFile())
+            if (exportMode == ExportMode.Export && !GetExportFile())
                 return ExportError.CancelByUser;
 
             return base.Write(exportMode);

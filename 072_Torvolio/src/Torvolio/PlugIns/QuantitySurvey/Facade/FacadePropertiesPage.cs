@@ -116,7 +116,7 @@ namespace Torvolio.PlugIns.QuantitySurvey.Facade
                 // the dialog opens.
                 if (reportData.ShowDialog() == DialogResult.OK)
                 {
-                    writer.Write(Torvolio.CyCore.Export.ExportMode.Printer);
+                    writer.Write(Torvolio.CyCore.Export.ExportMode.OneToOne);
                 }
             }
         }
