@@ -166,7 +166,7 @@ namespace Torvolio.CyCore.Update
 						this.installNowId = installNowInfo.UniqueStatusID;
 						// The status is set before the user confirms the exit. Cancelling keeps
 						// the dialog open with the timer still running.
-						installNowInfo.Status.UpdateStatus = UpdateStatusType.InstallationConfirmed;
+						installNowInfo.Status.UpdateStatus = UpdateStatusType.InstallationRequested;
 
 						if (installNowInfo.ShutDownAppToInstall)
 						{
@@ -187,7 +187,7 @@ namespace Torvolio.CyCore.Update
 				{
 					updateTimer.Stop();
 					SetRequestedStatusForSelectedItems();
-					// Saves the Confirmed states just set, so the background download logic
+					// Saves the DownloadRequested flags just set, so the background download logic
 					// can see them.
 					UpdateManager.WriteUpdateStatus();
 				}
@@ -280,7 +280,7 @@ namespace Torvolio.CyCore.Update
 			// installable views list every category.
 			foreach (UpdateCategory category in UpdateManager.UpdateInformation.Categories)
 			{
-				if (this.dialogScenario == DialogScenario.NewUpdatesAvailable && category.CategoryType != UpdateCategoryType.Updates)
+				if (this.dialogScenario == DialogScenario.NewUpdatesAvailable && category.CategoryType != UpdateCategoryType.Core)
 					continue;
 				if (this.dialogScenario == DialogScenario.NewAddOnsAvailable && category.CategoryType != UpdateCategoryType.AddOns)
 					continue;
@@ -291,7 +291,7 @@ namespace Torvolio.CyCore.Update
 				{
 					// Core entries appear in the "new" scenarios only when they update an
 					// installed component.
-					if ((category.CategoryType == UpdateCategoryType.Updates) &&
+					if ((category.CategoryType == UpdateCategoryType.Core) &&
 						(this.dialogScenario != DialogScenario.ShowUpdateStatus) &&
 						(this.dialogScenario != DialogScenario.NewDownloadsInstallable) &&
 						(!info.IsUpdateOfInstalledComponent))
@@ -303,7 +303,7 @@ namespace Torvolio.CyCore.Update
 						this.dialogScenario == DialogScenario.NewAddOnsAvailable ||
 						this.dialogScenario == DialogScenario.NewPlugInsAvailable)
 					{
-						if (info.Status.UpdateStatus != UpdateStatusType.Undefined)
+						if (info.Status.UpdateStatus != UpdateStatusType.None)
 							continue;
 					}
 
@@ -312,7 +312,7 @@ namespace Torvolio.CyCore.Update
 						case DialogScenario.NewUpdatesAvailable:
 						case DialogScenario.NewAddOnsAvailable:
 						case DialogScenario.NewPlugInsAvailable:
-							if (info.Status.UpdateStatus != UpdateStatusType.Undefined)
+							if (info.Status.UpdateStatus != UpdateStatusType.None)
 								continue;
 							break;
 						case DialogScenario.ShowUpdateStatus:
@@ -383,9 +383,9 @@ namespace Torvolio.CyCore.Update
 					UpdateInfo info = item.CommonInfo as UpdateInfo;
 					if (info == null) continue;
 
-					if (info.Status.UpdateStatus == UpdateStatusType.Undefined && item.ItemChecked)
+					if (info.Status.UpdateStatus == UpdateStatusType.None && item.ItemChecked)
 					{
-						info.Status.UpdateStatus = UpdateStatusType.Confirmed;
+						info.Status.UpdateStatus = UpdateStatusType.DownloadRequested;
 					}
 				}
 			}
@@ -623,7 +623,7 @@ namespace Torvolio.CyCore.Update
 
 			// The status is reset and saved before the job is cancelled. The list is then rebuilt
 			// from the updated status.
-			info.Status.UpdateStatus = UpdateStatusType.Undefined;
+			info.Status.UpdateStatus = UpdateStatusType.None;
 			info.Status.DownloadProgress = 0.0;
 			UpdateManager.WriteUpdateStatus();
 

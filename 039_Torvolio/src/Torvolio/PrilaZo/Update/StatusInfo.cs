@@ -73,7 +73,8 @@ namespace Torvolio.PrilaZo.Update
             {
                 return ((this.mUpdateStatus == UpdateStatusType.DownloadCompleted) ||
                     (this.mUpdateStatus == UpdateStatusType.DownloadValidated) ||
-                    (this.mUpdateStatus == UpdateStatusType.InstallationConfirmed));
+                    (this.mUpdateStatus == UpdateStatusType.InstallationConfirmed) ||
+                    (this.mUpdateStatus == UpdateStatusType.InstallationRequested));
             }
         }
 

@@ -6,5 +6,8 @@ namespace Torvolio.PrilaZo.Update {
         Updates,
         PlugIns,
         AddOns,
+        // 039 UpdateManager.cs HasAnyFillableEntries skips, of the Updates category, the entries that update no installed
+        // component; 056 CommonInfoDialog.cs FillInfoListBox skips them in the same new-updates list under Core
+        Core = Updates,
     }
 }
