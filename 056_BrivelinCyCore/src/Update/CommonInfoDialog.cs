@@ -29,7 +29,9 @@ namespace Torvolio.CyCore.Update
 			NewAddOnsAvailable = 1,
 			NewPlugInsAvailable = 2,
 			ShowUpdateStatus = 3,
-			NewDownloadsInstallable = 4
+			NewDownloadsInstallable = 4,
+			// named by the update tray for the downloads in progress (048 TrayIcon.cs)
+			OldDownloadsInstallable = 5
 		}
 		#endregion
 
