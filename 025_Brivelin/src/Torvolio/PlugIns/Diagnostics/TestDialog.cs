@@ -199,7 +199,7 @@ namespace Torvolio.PlugIns.Diagnostics
 
             foreach (CyConfigOption option in currCfg.Categories[0].Options)
             {
-                if (option.ValueType == CyConfigValueType.SystemString && option.Value != null)
+                if (option.ValueType == CyConfigValueType.String && option.Value != null)
                 {
                     if (AECManager.MaterialDatabase.FindMaterial(option.Value as string) != null)
                     {

@@ -75,5 +75,13 @@ namespace Torvolio.PrilaZo.Configuration {
         /// Marks a null value rather than a type.
         /// </summary>
         NullReference = 666,
+        // an option's type is set from its value (CyConfigOption.DetermineValueType), and the callers cast the values
+        // read under these names: (string) in 060 CaltaRa.cs and 025 TestDialog.cs ("as string"), "as string" in 060
+        // AECMaterialDatabase.cs GetDefaultMaterialName, (int) in 078 RoomPowerEquipment.cs; 063 LineData.cs gives the
+        // option typed Int32Array an int[] value
+        String = SystemString,
+        Reference = SystemString,
+        ValueList = SystemInt32,
+        Int32Array = SystemInt32Array,
     }
 }

@@ -90,7 +90,7 @@ namespace Torvolio.CaltaRa.Materials
             {
                 // Only non-null Reference options are kept. SortedList.Add throws on a duplicate
                 // ItemName, so the defaults file must not repeat a key.
-                if (option.ValueType == CyConfigValueType.SystemString && option.Value != null)
+                if (option.ValueType == CyConfigValueType.Reference && option.Value != null)
                     defaultHash.Add(option.ItemName, option.Value);
             }
         }

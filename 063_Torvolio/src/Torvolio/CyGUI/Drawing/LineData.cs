@@ -225,7 +225,7 @@ namespace Torvolio.CyGUI.Drawing
                 option = new CyConfigOption() { ItemName = "Pattern" };
                 // The type is set explicitly so the array is stored as integers, matching the
                 // int[] read in the configuration constructor.
-                option.ValueType = CyConfigValueType.SystemInt32Array;
+                option.ValueType = CyConfigValueType.Int32Array;
 
                 int[] values = new int[mLinePattern.Length];
                 for (int i = 0; i < mLinePattern.Length; i++)

@@ -940,7 +940,7 @@ namespace Torvolio.PlugIns.PowerPlan
          }
 
          CyConfigOption cyConfigOption = config.Options[key2];
-         if (cyConfigOption != null && cyConfigOption.ValueType == CyConfigValueType.SystemInt32)
+         if (cyConfigOption != null && cyConfigOption.ValueType == CyConfigValueType.ValueList)
          {
             // The option value is cast directly to int, so it must be boxed as an int.
             num = (int)cyConfigOption.Value;

@@ -624,7 +624,7 @@ namespace Torvolio.CaltaRa.Elements.Layer
 			if (configCategory != null)
 			{
 				CyConfigOption cyConfigOption = configCategory.Options["LayoutFile"];
-				if (cyConfigOption != null && cyConfigOption.ValueType == CyConfigValueType.SystemString && cyConfigOption.Value != null)
+				if (cyConfigOption != null && cyConfigOption.ValueType == CyConfigValueType.String && cyConfigOption.Value != null)
 				{
 					string path = (string)cyConfigOption.Value;
 					string text = null;
