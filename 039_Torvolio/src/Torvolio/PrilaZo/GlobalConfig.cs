@@ -888,6 +888,7 @@ namespace Torvolio.PrilaZo
             switch (localStorageType)
             {
                 case CyConfigStorageType.LocalUserAppData:
+                case CyConfigStorageType.AddOnOption:
                     // The Personal special folder is the user's Documents folder.
                     path = Environment.GetFolderPath(Environment.SpecialFolder.Personal);
                     break;
@@ -927,6 +928,7 @@ namespace Torvolio.PrilaZo
                     path = Path.GetTempPath();
                     break;
                 case CyConfigStorageType.AppPath:
+                case CyConfigStorageType.Resource:
                     path = Application.StartupPath;
                     break;
             }

@@ -125,7 +125,7 @@ public sealed partial class AECManager
 		}
 		else
 		{
-			AECManager.aecTables = new CyConfig(Torvolio.CaltaRa.Resources.Strings.filAecTables, false, CyConfigStorageType.AppPath);
+			AECManager.aecTables = new CyConfig(Torvolio.CaltaRa.Resources.Strings.filAecTables, false, CyConfigStorageType.Resource);
 		}
 		AECManager.materialContainer.Read();
 		AECManager.RegisterBaseProperties();

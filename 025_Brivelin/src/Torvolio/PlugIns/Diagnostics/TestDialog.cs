@@ -180,7 +180,7 @@ namespace Torvolio.PlugIns.Diagnostics
             CyConfig currCfg;
             try
             {
-                currCfg = new CyConfig("aecDefaults", false, CyConfigStorageType.LocalUserAppData);
+                currCfg = new CyConfig("aecDefaults", false, CyConfigStorageType.AddOnOption);
             }
             catch (Exception ex)
             {

@@ -509,7 +509,7 @@ namespace Torvolio.CyGUI.Drawing
                 System.IO.Path.Combine(GlobalConfig.AppCulturePath, Strings.filLineTypes), true);
             // read the user lines
             LoadTypesFromFile(
-                System.IO.Path.Combine(GlobalConfig.GetLocalStoragePath(CyConfigStorageType.LocalUserAppData, true), Strings.filUserLineTypes), false);
+                System.IO.Path.Combine(GlobalConfig.GetLocalStoragePath(CyConfigStorageType.LocalUser, true), Strings.filUserLineTypes), false);
 
         }
 
@@ -539,7 +539,7 @@ namespace Torvolio.CyGUI.Drawing
             // Predefined lines live in the application culture folder and user lines in the local
             // user storage. Only entries whose IsPreDefined matches the argument are written, so
             // each file holds one kind.
-            string tmpName = preDefinedLines ? GlobalConfig.AppCulturePath : GlobalConfig.GetLocalStoragePath(CyConfigStorageType.LocalUserAppData, true);
+            string tmpName = preDefinedLines ? GlobalConfig.AppCulturePath : GlobalConfig.GetLocalStoragePath(CyConfigStorageType.LocalUser, true);
             tmpName = System.IO.Path.Combine(tmpName, preDefinedLines ? Strings.filLineTypes : Strings.filUserLineTypes);
 
             System.IO.FileInfo fi = new System.IO.FileInfo(tmpName);
