@@ -352,7 +352,7 @@ namespace Torvolio.CyVisu.Files
                     foreach(FileChunk chunk in ((ChunkedFile)inFile).Chunks)
                     {
                         Data.Step();
-                        FireStatusTick(ThreadBaseState.Running);
+                        FireStatusTick(ThreadBaseState.Run);
 
                         // The header chunk must come before any geometry, light, material or
                         // texture chunk. Before it, the arrays are null, and the access throws and
@@ -440,7 +440,7 @@ namespace Torvolio.CyVisu.Files
                 for(int i = 0; i < data.materialCount; i++)
                 {
                     Data.Step();
-                    FireStatusTick(ThreadBaseState.Running);
+                    FireStatusTick(ThreadBaseState.Run);
                     // A texture GUID with no matching decoded texture leaves the material without
                     // a base texture.
                     if(data.materials[i].texID != Guid.Empty)
@@ -483,7 +483,7 @@ namespace Torvolio.CyVisu.Files
                 Data.StepOverall();
                 for(int i = 0; i < data.objectCount; i++)
                 {
-                    FireStatusTick(ThreadBaseState.Running);
+                    FireStatusTick(ThreadBaseState.Run);
                     ISceneNode s = data.objects[i].obj;
                     Guid parentID = data.objects[i].parentID;
 
@@ -574,7 +574,7 @@ namespace Torvolio.CyVisu.Files
                 Data.StepOverall();
                 for(int i = 0; i < data.lightCount; i++)
                 {
-                    FireStatusTick(ThreadBaseState.Running);
+                    FireStatusTick(ThreadBaseState.Run);
                     ISceneNode s = data.lights[i].obj;
                     Guid parentID = data.lights[i].parentID;
 

@@ -127,7 +127,7 @@ namespace Torvolio.PlugIns.Converter
 		{
 			// Any state other than WORKING, or a pending cancel, ends the load. That clears
 			// asyncSink and ends the wait loop in convert.
-			if ((e.State == ThreadBaseState.Running) && !cancel) {
+			if ((e.State == ThreadBaseState.WORKING) && !cancel) {
 				if (asyncBase != null) {
 					updateProgressBar(((SharedProgressData) (asyncBase.Data)).OverallProgress, progressBarCurrent);
 				}
