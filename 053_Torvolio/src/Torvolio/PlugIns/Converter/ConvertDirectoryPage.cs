@@ -61,7 +61,7 @@ namespace Torvolio.PlugIns.Converter
 				edtTarget.Text = data.TargetDirectory;
 				chkWithSubDirs.Checked = data.WithSubDirs;
 				chkWithStructure.Checked = data.WithStructure;
-				optKeep.Checked = data.FileHandle == FileHandling.Keep;
+				optKeep.Checked = data.FileHandle == FileHandling.UseExisting;
 				optReplace.Checked = data.FileHandle == FileHandling.Replace;
 				optAsk.Checked = data.FileHandle == FileHandling.Ask;
 				result = UpdateDialogDataResult.DialogUpdated;
@@ -72,7 +72,7 @@ namespace Torvolio.PlugIns.Converter
 				data.TargetDirectory = edtTarget.Text;
 				data.WithSubDirs = chkWithSubDirs.Checked;
 				data.WithStructure = chkWithStructure.Checked;
-				data.FileHandle = optReplace.Checked ? FileHandling.Replace : optAsk.Checked ? FileHandling.Ask : FileHandling.Keep;
+				data.FileHandle = optReplace.Checked ? FileHandling.Replace : optAsk.Checked ? FileHandling.Ask : FileHandling.UseExisting;
 				result = UpdateDialogDataResult.DataValidated;
 			}
 			// A target directory and its structure only count when the objects don't go beside their sources.

@@ -17,5 +17,7 @@ namespace Torvolio.PlugIns.Converter
         Keep = 0,
         Replace = 1,
         Ask = 2,
+        // the batch conversion keeps an existing target file under UseExisting (ProgressDialog.cs)
+        UseExisting = 3,
     }
 }

@@ -284,7 +284,7 @@ namespace Torvolio.PlugIns.Converter
 					// The file is converted when the target does not exist. When it does exist, it
 					// is converted only if the handling is not UseExisting and either no prompt is
 					// required or the user did not answer No.
-					if (!System.IO.File.Exists(targetFile) || (batchFileData.FileHandle != FileHandling.Ask || MessageBox.Show(ResourceHelper.GetString("msgOverWriteFile").Replace("%s", targetFile), ResourceHelper.GetString("strOverWriteFileTitle"), MessageBoxButtons.YesNo, MessageBoxIcon.Question) != DialogResult.No) && batchFileData.FileHandle != FileHandling.Keep) {
+					if (!System.IO.File.Exists(targetFile) || (batchFileData.FileHandle != FileHandling.Ask || MessageBox.Show(ResourceHelper.GetString("msgOverWriteFile").Replace("%s", targetFile), ResourceHelper.GetString("strOverWriteFileTitle"), MessageBoxButtons.YesNo, MessageBoxIcon.Question) != DialogResult.No) && batchFileData.FileHandle != FileHandling.UseExisting) {
 						TorvolioPreview.Scene.ClearScene();
 						lblCurrentFile.Text = sourceFile;
 						progressBarOverall.Value = i;
