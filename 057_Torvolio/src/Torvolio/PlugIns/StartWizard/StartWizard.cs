@@ -310,7 +310,7 @@ namespace Torvolio.PlugIns.StartWizard
                         RunProjectWizard();
                         break;
 
-                    case StartWizardClosingReason.RunVideos:
+                    case StartWizardClosingReason.Training:
                         OpenTrainingVideos();
                         break;
                 }

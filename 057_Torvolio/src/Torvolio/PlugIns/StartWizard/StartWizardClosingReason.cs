@@ -29,5 +29,11 @@ namespace Torvolio.PlugIns.StartWizard
         /// The user has cancelled the dialog
         /// </summary>
         Cancel,
+
+        /// <summary>
+        /// The videos: StartWizardDialog.cs and StartWizardDialogEx.cs close for them with RunVideos, the only reason
+        /// they give for it, and StartWizard.cs opens the training videos under Training.
+        /// </summary>
+        Training = RunVideos,
     }
 }
