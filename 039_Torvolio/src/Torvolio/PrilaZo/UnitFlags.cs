@@ -14,6 +14,9 @@ namespace Torvolio.PrilaZo {
 		/// <summary>The user is asked for the fraction to use.</summary>
 		AskForFraction = 4,
 		/// <summary>The global <see cref="Unit.Precision"/> is used.</summary>
-		UseGlobalPrecision = 8
+		UseGlobalPrecision = 8,
+		/// <summary>The start wizard sets the imperial choice under this name (057 StartWizard.cs); nothing else sets
+		/// the flag that <see cref="Unit"/> reads as UseImperialFormat (039 Unit.cs).</summary>
+		UseImperial = UseImperialFormat
 	}
 }

@@ -524,11 +524,11 @@ namespace Torvolio.PlugIns.StartWizard
                 // Apply new unit settings
                 if (!gridDialogData.UseImperial)
                 {
-                    settings.Unit.Flags &= ~(UnitFlags.UseImperialFormat);
+                    settings.Unit.Flags &= ~(UnitFlags.UseImperial);
                 }
                 else
                 {
-                    settings.Unit.Flags |= UnitFlags.UseImperialFormat;
+                    settings.Unit.Flags |= UnitFlags.UseImperial;
                 }
 
 
