@@ -149,7 +149,7 @@ namespace PowerPlacement
 						{
 							// When a neighbour was snapped to, the link is added if the placement
 							// is vertical and removed otherwise.
-							mp_placementState.RefSymbol?.ChangeWallInfo(powerSymbol, mp_placementState.Vertical ? PowerSymbolChangeReason.AddVertical : PowerSymbolChangeReason.Delete, mp_placementState.Index);
+							mp_placementState.RefSymbol?.ChangeWallInfo(powerSymbol, mp_placementState.Vertical ? PowerSymbolChangeReason.New : PowerSymbolChangeReason.Delete, mp_placementState.Index);
 						}
 						else if (powerSymbol.WallInfo?.OtherSymbols.Count > 0)
 						{

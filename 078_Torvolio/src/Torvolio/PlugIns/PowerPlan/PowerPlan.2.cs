@@ -33,6 +33,9 @@ namespace Torvolio.PlugIns.PowerPlan
         AddHorizontal,
         Delete,
         SizeChanged,
+        // the move tool stacks a snapped symbol onto its neighbour under New (078 WallSnapMoveTool.cs), as the wizard's
+        // snapping does under AddVertical (078 PowerPlanWizard.cs)
+        New = AddVertical,
     }
 
     /// <summary>
