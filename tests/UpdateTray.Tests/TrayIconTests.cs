@@ -125,6 +125,59 @@ namespace Brivelin.UpdateTray.Tests
             finally { Quit(tray); }
         }
 
+        /// <summary>The update folder offers an update of the installed program (version 1.0 in the machine's list of
+        /// installed programs): at start the program shows it as a new update, and OK on it (offered checked) confirms
+        /// it for the download, which then fetches it.</summary>
+        [Fact]
+        public void NewUpdateShownAtStartIsConfirmedAndDownloaded()
+        {
+            const string guid = "{0c9e51d2-3f4a-4b8e-a1d7-5b2e8f6c9a31}", installed = @"SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall\" + guid;
+            Arrange("Setup.exe");
+            using (Microsoft.Win32.RegistryKey key = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(installed))
+                key.SetValue("DisplayVersion", "1.0.0.0");
+            try
+            {
+                File.WriteAllText(Path.Combine(updates, "UpdateInfo.xml"),
+                    "<UpdateInformation><Category Type=\"Updates\">" +
+                    "<Info Guid=\"" + guid + "\" Identifier=\"Torvolio\" Version=\"98.0.0.0\" Name=\"Service pack 98\"" +
+                    " Url=\"" + Path.Combine(updates, "Setup.exe") + "\" Size=\"9\"><Description>Fixes</Description></Info>" +
+                    "</Category></UpdateInformation>");
+                UpdateManager.CheckForUpdates(false);
+                Assert.True(UpdateManager.NewUpdatesAvailable);
+
+                List<string> shown = new List<string>();
+                System.Windows.Forms.Timer user = new System.Windows.Forms.Timer { Interval = 100 };
+                user.Tick += (s, e) =>
+                {
+                    foreach (Form box in Application.OpenForms.Cast<Form>().Where(f => f.Modal && f.Visible).ToList())
+                    {
+                        List<Control> controls = All(box).ToList();
+                        shown.Add(string.Join(", ", controls.OfType<ListBox>().SelectMany(l => l.Items.Cast<object>())));
+                        controls.OfType<Button>().First(b => b.Text.Replace("&", "") == "OK").PerformClick();
+                    }
+                };
+                user.Start();
+                try { Torvolio.CyCore.Update.Updater.ShowUpdatesOnStartup(); }
+                finally { user.Stop(); user.Dispose(); }
+
+                Assert.Contains("Service pack 98", Assert.Single(shown));
+                UpdateInfo update = UpdateManager.UpdateInformation.Categories.Single().Infos.Single();
+                Assert.Equal(UpdateStatusType.Confirmed, update.Status.UpdateStatus);
+                UpdateManager.DownloadConfirmedComponents();
+                for (int i = 0; i < 100 && !File.Exists(update.GetLocalPath()); i++)
+                    Thread.Sleep(100);
+                Assert.Equal("Setup.exe", File.ReadAllText(update.GetLocalPath()));
+            }
+            finally
+            {
+                Microsoft.Win32.Registry.CurrentUser.DeleteSubKey(installed, false);
+                foreach (string state in new[] { "latest.info", "status.xml", "Setup.exe" })
+                    File.Delete(Path.Combine(GlobalConfig.UpdatePath, state));
+                if (Directory.Exists(updates))
+                    Directory.Delete(updates, true);
+            }
+        }
+
         /// <summary>An empty update folder: "Update status..." says that there is no update.</summary>
         [Fact]
         public void UpdateStatusReportsNoUpdateWhenThereIsNone()
