@@ -510,7 +510,7 @@ namespace Brivelin.PlugIns.PsiThermIFC
                 guideProps.GuideType = GuideType.Horizontal;
                 guideProps.LineType = guideLineType;
                 guideProps.LineProps.LineStyle = LineStyle.Solid;
-                guideProps.LineProps.PenStyle = PenStyle.Solid;
+                guideProps.LineProps.PenStyle = PenStyle.Massiv_Level1;
                 guideProps.LineProps.LineColor = Color.DarkGreen;
 
 

@@ -874,7 +874,7 @@ namespace Brivelin.PlugIns.PsiTherm
 
 				prop4 = new Filled2DProperties(typeof(BoundaryElement), iBoundaryType, Filled2DType.Shape);
 				prop4.LineProps.LineColor =  System.Drawing.Color.Black;
-				prop4.LineProps.PenStyle = PenStyle.Dash;
+				prop4.LineProps.PenStyle = PenStyle.ShortDash;
 				prop4.LineProps.Width=0.5f;
 				prop4.WithScaling=false;
 				plugInHost.RegisterBasePropertiesObject(prop4);

@@ -109,7 +109,7 @@ namespace Torvolio.PlugIns.Graphics2D
 				{
 					foreach (int v2dStructIndex in symbolProps.EmptyFillPropsIndizies)
 					{
-						symbol.V2DObjects[v2dStructIndex].FillProps.FillStyle = FillStyle.Empty;
+						symbol.V2DObjects[v2dStructIndex].FillProps.FillStyle = FillStyle.None;
 					}
 				}
 				// assign all misc dialog data

@@ -2687,7 +2687,7 @@ namespace Torvolio.CyCore
 			float unscaledWidth = (float)lineProps.Width;
 
 			Pen pen = null;
-			if(lineProps.LineStyle == LineStyle.Solid)
+			if(lineProps.LineStyle == LineStyle.Standard)
 			{
 				pen = new Pen(lineProps.LineColor);
 				if(pen != null)
@@ -2790,7 +2790,7 @@ namespace Torvolio.CyCore
 					return this.CreateScaledPen(graphics, lineProps, v2l.Line.Length);
 				}
 			}
-			else if(lineProps.LineStyle == LineStyle.Solid)
+			else if(lineProps.LineStyle == LineStyle.Standard)
 			{
 				// This assumes that a standard-style object is a V2DLine. For other types, v2l is
 				// null.

@@ -822,7 +822,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 				}
 				else
 				{
-					FillProps.FillProps.FillStyle = FillStyle.Empty;
+					FillProps.FillProps.FillStyle = FillStyle.NoFill;
 					FillProps.LineProps.PenStyle = PenStyle.DashDot;
 					FillProps.LineProps.LineColor = Color.LightGray;
 					viewMan.InsertPoly3(this, poly, FillProps.LineProps, FillProps.FillProps, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Snappable);

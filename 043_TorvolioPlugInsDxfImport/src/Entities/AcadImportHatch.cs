@@ -36,8 +36,8 @@ namespace Torvolio.PlugIns.DxfImport.Entities
             : base(entity)
         {
             this.poly = new Poly3();
-            this.linePropsField = new LineProperties(LineStyle.Empty);
-            this.fillPropsField = new HatchFillProperties(FillStyle.Empty, Color.Black);
+            this.linePropsField = new LineProperties(LineStyle.Invalid);
+            this.fillPropsField = new HatchFillProperties(FillStyle.Invalid, Color.Black);
 
             try
             {
@@ -194,7 +194,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
                 throw new BaseArgumentException("Entity is not an 'IAcadHatch'.", "entity");
             }
             // Only a plain hatch with the normal island style gets a fill style. Others keep
-            // FillStyle.Empty.
+            // FillStyle.Invalid.
             if (acadHatch.HatchObjectType == AcHatchObjectType.acHatchObject && acadHatch.HatchStyle == AcHatchStyle.acHatchStyleNormal)
             {
                 switch (acadHatch.PatternName)

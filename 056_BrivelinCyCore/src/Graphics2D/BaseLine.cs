@@ -47,7 +47,7 @@ namespace Torvolio.CyCore.Graphics2D
 			
 			// A deviation style is set up only for the deviation line style. For every other style
 			// it stays null, and ComputeScaleDeviation then does nothing.
-			if (p.LineProps.LineStyle == LineStyle.Deviation)
+			if (p.LineProps.LineStyle == LineStyle.DEVIATION)
 			{
 				deviationStyle = DrawUtil.GdiDeviationLineStyleList.GetGDIDeviationStyle(p.LineProps.PenStyle).Clone() as GDIDeviationLineStyle;
 			}
@@ -152,7 +152,7 @@ namespace Torvolio.CyCore.Graphics2D
 			ViewManSection section = viewMan as ViewManSection;
 			// Section views get their own insert calls. The plain style uses the non-clipping
 			// variant there, while other views use the normal clipped insert.
-			if (this.LineProps.LineProps.LineStyle == LineStyle.Deviation)
+			if (this.LineProps.LineProps.LineStyle == LineStyle.DEVIATION)
 			{
 				if (section != null) {section.InsertDeviationLineSegment(this, 
 				                                                         this.startPoint, 
@@ -310,7 +310,7 @@ namespace Torvolio.CyCore.Graphics2D
 			}
 				
 				
-			if (LineProps.LineProps.LineStyle == LineStyle.Deviation)
+			if (LineProps.LineProps.LineStyle == LineStyle.DEVIATION)
 			{
 				// The style is fetched again because the applied data may have changed the pen
 				// style. The scale is then recomputed from the current deviation height.

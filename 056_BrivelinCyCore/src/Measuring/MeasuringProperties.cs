@@ -167,7 +167,7 @@ namespace Torvolio.CyCore.Measuring
 
 				co = category.Options[A.PP.L(17088)];
 				if (co != null)
-					lineProps.PenStyle = co.Value != null ? (PenStyle)co.Value : PenStyle.Solid;
+					lineProps.PenStyle = co.Value != null ? (PenStyle)co.Value : PenStyle.Single;
 
 				co = category.Options[A.PP.L(17105)];
 				if (co != null)
@@ -175,7 +175,7 @@ namespace Torvolio.CyCore.Measuring
 
 				co = category.Options[A.PP.L(17116)];
 				if (co != null)
-					fillProps.FillStyle = co.Value != null ? (FillStyle)co.Value : FillStyle.Empty;
+					fillProps.FillStyle = co.Value != null ? (FillStyle)co.Value : FillStyle.None;
 
 				co = category.Options[A.PP.L(17135)];
 				if (co != null)

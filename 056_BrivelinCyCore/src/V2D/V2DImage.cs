@@ -146,7 +146,7 @@ namespace Torvolio.CyCore.V2D
 
 				// Arrow pens are scaled from a horizontal line as wide as the polygon's bounding
 				// box.
-				if(lineProperties.LineStyle == LineStyle.DinLineStyle)
+				if(lineProperties.LineStyle == LineStyle.Arrow)
 				{
 					double len = poly.GetBBox().Width;
 

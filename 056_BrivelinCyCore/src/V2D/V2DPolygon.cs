@@ -968,7 +968,7 @@ namespace Torvolio.CyCore.V2D
 			Brush brush = null;
 			
 			// create the brush for filling
-			if( this.fillProperties.FillStyle == FillStyle.CustomHatch )
+			if( this.fillProperties.FillStyle == FillStyle.CustomShade || this.fillProperties.FillStyle == FillStyle.CustomHatch )
 				DrawCustomHatchPolygon( viewMap, graphics );
 			else
 				brush = this.fillProperties.CreateBrush();

@@ -270,7 +270,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.ColorBar
 
 			LineProperties lineProps = new LineProperties();
 			lineProps.FillProperties = new FillProperties();
-			lineProps.FillProperties.FillStyle = FillStyle.Empty;
+			lineProps.FillProperties.FillStyle = FillStyle.Clear;
 
 			V2DPolygon polygon = new V2DPolygon(frame, lineProps.FillProperties, lineProps, V2DObjectBehaviorFlags.Selectable|V2DObjectBehaviorFlags.AdaptColor);
 			viewMan.InsertV2DObject( this, polygon );

@@ -725,7 +725,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 
 					LineProperties lp2			= new LineProperties();
 					lp2.LineColor				= Color.Empty;
-					lp2.LineStyle				= LineStyle.Empty;
+					lp2.LineStyle				= LineStyle.None;
 					lp2.FillProperties			= new FillProperties();
 					lp2.FillProperties.FillColor = evColor;
 					lp2.FillProperties.FillStyle = FillStyle.Solid;
@@ -761,7 +761,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 					lpb.LineStyle					= LineStyle.Solid;
 					lpb.FillProperties				= new FillProperties();
 					lpb.FillProperties.FillColor	= Color.Empty;
-					lpb.FillProperties.FillStyle	= FillStyle.Empty;
+					lpb.FillProperties.FillStyle	= FillStyle.None;
 
 					V2DPolygon pSide				= new V2DPolygon(p2, lpb.FillProperties, lpb, V2DObjectBehaviorFlags.CantMove | V2DObjectBehaviorFlags.CantRotPtM);
 

@@ -74,7 +74,7 @@ namespace FenviVan.MelvaTix.IxreTia
         {
             this._LineProps.LineColor = Color.Blue;
             this._LineProps.LineStyle = LineStyle.Solid;
-            this._LineProps.PenStyle = Torvolio.CyGUI.Drawing.PenStyle.Dash;
+            this._LineProps.PenStyle = Torvolio.CyGUI.Drawing.PenStyle.DASH_LARGE;
         }
 
         /// <summary>

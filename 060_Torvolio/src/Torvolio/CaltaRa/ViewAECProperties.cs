@@ -1358,7 +1358,7 @@ namespace Torvolio.CaltaRa
                 this.roofSurfaceLineProps.Width = 0.18f;
                 this.roofSurfaceLineProps.LineColor = Color.Black;
                 this.roofSurfaceLineProps.LineStyle = LineStyle.Solid;
-                this.roofSurfaceLineProps.PenStyle = PenStyle.Solid;
+                this.roofSurfaceLineProps.PenStyle = PenStyle.ByLayer;
 
                 this.roofSurfaceFillProps = new HatchFillProperties();
                 this.roofSurfaceFillProps.FillStyle = FillStyle.Solid;
@@ -1371,7 +1371,7 @@ namespace Torvolio.CaltaRa
                 this.roofPitchLineProps.Width = 0.13f;
                 this.roofPitchLineProps.LineColor = Color.Black;
                 this.roofPitchLineProps.LineStyle = LineStyle.Solid;
-                this.roofPitchLineProps.PenStyle = PenStyle.Solid;
+                this.roofPitchLineProps.PenStyle = PenStyle.ByLayer;
 
                 this.roofPitchLineDistance = 0.2;
 
@@ -1389,7 +1389,7 @@ namespace Torvolio.CaltaRa
                 this.roofEdgesAboutCutLineProps.LineStyle = LineStyle.Solid;
                 // The cut edges, the walls under the roof and the contour lines use ByBlock. The
                 // roof surface and pitch lines use ByLayer.
-                this.roofEdgesAboutCutLineProps.PenStyle = PenStyle.Solid;
+                this.roofEdgesAboutCutLineProps.PenStyle = PenStyle.ByBlock;
 
                 this.wallsUnderRoofDraw = false;
 
@@ -1397,7 +1397,7 @@ namespace Torvolio.CaltaRa
                 this.wallsUnderRoofLineProps.Width = 0.18f;
                 this.wallsUnderRoofLineProps.LineColor = Color.Black;
                 this.wallsUnderRoofLineProps.LineStyle = LineStyle.Solid;
-                this.wallsUnderRoofLineProps.PenStyle = PenStyle.Solid;
+                this.wallsUnderRoofLineProps.PenStyle = PenStyle.ByBlock;
                 this.wallsUnderRoofFillProps = new HatchFillProperties();
                 this.wallsUnderRoofFillProps.BackColor = Color.Gray;
                 this.wallsUnderRoofFillProps.FillColor = Color.Gray;
@@ -1413,13 +1413,13 @@ namespace Torvolio.CaltaRa
                 this.roofIsobaricLineProps1.Width = 0.25f;
                 this.roofIsobaricLineProps1.LineColor = Color.Black;
                 this.roofIsobaricLineProps1.LineStyle = LineStyle.Solid;
-                this.roofIsobaricLineProps1.PenStyle = PenStyle.Solid;
+                this.roofIsobaricLineProps1.PenStyle = PenStyle.ByBlock;
 
                 this.roofIsobaricLineProps2 = new LineProperties();
                 this.roofIsobaricLineProps2.Width = 0.25f;
                 this.roofIsobaricLineProps2.LineColor = Color.Black;
                 this.roofIsobaricLineProps2.LineStyle = LineStyle.Solid;
-                this.roofIsobaricLineProps2.PenStyle = PenStyle.Solid;
+                this.roofIsobaricLineProps2.PenStyle = PenStyle.ByBlock;
             }
             catch (Exception e)
             {
@@ -1438,13 +1438,13 @@ namespace Torvolio.CaltaRa
                 this.stairVisibleEdgesLineProps.Width = 0.18f;
                 this.stairVisibleEdgesLineProps.LineColor = Color.Black;
                 this.stairVisibleEdgesLineProps.LineStyle = LineStyle.Solid;
-                this.stairVisibleEdgesLineProps.PenStyle = PenStyle.Solid;
+                this.stairVisibleEdgesLineProps.PenStyle = PenStyle.ByLayer;
 
                 this.stairInvisibleEdgesLineProps = new LineProperties();
                 this.stairInvisibleEdgesLineProps.Width = 0.18f;
                 this.stairInvisibleEdgesLineProps.LineColor = Color.Black;
                 this.stairInvisibleEdgesLineProps.LineStyle = LineStyle.Solid;
-                this.stairInvisibleEdgesLineProps.PenStyle = PenStyle.Solid;
+                this.stairInvisibleEdgesLineProps.PenStyle = PenStyle.ByBlock;
 
                 this.stairCutDistance = defaultStairCutDistance;
                 this.stairCutHeight = defaultStairCutHeight;
@@ -1455,7 +1455,7 @@ namespace Torvolio.CaltaRa
                 this.stairWalkinglineVisibleLineProps.Width = 0.18f;
                 this.stairWalkinglineVisibleLineProps.LineColor = Color.Black;
                 this.stairWalkinglineVisibleLineProps.LineStyle = LineStyle.Solid;
-                this.stairWalkinglineVisibleLineProps.PenStyle = PenStyle.Solid;
+                this.stairWalkinglineVisibleLineProps.PenStyle = PenStyle.ByLayer;
 
                 // A new stair arrow starts at the maximum size, 0.24 wide and 0.12 long.
                 this.stairArrowWidth = maxStairArrowWidth;

@@ -337,7 +337,7 @@ namespace Brivelin.PlugIns.SurfaceEditor
                 if (!this.surfaceProperties.Contours[i2].Create)
                 {
                     osp.Filling.BackColor = Color.Transparent;
-                    osp.Filling.FillStyle = CyGUI.Drawing.FillStyle.Empty;
+                    osp.Filling.FillStyle = CyGUI.Drawing.FillStyle.Clear;
                     osp.LineProps.LineColor = Color.Gray;
                 }
                 else
@@ -430,7 +430,7 @@ namespace Brivelin.PlugIns.SurfaceEditor
                     if (!this.surfaceProperties.Contours[i].Create)
                     {
                         spr.Filling.BackColor = Color.Transparent;
-                        spr.Filling.FillStyle = CyGUI.Drawing.FillStyle.Empty;
+                        spr.Filling.FillStyle = CyGUI.Drawing.FillStyle.Clear;
                         spr.LineProps.LineColor = Color.Gray;
                     }
                     else

@@ -160,9 +160,9 @@
                     // the contour line stays on top.
                     viewMan.InsertPoly3(this, p.OutsidePoly, lp, fp, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Snapable, drawingPriority - 1);
                     // Zeichnen der gestrichelten Zuschneidekante.
-                    fp = new HatchFillProperties(FillStyle.Empty, Color.Gray);
+                    fp = new HatchFillProperties(FillStyle.Transparent, Color.Gray);
                     lp = new LineProperties();
-                    lp.PenStyle = PenStyle.Dash;
+                    lp.PenStyle = PenStyle.Dashed;
                     // The dashed line is the drawn contour before overhangs, shown inside the
                     // filled outside polygon.
                     viewMan.InsertPoly3(this, p.Contour, lp, fp, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Snapable, drawingPriority);

@@ -188,15 +188,15 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
 
             // Draw zone polygon
             Color lcolor = Color.Black;
-            LineProperties lprop = new LineProperties(LineStyle.Empty, 1.0f, lcolor);
-            HatchFillProperties fprop = new HatchFillProperties(FillStyle.Empty, lcolor);
+            LineProperties lprop = new LineProperties(LineStyle.None, 1.0f, lcolor);
+            HatchFillProperties fprop = new HatchFillProperties(FillStyle.None, lcolor);
             lprop.LineColor = lcolor;
             lprop.PenStyle = PenStyle.DashDot;
             vctrl.AddPoly(roofPoly, 10, Filled2DType.Filled, lprop, fprop);
 
             // Draw dach polygon
-            lprop = new LineProperties(LineStyle.Empty, 1.0f, lcolor);
-            fprop = new HatchFillProperties(FillStyle.Empty, lcolor);
+            lprop = new LineProperties(LineStyle.None, 1.0f, lcolor);
+            fprop = new HatchFillProperties(FillStyle.None, lcolor);
             lprop.LineColor = lcolor;
             lprop.PenStyle = PenStyle.Solid;
             // Wider roof outline once the measure offset goes above its minimum of 1.0, that is
@@ -278,7 +278,7 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
             // Darstellung des Pfeils
             Poly2 arrrow = GetFlagPoly(f0a3);
             Color lc = Color.Blue;
-            LineProperties linep = new LineProperties(LineStyle.Empty, 1.0f, lc);
+            LineProperties linep = new LineProperties(LineStyle.None, 1.0f, lc);
             Color col = Color.FromArgb(75, lc);
             HatchFillProperties fillp = new HatchFillProperties(FillStyle.Solid, col);
             linep.LineColor = lc;

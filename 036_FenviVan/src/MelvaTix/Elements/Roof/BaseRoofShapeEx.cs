@@ -528,7 +528,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				LineProperties lp = new LineProperties();
 
 				lp.LineColor = Color.DarkSeaGreen;
-				lp.PenStyle = PenStyle.Dot;
+				lp.PenStyle = PenStyle.DOT_LINE;
 
 				foreach (RoofSection rs in props.RoofSections)
 				{

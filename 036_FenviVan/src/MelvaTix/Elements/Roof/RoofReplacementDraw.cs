@@ -200,7 +200,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 								//shadow light
 								viewMan.InsertPoly3Ex(Roof
 									, p3Ex
-									, new LineProperties(LineStyle.Empty)
+									, new LineProperties(LineStyle.Null)
 									, viewProp.RoofSurfaceFillProps
 									, V2DObjectBehaviorFlags.Displayable | V2DObjectBehaviorFlags.Printable | V2DObjectBehaviorFlags.IgnoreInsertion);
 							}

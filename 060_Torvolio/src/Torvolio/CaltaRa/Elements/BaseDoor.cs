@@ -573,8 +573,8 @@ namespace Torvolio.CaltaRa.Elements
 
             // A border is drawn only when both edge line styles are non-editable. In that case it
             // is drawn only while the door is selected, see DrawSelectedOnly below.
-            LineProperties borderLineProps = (DoorRepresentationProps.InnerEdgeLineProps.LineStyle == LineStyle.Empty
-                && DoorRepresentationProps.OuterEdgeLineProps.LineStyle == LineStyle.Empty) ?
+            LineProperties borderLineProps = (DoorRepresentationProps.InnerEdgeLineProps.LineStyle == LineStyle.NonEditable
+                && DoorRepresentationProps.OuterEdgeLineProps.LineStyle == LineStyle.NonEditable) ?
                 LineProperties.Default : LineProperties.Empty;
             // color drawing
             if (DrawCustom)

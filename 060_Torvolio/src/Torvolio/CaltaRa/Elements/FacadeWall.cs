@@ -69,7 +69,7 @@ namespace Torvolio.CaltaRa.Elements
 
                 LineProperties lineProperties = new LineProperties {
                                                                             PenStyle =
-                                                                                PenStyle.DashDot
+                                                                                PenStyle.DashDotDash
                                                                         };
 
                 // Wall sides 0 and 2 are outlined dash-dot-dash. Degenerate segments are skipped.

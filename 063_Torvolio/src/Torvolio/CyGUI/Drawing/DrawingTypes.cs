@@ -38,6 +38,13 @@ namespace Torvolio.CyGUI.Drawing
 		// named by the first commit's roof wind zone preview and grid array properties; each has its own value
 		HS_FDIAGONAL,
 		kNone,
+		// named by the first commit's elements, pages and the DXF import; each has its own value
+		None,
+		Clear,
+		Invalid,
+		NoFill,
+		TransparentFill,
+		CustomShade
 	}
 
 	public enum HAlignment
@@ -86,7 +93,15 @@ namespace Torvolio.CyGUI.Drawing
 		/// Drawn with the pen scaled over the object's extent, like a back line.
 		/// </summary>
 		UseBackLine,
-		Dash
+		Dash,
+		// named by the first commit's elements, previews and views; each has its own value
+		None,
+		DEVIATION,
+		Standard,
+		NonEditable,
+		Null,
+		Arrow,
+		Invalid
 	}
 
 	public enum PenStyle
@@ -97,7 +112,20 @@ namespace Torvolio.CyGUI.Drawing
 		DashDot,
 		DashDotDot,
 		Point,
-		Centered
+		Centered,
+		// named by the first commit's elements and view properties; each has its own value
+		ByBlock,
+		ByLayer,
+		Dashed,
+		Dotted,
+		Massiv_Level1,
+		ShortDash,
+		DOT_LINE,
+		DASH_LARGE,
+		Single,
+		CutOff,
+		DashDotDash,
+		Double
 	}
 
 	/// <summary>

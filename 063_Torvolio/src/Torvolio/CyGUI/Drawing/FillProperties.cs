@@ -372,8 +372,8 @@ namespace Torvolio.CyGUI.Drawing
 
 		/// <summary>
 		/// Returns null for an empty fill and for a texture fill without an image, so callers must
-		/// check for null before drawing. The unhandled styles get the shared transparent brush,
-		/// which must not be disposed.
+		/// check for null before drawing. Path gradient and custom hatch get the shared transparent
+		/// brush, which must not be disposed; a style without a case gets a transparent brush of its own.
 		/// </summary>
 		public virtual Brush CreateBrush(Rectangle rect, Color curFillColor)
 		{
@@ -410,7 +410,7 @@ namespace Torvolio.CyGUI.Drawing
 					return Brushes.Transparent;
 			}
 
-			return Brushes.Transparent;
+			return new SolidBrush(Color.Transparent);
 		}
 
 		/// <summary>

@@ -335,7 +335,7 @@ namespace Torvolio.CyGUI.Drawing
         public Pen LastCreatedPen
         {
             // Only a reference to the most recent pen. This class does not dispose it. It may be
-            // null for an Empty style, or the shared Pens.Transparent.
+            // null for an Empty style.
             get { return _lastCreatedPen; }
         }
 
@@ -1139,9 +1139,9 @@ namespace Torvolio.CyGUI.Drawing
                     return p;
 
                 default:
-                    // The shared Pens.Transparent instance belongs to GDI+ and must not be
-                    // disposed by callers.
-                    return Pens.Transparent;
+                    // A style without a case gets a transparent pen of its own: the callers
+                    // dispose the pen they get.
+                    return new Pen(Color.Transparent, penWidth);
             }
         }
 

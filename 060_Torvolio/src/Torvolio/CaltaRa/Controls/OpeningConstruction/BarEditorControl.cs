@@ -150,7 +150,7 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 
         private static LineProperties BuildAreaLinePropeties()
         {
-            return new LineProperties(LineStyle.Solid, 0.01f, Color.Black) { PenStyle = PenStyle.Solid };
+            return new LineProperties(LineStyle.Solid, 0.01f, Color.Black) { PenStyle = PenStyle.CutOff };
         }
 
         private static HatchFillProperties BuildAreaFillProperties()

@@ -51,7 +51,7 @@ namespace Torvolio.CaltaRa.Elements.Foundation
             // assigns.
             this.thickness = type == FoundationType.BasePlate ? 0.4 : 0.8; // BasePlate:400mm, Other:800mm
             this.linePropertiesBPoly = new LineProperties(LineProperties.Default);
-            this.linePropertiesBPoly.PenStyle = PenStyle.Dot;
+            this.linePropertiesBPoly.PenStyle = PenStyle.Dotted;
             // visuals
             this.texTransform = new Transform3D();
             // The list holds this same Transform3D instance, so edits through TextureTransform

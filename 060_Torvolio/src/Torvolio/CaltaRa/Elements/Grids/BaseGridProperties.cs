@@ -45,7 +45,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
 
 		private double[] elementDistanceY = new double[] { 0d, 0.02d };
 
-		private readonly HatchFillProperties elementFillProps = new HatchFillProperties(FillStyle.Empty, Color.Transparent);
+		private readonly HatchFillProperties elementFillProps = new HatchFillProperties(FillStyle.TransparentFill, Color.Transparent);
 
 		private readonly LineProperties elementLineProps = new LineProperties(0f, Color.Black);
 

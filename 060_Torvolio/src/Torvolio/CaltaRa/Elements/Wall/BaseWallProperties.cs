@@ -128,10 +128,10 @@ namespace Torvolio.CaltaRa.Elements.Wall
 			lp.FillProperties = new FillProperties();
 
 			if(fWallType == WallType.UnderBeam)
-				lp.PenStyle = PenStyle.Dash;
+				lp.PenStyle = PenStyle.Dashed;
 			else if(fWallType == WallType.DivideRoom)
 			{
-				lp.PenStyle = PenStyle.DashDotDot;
+				lp.PenStyle = PenStyle.Double;
 			}
 
 			// Beam and foundation types get four face line styles, each its own copy. All other

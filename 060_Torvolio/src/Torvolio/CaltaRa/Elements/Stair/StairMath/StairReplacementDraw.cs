@@ -924,7 +924,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
         private static LineProperties GetInvisibleLineProps()
         {
             LineProperties lp = new LineProperties();
-            lp.PenStyle = PenStyle.Dot;
+            lp.PenStyle = PenStyle.Dotted;
             return lp;
         }
 
