@@ -641,7 +641,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             {
                 // The final true sets this circle tool apart from the plain circle tools, which
                 // pass false.
-                Tool tool = new FoundationToolCircle(v.Document, v.ActiveFoil, Strings.strConus, null, Tool.ExclusiveMode.Exclusive, 2, ToolCircle.CircleType.CenterRadius, false, CaltaRa.Elements.Foundation.FoundationType.Foundation, true);
+                Tool tool = new FoundationToolCircle(v.Document, v.ActiveFoil, Strings.strConus, null, Tool.ExclusiveMode.Exclusive, 2, ToolCircle.CircleType.Radius2Points, false, CaltaRa.Elements.Foundation.FoundationType.Foundation, true);
 
                 v.Document.ToolStack.Push(tool, true);
             }
@@ -674,7 +674,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
             if (v != null && v.IsGraphicView && v.Document != null)
             {
-                Tool tool = new FoundationToolCircle(v.Document, v.ActiveFoil, CyCore.ResourceHelper.GetString("strCircleSingular"), null, Tool.ExclusiveMode.Exclusive, 2, ToolCircle.CircleType.CenterRadius, false, CaltaRa.Elements.Foundation.FoundationType.Foundation, false);
+                Tool tool = new FoundationToolCircle(v.Document, v.ActiveFoil, CyCore.ResourceHelper.GetString("strCircleSingular"), null, Tool.ExclusiveMode.Exclusive, 2, ToolCircle.CircleType.Radius2Points, false, CaltaRa.Elements.Foundation.FoundationType.Foundation, false);
 
                 v.Document.ToolStack.Push(tool, true);
             }
@@ -692,7 +692,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             {
                 // Diameter2Points: the two clicks span the diameter. The radius variant uses
                 // Radius2Points.
-                Tool tool = new FoundationToolCircle(v.Document, v.ActiveFoil, CyCore.ResourceHelper.GetString("strCircleSingular"), null, Tool.ExclusiveMode.Exclusive, 2, ToolCircle.CircleType.CenterDiameter, false, CaltaRa.Elements.Foundation.FoundationType.Foundation,false);
+                Tool tool = new FoundationToolCircle(v.Document, v.ActiveFoil, CyCore.ResourceHelper.GetString("strCircleSingular"), null, Tool.ExclusiveMode.Exclusive, 2, ToolCircle.CircleType.Diameter2Points, false, CaltaRa.Elements.Foundation.FoundationType.Foundation,false);
 
                 v.Document.ToolStack.Push(tool, true);
             }
@@ -719,7 +719,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             if (v != null && v.IsGraphicView && v.Document != null)
             {
                 // Three clicks define the circle through points on its radius.
-                Tool tool = new FoundationToolCircle(v.Document, v.ActiveFoil, CyCore.ResourceHelper.GetString("strCircleSingular"), null, Tool.ExclusiveMode.Exclusive, 3, ToolCircle.CircleType.ThreePointsToCircle, false, CaltaRa.Elements.Foundation.FoundationType.Foundation,false);
+                Tool tool = new FoundationToolCircle(v.Document, v.ActiveFoil, CyCore.ResourceHelper.GetString("strCircleSingular"), null, Tool.ExclusiveMode.Exclusive, 3, ToolCircle.CircleType.Radius3Points, false, CaltaRa.Elements.Foundation.FoundationType.Foundation,false);
 
                 v.Document.ToolStack.Push(tool, true);
             }

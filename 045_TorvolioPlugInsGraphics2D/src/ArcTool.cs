@@ -73,7 +73,8 @@ namespace Torvolio.PlugIns.Graphics2D
 
 			switch(Type)
 			{
-				case ArcType.ThreePointsDiameter:
+				case ArcType.Arc3P:
+				case ArcType.START_END_ANGLE:
 				{
 					// The first two points span a diameter: center is their midpoint, so for (0,0)
 					// and (4,0) the radius is 2; the third point gives the arc's end.
@@ -89,7 +90,8 @@ namespace Torvolio.PlugIns.Graphics2D
 				}
 					break;
                 
-                case ArcType.ThreePointsRadius:
+                case ArcType.ArcCenterStartPoints:
+                case ArcType.START_START_RADIUS:
 				{
 					// Points[0] is the center and Points[1] lies on the arc, so their distance is
 					// the radius.
@@ -103,7 +105,8 @@ namespace Torvolio.PlugIns.Graphics2D
 						document.Insert(circle, foil, undoText);
 				}
 					break;
-                case ArcType.ThreePoints:
+                case ArcType.Sector:
+                case ArcType.OUTER_AND_ONE:
 			    {
 				    // The three points are projected into view coordinates so the circumcircle is
 				    // computed in the view's plane.

@@ -69,6 +69,7 @@ namespace Torvolio.PlugIns.Graphics2D
 			switch(Type)
 			{
 				case CircleType.CenterRadius:
+				case CircleType.CENTER:
 					{
 						// Points[0] is the center and Points[1] lies on the circle.
 						double radius = Points[0].GetDistanceTo(Points[1]);
@@ -86,6 +87,7 @@ namespace Torvolio.PlugIns.Graphics2D
 					}
 					break;
 				case CircleType.CenterDiameter:
+				case CircleType.DIAMETER:
 					{
 						// The two points are the ends of a diameter: for (0,0) and (6,0) the
 						// center is (3,0) and the radius 3.
@@ -105,6 +107,7 @@ namespace Torvolio.PlugIns.Graphics2D
 					}
 					break;
 				case CircleType.ThreePointsToCircle:
+				case CircleType.THREEPNT:
 				{
 					// The circumcircle is computed in view coordinates and its center converted
 					// back to world coordinates.

@@ -40,14 +40,16 @@ namespace Torvolio.PlugIns.Graphics2D
 				{
 					switch(t.Type)
 					{
-						case global::Torvolio.CyCore.Tools.ToolRectangle.RectType.Corners:
+						case global::Torvolio.CyCore.Tools.ToolRectangle.RectType.TwoPoints:
+						case global::Torvolio.CyCore.Tools.ToolRectangle.RectType.MIDDLE:
 						{
 							Point start = viewMap.WCtoDC(t.Points[0]);
 							cursor.DrawRectangle(start, screenPoint);
 						}
 						
 							break;
-						case global::Torvolio.CyCore.Tools.ToolRectangle.RectType.Rotated:
+						case global::Torvolio.CyCore.Tools.ToolRectangle.RectType.ThreePoints:
+						case global::Torvolio.CyCore.Tools.ToolRectangle.RectType.LOWERRIGHTUPPERLEFT:
 						{
 							// With one point placed only the first edge is shown, from the start
 							// point to the cursor.

@@ -65,6 +65,7 @@ namespace Torvolio.PlugIns.Graphics2D
 			switch(Type)
 			{
 				case EllipseType.CenterPosition:
+				case EllipseType.CENTER:
 				{
 					// Radii are measured along the view's axes, so the ellipse stays aligned to
 					// the view.
@@ -89,6 +90,7 @@ namespace Torvolio.PlugIns.Graphics2D
 				}
 					break;
 				case EllipseType.CornerToCorner:
+				case EllipseType.DIAMETER:
 				{
 					Vector2 start = new Vector2(viewMan.WCtoViewManC(Points[0]));
 					Vector2 end = new Vector2(viewMan.WCtoViewManC(Points[1]));
@@ -114,6 +116,7 @@ namespace Torvolio.PlugIns.Graphics2D
 				}
 					break;
 				case EllipseType.CenterScaleAngle:
+				case EllipseType.Diameter2PntsTool:
 				{
 					Vector3 center = Points[0].Transformed(viewMan.Transform);
 					Vector3 dimension = Points[1].Transformed(viewMan.Transform);

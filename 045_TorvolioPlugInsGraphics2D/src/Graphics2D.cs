@@ -824,7 +824,7 @@ namespace Torvolio.PlugIns.Graphics2D
             // Circle by centre takes 2 points.
             Tool tool = new CircleTool(activeView.Document, activeView.ActiveFoil,
                         ResourceHelper.GetString("strCircle"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 2,
-                ToolCircle.CircleType.CenterRadius, false);
+                ToolCircle.CircleType.CENTER, false);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -836,7 +836,7 @@ namespace Torvolio.PlugIns.Graphics2D
             // Circle by diameter takes 2 points.
             Tool tool = new CircleTool(activeView.Document, activeView.ActiveFoil,
                         ResourceHelper.GetString("strCircle"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 2,
-                ToolCircle.CircleType.CenterDiameter, false);
+                ToolCircle.CircleType.DIAMETER, false);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -848,7 +848,7 @@ namespace Torvolio.PlugIns.Graphics2D
             // Circle through three points takes 3 points.
             Tool tool = new CircleTool(activeView.Document, activeView.ActiveFoil,
                         ResourceHelper.GetString("strCircle"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 3,
-                ToolCircle.CircleType.ThreePointsToCircle, false);
+                ToolCircle.CircleType.THREEPNT, false);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -859,7 +859,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
             // A rectangle from its middle takes 2 points.
             Tool tool = new RectTool(activeView.Document, activeView.ActiveFoil,
-                        ResourceHelper.GetString("strRect"), 2, ToolRectangle.RectType.Corners);
+                        ResourceHelper.GetString("strRect"), 2, ToolRectangle.RectType.MIDDLE);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -870,7 +870,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
             // A rectangle from two corners is created with 3 points.
             Tool tool = new RectTool(activeView.Document, activeView.ActiveFoil,
-                        ResourceHelper.GetString("strRect"), 3, ToolRectangle.RectType.Rotated);
+                        ResourceHelper.GetString("strRect"), 3, ToolRectangle.RectType.LOWERRIGHTUPPERLEFT);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -882,7 +882,7 @@ namespace Torvolio.PlugIns.Graphics2D
             // Ellipse by centre takes 2 points.
             Tool tool = new EllipseTool(activeView.Document, activeView.ActiveFoil,
                 ResourceHelper.GetString("strEllipse"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 2,
-                ToolEllipse.EllipseType.CenterPosition, false);
+                ToolEllipse.EllipseType.CENTER, false);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -895,7 +895,7 @@ namespace Torvolio.PlugIns.Graphics2D
             // points.
             Tool tool = new EllipseTool(activeView.Document, activeView.ActiveFoil,
                 ResourceHelper.GetString("strEllipse"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 3,
-                ToolEllipse.EllipseType.CenterScaleAngle, false);
+                ToolEllipse.EllipseType.Diameter2PntsTool, false);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -907,7 +907,7 @@ namespace Torvolio.PlugIns.Graphics2D
             // Ellipse by diameter takes 2 points.
             Tool tool = new EllipseTool(activeView.Document, activeView.ActiveFoil,
                 ResourceHelper.GetString("strEllipse"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 2,
-                ToolEllipse.EllipseType.CornerToCorner, false);
+                ToolEllipse.EllipseType.DIAMETER, false);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -919,7 +919,7 @@ namespace Torvolio.PlugIns.Graphics2D
             // All three arc tools take 3 points.
             Tool tool = new ArcTool(activeView.Document, activeView.ActiveFoil,
                         ResourceHelper.GetString("strArc"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 3,
-                ToolArc.ArcType.ThreePoints);
+                ToolArc.ArcType.OUTER_AND_ONE);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -930,7 +930,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
             Tool tool = new ArcTool(activeView.Document, activeView.ActiveFoil,
                         ResourceHelper.GetString("strArc"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 3,
-                ToolArc.ArcType.ThreePointsRadius);
+                ToolArc.ArcType.START_START_RADIUS);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -941,7 +941,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
             Tool tool = new ArcTool(activeView.Document, activeView.ActiveFoil,
                         ResourceHelper.GetString("strArc"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 3,
-                ToolArc.ArcType.ThreePointsDiameter);
+                ToolArc.ArcType.START_END_ANGLE);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -1005,7 +1005,7 @@ namespace Torvolio.PlugIns.Graphics2D
             activeView.Document.ToolStack.AbortAllTools();
 
             ImageTool tool = new(activeView.Document, activeView.ActiveFoil,
-                        ResourceHelper.GetString("strImage"), 2, ToolRectangle.RectType.Corners);
+                        ResourceHelper.GetString("strImage"), 2, ToolRectangle.RectType.MIDDLE);
             if (tool.GetFileName())
                 activeView.Document.ToolStack.Push(tool);
         }
@@ -1020,7 +1020,7 @@ namespace Torvolio.PlugIns.Graphics2D
             activeView.Document.ToolStack.AbortAllTools();
 
             ImageTool tool = new(activeView.Document, activeView.ActiveFoil,
-                        ResourceHelper.GetString("strImage"), 3, ToolRectangle.RectType.Rotated);
+                        ResourceHelper.GetString("strImage"), 3, ToolRectangle.RectType.LOWERRIGHTUPPERLEFT);
             if (tool.GetFileName())
                 activeView.Document.ToolStack.Push(tool);
         }

@@ -90,6 +90,7 @@ namespace Torvolio.PlugIns.Graphics2D
 			switch (Type)
 			{
 				case RectType.Corners:
+				case RectType.MIDDLE:
 				{
 						// The two picked corners are converted to view coordinates so the other
 						// two corners come out axis-aligned in the view, then converted back to
@@ -109,7 +110,8 @@ namespace Torvolio.PlugIns.Graphics2D
 						else document.Insert(rect, foil, undoText);
 					}
 					break;
-				case RectType.Rotated:
+				case RectType.Diagonal:
+				case RectType.LOWERRIGHTUPPERLEFT:
 					{
 						// Points 0 and 1 form one edge, and the third point's perpendicular offset
 						// from that line places the opposite edge. E.g. edge (0,0)-(4,0) with

@@ -131,7 +131,7 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
 
                 window.InvokeToolClickEvent(ResourceHelper.GetGuid("CircleHow3").ToString());
                 CircleTool threePoints = Assert.IsType<CircleTool>(CyApp.ActiveDocument.ToolStack.Peek());
-                Assert.Equal(ToolCircle.CircleType.ThreePointsToCircle, threePoints.Type);
+                Assert.Equal(ToolCircle.CircleType.THREEPNT, threePoints.Type);
                 ProgramWindow.Point(0, 0);
                 ProgramWindow.Point(0.2, 0.2);
                 ProgramWindow.Point(0.5, 0.5);
@@ -145,6 +145,50 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                 BaseCircle byThree = Drawn<BaseCircle>(view).Single(c => c != byCentre);
                 AssertNear(new Vector3(0, 0, 0), byThree.Circle.Center);
                 Assert.Equal(0.3, byThree.Circle.Radius, 9);
+            });
+        }
+
+        /// <summary>The rectangle, ellipse and arc tools draw from the points of the how tool chosen: two corners
+        /// give a rectangle (the same corner twice gives the box that it has no area, and no rectangle), three points a
+        /// rotated one, centre and corner an ellipse of those radii, centre, start and end an arc.</summary>
+        [Fact]
+        public void RectanglesEllipseAndArcByTheirHowTools()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocumentWithTool(window, "Rectangle");
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("RectHow1").ToString());
+                ProgramWindow.Point(0, 0);
+                List<string> boxes = ProgramWindow.Answering("OK", () => ProgramWindow.Point(0, 0));
+                Assert.Contains("no area", Assert.Single(boxes));
+                Assert.Empty(Drawn<BaseRect>(view));
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(0.4, 0.2);
+                Assert.Single(Drawn<BaseRect>(view));
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("RectHow2").ToString());
+                ProgramWindow.Point(1, 0);
+                ProgramWindow.Point(1.4, 0);
+                ProgramWindow.Point(1.2, 0.3);
+                Assert.Equal(2, Drawn<BaseRect>(view).Count);
+
+                StartTool(window, "Ellipse");
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("EllipseHow1").ToString());
+                // the ellipse and arc tools read where the mouse snapped: it is over the view, off the shapes
+                Point free = ((ViewMap2D)view.ViewMap).WCtoDC(new Vector3(0.2, 1.8, 0));
+                ProgramWindow.Mouse(view, "MouseMove", free.X, free.Y, MouseButtons.None);
+                ProgramWindow.Point(0, 1);
+                ProgramWindow.Point(0.3, 1.2);
+                BaseEllipse ellipse = Assert.Single(Drawn<BaseEllipse>(view));
+                Assert.Equal(0.3, ellipse.RadiusX, 9);
+                Assert.Equal(0.2, ellipse.RadiusY, 9);
+
+                StartTool(window, "Arc");
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("ArcHow2").ToString());
+                ProgramWindow.Mouse(view, "MouseMove", free.X, free.Y, MouseButtons.None);
+                ProgramWindow.Point(2, 0);
+                ProgramWindow.Point(2.5, 0);
+                ProgramWindow.Point(2, 0.5);
+                Assert.Single(Drawn<BaseArc>(view));
             });
         }
 

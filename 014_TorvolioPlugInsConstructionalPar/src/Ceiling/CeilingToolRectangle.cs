@@ -29,7 +29,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Ceiling
                                 string undoText,
                                 CyCore.Cursors.Cursor cursor,
                                 CyCore.Tools.Tool.ExclusiveMode exclusiveMode):
-      base(doc, foil, undoText, cursor, exclusiveMode, 2, ToolRectangle.RectType.Unconstrained)
+      base(doc, foil, undoText, cursor, exclusiveMode, 2, ToolRectangle.RectType.Coord)
     {
       // Corners snap to object vertices and edges.
       this.adjustAtObjectFlags = SnapOnObjectFlags.Vertex | SnapOnObjectFlags.Edge;

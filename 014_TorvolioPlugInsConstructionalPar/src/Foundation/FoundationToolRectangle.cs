@@ -27,7 +27,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
       string undoText,
       FoundationType type,
       Tool.ExclusiveMode exclusiveMode)
-      : base(doc, foil, undoText, (Torvolio.CyCore.Cursors.Cursor) null, exclusiveMode, 2, ToolRectangle.RectType.Unconstrained)
+      : base(doc, foil, undoText, (Torvolio.CyCore.Cursors.Cursor) null, exclusiveMode, 2, ToolRectangle.RectType.Free)
     {
       // Snapping takes in both the inside and the rim of existing boxes.
       this.adjustAtObjectFlags = Tool.SnapOnObjectFlags.BoxInterior | Tool.SnapOnObjectFlags.BoxRim;

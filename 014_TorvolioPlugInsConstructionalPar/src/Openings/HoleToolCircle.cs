@@ -41,7 +41,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 		/// <param name="holeType">Hole type.</param>
 		public HoleToolCircle (Document doc, BFoil foil, string undoText,
             Cursor cursor, ExclusiveMode exclusiveMode, HoleType holeType)
-			: base(doc, foil, undoText, cursor, exclusiveMode, 2, ToolCircle.CircleType.CenterDiameter, false)
+			: base(doc, foil, undoText, cursor, exclusiveMode, 2, ToolCircle.CircleType.Diametral, false)
 		{
 			// The circle is not tied to the working plane because it is placed on the face of the
 			// wall or ceiling it is inserted into.

@@ -319,7 +319,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 // arc opens away from the wall on either sill.
                 var msrangle = new SketchMeasureAngle(this.sketchSill, refPoint, -sill.Angle);
                 msrangle.Offset = outside ? new Vector2(5.0, -5.0) : new Vector2(-5.0, -5.0);
-				msrangle.Alignment = AngleAlignment.VerticalDown;
+				msrangle.Alignment = AngleAlignment.DOWN;
 				msrangle.Direction = (outside ? MoveDirection.Left : MoveDirection.Right);
 				this.sketchSill.AddPrimitive(msrangle, this.edtAngle);
 			}

@@ -343,7 +343,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 			{
 				// An end or point snap picks the first piece with that endpoint, so a shared
 				// endpoint selects the piece listed first.
-				if (snapInfo[0].Type == SnapData.SnapType.Point)
+				if (snapInfo[0].Type == SnapData.SnapType.End || snapInfo[0].Type == SnapData.SnapType.Point)
 				{
 					foreach (Line2 line in inplaceLines)
 					{
@@ -354,7 +354,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 						}
 					}
 				}
-				else if (snapInfo[0].Type == SnapData.SnapType.Line)
+				else if (snapInfo[0].Type == SnapData.SnapType.Curve || snapInfo[0].Type == SnapData.SnapType.Line)
 				{
 					Vector2 current = new Vector2(viewMan.WCtoViewManC(currentPoint));
 					result = inplaceLines.GetNearestLine(current);

@@ -186,7 +186,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
       if (state == 0) //Clipping line selection
       {
         // Only a curve snap can serve as cutting edge; any other snap clears the preview edge.
-        if (snapInfo != null && snapInfo.Count > 0 && snapInfo[0].Type == SnapData.SnapType.Line)
+        if (snapInfo != null && snapInfo.Count > 0 && (snapInfo[0].Type == SnapData.SnapType.Curve || snapInfo[0].Type == SnapData.SnapType.Line))
         {
           trimLinesCursor.ClipLine = snapInfo[0].SnapLine;
         }

@@ -64,6 +64,7 @@ namespace Torvolio.CyCore.Cursors
           switch ( arcType )
           {
             case ToolArc.ArcType.ThreePoints:
+            case ToolArc.ArcType.OUTER_AND_ONE:
               {
                 // With only the first point placed, the first point and the cursor are treated as
                 // a diameter: a cursor 10 units away gives radius 5 about the midpoint.
@@ -113,6 +114,7 @@ namespace Torvolio.CyCore.Cursors
                 }
               } break;
             case ToolArc.ArcType.ThreePointsRadius:
+            case ToolArc.ArcType.START_START_RADIUS:
               {
                 // With one point, the first point is the center and the cursor distance is the
                 // radius (circle) or the per-axis extents (ellipse).
@@ -171,6 +173,7 @@ namespace Torvolio.CyCore.Cursors
                 }
               } break;
             case ToolArc.ArcType.ThreePointsDiameter:
+            case ToolArc.ArcType.START_END_ANGLE:
               {
                 if ( toolArc.Count == 1 )
                 {

@@ -32,7 +32,7 @@ namespace Torvolio.CyCore.Cursors
 			Vector3 first = circleTool.Points[0];
 			Vector3 center;
 			double radius;
-			if (circleTool.Type == ToolCircle.CircleType.ThreePointsToCircle && circleTool.Points.Count >= 2)
+			if ((circleTool.Type == ToolCircle.CircleType.ThreePointsToCircle || circleTool.Type == ToolCircle.CircleType.Radius3Points) && circleTool.Points.Count >= 2)
 			{
 				Vector3 second = circleTool.Points[1];
 				Vector2 c = ToolCircle.GetCenterFromThreePoints(new Vector2(first.x, first.y), new Vector2(second.x, second.y), new Vector2(point.x, point.y));
@@ -42,7 +42,8 @@ namespace Torvolio.CyCore.Cursors
 				}
 				center = new Vector3(c.x, c.y, first.z);
 			}
-			else if (circleTool.Type == ToolCircle.CircleType.CenterDiameter || circleTool.Type == ToolCircle.CircleType.ThreePointsToCircle)
+			else if (circleTool.Type == ToolCircle.CircleType.CenterDiameter || circleTool.Type == ToolCircle.CircleType.ThreePointsToCircle
+				|| circleTool.Type == ToolCircle.CircleType.Radius2Points || circleTool.Type == ToolCircle.CircleType.Radius3Points)
 			{
 				center = new Vector3((first.x + point.x) / 2.0, (first.y + point.y) / 2.0, first.z);
 			}

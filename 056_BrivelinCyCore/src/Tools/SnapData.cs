@@ -21,7 +21,14 @@ namespace Torvolio.CyCore.Tools
 			Intersection,
 			DynamicReferenceLine,
 			Plane,
-			Object
+			Object,
+			// named by the first commit's tools that read snaps; each has its own value
+			EDGE,
+			Edge,
+			Curve,
+			TargetLine,
+			End,
+			Angle
 		}
 
 		private readonly double distance;

@@ -18,7 +18,14 @@ namespace Torvolio.CyCore.Tools
 			/// <summary>Centre, start point (radius), then the end direction.</summary>
 			ThreePointsRadius,
 			/// <summary>Two points of a diameter (centre between them), then the end direction.</summary>
-			ThreePointsDiameter
+			ThreePointsDiameter,
+			// named by the first commit's 2D graphics arc tool and its how tools; each has its own value
+			Arc3P,
+			ArcCenterStartPoints,
+			Sector,
+			OUTER_AND_ONE,
+			START_START_RADIUS,
+			START_END_ANGLE
 		}
 
 		protected ArcType arcType;

@@ -15,7 +15,19 @@ namespace Torvolio.CyCore.Tools
 		{
 			CenterRadius,
 			CenterDiameter,
-			ThreePointsToCircle
+			ThreePointsToCircle,
+			// named by the first commit's how tools (2D graphics, foundations, openings) and the
+			// foundation tool; each has its own value
+			CENTER,
+			DIAMETER,
+			THREEPNT,
+			CIRCLE_2P_DIAMETER,
+			CIRCLE_2P_RADIUS,
+			CIRCLE_3P,
+			Radius2Points,
+			Diameter2Points,
+			Radius3Points,
+			Diametral
 		}
 
 		protected CircleType circleType;

@@ -14,7 +14,11 @@ namespace Torvolio.CyCore.Tools
 		{
 			CenterPosition,
 			CornerToCorner,
-			CenterScaleAngle
+			CenterScaleAngle,
+			// named by the first commit's 2D graphics how tools; each has its own value
+			CENTER,
+			Diameter2PntsTool,
+			DIAMETER
 		}
 
 		protected EllipseType ellipseType;

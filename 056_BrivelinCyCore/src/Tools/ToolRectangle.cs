@@ -28,7 +28,16 @@ namespace Torvolio.CyCore.Tools
 			Rectangular,
 			RectTwoPoints,
 			Standard,
-			TwoPoint
+			TwoPoint,
+			// named by the first commit's 2D graphics tools and cursor, ceilings and foundations;
+			// each has its own value
+			MIDDLE,
+			LOWERRIGHTUPPERLEFT,
+			TwoPoints,
+			ThreePoints,
+			Diagonal,
+			Coord,
+			Free
 		}
 
 		protected Vector3List points;

@@ -276,7 +276,7 @@ namespace FenviVan.MelvaTix.Tools
 				{
 					Trace.WriteLine(" Distance : " + snapData.ToString());
 
-					if ( snapData.Type == SnapData.SnapType.Line )
+					if ( snapData.Type == SnapData.SnapType.EDGE || snapData.Type == SnapData.SnapType.Line )
 					{
 						if (snapData.SnapLineWC != null )
 						{

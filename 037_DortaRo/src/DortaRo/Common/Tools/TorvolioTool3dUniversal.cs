@@ -479,7 +479,7 @@ namespace DortaRo.Common.Tools
                     foreach (SnapData sd in snapInfo)
                     {
                         Trace.WriteLine(" Distance : " + sd.Distance.ToString());
-                        if (sd.Type == SnapData.SnapType.Line)
+                        if (sd.Type == SnapData.SnapType.Edge || sd.Type == SnapData.SnapType.Line)
                         {
                             if (sd.SnapLineWC != null)
                             {

@@ -11,7 +11,10 @@ namespace Torvolio.CyGUI.Sketches
 		Horizontal = 0,
 		HorizontalRight = 180,
 		Vertical = 270,
-		VerticalDown = 90
+		VerticalDown = 90,
+		// same as VerticalDown: the value is the measure's rotation in degrees (this enum's comment;
+		// 063_Torvolio/src/Torvolio/CyGUI/Sketches/SketchMeasureAngle.cs: rotation = (int)value)
+		DOWN = 90
 	}
 
 

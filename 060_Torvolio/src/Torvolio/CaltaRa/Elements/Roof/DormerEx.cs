@@ -377,10 +377,13 @@ namespace Torvolio.CaltaRa.Elements.Roof
                                 point.CopyValuesFrom(d.SnapPointWC);
                                 break;
 
-                            case SnapData.SnapType.DynamicReferenceLine:
+                            case SnapData.SnapType.TargetLine:
                                 Trace.WriteLine(d.Type.ToString());
                                 break;
 
+                            case SnapData.SnapType.Angle:
+                                Trace.WriteLine(d.Type.ToString());
+                                break;
                         }
                     }
                 }
