@@ -400,8 +400,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 								Vector2 dir = new Vector2(wall2.Direction);
 								// Only non-direct hits are used here, and both end edges of wall1
 								// must be hit by the same side edge of wall2.
-								if (int11.Hit && int11.Type != Intersection2.LineIntersectionType.Intersection &&
-									int21.Hit && int21.Type != Intersection2.LineIntersectionType.Intersection)
+								if (int11.Hit && int11.Type != Intersection2.LineIntersectionType.direct &&
+									int21.Hit && int21.Type != Intersection2.LineIntersectionType.direct)
 								{
 									Vector2 intPoint;
 									// The hit nearer to the middle of wall2 is used, which limits
@@ -425,8 +425,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 										w2Edges[2] = w2Edges[2].AddedToPoint(d2, dir);
 									}
 								}
-								else if (int12.Hit && int12.Type != Intersection2.LineIntersectionType.Intersection &&
-									int22.Hit && int22.Type != Intersection2.LineIntersectionType.Intersection)
+								else if (int12.Hit && int12.Type != Intersection2.LineIntersectionType.direct &&
+									int22.Hit && int22.Type != Intersection2.LineIntersectionType.direct)
 								{
 									Vector2 intPoint;
 									if (w2p1.MidPoint(w2p2).GetDistanceTo(int12.IntersectionPoint) < w2p1.MidPoint(w2p2).GetDistanceTo(int22.IntersectionPoint))

@@ -26,24 +26,37 @@ namespace Torvolio.CyMath.Geo2D
       InsideLine2 = 4,
       /// <summary>The point lies on neither segment, only on the infinite lines.</summary>
       Outer = 5,
-      // IntersectionTwoLines answers every caller, and each outcome can only carry one value, which the callers
-      // test under names of their own. Parallel lines apart: None (060 Wall/WallIntersector.2.cs), Parallel
-      // (WallIntersector.3.cs, WallLayoutIntersector.cs), NoIntersection (Brivelin/CyAEC/.../WallIntersector.cs,
-      // joined into WallIntersector.15.cs), BarallelLineIntersection (WallIntersector.5.cs). One line: Collinear
-      // (WallLayoutIntersector.cs), LinesCollinear (WallIntersector.9.cs), OverLap (WallIntersector.4.cs). The
-      // point on both segments: InsideBoth (073 Geo2D/Poly2.cs:2393), Intersection (WallIntersector.3.cs, .16,
-      // Model/BStory_General.cs), Intersect (WallIntersector.4.cs, .6, .7), LineIntersection (WallIntersector.5.cs),
-      // Normal (056 ViewMan2D.cs:1521), LinesIntersectAtOnePoint (WallIntersector.9.cs).
-      Parallel = None,
-      NoIntersection = None,
-      LinesCollinear = Collinear,
-      Intersection = InsideBoth,
-      Intersect = InsideBoth,
-      LineIntersection = InsideBoth,
-      Normal = InsideBoth,
-      LinesIntersectAtOnePoint = InsideBoth,
-      OverLap = Collinear,
-      BarallelLineIntersection = None,
+      // IntersectionTwoLines answers every caller with one of the outcomes above; the callers test it under names of
+      // their own, each its own member here. LineIntersectionKind tells which names an outcome answers.
+      Parallel = 6,
+      NoIntersection = 7,
+      LinesCollinear = 8,
+      Intersection = 9,
+      Intersect = 10,
+      LineIntersection = 11,
+      Normal = 12,
+      LinesIntersectAtOnePoint = 13,
+      OverLap = 14,
+      BarallelLineIntersection = 15,
+      Point = 16,
+      LinesIntersect = 17,
+      LinesIntersectInfinitelyReversed = 18,
+      LinesAreEqual = 19,
+      Cross = 20,
+      InsidePoint = 21,
+      direct = 22,
+      AsSegment = 23,
+      WeakIntersect = 24,
+      SegmentIntersection = 25,
+      PointTouching = 26,
+      Overlap = 27,
+      LinesIntersectInfinitely = 28,
+      OneIntersect = 29,
+      PointOnOne = 30,
+      ParallelsInside = 31,
+      AreIntersecting = 32,
+      Overlay = 33,
+      IntersectionPoint = 34,
     }
 
     /// <summary>
@@ -65,6 +78,105 @@ namespace Torvolio.CyMath.Geo2D
 
     #endregion // ENUMS
 
+    /// <summary>
+    /// The outcome of IntersectionTwoLines as its callers test it: equal to each name that describes the outcome.
+    /// </summary>
+    public struct LineIntersectionKind
+    {
+      readonly LineIntersectionType outcome;
+      readonly bool atEnd;
+
+      public LineIntersectionKind(LineIntersectionType outcome, bool atEnd)
+      {
+        this.outcome = outcome;
+        this.atEnd = atEnd;
+      }
+
+      /// <summary>
+      /// True when the outcome answers to the name the caller tests (what the callers' comments in 060
+      /// Wall/WallIntersector*.cs and BaseWall*.cs say they take).
+      /// </summary>
+      public bool Is(LineIntersectionType name)
+      {
+        switch (name)
+        {
+          case LineIntersectionType.Parallel:
+          case LineIntersectionType.NoIntersection:
+          case LineIntersectionType.BarallelLineIntersection:
+            return outcome == LineIntersectionType.None;
+          case LineIntersectionType.LinesCollinear:
+          case LineIntersectionType.OverLap:
+          case LineIntersectionType.Overlap:
+          case LineIntersectionType.Overlay:
+          case LineIntersectionType.LinesAreEqual:
+          case LineIntersectionType.ParallelsInside:
+            return outcome == LineIntersectionType.Collinear;
+          case LineIntersectionType.Intersection:
+          case LineIntersectionType.Intersect:
+          case LineIntersectionType.LineIntersection:
+          case LineIntersectionType.Normal:
+          case LineIntersectionType.LinesIntersectAtOnePoint:
+          case LineIntersectionType.InsidePoint:
+          case LineIntersectionType.Cross:
+          case LineIntersectionType.direct:
+          case LineIntersectionType.AsSegment:
+          case LineIntersectionType.WeakIntersect:
+          case LineIntersectionType.SegmentIntersection:
+          case LineIntersectionType.AreIntersecting:
+            return outcome == LineIntersectionType.InsideBoth;
+          case LineIntersectionType.PointTouching:
+            // On both segments, at an end of one.
+            return outcome == LineIntersectionType.InsideBoth && atEnd;
+          case LineIntersectionType.PointOnOne:
+            // On one of the segments, not only on the extended lines (WallIntersector.6.cs).
+            return outcome == LineIntersectionType.InsideBoth || outcome == LineIntersectionType.InsideLine1 ||
+                   outcome == LineIntersectionType.InsideLine2;
+          case LineIntersectionType.Point:
+          case LineIntersectionType.OneIntersect:
+          case LineIntersectionType.IntersectionPoint:
+          case LineIntersectionType.LinesIntersect:
+            // A single crossing point of the full lines, neither parallel nor on one line (WallIntersector.14.cs,
+            // .cs, .8.cs; .7.cs moves a segment's end out to it).
+            return outcome != LineIntersectionType.None && outcome != LineIntersectionType.Collinear;
+          case LineIntersectionType.LinesIntersectInfinitely:
+          case LineIntersectionType.LinesIntersectInfinitelyReversed:
+            return outcome == LineIntersectionType.Outer;
+          default:
+            return outcome == name;
+        }
+      }
+
+      public static bool operator ==(LineIntersectionKind kind, LineIntersectionType name)
+      {
+        return kind.Is(name);
+      }
+
+      public static bool operator !=(LineIntersectionKind kind, LineIntersectionType name)
+      {
+        return !kind.Is(name);
+      }
+
+      public static implicit operator LineIntersectionType(LineIntersectionKind kind)
+      {
+        return kind.outcome;
+      }
+
+      public override bool Equals(object obj)
+      {
+        return obj is LineIntersectionKind && ((LineIntersectionKind)obj).outcome == outcome;
+      }
+
+      public override int GetHashCode()
+      {
+        return outcome.GetHashCode();
+      }
+
+      public override string ToString()
+      {
+        return outcome.ToString();
+      }
+    }
+
     #region LineIntersectionResult
 
     /// <summary>
@@ -73,21 +185,24 @@ namespace Torvolio.CyMath.Geo2D
     public class LineIntersectionResult
     {
       LineIntersectionType type;
+      bool atEnd;
       Vector2 intersectionPoint;
       double lambdaA;
       double lambdaB;
 
-      public LineIntersectionResult(LineIntersectionType type, Vector2 intersectionPoint, double lambdaA, double lambdaB)
+      public LineIntersectionResult(LineIntersectionType type, Vector2 intersectionPoint, double lambdaA, double lambdaB,
+        bool atEnd = false)
       {
         this.type = type;
+        this.atEnd = atEnd;
         this.intersectionPoint = intersectionPoint;
         this.lambdaA = lambdaA;
         this.lambdaB = lambdaB;
       }
 
-      public LineIntersectionType Type
+      public LineIntersectionKind Type
       {
-        get { return type; }
+        get { return new LineIntersectionKind(type, atEnd); }
       }
 
       /// <summary>
@@ -170,7 +285,9 @@ namespace Torvolio.CyMath.Geo2D
       else
         type = LineIntersectionType.Outer;
 
-      return new LineIntersectionResult(type, p, lambdaA, lambdaB);
+      bool atEnd = Math.Abs(lambdaA) * la <= Poly2.EpsilonDist || Math.Abs(1.0 - lambdaA) * la <= Poly2.EpsilonDist ||
+                   Math.Abs(lambdaB) * lb <= Poly2.EpsilonDist || Math.Abs(1.0 - lambdaB) * lb <= Poly2.EpsilonDist;
+      return new LineIntersectionResult(type, p, lambdaA, lambdaB, atEnd);
     }
 
     /// <summary>

@@ -395,14 +395,14 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
 			if (seg.MatID < props.Materials.Count)
 			{
 			  res = CyMath.Geo2D.Intersection2.IntersectionTwoLines(p1, p2, seg.p1, seg.p2);
-			  if (res.Hit  && res.Type == CyMath.Geo2D.Intersection2.LineIntersectionType.InsideBoth)
+			  if (res.Hit  && res.Type == CyMath.Geo2D.Intersection2.LineIntersectionType.AsSegment)
 			  {
 				colorIDHit1 = props.Materials[seg.MatID].VisuMaterialIndex;
 				break;
 			  }
 
 			  res = CyMath.Geo2D.Intersection2.IntersectionTwoLines(p1, p3, seg.p1, seg.p2);
-			  if (res.Hit && res.Type == CyMath.Geo2D.Intersection2.LineIntersectionType.InsideBoth)
+			  if (res.Hit && res.Type == CyMath.Geo2D.Intersection2.LineIntersectionType.AsSegment)
 			  {
 				colorIDHit2 = props.Materials[seg.MatID].VisuMaterialIndex;
 				break;
@@ -417,14 +417,14 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
 			if (seg.MatID < props.Materials.Count)
 			{
 			  res = CyMath.Geo2D.Intersection2.IntersectionTwoLines(p1, p2, seg.p1, seg.p2);
-			  if (res.Hit  && res.Type == CyMath.Geo2D.Intersection2.LineIntersectionType.InsideBoth)
+			  if (res.Hit  && res.Type == CyMath.Geo2D.Intersection2.LineIntersectionType.AsSegment)
 			  {
 				colorIDHit1 = props.Materials[seg.MatID].VisuMaterialIndex;
 				break;
 			  }
 
 			  res = CyMath.Geo2D.Intersection2.IntersectionTwoLines(p1, p3, seg.p1, seg.p2);
-			  if (res.Hit && res.Type == CyMath.Geo2D.Intersection2.LineIntersectionType.InsideBoth)
+			  if (res.Hit && res.Type == CyMath.Geo2D.Intersection2.LineIntersectionType.AsSegment)
 			  {
 				colorIDHit2 = props.Materials[seg.MatID].VisuMaterialIndex;
 				break;

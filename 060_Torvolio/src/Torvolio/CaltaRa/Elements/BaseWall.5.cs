@@ -198,7 +198,7 @@ namespace Torvolio.CaltaRa.Elements
           if (j >= p.PointCount)
             j = 0;
           Intersection2.LineIntersectionResult lir = Intersection2.IntersectionTwoLines(p.Points[i], p.Points[j], current.p1, current.p2);
-          if (lir.Hit && lir.Type == Intersection2.LineIntersectionType.Collinear)
+          if (lir.Hit && lir.Type == Intersection2.LineIntersectionType.Overlay)
             return true;
         }
       }

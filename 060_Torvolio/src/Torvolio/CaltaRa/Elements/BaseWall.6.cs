@@ -459,7 +459,7 @@ namespace Torvolio.CaltaRa.Elements
         Intersection2.IntersectionTwoLines( start, forwardEnd, segment.p1, segment.p2 );
         if( result.Hit )
         {
-          if( result.Type == Intersection2.LineIntersectionType.InsideBoth )
+          if( result.Type == Intersection2.LineIntersectionType.WeakIntersect )
           {
             // 已被加入
             if( power.Contains( segment ) )
@@ -473,7 +473,7 @@ namespace Torvolio.CaltaRa.Elements
         Intersection2.IntersectionTwoLines( start, backwardEnd, segment.p1, segment.p2 );
         if( result.Hit )
         {
-          if( result.Type == Intersection2.LineIntersectionType.InsideBoth )
+          if( result.Type == Intersection2.LineIntersectionType.WeakIntersect )
           {
             // 已被加入
             if( power.Contains( segment ) )
@@ -489,7 +489,7 @@ namespace Torvolio.CaltaRa.Elements
         Intersection2.IntersectionTwoLines( start, forwardEnd, segment.p1, segment.p2 );
         if( result.Hit )
         {
-          if( result.Type == Intersection2.LineIntersectionType.InsideBoth )
+          if( result.Type == Intersection2.LineIntersectionType.WeakIntersect )
           {
             // 已被加入
             if( power.Contains( segment ) )
@@ -503,7 +503,7 @@ namespace Torvolio.CaltaRa.Elements
         Intersection2.IntersectionTwoLines( start, backwardEnd, segment.p1, segment.p2 );
         if( result.Hit )
         {
-          if( result.Type == Intersection2.LineIntersectionType.InsideBoth )
+          if( result.Type == Intersection2.LineIntersectionType.WeakIntersect )
           {
             // 已被加入
             if( power.Contains( segment ) )

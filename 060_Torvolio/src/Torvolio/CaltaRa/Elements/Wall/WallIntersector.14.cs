@@ -596,8 +596,8 @@ namespace Torvolio.CaltaRa.Elements.Wall
                             // overlapping lines. Both end corners of this wall must also lie
                             // strictly inside the other wall's outline; the false flags are passed
                             // as they stand to IsPointInside.
-                            if (ls1.Type == Intersection2.LineIntersectionType.InsideBoth &&
-                                ls2.Type == Intersection2.LineIntersectionType.InsideBoth &&
+                            if (ls1.Type == Intersection2.LineIntersectionType.Point &&
+                                ls2.Type == Intersection2.LineIntersectionType.Point &&
                                 other.TopViewEdgesIntersected.IsPointInside(
                                     wall.TopViewEdgesIntersected[0],false, false) && 
                                 other.TopViewEdgesIntersected.IsPointInside(
@@ -648,8 +648,8 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                          wall.TopViewEdgesIntersected[3],
                                          other.TopViewEdgesIntersected[1],
                                          other.TopViewEdgesIntersected[2]);
-                            if (ls1.Type == Intersection2.LineIntersectionType.InsideBoth &&
-                                ls2.Type == Intersection2.LineIntersectionType.InsideBoth &&
+                            if (ls1.Type == Intersection2.LineIntersectionType.Point &&
+                                ls2.Type == Intersection2.LineIntersectionType.Point &&
                                 other.TopViewEdgesIntersected.IsPointInside(
                                     wall.TopViewEdgesIntersected[0],false, false) && 
                                 other.TopViewEdgesIntersected.IsPointInside(
@@ -699,8 +699,8 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                          wall.TopViewEdgesIntersected[3],
                                          other.TopViewEdgesIntersected[0],
                                          other.TopViewEdgesIntersected[3]);
-                            if (ls1.Type == Intersection2.LineIntersectionType.InsideBoth &&
-                                ls2.Type == Intersection2.LineIntersectionType.InsideBoth &&
+                            if (ls1.Type == Intersection2.LineIntersectionType.Point &&
+                                ls2.Type == Intersection2.LineIntersectionType.Point &&
                                 other.TopViewEdgesIntersected.IsPointInside(
                                     wall.TopViewEdgesIntersected[1],false, false) && 
                                 other.TopViewEdgesIntersected.IsPointInside(
@@ -739,8 +739,8 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                          wall.TopViewEdgesIntersected[3],
                                          other.TopViewEdgesIntersected[1],
                                          other.TopViewEdgesIntersected[2]);
-                            if (ls1.Type == Intersection2.LineIntersectionType.InsideBoth &&
-                                ls2.Type == Intersection2.LineIntersectionType.InsideBoth &&
+                            if (ls1.Type == Intersection2.LineIntersectionType.Point &&
+                                ls2.Type == Intersection2.LineIntersectionType.Point &&
                                 other.TopViewEdgesIntersected.IsPointInside(
                                     wall.TopViewEdgesIntersected[1], false, false) && 
                                 other.TopViewEdgesIntersected.IsPointInside(

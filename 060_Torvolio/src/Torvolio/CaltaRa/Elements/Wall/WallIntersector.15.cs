@@ -1473,15 +1473,15 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 intersectionTwoLines = Intersection2.IntersectionTwoLines(line, ws);
                 if (intersectionTwoLines.Hit)
                 {
-                    if (intersectionTwoLines.Type == Intersection2.LineIntersectionType.Collinear)
+                    if (intersectionTwoLines.Type == Intersection2.LineIntersectionType.LinesAreEqual)
                     {
                         return ws;
                     }
-                    else if (inside && intersectionTwoLines.Type == Intersection2.LineIntersectionType.Collinear)
+                    else if (inside && intersectionTwoLines.Type == Intersection2.LineIntersectionType.ParallelsInside)
                     {
                         return ws;
                     }
-                    else if (!inside && intersectionTwoLines.Type == Intersection2.LineIntersectionType.InsideBoth)
+                    else if (!inside && intersectionTwoLines.Type == Intersection2.LineIntersectionType.AreIntersecting)
                     {
                         return ws;
                     }
@@ -1495,7 +1495,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
             foreach (WallSegment wallsegment in w.WallSides[side].Segments)
             {
                 lineIntersectionResult = Intersection2.IntersectionTwoLines((Line2)wallsegment, line);
-                if (lineIntersectionResult.Hit && lineIntersectionResult.Type == Intersection2.LineIntersectionType.Collinear)
+                if (lineIntersectionResult.Hit && lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesAreEqual)
                     return wallsegment;
             }
             return (WallSegment)null;
@@ -1506,7 +1506,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
             foreach (WallSegment wallsegment in w.WallSides[side].Segments)
             {
                 lineIntersectionResult = Intersection2.IntersectionTwoLines(line, (Line2)wallsegment);
-                if (lineIntersectionResult.Hit && lineIntersectionResult.Type == Intersection2.LineIntersectionType.Collinear)
+                if (lineIntersectionResult.Hit && lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesAreEqual)
                 {
                     pnt.CopyValuesFrom(lineIntersectionResult.IntersectionPoint);
                     return wallsegment;
@@ -1523,17 +1523,17 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 // Unlike the other overloads, the Hit flag is not checked here, and only the
                 // intersection type is used.
                 lineIntersectionResult = Intersection2.IntersectionTwoLines(line, (Line2)wallsegment);
-                if (lineIntersectionResult.Type == Intersection2.LineIntersectionType.Collinear)
+                if (lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesAreEqual)
                 {
                     pnt.CopyValuesFrom(lineIntersectionResult.IntersectionPoint);
                     return wallsegment;
                 }
-                if (inside && lineIntersectionResult.Type == Intersection2.LineIntersectionType.Collinear)
+                if (inside && lineIntersectionResult.Type == Intersection2.LineIntersectionType.ParallelsInside)
                 {
                     pnt.CopyValuesFrom(lineIntersectionResult.IntersectionPoint);
                     return wallsegment;
                 }
-                if (!inside && lineIntersectionResult.Type == Intersection2.LineIntersectionType.InsideBoth)
+                if (!inside && lineIntersectionResult.Type == Intersection2.LineIntersectionType.AreIntersecting)
                 {
                     pnt.CopyValuesFrom(lineIntersectionResult.IntersectionPoint);
                     return wallsegment;
@@ -1554,7 +1554,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
             foreach (WallSegment wallsegment2 in w.WallSides[side].Segments)
             {
                 lineIntersectionResult = Intersection2.IntersectionTwoLines(line, (Line2)wallsegment2);
-                if (lineIntersectionResult.Hit && lineIntersectionResult.Type == Intersection2.LineIntersectionType.Collinear)
+                if (lineIntersectionResult.Hit && lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesAreEqual)
                 {
                     if (first)
                     {

@@ -27,7 +27,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 			Line2 cl1 = new Line2(wall1.CenterLine.p1.x, wall1.CenterLine.p1.y, wall1.CenterLine.p2.x, wall1.CenterLine.p2.y);
 			Line2 cl2 = new Line2(wall2.CenterLine.p1.x, wall2.CenterLine.p1.y, wall2.CenterLine.p2.x, wall2.CenterLine.p2.y);
 			var intersect = Intersection2.IntersectionTwoLines(cl1, cl2);
-			if(!intersect.Hit || intersect.Type != Intersection2.LineIntersectionType.InsideBoth)return false;
+			if(!intersect.Hit || intersect.Type != Intersection2.LineIntersectionType.Cross)return false;
 
 			var w1LeftSeg = FindTheNearestSegment(wall1, 0, intersect.IntersectionPoint, false);
 			var w1RightSeg = FindTheNearestSegment(wall1, 2, intersect.IntersectionPoint, false);
@@ -425,8 +425,8 @@ namespace Torvolio.CaltaRa.Elements.Wall
 						var result = Intersection2.IntersectionTwoLines(newseg, seg1);
 						
 						if(result.Hit) {
-							if(result.Type == Intersection2.LineIntersectionType.InsideBoth ||
-							   result.Type == Intersection2.LineIntersectionType.Collinear) {
+							if(result.Type == Intersection2.LineIntersectionType.Cross ||
+							   result.Type == Intersection2.LineIntersectionType.Overlap) {
 								// When the lines cross or overlap, both the cap and seg1 are
 								// trimmed to the shared point.
 								newseg.p1.CopyValuesFrom(result.IntersectionPoint);
@@ -454,8 +454,8 @@ namespace Torvolio.CaltaRa.Elements.Wall
 						var result2 = Intersection2.IntersectionTwoLines(newseg, seg1);
 						
 						if(result2.Hit) {
-							if(result2.Type == Intersection2.LineIntersectionType.InsideBoth ||
-							   result2.Type == Intersection2.LineIntersectionType.Collinear) {
+							if(result2.Type == Intersection2.LineIntersectionType.Cross ||
+							   result2.Type == Intersection2.LineIntersectionType.Overlap) {
 								newseg.p1.CopyValuesFrom(result2.IntersectionPoint);
 								seg1.p2.CopyValuesFrom(result2.IntersectionPoint);
 							} else {
@@ -488,8 +488,8 @@ namespace Torvolio.CaltaRa.Elements.Wall
 						var result = Intersection2.IntersectionTwoLines(newseg, seg2);
 						
 						if(result.Hit) {
-							if(result.Type == Intersection2.LineIntersectionType.InsideBoth ||
-							   result.Type == Intersection2.LineIntersectionType.Collinear) {
+							if(result.Type == Intersection2.LineIntersectionType.Cross ||
+							   result.Type == Intersection2.LineIntersectionType.Overlap) {
 								newseg.p2.CopyValuesFrom(result.IntersectionPoint);
 								seg2.p1.CopyValuesFrom(result.IntersectionPoint);
 							} else {
@@ -513,8 +513,8 @@ namespace Torvolio.CaltaRa.Elements.Wall
 						var result2 = Intersection2.IntersectionTwoLines(newseg, seg2);
 						
 						if(result2.Hit) {
-							if(result2.Type == Intersection2.LineIntersectionType.InsideBoth ||
-							   result2.Type == Intersection2.LineIntersectionType.Collinear) {
+							if(result2.Type == Intersection2.LineIntersectionType.Cross ||
+							   result2.Type == Intersection2.LineIntersectionType.Overlap) {
 								newseg.p2.CopyValuesFrom(result2.IntersectionPoint);
 								seg2.p1.CopyValuesFrom(result2.IntersectionPoint);
 							} else {

@@ -48,7 +48,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                     j = Intersection2.IntersectionTwoLines(i, c);
                     // Only a hit that lies on one of the two segments causes a split. Crossings
                     // that lie only on the extended lines are ignored.
-                    if (j.Hit && j.Type == Intersection2.LineIntersectionType.InsideLine1)
+                    if (j.Hit && j.Type == Intersection2.LineIntersectionType.PointOnOne)
                     {
                         if (i.WallSide.Location != WallFaceLocation.Front && i.WallSide.Location != WallFaceLocation.Rear && c.p1.NearEqual(j.IntersectionPoint) && i.p2.NearEqual(j.IntersectionPoint) || c.p2.NearEqual(j.IntersectionPoint) && i.p1.NearEqual(j.IntersectionPoint))
                         {
@@ -64,7 +64,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                             Intersection2.LineIntersectionResult n = Intersection2.IntersectionTwoLines(c.p1, c.p2, m.TopViewEdgesIntersected[l], m.TopViewEdgesIntersected[l + 1]);
                             // When c crosses that outline edge, the shared end point is left alone
                             // and this segment is not split.
-                            if (n.Hit && n.Type == Intersection2.LineIntersectionType.InsideLine1)
+                            if (n.Hit && n.Type == Intersection2.LineIntersectionType.PointOnOne)
                             {
                                 continue;
                             }

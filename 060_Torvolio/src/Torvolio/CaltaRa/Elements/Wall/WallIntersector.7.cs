@@ -101,7 +101,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                 oppositeSegment.p1, oppositeSegment.p2, segment.p1, segment.p2);
                             if (result.Hit)
                             {
-                                if ((result.Type == Intersection2.LineIntersectionType.InsideBoth) ||
+                                if ((result.Type == Intersection2.LineIntersectionType.PointTouching) ||
                                     (result.Type == Intersection2.LineIntersectionType.Intersect))
                                 {
                                     // The tail keeps the part of the segment from the cut point
@@ -152,7 +152,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                     oppositeSegment.p1, oppositeSegment.p2, candidate.p1, candidate.p2);
                                 if (result.Hit)
                                 {
-                                    if ((result.Type == Intersection2.LineIntersectionType.InsideBoth) ||
+                                    if ((result.Type == Intersection2.LineIntersectionType.PointTouching) ||
                                         (result.Type == Intersection2.LineIntersectionType.Intersect))
                                     {
                                         var splitSegment = new WallSegment(candidate);
@@ -207,7 +207,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                         oppositeSegment.p1, oppositeSegment.p2, otherSideSegment.p1, otherSideSegment.p2);
                                     if (result.Hit)
                                     {
-                                        if (result.Type == Intersection2.LineIntersectionType.InsideBoth)
+                                        if (result.Type == Intersection2.LineIntersectionType.LinesIntersect)
                                         {
                                             // The point is compared with the direction p1→p2. When
                                             // it lies behind p1, the segment is extended backwards
@@ -240,7 +240,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                                 oppositeSegment.p1, oppositeSegment.p2, otherSideSegment.p1, otherSideSegment.p2);
                                             if (result.Hit)
                                             {
-                                                if (result.Type == Intersection2.LineIntersectionType.InsideBoth)
+                                                if (result.Type == Intersection2.LineIntersectionType.LinesIntersect)
                                                 {
                                                     if (otherSideSegment.p2.SubtractNormalized(otherSideSegment.p1).NearEqual(
                                                             result.IntersectionPoint.SubtractNormalized(otherSideSegment.p1), dlz))
@@ -280,7 +280,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                         oppositeSegment.p1, oppositeSegment.p2, otherSideSegment.p1, otherSideSegment.p2);
                                     if (result.Hit)
                                     {
-                                        if (result.Type == Intersection2.LineIntersectionType.InsideBoth)
+                                        if (result.Type == Intersection2.LineIntersectionType.LinesIntersect)
                                         {
                                             if (!otherSideSegment.p2.SubtractNormalized(otherSideSegment.p1).NearEqual(
                                                     result.IntersectionPoint.SubtractNormalized(otherSideSegment.p1), dlz))
@@ -307,7 +307,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                                 oppositeSegment.p1, oppositeSegment.p2, otherSideSegment.p1, otherSideSegment.p2);
                                             if (result.Hit)
                                             {
-                                                if (result.Type == Intersection2.LineIntersectionType.InsideBoth)
+                                                if (result.Type == Intersection2.LineIntersectionType.LinesIntersect)
                                                 {
                                                     if (otherSideSegment.p2.SubtractNormalized(otherSideSegment.p1).NearEqual(
                                                             result.IntersectionPoint.SubtractNormalized(otherSideSegment.p1), dlz))
@@ -389,7 +389,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                 oppositeSegment.p1, oppositeSegment.p2, segment.p1, segment.p2);
                             if (result.Hit)
                             {
-                                if ((result.Type == Intersection2.LineIntersectionType.InsideBoth) ||
+                                if ((result.Type == Intersection2.LineIntersectionType.PointTouching) ||
                                     (result.Type == Intersection2.LineIntersectionType.Intersect))
                                 {
                                     var headSegment = new WallSegment(segment);
@@ -429,7 +429,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                     oppositeSegment.p1, oppositeSegment.p2, candidate.p1, candidate.p2);
                                 if (result.Hit)
                                 {
-                                    if ((result.Type == Intersection2.LineIntersectionType.InsideBoth) ||
+                                    if ((result.Type == Intersection2.LineIntersectionType.PointTouching) ||
                                         (result.Type == Intersection2.LineIntersectionType.Intersect))
                                     {
                                         var splitSegment = new WallSegment(candidate);
@@ -471,7 +471,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                         oppositeSegment.p1, oppositeSegment.p2, otherSideSegment.p1, otherSideSegment.p2);
                                     if (result.Hit)
                                     {
-                                        if (result.Type == Intersection2.LineIntersectionType.InsideBoth)
+                                        if (result.Type == Intersection2.LineIntersectionType.LinesIntersect)
                                         {
                                             if (!otherSideSegment.p2.SubtractNormalized(otherSideSegment.p1).NearEqual(
                                                     result.IntersectionPoint.SubtractNormalized(otherSideSegment.p1), dlz))
@@ -497,7 +497,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                                 oppositeSegment.p1, oppositeSegment.p2, otherSideSegment.p1, otherSideSegment.p2);
                                             if (result.Hit)
                                             {
-                                                if (result.Type == Intersection2.LineIntersectionType.InsideBoth)
+                                                if (result.Type == Intersection2.LineIntersectionType.LinesIntersect)
                                                 {
                                                     if (otherSideSegment.p2.SubtractNormalized(otherSideSegment.p1).NearEqual(
                                                             result.IntersectionPoint.SubtractNormalized(otherSideSegment.p1), dlz))
@@ -533,7 +533,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                         oppositeSegment.p1, oppositeSegment.p2, otherSideSegment.p1, otherSideSegment.p2);
                                     if (result.Hit)
                                     {
-                                        if (result.Type == Intersection2.LineIntersectionType.InsideBoth)
+                                        if (result.Type == Intersection2.LineIntersectionType.LinesIntersect)
                                         {
                                             if (!otherSideSegment.p2.SubtractNormalized(otherSideSegment.p1).NearEqual(
                                                     result.IntersectionPoint.SubtractNormalized(otherSideSegment.p1), dlz))
@@ -559,7 +559,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                                 oppositeSegment.p1, oppositeSegment.p2, otherSideSegment.p1, otherSideSegment.p2);
                                             if (result.Hit)
                                             {
-                                                if (result.Type == Intersection2.LineIntersectionType.InsideBoth)
+                                                if (result.Type == Intersection2.LineIntersectionType.LinesIntersect)
                                                 {
                                                     if (otherSideSegment.p2.SubtractNormalized(otherSideSegment.p1).NearEqual(
                                                             result.IntersectionPoint.SubtractNormalized(otherSideSegment.p1), dlz))

@@ -147,7 +147,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 // return.
                 Intersection2.LineIntersectionResult hh = Intersection2.IntersectionTwoLines(firstWallSegment.p1, firstWallSegment.p2, secondWallSegment.p1, secondWallSegment.p2);
 
-                if (hh.Hit && hh.Type == Torvolio.CyMath.Geo2D.Intersection2.LineIntersectionType.InsideBoth)
+                if (hh.Hit && hh.Type == Torvolio.CyMath.Geo2D.Intersection2.LineIntersectionType.IntersectionPoint)
                 {
                     //Now we need to condition the wall segments of both walls to work together
                     if(k== 0 || k == 3)
@@ -530,7 +530,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                             Line2 lineSegment = new Line2(first.p2, second.p1);
 
                             Intersection2.LineIntersectionResult result = Intersection2.IntersectionTwoLines(firstWallSegment, lineSegment);
-                            if (result.Hit && result.Type == Intersection2.LineIntersectionType.InsideBoth)
+                            if (result.Hit && result.Type == Intersection2.LineIntersectionType.SegmentIntersection)
                             {
                                 WallSegment end = second.Next;
 
@@ -542,7 +542,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                             }
 
                             result = Intersection2.IntersectionTwoLines(lastWallSegment, lineSegment);
-                            if (result.Hit && result.Type == Intersection2.LineIntersectionType.InsideBoth)
+                            if (result.Hit && result.Type == Intersection2.LineIntersectionType.SegmentIntersection)
                             {
                                 WallSegment end = second.Next;
 
@@ -608,7 +608,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                             Line2 lineSegment = new Line2(first.p2, second.p1);
 
                             Intersection2.LineIntersectionResult result = Intersection2.IntersectionTwoLines(firstWallSegment, lineSegment);
-                            if (result.Hit && result.Type == Intersection2.LineIntersectionType.InsideBoth)
+                            if (result.Hit && result.Type == Intersection2.LineIntersectionType.SegmentIntersection)
                             {
                                 WallSegment end = second.Next;
 
@@ -620,7 +620,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                             }
 
                             result = Intersection2.IntersectionTwoLines(lastWallSegment, lineSegment);
-                            if (result.Hit && result.Type == Intersection2.LineIntersectionType.InsideBoth)
+                            if (result.Hit && result.Type == Intersection2.LineIntersectionType.SegmentIntersection)
                             {
                                 WallSegment end = second.Next;
 

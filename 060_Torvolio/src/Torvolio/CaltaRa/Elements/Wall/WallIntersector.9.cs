@@ -255,7 +255,7 @@ public sealed partial class WallIntersector
 			lineIntersectionResult = Intersection2.IntersectionTwoLines(wall.TopViewEdgesIntersected[0], wall.TopViewEdgesIntersected[1], other.TopViewEdgesIntersected[2], other.TopViewEdgesIntersected[3]);
 			if (lineIntersectionResult.Hit)
 			{
-				if (lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesCollinear || lineIntersectionResult.Type == Intersection2.LineIntersectionType.Outer)
+				if (lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesCollinear || lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesIntersectInfinitely)
 				{
 					return IntersectionLocation.Between;
 				}
@@ -278,7 +278,7 @@ public sealed partial class WallIntersector
 			lineIntersectionResult = Intersection2.IntersectionTwoLines(wall.TopViewEdgesIntersected[2], wall.TopViewEdgesIntersected[3], other.TopViewEdgesIntersected[0], other.TopViewEdgesIntersected[1]);
 			if (lineIntersectionResult.Hit)
 			{
-				if (lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesCollinear || lineIntersectionResult.Type == Intersection2.LineIntersectionType.Outer)
+				if (lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesCollinear || lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesIntersectInfinitelyReversed)
 				{
 					return IntersectionLocation.Between;
 				}
@@ -300,7 +300,7 @@ public sealed partial class WallIntersector
 			// This is reached only when neither test above returned. The result then depends on
 			// whether the hit lies in the direction of other's edge from corner 0 to corner 1,
 			// seen from corner 0.
-			if (lineIntersectionResult.Hit && lineIntersectionResult.Type == Intersection2.LineIntersectionType.Outer)
+			if (lineIntersectionResult.Hit && lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesIntersectInfinitelyReversed)
 			{
 				return IntersectionLocation.Between;
 			}
@@ -322,7 +322,7 @@ public sealed partial class WallIntersector
 			lineIntersectionResult = Intersection2.IntersectionTwoLines(wall.TopViewEdgesIntersected[2], wall.TopViewEdgesIntersected[3], other.TopViewEdgesIntersected[2], other.TopViewEdgesIntersected[3]);
 			if (lineIntersectionResult.Hit)
 			{
-				if (lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesCollinear || lineIntersectionResult.Type == Intersection2.LineIntersectionType.Outer)
+				if (lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesCollinear || lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesIntersectInfinitely)
 				{
 					return IntersectionLocation.Between;
 				}
@@ -345,7 +345,7 @@ public sealed partial class WallIntersector
 			lineIntersectionResult = Intersection2.IntersectionTwoLines(wall.TopViewEdgesIntersected[0], wall.TopViewEdgesIntersected[1], other.TopViewEdgesIntersected[0], other.TopViewEdgesIntersected[1]);
 			if (lineIntersectionResult.Hit)
 			{
-				if (lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesCollinear || lineIntersectionResult.Type == Intersection2.LineIntersectionType.Outer)
+				if (lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesCollinear || lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesIntersectInfinitelyReversed)
 				{
 					return IntersectionLocation.Between;
 				}
@@ -364,7 +364,7 @@ public sealed partial class WallIntersector
 				}
 			}
 			// These checks reuse the result of the 0–1 against 0–1 test just above.
-			if (lineIntersectionResult.Hit && lineIntersectionResult.Type == Intersection2.LineIntersectionType.Outer)
+			if (lineIntersectionResult.Hit && lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesIntersectInfinitelyReversed)
 			{
 				return IntersectionLocation.Between;
 			}
@@ -386,7 +386,7 @@ public sealed partial class WallIntersector
 			lineIntersectionResult = Intersection2.IntersectionTwoLines(wall.TopViewEdgesIntersected[0], wall.TopViewEdgesIntersected[1], other.TopViewEdgesIntersected[0], other.TopViewEdgesIntersected[1]);
 			if (lineIntersectionResult.Hit)
 			{
-				if (lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesCollinear || lineIntersectionResult.Type == Intersection2.LineIntersectionType.Outer)
+				if (lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesCollinear || lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesIntersectInfinitely)
 				{
 					return IntersectionLocation.Between;
 				}
@@ -407,7 +407,7 @@ public sealed partial class WallIntersector
 			lineIntersectionResult = Intersection2.IntersectionTwoLines(wall.TopViewEdgesIntersected[2], wall.TopViewEdgesIntersected[3], other.TopViewEdgesIntersected[2], other.TopViewEdgesIntersected[3]);
 			if (lineIntersectionResult.Hit)
 			{
-				if (lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesCollinear || lineIntersectionResult.Type == Intersection2.LineIntersectionType.Outer)
+				if (lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesCollinear || lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesIntersectInfinitelyReversed)
 				{
 					return IntersectionLocation.Between;
 				}
@@ -426,7 +426,7 @@ public sealed partial class WallIntersector
 				}
 			}
 			lineIntersectionResult = Intersection2.IntersectionTwoLines(wall.TopViewEdgesIntersected[2], wall.TopViewEdgesIntersected[3], other.TopViewEdgesIntersected[2], other.TopViewEdgesIntersected[3]);
-			if (lineIntersectionResult.Hit && lineIntersectionResult.Type == Intersection2.LineIntersectionType.Outer)
+			if (lineIntersectionResult.Hit && lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesIntersectInfinitelyReversed)
 			{
 				return IntersectionLocation.Between;
 			}
@@ -450,7 +450,7 @@ public sealed partial class WallIntersector
 			lineIntersectionResult = Intersection2.IntersectionTwoLines(wall.TopViewEdgesIntersected[2], wall.TopViewEdgesIntersected[3], other.TopViewEdgesIntersected[2], other.TopViewEdgesIntersected[3]);
 			if (lineIntersectionResult.Hit)
 			{
-				if (lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesCollinear || lineIntersectionResult.Type == Intersection2.LineIntersectionType.Outer)
+				if (lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesCollinear || lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesIntersectInfinitely)
 				{
 					return IntersectionLocation.Between;
 				}
@@ -471,7 +471,7 @@ public sealed partial class WallIntersector
 			lineIntersectionResult = Intersection2.IntersectionTwoLines(wall.TopViewEdgesIntersected[0], wall.TopViewEdgesIntersected[1], other.TopViewEdgesIntersected[2], other.TopViewEdgesIntersected[3]);
 			if (lineIntersectionResult.Hit)
 			{
-				if (lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesCollinear || lineIntersectionResult.Type == Intersection2.LineIntersectionType.Outer)
+				if (lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesCollinear || lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesIntersectInfinitelyReversed)
 				{
 					return IntersectionLocation.Between;
 				}
@@ -490,7 +490,7 @@ public sealed partial class WallIntersector
 				}
 			}
 			lineIntersectionResult = Intersection2.IntersectionTwoLines(wall.TopViewEdgesIntersected[0], wall.TopViewEdgesIntersected[1], other.TopViewEdgesIntersected[2], other.TopViewEdgesIntersected[3]);
-			if (lineIntersectionResult.Hit && lineIntersectionResult.Type == Intersection2.LineIntersectionType.Outer)
+			if (lineIntersectionResult.Hit && lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesIntersectInfinitelyReversed)
 			{
 				return IntersectionLocation.Between;
 			}

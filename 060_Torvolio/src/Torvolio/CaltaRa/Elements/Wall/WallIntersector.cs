@@ -96,7 +96,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 					Line2 line = new Line2(baseWall.CenterLine);
 					Line2 line2 = new Line2(wall.CenterLine);
 					Intersection2.LineIntersectionResult lineIntersectionResult2 = Intersection2.IntersectionTwoLines(line, line2);
-					if (lineIntersectionResult2.Hit && lineIntersectionResult2.Type == Intersection2.LineIntersectionType.InsideBoth)
+					if (lineIntersectionResult2.Hit && lineIntersectionResult2.Type == Intersection2.LineIntersectionType.InsidePoint)
 					{
 						baseObjectCollList.Add(baseWall);
 						continue;
@@ -108,13 +108,13 @@ namespace Torvolio.CaltaRa.Elements.Wall
 				{
 					Line2 line3 = new Line2(baseWall.CenterLine);
 					Intersection2.LineIntersectionResult lineIntersectionResult3 = Intersection2.IntersectionTwoLines(line3.p1, line3.p2, wall.TopViewEdgesIntersected[0], wall.TopViewEdgesIntersected[1]);
-					if (lineIntersectionResult3.Hit && lineIntersectionResult3.Type == Intersection2.LineIntersectionType.InsideBoth)
+					if (lineIntersectionResult3.Hit && lineIntersectionResult3.Type == Intersection2.LineIntersectionType.InsidePoint)
 					{
 						baseObjectCollList.Add(baseWall);
 						continue;
 					}
 					lineIntersectionResult3 = Intersection2.IntersectionTwoLines(line3.p1, line3.p2, wall.TopViewEdgesIntersected[2], wall.TopViewEdgesIntersected[3]);
-					if (lineIntersectionResult3.Hit && lineIntersectionResult3.Type == Intersection2.LineIntersectionType.InsideBoth)
+					if (lineIntersectionResult3.Hit && lineIntersectionResult3.Type == Intersection2.LineIntersectionType.InsidePoint)
 					{
 						baseObjectCollList.Add(baseWall);
 						continue;
@@ -124,13 +124,13 @@ namespace Torvolio.CaltaRa.Elements.Wall
 				{
 					Line2 line4 = new Line2(wall.CenterLine);
 					Intersection2.LineIntersectionResult lineIntersectionResult4 = Intersection2.IntersectionTwoLines(line4.p1, line4.p2, baseWall.TopViewEdgesIntersected[0], baseWall.TopViewEdgesIntersected[1]);
-					if (lineIntersectionResult4.Hit && lineIntersectionResult4.Type == Intersection2.LineIntersectionType.InsideBoth)
+					if (lineIntersectionResult4.Hit && lineIntersectionResult4.Type == Intersection2.LineIntersectionType.InsidePoint)
 					{
 						baseObjectCollList.Add(baseWall);
 						continue;
 					}
 					lineIntersectionResult4 = Intersection2.IntersectionTwoLines(line4.p1, line4.p2, baseWall.TopViewEdgesIntersected[2], baseWall.TopViewEdgesIntersected[3]);
-					if (lineIntersectionResult4.Hit && lineIntersectionResult4.Type == Intersection2.LineIntersectionType.InsideBoth)
+					if (lineIntersectionResult4.Hit && lineIntersectionResult4.Type == Intersection2.LineIntersectionType.InsidePoint)
 					{
 						baseObjectCollList.Add(baseWall);
 						continue;
@@ -227,7 +227,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 							Intersection2.LineIntersectionResult lineIntersectionResult5 = Intersection2.IntersectionTwoLines(wall.TopViewEdges[2], wall.TopViewEdges[3], edge.p1, edge.p2);
 							// Only a single crossing point is used; collinear overlaps leave the
 							// corner where it is.
-							if (lineIntersectionResult5.Hit && lineIntersectionResult5.Type == Intersection2.LineIntersectionType.InsideBoth)
+							if (lineIntersectionResult5.Hit && lineIntersectionResult5.Type == Intersection2.LineIntersectionType.OneIntersect)
 							{
 								wall.TopViewEdges[3].GetDistanceTo(lineIntersectionResult5.IntersectionPoint);
 								wall.TopViewEdges[3].CopyValuesFrom(lineIntersectionResult5.IntersectionPoint);
@@ -241,7 +241,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 						if (wall.TopViewEdges[1].OnLineSegment(edge.p1, edge.p2, true, dlz))
 						{
 							Intersection2.LineIntersectionResult lineIntersectionResult6 = Intersection2.IntersectionTwoLines(wall.TopViewEdges[0], wall.TopViewEdges[1], edge.p1, edge.p2);
-							if (lineIntersectionResult6.Hit && lineIntersectionResult6.Type == Intersection2.LineIntersectionType.InsideBoth)
+							if (lineIntersectionResult6.Hit && lineIntersectionResult6.Type == Intersection2.LineIntersectionType.OneIntersect)
 							{
 								wall.TopViewEdges[1].GetDistanceTo(lineIntersectionResult6.IntersectionPoint);
 								wall.TopViewEdges[1].CopyValuesFrom(lineIntersectionResult6.IntersectionPoint);
@@ -255,7 +255,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 						if (wall.TopViewEdges[2].OnLineSegment(edge.p1, edge.p2, true, dlz))
 						{
 							Intersection2.LineIntersectionResult lineIntersectionResult7 = Intersection2.IntersectionTwoLines(wall.TopViewEdges[3], wall.TopViewEdges[2], edge.p1, edge.p2);
-							if (lineIntersectionResult7.Hit && lineIntersectionResult7.Type == Intersection2.LineIntersectionType.InsideBoth)
+							if (lineIntersectionResult7.Hit && lineIntersectionResult7.Type == Intersection2.LineIntersectionType.OneIntersect)
 							{
 								wall.TopViewEdges[2].GetDistanceTo(lineIntersectionResult7.IntersectionPoint);
 								wall.TopViewEdges[2].CopyValuesFrom(lineIntersectionResult7.IntersectionPoint);
