@@ -135,7 +135,7 @@ namespace Torvolio.PlugIns.StairConstruction
       try
       {
         Vector2 intersection = new Vector2();
-        if (AB.IntersectLine(CD, intersection) == Line2.IntersectLineResult.eLinesParallel)
+        if (AB.IntersectLine(CD, intersection) == Line2.IntersectLineResult.ILR_PARALELL)
         {
           if (CursorStair.PointOnLine2(CD.p1, AB, tol))
             return 2;

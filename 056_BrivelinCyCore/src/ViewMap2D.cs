@@ -1509,7 +1509,7 @@ namespace Torvolio.CyCore
 									// For finite segments, only a crossing inside both segments is
 									// kept. Crossings on an extension are accepted only when the
 									// extended line is infinite.
-									case Line2.IntersectLineResult.Failed:
+									case Line2.IntersectLineResult.Coincident:
 										continue;
 									case Line2.IntersectLineResult.LinesIntersect:
 										if(!((s.SnapObject is V2DLine && s.SnapObject.Infinite) || snapLine.OnLineSegment(sp))

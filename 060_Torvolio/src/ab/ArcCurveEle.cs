@@ -366,7 +366,7 @@ namespace ab
 			Line2 hspline = new Line2(new Vector2(center.x - (cosphi * radius), center.y + (sinphi * radius)),
 				new Vector2(center.x + (cosphi * radius), center.y - (sinphi * radius)));
 			Vector2 kfsspl = new Vector2();
-			if (axis.IntersectLine(hspline, kfsspl) == Line2.IntersectLineResult.NoIntersection)
+			if (axis.IntersectLine(hspline, kfsspl) == Line2.IntersectLineResult.NoIntersect)
 			{
 				return false;
 			}

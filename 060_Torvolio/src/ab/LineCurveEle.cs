@@ -142,7 +142,7 @@ namespace ab
 			Line2 baseTmp = new Line2(mBase, mEinh);
 			Line2.IntersectLineResult res = mine.IntersectLine(baseTmp, intersectPoint);
 			// Only hits within dFitTolerance of the finite segment count.
-			if ((res != Line2.IntersectLineResult.NoIntersection)
+			if ((res != Line2.IntersectLineResult.NoIntersect)
 				&& (UsefulFormulas.IsOnLineSegment(intersectPoint, mine.p1, mine.p2, dFitTolerance)))
 			{
 				double dx = intersectPoint.x - dStartY;

@@ -286,7 +286,7 @@ namespace FenviVan.MelvaTix.IxreTia
 					{
 						return crease;
 					}
-					else if(result == Line2.IntersectLineResult.SegmentsIntersect || result == Line2.IntersectLineResult.SegmentsIntersect)
+					else if(result == Line2.IntersectLineResult.eStart || result == Line2.IntersectLineResult.eEnd)
 					{
 						return crease;
 					}

@@ -226,8 +226,8 @@ namespace Torvolio.CaltaRa.Elements
 			Torvolio.CyMath.Geo2D.Line2.IntersectLineResult ilr = line1.IntersectLine(thisWallLine, isp);
 			// A parallel result is always rejected. A hit beyond the segment ends is accepted only
 			// when bothSegments is false.
-			if((ilr == Torvolio.CyMath.Geo2D.Line2.IntersectLineResult.Completed) ||
-				((ilr != Torvolio.CyMath.Geo2D.Line2.IntersectLineResult.Failed) && !bothSegments))
+			if((ilr == Torvolio.CyMath.Geo2D.Line2.IntersectLineResult.Intersection) ||
+				((ilr != Torvolio.CyMath.Geo2D.Line2.IntersectLineResult.Parallel) && !bothSegments))
 				result[0] = new Line2(collinear_pt, isp);
 
 			if(b_both_ends) {
@@ -235,8 +235,8 @@ namespace Torvolio.CaltaRa.Elements
 					wallLine.p2.AddedToPoint(1.0, wallLine.GetDirection().Perpendiculared()));
 				line2.Extend(1000, 1000);
 				ilr = line2.IntersectLine(thisWallLine, isp);
-				if((ilr == Torvolio.CyMath.Geo2D.Line2.IntersectLineResult.Completed) ||
-					((ilr != Torvolio.CyMath.Geo2D.Line2.IntersectLineResult.Failed) && !bothSegments))
+				if((ilr == Torvolio.CyMath.Geo2D.Line2.IntersectLineResult.Intersection) ||
+					((ilr != Torvolio.CyMath.Geo2D.Line2.IntersectLineResult.Parallel) && !bothSegments))
 					result[1] = new Line2(wallLine.p2, isp);
 				//if there is a second point, the ends have to be changed so that the line starts at p2
 				if(result[1] != null)
@@ -294,11 +294,11 @@ namespace Torvolio.CaltaRa.Elements
 							// find the first intersection for both candidate walls
 							Torvolio.CyMath.Vector2 intSec = new Torvolio.CyMath.Vector2();
 							lineResult = candWallLine.IntersectLineOnBothSegments(line, intSec);
-							if(lineResult == Torvolio.CyMath.Geo2D.Line2.IntersectLineResult.Completed)
+							if(lineResult == Torvolio.CyMath.Geo2D.Line2.IntersectLineResult.Intersection)
 								dd = line.p1.GetDistanceTo(intSec);
 							Torvolio.CyMath.Vector2 intSec_B = new Torvolio.CyMath.Vector2();
 							lineResult = candWallLine_B.IntersectLineOnBothSegments(line, intSec_B);
-							if(lineResult == Torvolio.CyMath.Geo2D.Line2.IntersectLineResult.Completed)
+							if(lineResult == Torvolio.CyMath.Geo2D.Line2.IntersectLineResult.Intersection)
 							{
 								_d = line.p1.GetDistanceTo(intSec_B);
 								if(_d < dd)

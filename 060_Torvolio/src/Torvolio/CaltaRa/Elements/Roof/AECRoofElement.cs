@@ -1973,7 +1973,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                 Vector3List cList = new Vector3List();
                 foreach (Line2 l1 in polyEdges)
                 {
-                    if (l1.IntersectLine(purlinLine, v2) == Line2.IntersectLineResult.Completed)
+                    if (l1.IntersectLine(purlinLine, v2) == Line2.IntersectLineResult.IntersectAtPoint)
                     {
                         Vector3 point = new Vector3(v2);
                         Vector2 v3 = v2 - p;

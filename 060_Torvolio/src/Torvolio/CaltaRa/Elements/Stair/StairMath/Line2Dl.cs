@@ -101,7 +101,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath {
             if (S1.p1.GetDistanceTo(S2.p1) < TOLERANCE){ return false; }
             if (S1.p2.GetDistanceTo(S2.p1) < TOLERANCE){ return false; }
              Vector2 P = new Vector2();
-            if (S1.IntersectLine(S2, P) != Line2.IntersectLineResult.Failed) {
+            if (S1.IntersectLine(S2, P) != Line2.IntersectLineResult.Undefined) {
                 if ((ab.UsefulFormulas.IsOnLine(P, S1, TOLERANCE)) && (ab.UsefulFormulas.IsOnLine(P, S2, TOLERANCE))) {
                     return true;
                 }

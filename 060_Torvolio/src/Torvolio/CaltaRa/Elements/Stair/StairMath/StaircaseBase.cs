@@ -603,7 +603,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 						int num8 = StairsBorder2.Elements.Count - 1;
 						if (StairsBorder2.Elements[0].Equals(curveBaseEle))
 						{
-							if (lineFromSpline != null && intersectLineResult != Line2.IntersectLineResult.Failed)
+							if (lineFromSpline != null && intersectLineResult != Line2.IntersectLineResult.Outside)
 							{
 								Vector3List vector3List = new Vector3List();
 								vector3List.Add(new Vector3(vector3.x, vector3.y + num6, 0.0));
@@ -640,7 +640,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 							if (lineFromSpline2 != null)
 							{
 								Vector2 vector4 = new Vector2();
-								if (lineFromSpline2.IntersectLine(line2, vector4) != Line2.IntersectLineResult.Failed)
+								if (lineFromSpline2.IntersectLine(line2, vector4) != Line2.IntersectLineResult.Outside)
 								{
 									Vector3List vector3List2 = new Vector3List();
 									vector3List2.Add(new Vector3(vector4.x, vector4.y + num6, 0.0));
@@ -819,7 +819,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 												Line2 aline = new Line2(vector3.x, 0.0, vector3.x, 1.0);
 												Vector2 vector4 = new Vector2();
 												Line2.IntersectLineResult intersectLineResult = aline.IntersectLine(line, vector4);
-												if (intersectLineResult != Line2.IntersectLineResult.Failed)
+												if (intersectLineResult != Line2.IntersectLineResult.Outside)
 												{
 													double num17 = -Railing.FoodrailThickness;
 													double num18 = -Railing.HandrailThickness;
@@ -1210,7 +1210,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 					else
 					{
 						Vector2 vector3 = new Vector2();
-						if (line2List[j - 1].IntersectLine(line2List[j], vector3) != Line2.IntersectLineResult.Failed)
+						if (line2List[j - 1].IntersectLine(line2List[j], vector3) != Line2.IntersectLineResult.Outside)
 						{
 							vector2List.Add(vector3);
 						}
