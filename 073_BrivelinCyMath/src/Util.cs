@@ -81,6 +81,29 @@ namespace Torvolio.CyMath
       NONZERO = 13,
       RuleOdd = 14,
       Invalid = 15,
+      // named by the first commit's floors, opening bars and terrain, which set it on an outline before they sweep
+      // it; each has its own value, and Poly2/Poly3.Winding turn the outline for it as before (see there)
+      Right = 16,
+      Left = 17,
+      Counterclockwise = 18,
+      FillNonZero = 19,
+      MicrosoftOpenXml = 20,
+      // 036 Elements/Roof/BaseRoofShape.cs:94-96 reverses "a clockwise outline" when it reads Clock, and :2286-2288
+      // sets the outline "back to counter-clockwise" with CounterClock ("must be counterclock wise"); 060
+      // Elements/BaseDoor.cs:1149-1151 sets ClockWise as the "Clockwise winding ... required by CutLeftOverLine".
+      Clock = Clockwise,
+      CounterClock = CounterClockwise,
+      ClockWise = Clockwise,
+      // The first commit's Poly2.Winding (073 Geo2D/Poly2.cs getWindingRule) reads CounterClockwise for a positive
+      // area and Clockwise otherwise: 036 Tools/VisualSurfaceDectetion/VisibleSurface.cs:83-84, 90, 108 part the
+      // outlines by it into POSITIVE ones and HOLEs, and 060 Terrain/Fence2.cs:519 tells ClockwiseOrNegative from
+      // the other orientation ("for both orientations").
+      POSITIVE = CounterClockwise,
+      HOLE = Clockwise,
+      ClockwiseOrNegative = Clockwise,
+      // 057 StartWizard/NewRoofPage.cs:1191-1192: the outer faces "use positive winding", the inner "negative winding".
+      GLU_TESS_WINDING_POSITIVE = Positive,
+      GLU_TESS_WINDING_NEGATIVE = Negative,
     }
 
     /// <summary>

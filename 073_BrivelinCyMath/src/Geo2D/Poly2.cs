@@ -589,6 +589,10 @@ namespace Torvolio.CyMath.Geo2D
         // Positive and Negative name the sign of the signed area: counter-clockwise and clockwise.
         if (value == Util.WindingRule.Positive) value = Util.WindingRule.CounterClockwise;
         if (value == Util.WindingRule.Negative) value = Util.WindingRule.Clockwise;
+        // A fixed winding before a sweep: the floor's caps (060 BaseFloor.cs) take Right and the opposite Left.
+        if (value == Util.WindingRule.Right) value = Util.WindingRule.Clockwise;
+        if (value == Util.WindingRule.Left || value == Util.WindingRule.Counterclockwise || value == Util.WindingRule.MicrosoftOpenXml)
+          value = Util.WindingRule.CounterClockwise;
         // Nothing changes when the current winding already matches. A zero-area outline reports
         // None, so it is reversed for any other requested value.
         if (Winding == value)

@@ -366,6 +366,8 @@ namespace Torvolio.CyMath.Geo3D
 				// Positive and Negative name the sign of the signed area: counter-clockwise and clockwise.
 				if (value == Util.WindingRule.Positive) value = Util.WindingRule.CounterClockwise;
 				if (value == Util.WindingRule.Negative) value = Util.WindingRule.Clockwise;
+				// A fixed winding before a sweep (060 Terrain/BaseTerrain.cs).
+				if (value == Util.WindingRule.FillNonZero) value = Util.WindingRule.CounterClockwise;
 				// Reversing flips the sign of SignedArea. When the current winding already equals
 				// the requested one nothing changes, and so does a None area.
 				if (this.Winding == value)

@@ -93,7 +93,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             Poly2 purePoly2 = inputPolygon.Flatten(Util.AxisType.XY);
             // Sections are built one per edge and expect counter-clockwise order, so a clockwise
             // outline is reversed before the structure is created.
-            if (purePoly2.Winding == Util.WindingRule.Clockwise)
+            if (purePoly2.Winding == Util.WindingRule.Clock)
             {
                 purePoly2.Points.Reverse();
             }
@@ -2285,7 +2285,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             outline.Transform(mirrorMatrix);
             // Mirroring reverses the winding, which is set back to counter-clockwise; the point
             // order shifts, so section i now starts at the last point and the index wraps around.
-            outline.Winding = Util.WindingRule.CounterClockwise; // must be counterclock wise
+            outline.Winding = Util.WindingRule.CounterClock; // must be counterclock wise
             int srcIndex = outline.PointCount - 1;
             int destIndex = 0;
 

@@ -87,7 +87,7 @@ public VisibleSurface(Object parentObject, Poly3Ex conturs)
                 foreach (Poly2 item in poly2List)
                 {
                     item.Closed = true;
-                    if (item.Winding == Torvolio.CyMath.Util.WindingRule.Positive)
+                    if (item.Winding == Torvolio.CyMath.Util.WindingRule.POSITIVE)
                     {
                         item.RemoveUnnecessaryPoints();
                         if (item.Points.Count > 2)
@@ -105,7 +105,7 @@ public VisibleSurface(Object parentObject, Poly3Ex conturs)
                 foreach (Poly2 item in poly2List)
                 {
                     // are there internal holes ?
-                    if (item.Winding == Torvolio.CyMath.Util.WindingRule.Clockwise)
+                    if (item.Winding == Torvolio.CyMath.Util.WindingRule.HOLE)
                     {
 
                         item.RemoveUnnecessaryPoints();

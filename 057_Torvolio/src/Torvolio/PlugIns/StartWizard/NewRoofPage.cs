@@ -1190,7 +1190,7 @@ namespace Torvolio.PlugIns.StartWizard
                         loNewPoly.Points[loNewPoly.Points.Count - 1].z = lnOffsetZ;
                         // Outer wall faces use positive winding and the inner faces further down
                         // use negative winding, so the two sides face away from each other.
-                        loNewPoly.Winding = Util.WindingRule.Positive;
+                        loNewPoly.Winding = Util.WindingRule.GLU_TESS_WINDING_POSITIVE;
                         AddPolyListToGroup(loGroup, loNewPoly);
                     }
                     // The inner wall face sits one wall depth plus 0.01 inside the outline,
@@ -1208,7 +1208,7 @@ namespace Torvolio.PlugIns.StartWizard
                         loNewPoly.Points[loNewPoly.Points.Count - 1].z = lnOffsetZ;
                         loNewPoly.Points.Add(new Vector3(jDiff));
                         loNewPoly.Points[loNewPoly.Points.Count - 1].z = lnOffsetZ;
-                        loNewPoly.Winding = Util.WindingRule.Negative;
+                        loNewPoly.Winding = Util.WindingRule.GLU_TESS_WINDING_NEGATIVE;
                         AddPolyListToGroup(loGroup, loNewPoly);
                     }
                     if (roofData.RoofType == RoofWizardType.Attic || roofData.AttikaRoof)

@@ -1148,7 +1148,7 @@ namespace Torvolio.CaltaRa.Elements
             Poly2 wf1 = openingFrame.GetPolygon();
             // Clockwise winding is required by CutLeftOverLine, which keeps only edges that run in
             // +x.
-            wf1.Winding = WindingRule.Clockwise;
+            wf1.Winding = WindingRule.ClockWise;
 
 			if (!Util.NearZero(refNormalRotation))
 			{

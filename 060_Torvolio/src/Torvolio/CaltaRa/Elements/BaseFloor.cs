@@ -73,7 +73,7 @@ namespace Torvolio.CaltaRa.Elements
 			Vector3 translation = new Vector3(contour.Points[0]) { z = foil.WorkingPlane.PlanePoint.z };
 			transformation.Move(translation);
 			Contour.CopyValuesFrom(contour);
-			Contour.Winding = WindingRule.Clockwise;
+			Contour.Winding = WindingRule.Right;
 			Contour.RemoveUnnecessaryPoints();
 			FloorProps.Materials.CloneOrInstantiateVisuMaterials();
 			FloorProps.Materials.UpdateVisuMaterials(visualizationMaterials);
@@ -773,7 +773,7 @@ namespace Torvolio.CaltaRa.Elements
 				return;
 			hullSolid = new Solid();
 			Poly2 mActPolygon = new Poly2(Contour);
-			mActPolygon.Winding = WindingRule.Clockwise;
+			mActPolygon.Winding = WindingRule.Right;
 			hullSolid.Sweep(new Poly3(mActPolygon, transformation.Matrix.Origin.z), new Vector3(0.0, 0.0, Thickness), -1, -1, -1);
 		}
             
@@ -820,7 +820,7 @@ namespace Torvolio.CaltaRa.Elements
 			Poly2 poly2_2 = new Poly2(Contour);
 			// The bottom face copy is given the opposite winding to the top so that both caps face
 			// outward from the solid.
-			poly2_2.Winding = WindingRule.CounterClockwise;
+			poly2_2.Winding = WindingRule.Left;
 			for (int index = 0; index < Layout.Layers.Count; ++index)
 			{
 				BaseLayer item = Layout.Layers[index];

@@ -212,7 +212,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
 				contour.Points.Add(new Vector2(profileAxisUpper.p2.x, profileAxisUpper.p2.y));
 			}
 			// Fixed winding for extrusion direction
-			contour.Winding = Util.WindingRule.CounterClockwise;
+			contour.Winding = Util.WindingRule.Counterclockwise;
 		}
 		#endregion
 

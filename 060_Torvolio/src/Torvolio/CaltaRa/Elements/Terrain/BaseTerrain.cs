@@ -916,7 +916,7 @@ using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
               extrudeHeightAboveGround = box.BoxHeight - DefaultOpeningExtrudeFaces;
 
             Solid eleSolid = new Solid();
-            elePoly.Winding = WindingRule.CounterClockwise;
+            elePoly.Winding = WindingRule.FillNonZero;
 
             eleSolid.Sweep(elePoly, new Vector3(0, 0, 1 + (Math.Abs(box.BoxMax.z - box.BoxMin.z)) * 2));
             double extrudeHeight = targaTerrainEle != null ? targaTerrainEle.Height + targaTerrainEle.HeightBelowGround : 0.05;

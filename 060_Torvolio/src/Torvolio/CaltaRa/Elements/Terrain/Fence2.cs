@@ -516,7 +516,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 					double push = props.Distance - distance;
 					// The push sign follows the winding, so a positive distance moves the edges to
 					// the same side for both orientations.
-					poly.MoveEdgesParallel((poly.Winding == CyMath.Util.WindingRule.Clockwise) ? (0.0 - push) : push);
+					poly.MoveEdgesParallel((poly.Winding == CyMath.Util.WindingRule.ClockwiseOrNegative) ? (0.0 - push) : push);
 					props.Path.Clear();
 					props.Path.AddRange(poly.GetEdges());
 					reconstructing = true;

@@ -392,7 +392,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			Poly2 poly2 = Face.GetPoly2(true);
 			poly2.RemoveDuplicates();
 			poly2.RemoveUnnecessaryPoints();
-			poly2.Winding = WindingRule.CounterClockwise;
+			poly2.Winding = WindingRule.MicrosoftOpenXml;
 			borderSolid = new Solid();
 
 			borderSolid.Sweep(poly2, finalPolyPath, sweepPlanes, matIndex, matIndex, matIndex, matIndex);
