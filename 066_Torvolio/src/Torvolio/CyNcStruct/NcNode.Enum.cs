@@ -127,6 +127,11 @@ namespace Torvolio.CyNcStruct
 		cut	= 14,
 		Plus	= 15,
 		SUB	= 16,
-		eMin	= 17
+		eMin	= 17,
+		/// <summary>(1) machined away: 036 MiviLio/NcStruct/CAM/HouseLapJoints/ParaRidgeLap.cs:21-22 sets minus on the
+		/// brick that "is subtracted", 060 Roof/RoofPrincipalCorniceDetails.cs:212-213 BO_SUB on the solid whose
+		/// "Subtracting ... trims the cap".</summary>
+		minus	= eDifference,
+		BO_SUB	= eDifference
 	}
 }

@@ -45,7 +45,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.HouseLapJoints
                 brick2.Movements.Add(new NcMovementTranslation("0.5*&DSize-&RS", "0", "0"));
                 brick2.Movements.Add(new NcMovementRotationGRAD("0", "-90+&Nei+&NGs", "0"));
                 brick2.Movements.Add(new NcMovementRotationGRAD("0", "0", "180*&RL"));
-                brick2.BooleanOperation = eBooleanOperation.eDifference;
+                brick2.BooleanOperation = eBooleanOperation.minus;
                 ridgeDiff.Solids.Add(brick2);
 
                 m_CncStruct.Parameter.Add(new NcPara("RL", this.RL));
@@ -75,7 +75,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.HouseLapJoints
 
                 ridgeDiff.Parameter.Add(new NcPara("NGs", 0, "&NGs"));
                 ridgeDiff.Parameter.Add(new NcPara("RS", 0, "&RS"));
-                ridgeDiff.BooleanOperation = eBooleanOperation.eDifference;
+                ridgeDiff.BooleanOperation = eBooleanOperation.minus;
 
                 m_CncStruct.Clients.Add(ridgeDiff);
 

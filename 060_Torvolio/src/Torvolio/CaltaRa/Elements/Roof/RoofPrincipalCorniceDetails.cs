@@ -210,7 +210,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                 }
 
                 // Subtracting the above-rafters solid trims the cap to the roof skin.
-                beamNode.PlaceTemplateNode(true, MipNode, new Matrix34()).BooleanOperation = eBooleanOperation.eDifference;
+                beamNode.PlaceTemplateNode(true, MipNode, new Matrix34()).BooleanOperation = eBooleanOperation.BO_SUB;
             }
             catch (Exception e)
             {
@@ -379,7 +379,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                                 // valley plane succeeds.
                                 if (hortBoard.BeamTrimOnPlane(point, cutter3, 0))
                                 {
-                                    hortBoard.PlaceTemplateNode(true, MipNode, new Matrix34()).BooleanOperation = eBooleanOperation.eDifference;
+                                    hortBoard.PlaceTemplateNode(true, MipNode, new Matrix34()).BooleanOperation = eBooleanOperation.BO_SUB;
                                 }
 
                                 CncSaws.CNC_PlaceSaw(vertBoard, point, cutter3, null, 0, false);
