@@ -28,7 +28,10 @@ namespace Torvolio.CyCore
 		// named by the solid subtractions, its own
 		Enclose,
 		/// <summary>The same statements of 060 Brivelin/CyAEC/Elements/BaseSolidSubtraction.cs (CheckBounds) name Intersection.</summary>
-		Intersect = Intersection
+		Intersect = Intersection,
+		/// <summary>None above is the first commit's "The bounds don't intersect at all", and 060 Torvolio/CaltaRa/Elements/
+		/// BaseOpening.cs:296 tests CheckBounds(..) != None for a mutator whose bounds meet the opening's.</summary>
+		NotIntersect = None
 	}
 	#endregion
 

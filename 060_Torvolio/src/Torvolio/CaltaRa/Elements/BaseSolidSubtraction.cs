@@ -742,7 +742,7 @@ namespace Torvolio.CaltaRa.Elements {
 
 		public BoundsIntersectionType CheckBounds(IBounds targetBounds) {
 			if (targetBounds == null || targetBounds.Empty) {
-				return BoundsIntersectionType.None;
+				return BoundsIntersectionType.NotIntersect;
 			}
 			Plane subtractionPlane = GetSubtractionPlane();
 			if (subtractionPlane != null) {
@@ -755,19 +755,19 @@ namespace Torvolio.CaltaRa.Elements {
 				} else if (subtractionPlane.IntersectsBounds(existSolidMin, existSolidMax)) {
 					return BoundsIntersectionType.Intersect;
 				} else {
-					return BoundsIntersectionType.None;
+					return BoundsIntersectionType.NotIntersect;
 				}
 			}
 			IBounds ownSolidBounds = solids.GetBounds();
 			if (ownSolidBounds == null || ownSolidBounds.Empty) {
-				return BoundsIntersectionType.None;
+				return BoundsIntersectionType.NotIntersect;
 			}
 			if (ownSolidBounds.EnclosesBounds(targetBounds)) {
 				return BoundsIntersectionType.Enclose;
 			} else if (ownSolidBounds.IntersectsBounds(targetBounds)) {
 				return BoundsIntersectionType.Intersect;
 			}
-			return BoundsIntersectionType.None;
+			return BoundsIntersectionType.NotIntersect;
 		}
 
 		public Solid GetSubtractionSolid() {
