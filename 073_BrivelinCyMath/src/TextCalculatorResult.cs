@@ -20,5 +20,11 @@ namespace Torvolio.CyMath
     /// (066_Torvolio/src/Brivelin/BridaRen/NcParaValue.cs, ComputeValues) tests the default (zero) result.
     /// </summary>
     NO_ERROR = Success,
+
+    /// <summary>
+    /// 037 RoofConsEx/MetalCladding/CoordinateTableCrtl.cs:273-303 starts from SyntaxError and keeps the value only
+    /// for Ok; any other answer is "A rejected entry".
+    /// </summary>
+    Ok = Success,
   }
 }

@@ -280,7 +280,7 @@ namespace Torvolio.PlugIns.RoofConsEx.MetalCladding
 								// reformatted value.
 								double d = TextCalculator.Calculate( dvr.Cells[e.ColumnIndex].Value as string, out ct );
 								d = _unit.GetDefaultValue( d );
-								if( ct == TextCalculatorResult.Success )
+								if( ct == TextCalculatorResult.Ok )
 								{
 									_coords[e.RowIndex].x = d;	// Update
 									dvr.Cells[e.ColumnIndex].Value = _unit.FormatValue( d, false, _digits );
@@ -300,7 +300,7 @@ namespace Torvolio.PlugIns.RoofConsEx.MetalCladding
 							{
 								double d = TextCalculator.Calculate( dvr.Cells[e.ColumnIndex].Value as string, out ct );
 								d = _unit.GetDefaultValue( d );
-								if( ct == TextCalculatorResult.Success )
+								if( ct == TextCalculatorResult.Ok )
 								{
 									_coords[e.RowIndex].y = d; // Update
 									dvr.Cells[e.ColumnIndex].Value = _unit.FormatValue( d, false, _digits );
