@@ -22,6 +22,12 @@ namespace Torvolio.CySolid.Csg
 		/// <summary>
 		/// Difference of two objects.
 		/// </summary>
-		Difference 
+		Difference,
+		/// <summary>
+		/// The four-case switches of 068 Solids/BooleanOperationPropertiesPage.cs:168-169 and Tools/BooleanTool.cs:298-299
+		/// give Clear the image "imgEditObjectsMerge" and Subtraction the text "strEditObjectsDifference".
+		/// </summary>
+		Clear = Merge,
+		Subtraction = Difference
 	}
 }

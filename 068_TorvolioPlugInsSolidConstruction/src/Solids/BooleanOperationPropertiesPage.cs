@@ -165,7 +165,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 				// An operation with no case here leaves the previous tree image unchanged.
 				switch (node.Operation)
 				{
-					case BooleanOperation.Merge :
+					case BooleanOperation.Clear :
 						TreeImage = ResourceHelper.GetBitmap("imgEditObjectsMerge");
 						break;
 

@@ -295,7 +295,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
                     return ResourceHelper.GetString("strEditObjectsUnion");
                 case BooleanOperation.Intersection:
                     return ResourceHelper.GetString("strEditObjectsIntersection");
-                case BooleanOperation.Difference:
+                case BooleanOperation.Subtraction:
                     return ResourceHelper.GetString("strEditObjectsDifference");
                 default:
                     // Operations not listed get an empty undo text.
