@@ -45,6 +45,7 @@ namespace Torvolio.CyMath
       XZPlane = 16,
       AxisXY = 17,
       z = 18,
+      ZX = 19,
     }
 
     /// <summary>

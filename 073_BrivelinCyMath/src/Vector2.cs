@@ -81,6 +81,8 @@ namespace Torvolio.CyMath
         case Util.AxisType.XZ:
         case Util.AxisType.X_Z:
         case Util.AxisType.Front:
+        // 068 Tools/SolidToolRotation.cs:125-181 keeps x along the axis and lifts by the projection's y along Z
+        case Util.AxisType.ZX:
           this.x = v.x;
           this.y = v.z;
           break;

@@ -136,7 +136,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
       polyTransformed.Rotate (Vector3.zeroVector, Vector3.unitZ, lineMarker.Angle);
 
       Poly2 polyTransformedProj =
-        new Poly2 (polyTransformed, Util.AxisType.XZ);
+        new Poly2 (polyTransformed, Util.AxisType.ZX);
 
       polyTransformedProj.RemoveUnnecessaryPoints ();
 
