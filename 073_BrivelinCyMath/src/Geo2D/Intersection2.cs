@@ -57,6 +57,7 @@ namespace Torvolio.CyMath.Geo2D
       AreIntersecting = 32,
       Overlay = 33,
       IntersectionPoint = 34,
+      NoneParallel = 35,
     }
 
     /// <summary>
@@ -135,8 +136,9 @@ namespace Torvolio.CyMath.Geo2D
           case LineIntersectionType.OneIntersect:
           case LineIntersectionType.IntersectionPoint:
           case LineIntersectionType.LinesIntersect:
+          case LineIntersectionType.NoneParallel:
             // A single crossing point of the full lines, neither parallel nor on one line (WallIntersector.14.cs,
-            // .cs, .8.cs; .7.cs moves a segment's end out to it).
+            // .cs, .8.cs, "not parallel" in .4.cs; .7.cs moves a segment's end out to it).
             return outcome != LineIntersectionType.None && outcome != LineIntersectionType.Collinear;
           case LineIntersectionType.LinesIntersectInfinitely:
           case LineIntersectionType.LinesIntersectInfinitelyReversed:

@@ -108,7 +108,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
             // edge of aR and the lines are not parallel.
             resultA = Intersection2.IntersectionTwoLines(aC[2], aC[3], aR[2], aR[3]);
             if (aC[1].OnLineSegment(aR[2], aR[3]) && resultA.Hit &&
-                resultA.IntersectionPoint != null)
+                resultA.Type == LineIntersectionType.NoneParallel)
             {
                 return true;
             }
@@ -128,7 +128,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
             // corner that must lie on aR's edge becomes aC corner 3.
             resultA = Intersection2.IntersectionTwoLines(aC[0], aC[1], aR[2], aR[3]);
             if (aC[3].OnLineSegment(aR[2], aR[3]) && resultA.Hit &&
-                resultA.IntersectionPoint != null)
+                resultA.Type == LineIntersectionType.NoneParallel)
             {
                 return true;
             }
@@ -147,7 +147,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
             // for the dlz test.
             resultA = Intersection2.IntersectionTwoLines(aC[0], aC[1], aR[0], aR[1]);
             if (aC[2].OnLineSegment(aR[0], aR[1]) && resultA.Hit &&
-                resultA.IntersectionPoint != null)
+                resultA.Type == LineIntersectionType.NoneParallel)
             {
                 return true;
             }
@@ -163,7 +163,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 
             resultA = Intersection2.IntersectionTwoLines(aC[2], aC[3], aR[0], aR[1]);
             if (aC[0].OnLineSegment(aR[0], aR[1]) && resultA.Hit &&
-                resultA.IntersectionPoint != null)
+                resultA.Type == LineIntersectionType.NoneParallel)
             {
                 return true;
             }
@@ -199,7 +199,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 resultB.Type == LineIntersectionType.OverLap)
             {
                 LineIntersectionResult iresult = Intersection2.IntersectionTwoLines(aR[2], aR[3], aC[2], aC[3]);
-                if (iresult.Hit && iresult.IntersectionPoint != null)
+                if (iresult.Hit && iresult.Type == LineIntersectionType.NoneParallel)
                 {
                     return true;
                 }
@@ -211,7 +211,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 resultB.Type == LineIntersectionType.OverLap)
             {
                 LineIntersectionResult iresult = Intersection2.IntersectionTwoLines(aR[2], aR[3], aC[0], aC[1]);
-                if (iresult.Hit && iresult.IntersectionPoint != null)
+                if (iresult.Hit && iresult.Type == LineIntersectionType.NoneParallel)
                 {
                     return true;
                 }
@@ -224,7 +224,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 resultB.Type == LineIntersectionType.OverLap)
             {
                 LineIntersectionResult iresult = Intersection2.IntersectionTwoLines(aR[0], aR[1], aC[0], aC[1]);
-                if (iresult.Hit && iresult.IntersectionPoint != null)
+                if (iresult.Hit && iresult.Type == LineIntersectionType.NoneParallel)
                 {
                     return true;
                 }
@@ -236,7 +236,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 resultB.Type == LineIntersectionType.OverLap)
             {
                 LineIntersectionResult iresult = Intersection2.IntersectionTwoLines(aR[0], aR[1], aC[2], aC[3]);
-                if (iresult.Hit && iresult.IntersectionPoint != null)
+                if (iresult.Hit && iresult.Type == LineIntersectionType.NoneParallel)
                 {
                     return true;
                 }
