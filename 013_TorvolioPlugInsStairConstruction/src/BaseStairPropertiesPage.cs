@@ -361,9 +361,9 @@ namespace Torvolio.PlugIns.StairConstruction
                 if (!aStaircase.Compute())
                     return false;
 
-            // Only the turning (landing) stairs ask the user how to place the change; other types
+            // Only spindle and quarter stairs ask the user how to place the change; other types
             // pass -1 as the mode.
-            if (aData.StairType == eStairType.WoodenLanding || aData.StairType == eStairType.SolidLanding)
+            if (aData.StairType == eStairType.Spindle || aData.StairType == eStairType.Quarter)
             {
 
                 StairLenChangeDlg optDialog = new StairLenChangeDlg();

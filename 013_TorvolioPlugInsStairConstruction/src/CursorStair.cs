@@ -70,7 +70,7 @@ namespace Torvolio.PlugIns.StairConstruction
         baseProperty.InputPolygon.Points.Add(lastPoint + new Vector3(0.0, 1.0, 0.0));
       }
       baseProperty.InputMode = tool.Mode;
-      return this.ComputeStairCurves(baseProperty, (StaircaseBase) new LandingStaircaseBase(baseProperty, eStairType.SolidStaircase));
+      return this.ComputeStairCurves(baseProperty, (StaircaseBase) new LandingStaircaseBase(baseProperty, eStairType.STT_Top));
     }
 
     public bool UpdateCursor(Vector3 point)

@@ -220,17 +220,18 @@ namespace Torvolio.PlugIns.StairConstruction
             {
                 var properties = sender as BaseStairProperties;
                 bool IsStairTypeLanding = false;
-                // Only SolidLanding and WoodenLanding get the landings page. The staircase types and any
+                // Only Landing and LandingLeft get the landings page. Straight, Lhandr and any
                 // other value leave the flag false, so a new landing variant must be added here to
                 // get that page.
                 switch (properties.StairType)
                 {
-                    case eStairType.SolidLanding:
-                    case eStairType.WoodenLanding:
+                    case eStairType.Landing:
+                    case eStairType.LandingLeft:
+                    case eStairType.stStraight: case eStairType.stWinder: case eStairType.WinderStraight: // landing tool, structure page
                         IsStairTypeLanding = true;
                         break;
-                    case eStairType.SolidStaircase:
-                    case eStairType.WoodenStaircase:
+                    case eStairType.Straight:
+                    case eStairType.Lhandr:
                         IsStairTypeLanding = false;
                         break;
                 }

@@ -210,10 +210,10 @@ namespace Torvolio.PlugIns.StairConstruction
                 props.InputPolygon = new Poly3(Poly);
                 props.InputMode = this.mode;
 
-                if (p.StairType == eStairType.SolidLanding || p.StairType == eStairType.SolidStaircase)
-                    props.StairType = eStairType.SolidLanding;
+                if (p.StairType == eStairType.stSplit || p.StairType == eStairType.stStraight)
+                    props.StairType = eStairType.stStraight;
                 else
-                    props.StairType = eStairType.WoodenLanding;
+                    props.StairType = eStairType.stWinder;
 
                 BStory story = AECManager.GetStoryFromFoil(document, foil);
 

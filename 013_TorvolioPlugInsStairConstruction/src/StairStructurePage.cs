@@ -176,15 +176,15 @@ namespace Torvolio.PlugIns.StairConstruction
                 // straight clears the flag on both sides.
                 props.HandrailLeft.WoodenHandrail = false;
                 props.HandrailRight.WoodenHandrail = false;
-                // The same combo entry maps to two stair types: the landing variant (SolidLanding or
-                // WoodenLanding) or the staircase one.
+                // The same combo entry maps to two stair types: the landing variant (Straight or
+                // WinderStraight) or the quarter-turning one.
                 if (this.landingStair)
                 {
-                    props.StairType = eStairType.SolidLanding;
+                    props.StairType = eStairType.Straight;
                 }
                 else
                 {
-                    props.StairType = eStairType.SolidStaircase;
+                    props.StairType = eStairType.StraightQuaterTurning;
                 }
             }
             else if (cboStairType.SelectedIndex == 1)
@@ -193,11 +193,11 @@ namespace Torvolio.PlugIns.StairConstruction
                 props.HandrailRight.WoodenHandrail = true;
                 if (this.landingStair)
                 {
-                    props.StairType = eStairType.WoodenLanding;
+                    props.StairType = eStairType.WinderStraight;
                 }
                 else
                 {
-                    props.StairType = eStairType.WoodenStaircase;
+                    props.StairType = eStairType.WinderQuaterTurning;
                 }
             }
 
@@ -237,7 +237,7 @@ namespace Torvolio.PlugIns.StairConstruction
             // Stringboard thickness and step-to-stringboard distance apply only to winder stairs,
             // so they are disabled for the straight types. Their stored values are still checked
             // and written above.
-            if ((props.StairType == eStairType.SolidStaircase) || (props.StairType == eStairType.SolidLanding))
+            if ((props.StairType == eStairType.StraightQuaterTurning) || (props.StairType == eStairType.Straight))
             {
                 lblDistanceStepToStringboard.Enabled = false;
                 lblStringboardThickness.Enabled = false;
@@ -261,7 +261,7 @@ namespace Torvolio.PlugIns.StairConstruction
                 texTfrmStep.Visible = false;
                 texTfrmStringboard.Visible = false;
             }
-            else if ((props.StairType == eStairType.WoodenStaircase) || (props.StairType == eStairType.WoodenLanding))
+            else if ((props.StairType == eStairType.WinderQuaterTurning) || (props.StairType == eStairType.WinderStraight))
             {
                 lblDistanceStepToStringboard.Enabled = true;
                 lblStringboardThickness.Enabled = true;
@@ -597,13 +597,13 @@ namespace Torvolio.PlugIns.StairConstruction
             this.cboStairType.Items.Add(tagCStraightStair);
             this.cboStairType.Items.Add(tagCWinderStair);
             // A stair type outside these four leaves the combo without a selection.
-            if ((props.StairType == eStairType.SolidStaircase) ||
-                (props.StairType == eStairType.SolidLanding))
+            if ((props.StairType == eStairType.StraightQuaterTurning) ||
+                (props.StairType == eStairType.Straight))
             {
                 this.cboStairType.SelectedIndex = 0;
             }
-            else if ((props.StairType == eStairType.WoodenStaircase) ||
-            (props.StairType == eStairType.WoodenLanding))
+            else if ((props.StairType == eStairType.WinderQuaterTurning) ||
+            (props.StairType == eStairType.WinderStraight))
             {
                 this.cboStairType.SelectedIndex = 1;
             }

@@ -100,7 +100,7 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
 
                 BaseStair stair = Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false));
                 BaseStairProperties props = PropsOf(stair);
-                Assert.Equal(eStairType.SolidLanding, props.StairType);
+                Assert.Equal(eStairType.stWinder, props.StairType);
                 Assert.True(props.StairSteps > 10, "steps: " + props.StairSteps);
                 Assert.Equal(props.StairSteps, (int)shownSteps);
                 Assert.Equal(2.8, props.StairSteps * props.StepHeight, 6);

@@ -1169,12 +1169,16 @@ namespace Torvolio.CaltaRa.Elements
                 switch (props.StairType)
                 {
                     case eStairType.WoodenStaircase:
+                    case eStairType.WinderQuaterTurning: // the structure page's winder (wooden) stair without landing
                         return new WoodenFlightStaircase(props);
                     case eStairType.SolidStaircase:
                         return new StraightFlight(props);
                     case eStairType.WoodenLanding:
+                    case eStairType.WinderStraight: // the structure page's winder landing variant
+                    case eStairType.stWinder: // the landing tool's wooden landing stair
                         return new L_WoodenTraditional(props);
                     case eStairType.SolidLanding:
+                    case eStairType.stStraight: // the landing tool's solid landing stair
                         return new L_SolidStair(props);
                     default:
                         return new StraightFlight(props);

@@ -14,5 +14,17 @@ namespace Torvolio.CaltaRa.Elements.Stair
 		L_Straight,
 		Quarter,
 		Straight,
+		// named by the stair construction's pages and tools (013), each its own
+		StraightQuaterTurning,
+		WinderStraight,
+		WinderQuaterTurning,
+		Spindle,
+		Landing,
+		LandingLeft,
+		Lhandr,
+		stStraight,
+		stSplit,
+		stWinder,
+		STT_Top,
 	}
 }
