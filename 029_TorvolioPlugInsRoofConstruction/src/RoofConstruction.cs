@@ -961,21 +961,21 @@ namespace Torvolio.PlugIns.RoofConstruction
 			try
 			{
 				BEnvironment environment = AECManager.GetEnvironment(a_iView.Document);
-				BaseObjectCollList objects = environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoofShape));
-				BaseObjectCollList objects2 = environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoofShapeEx));
+				BaseObjectCollList objects = environment.GetObjects(ObjectSearchScope.AllCategories, null, typeof(BaseRoofShape));
+				BaseObjectCollList objects2 = environment.GetObjects(ObjectSearchScope.AllCategories, null, typeof(BaseRoofShapeEx));
 				objects.AddRange(objects2);
 				// Only beams without a parent are collected; beams owned by a roof are presumably
 				// reported through the roof collection.
-				List<BeamPurlin> list = (from a in environment.GetObjects(ObjectSearchScope.Document, null, typeof(BeamPurlin)).OfType<BeamPurlin>()
+				List<BeamPurlin> list = (from a in environment.GetObjects(ObjectSearchScope.AllCategories, null, typeof(BeamPurlin)).OfType<BeamPurlin>()
 				where a.Parent == null
 				select a).ToList<BeamPurlin>();
-				List<BeamTiePiece> list2 = (from a in environment.GetObjects(ObjectSearchScope.Document, null, typeof(BeamTiePiece)).OfType<BeamTiePiece>()
+				List<BeamTiePiece> list2 = (from a in environment.GetObjects(ObjectSearchScope.AllCategories, null, typeof(BeamTiePiece)).OfType<BeamTiePiece>()
 				where a.Parent == null
 				select a).ToList<BeamTiePiece>();
-				List<BeamRafter> list3 = (from a in environment.GetObjects(ObjectSearchScope.Document, null, typeof(BeamRafter)).OfType<BeamRafter>()
+				List<BeamRafter> list3 = (from a in environment.GetObjects(ObjectSearchScope.AllCategories, null, typeof(BeamRafter)).OfType<BeamRafter>()
 				where a.Parent == null
 				select a).ToList<BeamRafter>();
-				List<BeamAngleValley> list4 = (from a in environment.GetObjects(ObjectSearchScope.Document, null, typeof(BeamAngleValley)).OfType<BeamAngleValley>()
+				List<BeamAngleValley> list4 = (from a in environment.GetObjects(ObjectSearchScope.AllCategories, null, typeof(BeamAngleValley)).OfType<BeamAngleValley>()
 				where a.Parent == null
 				select a).ToList<BeamAngleValley>();
 				// Nothing is shown when the document contains no roofs or free beams.

@@ -493,7 +493,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 				return;
 			// Only walls visible in the current and lower levels on this foil are collected. A
 			// null result leaves the list empty.
-			BaseObjectCollList myColl = myEnv.GetObjects(ObjectSearchScope.CurrentStory, foil, typeof(BaseWall));
+			BaseObjectCollList myColl = myEnv.GetObjects(ObjectSearchScope.VisibleObjectsInCurrentAndUnderneathLevels, foil, typeof(BaseWall));
 			if (myColl != null)
 				allWalls.AddRange(myColl);
 		}

@@ -145,7 +145,7 @@ namespace ArConImport {
 				foreach(BStory story in building.Stories) {
 					//walls
 					BaseObjectCollList walls = environment.GetObjects(
-						ObjectSearchScope.GivenObject, story,
+						ObjectSearchScope.Storey, story,
 						typeof(BaseWall));
 					BaseObjectCollList intWalls = new BaseObjectCollList();
 					foreach(BaseWall curWall in walls) {

@@ -274,7 +274,7 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
       // areas start at 1.
       plantItems.Add(new PlantListItem(Guid.Empty, Strings.strAllPlants));
       BEnvironment environment = AECManager.GetEnvironment(activeDocument);
-      foreach (IBaseObject item in environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseSolarPlant)))
+      foreach (IBaseObject item in environment.GetObjects(ObjectSearchScope.ActiveDocument, null, typeof(BaseSolarPlant)))
       {
         BaseSolarPlant baseSolarPlant = (BaseSolarPlant)item;
         flag = true;
@@ -293,7 +293,7 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
           baseSolarPlant.PlantProps.AppliedToObject += OnPlantUpdated;
       }
 
-      foreach (IBaseObject item2 in environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseSolarArea)))
+      foreach (IBaseObject item2 in environment.GetObjects(ObjectSearchScope.ActiveDocument, null, typeof(BaseSolarArea)))
       {
         BaseSolarArea baseSolarArea = (BaseSolarArea)item2;
         flag = true;

@@ -707,7 +707,7 @@ namespace Torvolio.PlugIns.StartWizard
                 if (hadActiveDocument)
                 {
                     // create a new Building and story object
-                    BaseObjectCollList buildings = environment.GetObjects(ObjectSearchScope.GivenObject, environment.CurrentBuilding, typeof(BaseWall));
+                    BaseObjectCollList buildings = environment.GetObjects(ObjectSearchScope.WholeModel, environment.CurrentBuilding, typeof(BaseWall));
                     if (buildings.Count > 0)
                     {
                         BBuilding building = new BBuilding(doc, environment);
@@ -787,7 +787,7 @@ namespace Torvolio.PlugIns.StartWizard
                 }
 
                 // After we got the completed floor, we can work on the walls (when inserted).
-                BaseObjectCollList objects = environment.GetObjects(ObjectSearchScope.GivenObject, story1, typeof(BaseWall));
+                BaseObjectCollList objects = environment.GetObjects(ObjectSearchScope.WholeModel, story1, typeof(BaseWall));
 
                 BaseObjectCollList recentlyUpdatedIntersectionObjects = new BaseObjectCollList();
                 foreach (IBaseObject bo in objects)
@@ -890,7 +890,7 @@ namespace Torvolio.PlugIns.StartWizard
                 if (newRoofData.RoofType == RoofWizardType.Attic || newRoofData.AttikaRoof)
                 {
                     // Bearing depth 0 is set on walls of the topmost story only.
-                    objects = environment.GetObjects(ObjectSearchScope.GivenObject, environment.CurrentBuilding.Stories[environment.CurrentBuilding.Stories.Count - 1], typeof(BaseWall));
+                    objects = environment.GetObjects(ObjectSearchScope.WholeModel, environment.CurrentBuilding.Stories[environment.CurrentBuilding.Stories.Count - 1], typeof(BaseWall));
 
                     foreach (IBaseObject bo in objects)
                     {
@@ -901,7 +901,7 @@ namespace Torvolio.PlugIns.StartWizard
 
                     if (newRoofData.RoofType == RoofWizardType.Attic)
                     {
-                        BaseObjectCollList floors = environment.GetObjects(ObjectSearchScope.GivenObject, 
+                        BaseObjectCollList floors = environment.GetObjects(ObjectSearchScope.WholeModel, 
                             environment.CurrentBuilding.Stories[environment.CurrentBuilding.Stories.Count - 1],
                             typeof(BaseFloor));
                         foreach (IBaseObject bo in floors)

@@ -384,15 +384,18 @@ namespace Torvolio.CaltaRa.Model
 			switch (searchScope)
 			{
 				case ObjectSearchScope.Document:
+				case ObjectSearchScope.ActiveDocument: case ObjectSearchScope.AllCategories: // callers pass no object
 					searchDoc = this.Document;
 					break;
 				case ObjectSearchScope.Environment:
 					searchEnv = this;
 					break;
 				case ObjectSearchScope.CurrentBuilding:
+				case ObjectSearchScope.Building: // the facade's walls of all storeys of the building
 					searchBuilding = this.CurrentBuilding;
 					break;
 				case ObjectSearchScope.CurrentStory:
+				case ObjectSearchScope.VisibleObjectsInCurrentAndUnderneathLevels: // the wall intersection's walls
 					// Throws if there is no current building; the same holds for the foil scope.
 					searchStory = this.CurrentBuilding.CurrentStory;
 					break;
@@ -400,6 +403,7 @@ namespace Torvolio.CaltaRa.Model
 					searchFoil = this.CurrentBuilding.CurrentStory.CurrentFoil;
 					break;
 				case ObjectSearchScope.GivenObject:
+				case ObjectSearchScope.WholeModel: case ObjectSearchScope.Storey: // callers pass the building or storey
 					// With GivenObject, a null object searches the whole document; an object of a
 					// type not listed below matches no branch and the result is empty.
 					if (searchObject == null)

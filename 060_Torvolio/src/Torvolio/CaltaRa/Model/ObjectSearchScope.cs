@@ -16,5 +16,12 @@ namespace Torvolio.CaltaRa.Model
 		SubTree,
 		// named by the surface editor
 		AllNoGroups,
+		// named by the roof construction, parts list, start wizard, wall intersection, ArCon import and facade callers
+		ActiveDocument,
+		AllCategories,
+		WholeModel,
+		Storey,
+		VisibleObjectsInCurrentAndUnderneathLevels,
+		Building,
 	}
 }

@@ -156,7 +156,7 @@ namespace Torvolio.PlugIns.QuantitySurvey.Facade {
 				}
 				// Walls on the selected wall's own storey must also share a wall on an adjacent
 				// storey, not merely lie in the same plane.
-				var allWalls = environment.GetObjects(ObjectSearchScope.CurrentBuilding, baseWall.ParentStory, typeof(BaseWall)).OfType<BaseWall>();
+				var allWalls = environment.GetObjects(ObjectSearchScope.Building, baseWall.ParentStory, typeof(BaseWall)).OfType<BaseWall>();
 
 
 				foreach (var curWall in allWalls) {
@@ -208,7 +208,7 @@ namespace Torvolio.PlugIns.QuantitySurvey.Facade {
 			if (environment == null) {
 				return null;
 			}
-			BaseObjectCollList collection = environment.GetObjects(ObjectSearchScope.CurrentBuilding, ownerStory, typeof(BaseWall));
+			BaseObjectCollList collection = environment.GetObjects(ObjectSearchScope.Building, ownerStory, typeof(BaseWall));
 			if ((collection == null) || collection.Count == 0) {
 				return new List<BaseWall>();
 			}
