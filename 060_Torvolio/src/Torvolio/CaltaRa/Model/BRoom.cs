@@ -127,6 +127,8 @@ namespace Torvolio.CaltaRa.Model
 			VolumeSolidJambWallArea,
 			// The first commit's callers name these; each has its own value.
 			Floor, Total, Ceiling, Walls, UsedSpace, BetweenFloors, WoRoofs, Net,
+			// named by the room book (021 RoomInfo, RoomBookDIN277Report)
+			Usable, Din277, WoFlV,
 		};
 
 		/// <summary>
@@ -145,6 +147,8 @@ namespace Torvolio.CaltaRa.Model
 			Din277NetVolume,
 			// The first commit's callers name these; each has its own value.
 			Total, UsedSpace,
+			// named by the room book (021 RoomInfo)
+			Contour, Din277,
 		};
 
 		private readonly Poly2 contourPoly; //the contour of the room
@@ -1260,7 +1264,7 @@ namespace Torvolio.CaltaRa.Model
 			AreaResult ar;
 			// Only WoFlV applies the room's contribution factor, on top of the 0.5 and 1.0 factors
 			// tagged on the faces.
-			if (type == AreaType.WoFlVArea)
+			if (type == AreaType.WoFlVArea || type == AreaType.WoFlV)
 			{
 				ar = new AreaResult (triangles, false, AreaProps.ContributionFactor);
 			}
@@ -2003,6 +2007,8 @@ namespace Torvolio.CaltaRa.Model
 
 		private Poly3ExList GetAreaPolygons (AreaType areaType)
 		{
+			// the room book's floor, DIN 277 net and WoFlV areas (021 RoomInfo's areaFloor, areaDin277, areaWoFlV)
+			areaType = areaType == AreaType.Floor ? AreaType.FloorArea : areaType == AreaType.Din277 ? AreaType.Din277NetAreaSum : areaType == AreaType.WoFlV ? AreaType.WoFlVArea : areaType;
 			// get environment
 			BEnvironment environ = AECManager.GetEnvironment (objectDocument);
 			if (environ == null)

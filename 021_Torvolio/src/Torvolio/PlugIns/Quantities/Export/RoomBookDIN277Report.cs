@@ -101,7 +101,7 @@ namespace Torvolio.PlugIns.Quantities.Export
                         {
                             // The building area uses the Usable area type, no matter which rooms
                             // are selected.
-                            CyCore.Quantities.AreaResult resultBuilding = building.GetAreaResult(BRoom.AreaType.Din277NetAreaSum);
+                            CyCore.Quantities.AreaResult resultBuilding = building.GetAreaResult(BRoom.AreaType.Usable);
                             BuildingInfo buildingInfo = new BuildingInfo(building.Props.ObjectName, resultBuilding.Formula, resultBuilding.Area);
                             foreach (BStory story in building.Stories)
                             {

@@ -33,7 +33,7 @@ namespace Torvolio.PlugIns.Quantities.Export
         public RoomInfo(BRoom room)
         {
             AreaResult result =
-                room.GetAreaResult((BRoom.AreaType)(BRoom.AreaType.FloorArea));
+                room.GetAreaResult((BRoom.AreaType)(BRoom.AreaType.Floor));
             if (result != null)
             {
                 this.areaFloor = result.Area;
@@ -41,17 +41,17 @@ namespace Torvolio.PlugIns.Quantities.Export
             }
             // Volumes are read even when the matching area result is null; a missing area result
             // leaves the area at 0 and its formula null.
-            this.volumeContour = room.GetVolume(new object[] { BRoom.VolumeType.ContourVolume });
+            this.volumeContour = room.GetVolume(new object[] { BRoom.VolumeType.Contour });
 
             result =
-                room.GetAreaResult((BRoom.AreaType)(BRoom.AreaType.Din277NetAreaSum));
+                room.GetAreaResult((BRoom.AreaType)(BRoom.AreaType.Din277));
             if (result != null)
             {
                 this.areaDin277 = result.Area;
                 this.areaFormulaDin277 = result.Formula;
             }
-            this.volumeDin277 = room.GetVolume(new object[] { BRoom.VolumeType.Din277NetVolume });
-            VolumeResult vresult = room.GetVolumeResult(BRoom.VolumeType.Din277NetVolume);
+            this.volumeDin277 = room.GetVolume(new object[] { BRoom.VolumeType.Din277 });
+            VolumeResult vresult = room.GetVolumeResult(BRoom.VolumeType.Din277);
             if (vresult != null)
             {
                 this.volumeFormulaDin277 = vresult.Formula;
@@ -63,7 +63,7 @@ namespace Torvolio.PlugIns.Quantities.Export
 
             this.bounds = room.AreaProps.Bounds;
 
-            result = room.GetAreaResult((BRoom.AreaType)(BRoom.AreaType.WoFlVArea));
+            result = room.GetAreaResult((BRoom.AreaType)(BRoom.AreaType.WoFlV));
             if (result != null)
             {
                 RoomAreaProperties areaProps = room.Properties.GetTypedObject(
