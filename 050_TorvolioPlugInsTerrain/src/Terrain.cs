@@ -1266,7 +1266,8 @@ namespace Torvolio.Plugins.Terrain
 
 				// One property type serves both element kinds. Lake gets the pond page, and every
 				// other Style gets the river page bound to the same object.
-				if (terrainElementWaterProperties.Style == TerrainElementWater.Style.Lake)
+				if (terrainElementWaterProperties.Style == TerrainElementWater.Style.WATER
+					|| terrainElementWaterProperties.Style == TerrainElementWater.Style.Lake || terrainElementWaterProperties.Style == TerrainElementWater.Style.Horizontal)
 				{
 					var terrainElementWaterPropertiesPage = new TerrainElementWaterPropertiesPage();
 					terrainElementWaterPropertiesPage.SetDataReference(terrainElementWaterProperties);

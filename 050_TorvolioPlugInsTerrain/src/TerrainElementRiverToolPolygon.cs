@@ -66,7 +66,7 @@ namespace Torvolio.Plugins.Terrain
 
             // Forced to the path style so that everything drawn with this tool becomes a river
             // path.
-            waterProps.Style = TerrainElementWater.Style.River;
+            waterProps.Style = TerrainElementWater.Style.Path;
 
             // A cursor passed in is kept; otherwise one is built that previews the path at the
             // current width.
@@ -86,7 +86,7 @@ namespace Torvolio.Plugins.Terrain
             waterProps.Poly = Poly;
             // The style is set again before each insert because the shared properties may have
             // been changed in between.
-            waterProps.Style = TerrainElementWater.Style.River;
+            waterProps.Style = TerrainElementWater.Style.Path;
 
             TerrainElementWater water = new TerrainElementWater(
                 document, waterProps);

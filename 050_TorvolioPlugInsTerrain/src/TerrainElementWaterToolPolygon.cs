@@ -36,7 +36,7 @@ namespace Torvolio.Plugins.Terrain
                 this.mWaterProperties.ReadDefaults(new CyDialogDefaultsEventArgs(this.mWaterProperties, false));
             }
             // Water drawn with this tool always has a horizontal surface.
-            this.mWaterProperties.Style = TerrainElementWater.Style.Lake;
+            this.mWaterProperties.Style = TerrainElementWater.Style.Horizontal;
         }
 
         private void CreateTerrainElementWater()
@@ -44,7 +44,7 @@ namespace Torvolio.Plugins.Terrain
             // Duplicate points are dropped before the outline is handed to the new element.
             base.Poly.RemoveDuplicates();
             this.mWaterProperties.Poly = base.Poly;
-            this.mWaterProperties.Style = TerrainElementWater.Style.Lake;
+            this.mWaterProperties.Style = TerrainElementWater.Style.Horizontal;
             TerrainElementWater baseObject = new TerrainElementWater(base.document, this.mWaterProperties);
             BEnvironment environment = AECManager.GetEnvironment(base.document);
             // The water goes into the tool's foil only when that foil belongs to the terrain

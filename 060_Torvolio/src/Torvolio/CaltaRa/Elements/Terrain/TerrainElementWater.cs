@@ -47,7 +47,11 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 
 		public enum Style : int {
 			Lake		= 0,
-			River		= 1
+			River		= 1,
+			// named by the terrain plug-in's river tool, water tool and properties dialog (050), each its own
+			Path		= 2,
+			Horizontal	= 3,
+			WATER		= 4
 		}
 
 		#endregion
@@ -225,7 +229,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 
 			// A lake outline is kept counter-clockwise. A clockwise polygon is reversed on a
 			// clone, so the user's properties polygon is left untouched.
-			if (Props.Style == Style.Lake) {
+			if (Props.Style == Style.Lake || Props.Style == Style.Horizontal) { // the water tool's horizontal surface
 				Poly3		poly = wProps.Poly;
 				if (poly.Winding == Util.WindingRule.CW) {
 					poly = (Poly3) poly.Clone();
