@@ -2201,7 +2201,7 @@ namespace Torvolio.CyCore.Measurement
 
 		public Vector3 P2 { get { return this.p2; } }
 
-		private bool IsHeightMeasure { get { return this.type == MeasureType.Height1 || this.type == MeasureType.Height2; } }
+		private bool IsHeightMeasure { get { return this.type == MeasureType.Height1 || this.type == MeasureType.Height2 || this.type == MeasureType.Height; } }
 
 		/// <summary>
 		/// Whether the measure measures the points it was given (not those found along p1-p2).
@@ -2212,7 +2212,8 @@ namespace Torvolio.CyCore.Measurement
 			{
 				return this.type == MeasureType.MultiNPoints || this.type == MeasureType.CumulativeNPoints ||
 					this.type == MeasureType.Linear || this.type == MeasureType.XCoord ||
-					this.type == MeasureType.YCoord || this.type == MeasureType.Thickness;
+					this.type == MeasureType.YCoord || this.type == MeasureType.Thickness ||
+					this.type == MeasureType.Distance || this.type == MeasureType.Angle; // the previews' measures (036 View2DPreviewCrtl)
 			}
 		}
 

@@ -27,5 +27,7 @@ namespace Torvolio.CyCore.Measurement
 		Distance,
 		Height,
 		Length,
+		// named by 036 View2DPreviewCrtl for the angle measure of its four given points
+		Angle,
 	}
 }

@@ -427,7 +427,7 @@ namespace FenviVan.MelvaTix.DortaRo.V2D
                     list,
                     -distance,
                     false,
-                    MeasureType.Single,
+                    MeasureType.Distance,
                     props);
             // The caller's control is stored as Tag, linking the measure back to the control it
             // belongs to.
@@ -455,7 +455,7 @@ namespace FenviVan.MelvaTix.DortaRo.V2D
                 new Vector3(line.p2.x, line.p2.y, val),
                 0.0,
                 onLeftSide,
-                MeasureType.Height1,
+                MeasureType.Height,
                 props);
                 
             measure.Tag = control;
@@ -493,7 +493,7 @@ namespace FenviVan.MelvaTix.DortaRo.V2D
                 pointList, 
                 0.0, 
                 true, 
-                MeasureType.MultiNPoints, 
+                MeasureType.Angle, 
                 prop);
             measure.Tag = control;
             AddBaseObject(measure);
