@@ -33,6 +33,11 @@ namespace Torvolio.PlugIns.StartWizard
         /// <summary>
         /// Shape that is freely defined
         /// </summary>
-        Free
+        Free,
+
+        /// <summary>
+        /// Named by the plan page (NewPlanPage), which hides inputs three and four for it
+        /// </summary>
+        Rectangular
     }
 }
