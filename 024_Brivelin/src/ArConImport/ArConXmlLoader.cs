@@ -617,7 +617,7 @@ namespace ArConImport {
 			BaseWindowConstruction bwc = new BaseWindowConstruction(document, wall,
 				trfm, new Vector3(), propsList, false);
 
-			bwc.RefNormal.CopyValuesFrom(wall.WallSides[WallSideType.Left].GetNormal());
+			bwc.RefNormal.CopyValuesFrom(wall.WallSides[WallSideType.Interior].GetNormal());
 
 			TextProperties txtSillProps = new TextProperties(typeof(BSillText), 0);
 			CyDialogDefaultsEventArgs defaultArgs = new CyDialogDefaultsEventArgs(txtSillProps, false);
@@ -665,7 +665,7 @@ namespace ArConImport {
 			BaseDoor dr = new BaseDoor(document, wall, trfm, new Vector3(), propsList,
 				false);
 
-			dr.RefNormal.CopyValuesFrom(wall.WallSides[WallSideType.Left].GetNormal());
+			dr.RefNormal.CopyValuesFrom(wall.WallSides[WallSideType.Interior].GetNormal());
 			return dr;
 		}
 		#endregion

@@ -16,5 +16,8 @@ namespace Torvolio.CaltaRa.Elements.Wall
 		// named by the ACP loader
 		Inside,
 		Outside,
+		// the ArCon import's door side: 024 ArConXmlLoader.ParseDoorInternal sets the door's RefNormal from
+		// WallSides[Interior], the same statement as 060 BaseOpening.cs's door creation with WallSides[WallSideType.Left]
+		Interior = Left,
 	}
 }
