@@ -384,7 +384,7 @@ namespace Torvolio.CaltaRa.Model
 			switch (searchScope)
 			{
 				case ObjectSearchScope.Document:
-				case ObjectSearchScope.ActiveDocument: case ObjectSearchScope.AllCategories: // callers pass no object
+				case ObjectSearchScope.ActiveDocument: case ObjectSearchScope.AllCategories: case ObjectSearchScope.AllNoGroups: // callers pass no object
 					searchDoc = this.Document;
 					break;
 				case ObjectSearchScope.Environment:
@@ -403,7 +403,7 @@ namespace Torvolio.CaltaRa.Model
 					searchFoil = this.CurrentBuilding.CurrentStory.CurrentFoil;
 					break;
 				case ObjectSearchScope.GivenObject:
-				case ObjectSearchScope.WholeModel: case ObjectSearchScope.Storey: // callers pass the building or storey
+				case ObjectSearchScope.WholeModel: case ObjectSearchScope.Storey: case ObjectSearchScope.SubTree: case ObjectSearchScope.ForFoil: // callers pass the building, storey or foil
 					// With GivenObject, a null object searches the whole document; an object of a
 					// type not listed below matches no branch and the result is empty.
 					if (searchObject == null)
