@@ -364,7 +364,7 @@ namespace Torvolio.CyCore.Collections
 		{
 			// A plain page dialog has no page container: the list or tree dialog that the first properties prefer
 			// shows the pages, as for a dialog object.
-			using (CyPageDialog dialog = this.count > 0 && this.items[0] != null && this.items[0].PreferedPageDialog == PageDialogType.TreeDialog
+			using (CyPageDialog dialog = this.count > 0 && this.items[0] != null && (this.items[0].PreferedPageDialog == PageDialogType.TreeDialog || this.items[0].PreferedPageDialog == PageDialogType.eNavigationPane || this.items[0].PreferedPageDialog == PageDialogType.Preview2D3D)
 				? (CyPageDialog)new CyTreeDialog() : new CyListDialog())
 			{
 				return dialog.ShowDialog(owner, (IList)this);

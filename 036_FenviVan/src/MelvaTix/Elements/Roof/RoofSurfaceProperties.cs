@@ -14,7 +14,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
         public RoofSurfaceProperties(System.Type baseObjectType, int subType) : base(baseObjectType, subType, false)
         {
             // Surface dialogs open as tabbed pages.
-            preferedPageDialog = PageDialogType.ListDialog;
+            preferedPageDialog = PageDialogType.Tabbed;
         }
 
         public RoofSurfaceProperties(RoofSurfaceProperties source) : base(source)

@@ -182,7 +182,16 @@ namespace Torvolio.CyGUI.Base
 	public enum PageDialogType
 	{
 		ListDialog,
-		TreeDialog
+		TreeDialog,
+		// named by the properties of roofs, dormers, solids, stairs and walls, each its own: their pages show in a
+		// list dialog (Tabbed, Dialog, Kind3, RasterImage, SinglePage) or a tree dialog (eNavigationPane, Preview2D3D)
+		Tabbed,
+		Dialog,
+		eNavigationPane,
+		Kind3,
+		RasterImage,
+		SinglePage,
+		Preview2D3D
 	}
 
 	/// <summary>

@@ -100,10 +100,11 @@ namespace Torvolio.CyGUI.Base
 			if (this.dataObjects.Count > 0) {
 				// A preference other than list or tree leaves dialog null, and the call returns
 				// Abort without showing anything.
-				if (this.dataObjects[0].PreferedPageDialog == PageDialogType.ListDialog) {
+				PageDialogType kind = this.dataObjects[0].PreferedPageDialog;
+				if (kind == PageDialogType.ListDialog || kind == PageDialogType.Tabbed || kind == PageDialogType.Dialog || kind == PageDialogType.Kind3 || kind == PageDialogType.RasterImage || kind == PageDialogType.SinglePage) {
 					dialog = new CyListDialog(createFlags);
 				}
-				if (this.dataObjects[0].PreferedPageDialog == PageDialogType.TreeDialog) {
+				if (kind == PageDialogType.TreeDialog || kind == PageDialogType.eNavigationPane || kind == PageDialogType.Preview2D3D) {
 					dialog = new CyTreeDialog(createFlags);
 				}
 			}

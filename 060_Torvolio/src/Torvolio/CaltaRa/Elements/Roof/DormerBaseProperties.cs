@@ -68,7 +68,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 			: base(baseObjectType, (int)typ)
 		{
 			base.DataVersion = 10;
-			base.preferedPageDialog = PageDialogType.ListDialog;
+			base.preferedPageDialog = PageDialogType.Dialog;
 			dormerType = typ;
 			localPos = new Vector2();
 			CreateDormerShape();
@@ -78,7 +78,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 			: base(typeof(BaseDormer), (int)typ)
 		{
 			base.DataVersion = 10;
-			base.preferedPageDialog = PageDialogType.ListDialog;
+			base.preferedPageDialog = PageDialogType.Dialog;
 			dormerType = typ;
 			localPos = new Vector2(localPosition);
 			parentRoofSection = parentSection;

@@ -31,7 +31,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 
 		public RoofStyleProperties(System.Type baseType) : base(baseType, (int)eDialogCheckFlags.eEmpty)
 		{
-			this.preferedPageDialog = PageDialogType.TreeDialog;
+			this.preferedPageDialog = PageDialogType.eNavigationPane;
 		}
 
 		/// <summary>
@@ -48,7 +48,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 			rect.Points.Add(new Vector3(-5,  4,  0));
 
 			CreateRoofSectionsOnBase(rect);
-			this.preferedPageDialog = PageDialogType.TreeDialog;
+			this.preferedPageDialog = PageDialogType.eNavigationPane;
 		}
 
 		public RoofStyleProperties(Poly3 newPolygon, RoofStyleProperties source) : base(typeof(BaseRoof), (int)eDialogCheckFlags.eEmpty)
@@ -58,7 +58,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 			CopyValuesFrom(source);
 
 			CreateRoofSectionsOnBase(newPolygon);
-			this.preferedPageDialog = PageDialogType.TreeDialog;
+			this.preferedPageDialog = PageDialogType.eNavigationPane;
 		}
 
 		public RoofStyleProperties(RoofStyleProperties source) : base(source)

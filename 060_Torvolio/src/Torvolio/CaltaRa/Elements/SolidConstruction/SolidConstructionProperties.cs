@@ -53,7 +53,7 @@ namespace Torvolio.CaltaRa.Elements.SolidConstruction
 		public SolidConstructionProperties(PrimitiveType primitiveType)
 			: base(typeof(BaseSolidConstruction), primitiveType)
 		{
-			preferedPageDialog = PageDialogType.ListDialog;
+			preferedPageDialog = PageDialogType.Kind3;
 
 			flags = SolidConstructionFlags.None;
 			contourLineProps = new Torvolio.CyGUI.Drawing.LineProperties();

@@ -43,7 +43,7 @@ namespace Torvolio.CaltaRa.Elements.SolidConstruction
         {
             // The preview shows this primitive as a raster image page rather than a vector one;
             // other solid property classes may choose differently.
-            preferedPageDialog = PageDialogType.ListDialog;
+            preferedPageDialog = PageDialogType.RasterImage;
 
             // Create the line properties.
             lineProps = new LineProperties();

@@ -118,7 +118,7 @@ namespace Torvolio.CaltaRa.Elements.Stair
         {
             this.m_trans3DList = new CyMath.Collections.Transform3DList();
 
-            this.preferedPageDialog = PageDialogType.ListDialog;
+            this.preferedPageDialog = PageDialogType.SinglePage;
         }
 
         /// <summary>

@@ -60,7 +60,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 		public BaseWallProperties(Type baseObjectType, int subType, bool createDefaultMaterials) : base(baseObjectType, subType)
 		{
 			DataVersion = 4;
-			preferedPageDialog = PageDialogType.TreeDialog;
+			preferedPageDialog = PageDialogType.Preview2D3D;
 
 			if(baseObjectType == typeof(BaseDormer) || baseObjectType.IsSubclassOf(typeof(BaseDormer)))
 				fWallType = WallType.Outer; //wall type is unspecific therefor set to defaul
