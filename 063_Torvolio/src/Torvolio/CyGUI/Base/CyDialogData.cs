@@ -168,6 +168,9 @@ namespace Torvolio.CyGUI.Base
                     FireDialogRequest(eventArgs as CyDialogRequestEventArgs);
                     break;
                 case DialogDataEventType.UpdateDialog:
+                // the solar yield pages tell the pages of the dialog so after a new computation or plant section
+                case DialogDataEventType.Update:
+                case DialogDataEventType.PageChanged:
                     FireUpdateDialog(eventArgs);
                     break;
                 case DialogDataEventType.UpdateDialogUI:

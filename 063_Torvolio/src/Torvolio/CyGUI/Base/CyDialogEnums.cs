@@ -162,7 +162,10 @@ namespace Torvolio.CyGUI.Base
 		UpdateDialogUI,
 		AppliedToObject,
 		AppliedToData,
-		DialogRequest
+		DialogRequest,
+		// named by the solar yield pages (028 SolarResultParameterPage.cs, SolarResultPlantPage.cs), each its own
+		Update,
+		PageChanged
 	}
 
 	public enum DialogHelpType
