@@ -207,7 +207,7 @@ namespace Torvolio.ZenlaFen
         {
           tb = toolbarsManager.Toolbars["SimplePlugIn"];
         } //if
-        else if (toolBar == ApplicationToolbars.View)
+        else if (toolBar == ApplicationToolbars.View || toolBar == ApplicationToolbars.ViewZoom)
         {
           tb = viewToolbar;
         } //if

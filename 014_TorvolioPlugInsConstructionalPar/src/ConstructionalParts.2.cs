@@ -370,7 +370,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             #region toolbar
 
             // add toolbar
-            toolbarToolsData = new ToolbarToolsData(ApplicationToolbars.View);
+            toolbarToolsData = new ToolbarToolsData(ApplicationToolbars.ViewZoom);
             toolbarToolsData.ParentPlugIn = this;
             toolbarToolsData.ToolbarToolsImageList = s_imageList;
 

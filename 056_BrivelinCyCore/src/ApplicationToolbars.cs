@@ -18,5 +18,7 @@ namespace Torvolio.CyCore
 		Type4,
 		// named by the document viewer (035 DocumentViewer.8.cs)
 		FoilToolbar,
+		// named by the constructional parts (014 ConstructionalParts.2.cs, the ceiling on/off button)
+		ViewZoom,
 	}
 }
