@@ -77,7 +77,7 @@ namespace Torvolio.PlugIns.DxfImport
                     MenuCategories.File, SubMenuCategories.Import,
                     OnImportMenu, 0, null)
             {
-                Activate = MenuEntryActivation.Active
+                Activate = MenuEntryActivation.Always
             };
             plugInHost.MenuAddEntry(menu1);
             // The help menu entry is added only when the host resolves a help file path;

@@ -12,6 +12,9 @@ namespace Torvolio.CyCore.PlugIn
 		// named by the plug-ins (solar plants, roof construction, quantity survey), each its own
 		ButtonClick,
 		StaticAndDynamic,
-		NoDocOrWorksessions
+		NoDocOrWorksessions,
+		// named by the DXF import (043 DxfImport.cs) and the start wizard (057 StartWizard.cs), each its own
+		Always,
+		ActiveAndBlocked
 	}
 }

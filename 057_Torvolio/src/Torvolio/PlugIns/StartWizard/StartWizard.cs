@@ -112,7 +112,7 @@ namespace Torvolio.PlugIns.StartWizard
             
             // Index 1 places the entry within the Planwork submenu.
             plugInMenuEntry.EntryIndex = 1;
-            plugInMenuEntry.Activate = MenuEntryActivation.Active;
+            plugInMenuEntry.Activate = MenuEntryActivation.ActiveAndBlocked;
             plugInHost.MenuAddEntry(plugInMenuEntry);
 
             Application.RegisterAppMessage(StartWizard.ShowWizardMessageId, ResourceHelper.GetString("strStartWizard"), true);
