@@ -89,7 +89,7 @@ namespace Torvolio.CyCatalog.ChunkData
 
 		public void InitGraphics2D()
 		{
-			// Once set, export writes CygObjectType.NotSpecified, whatever the single fixed entry in the
+			// Once set, export writes CygObjectType.None, whatever the single fixed entry in the
 			// combo says.
 			initNew = true;
 
@@ -132,7 +132,7 @@ namespace Torvolio.CyCatalog.ChunkData
 				if(cboObjectType.SelectedIndex >=0 && !initNew)
 					info.ObjectType = (CygObjectType)cboObjectType.SelectedIndex;
 				else
-					info.ObjectType = CygObjectType.NotSpecified;
+					info.ObjectType = CygObjectType.None;
 
 				info.AdditionalInfo = edtAdditionalInfo.Text;
 				info.Comment = edtComment.Text;

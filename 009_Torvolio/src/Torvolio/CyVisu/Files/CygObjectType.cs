@@ -25,7 +25,11 @@ namespace Torvolio.CyVisu.Files
     LightBulb,				// light bulb
     Radiator,				// radiator
     LightStrip,				// light strip
-    PLUDocument				// PLU document
+    PLUDocument,				// PLU document
+    // 019_TorvolioCyCatalog/src/ChunkData/InfoChunkPage.cs: the page of 2D symbols and groups holds one combo
+    // entry (InitGraphics2D, InitGoup), writes None on export and reads the type back as the combo index
+    // (int)info.ObjectType, so None is the number 0
+    None = NotSpecified
 
   }
 
