@@ -186,7 +186,7 @@ namespace Torvolio.CyCatalog
 
             // The default height only applies in automatic drop mode; in every other mode the
             // editor is greyed out.
-            numDefaultZ.Enabled = (DropMode)cboDropMode.SelectedItem == DropMode.Fixed;
+            numDefaultZ.Enabled = (DropMode)cboDropMode.SelectedItem == DropMode.Automatic;
 
             return result;
          }

@@ -389,7 +389,7 @@ using CatalogTreeView = Torvolio.CyGUI.Controls.CatalogTreeView;
                 // The default height only has an effect in Flush mode, so the editor is enabled
                 // only for Flush. This runs in both directions so the state follows every drop
                 // mode change.
-                this.numDefaultZ.Enabled = (Torvolio.CyVisu.Public.DropMode)this.cboDropMode.SelectedItem == Torvolio.CyVisu.Public.DropMode.Fixed;
+                this.numDefaultZ.Enabled = (Torvolio.CyVisu.Public.DropMode)this.cboDropMode.SelectedItem == Torvolio.CyVisu.Public.DropMode.Flush;
             }
             finally
             {
@@ -416,7 +416,7 @@ using CatalogTreeView = Torvolio.CyGUI.Controls.CatalogTreeView;
             // Control values are pushed into the object first, so that the comparison below sees
             // the user's latest choice.
             this.UpdateDialogData(true);
-            DropMode newDropMode = Torvolio.CyVisu.Public.DropMode.Floor;
+            DropMode newDropMode = Torvolio.CyVisu.Public.DropMode.Snap;
             double newDefaultZ = 0.0;
             if (this.torvolioPreview.CurrentObject != null)
             {
@@ -938,7 +938,7 @@ using CatalogTreeView = Torvolio.CyGUI.Controls.CatalogTreeView;
             this.UpdateDialogData(true);
             if (this.torvolioPreview.CurrentObject != null)
             {
-                DropMode newDropMode = Torvolio.CyVisu.Public.DropMode.Floor;
+                DropMode newDropMode = Torvolio.CyVisu.Public.DropMode.Snap;
                 double newDefaultZ = 0.0;
 
                 newDropMode = this.torvolioPreview.CurrentObject.DropMode;

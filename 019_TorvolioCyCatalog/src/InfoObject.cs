@@ -261,7 +261,7 @@ namespace Torvolio.CyCatalog
 
         // The default height only applies when the object is placed at the cursor, so the editor
         // is disabled for every other mode.
-        numDefaultZ.Enabled = ((DropMode)cboDropMode.SelectedItem == DropMode.Fixed);
+        numDefaultZ.Enabled = ((DropMode)cboDropMode.SelectedItem == DropMode.DM_CURSOR);
       }
       finally
       {
@@ -282,7 +282,7 @@ namespace Torvolio.CyCatalog
       {
         // Pulls the last edits into the object before the change test.
         UpdateDialogData(true);
-        DropMode drop_mode = DropMode.Floor;
+        DropMode drop_mode = DropMode.DM_STICK;
         double z_pos = 0.0;
         if (_preview.CurrentObject != null)
         {

@@ -212,7 +212,7 @@ namespace Torvolio.CyCatalog
 
                 // The base height is only editable in ObjectSnap mode; every other drop mode
                 // ignores it, so the editor is greyed out.
-                this.numDefaultZ.Enabled = (DropMode)this.cboDropMode.SelectedItem == DropMode.Fixed ? true : false;
+                this.numDefaultZ.Enabled = (DropMode)this.cboDropMode.SelectedItem == DropMode.ObjectSnap ? true : false;
 
 
                 return retVal;
@@ -242,7 +242,7 @@ namespace Torvolio.CyCatalog
             // what the user last set.
             UpdateDialogData(true);
 
-            DropMode actualDropMode = DropMode.Floor;
+            DropMode actualDropMode = DropMode.World;
             double actualDefaultZ = 0d;
 
             if (this.prvControl.CurrentObject != null)

@@ -364,7 +364,7 @@ namespace TorvolioObjectScaling
 				if (cyConfigOption == null) {
 					success = false;
 				} else
-					DropMode = cyConfigOption.Value == null ? DropMode.Object : (DropMode)cyConfigOption.Value;
+					DropMode = cyConfigOption.Value == null ? DropMode.DropToGeometry : (DropMode)cyConfigOption.Value;
 				
 				cyConfigOption = cyConfigCategory.Options["Height"];
 				if (cyConfigOption == null) {

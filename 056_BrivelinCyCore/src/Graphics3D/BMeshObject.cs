@@ -313,7 +313,9 @@ namespace Torvolio.CyCore.Graphics3D
                     // terrain, DropToFoil puts the bottom on the terrain. None, or any other
                     // value, leaves dz at 0.
                     switch( moProps.DropMode ) {
+                        // the object files' loader (CygSceneNodeLoader) gives the modes Ceiling and Floor
                         case DropMode.Ceiling:
+                        case DropMode.DropToRoof:
                             dz = rz - visualizationObject.WorldBounds.BoxMax.z;
                             break;
                         case DropMode.FixedHeight:
@@ -322,6 +324,7 @@ namespace Torvolio.CyCore.Graphics3D
                             dz = fz + moProps.HeightFloor - minz;
                             break;
                         case DropMode.Floor:
+                        case DropMode.DropToFoil:
                             dz = fz - minz;
                             break;
                         case DropMode.None:
@@ -353,7 +356,7 @@ namespace Torvolio.CyCore.Graphics3D
             // OnAppliedData.
             if( FlagSet.AnyFlagsSet( modification, Modifications.MoveX | Modifications.MoveY | Modifications.MoveZ ) ) {
                 if( Props != null ) {
-                    if( Props.DropMode == DropMode.Ceiling ) {
+                    if( Props.DropMode == DropMode.DropToRoof || Props.DropMode == DropMode.Ceiling ) {
                         retVal.z = visualizationObject.WorldBounds.BoxMax.z;
                     }
                     else {
@@ -372,10 +375,12 @@ namespace Torvolio.CyCore.Graphics3D
                 // constraint. Any other mode, or missing properties, falls back to the base class.
                 switch( moProps.DropMode ) {
                     case DropMode.Ceiling:
+                    case DropMode.DropToRoof:
                         return new ToolConstraintDropLevel( false );
                     case DropMode.FixedHeight:
                         return new ToolConstraintFixedLevel( moProps.HeightFloor );
                     case DropMode.Floor:
+                    case DropMode.DropToFoil:
                         return new ToolConstraintDropLevel( true );
                     case DropMode.None:
                         return null;

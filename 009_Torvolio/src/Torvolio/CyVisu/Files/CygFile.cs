@@ -182,13 +182,14 @@ namespace Torvolio.CyVisu.Files {
 
 				UInt32 dropMode = 0;
 
+				// the converter (ObjectConvertPage, ConverterSettings) gives its objects the DROP_MODE_ modes and DropToGeometry
 				if (facesets[0].DropMode == DropMode.Fixed) {
 					dropMode |= 1;
-				} else if (facesets[0].DropMode == DropMode.Floor) {
+				} else if (facesets[0].DropMode == DropMode.Floor || facesets[0].DropMode == DropMode.DROP_MODE_FLOOR) {
 					dropMode |= 2;
-				} else if (facesets[0].DropMode == DropMode.Ceiling) {
+				} else if (facesets[0].DropMode == DropMode.Ceiling || facesets[0].DropMode == DropMode.DROP_MODE_CEILING) {
 					dropMode |= 4;
-				} else if (facesets[0].DropMode == DropMode.Object) {
+				} else if (facesets[0].DropMode == DropMode.Object || facesets[0].DropMode == DropMode.DROP_MODE_FREE || facesets[0].DropMode == DropMode.DropToGeometry) {
 					dropMode |= 8;
 				}
 

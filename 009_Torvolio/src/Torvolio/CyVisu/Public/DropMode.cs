@@ -23,7 +23,24 @@ namespace Torvolio.CyVisu.Public
     /// </summary>
     Ceiling,				// object can only be moved along the ceiling
     Object,				// object can be moved onto other objects
-    FixedHeight			// object stands at its floor height above the terrain
+    FixedHeight,			// object stands at its floor height above the terrain
+    // named by the placing of mesh objects (056 BMeshObject.cs), the catalog's info pages (019 InfoObject.cs,
+    // InfoGroup.cs, InfoRailing.cs, InfoFences.cs) and the converter (053 ObjectConvertPage.cs, ConverterSettings.cs),
+    // each its own
+    DropToRoof,
+    DropToFoil,
+    DM_CURSOR,
+    DM_STICK,
+    Snap,
+    Flush,
+    ObjectSnap,
+    World,
+    Automatic,
+    DROP_MODE_FREE,
+    DROP_MODE_CEILING,
+    DROP_MODE_FLOOR,
+    DROP_MODE_NONE,
+    DropToGeometry
   }
 
 }

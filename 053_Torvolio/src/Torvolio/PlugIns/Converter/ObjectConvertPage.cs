@@ -164,16 +164,16 @@ namespace Torvolio.PlugIns.Converter
 				chkRotateZ.Checked = options.RotateZ;
 				switch (options.DropMode)
 				{
-				case DropMode.Object:
+				case DropMode.DROP_MODE_FREE:
 					optPlaceFree.Checked = true;
 					break;
-				case DropMode.Ceiling:
+				case DropMode.DROP_MODE_CEILING:
 					optPlaceFloor.Checked = true;
 					break;
-				case DropMode.Floor:
+				case DropMode.DROP_MODE_FLOOR:
 					optPlaceCeiling.Checked = true;
 					break;
-				case DropMode.None:
+				case DropMode.DROP_MODE_NONE:
 					optPlaceNone.Checked = true;
 					break;
 				}
@@ -209,22 +209,22 @@ namespace Torvolio.PlugIns.Converter
 				options.ChangeShininess = chkChangeShininess.Checked;
 				if (optPlaceFree.Checked)
 				{
-					options.DropMode = DropMode.Object;
+					options.DropMode = DropMode.DROP_MODE_FREE;
 				}
 				else if (optPlaceFloor.Checked)
 				{
-					options.DropMode = DropMode.Ceiling;
+					options.DropMode = DropMode.DROP_MODE_CEILING;
 				}
 				else if (optPlaceCeiling.Checked)
 				{
-					options.DropMode = DropMode.Floor;
+					options.DropMode = DropMode.DROP_MODE_FLOOR;
 				}
 				else if (optPlaceNone.Checked)
 				{
-					options.DropMode = DropMode.None;
+					options.DropMode = DropMode.DROP_MODE_NONE;
 				}
 				// DefaultZ is written only in free mode; the other modes keep the stored height.
-				if (options.DropMode == DropMode.Object)
+				if (options.DropMode == DropMode.DROP_MODE_FREE)
 				{
 					options.DefaultZ = numHeight.Value;
 				}
