@@ -1023,15 +1023,15 @@ namespace Torvolio.PlugIns.ConstructionalParts
             Torvolio.PrilaZo.IO.IFileTypeCategory fileCategory;
             // A library category can be missing from IOManager. In that case no specialized
             // placement tool is mapped for that file type.
-            fileCategory = Torvolio.PrilaZo.IO.IOManager.IOCategories[Torvolio.CaltaRa.AECCategoryType.Windows];
+            fileCategory = Torvolio.PrilaZo.IO.IOManager.IOCategories[Torvolio.CaltaRa.AECCategoryType.WindowLibrary];
             if (fileCategory != null)
                 ToolPlaceObject.SpecializedToolTypes[fileCategory] = typeof(WindowTool);
 
-            fileCategory = Torvolio.PrilaZo.IO.IOManager.IOCategories[Torvolio.CaltaRa.AECCategoryType.Doors];
+            fileCategory = Torvolio.PrilaZo.IO.IOManager.IOCategories[Torvolio.CaltaRa.AECCategoryType.DoorLibrary];
             if (fileCategory != null)
                 ToolPlaceObject.SpecializedToolTypes[fileCategory] = typeof(DoorTool);
 
-            fileCategory = Torvolio.PrilaZo.IO.IOManager.IOCategories[Torvolio.CaltaRa.AECCategoryType.WindowConstructions];
+            fileCategory = Torvolio.PrilaZo.IO.IOManager.IOCategories[Torvolio.CaltaRa.AECCategoryType.WindowConstructionLibrary];
             if (fileCategory != null)
                 ToolPlaceObject.SpecializedToolTypes[fileCategory] = typeof(WindowConstructionTool);
 

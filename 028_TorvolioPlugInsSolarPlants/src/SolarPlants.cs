@@ -1442,7 +1442,7 @@ namespace Torvolio.PlugIns.SolarPlants
             {
                 if (profileU == null)
                 {
-                    IFileTypeCategory category = IOManager.IOCategories[(AECCategoryType.Profiles)];
+                    IFileTypeCategory category = IOManager.IOCategories[(AECCategoryType.Profile)];
                     // The fallback U-profile, a rectangle of 80 by 40 mm, is created only when a
                     // .profile loader is registered. Otherwise the method returns before the
                     // parts-list material is created.

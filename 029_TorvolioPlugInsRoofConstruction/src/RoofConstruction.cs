@@ -351,12 +351,12 @@ namespace Torvolio.PlugIns.RoofConstruction
 			plugInHost.MenuAddEntry(plugInMenuEntry);
 			// These specialized tool types are set only if the host knows the file type category;
 			// otherwise the generic placement tool stays in use.
-			IFileTypeCategory itc = IOManager.IOCategories[AECCategoryType.RoofWindows];
+			IFileTypeCategory itc = IOManager.IOCategories[AECCategoryType.SDS2Data];
 			if (itc != null)
 			{
 				ToolPlaceObject.SpecializedToolTypes[itc] = typeof(RoofWindowTool);
 			}
-			IFileTypeCategory itc2 = IOManager.IOCategories[AECCategoryType.SolarPanels];
+			IFileTypeCategory itc2 = IOManager.IOCategories[AECCategoryType.SolarQuarivik];
 			if (itc2 != null)
 			{
 				ToolPlaceObject.SpecializedToolTypes[itc2] = typeof(SolarPanelTool);

@@ -86,7 +86,7 @@ namespace Torvolio.PlugIns.Terrain {
                     ab.InitializeSelection(ah.Materials, 0);
                 }
 
-                t.FileTypeCategory = IOManager.IOCategories[AECCategoryType.Profiles];
+                t.FileTypeCategory = IOManager.IOCategories[AECCategoryType.ProfileFrames];
                 // Only the first texture transform is bound to the selector.
                 ac.TextureTransform = ah.TextureTransformList[0];
             }
@@ -169,7 +169,7 @@ namespace Torvolio.PlugIns.Terrain {
             }
 
             IFileTypeCategory y =
-               IOManager.IOCategories[AECCategoryType.Profiles];
+               IOManager.IOCategories[AECCategoryType.ProfileFrames];
             if (y != null) {
                 if (y.IORegister.FindLoaderByExtension(x.FileName) is ProfileLoader z) {
                     if (z.Load(x.FileName) is Profile2 @as) {

@@ -62,8 +62,8 @@ namespace Torvolio.PlugIns.PowerPlan.Tests
                 string file = IOManager.IORegistry[CyFileType.SymbolFile].DefaultPaths.GetAbsolutePath(socket);
                 Assert.NotNull(file);
 
-                // the tool the catalog starts for a symbol of the power symbols' category
-                Type toolType = ToolPlaceObject.SpecializedToolTypes[IOManager.IOCategories[AECCategoryType.PowerSymbols]];
+                // the tool the catalog starts for a symbol of the interior objects' category
+                Type toolType = ToolPlaceObject.SpecializedToolTypes[IOManager.IOCategories[AECCategoryType.InteriorObjects]];
                 doc.ToolStack.Push((Tool)Activator.CreateInstance(toolType, new BSymbol(doc, new SymbolLoader().Load(file), socket), doc, story.CurrentFoil, "", Tool.ExclusiveMode.Exclusive));
                 ProgramWindow.Point(2, 3);
 

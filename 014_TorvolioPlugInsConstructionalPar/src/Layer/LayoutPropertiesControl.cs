@@ -116,7 +116,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Layer
 			cboLayer.LostFocus += new EventHandler(cboLayer_LostFocus);
 			// Restricts the catalog selector to wall layout files.
 			catalogLayoutSelector.FileTypeCategory = 
-				IOManager.IOCategories[AECCategoryType.Layouts];
+				IOManager.IOCategories[AECCategoryType.WallLayout];
 			// Update the layout list
 			UpdateDialogData(false);
 			layoutPreview.LayoutProperties = layoutProperties;

@@ -289,7 +289,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 				return;
 			}
 
-			IFileTypeCategory category = IOManager.IOCategories[AECCategoryType.Custom];
+			IFileTypeCategory category = IOManager.IOCategories[AECCategoryType.CassettePartConstruction];
 			if (category != null)
 			{
 				IConstructionLoader loader = category.IORegister.FindLoaderByExtension(f.FileName) as IConstructionLoader;
@@ -370,7 +370,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 
 			initiallyFocusedControl = edtWidth;
 
-			this.catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.Custom];
+			this.catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.CassettePartConstruction];
 
 			// Register events
 			edtWidth.ValueChanged += new EventHandler(OnWidthHeightChanged);

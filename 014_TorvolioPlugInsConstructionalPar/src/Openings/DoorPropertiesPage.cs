@@ -18,7 +18,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         {
             InitializeComponent();
             initiallyFocusedControl = edtWidth;
-            catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.Custom];
+            catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.ParametricElementImportExport];
             edtHeight.ValueChanged += OnWidthHeightChanged;
             edtWidth.ValueChanged += OnWidthHeightChanged;
             // Sill height changes do not alter the displayed geometry, so they go to the

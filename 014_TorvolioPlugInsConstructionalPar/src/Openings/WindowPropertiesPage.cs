@@ -258,7 +258,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 
             initiallyFocusedControl = edtWidth;
 
-            catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.Windows];
+            catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.GenericWindow];
 
             edtWidth.ValueChanged += OnWidthHeightChanged;
             edtHeight.ValueChanged += OnWidthHeightChanged;

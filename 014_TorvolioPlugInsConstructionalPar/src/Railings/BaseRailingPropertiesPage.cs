@@ -410,7 +410,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                     this.props.Materials.InstantiateVisuMaterials(false);
                     this.props.Materials.UpdateVisuMaterials(this.visualizationMaterials);
                     this.railingCatalogSelector.Category = CatalogCategoryType.Object;
-                    this.railingCatalogSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.Railings];
+                    this.railingCatalogSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.Railing];
                     this.objectFileSelector.Category = CatalogCategoryType.Undefined;
                     this.objectFileSelector.File = IOManager.IORegistry[CyFileType.TriangularGrid].DefaultPaths.GetAbsolutePath(this.props.ObjFile);
                     this.finalFileSelector.Category = CatalogCategoryType.Undefined;

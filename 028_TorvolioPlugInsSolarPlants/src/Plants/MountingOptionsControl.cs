@@ -94,7 +94,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
         public MountingOptionsControl()
         {
             InitializeComponent();
-            catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.SolarPanels];
+            catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.CATEGORY_SOLARPANEL];
 
             catalogFileSelector.FileChanged += fileSelector_FileChanged;
         }
@@ -494,7 +494,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 
 
                 string sFilePath = e.FileName;
-                IFileTypeCategory FileTypeCategory = IOManager.IOCategories[AECCategoryType.SolarPanels];
+                IFileTypeCategory FileTypeCategory = IOManager.IOCategories[AECCategoryType.CATEGORY_SOLARPANEL];
                 // The object file is stored relative to the default paths of the solar panel
                 // category.
                 mSystemProps.SystemSettings.Module.ObjectFile = FileTypeCategory.DefaultPaths.GetRelativePath(sFilePath);

@@ -55,7 +55,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 
             this.initiallyFocusedControl = this.edtWidth;
             // The selector lists files of the plant I/O category only.
-            this.catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.SolarPanels];
+            this.catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.Plant];
             
             // Each editor reports both in-progress edits (ValueChanging) and committed values
             // (ValueChanged), so the page is marked changed while typing and the view is refreshed

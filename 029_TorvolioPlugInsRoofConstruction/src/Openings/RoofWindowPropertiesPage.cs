@@ -43,7 +43,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 			
 			initiallyFocusedControl = edtWidth;
 			
-			catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.RoofWindows];
+			catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.BuiltInElement];
 			
 			// Set event handlers
 			edtWidth.ValueChanged += OnVisualSubParamChanged;

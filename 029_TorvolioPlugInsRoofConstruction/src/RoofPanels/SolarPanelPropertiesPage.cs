@@ -91,7 +91,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
 			// Width gets focus first because it is the first size field.
 			initiallyFocusedControl = edtWidth;
 			
-			this.catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.SolarPanels];
+			this.catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.SolarPanelModule];
 			// Size and power edits change the preview; depth offset and position do not, so those
 			// raise the non-visual event.
 			this.edtWidth.ValueChanged += new System.EventHandler(this.OnVisualSubParamChanged);

@@ -283,7 +283,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 
           // file selectors
           this.cfsSegmentCatalog.Category = CatalogCategoryType.Primitives;
-          this.cfsSegmentCatalog.FileTypeCategory = IOManager.IOCategories[AECCategoryType.Fences];
+          this.cfsSegmentCatalog.FileTypeCategory = IOManager.IOCategories[AECCategoryType.Fence];
           this.cfsObjFile.Category = CatalogCategoryType.None;
           this.cfsObjFile.File = Path.Combine(GlobalConfig.CatalogPath, this.renderPostProperties.ObjFile);
           this.cfsFinalFile.Category = CatalogCategoryType.None;

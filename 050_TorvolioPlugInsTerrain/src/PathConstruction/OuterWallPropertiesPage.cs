@@ -133,7 +133,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                     this.topMaterialSelector.InitializeSelection(this.iOuterWallProps.Materials, 1);
                     this.foundationMaterialSelector.InitializeSelection(this.iOuterWallProps.Materials, 2);
                 }
-                this.profileFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.Profiles];
+                this.profileFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.Profile];
                 // Keeps a fallback segment length for when the stored one is near zero. Without
                 // segments this is OuterWallProperties.DefaultSegmentLength.
                 this.iSegmentLength = this.iOuterWallProps.WithSegments ? this.iOuterWallProps.SegmentLength : OuterWallProperties.DefaultSegmentLength;
@@ -264,7 +264,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                 }
                 if (this.iOuterWallProps != null)
                 {
-                    IFileTypeCategory category = IOManager.IOCategories[AECCategoryType.Profiles];
+                    IFileTypeCategory category = IOManager.IOCategories[AECCategoryType.Profile];
                     if (category != null)
                     {
                         ProfileLoader loader = category.IORegister.FindLoaderByExtension(e.FileName) as ProfileLoader;

@@ -351,7 +351,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 				if (properties.Materials.Count > 0)
 					aecMaterialSelectorFold.InitializeSelection(properties.Materials, 0);
 
-				catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.Profiles];
+				catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.erbin];
 			}
 
 			base.OnInitDialogPage(sender, e);
@@ -446,7 +446,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 			if (properties == null)
 				return;
 
-			IFileTypeCategory fileTypeCategory = IOManager.IOCategories[AECCategoryType.Profiles];
+			IFileTypeCategory fileTypeCategory = IOManager.IOCategories[AECCategoryType.erbin];
 			if (fileTypeCategory != null)
 			{
 				// Looked up by file extension; files with no profile loader are ignored.

@@ -832,7 +832,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
 			{	
 				// Existing files under a profile default folder are stored relative to it. Other
 				// existing files stay absolute.
-				IFileTypeCategory category =  IOManager.IOCategories[AECCategoryType.Profiles];
+				IFileTypeCategory category =  IOManager.IOCategories[AECCategoryType.CategoryPlantProfile];
 				if (category != null)
 					modifiedPath		=  category.DefaultPaths.GetRelativePath(filePath) ?? filePath;
 				else
@@ -853,7 +853,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
 		internal static string GetAbsolutePath(string filePath)
 		{
 			// Without a profile category, the path is returned unchanged.
-			IFileTypeCategory category =  IOManager.IOCategories[AECCategoryType.Profiles];
+			IFileTypeCategory category =  IOManager.IOCategories[AECCategoryType.CategoryPlantProfile];
 			if (category != null)
 				return category.DefaultPaths.GetAbsolutePath(filePath);
 
@@ -919,7 +919,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
 			  // The field size object must exist before the module block writes x and y into it.
 			  createField();
 
-			  IFileTypeCategory cat = IOManager.IOCategories[AECCategoryType.Profiles];
+			  IFileTypeCategory cat = IOManager.IOCategories[AECCategoryType.CategoryPlantProfile];
 			  if (cat == null)
 				 return;
 			  if (cat.IORegister == null)

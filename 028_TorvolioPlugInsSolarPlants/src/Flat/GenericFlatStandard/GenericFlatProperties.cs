@@ -580,7 +580,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
             }
             else if (File.Exists(fileName))
             {
-                IFileTypeCategory profileExtCateg = IOManager.IOCategories[AECCategoryType.Profiles];
+                IFileTypeCategory profileExtCateg = IOManager.IOCategories[AECCategoryType.ProfileCategory];
                 if (profileExtCateg != null)
                     profileFile = profileExtCateg.DefaultPaths.GetRelativePath(fileName) ??
                                   fileName;
@@ -593,7 +593,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 
         internal static string GetFullProfileFileName(string filename)
         {
-            var profileCateg = IOManager.IOCategories[AECCategoryType.Profiles];
+            var profileCateg = IOManager.IOCategories[AECCategoryType.ProfileCategory];
             if (profileCateg != null)
                 return profileCateg.DefaultPaths.GetAbsolutePath(filename);
 
@@ -654,7 +654,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
             {
                 CalcStandDistance();
 
-                IFileTypeCategory profileCateg = IOManager.IOCategories[AECCategoryType.Profiles];
+                IFileTypeCategory profileCateg = IOManager.IOCategories[AECCategoryType.ProfileCategory];
                 if (profileCateg == null || profileCateg.IORegister == null) return;
 
                 ProfileLoader loader = 

@@ -301,6 +301,27 @@ public sealed partial class AECManager
 			aECCategory17.DefaultPaths.AddSplittedPath(GlobalConfig.CatalogPath, GlobalConfig.GetExeConfigValue("Catalog-SubPathShutters", "Bauteile\\Fenster_Tueren\\Jalousien"), PathFlags.Folder);
 			aECCategory17.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory17);
+			// The categories that the plug-ins' pages and tools name, each its own, list the files of the category
+			// beside them: its file type, folders and flags.
+			foreach (AECCategoryType[] named in new[] {
+				new[] { AECCategoryType.WindowLibrary, AECCategoryType.Windows }, new[] { AECCategoryType.GenericWindow, AECCategoryType.Windows },
+				new[] { AECCategoryType.DoorLibrary, AECCategoryType.Doors }, new[] { AECCategoryType.WindowConstructionLibrary, AECCategoryType.WindowConstructions },
+				new[] { AECCategoryType.WallLayout, AECCategoryType.Layouts }, new[] { AECCategoryType.Railing, AECCategoryType.Railings },
+				new[] { AECCategoryType.Fence, AECCategoryType.Fences }, new[] { AECCategoryType.InteriorObjects, AECCategoryType.PowerSymbols },
+				new[] { AECCategoryType.BuiltInElement, AECCategoryType.RoofWindows }, new[] { AECCategoryType.SDS2Data, AECCategoryType.RoofWindows },
+				new[] { AECCategoryType.CATEGORY_SOLARPANEL, AECCategoryType.SolarPanels }, new[] { AECCategoryType.Plant, AECCategoryType.SolarPanels },
+				new[] { AECCategoryType.SolarQuarivik, AECCategoryType.SolarPanels }, new[] { AECCategoryType.SolarPanelModule, AECCategoryType.SolarPanels },
+				new[] { AECCategoryType.Profile, AECCategoryType.Profiles }, new[] { AECCategoryType.ProfileCategory, AECCategoryType.Profiles },
+				new[] { AECCategoryType.CategoryPlantProfile, AECCategoryType.Profiles }, new[] { AECCategoryType.ProfileFrames, AECCategoryType.Profiles },
+				new[] { AECCategoryType.erbin, AECCategoryType.Profiles } })
+			{
+				IFileTypeCategory like = IOManager.IOCategories[named[1]];
+				AECCategory category = new AECCategory(named[0], like.FileType, like.CustomFileTypeID);
+				foreach (PathListItem path in like.DefaultPaths)
+					category.DefaultPaths.Add(path);
+				category.Flags = like.Flags;
+				IOManager.IOCategories.Add(category);
+			}
 			// Placing from the object-group category uses the specialized group tool. The lookup
 			// assumes this category was added just above.
 			ToolPlaceObject.SpecializedToolTypes[IOManager.IOCategories[AECCategoryType.ObjectGroups]] = typeof(ToolPlaceObjectGroup);

@@ -72,5 +72,28 @@ namespace Torvolio.CaltaRa
 		// named by the ACP loader
 		Window,
 		RoofWindow,
+		// named by the plug-ins' pages and tools (constructional parts, solar plants, roof construction, terrain,
+		// power plan), each its own
+		WindowLibrary,
+		DoorLibrary,
+		WindowConstructionLibrary,
+		WallLayout,
+		CassettePartConstruction,
+		ParametricElementImportExport,
+		GenericWindow,
+		Railing,
+		CategoryPlantProfile,
+		ProfileCategory,
+		CATEGORY_SOLARPANEL,
+		Plant,
+		Profile,
+		BuiltInElement,
+		SDS2Data,
+		SolarQuarivik,
+		SolarPanelModule,
+		Fence,
+		erbin,
+		ProfileFrames,
+		InteriorObjects,
 	}
 }

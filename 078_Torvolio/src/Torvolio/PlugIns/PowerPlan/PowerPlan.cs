@@ -85,7 +85,7 @@ namespace Torvolio.PlugIns.PowerPlan
 			PlugInMenuEntry menuEntry = new PlugInMenuEntry(this, Resources.strPlugInName, MenuCategories.Tools, SubMenuCategories.BuildingPlanning, new MenuEntryEventHandler(ToolPowerWizard_Menu), -1, null);
 			plugInHost.MenuAddEntry(menuEntry);
 			// Register the tool that should be used for power symbols
-			IFileTypeCategory fileCategory = IOManager.IOCategories[AECCategoryType.PowerSymbols];
+			IFileTypeCategory fileCategory = IOManager.IOCategories[AECCategoryType.InteriorObjects];
 			// The special placement tool is registered only if the interior objects category
 			// exists.
 			if (fileCategory != null)
