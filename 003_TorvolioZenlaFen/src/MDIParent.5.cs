@@ -511,12 +511,15 @@ namespace Torvolio.ZenlaFen
             // projects of the register of Project
             IOManager.IORegistry[CyFileType.XFLR5].Loaders.Add(new DocumentLoader());
             IOManager.IORegistry[CyFileType.Project].Loaders.Add(new DocumentLoader());
+            // the catalog lists its projects by the loaders of cyProject
+            IOManager.IORegistry[CyFileType.cyProject].Loaders.Add(new DocumentLoader());
 
             var cyFileType2 = IOManager.IORegistry[CyFileType.Cy2DSymbol];
             cyFileType2.Loaders.Add(new SymbolLoader());
             cyFileType2.Writers.Add(new SymbolWriter());
-            // the chimney and the line pages pick symbols with the loaders of Symbol3D and BinaryFile
-            foreach (CyFileType symbolFileType in new[] { CyFileType.Symbol3D, CyFileType.BinaryFile })
+            // the chimney and the line pages pick symbols with the loaders of Symbol3D and BinaryFile, the catalog
+            // lists and opens them with those of cySymbol
+            foreach (CyFileType symbolFileType in new[] { CyFileType.Symbol3D, CyFileType.BinaryFile, CyFileType.cySymbol })
                 IOManager.IORegistry[symbolFileType].Loaders.Add(new SymbolLoader());
 
             var cyFileType3 = IOManager.IORegistry[CyFileType.CyExport];
@@ -535,8 +538,8 @@ namespace Torvolio.ZenlaFen
             cyFileType6.Loaders.Add(new ObjectGroupLoader());
             cyFileType6.Writers.Add(new ObjectGroupWriter());
             // dropped on a view, object groups are mesh data files placed by their category's tool; the catalog's
-            // group pages find their loader in the registers of CyGroup and Group
-            foreach (CyFileType groupFileType in new[] { CyFileType.MeshData, CyFileType.CyGroup, CyFileType.Group })
+            // group pages find their loader in the registers of CyGroup and Group, the catalog lists them by cyObjectGroup
+            foreach (CyFileType groupFileType in new[] { CyFileType.MeshData, CyFileType.CyGroup, CyFileType.Group, CyFileType.cyObjectGroup })
                 IOManager.IORegistry[groupFileType].Loaders.Add(new ObjectGroupLoader());
 
             AECManager.Initialize();

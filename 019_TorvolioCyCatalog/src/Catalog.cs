@@ -1386,12 +1386,12 @@ namespace Torvolio.CyCatalog
         return ;
       }
       if ( ( ( suppressedDialogFlags & SuppressedDialogFlags.Object ) == SuppressedDialogFlags.Object ) &&
-        ( IOManager.GetTypeOfFile( e.Item.FileName ) == CyFileType.Object ) )
+        ( IOManager.GetTypeOfFile( e.Item.FileName ) == CyFileType.cyObject ) )
       {
         return ;
       }
       if ( ( ( suppressedDialogFlags & SuppressedDialogFlags.Textures ) == SuppressedDialogFlags.Textures ) &&
-        ( IOManager.GetTypeOfFile( e.Item.FileName ) == CyFileType.Image ) )
+        ( IOManager.GetTypeOfFile( e.Item.FileName ) == CyFileType.cyTexture ) )
       {
         return ;
       }
@@ -1650,10 +1650,10 @@ namespace Torvolio.CyCatalog
         // category.
         switch ( catalogTreeNodeProduct.ProductType )
         {
-          case CyFileType.Object:
+          case CyFileType.cyObject:
             currentCategoryType = CatalogCategoryType.Objects;
 	            break;
-          case CyFileType.Image:
+          case CyFileType.cyTexture:
             currentCategoryType = CatalogCategoryType.Textures;
 	            break;
           case CyFileType.Material:
@@ -2379,7 +2379,7 @@ namespace Torvolio.CyCatalog
     private void ShowCatalogItem(string fileName, string text, List<CatalogListViewItem> items = null)
     {
       CyFileType fileType = IOManager.GetTypeOfFile( fileName );
-      if ( fileType == CyFileType.Object )
+      if ( fileType == CyFileType.cyObject )
       {
         var infoObject = new InfoObject( fileName, text, items );
         if ( infoObject.ShowDialog() == DialogResult.OK )
@@ -2389,7 +2389,7 @@ namespace Torvolio.CyCatalog
           SelectEditedItem( items, infoObject.ItemIndex );
         }
       }
-      else if ( fileType == CyFileType.Image )
+      else if ( fileType == CyFileType.cyTexture )
       {
         ProducerCatalogDataHandler.GetImageData( Path.GetDirectoryName( fileName ) );
         var infoTexture = new InfoTexture( fileName, text, _CatalogListView.GetCurrentImageData( _CatalogListView, fileName ), items,
@@ -2425,7 +2425,7 @@ namespace Torvolio.CyCatalog
           SelectEditedItem( items, infoGroup.ItemIndex );
         }
       }
-      else if ( fileType == CyFileType.Railings )
+      else if ( fileType == CyFileType.cyRailing )
       {
         var infoRailing = new InfoRailing( fileName, text, items );
         if ( infoRailing.ShowDialog() == DialogResult.OK )
@@ -2433,7 +2433,7 @@ namespace Torvolio.CyCatalog
           SelectEditedItem( items, infoRailing.ItemIndex );
         }
       }
-      else if ( fileType == CyFileType.Fences )
+      else if ( fileType == CyFileType.cyFence )
       {
         var infoFences = new InfoFences( fileName, text, items );
         if ( infoFences.ShowDialog() == DialogResult.OK )
@@ -2459,12 +2459,12 @@ namespace Torvolio.CyCatalog
     /// </summary>
     private void ShowProductDetails(CatalogTreeNodeProduct node, TreeNode tn = null)
     {
-      if ( node.ProductType == CyFileType.Object )
+      if ( node.ProductType == CyFileType.cyObject )
       {
         new InfoObject( node.AssemblyDrawingPath, string.Empty, tn ).ShowDialog();
         return ;
       }
-      if ( node.ProductType == CyFileType.Image )
+      if ( node.ProductType == CyFileType.cyTexture )
       {
         var infoTexture = new InfoTexture( node.AssemblyDrawingPath, (IProductDetails) node, _CatalogListView.GetCurrentImageData( producerListView, node.AssemblyDrawingPath ) );
         infoTexture.ImageDataChanged += infoTexture_ImageDataChanged;
@@ -2704,15 +2704,15 @@ namespace Torvolio.CyCatalog
       {
         case CatalogCategoryType.Objects:
         case CatalogCategoryType.AEC:
-          fileType = CyFileType.Object;
+          fileType = CyFileType.cyObject;
           break;
         case CatalogCategoryType.Graphics2D:
-          fileType = CyFileType.Symbol;
+          fileType = CyFileType.cySymbol;
           break;
       }
 
       // Only objects, AEC elements and symbols can be opened this way.
-      if ( fileType == CyFileType.Object || fileType == CyFileType.Symbol )
+      if ( fileType == CyFileType.cyObject || fileType == CyFileType.cySymbol )
       {
         var openDialog = new CyOpenFileDialog( fileType, IOManager.IORegistry[ fileType ].Loaders );
         if ( openDialog.ShowDialog( this ) == DialogResult.OK )
@@ -2738,23 +2738,22 @@ namespace Torvolio.CyCatalog
       switch ( currentCategoryType )
       {
         case CatalogCategoryType.Objects:
-        case CatalogCategoryType.AECElements:
-          // the object files' (.cyg) loader is registered under the mesh type (SceneManager.StartupInitialize)
-          return IOManager.IORegistry[ CyFileType.Mesh ].LoadableFileTypes;
+        case CatalogCategoryType.AEC:
+          return IOManager.IORegistry[ CyFileType.cyObject ].LoadableFileTypes;
         case CatalogCategoryType.Textures:
         case CatalogCategoryType.Backgrounds:
         case CatalogCategoryType.BumpMaps:
-          return IOManager.IORegistry[ CyFileType.Image ].LoadableFileTypes;
+          return IOManager.IORegistry[ CyFileType.cyTexture ].LoadableFileTypes;
         case CatalogCategoryType.Materials:
-          return IOManager.IORegistry[ CyFileType.Material ].LoadableFileTypes;
+          return IOManager.IORegistry[ CyFileType.cyMaterial ].LoadableFileTypes;
         case CatalogCategoryType.Projects:
-          return IOManager.IORegistry[ CyFileType.Document ].LoadableFileTypes;
+          return IOManager.IORegistry[ CyFileType.cyProject ].LoadableFileTypes;
         case CatalogCategoryType.Graphics2D:
-          return IOManager.IORegistry[ CyFileType.Symbol ].LoadableFileTypes;
+          return IOManager.IORegistry[ CyFileType.cySymbol ].LoadableFileTypes;
         case CatalogCategoryType.ObjectGroups:
-          return IOManager.IORegistry[ CyFileType.ObjectGroups ].LoadableFileTypes;
+          return IOManager.IORegistry[ CyFileType.cyObjectGroup ].LoadableFileTypes;
         case CatalogCategoryType.Profiles:
-          return IOManager.IORegistry[ CyFileType.Railings ].LoadableFileTypes;
+          return IOManager.IORegistry[ CyFileType.cyProfile ].LoadableFileTypes;
         // Categories without a registered loader type get no filter list.
         default:
           return null;

@@ -199,6 +199,9 @@ public sealed partial class AECManager
 		// the catalog's railing and fence pages find these loaders in the registers of Cg2FileExtension3 and Visu
 		IOManager.IORegistry[CyFileType.Cg2FileExtension3].Loaders.Add(iORegister6.Loaders[0]);
 		IOManager.IORegistry[CyFileType.Visu].Loaders.Add(iORegister7.Loaders[0]);
+		// the catalog names railing and fence files cyRailing and cyFence (IOManager.GetTypeOfFile)
+		IOManager.IORegistry[CyFileType.cyRailing].Loaders.Add(iORegister6.Loaders[0]);
+		IOManager.IORegistry[CyFileType.cyFence].Loaders.Add(iORegister7.Loaders[0]);
 		IORegister iORegister8 = IOManager.IORegistry[CyFileType.Symbol];
 		iORegister8.Loaders.Add(new PowerSymbolLoader());
 		iORegister8.Writers.Add(new SymbolWriter());

@@ -2280,6 +2280,8 @@ namespace Torvolio.CyVisu.Public
 					// Registering loaders/writers for material files
 					IOManager.IORegistry[CyFileType.Material].Loaders.Add(new BaseMaterialLoader());
 					IOManager.IORegistry[CyFileType.Material].Writers.Add(new BaseMaterialWriter());
+					// the catalog lists its materials and textures by the loaders of cyMaterial and cyTexture
+					IOManager.IORegistry[CyFileType.cyMaterial].Loaders.Add(new BaseMaterialLoader());
 					
 					// Registering factories to create texture implementations
 					ms_textureFactories.Add(new TextureFactory());
@@ -2287,6 +2289,7 @@ namespace Torvolio.CyVisu.Public
 					// Registering loaders/writers for texture files
 					IOManager.IORegistry[CyFileType.Texture].Loaders.Add(new GdiTextureLoader());
 					IOManager.IORegistry[CyFileType.Texture].Writers.Add(new GdiTextureWriter());
+					IOManager.IORegistry[CyFileType.cyTexture].Loaders.Add(new GdiTextureLoader());
 				
 					// Register factories to create scene node implementations
 					ms_sceneNodeFactories.Add(new LightNodeFactory());
@@ -2310,8 +2313,8 @@ namespace Torvolio.CyVisu.Public
 					IOManager.IORegistry[CyFileType.Mesh].Writers.Add(new CYGObjectWriter());
 					// the views tell dropped scene node files by their own register (ViewMapGeo.IsDropableFile)
 					IOManager.IORegistry[CyFileType.SceneNode].Loaders.Add(new CygSceneNodeLoader());
-					// railings, fences and the converter read their .cyg files through these types' registers
-					foreach (CyFileType meshFileType in new[] { CyFileType.TriangularGrid, CyFileType.Geometry, CyFileType.Sweep, CyFileType.DirectX, CyFileType.CyFile })
+					// railings, fences, the converter and the catalog read their .cyg files through these types' registers
+					foreach (CyFileType meshFileType in new[] { CyFileType.TriangularGrid, CyFileType.Geometry, CyFileType.Sweep, CyFileType.DirectX, CyFileType.CyFile, CyFileType.cyObject })
 						IOManager.IORegistry[meshFileType].Loaders.Add(new CygSceneNodeLoader());
 
 					// Registering factories to create renderer implementations

@@ -153,8 +153,9 @@ namespace Torvolio.PrilaZo.IO
         public static CyFileType GetTypeOfFile(string fileName)
         {
             // Scene node and mesh data files are named by these types first: the registers of the
-            // wider kinds (meshes, object groups) read them too.
-            foreach (CyFileType fileType in new[] { CyFileType.SceneNode, CyFileType.MeshData })
+            // wider kinds (meshes, object groups) read them too. The catalog names railing and fence files
+            // by the types of its own.
+            foreach (CyFileType fileType in new[] { CyFileType.SceneNode, CyFileType.MeshData, CyFileType.cyRailing, CyFileType.cyFence })
             {
                 if (ioRegistry[fileType].IsSupportedFileType(fileName))
                 {
