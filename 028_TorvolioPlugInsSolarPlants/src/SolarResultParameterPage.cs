@@ -158,7 +158,7 @@ namespace Torvolio.PlugIns.SolarPlants
 
                     // Listeners are only told about the update after the results have been
                     // recomputed.
-                    data.InvokeEvent(DialogDataEventType.UpdateDialog, null, EventArgs.Empty);
+                    data.InvokeEvent(DialogDataEventType.Update, null, EventArgs.Empty);
                     updateDialogDataResult = UpdateDialogDataResult.Updated;
                 }
                 else

@@ -215,7 +215,7 @@ namespace Torvolio.PlugIns.SolarPlants
 				return;
 			}
 
-			((CyDialogData)resultProps).InvokeEvent(DialogDataEventType.UpdateDialog, null, EventArgs.Empty);
+			((CyDialogData)resultProps).InvokeEvent(DialogDataEventType.PageChanged, null, EventArgs.Empty);
 		}
 
 		#endregion
