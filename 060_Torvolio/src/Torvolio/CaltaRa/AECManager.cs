@@ -199,6 +199,9 @@ public sealed partial class AECManager
 		// the catalog's railing and fence pages find these loaders in the registers of Cg2FileExtension3 and Visu
 		IOManager.IORegistry[CyFileType.Cg2FileExtension3].Loaders.Add(iORegister6.Loaders[0]);
 		IOManager.IORegistry[CyFileType.Visu].Loaders.Add(iORegister7.Loaders[0]);
+		// the catalog names railing and fence files cyRailing and cyFence (IOManager.GetTypeOfFile)
+		IOManager.IORegistry[CyFileType.cyRailing].Loaders.Add(iORegister6.Loaders[0]);
+		IOManager.IORegistry[CyFileType.cyFence].Loaders.Add(iORegister7.Loaders[0]);
 		IORegister iORegister8 = IOManager.IORegistry[CyFileType.Symbol];
 		iORegister8.Loaders.Add(new PowerSymbolLoader());
 		iORegister8.Writers.Add(new SymbolWriter());
@@ -301,6 +304,27 @@ public sealed partial class AECManager
 			aECCategory17.DefaultPaths.AddSplittedPath(GlobalConfig.CatalogPath, GlobalConfig.GetExeConfigValue("Catalog-SubPathShutters", "Bauteile\\Fenster_Tueren\\Jalousien"), PathFlags.Folder);
 			aECCategory17.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory17);
+			// The categories that the plug-ins' pages and tools name, each its own, list the files of the category
+			// beside them: its file type, folders and flags.
+			foreach (AECCategoryType[] named in new[] {
+				new[] { AECCategoryType.WindowLibrary, AECCategoryType.Windows }, new[] { AECCategoryType.GenericWindow, AECCategoryType.Windows },
+				new[] { AECCategoryType.DoorLibrary, AECCategoryType.Doors }, new[] { AECCategoryType.WindowConstructionLibrary, AECCategoryType.WindowConstructions },
+				new[] { AECCategoryType.WallLayout, AECCategoryType.Layouts }, new[] { AECCategoryType.Railing, AECCategoryType.Railings },
+				new[] { AECCategoryType.Fence, AECCategoryType.Fences }, new[] { AECCategoryType.InteriorObjects, AECCategoryType.PowerSymbols },
+				new[] { AECCategoryType.BuiltInElement, AECCategoryType.RoofWindows }, new[] { AECCategoryType.SDS2Data, AECCategoryType.RoofWindows },
+				new[] { AECCategoryType.CATEGORY_SOLARPANEL, AECCategoryType.SolarPanels }, new[] { AECCategoryType.Plant, AECCategoryType.SolarPanels },
+				new[] { AECCategoryType.SolarQuarivik, AECCategoryType.SolarPanels }, new[] { AECCategoryType.SolarPanelModule, AECCategoryType.SolarPanels },
+				new[] { AECCategoryType.Profile, AECCategoryType.Profiles }, new[] { AECCategoryType.ProfileCategory, AECCategoryType.Profiles },
+				new[] { AECCategoryType.CategoryPlantProfile, AECCategoryType.Profiles }, new[] { AECCategoryType.ProfileFrames, AECCategoryType.Profiles },
+				new[] { AECCategoryType.erbin, AECCategoryType.Profiles } })
+			{
+				IFileTypeCategory like = IOManager.IOCategories[named[1]];
+				AECCategory category = new AECCategory(named[0], like.FileType, like.CustomFileTypeID);
+				foreach (PathListItem path in like.DefaultPaths)
+					category.DefaultPaths.Add(path);
+				category.Flags = like.Flags;
+				IOManager.IOCategories.Add(category);
+			}
 			// Placing from the object-group category uses the specialized group tool. The lookup
 			// assumes this category was added just above.
 			ToolPlaceObject.SpecializedToolTypes[IOManager.IOCategories[AECCategoryType.ObjectGroups]] = typeof(ToolPlaceObjectGroup);
