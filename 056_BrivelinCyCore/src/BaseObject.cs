@@ -1188,8 +1188,13 @@ namespace Torvolio.CyCore
 			this.InitializeRemove(true);
 		}
 
+		/// <summary>
+		/// Tells the object and the objects referring to it that it was deleted (a room's floor slab goes with it).
+		/// </summary>
 		public virtual void FinalizeRemove(bool sendEvents, BFoil foil)
 		{
+			if (sendEvents)
+				this.FireBaseObjectModifiedEvent(BaseObjectEventDescription.Deleted);
 		}
 
 		public void FinalizeRemove(BFoil foil)

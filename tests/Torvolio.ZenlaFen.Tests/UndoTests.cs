@@ -56,6 +56,38 @@ namespace Torvolio.ZenlaFen.Tests
             });
         }
 
+        /// <summary>Four walls of a closed room (its room and floor slab appear) deleted and brought back with Undo:
+        /// the deleted room's floor slab goes with it, so after Undo the story holds the one floor slab of the room
+        /// found again, not an orphan slab beside it.</summary>
+        [Fact]
+        public void UndoOfDeletedRoomWallsLeavesOneFloorSlab()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = StartWallTool(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                Vector3[] corners = new[] { new System.Drawing.Point(100, 100), new System.Drawing.Point(300, 100),
+                    new System.Drawing.Point(300, 250), new System.Drawing.Point(100, 250) }.Select(p => map.DCtoWC(p)).ToArray();
+                foreach (Vector3 corner in corners.Concat(new[] { corners[0] }))
+                    ProgramWindow.Point(corner.x, corner.y);
+                ProgramWindow.Key(view, Keys.Escape);
+                Assert.Single(Floors(view));
+
+                view.Focus();
+                ProgramWindow.Mouse(view, "MouseMove", 50, 50, MouseButtons.None);
+                ProgramWindow.Mouse(view, "MouseDown", 50, 50);
+                ProgramWindow.Mouse(view, "MouseMove", 350, 300, MouseButtons.Left);
+                ProgramWindow.Mouse(view, "MouseUp", 350, 300);
+                window.InvokeToolClickEvent("Delete");
+                Assert.Empty(Walls(view));
+                Assert.Empty(Floors(view));
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Equal(4, Walls(view).Count);
+                Assert.Single(Floors(view));
+            });
+        }
+
         /// <summary>A wall drawn in a plan view gets a new height as its properties dialog gives it on OK
         /// (InitializeUpdate, ApplyDataToObject of the dialog's edited data, FinalizeUpdate): Undo gives the old height
         /// back (the undo copy keeps the wall's identity, by which Undo finds the wall). The window's multi copy tool
@@ -166,6 +198,13 @@ namespace Torvolio.ZenlaFen.Tests
         static List<BaseWall> Walls(View2D view)
         {
             return view.ActiveFoil.BaseObjectList.Cast<object>().OfType<BaseWall>().ToList();
+        }
+
+        /// <summary>The floor slabs on all layers of the view's story.</summary>
+        static List<BaseFloor> Floors(View2D view)
+        {
+            Torvolio.CaltaRa.Model.BStory story = Torvolio.CaltaRa.AECManager.GetStoryFromFoil(CyApp.ActiveDocument, view.ActiveFoil);
+            return story.Foils.BaseObjectList.Cast<BFoil>().SelectMany(f => f.BaseObjectList.Cast<object>().OfType<BaseFloor>()).ToList();
         }
 
         static string Line(BaseWall wall)
