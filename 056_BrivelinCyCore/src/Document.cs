@@ -3019,7 +3019,7 @@ namespace Torvolio.CyCore
 					this.FireObjectsRemovedEvent(eventArgs);
 					}
 
-				baseObject.FinalizeRemove(foilForRawWithBaseOBject);
+				baseObject.FinalizeRemove(sendEvents, foilForRawWithBaseOBject);
 				}
 			finally
 				{

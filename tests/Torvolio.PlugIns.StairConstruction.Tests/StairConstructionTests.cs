@@ -86,6 +86,31 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
             });
         }
 
+        /// <summary>A stair that cut its opening into the ceiling, selected and deleted with the Delete tool: its
+        /// opening goes with it, no ceiling hole is left in the document.</summary>
+        [Fact]
+        public void DeletedStairTakesItsOpeningWithIt()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                doc.ToolStack.Push(new CeilingToolRectangle(doc, CyApp.ActiveView.ActiveFoil, "Ceiling", null, Tool.ExclusiveMode.Exclusive), true);
+                ProgramWindow.Point(-1, -2);
+                ProgramWindow.Point(6, 3);
+                doc.ToolStack.Pop(Tool.Result.Exit);
+                DrawStair(window, "StairConObjectHow1", 0, 0, 3.5, 0);
+                doc.ToolStack.AbortAllTools();
+                BaseStair stair = Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false));
+                Assert.IsType<BaseHole>(stair.Aperture);
+
+                doc.SelectObject(stair, true);
+                ((Control)CyApp.ActiveView).Focus();
+                window.InvokeToolClickEvent("Delete");
+                Assert.Empty(doc.FindBaseObjectsByType<BaseStair>(false));
+                Assert.Empty(doc.FindBaseObjectsByType<BaseHole>(false));
+            });
+        }
+
         /// <summary>A stair with landings on three points (4 m, then 3 m at a right angle): the dialog shows the
         /// steps worked out for the storey height, and the stair is inserted with two flights whose steps add up
         /// to its steps, with its solids.</summary>
