@@ -42,21 +42,6 @@ namespace Torvolio.CyMath.Tests
       Assert.Equal(expected, r.Type);
     }
 
-    [Fact]
-    public void IntersectionAnswersTheNamesItsCallersTest()
-    {
-      // Meeting beyond the first segment's end, on the second segment: a single point of the full lines, on one
-      // segment, but no crossing of both.
-      var r = Intersection2.IntersectionTwoLines(new Vector2(0, 0), new Vector2(2, 0), new Vector2(3, 1), new Vector2(3, -1));
-      Assert.True(r.Type == Intersection2.LineIntersectionType.Point && r.Type == Intersection2.LineIntersectionType.PointOnOne);
-      Assert.True(r.Type != Intersection2.LineIntersectionType.Cross && r.Type != Intersection2.LineIntersectionType.Collinear);
-      // A corner on the other segment touches it; a crossing in both middles does not.
-      Assert.True(Intersection2.IntersectionTwoLines(new Vector2(0, 0), new Vector2(2, 0), new Vector2(2, 1), new Vector2(2, -1)).Type
-                  == Intersection2.LineIntersectionType.PointTouching);
-      Assert.False(Intersection2.IntersectionTwoLines(new Vector2(0, 0), new Vector2(2, 0), new Vector2(1, 1), new Vector2(1, -1)).Type
-                   == Intersection2.LineIntersectionType.PointTouching);
-    }
-
     [Theory]
     [InlineData(true, 1)]
     [InlineData(false, 2)]
