@@ -330,7 +330,7 @@ namespace DortaRo.Elements.SlabElements
     {
       // Allows moving, rotating, expanding in any direction and changes of height or Z axis. Any
       // other modification is refused.
-      if (FlagSet.AnyFlagsSet((int)modification, (int)Modifications.Move))
+      if (FlagSet.AnyFlagsSet((int)modification, (int)Modifications.Moved))
       {
         return true;
       }
@@ -338,17 +338,17 @@ namespace DortaRo.Elements.SlabElements
       {
         return true;
       }
-      if (FlagSet.AnyFlagsSet((int)modification, (int)(Modifications.Resize |
-                                                      Modifications.Resize |
-                                                      Modifications.Resize |
-                                                      Modifications.Resize |
-                                                      Modifications.Resize)))
+      if (FlagSet.AnyFlagsSet((int)modification, (int)(Modifications.Expanded |
+                                                      Modifications.ExpandedXNegative |
+                                                      Modifications.ExpandedXpositive |
+                                                      Modifications.ExpandedYNegative |
+                                                      Modifications.ExpandedYPositive)))
       {
         return true;
       }
-      if (FlagSet.AnyFlagsSet((int)modification, (int)(Modifications.Resize |
-                                                      Modifications.RotateX |
-                                                      Modifications.RotateY)))
+      if (FlagSet.AnyFlagsSet((int)modification, (int)(Modifications.UpdatedHeight |
+                                                      Modifications.UpdatedZAxisX |
+                                                      Modifications.UpdatedZAxisY)))
       {
         return true;
       }
