@@ -381,13 +381,13 @@ namespace Torvolio.PlugIns.ConstructionalParts
 								try
 								{
 									// test first for mutability
-									if (    theObject.IsMutableBy(Modifications.Transform) == false
-									     && theObject.IsMutableBy(Modifications.Transform) == false)
+									if (    theObject.IsMutableBy(Modifications.MovedByPoints) == false
+									     && theObject.IsMutableBy(Modifications.MovedByVectors) == false)
 										continue;
 									// then for parent
 									BaseObject mutationParent = theObject.GetMutationParent(Modifications.Move);
 									if (    mutationParent != null
-									     && (mutationParent.IsMutableBy(Modifications.Transform) == true || mutationParent.IsMutableBy(Modifications.Transform) == true))
+									     && (mutationParent.IsMutableBy(Modifications.MovedByPoints) == true || mutationParent.IsMutableBy(Modifications.MovedByVectors) == true))
 									{
 										continue;
 									}

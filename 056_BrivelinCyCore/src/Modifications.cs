@@ -62,6 +62,10 @@ namespace Torvolio.CyCore
 		ePaste = MoveX,
 		eCreation = MoveY,
 		eDeletion = MoveY,
+		// 014 MoveBuildingTool.CollectObjects, the same filter of the building's objects, asks IsMutableBy(MovedByPoints)
+		// || IsMutableBy(MovedByVectors) and their parent of Move (4 and 8 with the parent of 12 in AECManager.4.cs)
+		MovedByPoints = MoveX,
+		MovedByVectors = MoveY,
 		Move = MoveX | MoveY | MoveZ,
 		Movable = Move,
 		// 036 BaseDormerShape.GetMutationTool offers the dormer's move tool for Resize | Location, which

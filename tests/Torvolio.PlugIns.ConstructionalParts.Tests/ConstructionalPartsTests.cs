@@ -273,6 +273,39 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>"Move building" of the building category: a reference point and a target point move the building's
+        /// walls by their offset (the objects that the tool's filter of the building's movable objects takes).</summary>
+        [Fact]
+        public void MoveBuildingMovesTheWallsByTheClicksOffset()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                foreach (Vector3 corner in new[] { new Vector3(0, 0, 0), new Vector3(6, 0, 0), new Vector3(6, 4, 0), new Vector3(0, 4, 0), new Vector3(0, 0, 0) })
+                    ProgramWindow.Point(corner.x, corner.y);
+                ProgramWindow.Key(view, Keys.Escape);
+                List<BaseWall> walls = Inserted<BaseWall>(view);
+                List<Vector3> starts = walls.Select(w => new Vector3(w.CenterLine.p1)).ToList();
+
+                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                PopupMenuTool categories = (PopupMenuTool)bars.Toolbars["Modification"].Tools["ModificationCategories"];
+                ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Edit building tool name")).Checked = true;
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("EditBuildingHow3").ToString());
+                Assert.IsType<Building.MoveBuildingTool>(CyApp.ActiveDocument.ToolStack.Peek());
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                Click(view, map.WCtoDC(new Vector3(0, 0, 0)));
+                Click(view, map.WCtoDC(new Vector3(10, 20, 0)));
+
+                // the clicks' offset, to the pixel
+                Vector3 offset = walls[0].CenterLine.p1 - starts[0];
+                Assert.True(offset.GetDistanceTo(new Vector3(10, 20, 0)) < 0.5, "moved by " + offset);
+                Assert.Equal(4, walls.Count);
+                for (int i = 0; i < walls.Count; i++)
+                    AssertNear(starts[i] + offset, walls[i].CenterLine.p1);
+            });
+        }
+
         /// <summary>"Mirror building" of the building category: two points give the mirror axis; the building's walls
         /// then lie mirrored about it, their outlines in the plan too.</summary>
         [Fact]
