@@ -51,6 +51,9 @@ namespace Torvolio.CyCore
 		DistributeY = 1 << 30,
 		StretchPropagate = 1 << 31,
 		TranslateXY = MoveX | MoveY,
+		// 060 RoofElementTool.UpdateToggleOffsets passes All ^ XY, which its comment calls all flags but the XY ones, so
+		// that the offsets never move the element within the XY plane
+		XY = TranslateXY,
 		// 014 CopyStoryTool.CreateList takes the objects to copy with IsMutableBy(CopyPaste) || IsMutableBy(Duplicate)
 		// and no GetMutationParent(CopyPaste | Duplicate); its copy 060 AECManager.CopyFoil (the same steps of the
 		// story copy) asks (Modifications)4 || (Modifications)8 and the parent of 12
@@ -109,5 +112,13 @@ namespace Torvolio.CyCore
 		Contour = MoveVertex | Stretch | StretchPropagate,
 		TransformMask = Move | Rotate | RotateInViewPlane | Mirror | MirrowX | MirrowY | Transform | Scale,
 		All = ~None,
+		// 029 SolarPanelTool.cs passes AnyMod & ~(eModX | eModY), which its comment calls every modification except
+		// the X and Y moves
+		AnyMod = All,
+		eModX = MoveX,
+		eModY = MoveY,
+		// 029 RoofWindowTool.cs passes Offsets to the cursor's AddToggleOffsets where its copy 051 RoofWindowTool.cs
+		// passes AllModifications
+		Offsets = All,
 	}
 }

@@ -72,7 +72,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 			// the inserted clone turns this check on.
 			cursorObj.AutoValidateRoofCrease = false ;
 			this.cursoringObject = cursorObj;
-			cursorObj.AddToggleOffsets(this.toggleOffsets, Modifications.All);
+			cursorObj.AddToggleOffsets(this.toggleOffsets, Modifications.Offsets);
 
             this.cursor = new RoofWindowCursor( this );
 			this.cursor.Cursor3D = cursorObj.GetVisualizationObject();

@@ -101,7 +101,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
             cursoringObject.AutoValidateRoofCrease = false;
             this.cursoringObject = cursoringObject;
             // Toggle offsets cover every modification except the X and Y moves.
-            cursoringObject.AddToggleOffsets(toggleOffsets, Modifications.All & ~(Modifications.MoveX | Modifications.MoveY));
+            cursoringObject.AddToggleOffsets(toggleOffsets, Modifications.AnyMod & ~(Modifications.eModX | Modifications.eModY));
             
             // Create the cursor
             var cursor = new SolarPanelCursor(this);

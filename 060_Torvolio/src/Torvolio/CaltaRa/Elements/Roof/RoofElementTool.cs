@@ -212,7 +212,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
       // All XY modification flags are excluded, so these toggle offsets never move the element
       // within the XY plane. cursoringObject must be non-null.
       cursoringObject.AddToggleOffsets(toggleOffsets,
-        Modifications.All ^ Modifications.TranslateXY);
+        Modifications.All ^ Modifications.XY);
     }
 
     #endregion
