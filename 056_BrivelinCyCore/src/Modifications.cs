@@ -80,6 +80,9 @@ namespace Torvolio.CyCore
 		Rotate = RotateX | RotateY | RotateZ,
 		Rotated = Rotate,
 		all6 = Move | Rotate,
+		// 036 FlatRoofElement.IsMutableBy refuses TransformationModifications, which its comment says stops the Move,
+		// Rotate and Transform that the element overrides from being offered
+		TransformationModifications = Move | Rotate | Transform,
 		Orientation = Rotate | RotateInViewPlane,
 		Mirror = MirrorByAxis | MirrorByPlane,
 		// the mirror buttons: MirrorAble in 003 MDIParent.2.cs, CanBeMirrored in its copy 075 MDIParent.4.cs, read

@@ -455,7 +455,7 @@
             public override bool IsMutableBy(Modifications modification)
             {
                 // No transformations are supported.
-                if (FlagSet.AnyFlagsSet(modification, Modifications.Transform))
+                if (FlagSet.AnyFlagsSet(modification, Modifications.TransformationModifications))
                     return false;
                 // Move, Rotate and Transform are still overridden, but this check stops them from
                 // being offered as modifications.
