@@ -51,6 +51,9 @@ namespace Torvolio.CyCore
 		DistributeY = 1 << 30,
 		StretchPropagate = 1 << 31,
 		TranslateXY = MoveX | MoveY,
+		// 060 RoofElementTool.UpdateToggleOffsets passes All ^ XY, which its comment calls all flags but the XY ones, so
+		// that the offsets never move the element within the XY plane
+		XY = TranslateXY,
 		// 014 CopyStoryTool.CreateList takes the objects to copy with IsMutableBy(CopyPaste) || IsMutableBy(Duplicate)
 		// and no GetMutationParent(CopyPaste | Duplicate); its copy 060 AECManager.CopyFoil (the same steps of the
 		// story copy) asks (Modifications)4 || (Modifications)8 and the parent of 12
@@ -62,6 +65,10 @@ namespace Torvolio.CyCore
 		ePaste = MoveX,
 		eCreation = MoveY,
 		eDeletion = MoveY,
+		// 014 MoveBuildingTool.CollectObjects, the same filter of the building's objects, asks IsMutableBy(MovedByPoints)
+		// || IsMutableBy(MovedByVectors) and their parent of Move (4 and 8 with the parent of 12 in AECManager.4.cs)
+		MovedByPoints = MoveX,
+		MovedByVectors = MoveY,
 		Move = MoveX | MoveY | MoveZ,
 		Movable = Move,
 		// 036 BaseDormerShape.GetMutationTool offers the dormer's move tool for Resize | Location, which
@@ -73,6 +80,9 @@ namespace Torvolio.CyCore
 		Rotate = RotateX | RotateY | RotateZ,
 		Rotated = Rotate,
 		all6 = Move | Rotate,
+		// 036 FlatRoofElement.IsMutableBy refuses TransformationModifications, which its comment says stops the Move,
+		// Rotate and Transform that the element overrides from being offered
+		TransformationModifications = Move | Rotate | Transform,
 		Orientation = Rotate | RotateInViewPlane,
 		Mirror = MirrorByAxis | MirrorByPlane,
 		// the mirror buttons: MirrorAble in 003 MDIParent.2.cs, CanBeMirrored in its copy 075 MDIParent.4.cs, read
@@ -105,5 +115,13 @@ namespace Torvolio.CyCore
 		Contour = MoveVertex | Stretch | StretchPropagate,
 		TransformMask = Move | Rotate | RotateInViewPlane | Mirror | MirrowX | MirrowY | Transform | Scale,
 		All = ~None,
+		// 029 SolarPanelTool.cs passes AnyMod & ~(eModX | eModY), which its comment calls every modification except
+		// the X and Y moves
+		AnyMod = All,
+		eModX = MoveX,
+		eModY = MoveY,
+		// 029 RoofWindowTool.cs passes Offsets to the cursor's AddToggleOffsets where its copy 051 RoofWindowTool.cs
+		// passes AllModifications
+		Offsets = All,
 	}
 }
