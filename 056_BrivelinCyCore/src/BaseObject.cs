@@ -1148,8 +1148,14 @@ namespace Torvolio.CyCore
 			this.InitializeInsert(true);
 		}
 
+		/// <summary>
+		/// An object that Undo or Redo puts back tells the objects referring to it that it was inserted again
+		/// (its wall takes a window back, a window comes back with its wall).
+		/// </summary>
 		public virtual void FinalizeInsert(bool sendEvents)
 		{
+			if (sendEvents && this.objectDocument != null && this.objectDocument.DocUndoManager.IsReplaying)
+				this.FireBaseObjectModifiedEvent(BaseObjectEventDescription.Inserted);
 		}
 
 		public void FinalizeInsert()
@@ -1189,12 +1195,16 @@ namespace Torvolio.CyCore
 		}
 
 		/// <summary>
-		/// Tells the object and the objects referring to it that it was deleted (a room's floor slab goes with it).
+		/// Tells the object and the objects referring to it that it was deleted (a room's floor slab goes with it)
+		/// and removed (its wall lets a window go, a window goes with its wall).
 		/// </summary>
 		public virtual void FinalizeRemove(bool sendEvents, BFoil foil)
 		{
 			if (sendEvents)
+			{
 				this.FireBaseObjectModifiedEvent(BaseObjectEventDescription.Deleted);
+				this.FireBaseObjectModifiedEvent(BaseObjectEventDescription.Removed);
+			}
 		}
 
 		public void FinalizeRemove(BFoil foil)

@@ -138,6 +138,49 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>A window placed in a wall, selected and deleted with the Delete tool: the wall lets it go (it is no
+        /// longer among the wall's openings, and the hole is closed); Undo puts it back into the wall once, with its
+        /// hole. Deleting the wall then takes its window with it.</summary>
+        [Fact]
+        public void ADeletedWindowLeavesItsWallAndADeletedWallTakesItsWindow()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseWall wall = Assert.Single(Inserted<BaseWall>(view));
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(6, 0, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                double whole = wall.GetVolume();
+                ClickPlugInTool(window, view, "WindowToolConstruction", "WindowHowConstructionFree");
+                Click(view, map.WCtoDC(new Vector3(3, 0, 0)));
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseOpening opening = Assert.Single(wall.Openings.Cast<BaseOpening>());
+                double cut = wall.GetVolume();
+                Assert.True(cut < whole - 0.01, whole + " -> " + cut);
+
+                CyApp.ActiveDocument.SelectObject(opening, true);
+                view.Focus();
+                window.InvokeToolClickEvent("Delete");
+                Assert.Empty(Inserted<BaseOpening>(view));
+                Assert.Empty(wall.Openings);
+                Assert.Equal(whole, wall.GetVolume(), 6);
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Same(opening, Assert.Single(wall.Openings.Cast<BaseOpening>()));
+                Assert.Equal(cut, wall.GetVolume(), 6);
+
+                CyApp.ActiveDocument.SelectObject(wall, true);
+                window.InvokeToolClickEvent("Delete");
+                Assert.Empty(Inserted<BaseWall>(view));
+                Assert.Empty(Inserted<BaseOpening>(view));
+            });
+        }
+
         /// <summary>The railing tool (polyline) takes a railing's path along three points, its options panel up;
         /// ended by a double click, it inserts the railing of the dialog (its end object from the catalog) along
         /// them.</summary>

@@ -87,7 +87,7 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
         }
 
         /// <summary>A stair that cut its opening into the ceiling, selected and deleted with the Delete tool: its
-        /// opening goes with it, no ceiling hole is left in the document.</summary>
+        /// opening goes with it, no ceiling hole is left in the document nor in the ceiling's openings.</summary>
         [Fact]
         public void DeletedStairTakesItsOpeningWithIt()
         {
@@ -108,6 +108,7 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
                 window.InvokeToolClickEvent("Delete");
                 Assert.Empty(doc.FindBaseObjectsByType<BaseStair>(false));
                 Assert.Empty(doc.FindBaseObjectsByType<BaseHole>(false));
+                Assert.Empty(doc.FindBaseObjectsByType<BaseCeiling>(false).Cast<BaseCeiling>().Single().Openings);
             });
         }
 

@@ -816,6 +816,7 @@ namespace Torvolio.CaltaRa.Elements
                         // Reconstruct solid geometry for this Ceiling, and do not refresh 2D
                         case BaseObjectEventDescription.GeoPropModified:
                         case BaseObjectEventDescription.GeoPropModifiedReactive:
+                        case BaseObjectEventDescription.Deleted: // a deleted opening leaves the ceiling, as it leaves a floor (BaseFloor)
 
                             solved = Document.DisableAllViewMans(this.ViewManUpdateFlags);
 
