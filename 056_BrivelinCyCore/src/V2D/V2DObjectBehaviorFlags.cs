@@ -100,5 +100,12 @@ namespace Torvolio.CyCore.V2D
 		Default = Visible | Selectable | Snapable,
 		// the default flags under a second name (AECElement's measure lines, which are drawn only when visible)
 		DefaultFlags = Default,
+		// The value its name gives, which the first commit casts for plainly drawn entities
+		// (036_FenviVan/src/MelvaTix/Elements/Roof/Cladding/SheetBaseElement.cs:276, 071_MelviZa/src/A/DxfDrawing.cs:330).
+		BehaviorFlags7 = 7,
+		// 036_FenviVan/src/MelvaTix/Elements/Roof/BaseRoofShape.cs:2116 draws the same fallback roof surfaces as
+		// BaseDormerShape.cs:168 with eV2DViewInaktiveTransition | eV2DReshapeable | eV2DTouchable, which stand there as
+		// Visible | Modifiable | Selectable.
+		VisibleSelectable = Visible | Modifiable | Selectable,
 	}
 }

@@ -160,7 +160,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                                 var roofSurface = ((BaseRoofSurface)baseObject).RoofSurface;
                                 if (roofSurface != null)
                                 {
-                                    viewMan.InsertPoly3Ex(this, new Poly3Ex(roofSurface), new LineProperties(), new HatchFillProperties(), V2DObjectBehaviorFlags.Default);
+                                    viewMan.InsertPoly3Ex(this, new Poly3Ex(roofSurface), new LineProperties(), new HatchFillProperties(), V2DObjectBehaviorFlags.VisibleSelectable);
                                     if (roofSurface.Holes != null)
                                     {
                                         foreach (var poly in roofSurface.Holes)
@@ -170,7 +170,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                                                 var cyRoofSurface = poly as CyRoofSurface;
                                                 if (cyRoofSurface != null && cyRoofSurface.IsFromDormer)
                                                 {
-                                                    viewMan.InsertPoly3Ex(this, new Poly3Ex(poly), new LineProperties(), new HatchFillProperties(), V2DObjectBehaviorFlags.Default);
+                                                    viewMan.InsertPoly3Ex(this, new Poly3Ex(poly), new LineProperties(), new HatchFillProperties(), V2DObjectBehaviorFlags.VisibleSelectable);
                                                 }
                                             }
                                         }

@@ -1761,10 +1761,11 @@ namespace Torvolio.CaltaRa.Elements
             base.Insert2DRep(viewMan);
             BaseRailingProperties props = (BaseRailingProperties)RailingProps;
 
+            // The fence draws the same (Fence2.Insert2DRep) with BehaviorFlags7 (7: Visible | Selectable | Snapable).
             viewMan.InsertPoly3(this, props.InputPoly, props.LineProps, HatchFillProperties.Empty,
                     V2DObjectBehaviorFlags.Selectable |
-                    V2DObjectBehaviorFlags.Modifiable |
-                    V2DObjectBehaviorFlags.Modifiable);
+                    V2DObjectBehaviorFlags.Visible |
+                    V2DObjectBehaviorFlags.Snapable);
 
             // The mesh outline is drawn only for 3D-object railings without a handrail. All others
             // show only the input line.
@@ -1773,8 +1774,8 @@ namespace Torvolio.CaltaRa.Elements
                 V2DMeshObject mesh = new V2DMeshObject(GetVisualizationObject(),
                     visualizationObject.GetWorldPosition(), viewMan.Transform.Inverse(), props.LineProps,
                     V2DObjectBehaviorFlags.Selectable |
-                   V2DObjectBehaviorFlags.Modifiable |
-                   V2DObjectBehaviorFlags.Modifiable,
+                   V2DObjectBehaviorFlags.Visible |
+                   V2DObjectBehaviorFlags.Snapable,
                    viewMan.RepresentationFlags);
                 viewMan.InsertV2DObject(this, mesh);
             }

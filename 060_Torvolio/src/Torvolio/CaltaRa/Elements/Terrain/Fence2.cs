@@ -857,10 +857,10 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			base.Insert2DRep(viewMan);
 
 			BaseFenceProperties fenceProps = FenceProps;
-			viewMan.InsertPoly3(this, fenceProps.InputPoly, fenceProps.LineProps, HatchFillProperties.Empty, V2DObjectBehaviorFlags.Default);
+			viewMan.InsertPoly3(this, fenceProps.InputPoly, fenceProps.LineProps, HatchFillProperties.Empty, V2DObjectBehaviorFlags.BehaviorFlags7);
 			if (!fenceProps.WithHandrail && FenceProps.UseSegmentObject3D)
 			{
-				V2DMeshObject mesh = new V2DMeshObject(GetVisualizationObject(), visualizationObject.GetWorldPosition(), viewMan.Transform.Inverse(), fenceProps.LineProps, V2DObjectBehaviorFlags.Default, viewMan.RepresentationFlags);
+				V2DMeshObject mesh = new V2DMeshObject(GetVisualizationObject(), visualizationObject.GetWorldPosition(), viewMan.Transform.Inverse(), fenceProps.LineProps, V2DObjectBehaviorFlags.BehaviorFlags7, viewMan.RepresentationFlags);
 				viewMan.InsertV2DObject(this, mesh);
 			}
 		}
