@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
 using Torvolio.CaltaRa.Elements;
@@ -7,6 +8,9 @@ using Torvolio.CaltaRa.Elements.Stair;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyGUI.Controls;
+using Torvolio.DalbeNia;
+using Infragistics.Win.UltraWinToolbars;
+using Infragistics.Win.UltraWinTree;
 using Torvolio.PlugIns.ConstructionalParts.Ceiling;
 using Torvolio.Tests;
 using Torvolio.ZenlaFen;
@@ -108,6 +112,51 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
                 window.InvokeToolClickEvent("Delete");
                 Assert.Empty(doc.FindBaseObjectsByType<BaseStair>(false));
                 Assert.Empty(doc.FindBaseObjectsByType<BaseHole>(false));
+            });
+        }
+
+        /// <summary>Two stairs that cut their openings into the ceiling, then their storey's height set to 3 m on the
+        /// storey's page (the explorer's Properties on the storey, OK): each stair spreads its steps over the new
+        /// height and rebuilds its opening, one ceiling hole a stair.</summary>
+        [Fact]
+        public void StoryHeightChangedOnItsPageRebuildsTheStairAndItsOpening()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                doc.ToolStack.Push(new CeilingToolRectangle(doc, CyApp.ActiveView.ActiveFoil, "Ceiling", null, Tool.ExclusiveMode.Exclusive), true);
+                ProgramWindow.Point(-1, -2);
+                ProgramWindow.Point(6, 6);
+                doc.ToolStack.Pop(Tool.Result.Exit);
+                DrawStair(window, "StairConObjectHow1", 0, 0, 3.5, 0);
+                doc.ToolStack.AbortAllTools();
+                DrawStair(window, "StairConObjectHow1", 0, 3, 3.5, 3);
+                doc.ToolStack.AbortAllTools();
+                BaseStair[] stairs = doc.FindBaseObjectsByType<BaseStair>(false).ToArray();
+                Assert.Equal(2, stairs.Length);
+                BaseStair stair = stairs[0];
+
+                DocumentViewer explorer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                Func<IEnumerable<UltraTreeNode>, IEnumerable<UltraTreeNode>> all = null;
+                all = nodes => nodes.SelectMany(n => new[] { n }.Concat(all(n.Nodes.Cast<UltraTreeNode>())));
+                UltraTree tree = ProgramWindow.AllControls(explorer).OfType<UltraTree>().First(t => all(t.Nodes.Cast<UltraTreeNode>()).Any(n => n.Tag == stair.ParentStory));
+                tree.ActiveNode = all(tree.Nodes.Cast<UltraTreeNode>()).First(n => n.Tag == stair.ParentStory);
+                ToolStripItem properties = ProgramWindow.AllControls(explorer).OfType<ToolStrip>().SelectMany(s => s.Items.Cast<ToolStripItem>())
+                    .First(i => i.Tag is ToolBase t && t.Key == "Properties" && i.Available);
+                ProgramWindow.Answering(form =>
+                {
+                    ProgramWindow.AllControls(form).OfType<NumericEditor>().Single(n => n.Name == "numHeight").Value = 3.0;
+                    return ProgramWindow.AllControls(form).OfType<Button>().First(b => b.Text.Replace("&", "") == "OK");
+                }, properties.PerformClick);
+
+                Assert.Equal(3.0, stair.ParentStory.Height, 6);
+                List<BaseHole> holes = doc.FindBaseObjectsByType<BaseHole>(false);
+                Assert.Equal(2, holes.Count);
+                foreach (BaseStair each in stairs)
+                {
+                    Assert.Equal(3.0 / 15, PropsOf(each).StepHeight, 6);
+                    Assert.Contains(Assert.IsType<BaseHole>(each.Aperture), holes);
+                }
             });
         }
 

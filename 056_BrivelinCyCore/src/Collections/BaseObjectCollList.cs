@@ -23,8 +23,6 @@ namespace Torvolio.CyCore.Collections
 		private bool isUnique;
 		private bool isReadOnly;
 		[NonSerialized]
-		private int version;
-		[NonSerialized]
 		private object tag;
 
 		public BaseObjectCollList() : this(16) { }
@@ -129,7 +127,6 @@ namespace Torvolio.CyCore.Collections
 				this.CheckIndex(index, this.count);
 				if (this.isUnique && this.IndexOf(value) >= 0 && this.IndexOf(value) != index) throw new NotSupportedException("The list holds this element already.");
 				this.items[index] = value;
-				this.version++;
 			}
 		}
 
@@ -139,7 +136,6 @@ namespace Torvolio.CyCore.Collections
 			if (this.isUnique && this.IndexOf(value) >= 0) throw new NotSupportedException("The list holds this element already.");
 			this.EnsureCapacity(this.count + 1);
 			this.items[this.count] = value;
-			this.version++;
 			return this.count++;
 		}
 
@@ -161,7 +157,6 @@ namespace Torvolio.CyCore.Collections
 			this.CheckWritable();
 			Array.Clear(this.items, 0, this.count);
 			this.count = 0;
-			this.version++;
 		}
 
 		/// <summary>
@@ -197,7 +192,6 @@ namespace Torvolio.CyCore.Collections
 			Array.Copy(this.items, index, this.items, index + 1, this.count - index);
 			this.items[index] = value;
 			this.count++;
-			this.version++;
 		}
 
 		public virtual void Remove(IBaseObject value)
@@ -213,7 +207,6 @@ namespace Torvolio.CyCore.Collections
 			this.count--;
 			Array.Copy(this.items, index + 1, this.items, index, this.count - index);
 			this.items[this.count] = default(IBaseObject);
-			this.version++;
 		}
 
 		public virtual void RemoveRange(int index, int count)
@@ -223,21 +216,18 @@ namespace Torvolio.CyCore.Collections
 			Array.Copy(this.items, index + count, this.items, index, this.count - index - count);
 			Array.Clear(this.items, this.count - count, count);
 			this.count -= count;
-			this.version++;
 		}
 
 		public virtual void Reverse()
 		{
 			this.CheckWritable();
 			Array.Reverse(this.items, 0, this.count);
-			this.version++;
 		}
 
 		public virtual void Sort(IComparer comparer)
 		{
 			this.CheckWritable();
 			Array.Sort(this.items, 0, this.count, comparer);
-			this.version++;
 		}
 
 		public virtual void Sort() { this.Sort(null); }
@@ -319,13 +309,15 @@ namespace Torvolio.CyCore.Collections
 		private sealed class Enumerator : IIBaseObjectEnumerator
 		{
 			private readonly BaseObjectCollList list;
-			private readonly int version;
+			// The list's count when enumeration began, as the program's other typed lists keep it: only a
+			// change in the number of elements invalidates the enumerator.
+			private readonly int count;
 			private int index;
 
 			internal Enumerator(BaseObjectCollList list)
 			{
 				this.list = list;
-				this.version = list.version;
+				this.count = list.count;
 				this.index = -1;
 			}
 
@@ -342,7 +334,7 @@ namespace Torvolio.CyCore.Collections
 
 			public bool MoveNext()
 			{
-				if (this.version != this.list.version) throw new InvalidOperationException("The list was changed.");
+				if (this.count != this.list.count) throw new InvalidOperationException("The list was changed.");
 				return ++this.index < this.list.count;
 			}
 
