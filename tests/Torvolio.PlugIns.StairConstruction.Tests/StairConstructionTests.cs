@@ -5,6 +5,7 @@ using System.Windows.Forms;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Openings;
 using Torvolio.CaltaRa.Elements.Stair;
+using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyGUI.Controls;
@@ -134,13 +135,14 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
                 doc.ToolStack.AbortAllTools();
                 BaseStair[] stairs = doc.FindBaseObjectsByType<BaseStair>(false).ToArray();
                 Assert.Equal(2, stairs.Length);
-                BaseStair stair = stairs[0];
+                BStory story = stairs[0].ParentStory;
 
+                // The storey's node made active in the explorer's tree, then the explorer's Properties.
                 DocumentViewer explorer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
                 Func<IEnumerable<UltraTreeNode>, IEnumerable<UltraTreeNode>> all = null;
                 all = nodes => nodes.SelectMany(n => new[] { n }.Concat(all(n.Nodes.Cast<UltraTreeNode>())));
-                UltraTree tree = ProgramWindow.AllControls(explorer).OfType<UltraTree>().First(t => all(t.Nodes.Cast<UltraTreeNode>()).Any(n => n.Tag == stair.ParentStory));
-                tree.ActiveNode = all(tree.Nodes.Cast<UltraTreeNode>()).First(n => n.Tag == stair.ParentStory);
+                UltraTreeNode node = ProgramWindow.AllControls(explorer).OfType<UltraTree>().SelectMany(t => all(t.Nodes.Cast<UltraTreeNode>())).First(n => n.Tag == story);
+                node.Control.ActiveNode = node;
                 ToolStripItem properties = ProgramWindow.AllControls(explorer).OfType<ToolStrip>().SelectMany(s => s.Items.Cast<ToolStripItem>())
                     .First(i => i.Tag is ToolBase t && t.Key == "Properties" && i.Available);
                 ProgramWindow.Answering(form =>
@@ -149,7 +151,7 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
                     return ProgramWindow.AllControls(form).OfType<Button>().First(b => b.Text.Replace("&", "") == "OK");
                 }, properties.PerformClick);
 
-                Assert.Equal(3.0, stair.ParentStory.Height, 6);
+                Assert.Equal(3.0, story.Height, 6);
                 List<BaseHole> holes = doc.FindBaseObjectsByType<BaseHole>(false);
                 Assert.Equal(2, holes.Count);
                 foreach (BaseStair each in stairs)
