@@ -260,7 +260,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
             bool changed = document.DisableAllViewMans(ViewManEnableToggleFlags.SkipWriteLocked);
             try
             {
-                document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, undoText);
+                document.DocUndoManager.OpenEntry(UndoManager.UndoType.Undo, undoText);
                 // The wall and the window are taken out of view management while they change and
                 // put back afterwards, so their display is rebuilt from the final state.
                 window.SetInsertionParent(null);

@@ -243,7 +243,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			{
 				switch (undoRedoData.UndoRedoEntry.TheType)
 				{
-					case UndoManager.UndoType.Changed:
+					case UndoManager.UndoType.Modify:
 						BaseWall orgWall = myOrgObjStackEnumerator.Current as BaseWall;
 						BaseWall clnWall = myCloneObjStackEnumerator.Current as BaseWall;
 						if (orgWall != null && clnWall != null)

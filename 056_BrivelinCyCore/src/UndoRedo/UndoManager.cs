@@ -87,10 +87,14 @@ namespace Torvolio.CyCore.UndoRedo
 			// named by the callers that open undo entries, each its own (an entry is replayed as the kind KindOf gives)
 			Add, Additive, AddObject, CreateNewObjects, Delete, DeleteAElement, DeleteBObject, Deletion, Edit,
 			Element, Enclosed, eRegisterExecution, eRestoreElement, eTransformed, GeometryModification, grouping,
-			Insert, InsertAElement, Insertion, Modification, Modified, Modify, ModifyObject, Move, None, none,
+			Insert, InsertAElement, Insertion, Modification, Modified, ModifyObject, Move, None, none,
 			NormalUndo, normalUndoEntry, Object, ObjectCreation, ObjectRedim, PropertyChange, Remove, Replay, Reshape,
 			SingleCommand, Standard, Transform, treeList, TreeMutation, UndoRedo, Update, User, UserData,
-			UTUpdateObjects, WriteAccessOpened
+			UTUpdateObjects, WriteAccessOpened,
+			/// <summary>The first commit's wall removal (060 CaltaRa/AECManager.4.cs:699) tests the current entry for (UndoType)4, Changed, where its twin for strip foundations (AECManager.5.cs:354) tests Modify, before the same DeleteWall(wall, !flag).</summary>
+			Modify = Changed,
+			/// <summary>The twin copies of ToolPlaceProfile (060 Torvolio/CaltaRa/Elements/Profile/ToolPlaceProfile.cs:83 and Brivelin/CyAEC/Elements/Profile/ToolPlaceProfile.cs:109) open the same entry before inserting the placed profile, one as SingleCommand, the other as Undo.</summary>
+			Undo = SingleCommand,
 		}
 
 		/// <summary>
@@ -111,7 +115,7 @@ namespace Torvolio.CyCore.UndoRedo
 					return UndoType.Deleted;
 				case UndoType.Additive: case UndoType.Edit: case UndoType.Element: case UndoType.Enclosed:
 				case UndoType.eRegisterExecution: case UndoType.GeometryModification: case UndoType.Modification:
-				case UndoType.Modified: case UndoType.Modify: case UndoType.ModifyObject: case UndoType.normalUndoEntry:
+				case UndoType.Modified: case UndoType.ModifyObject: case UndoType.normalUndoEntry:
 				case UndoType.Object: case UndoType.ObjectRedim: case UndoType.PropertyChange: case UndoType.Reshape:
 				case UndoType.SingleCommand: case UndoType.Standard: case UndoType.TreeMutation: case UndoType.Update:
 				case UndoType.UserData: case UndoType.UTUpdateObjects: case UndoType.WriteAccessOpened:

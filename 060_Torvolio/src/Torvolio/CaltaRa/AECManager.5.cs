@@ -351,7 +351,7 @@ namespace Torvolio.CaltaRa
 			if (story == null) return;
 			bool isModify = false;
 			// During a Modify undo entry, the second DeleteWall argument is false.
-			if (foundation.Document.DocUndoManager.CurrentEntry != null && foundation.Document.DocUndoManager.CurrentEntry.TheType == UndoManager.UndoType.Changed) isModify = true;
+			if (foundation.Document.DocUndoManager.CurrentEntry != null && foundation.Document.DocUndoManager.CurrentEntry.TheType == UndoManager.UndoType.Modify) isModify = true;
 			ArrayList wallSides = story.DeleteWall(foundation, !isModify);
 			BaseObjectCollList affected = new BaseObjectCollList();
 			WallIntersector.RemoveOneWallEx(foundation, story.CurrentFoil, story, true, affected);

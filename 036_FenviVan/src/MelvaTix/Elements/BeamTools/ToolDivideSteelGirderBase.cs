@@ -104,7 +104,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 					baseBeamArea.AddChildElement(element, false);
 				}
 
-				baseBeamArea.AddUndoEntry(Torvolio.CyCore.Document.UndoMode.Undo, UndoManager.UndoType.Changed);
+				baseBeamArea.AddUndoEntry(Torvolio.CyCore.Document.UndoMode.Undo, UndoManager.UndoType.Undo);
 
 				baseBeamArea.InsertTreeToDocument(Torvolio.CaltaRa.Elements.TreeArgs.defaultTreeArgs, foil, true);
 			}

@@ -980,7 +980,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
           if (DialogResult.OK == testBeam.ShowDialog(Torvolio.CyCore.Application.MDIParent as IWin32Window))
           {
             // create undo entry
-            elementsCommon.TreeUndoEntry undoEntry = new elementsCommon.TreeUndoEntry(doc, UndoManager.UndoType.Changed, undoText);
+            elementsCommon.TreeUndoEntry undoEntry = new elementsCommon.TreeUndoEntry(doc, UndoManager.UndoType.Undo, undoText);
             undoEntry.AddUndoElement(aRoof); // create undo entry for Parent element
             undoEntry.CloseEntry();
 

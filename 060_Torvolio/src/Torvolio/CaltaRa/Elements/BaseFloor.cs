@@ -423,7 +423,7 @@ namespace Torvolio.CaltaRa.Elements
 			// Only Modify entries that do not contain this floor are handled. ObjStack and
 			// ClonedObjStack are walked in parallel, so a room at one position is swapped for its
 			// counterpart at the same position in the other stack.
-			if (undoRedoData == null || undoRedoData.UndoRedoEntry == null || undoRedoData.UndoRedoEntry.TheType != UndoManager.UndoType.Changed || undoRedoData.UndoRedoEntry.ObjStack.Contains(this))
+			if (undoRedoData == null || undoRedoData.UndoRedoEntry == null || undoRedoData.UndoRedoEntry.TheType != UndoManager.UndoType.Modify || undoRedoData.UndoRedoEntry.ObjStack.Contains(this))
 				return;
 			IEnumerator enumerator = undoRedoData.UndoRedoEntry.ObjStack.GetEnumerator();
 			IEnumerator en = undoRedoData.UndoRedoEntry.ClonedObjStack.GetEnumerator();
