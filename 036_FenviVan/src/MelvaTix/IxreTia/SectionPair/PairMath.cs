@@ -320,10 +320,10 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 			{
 				// links Seite (hinten)
 
-				if (move == MoveDirection.Left)
-					move = MoveDirection.Right;
+				if (move == MoveDirection.down)
+					move = MoveDirection.up;
 				else
-					move = MoveDirection.Left;
+					move = MoveDirection.down;
 
 				// Linie definieren
 				measureLine = new Line2(

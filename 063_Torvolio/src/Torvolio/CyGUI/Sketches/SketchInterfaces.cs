@@ -140,6 +140,9 @@ namespace Torvolio.CyGUI.Sketches
 	public enum MoveDirection
 	{
 		Left = -1,
-		Right = 1
+		Right = 1,
+		/// <summary>The twin DrawMeasureHeight methods turn the direction round for a mirrored measure: 036 MelvaTix/IxreTia/SectionPair/PairMath.cs:304-307 down to up (else down), 037 Torvolio/RoofDrawing/PreviewGeometry.cs:276-280 Left to Right (else Left).</summary>
+		down = Left,
+		up = Right
 	}
 }
