@@ -181,7 +181,7 @@ namespace Torvolio.PlugIns.RoofConstruction
                                         // The window is rotated to face the new wall's inside
                                         // direction and takes the outside normal as its reference,
                                         // so a moved copy faces the right way.
-                                        baseWindowConstruction.Transformation.RotateZ(Util.DegreesToRadians(90.0) - list[wallIndex].WallSides[WallSideType.Left].Direction.Angle);
+                                        baseWindowConstruction.Transformation.RotateZ(Util.DegreesToRadians(90.0) - list[wallIndex].WallSides[WallSideType.InSide].Direction.Angle);
                                         baseWindowConstruction.Transformation.MoveTo(windowPoint);
                                         baseWindowConstruction.RefNormal.CopyValuesFrom(list[wallIndex].WallSides[WallSideType.Right].GetNormal());
                                         WindowRepresentationProperties windowRepresentationProps = baseWindowConstruction.WindowRepresentationProps;
