@@ -66,12 +66,12 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                 else
                 {
                     Poly.Points.Clear();
-                    return Result.GoOn;
+                    return Result.Success;
                 }
             }
             else if (Count == 1)
                 optionsControl = new DistanceOptionsControl(this);
-            return Result.GoOn;
+            return Result.Success;
         }
 
         public override void OnDataReceived(Result result)

@@ -62,7 +62,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                     // over from its first corner.
                     Points.Clear();
                     Count = 0;
-                    return Result.GoOn;
+                    return Result.Success;
                 }
 
                 try
@@ -85,7 +85,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
             }
             else if (Count == 1)
                 optionsControl = new DistanceOptionsControl(this);
-            return Result.GoOn;
+            return Result.Success;
         }
 
         public override void OnDataReceived(Result result)

@@ -79,7 +79,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
             }
             else if (Count == 1)
                 optionsControl = new DistanceOptionsControl(this);
-            return Result.GoOn;
+            return Result.Success;
         }
 
         public override void OnDataReceived(Result result)
