@@ -19,6 +19,10 @@ public class DragPoint
     point,
     line,
     close,
+    /// <summary>056 Measurement/BMeasure.cs GetDragPoints asks change_coordinates || touch_point where the same method of 056 Graphics2D/BaseLine.cs asks normal_point || touch_point; both answer with the two end points as change_coordinates drag points.</summary>
+    normal_point = change_coordinates,
+    /// <summary>056 Graphics2D/BaseInsulationlineTrapez.cs GetDragPoints adds the second line's ends as change_coordinates drag points to those of its base BaseLine under standard || touch_point ("the extra points").</summary>
+    standard = change_coordinates,
   };
 
   #region constructor

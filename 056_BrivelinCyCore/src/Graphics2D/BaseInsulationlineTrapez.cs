@@ -64,7 +64,7 @@ namespace Torvolio.CyCore.Graphics2D {
 			if(points != null) {
 				// Only these two drag types get the extra points, letting the user move each end
 				// of the second line separately.
-				if(type == DragPoint.eType.change_coordinates || type == DragPoint.eType.touch_point) {
+				if(type == DragPoint.eType.standard || type == DragPoint.eType.touch_point) {
 					points.Add(new DragPoint() { Type = DragPoint.eType.change_coordinates,
 						 LinkPoint1 = this.secendLine.p1, LinkPoint2 = null, IsModified = false });
 					points.Add(new DragPoint() { Type = DragPoint.eType.change_coordinates,

@@ -345,7 +345,7 @@ namespace Torvolio.CyCore.Graphics2D
 		
 		public override DragPointList GetDragPoints(DragPoint.eType type)
 		{
-			if (type == DragPoint.eType.change_coordinates || type == DragPoint.eType.touch_point)
+			if (type == DragPoint.eType.normal_point || type == DragPoint.eType.touch_point)
 			{
 				// Each drag point links to the live endpoint object, so dragging one edits this
 				// line's geometry directly.
