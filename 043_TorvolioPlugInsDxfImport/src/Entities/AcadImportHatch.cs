@@ -206,7 +206,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
                         if (acadHatch.PatternAngle - Math.PI / 4.0 < 1E-05)
                         {
                             this.fillPropsField.HatchStyle = System.Drawing.Drawing2D.HatchStyle.BackwardDiagonal;
-                            this.fillPropsField.FillStyle = FillStyle.Hatch;
+                            this.fillPropsField.FillStyle = FillStyle.Pattern;
                         }
                         break;
                     case "SOLID":
@@ -216,7 +216,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
                         if (acadHatch.PatternAngle - Math.PI / 4.0 < 1E-05)
                         {
                             this.fillPropsField.HatchStyle = System.Drawing.Drawing2D.HatchStyle.BackwardDiagonal;
-                            this.fillPropsField.FillStyle = FillStyle.Hatch;
+                            this.fillPropsField.FillStyle = FillStyle.Pattern;
                         }
                         break;
                 }

@@ -44,7 +44,9 @@ namespace Torvolio.CyGUI.Drawing
 		Invalid,
 		NoFill,
 		TransparentFill,
-		CustomShade
+		CustomShade,
+		/// <summary>040 AcadDrawingWriter.cs Cast writes Hatch as the DXF pattern "LINE"; 043 Entities/AcadImportHatch.cs reads "LINE" back as Pattern, with the hatch style that only Hatch draws.</summary>
+		Pattern = Hatch
 	}
 
 	public enum HAlignment
