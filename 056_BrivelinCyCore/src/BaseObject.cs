@@ -144,6 +144,7 @@ namespace Torvolio.CyCore
 		{
 			this.objectDocument = doc;
 			this.objectGuid = Guid.NewGuid();
+			this.drawingPriority = DrawUtil.InitialDrawingPriority;
 			this.transformation = new Transform3D();
 			this.objectProps = new BasePropertiesCollList();
 			this.objectProps.Parent = this;
@@ -1280,8 +1281,8 @@ namespace Torvolio.CyCore
 
 		/// <summary>
 		/// The outline of the object in a 2D view (view manager coordinates): the chain of the lines
-		/// the view shows of it (without its selection handles), closed when it ends where it began; null when the view shows no
-		/// lines of it or they form no one chain.
+		/// the view shows of it (without its selection handles), closed when it ends where it began; the box around
+		/// them when they form no one chain (a window's symbol in its wall); null when the view shows no lines of it.
 		/// </summary>
 		public virtual Poly2 GetPoly2D(ViewMan2D viewMan)
 		{
@@ -1291,6 +1292,8 @@ namespace Torvolio.CyCore
 			}
 
 			Poly2 outline = new Poly2();
+			BBox2 box = new BBox2();
+			bool chain = true;
 			foreach (V2D.V2DObject v2dObject in viewMan.ObjectV2DDictionary[this])
 			{
 				// the handles and marks shown while the object is selected are no part of it
@@ -1298,20 +1301,27 @@ namespace Torvolio.CyCore
 				{
 					continue;
 				}
-				foreach (Line2 line in v2dObject.GetLines())
+				// hidden objects give no lines (null)
+				foreach (Line2 line in v2dObject.GetLines() ?? new Line2List())
 				{
+					box.AddPoint(line.p1);
+					box.AddPoint(line.p2);
 					if (outline.Points.Count == 0)
 					{
 						outline.Points.Add(new Vector2(line.p1));
 					}
 					else if (!outline.Points[outline.Points.Count - 1].GetDistanceTo(line.p1).NearZero())
 					{
-						return null;
+						chain = false;
 					}
 					outline.Points.Add(new Vector2(line.p2));
 				}
 			}
 
+			if (!chain)
+			{
+				return box.CreatePolygon();
+			}
 			if (outline.Points.Count < 2)
 			{
 				return null;

@@ -181,6 +181,39 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>A window placed in a wall is selected by a click on it in the plan; a click on empty space selects
+        /// nothing, a click on the wall away from the window selects the wall.</summary>
+        [Fact]
+        public void AClickOnAWindowInItsWallSelectsTheWindow()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseWall wall = Assert.Single(Inserted<BaseWall>(view));
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(6, 0, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                ClickPlugInTool(window, view, "WindowToolConstruction", "WindowHowConstructionFree");
+                Click(view, map.WCtoDC(new Vector3(3, 0, 0)));
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseOpening opening = Assert.Single(wall.Openings.Cast<BaseOpening>());
+                // the click is taken once it is known to be no double click
+                Func<Vector3, IList> clickAt = at =>
+                {
+                    Click(view, map.WCtoDC(at));
+                    ProgramWindow.Wait(SystemInformation.DoubleClickTime + 300);
+                    return CyApp.ActiveDocument.SelectedObjects;
+                };
+                Assert.Same(opening, Assert.Single(clickAt(new Vector3(3, 0, 0)).Cast<object>()));
+                Assert.Empty(clickAt(new Vector3(3, 3, 0)));
+                Assert.Same(wall, Assert.Single(clickAt(new Vector3(1, 0, 0)).Cast<object>()));
+            });
+        }
+
         /// <summary>The railing tool (polyline) takes a railing's path along three points, its options panel up;
         /// ended by a double click, it inserts the railing of the dialog (its end object from the catalog) along
         /// them.</summary>
