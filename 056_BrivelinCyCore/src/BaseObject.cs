@@ -1402,7 +1402,9 @@ namespace Torvolio.CyCore
 		public virtual void Move(Vector3 translation, bool createUndoEntry)
 		{
 			this.transformation.Move(translation);
-			this.FireBaseObjectModifiedEvent(BaseObjectEventDescription.ObjectMoved, translation);
+			// Moved with the translation is what the referencing objects read (e.g. a wall's window
+			// follows it, 060 AECElement.OnBaseObjectNotification).
+			this.FireBaseObjectModifiedEvent(BaseObjectEventDescription.Moved, translation);
 		}
 
 		public virtual void Rotate(Vector3 center, Vector3 axis, double angle, bool createUndoEntry)

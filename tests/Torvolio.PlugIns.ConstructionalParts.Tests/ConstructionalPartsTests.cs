@@ -306,6 +306,39 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>"Move building" takes a window along with its wall: the filter leaves the window to its wall (its
+        /// mutation parent), and the window follows its wall's move.</summary>
+        [Fact]
+        public void MoveBuildingTakesAWindowAlongWithItsWall()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                foreach (Vector3 corner in new[] { new Vector3(0, 0, 0), new Vector3(6, 0, 0), new Vector3(6, 4, 0), new Vector3(0, 4, 0), new Vector3(0, 0, 0) })
+                    ProgramWindow.Point(corner.x, corner.y);
+                ProgramWindow.Key(view, Keys.Escape);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                ClickPlugInTool(window, view, "WindowToolConstruction", "WindowHowConstructionFree");
+                Click(view, map.WCtoDC(new Vector3(3, 0, 0)));
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseWall wall = Inserted<BaseWall>(view).Single(w => Math.Abs(w.CenterLine.p1.y) < 1e-6 && Math.Abs(w.CenterLine.p2.y) < 1e-6);
+                BaseOpening opening = Assert.Single(wall.Openings.Cast<BaseOpening>());
+                Vector3 wallStart = new Vector3(wall.CenterLine.p1), windowStart = opening.Transformation.ExtractTranslate();
+
+                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                PopupMenuTool categories = (PopupMenuTool)bars.Toolbars["Modification"].Tools["ModificationCategories"];
+                ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Edit building tool name")).Checked = true;
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("EditBuildingHow3").ToString());
+                Click(view, map.WCtoDC(new Vector3(0, 0, 0)));
+                Click(view, map.WCtoDC(new Vector3(10, 20, 0)));
+
+                Vector3 offset = wall.CenterLine.p1 - wallStart;
+                Assert.True(offset.GetDistanceTo(new Vector3(10, 20, 0)) < 0.5, "moved by " + offset);
+                AssertNear(windowStart + offset, opening.Transformation.ExtractTranslate());
+            });
+        }
+
         /// <summary>"Mirror building" of the building category: two points give the mirror axis; the building's walls
         /// then lie mirrored about it, their outlines in the plan too.</summary>
         [Fact]

@@ -98,7 +98,7 @@ namespace Torvolio.PlugIns.SurfaceEditor
 					break;					
 					}
 					case BaseObjectEventDescription.Move : 
-					case BaseObjectEventDescription.ObjectMoved : // the translation a base object's Move reports
+					case BaseObjectEventDescription.Moved : // the translation a base object's Move reports
 					{
 						// The false argument passes on to Move; the data must be a Vector3 or the
 						// cast throws.
