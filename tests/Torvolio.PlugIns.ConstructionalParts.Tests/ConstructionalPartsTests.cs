@@ -306,6 +306,20 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>Four walls of a room and a window placed "free" by a click on the first wall; that wall and its window.</summary>
+        static BaseOpening RoomWithAWindow(MDIParent window, View2D view, out BaseWall wall)
+        {
+            ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+            foreach (Vector3 corner in new[] { new Vector3(0, 0, 0), new Vector3(6, 0, 0), new Vector3(6, 4, 0), new Vector3(0, 4, 0), new Vector3(0, 0, 0) })
+                ProgramWindow.Point(corner.x, corner.y);
+            ProgramWindow.Key(view, Keys.Escape);
+            ClickPlugInTool(window, view, "WindowToolConstruction", "WindowHowConstructionFree");
+            Click(view, ((ViewMap2D)view.ViewMap).WCtoDC(new Vector3(3, 0, 0)));
+            ProgramWindow.Key(view, Keys.Escape);
+            wall = Inserted<BaseWall>(view).Single(w => Math.Abs(w.CenterLine.p1.y) < 1e-6 && Math.Abs(w.CenterLine.p2.y) < 1e-6);
+            return Assert.Single(wall.Openings.Cast<BaseOpening>());
+        }
+
         /// <summary>"Move building" takes a window along with its wall: the filter leaves the window to its wall (its
         /// mutation parent), and the window follows its wall's move.</summary>
         [Fact]
@@ -314,28 +328,45 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             ProgramWindow.Run(window =>
             {
                 View2D view = NewDocument(window);
-                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
-                foreach (Vector3 corner in new[] { new Vector3(0, 0, 0), new Vector3(6, 0, 0), new Vector3(6, 4, 0), new Vector3(0, 4, 0), new Vector3(0, 0, 0) })
-                    ProgramWindow.Point(corner.x, corner.y);
-                ProgramWindow.Key(view, Keys.Escape);
-                ViewMap2D map = (ViewMap2D)view.ViewMap;
-                ClickPlugInTool(window, view, "WindowToolConstruction", "WindowHowConstructionFree");
-                Click(view, map.WCtoDC(new Vector3(3, 0, 0)));
-                ProgramWindow.Key(view, Keys.Escape);
-                BaseWall wall = Inserted<BaseWall>(view).Single(w => Math.Abs(w.CenterLine.p1.y) < 1e-6 && Math.Abs(w.CenterLine.p2.y) < 1e-6);
-                BaseOpening opening = Assert.Single(wall.Openings.Cast<BaseOpening>());
+                BaseWall wall;
+                BaseOpening opening = RoomWithAWindow(window, view, out wall);
                 Vector3 wallStart = new Vector3(wall.CenterLine.p1), windowStart = opening.Transformation.ExtractTranslate();
 
                 UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
                 PopupMenuTool categories = (PopupMenuTool)bars.Toolbars["Modification"].Tools["ModificationCategories"];
                 ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Edit building tool name")).Checked = true;
                 window.InvokeToolClickEvent(ResourceHelper.GetGuid("EditBuildingHow3").ToString());
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
                 Click(view, map.WCtoDC(new Vector3(0, 0, 0)));
                 Click(view, map.WCtoDC(new Vector3(10, 20, 0)));
 
                 Vector3 offset = wall.CenterLine.p1 - wallStart;
                 Assert.True(offset.GetDistanceTo(new Vector3(10, 20, 0)) < 0.5, "moved by " + offset);
                 AssertNear(windowStart + offset, opening.Transformation.ExtractTranslate());
+            });
+        }
+
+        /// <summary>One wall of a room, clicked and moved with the window's move command (reference point, target), is
+        /// joined to its neighbours again and takes its window along.</summary>
+        [Fact]
+        public void AWallMovedWithTheMoveCommandTakesItsWindowAlong()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                BaseWall wall;
+                BaseOpening opening = RoomWithAWindow(window, view, out wall);
+                Vector3 windowStart = opening.Transformation.ExtractTranslate();
+                Click(view, ((ViewMap2D)view.ViewMap).WCtoDC(new Vector3(1, 0, 0)));
+                ProgramWindow.Wait(SystemInformation.DoubleClickTime + 300);
+                Assert.Same(wall, Assert.Single(CyApp.ActiveDocument.SelectedObjects.Cast<object>()));
+
+                window.InvokeToolClickEvent("MoveSelectionPoint");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(0, -2);
+
+                AssertNear(new Vector3(0, -2, 0), wall.CenterLine.p1);
+                AssertNear(windowStart + new Vector3(0, -2, 0), opening.Transformation.ExtractTranslate());
             });
         }
 

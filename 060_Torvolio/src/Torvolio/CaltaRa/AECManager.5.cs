@@ -69,7 +69,7 @@ namespace Torvolio.CaltaRa
 				wall.Reset();
 				WallIntersector.RemoveOneWallEx(wall, foil, story, updateNeighbours, affected);
 				WallIntersector.AddOneWall(wall, foil, IntersectionMode.Always, false, true, affected, true);
-				fj(wallSides, affected);
+				RestoreClipSideSegments(wallSides, affected);
 				if (rebuildRooms)
 				{
 					// If DeleteWall returned nothing, sides 0 and 2 of the wall are used as the
