@@ -181,6 +181,41 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>A window placed in a wall cuts its hole where it stands, through the wall; the wall deleted with
+        /// its window comes back by Undo with the same hole.</summary>
+        [Fact]
+        public void AWallDeletedWithItsWindowComesBackByUndoWithTheSameHole()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseWall wall = Assert.Single(Inserted<BaseWall>(view));
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(6, 0, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                double whole = wall.GetVolume();
+                ClickPlugInTool(window, view, "WindowToolConstruction", "WindowHowConstructionFree");
+                Click(view, map.WCtoDC(new Vector3(3, 0, 0)));
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseOpening opening = Assert.Single(wall.Openings.Cast<BaseOpening>());
+                double cut = wall.GetVolume();
+                Assert.Equal(whole - opening.Width * opening.Height * wall.Thickness, cut, 6);
+
+                CyApp.ActiveDocument.SelectObject(wall, true);
+                view.Focus();
+                window.InvokeToolClickEvent("Delete");
+                Assert.Empty(Inserted<BaseWall>(view));
+                window.InvokeToolClickEvent("Undo");
+                Assert.Same(wall, Assert.Single(Inserted<BaseWall>(view)));
+                Assert.Same(opening, Assert.Single(wall.Openings.Cast<BaseOpening>()));
+                Assert.Equal(cut, wall.GetVolume(), 6);
+            });
+        }
+
         /// <summary>The railing tool (polyline) takes a railing's path along three points, its options panel up;
         /// ended by a double click, it inserts the railing of the dialog (its end object from the catalog) along
         /// them.</summary>

@@ -272,6 +272,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
                 window.Transformation.RotateZ(window.RefNormalRotationZ);
 
                 window.Transformation.Move(currentPoint + ToggleOffset);
+                // The clone's opening solid is the cursor's, built at the origin: it is built again at the
+                // window's place before the wall cuts it.
+                window.ConstructSolidGeometry();
 
                 window.ValidateMeasureText(false);
                 // With no template, the text properties come from the BSillText defaults and the
