@@ -138,9 +138,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
-        /// <summary>A window placed in a wall, selected and deleted with the Delete tool: the wall lets it go (it is no
-        /// longer among the wall's openings, and the hole is closed); Undo puts it back into the wall once, with its
-        /// hole. Deleting the wall then takes its window with it.</summary>
+        /// <summary>A window placed in a wall cuts its hole where it stands, through the wall. Selected and deleted with
+        /// the Delete tool, the wall lets it go (it is no longer among the wall's openings, and the hole is closed); Undo
+        /// puts it back into the wall once, with its hole. Deleting the wall then takes its window with it, and Undo
+        /// brings the wall back with its window and the same hole.</summary>
         [Fact]
         public void ADeletedWindowLeavesItsWallAndADeletedWallTakesItsWindow()
         {
@@ -161,7 +162,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 ProgramWindow.Key(view, Keys.Escape);
                 BaseOpening opening = Assert.Single(wall.Openings.Cast<BaseOpening>());
                 double cut = wall.GetVolume();
-                Assert.True(cut < whole - 0.01, whole + " -> " + cut);
+                Assert.Equal(whole - opening.Width * opening.Height * wall.Thickness, cut, 6);
 
                 CyApp.ActiveDocument.SelectObject(opening, true);
                 view.Focus();
@@ -178,6 +179,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 window.InvokeToolClickEvent("Delete");
                 Assert.Empty(Inserted<BaseWall>(view));
                 Assert.Empty(Inserted<BaseOpening>(view));
+                window.InvokeToolClickEvent("Undo");
+                Assert.Same(wall, Assert.Single(Inserted<BaseWall>(view)));
+                Assert.Same(opening, Assert.Single(wall.Openings.Cast<BaseOpening>()));
+                Assert.Equal(cut, wall.GetVolume(), 6);
             });
         }
 
@@ -349,39 +354,6 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
-        /// <summary>"Move building" of the building category: a reference point and a target point move the building's
-        /// walls by their offset (the objects that the tool's filter of the building's movable objects takes).</summary>
-        [Fact]
-        public void MoveBuildingMovesTheWallsByTheClicksOffset()
-        {
-            ProgramWindow.Run(window =>
-            {
-                View2D view = NewDocument(window);
-                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
-                foreach (Vector3 corner in new[] { new Vector3(0, 0, 0), new Vector3(6, 0, 0), new Vector3(6, 4, 0), new Vector3(0, 4, 0), new Vector3(0, 0, 0) })
-                    ProgramWindow.Point(corner.x, corner.y);
-                ProgramWindow.Key(view, Keys.Escape);
-                List<BaseWall> walls = Inserted<BaseWall>(view);
-                List<Vector3> starts = walls.Select(w => new Vector3(w.CenterLine.p1)).ToList();
-
-                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
-                PopupMenuTool categories = (PopupMenuTool)bars.Toolbars["Modification"].Tools["ModificationCategories"];
-                ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Edit building tool name")).Checked = true;
-                window.InvokeToolClickEvent(ResourceHelper.GetGuid("EditBuildingHow3").ToString());
-                Assert.IsType<Building.MoveBuildingTool>(CyApp.ActiveDocument.ToolStack.Peek());
-                ViewMap2D map = (ViewMap2D)view.ViewMap;
-                Click(view, map.WCtoDC(new Vector3(0, 0, 0)));
-                Click(view, map.WCtoDC(new Vector3(10, 20, 0)));
-
-                // the clicks' offset, to the pixel
-                Vector3 offset = walls[0].CenterLine.p1 - starts[0];
-                Assert.True(offset.GetDistanceTo(new Vector3(10, 20, 0)) < 0.5, "moved by " + offset);
-                Assert.Equal(4, walls.Count);
-                for (int i = 0; i < walls.Count; i++)
-                    AssertNear(starts[i] + offset, walls[i].CenterLine.p1);
-            });
-        }
-
         /// <summary>Four walls of a room and a window placed "free" by a click on the first wall; that wall and its window.</summary>
         static BaseOpening RoomWithAWindow(MDIParent window, View2D view, out BaseWall wall)
         {
@@ -396,7 +368,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             return Assert.Single(wall.Openings.Cast<BaseOpening>());
         }
 
-        /// <summary>"Move building" takes a window along with its wall: the filter leaves the window to its wall (its
+        /// <summary>"Move building" of the building category: a reference point and a target point move the building's
+        /// walls by their offset, and a window along with its wall: the filter leaves the window to its wall (its
         /// mutation parent), and the window follows its wall's move.</summary>
         [Fact]
         public void MoveBuildingTakesAWindowAlongWithItsWall()
@@ -406,6 +379,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 View2D view = NewDocument(window);
                 BaseWall wall;
                 BaseOpening opening = RoomWithAWindow(window, view, out wall);
+                List<BaseWall> walls = Inserted<BaseWall>(view);
+                List<Vector3> starts = walls.Select(w => new Vector3(w.CenterLine.p1)).ToList();
                 Vector3 wallStart = new Vector3(wall.CenterLine.p1), windowStart = opening.Transformation.ExtractTranslate();
 
                 UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
@@ -418,6 +393,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
 
                 Vector3 offset = wall.CenterLine.p1 - wallStart;
                 Assert.True(offset.GetDistanceTo(new Vector3(10, 20, 0)) < 0.5, "moved by " + offset);
+                Assert.Equal(4, walls.Count);
+                for (int i = 0; i < walls.Count; i++)
+                    AssertNear(starts[i] + offset, walls[i].CenterLine.p1);
                 AssertNear(windowStart + offset, opening.Transformation.ExtractTranslate());
             });
         }
