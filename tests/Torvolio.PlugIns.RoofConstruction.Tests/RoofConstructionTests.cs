@@ -68,7 +68,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
         /// <summary>The rectangle tool takes the corners of a 10 m x 8 m plan, the roof dialog with the plug-in's
         /// pages is confirmed, and a roof of four sections is inserted. It is hipped (equal pitches): its ridge is as
         /// long as the long side less the short side (10 - 8 = 2), and its timber structure has one hip rafter per
-        /// corner, all four alike, and a ridge purlin.</summary>
+        /// corner, all four alike, and a ridge purlin. The roof shows in the plan: a click on it there selects it.</summary>
         [Fact]
         public void RectangleToolInsertsAHippedRoofWithItsTimberStructure()
         {
@@ -88,6 +88,17 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                 TimberPart hips = Assert.Single(parts, p => p.NodeRef.Typ == 10019);
                 Assert.Equal(4, hips.Cnt);
                 Assert.Contains(parts, p => p.NodeRef.Name == Torvolio.CaltaRa.ResourceHelper.GetString("strRidgePurlin"));
+
+                var view = (Torvolio.ZenlaFen.View2D)CyApp.ActiveView;
+                var map = (Torvolio.CyCore.ViewMap2D)view.ViewMap;
+                ProgramWindow.Key(view, Keys.Escape);
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(10, 8, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                System.Drawing.Point at = map.WCtoDC(new Vector3(5, 4, 0));
+                ProgramWindow.Mouse(view, "MouseMove", at.X, at.Y, MouseButtons.None);
+                ProgramWindow.Click(view, at.X, at.Y);
+                ProgramWindow.Wait(SystemInformation.DoubleClickTime + 300);
+                Assert.Same(roof, Assert.Single(CyApp.ActiveDocument.SelectedObjects.Cast<object>()));
             });
         }
 

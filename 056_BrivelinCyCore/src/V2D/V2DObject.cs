@@ -503,14 +503,15 @@ namespace Torvolio.CyCore.V2D
 		public virtual bool Visible
 		{
 			// Each flag property reads and writes a single bit of behaviorFlags and leaves the
-			// other bits as they are.
-			get { return (behaviorFlags & V2DObjectBehaviorFlags.Visible) != 0; }
+			// other bits as they are. Displayable, VisibleInLinework and VisisbleInFill are the names under which the
+			// roof's and the supports' plan drawings and the floor slabs set it.
+			get { return (behaviorFlags & (V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Displayable | V2DObjectBehaviorFlags.VisibleInLinework | V2DObjectBehaviorFlags.VisisbleInFill)) != 0; }
 			set 
 			{
 				if (value)
 					behaviorFlags |= V2DObjectBehaviorFlags.Visible;
 				else
-					behaviorFlags &= ~V2DObjectBehaviorFlags.Visible;
+					behaviorFlags &= ~(V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Displayable | V2DObjectBehaviorFlags.VisibleInLinework | V2DObjectBehaviorFlags.VisisbleInFill);
 			}
 		}						
 
