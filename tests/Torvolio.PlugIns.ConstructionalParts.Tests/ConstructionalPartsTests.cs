@@ -72,6 +72,32 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             Assert.True(expected.GetDistanceTo(actual) < 1e-6, "expected " + expected + ", got " + actual);
         }
 
+        /// <summary>"Multi two points" (0,0), (6,0), (6,4): the two walls are joined at the corner, and not only in
+        /// the plan. Each wall's solid fills its part of the outer corner (6 + t/2, -t/2), as its plan outline does.</summary>
+        [Fact]
+        public void WallsDrawnAsACornerFillTheCornerWithTheirSolids()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 0);
+                ProgramWindow.Point(6, 4);
+                ProgramWindow.Key(view, System.Windows.Forms.Keys.Escape);
+                List<BaseWall> walls = Inserted<BaseWall>(view);
+                Assert.Equal(2, walls.Count);
+                double half = walls[0].Thickness / 2;
+                foreach (BaseWall wall in walls)
+                {
+                    Assert.Single(wall.intersectedWalls);
+                    Torvolio.CyVisu.Public.IBounds box = wall.Solids.GetBounds();
+                    Assert.Equal(6 + half, box.BoxMax.x, 6);
+                    Assert.Equal(-half, box.BoxMin.y, 6);
+                }
+            });
+        }
+
         /// <summary>"Two points" for an outer wall: a click starts the wall, a second click gives its direction and
         /// brings up the input of its length; the length typed there ends the wall.</summary>
         [Fact]

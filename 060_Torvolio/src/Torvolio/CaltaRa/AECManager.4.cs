@@ -645,6 +645,7 @@ public sealed partial class AECManager
         {
             story.AddNewWall(wall, wallsIntersected, adjustItself);
         }
+        WallLayoutIntersector.AddOneWall(wall, ((BaseObject)wall).Foil, doInternals, false, false, wallsIntersected);
         WallLayoutIntersector.IntersectAll(((BaseObject)wall).Foil, wallsIntersected);
         // If the wall meets no other wall, it is still rebuilt on its own.
         if (wallsIntersected.Count==0)
