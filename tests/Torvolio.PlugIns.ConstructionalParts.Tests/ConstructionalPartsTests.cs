@@ -186,6 +186,31 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>A door placed "free" by a click on a wall cuts its hole through the wall, where it stands.</summary>
+        [Fact]
+        public void ADoorPlacedInAWallCutsItsHole()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseWall wall = Assert.Single(Inserted<BaseWall>(view));
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(6, 0, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                double whole = wall.GetVolume();
+                ClickPlugInTool(window, view, "DoorToolDefault", "DoorHowFree");
+                Click(view, map.WCtoDC(new Vector3(3, 0, 0)));
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseDoor door = Assert.IsType<BaseDoor>(Assert.Single(wall.Openings.Cast<BaseOpening>()));
+                Assert.True(door.Width > 0 && door.Height > 0, "door " + door.Width + " x " + door.Height);
+                Assert.Equal(whole - door.Width * door.Height * wall.Thickness, wall.GetVolume(), 6);
+            });
+        }
+
         /// <summary>A window placed in a wall is selected by a click on it in the plan; a click on empty space selects
         /// nothing, a click on the wall away from the window selects the wall.</summary>
         [Fact]

@@ -246,6 +246,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 // The move comes after the rotation so the door turns about its own origin before
                 // going to the clicked point plus toggle offset.
                 door.Transformation.Move(currentPoint + ToggleOffset);
+                // The clone's opening solid is the cursor's, built at the origin: it is built again at the
+                // door's place before the wall cuts it.
+                door.ConstructSolidGeometry();
                 door.ValidateMeasureText(false);
 
                 document.Insert(door, foil, undoText);
