@@ -63,7 +63,8 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
 
         /// <summary>A ceiling drawn over the storey (with the ceiling tool of the constructional parts), then a
         /// straight stair of 3.5 m by two points: its steps follow 2 * rise + going = 0.63 (15 risers on goings of
-        /// 0.25) and it cuts its opening into the ceiling: a ceiling hole that the ceiling holds.</summary>
+        /// 0.25) and it cuts its opening into the ceiling: a ceiling hole that the ceiling holds, cut out of the
+        /// ceiling's solid.</summary>
         [Fact]
         public void StraightStairUnderACeilingCutsItsOpening()
         {
@@ -77,6 +78,7 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
                 ProgramWindow.Point(6, 3);
                 doc.ToolStack.Pop(Tool.Result.Exit);
                 BaseCeiling ceiling = Assert.Single(doc.FindBaseObjectsByType<BaseCeiling>(false));
+                double volume = ceiling.GetVolume();
 
                 DrawStair(window, "StairConObjectHow1", 0, 0, 3.5, 0);
 
@@ -88,6 +90,7 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
                 BaseHole hole = Assert.IsType<BaseHole>(stair.Aperture);
                 Assert.Equal(HoleType.Ceiling, hole.HoleProps.HoleType);
                 Assert.Contains(hole, ceiling.Openings.Cast<object>());
+                Assert.Equal(volume - hole.Width * hole.Height * ceiling.Thickness, ceiling.GetVolume(), 6);
             });
         }
 

@@ -1078,6 +1078,7 @@ namespace Torvolio.CaltaRa.Elements
             this.AddChildElement(this._aperture, false);
             ceilingAtOpeningPos.AddOpening(this._aperture);
             this.Document.Insert(_aperture, Foil);
+            AECManager.ChangeElement(ceilingAtOpeningPos, false); // cuts the new hole into the ceiling, as for an adopted opening (Added)
             BaseHole baseHole = this._aperture as BaseHole;
             if (baseHole != null)
             {
