@@ -1430,13 +1430,14 @@ namespace Torvolio.CyCore
 		public virtual void Rotate(Vector3 center, Vector3 axis, double angle, bool createUndoEntry)
 		{
 			this.transformation.Rotate(center, axis, angle);
-			this.FireBaseObjectModifiedEvent(BaseObjectEventDescription.ObjectRotated, null);
+			// Rotated and Mirrored with their data, as the referencing objects read them (AECElement).
+			this.FireBaseObjectModifiedEvent(BaseObjectEventDescription.Rotated, new BaseObjectEventDataRotated(center, axis, angle));
 		}
 
 		public virtual void Mirror(Vector3 center, Vector3 axis, bool createUndoEntry)
 		{
 			this.transformation.Mirror(center, axis);
-			this.FireBaseObjectModifiedEvent(BaseObjectEventDescription.ObjectMirrored, null);
+			this.FireBaseObjectModifiedEvent(BaseObjectEventDescription.Mirrored, new BaseObjectEventDataMirrored(center, axis));
 		}
 
 		public virtual void Mirror(Plane plane, bool createUndoEntry)

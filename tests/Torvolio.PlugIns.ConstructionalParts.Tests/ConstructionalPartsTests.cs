@@ -475,8 +475,33 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>One wall of a room, clicked and rotated with the window's rotate command about the z axis (centre,
+        /// a point giving the angle), takes its window along, turned with it.</summary>
+        [Fact]
+        public void AWallRotatedWithTheRotateCommandTakesItsWindowAlong()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                BaseWall wall;
+                BaseOpening opening = RoomWithAWindow(window, view, out wall);
+                Vector3 windowStart = opening.Transformation.ExtractTranslate();
+                Click(view, ((ViewMap2D)view.ViewMap).WCtoDC(new Vector3(1, 0, 0)));
+                ProgramWindow.Wait(SystemInformation.DoubleClickTime + 300);
+                Assert.Same(wall, Assert.Single(CyApp.ActiveDocument.SelectedObjects.Cast<object>()));
+
+                window.InvokeToolClickEvent("RotateSelectionZAxis");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(0, -5);
+
+                AssertNear(new Vector3(0, -6, 0), wall.CenterLine.p2);
+                AssertNear(new Vector3(0, -3, windowStart.z), opening.Transformation.ExtractTranslate());
+                AssertNear(new Vector3(1, 0, 0), opening.RefNormal);
+            });
+        }
+
         /// <summary>"Mirror building" of the building category: two points give the mirror axis; the building's walls
-        /// then lie mirrored about it, their outlines in the plan too.</summary>
+        /// then lie mirrored about it, their outlines in the plan too, and a window with its wall.</summary>
         [Fact]
         public void MirrorBuildingMirrorsTheWallsAboutTheAxis()
         {
@@ -484,12 +509,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             {
                 View2D view = NewDocument(window);
                 ViewMan2D plan = (ViewMan2D)view.ViewMap.ViewMan;
-                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
-                foreach (Vector3 corner in new[] { new Vector3(0, 0, 0), new Vector3(6, 0, 0), new Vector3(6, 4, 0), new Vector3(0, 4, 0), new Vector3(0, 0, 0) })
-                    ProgramWindow.Point(corner.x, corner.y);
-                ProgramWindow.Key(view, Keys.Escape);
+                BaseWall wall;
+                BaseOpening opening = RoomWithAWindow(window, view, out wall);
                 List<BaseWall> walls = Inserted<BaseWall>(view);
                 Func<Vector3, Vector3> mirrored = p => new Vector3(20 - p.x, p.y, p.z);
+                Vector3 windowAt = mirrored(opening.Transformation.ExtractTranslate());
                 List<Vector3[]> expected = walls.Select(w => new[] { mirrored(w.CenterLine.p1), mirrored(w.CenterLine.p2),
                     mirrored(new Vector3(w.GetPoly2D(plan).GetCenter())) }).ToList();
 
@@ -507,6 +531,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                     AssertNear(expected[i][1], walls[i].CenterLine.p2);
                     AssertNear(expected[i][2], new Vector3(walls[i].GetPoly2D(plan).GetCenter()));
                 }
+                AssertNear(windowAt, opening.Transformation.ExtractTranslate());
             });
         }
     }
