@@ -120,6 +120,30 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
             });
         }
 
+        /// <summary>A stair drawn under a ceiling, then one Undo: the stair goes with its opening, the ceiling holds no
+        /// hole any more.</summary>
+        [Fact]
+        public void OneUndoTakesBackADrawnStairWithItsOpening()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                doc.ToolStack.Push(new CeilingToolRectangle(doc, CyApp.ActiveView.ActiveFoil, "Ceiling", null, Tool.ExclusiveMode.Exclusive), true);
+                ProgramWindow.Point(-1, -2);
+                ProgramWindow.Point(6, 3);
+                doc.ToolStack.Pop(Tool.Result.Exit);
+                DrawStair(window, "StairConObjectHow1", 0, 0, 3.5, 0);
+                doc.ToolStack.AbortAllTools();
+                Assert.IsType<BaseHole>(Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false)).Aperture);
+
+                ((Control)CyApp.ActiveView).Focus();
+                window.InvokeToolClickEvent("Undo");
+                Assert.Empty(doc.FindBaseObjectsByType<BaseStair>(false));
+                Assert.Empty(doc.FindBaseObjectsByType<BaseHole>(false));
+                Assert.Empty(doc.FindBaseObjectsByType<BaseCeiling>(false).Cast<BaseCeiling>().Single().Openings);
+            });
+        }
+
         /// <summary>Two stairs that cut their openings into the ceiling, then their storey's height set to 3 m on the
         /// storey's page (the explorer's Properties on the storey, OK): each stair spreads its steps over the new
         /// height and rebuilds its opening, one ceiling hole a stair.</summary>

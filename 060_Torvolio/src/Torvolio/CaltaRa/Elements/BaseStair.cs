@@ -1077,7 +1077,7 @@ namespace Torvolio.CaltaRa.Elements
             // document. OnBaseObjectNotification then sees the hole as a child of this stair.
             this.AddChildElement(this._aperture, false);
             ceilingAtOpeningPos.AddOpening(this._aperture);
-            this.Document.Insert(_aperture, Foil);
+            this.Document.Insert(_aperture, Foil, Document.UndoMode.NONE); // no undo entry of its own (as its removal above): Undo of the stair takes it along
             AECManager.ChangeElement(ceilingAtOpeningPos, false); // cuts the new hole into the ceiling, as for an adopted opening (Added)
             BaseHole baseHole = this._aperture as BaseHole;
             if (baseHole != null)
