@@ -475,6 +475,37 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>A wall, its window and the window of another wall, selected and moved with the window's move
+        /// command: the wall's window moves once, with its wall; Undo gives each object back its own move.</summary>
+        [Fact]
+        public void AWallAndItsWindowMovedTogetherMoveOnceAndComeBackWithUndo()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                BaseWall wall;
+                BaseOpening opening = RoomWithAWindow(window, view, out wall);
+                ClickPlugInTool(window, view, "WindowToolConstruction", "WindowHowConstructionFree");
+                Click(view, ((ViewMap2D)view.ViewMap).WCtoDC(new Vector3(6, 2, 0)));
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseOpening other = Inserted<BaseOpening>(view).Single(o => o != opening);
+                Vector3 wallStart = new Vector3(wall.CenterLine.p1), windowStart = opening.Transformation.ExtractTranslate(), otherStart = other.Transformation.ExtractTranslate();
+                foreach (BaseObject selected in new BaseObject[] { wall, opening, other })
+                    CyApp.ActiveDocument.SelectObject(selected, selected == wall);
+
+                window.InvokeToolClickEvent("MoveSelectionPoint");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(1, -1);
+                AssertNear(wallStart + new Vector3(1, -1, 0), wall.CenterLine.p1);
+                AssertNear(windowStart + new Vector3(1, -1, 0), opening.Transformation.ExtractTranslate());
+
+                window.InvokeToolClickEvent("Undo");
+                AssertNear(wallStart, wall.CenterLine.p1);
+                AssertNear(windowStart, opening.Transformation.ExtractTranslate());
+                AssertNear(otherStart, other.Transformation.ExtractTranslate());
+            });
+        }
+
         /// <summary>"Mirror building" of the building category: two points give the mirror axis; the building's walls
         /// then lie mirrored about it, their outlines in the plan too.</summary>
         [Fact]

@@ -64,6 +64,11 @@ namespace Torvolio.CyCore.Tools
 				{
 					continue;
 				}
+				// a child whose mutation parent is moved too follows its parent (e.g. a wall's window)
+				if (this.document.SelectedObjects.Contains(baseObject.GetMutationParent(Modifications.Move)))
+				{
+					continue;
+				}
 				this.transformableObjects.Add(new MultiSelectionModification(baseObject, Modifications.Move, this));
 				movedObjects.Add(baseObject);
 			}

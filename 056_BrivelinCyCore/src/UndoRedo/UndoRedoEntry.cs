@@ -599,6 +599,7 @@ namespace Torvolio.CyCore.UndoRedo
                         // The lists were filled in pop order, which is the reverse of recording
                         // order; reversing them restores the recorded order.
                         transObjs.Reverse();
+                        vecs.Reverse();
                         undoMan.Document.MoveObjects(transObjs, vecs, false);
                         break;
                     case UndoManager.UndoType.Rotated:
