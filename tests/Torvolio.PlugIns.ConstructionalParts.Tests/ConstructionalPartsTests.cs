@@ -506,6 +506,47 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>Of two walls drawn as a corner, (0,0), (6,0), (6,4), the second is moved with the window's move
+        /// command by +1 in x, out of the corner (together with a wall standing apart), and back into it (alone): the
+        /// walls' solids follow their joins in the plan, the first wall's solid ends plainly at x = 6, and then both
+        /// fill the corner again.</summary>
+        [Fact]
+        public void AWallMovedOutOfACornerAndBackFillsTheCornerWithTheSolids()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                foreach (Vector3 p in new[] { new Vector3(0, 0, 0), new Vector3(6, 0, 0), new Vector3(6, 4, 0) })
+                    ProgramWindow.Point(p.x, p.y);
+                ProgramWindow.Key(view, Keys.Escape);
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                ProgramWindow.Point(10, 0);
+                ProgramWindow.Point(10, 4);
+                ProgramWindow.Key(view, Keys.Escape);
+                List<BaseWall> walls = Inserted<BaseWall>(view);
+                Assert.Equal(3, walls.Count);
+                double half = walls[0].Thickness / 2;
+                foreach (double x in new[] { 7.0, 6.0 })
+                {
+                    CyApp.ActiveDocument.SelectObject(walls[1], true);
+                    if (x == 7)
+                        CyApp.ActiveDocument.SelectObject(walls[2], false);
+                    window.InvokeToolClickEvent("MoveSelectionPoint");
+                    ProgramWindow.Point(13 - x, 2);
+                    ProgramWindow.Point(x, 2);
+                    Assert.Equal(x == 7 ? 6 : 6 + half, walls[0].Solids.GetBounds().BoxMax.x, 6);
+                }
+                Assert.Equal(6, walls[1].CenterLine.p1.x, 6);
+                foreach (BaseWall wall in walls.Take(2))
+                {
+                    Torvolio.CyVisu.Public.IBounds box = wall.Solids.GetBounds();
+                    Assert.Equal(6 + half, box.BoxMax.x, 6);
+                    Assert.Equal(-half, box.BoxMin.y, 6);
+                }
+            });
+        }
+
         /// <summary>"Mirror building" of the building category: two points give the mirror axis; the building's walls
         /// then lie mirrored about it, their outlines in the plan too.</summary>
         [Fact]

@@ -65,6 +65,7 @@ namespace Torvolio.CaltaRa
                 WallIntersector.AddOneWall(wall, foil, IntersectionMode.Always, false, true, affected, true);
                 if (!(wall is BaseBearer) && !(wall is BaseStripFoundation))
                     story.AddNewWall(wall, affected, clearDeletedRooms);
+                WallLayoutIntersector.AddOneWall(wall, foil, false, false, false, affected);
                 WallLayoutIntersector.IntersectAll(foil, affected);
             }
             if (!affected.Contains(wall))

@@ -91,6 +91,7 @@ namespace Torvolio.CaltaRa
 					}
 					story.BuildMissingRooms(roomWalls);
 				}
+				WallLayoutIntersector.AddOneWall(wall, foil, false, false, false, affected);
 				WallLayoutIntersector.IntersectAll(foil, affected);
 				// The wall itself is not always among the affected objects, so it is added to make
 				// sure its segments and clipping are refreshed.
