@@ -500,6 +500,29 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>A wall with a window, selected and copied with the window's multiple copy command (base point,
+        /// target): the copy stands at the target with a copy of the window in it; the original keeps its own.</summary>
+        [Fact]
+        public void AWallCopiedWithMultiCopyGetsACopyOfItsWindow()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                BaseWall wall;
+                BaseOpening opening = RoomWithAWindow(window, view, out wall);
+                CyApp.ActiveDocument.SelectObject(wall, true);
+                window.InvokeToolClickEvent("MultiCopySelection");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(0, -3);
+
+                BaseWall copy = Inserted<BaseWall>(view).Single(w => Math.Abs(w.CenterLine.p1.y + 3) < 1e-6);
+                BaseOpening copied = Assert.Single(copy.Openings.Cast<BaseOpening>());
+                Assert.NotSame(opening, copied);
+                AssertNear(opening.Transformation.ExtractTranslate() + new Vector3(0, -3, 0), copied.Transformation.ExtractTranslate());
+                Assert.Same(opening, Assert.Single(wall.Openings.Cast<BaseOpening>()));
+            });
+        }
+
         /// <summary>"Mirror building" of the building category: two points give the mirror axis; the building's walls
         /// then lie mirrored about it, their outlines in the plan too, and a window with its wall.</summary>
         [Fact]

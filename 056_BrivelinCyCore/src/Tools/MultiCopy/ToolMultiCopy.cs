@@ -22,13 +22,23 @@ namespace Torvolio.CyCore.Tools.MultiCopy
 			this.restrictToWorkingPlane = false;
 			foreach (BaseObject baseObject in this.document.SelectedObjects)
 			{
-				if (!baseObject.IsMutableBy(Modifications.Copy))
+				if (!baseObject.IsMutableBy(Modifications.Copy) || this.copiedObjects.Contains(baseObject))
 				{
 					continue;
 				}
 				this.copiedObjects.Add(baseObject);
 				// each object may restrict how it is copied
 				baseObject.ModifyMutationOptions(Modifications.Copy, this.options);
+				// its children (a wall's windows) are copied along, as the mirror copy of 060 ToolMirrorAECElement does
+				System.Collections.Generic.List<Groups.IGroupableBaseObject> children = new System.Collections.Generic.List<Groups.IGroupableBaseObject>();
+				baseObject.GroupAddChildren(children);
+				foreach (BaseObject child in children)
+				{
+					if (!this.copiedObjects.Contains(child))
+					{
+						this.copiedObjects.Add(child);
+					}
+				}
 			}
 		}
 
