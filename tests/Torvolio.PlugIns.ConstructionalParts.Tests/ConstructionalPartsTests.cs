@@ -523,6 +523,30 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>A wall with a window, mirror-copied with the window's mirror copy command about an axis (two points):
+        /// the copy stands mirrored with a copy of the window; Undo takes both out again.</summary>
+        [Fact]
+        public void UndoTakesBackAWallMirrorCopiedWithItsWindow()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                BaseWall wall;
+                BaseOpening opening = RoomWithAWindow(window, view, out wall);
+                CyApp.ActiveDocument.SelectObject(wall, true);
+                window.InvokeToolClickEvent("MirrorCopyAxis");
+                ProgramWindow.Point(-1, -2);
+                ProgramWindow.Point(10, -2);
+                BaseWall copy = Inserted<BaseWall>(view).Single(w => Math.Abs(w.CenterLine.p1.y + 4) < 1e-6);
+                Assert.Single(copy.Openings.Cast<BaseOpening>());
+                Assert.Equal(5, Inserted<BaseWall>(view).Count);
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Equal(4, Inserted<BaseWall>(view).Count);
+                Assert.Same(opening, Assert.Single(Inserted<BaseOpening>(view)));
+            });
+        }
+
         /// <summary>"Mirror building" of the building category: two points give the mirror axis; the building's walls
         /// then lie mirrored about it, their outlines in the plan too, and a window with its wall.</summary>
         [Fact]

@@ -126,7 +126,7 @@ namespace Torvolio.CyCore.Tools
 						copies.Add(copy);
 					}
 				}
-				this.document.DocUndoManager.OpenEntry(UndoManager.UndoType.Moved, this.undoText);
+				this.document.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, this.undoText);
 				this.document.MirrorObjects(copies, this.center, this.Axis, false);
 				if (!this.atAxis)
 				{

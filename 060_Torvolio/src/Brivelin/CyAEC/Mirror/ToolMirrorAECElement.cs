@@ -56,7 +56,8 @@ namespace Torvolio.CaltaRa.Mirror
 							}
 						}
 					}
-					document.DocUndoManager.OpenEntry(UndoManager.UndoType.Moved, Torvolio.CyCore.ResourceHelper.GetString("strInsertMirroredObject"));
+					// the entry holds the inserted copies (its text: insert mirrored object), so Undo takes them out
+					document.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, Torvolio.CyCore.ResourceHelper.GetString("strInsertMirroredObject"));
 					if (!atAxis)
 					{
 						// The mirrored copies, including children, go to the copy buffer and are
