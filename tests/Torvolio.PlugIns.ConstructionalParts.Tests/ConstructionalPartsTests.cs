@@ -4,12 +4,16 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Reflection;
 using System.Drawing;
+using System.IO;
 using System.Windows.Forms;
 using Infragistics.Win.UltraWinToolbars;
 using Torvolio.CyGUI.Controls;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CyCore;
 using Torvolio.CyCore.PlugIn;
+using Torvolio.CyCore.Serialization;
+using Torvolio.CyGUI;
+using Torvolio.PrilaZo.IO;
 using Torvolio.CyMath;
 using Torvolio.Tests;
 using Torvolio.ZenlaFen;
@@ -234,6 +238,59 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 BaseDoor door = Assert.IsType<BaseDoor>(Assert.Single(wall.Openings.Cast<BaseOpening>()));
                 Assert.True(door.Width > 0 && door.Height > 0, "door " + door.Width + " x " + door.Height);
                 Assert.Equal(whole - door.Width * door.Height * wall.Thickness, wall.GetVolume(), 6);
+            });
+        }
+
+        /// <summary>A wall with a window, written as the code's writer writes it behind the demo check (Save refuses in
+        /// the demo), closed and read back by File/Open (full path typed in the open dialog, OK): the window is in its
+        /// wall's openings again with its properties, and the wall's solid has its hole.</summary>
+        [Fact]
+        public void AWallWithAWindowIsReadBackFromItsFile()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(6, 0, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                ClickPlugInTool(window, view, "WindowToolConstruction", "WindowHowConstructionFree");
+                Click(view, map.WCtoDC(new Vector3(3, 0, 0)));
+                ProgramWindow.Key(view, Keys.Escape);
+                Document doc = view.Document;
+                double cut = Assert.Single(Inserted<BaseWall>(view)).GetVolume();
+
+                IDocumentWriter writer = (IDocumentWriter)IOManager.IORegistry[CyFileType.Document].Writers[0];
+                // a folder of its own: the open dialog lists the folder it shows
+                string folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName;
+                string file = Path.Combine(folder, "house" + writer.SupportedFileTypes[0].DefaultExtension);
+                try
+                {
+                    Assert.True(writer.Write(doc, file, true));
+                    ProgramWindow.Answering(form => ProgramWindow.AllControls(form).OfType<Button>().OrderBy(b => b.Text.Replace("&", "") == "No" ? 0 : 1).First(),
+                        () => { foreach (Form each in doc.Views.Cast<Form>().ToList()) each.Close(); });
+                    List<string> boxes = ProgramWindow.Answering(form =>
+                    {
+                        if (!(form is CyOpenFileDialog))
+                            return ProgramWindow.AllControls(form).OfType<Button>().First();
+                        ProgramWindow.AllControls(form).Single(c => c.Name == "cboFile").Text = file;
+                        return ProgramWindow.AllControls(form).OfType<Button>().Single(b => b.Name == "btnOk");
+                    }, () => window.InvokeToolClickEvent("Open"));
+
+                    Document back = CyApp.DocList.Cast<Document>().Single(d => d.DocumentFileName == file);
+                    BaseWall wall = Assert.Single(back.FindBaseObjectsByType<BaseWall>(false));
+                    BaseOpening opening = Assert.Single(wall.Openings.Cast<BaseOpening>());
+                    Assert.Contains(opening, back.FindBaseObjectsByType<BaseOpening>(false));
+                    Assert.NotNull(opening.OpeningProps);
+                    Assert.Equal(cut, wall.GetVolume(), 6);
+                }
+                finally
+                {
+                    Directory.Delete(folder, true);
+                }
             });
         }
 

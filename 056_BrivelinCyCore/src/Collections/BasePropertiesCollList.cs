@@ -373,6 +373,16 @@ namespace Torvolio.CyCore.Collections
 
 		public IBasePropertiesEnumerator GetEnumerator() { return new Enumerator(this); }
 
+		/// <summary>
+		/// Writes the list with a free slot: a loaded owner's constructor that adds a missing default
+		/// element runs before Mono fills the read elements into the array, which must stay the same.
+		/// </summary>
+		[System.Runtime.Serialization.OnSerializing]
+		private void OnSerializing(System.Runtime.Serialization.StreamingContext context)
+		{
+			this.EnsureCapacity(this.count + 1);
+		}
+
 		private void EnsureCapacity(int minimum)
 		{
 			if (minimum > this.items.Length) this.Capacity = Math.Max(minimum, this.items.Length * 2);
