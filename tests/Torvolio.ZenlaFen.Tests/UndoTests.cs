@@ -175,7 +175,7 @@ namespace Torvolio.ZenlaFen.Tests
 
         /// <summary>A new document with a plan view, the constructional parts' wall tool started in it with its way
         /// of drawing "Multi two points"; returns the view.</summary>
-        static View2D StartWallTool(Torvolio.ZenlaFen.MDIParent window)
+        internal static View2D StartWallTool(Torvolio.ZenlaFen.MDIParent window)
         {
             ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
             window.InvokeToolClickEvent("New2DView");

@@ -1,0 +1,69 @@
+using System.Collections.Generic;
+using System.Linq;
+using System.Windows.Forms;
+using Torvolio.CaltaRa;
+using Torvolio.CaltaRa.Model;
+using Torvolio.CyCore;
+using Torvolio.CyMath;
+using Torvolio.Tests;
+using Xunit;
+using CyApp = Torvolio.CyCore.Application;
+
+namespace Torvolio.ZenlaFen.Tests
+{
+    public class RoomTests
+    {
+        /// <summary>Four walls drawn as a closed room make a room with its text in the plan: the text is in the
+        /// room's layer and shows the room's name.</summary>
+        [Fact]
+        public void AClosedRoomGetsItsTextInThePlan()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BRoom room = DrawRoom(window);
+                BRoomText text = room.FindChildText();
+                Assert.NotNull(text);
+                Assert.Equal(room.Props.ObjectName, text.TextProps.Text);
+            });
+        }
+
+        /// <summary>The room selected and its properties dialog opened with Edit/Properties: the room's page shows
+        /// its floor area; a name typed there is the room's name after OK.</summary>
+        [Fact]
+        public void TheRoomsDialogShowsItsAreaAndRenamesIt()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BRoom room = DrawRoom(window);
+                CyApp.ActiveDocument.SelectObject(room, true);
+                string area = null;
+                List<string> answered = ProgramWindow.Answering(form =>
+                {
+                    Control page = ProgramWindow.AllControls(form).FirstOrDefault(c => c.GetType().Name == "RoomPropertiesPage");
+                    TextBox shown = page == null ? null : ProgramWindow.AllControls(page).Where(c => c.Name == "numFloorArea").SelectMany(ProgramWindow.AllControls).OfType<TextBox>().FirstOrDefault();
+                    if (shown == null)
+                        return null;
+                    area = shown.Text;
+                    ProgramWindow.AllControls(page).Single(c => c.Name == "txtName").Text = "Kitchen";
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                Assert.Single(answered);
+                Assert.Equal(room.GetArea(BRoom.AreaType.FloorArea).ToString("0.00"), area);
+                Assert.Equal("Kitchen", room.Props.ObjectName);
+            });
+        }
+
+        /// <summary>A new document whose plan holds four walls drawn as a closed room; the room found in its story.</summary>
+        static BRoom DrawRoom(MDIParent window)
+        {
+            View2D view = UndoTests.StartWallTool(window);
+            ViewMap2D map = (ViewMap2D)view.ViewMap;
+            Vector3[] corners = new[] { new System.Drawing.Point(100, 100), new System.Drawing.Point(300, 100),
+                new System.Drawing.Point(300, 250), new System.Drawing.Point(100, 250) }.Select(p => map.DCtoWC(p)).ToArray();
+            foreach (Vector3 corner in corners.Concat(new[] { corners[0] }))
+                ProgramWindow.Point(corner.x, corner.y);
+            ProgramWindow.Key(view, Keys.Escape);
+            return Assert.Single(AECManager.GetStoryFromFoil(CyApp.ActiveDocument, view.ActiveFoil).Rooms.Cast<BRoom>());
+        }
+    }
+}
