@@ -1,7 +1,6 @@
 using System;
 using System.Collections;
 using System.Collections.Generic;
-using System.Linq;
 using System.Drawing;
 using System.Drawing.Drawing2D;
 using System.Reflection;
@@ -1152,16 +1151,12 @@ namespace Torvolio.CyCore
 
 		/// <summary>
 		/// An object that Undo or Redo puts back tells the objects referring to it that it was inserted again
-		/// (its wall takes a window back, a window comes back with its wall). A text made for the object before
-		/// it was inserted (a new room's text) goes into its foil with it.
+		/// (its wall takes a window back, a window comes back with its wall).
 		/// </summary>
 		public virtual void FinalizeInsert(bool sendEvents)
 		{
 			if (sendEvents && this.objectDocument != null && this.objectDocument.DocUndoManager.IsReplaying)
 				this.FireBaseObjectModifiedEvent(BaseObjectEventDescription.Inserted);
-			foreach (Text.BChildText text in this.referencingObjects.ToArray().OfType<Text.BChildText>())
-				if (text.Parent == this && text.Foil == null && this.objectFoil != null)
-					this.objectDocument.Insert(text, this.objectFoil, Document.UndoMode.IgnoreUndo);
 		}
 
 		public void FinalizeInsert()

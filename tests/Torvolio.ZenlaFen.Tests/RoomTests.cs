@@ -42,7 +42,7 @@ namespace Torvolio.ZenlaFen.Tests
                     Control page = ProgramWindow.AllControls(form).FirstOrDefault(c => c.GetType().Name == "RoomPropertiesPage");
                     TextBox shown = page == null ? null : ProgramWindow.AllControls(page).Where(c => c.Name == "numFloorArea").SelectMany(ProgramWindow.AllControls).OfType<TextBox>().FirstOrDefault();
                     if (shown == null)
-                        return null;
+                        return ProgramWindow.Confirm(form);
                     area = shown.Text;
                     ProgramWindow.AllControls(page).Single(c => c.Name == "txtName").Text = "Kitchen";
                     return ProgramWindow.Confirm(form);

@@ -1206,6 +1206,7 @@ namespace Torvolio.CaltaRa.Model
             Document.Insert(bRoom.Floor, this.currentFoil, Document.UndoMode.IgnoreUndo);
 
             AddRoom(bRoom, this.CurrentFoil, Document.UndoMode.IgnoreUndo);
+            if (roomText.Foil == null) Document.Insert(roomText, this.CurrentFoil, Document.UndoMode.IgnoreUndo);
 
             UpdateWallLayouts(bRoom, segmentList);
             return bRoom;
