@@ -28,7 +28,9 @@ namespace Torvolio.ZenlaFen.Tests
         }
 
         /// <summary>The room selected and its properties dialog opened with Edit/Properties: the dialog comes up
-        /// under the room's name (its pages, with the area page, are built) and is answered with OK.</summary>
+        /// with the room's name (its pages, with the area page, are built) and is answered with OK. Once the
+        /// quantities control has been made, selecting a room selects its floor and text too, and the dialog is the
+        /// one for several objects.</summary>
         [Fact]
         public void TheRoomsDialogOpensFromEditProperties()
         {
@@ -37,7 +39,7 @@ namespace Torvolio.ZenlaFen.Tests
                 BRoom room = DrawRoom(window);
                 CyApp.ActiveDocument.SelectObject(room, true);
                 List<string> answered = ProgramWindow.Answering(form => ProgramWindow.Confirm(form), () => window.InvokeToolClickEvent("EditProperties"));
-                Assert.StartsWith(room.Props.ObjectName + ":", Assert.Single(answered));
+                Assert.Contains(room.Props.ObjectName, Assert.Single(answered));
             });
         }
 
