@@ -1224,16 +1224,32 @@ namespace Torvolio.CyCore
 
 		/// <summary>
 		/// Called on the copies before they are inserted; false drops the copy. origs[i] is the original of copies[i].
+		/// A reference to a copied original goes to its copy (a window's copy to its wall's copy, whose moves it follows).
 		/// </summary>
 		public virtual bool PrepareForCopying(bool notifyDereferencedObjects, BaseObjectCollList origs, BaseObjectCollList copies)
 		{
+			this.ReferToCopies(origs, copies);
 			return true;
 		}
 
 		public virtual bool PrepareForPasting(Document document, BFoil foil, BaseObjectCollList copyObjects, BaseObjectCollList pasteObjects)
 		{
 			this.objectDocument = document;
+			this.ReferToCopies(copyObjects, pasteObjects);
 			return true;
+		}
+
+		private void ReferToCopies(BaseObjectCollList origs, BaseObjectCollList copies)
+		{
+			foreach (IBaseObject referenced in this.referencedObjects.ToArray())
+			{
+				int index = origs.IndexOf(referenced);
+				if (index >= 0)
+				{
+					this.referencedObjects.Remove(referenced);
+					this.AddReferenceTo(copies[index] as BaseObject);
+				}
+			}
 		}
 
 		public virtual void OnPastedObject(CopyObjectsEventArgs eventArgs)

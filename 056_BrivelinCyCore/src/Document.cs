@@ -1389,6 +1389,13 @@ namespace Torvolio.CyCore
 				}
 
 				BaseObjectCollList selectedObjectCopies = new BaseObjectCollList(this.selectedObjects);
+				// a wall's copy keeps only the windows copied with it, so the children go along (as in the multiple copy)
+				List<Groups.IGroupableBaseObject> children = new List<Groups.IGroupableBaseObject>();
+				foreach (BaseObject selected in this.selectedObjects)
+					selected.GroupAddChildren(children);
+				foreach (BaseObject child in children)
+					if (!selectedObjectCopies.Contains(child))
+						selectedObjectCopies.Add(child);
 
 				BaseObjectCollList newBaseObjectMapping = this.CopyTheObjects(selectedObjectCopies);
 				Application.CopyBuffer.AddRange(newBaseObjectMapping);

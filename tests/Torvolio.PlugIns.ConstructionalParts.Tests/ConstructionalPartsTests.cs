@@ -652,6 +652,32 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>A wall with a window, copied with the window's Copy at point command (reference point, target): the copy
+        /// stands at the target with a copy of the window in it, which cuts its hole; Undo takes back the move, then the copy.</summary>
+        [Fact]
+        public void AWallCopiedAtAPointGetsACopyOfItsWindow()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                BaseWall wall;
+                BaseOpening opening = RoomWithAWindow(window, view, out wall);
+                CyApp.ActiveDocument.SelectObject(wall, true);
+                window.InvokeToolClickEvent("CopySelectionPoint");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(0, -3);
+
+                BaseWall copy = Inserted<BaseWall>(view).Single(w => Math.Abs(w.CenterLine.p1.y + 3) < 1e-6);
+                BaseOpening copied = Assert.Single(copy.Openings.Cast<BaseOpening>());
+                AssertNear(opening.Transformation.ExtractTranslate() + new Vector3(0, -3, 0), copied.Transformation.ExtractTranslate());
+                Assert.Equal((copy.Length * copy.Height - opening.Width * opening.Height) * copy.Thickness, copy.GetVolume(), 6);
+                window.InvokeToolClickEvent("Undo");
+                window.InvokeToolClickEvent("Undo");
+                Assert.Equal(4, Inserted<BaseWall>(view).Count);
+                Assert.Same(opening, Assert.Single(Inserted<BaseOpening>(view)));
+            });
+        }
+
         /// <summary>A wall with a window, mirror-copied with the window's mirror copy command about an axis (two points):
         /// the copy stands mirrored with a copy of the window; Undo takes both out again.</summary>
         [Fact]
