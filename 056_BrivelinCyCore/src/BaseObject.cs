@@ -1196,15 +1196,17 @@ namespace Torvolio.CyCore
 		}
 
 		/// <summary>
-		/// Tells the object and the objects referring to it that it was deleted (a room's floor slab goes with it)
-		/// and removed (its wall lets a window go, a window goes with its wall).
+		/// Tells the object and the objects referring to it that it was removed (its wall lets a window go, a
+		/// window goes with its wall) and deleted (a room's floor slab goes with it). Removed comes first: a child
+		/// that goes with its parent stops the parent from hearing it go (AECElement), before the parent's own
+		/// Deleted handler (a stair's for its hole) would take that for the child's deletion.
 		/// </summary>
 		public virtual void FinalizeRemove(bool sendEvents, BFoil foil)
 		{
 			if (sendEvents)
 			{
-				this.FireBaseObjectModifiedEvent(BaseObjectEventDescription.Deleted);
 				this.FireBaseObjectModifiedEvent(BaseObjectEventDescription.Removed);
+				this.FireBaseObjectModifiedEvent(BaseObjectEventDescription.Deleted);
 			}
 		}
 

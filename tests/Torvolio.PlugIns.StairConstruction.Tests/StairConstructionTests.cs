@@ -120,6 +120,38 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
             });
         }
 
+        /// <summary>A stair under a ceiling deleted with the Delete tool, then Undo: the stair is back with its opening,
+        /// which the ceiling holds and which is cut out of the ceiling's solid again.</summary>
+        [Fact]
+        public void DeletedStairComesBackWithItsOpeningOnUndo()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                doc.ToolStack.Push(new CeilingToolRectangle(doc, CyApp.ActiveView.ActiveFoil, "Ceiling", null, Tool.ExclusiveMode.Exclusive), true);
+                ProgramWindow.Point(-1, -2);
+                ProgramWindow.Point(6, 3);
+                doc.ToolStack.Pop(Tool.Result.Exit);
+                BaseCeiling ceiling = Assert.Single(doc.FindBaseObjectsByType<BaseCeiling>(false));
+                DrawStair(window, "StairConObjectHow1", 0, 0, 3.5, 0);
+                doc.ToolStack.AbortAllTools();
+                BaseStair stair = Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false));
+                double volume = ceiling.GetVolume();
+
+                doc.SelectObject(stair, true);
+                ((Control)CyApp.ActiveView).Focus();
+                window.InvokeToolClickEvent("Delete");
+                Assert.Empty(doc.FindBaseObjectsByType<BaseStair>(false));
+                window.InvokeToolClickEvent("Undo");
+
+                Assert.Same(stair, Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false)));
+                BaseHole hole = Assert.IsType<BaseHole>(stair.Aperture);
+                Assert.Same(hole, Assert.Single(doc.FindBaseObjectsByType<BaseHole>(false)));
+                Assert.Same(hole, Assert.Single(ceiling.Openings.Cast<object>()));
+                Assert.Equal(volume, ceiling.GetVolume(), 6);
+            });
+        }
+
         /// <summary>A stair drawn under a ceiling, then one Undo: the stair goes with its opening, the ceiling holds no
         /// hole any more.</summary>
         [Fact]
@@ -146,7 +178,7 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
 
         /// <summary>Two stairs that cut their openings into the ceiling, then their storey's height set to 3 m on the
         /// storey's page (the explorer's Properties on the storey, OK): each stair spreads its steps over the new
-        /// height and rebuilds its opening, one ceiling hole a stair.</summary>
+        /// height and rebuilds its opening, one ceiling hole a stair, which the ceiling holds in place of the old one.</summary>
         [Fact]
         public void StoryHeightChangedOnItsPageRebuildsTheStairAndItsOpening()
         {
@@ -182,6 +214,7 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
                 Assert.Equal(3.0, story.Height, 6);
                 List<BaseHole> holes = doc.FindBaseObjectsByType<BaseHole>(false);
                 Assert.Equal(2, holes.Count);
+                Assert.Equal(2, Assert.Single(doc.FindBaseObjectsByType<BaseCeiling>(false)).Openings.Cast<object>().Count());
                 foreach (BaseStair each in stairs)
                 {
                     Assert.Equal(3.0 / 15, PropsOf(each).StepHeight, 6);

@@ -505,6 +505,10 @@ namespace Torvolio.CaltaRa.Elements
                             BaseHole baseHole = this._aperture as BaseHole;
                             if (baseHole != null)
                             {
+                                // The ceiling takes back the hole it let go with the stair, as CreateAndInsertAperture gave it.
+                                BaseCeiling ceilingAtOpeningPos = this.GetCeilingAtPos(this.GetAperturePoly());
+                                ceilingAtOpeningPos?.AddOpening(baseHole);
+                                AECManager.ChangeElement(ceilingAtOpeningPos, false);
                                 baseHole.AddOpeningToFloorAbove();
                             }
                         }
@@ -992,7 +996,8 @@ namespace Torvolio.CaltaRa.Elements
             // whatever is held is disposed and a fresh hole is built.
             if (this._aperture?.Foil != null)
             {
-                this.Document.Remove(this._aperture, Document.UndoMode.NONE, false, false);
+                this.RemoveChildElement(this._aperture, false); // the stair neither hears its old hole go nor brings it back
+                this.Document.Remove(this._aperture, Document.UndoMode.NONE, false, true); // the ceiling and the floor above let it go
             }
             else if (this._aperture == null)
             {
