@@ -10,11 +10,14 @@ using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
 using Torvolio.CyCore.PlugIn;
+using Torvolio.CyCore.Serialization;
 using Torvolio.CyCore.Tools;
+using Torvolio.CyGUI;
 using Torvolio.CyMath;
 using Torvolio.CyNcStruct.Lib3D;
 using Torvolio.CyNcStruct.PartsList;
 using Torvolio.CyPlugIn;
+using Torvolio.PrilaZo.IO;
 using Torvolio.CyRoof;
 using Torvolio.Tests;
 using Xunit;
@@ -89,16 +92,64 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                 Assert.Equal(4, hips.Cnt);
                 Assert.Contains(parts, p => p.NodeRef.Name == Torvolio.CaltaRa.ResourceHelper.GetString("strRidgePurlin"));
 
-                var view = (Torvolio.ZenlaFen.View2D)CyApp.ActiveView;
-                var map = (Torvolio.CyCore.ViewMap2D)view.ViewMap;
-                ProgramWindow.Key(view, Keys.Escape);
-                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(10, 8, 0))); step++)
-                    window.InvokeToolClickEvent("ZoomOut");
-                System.Drawing.Point at = map.WCtoDC(new Vector3(5, 4, 0));
-                ProgramWindow.Mouse(view, "MouseMove", at.X, at.Y, MouseButtons.None);
-                ProgramWindow.Click(view, at.X, at.Y);
-                ProgramWindow.Wait(SystemInformation.DoubleClickTime + 300);
-                Assert.Same(roof, Assert.Single(CyApp.ActiveDocument.SelectedObjects.Cast<object>()));
+                Assert.Same(roof, Assert.Single(SelectedByAClickOnTheRoof(window)));
+            });
+        }
+
+        /// <summary>What a click in the middle of the drawn roof's plan selects in the active plan view (zoomed out
+        /// until the plan is in view).</summary>
+        static IEnumerable<object> SelectedByAClickOnTheRoof(Torvolio.ZenlaFen.MDIParent window)
+        {
+            var view = (Torvolio.ZenlaFen.View2D)CyApp.ActiveView;
+            var map = (Torvolio.CyCore.ViewMap2D)view.ViewMap;
+            ProgramWindow.Key(view, Keys.Escape);
+            for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(10, 8, 0))); step++)
+                window.InvokeToolClickEvent("ZoomOut");
+            System.Drawing.Point at = map.WCtoDC(new Vector3(5, 4, 0));
+            ProgramWindow.Mouse(view, "MouseMove", at.X, at.Y, MouseButtons.None);
+            ProgramWindow.Click(view, at.X, at.Y);
+            ProgramWindow.Wait(SystemInformation.DoubleClickTime + 300);
+            return CyApp.ActiveDocument.SelectedObjects.Cast<object>();
+        }
+
+        /// <summary>A drawn roof is written to a file (as the code's writer writes it behind the demo check: Save
+        /// itself refuses in the demo), its document closed and read back by File/Open through the program's open
+        /// dialog: the document holds the roof with as many sections, and a click on it in the plan selects it.</summary>
+        [Fact]
+        public void ADrawnRoofIsReadBackFromItsFile()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseRoofShape drawn = DrawRoof(window, out int pages);
+                Document doc = CyApp.ActiveDocument;
+                int sections = drawn.FindChildren(typeof(BaseRoofSection), false).Count;
+                Assert.Equal(4, sections);
+                IDocumentWriter writer = (IDocumentWriter)IOManager.IORegistry[CyFileType.Document].Writers[0];
+                // a folder of its own: the open dialog lists the folder it shows
+                string folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName;
+                string file = Path.Combine(folder, "roof" + writer.SupportedFileTypes[0].DefaultExtension);
+                try
+                {
+                    Assert.True(writer.Write(doc, file, true));
+                    ProgramWindow.Answering(form => ProgramWindow.AllControls(form).OfType<Button>().OrderBy(b => b.Text.Replace("&", "") == "No" ? 0 : 1).First(),
+                        () => { foreach (Form each in doc.Views.Cast<Form>().ToList()) each.Close(); });
+                    ProgramWindow.Answering(form =>
+                    {
+                        if (!(form is CyOpenFileDialog))
+                            return ProgramWindow.AllControls(form).OfType<Button>().First();
+                        ProgramWindow.AllControls(form).Single(c => c.Name == "cboFile").Text = file;
+                        return ProgramWindow.AllControls(form).OfType<Button>().Single(b => b.Name == "btnOk");
+                    }, () => window.InvokeToolClickEvent("Open"));
+
+                    Document back = CyApp.DocList.Cast<Document>().Single(d => d.DocumentFileName == file);
+                    BaseRoofShape roof = Assert.Single(back.FindBaseObjectsByType<BaseRoofShape>(false));
+                    Assert.Equal(sections, roof.FindChildren(typeof(BaseRoofSection), false).Count);
+                    Assert.Same(roof, Assert.Single(SelectedByAClickOnTheRoof(window)));
+                }
+                finally
+                {
+                    Directory.Delete(folder, true);
+                }
             });
         }
 

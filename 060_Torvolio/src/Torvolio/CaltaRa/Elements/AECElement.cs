@@ -1356,7 +1356,13 @@ namespace Torvolio.CaltaRa.Elements
         if (!AECManager.ClippingEnabled())
           AECManager.EnableClipping();
 
-        AECManager.InsertElement(this);
+        // A tree root puts its children (a roof's sections) into the document with itself, as its Inserted
+        // handler (UpdateModified) does when Undo/Redo puts it back; InsertTreeToDocument registers it with the
+        // AEC manager.
+        if (this.IsRootOfTree && this.Foil != null)
+          this.InsertTreeToDocument(new TreeArgs(Document.UndoMode.None, false, false, false), this.Foil, true);
+        else
+          AECManager.InsertElement(this);
       }
     }
 
