@@ -241,6 +241,33 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>The door tool places a door at each click on a wall and goes on until Escape, as the window tool does
+        /// (a click beside the wall places nothing and the tool goes on too).</summary>
+        [Fact]
+        public void TheDoorToolPlacesADoorAtEachClick()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(8, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseWall wall = Assert.Single(Inserted<BaseWall>(view));
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(8, 0, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                ClickPlugInTool(window, view, "DoorToolDefault", "DoorHowFree");
+                Click(view, map.WCtoDC(new Vector3(4, 3, 0)));
+                Click(view, map.WCtoDC(new Vector3(2, 0, 0)));
+                Assert.IsType<Openings.DoorTool>(CyApp.ActiveDocument.ToolStack.Peek());
+                Click(view, map.WCtoDC(new Vector3(6, 0, 0)));
+                ProgramWindow.Key(view, Keys.Escape);
+                Assert.Equal(2, wall.Openings.Cast<BaseOpening>().OfType<BaseDoor>().Count());
+                Assert.True(CyApp.ActiveDocument.ToolStack.IsEmpty);
+            });
+        }
+
         /// <summary>A wall with a window, written as the code's writer writes it behind the demo check (Save refuses in
         /// the demo), closed and read back by File/Open (full path typed in the open dialog, OK): the window is in its
         /// wall's openings again with its properties, and the wall's solid has its hole.</summary>

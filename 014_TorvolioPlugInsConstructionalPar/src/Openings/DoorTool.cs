@@ -208,6 +208,15 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             }
         }
 
+        /// <summary>
+        /// A click does not finish the tool: each click inserts a clone and the tool goes on, as the window tool
+        /// (WindowTool.cs) answers ok where this tool answers Success.
+        /// </summary>
+        public override Tool.Result MouseDownResult()
+        {
+            return Result.GoOn;
+        }
+
         protected override Tool.Result TransferPoint(Vector3 point)
         {
             // The base call works out the insertion wall and validity that are checked next.

@@ -169,6 +169,14 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
         }
 
         /// <summary>
+        /// A click does not finish the tool: each click inserts a clone and the tool keeps running (TransferPoint).
+        /// </summary>
+        public override Result MouseDownResult()
+        {
+            return Result.GoOn;
+        }
+
+        /// <summary>
         /// Method to transfer point selection to overlying BaseObject
         /// </summary>
         /// <param name="point">Position point from user</param>
@@ -182,7 +190,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
             {
                 // Clicks outside a valid crease are ignored but still reported as success so the
                 // tool keeps running.
-                return Result.GoOn;
+                return Result.Success;
             }
 
             // Error reporting during this insertion may add layout objects
@@ -240,7 +248,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
                 }
             }
 
-            return Result.GoOn;
+            return Result.Success;
         }
     }
 }

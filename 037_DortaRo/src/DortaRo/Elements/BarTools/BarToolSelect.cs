@@ -92,7 +92,7 @@ namespace DortaRo.Elements.BarTools {
 				menu	= contextMenu;
 				FillMenu();
 			}
-			return CyCore.Tools.Tool.Result.GoOn;
+			return CyCore.Tools.Tool.Result.Success;
 		}
 
 		/// <summary>
@@ -144,6 +144,13 @@ namespace DortaRo.Elements.BarTools {
 		}
 
 		/// <summary>
+		/// A click does not finish the tool: the selection goes on (with the shift key, several bars) until Exit.
+		/// </summary>
+		public override CyCore.Tools.Tool.Result MouseDownResult() {
+			return CyCore.Tools.Tool.Result.GoOn;
+		}
+
+		/// <summary>
 		/// Fire events for the selection.
 		/// </summary>
 		protected override CyCore.Tools.Tool.Result TransferPoint(CyMath.Vector3 point) {
@@ -178,7 +185,7 @@ namespace DortaRo.Elements.BarTools {
 
 				}
 			} // if(node != null)
-			return CyCore.Tools.Tool.Result.GoOn;
+			return CyCore.Tools.Tool.Result.Success;
 		}
 
 		/// <summary>
