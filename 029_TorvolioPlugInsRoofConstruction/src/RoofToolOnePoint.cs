@@ -49,7 +49,9 @@ namespace Torvolio.PlugIns.RoofConstruction
 			// The base class picks the contour; only an Ok result continues into roof creation.
 			Tool.Result res = base.TransferPoint (point);
 
-			if (res == Tool.Result.Done)
+			// The base answers SuccessFinished for a picked contour (060 ToolChooseContour.cs), the answer called Ok
+			// above; Ok itself means going on in the roof window tools (RoofWindowTool.cs).
+			if (res == Tool.Result.SuccessFinished)
 			{
 				// The contour index is checked against the list bounds before it is used.
 				if (this.currentContour < 0 || this.outlineContours == null || this.currentContour >= this.outlineContours.Count)

@@ -268,6 +268,33 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>The automatic roof (the roof plug-in's tool started by its button's handler): a click inside the closed
+        /// outline of the story's walls puts a roof on that outline (a click beside them puts none).</summary>
+        [Fact]
+        public void TheAutomaticRoofCoversTheOutlineOfTheWalls()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(10, 0);
+                ProgramWindow.Point(10, 8);
+                ProgramWindow.Point(0, 8);
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                Hashtable categories = (Hashtable)typeof(MDIParent).GetField("categoriesById", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(window);
+                ToolsData auto = categories.Values.OfType<CategoryToolsData>().SelectMany(c => All(c.CategoryTools))
+                    .First(t => t.ToolClickHandler != null && t.ToolClickHandler.Method.Name == "OnHowRoofAuto");
+                auto.ToolClickHandler(view, auto.ToolID);
+                // a click beside the walls finds no outline: no roof, the tool waits for another click
+                Assert.Equal(CyCore.Tools.Tool.Result.Failed, ProgramWindow.Point(20, 20));
+                ProgramWindow.Answering(form => ProgramWindow.Confirm(form), () => ProgramWindow.Point(5, 4));
+                FenviVan.MelvaTix.Elements.Roof.BaseRoofShape roof = Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<FenviVan.MelvaTix.Elements.Roof.BaseRoofShape>(false));
+                Assert.Equal(4, roof.RoofProps.RoofSections.Count);
+            });
+        }
+
         /// <summary>A wall with a window, written as the code's writer writes it behind the demo check (Save refuses in
         /// the demo), closed and read back by File/Open (full path typed in the open dialog, OK): the window is in its
         /// wall's openings again with its properties, and the wall's solid has its hole.</summary>
