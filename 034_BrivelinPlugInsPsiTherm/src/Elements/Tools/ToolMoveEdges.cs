@@ -158,7 +158,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
                     FetchHitObjects();
                     if (m_hittedEdges.Count == 0)
                     {
-                        result = Result.GoOn;
+                        result = Result.error;
                         Reset();
                     }
                     else
