@@ -327,6 +327,46 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>A window whose top view fill is set (a colour of its representation) shows that fill in the plan
+        /// where it stands, while it is neither selected nor under the mouse.</summary>
+        [Fact]
+        public void AWindowsTopViewFillIsDrawnInThePlan()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseWall wall = Assert.Single(Inserted<BaseWall>(view));
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(6, 0, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                ClickPlugInTool(window, view, "WindowToolConstruction", "WindowHowConstructionFree");
+                Click(view, map.WCtoDC(new Vector3(3, 0, 0)));
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseWindowConstruction opening = Assert.IsType<BaseWindowConstruction>(Assert.Single(wall.Openings.Cast<BaseOpening>()));
+                Color fill = Color.FromArgb(12, 180, 90);
+                opening.RepresentationProps.TopViewFillProps.FillStyle = Torvolio.CyGUI.Drawing.FillStyle.Solid;
+                opening.RepresentationProps.TopViewFillProps.FillColor = fill;
+                CyApp.ActiveDocument.ViewManRemove(opening);
+                CyApp.ActiveDocument.ViewManInsert(opening);
+                CyApp.ActiveDocument.SelectObjects(new SelectionList(), true);
+                ProgramWindow.Mouse(view, "MouseMove", 1, 1, MouseButtons.None);
+                int shown = 0;
+                using (Bitmap plan = new Bitmap(view.ClientSize.Width, view.ClientSize.Height))
+                {
+                    using (Graphics graphics = Graphics.FromImage(plan))
+                        map.DrawAll(graphics, view.ClientRectangle);
+                    for (int x = 0; x < plan.Width; x++)
+                        for (int y = 0; y < plan.Height; y++)
+                            shown += plan.GetPixel(x, y).ToArgb() == fill.ToArgb() ? 1 : 0;
+                }
+                Assert.True(shown > 0);
+            });
+        }
+
         /// <summary>The railing tool (polyline) takes a railing's path along three points, its options panel up;
         /// ended by a double click, it inserts the railing of the dialog (its end object from the catalog) along
         /// them.</summary>

@@ -7,6 +7,7 @@ using System.Text;
 using System.Windows.Forms;
 using FenviVan.MelvaTix.Elements.Roof;
 using Torvolio.CaltaRa;
+using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
 using Torvolio.CyCore.PlugIn;
@@ -99,6 +100,41 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                 ProgramWindow.Click(view, at.X, at.Y);
                 ProgramWindow.Wait(SystemInformation.DoubleClickTime + 300);
                 Assert.Same(roof, Assert.Single(CyApp.ActiveDocument.SelectedObjects.Cast<object>()));
+            });
+        }
+
+        /// <summary>The roof category's roof window, placed free by a click on a roof surface, is in the plan: a
+        /// click on it there selects it (the roof under it, drawn at the same priority, is found there too).</summary>
+        [Fact]
+        public void ARoofWindowPlacedOnARoofIsSelectedByAClickInThePlan()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Assert.NotNull(DrawRoof(window, out int pages));
+                var view = (Torvolio.ZenlaFen.View2D)CyApp.ActiveView;
+                var map = (Torvolio.CyCore.ViewMap2D)view.ViewMap;
+                ProgramWindow.Key(view, Keys.Escape);
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(10, 8, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                System.Drawing.Point at = map.WCtoDC(new Vector3(5, 1.5, 0));
+                Action click = () =>
+                {
+                    ProgramWindow.Mouse(view, "MouseMove", at.X, at.Y, MouseButtons.None);
+                    ProgramWindow.Click(view, at.X, at.Y);
+                };
+                window.InvokeToolClickEvent("099b6712-d9be-4395-b819-d6535407663d");
+                window.InvokeToolClickEvent("01637c14-2f42-46b2-862f-938380843f0c");
+                click();
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseRoofWindow roofWindow = Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofWindow>(false, null).Cast<BaseRoofWindow>());
+                // the roof lies under it at the same drawing priority: a second click at the same point steps to the
+                // next object found there
+                for (int clicks = 0; clicks == 0 || (clicks < 2 && !CyApp.ActiveDocument.SelectedObjects.Contains(roofWindow)); clicks++)
+                {
+                    click();
+                    ProgramWindow.Wait(SystemInformation.DoubleClickTime + 300);
+                }
+                Assert.Same(roofWindow, Assert.Single(CyApp.ActiveDocument.SelectedObjects.Cast<object>()));
             });
         }
 

@@ -96,7 +96,10 @@ namespace Torvolio.CyCore.V2D
 		NotClippable = 1L << 61,
 		TryCam = 1L << 61,
 		CacheTransformCoordinates = 1L << 61,
-		All = ~None,
+		// Every behaviour but drawing only while selected or highlighted: 060 BaseOpening.cs InsertOpeningFilling2DRep
+		// draws an opening's filling with All, and its override in BaseDoor.cs marks the filling DrawSelectedOnly by
+		// itself, only for a bordered door ("drawn only while the door is selected").
+		All = ~(DrawSelectedOnly | DrawHighlightedOnly),
 		Default = Visible | Selectable | Snapable,
 		// the default flags under a second name (AECElement's measure lines, which are drawn only when visible)
 		DefaultFlags = Default,
