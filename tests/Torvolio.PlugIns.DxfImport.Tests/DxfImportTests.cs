@@ -6,6 +6,7 @@ using System.Windows.Forms;
 using TeighaX;
 using Torvolio.CyCore;
 using Torvolio.CyCore.PlugIn;
+using Torvolio.CyCore.V2D;
 using Torvolio.CyGUI;
 using Torvolio.PrilaZo.IO;
 using Torvolio.Tests;
@@ -23,8 +24,7 @@ namespace Torvolio.PlugIns.DxfImport.Tests
         [Fact]
         public void ImportPlacesTheDxfAsADrawing()
         {
-            string file = Guid.NewGuid().ToString("N") + ".dxf";
-            File.WriteAllText(file, string.Join("\n",
+            BAcadDrawing drawing = Import(
                 "0", "SECTION", "2", "TABLES", "0", "TABLE", "2", "LAYER",
                 "0", "LAYER", "2", "WALLS", "62", "1", "0", "LAYER", "2", "NOTES", "62", "3", "0", "ENDTAB", "0", "ENDSEC",
                 "0", "SECTION", "2", "ENTITIES",
@@ -32,7 +32,38 @@ namespace Torvolio.PlugIns.DxfImport.Tests
                 "0", "LWPOLYLINE", "8", "WALLS", "90", "3", "70", "1", "10", "0", "20", "0", "10", "4", "20", "0", "10", "4", "20", "2",
                 "0", "CIRCLE", "8", "NOTES", "10", "2.0", "20", "1.0", "30", "0.0", "40", "0.5",
                 "0", "TEXT", "8", "NOTES", "10", "1.0", "20", "1.0", "30", "0.0", "40", "0.25", "1", "Room 1",
-                "0", "ENDSEC", "0", "EOF") + "\n");
+                "0", "ENDSEC", "0", "EOF");
+            Assert.Equal(4, drawing.V2DObjects.Count);
+        }
+
+        /// <summary>Texts land where the file puts them beside its lines: a left text's box starts at its insertion
+        /// point, a middle-centred multiline text's box is centred on its point (the import turns the point into the
+        /// box's top-left corner; the text is not shifted by its alignment a second time).</summary>
+        [Fact]
+        public void ImportedTextsStandWhereTheFileSetsThem()
+        {
+            BAcadDrawing drawing = Import(
+                "0", "SECTION", "2", "ENTITIES",
+                "0", "LINE", "8", "0", "10", "0.0", "20", "0.0", "30", "0.0", "11", "4.0", "21", "0.0", "31", "0.0",
+                "0", "TEXT", "8", "0", "10", "0.0", "20", "0.0", "30", "0.0", "40", "0.25", "1", "Room 1",
+                "0", "MTEXT", "8", "0", "10", "2.0", "20", "1.0", "30", "0.0", "40", "0.25", "41", "2.0", "71", "5", "1", "Living",
+                "0", "ENDSEC", "0", "EOF");
+            V2DBoundingBox line = drawing.V2DObjects.OfType<V2DLine>().Single().GetBoundingBox(null, null);
+            V2DBoundingBox text = drawing.V2DObjects.OfType<V2DText>().Single(t => t.Text == "Room 1").GetBoundingBox(null, null);
+            V2DBoundingBox mtext = drawing.V2DObjects.OfType<V2DText>().Single(t => t.Text == "Living").GetBoundingBox(null, null);
+            Assert.Equal(line.min.x, text.min.x, 6);
+            Assert.Equal(line.min.y, text.min.y, 6);
+            Assert.Equal(line.min.x + 2.0, (mtext.min.x + mtext.max.x) / 2, 6);
+            Assert.Equal(line.min.y + 1.0, (mtext.min.y + mtext.max.y) / 2, 6);
+        }
+
+        /// <summary>Imports a DXF of the given lines through the plug-in's File > Import command in a new document's
+        /// view (open dialog, import dialog) and places it at a point; answers the drawing placed.</summary>
+        private static BAcadDrawing Import(params string[] lines)
+        {
+            string file = Guid.NewGuid().ToString("N") + ".dxf";
+            File.WriteAllText(file, string.Join("\n", lines) + "\n");
+            BAcadDrawing drawing = null;
             try
             {
                 ProgramWindow.Run(window =>
@@ -57,14 +88,14 @@ namespace Torvolio.PlugIns.DxfImport.Tests
                     }, () => command.Invoke(data.PlugIn, new object[] { Application.ActiveView, null }));
                     ProgramWindow.Point(1, 1);
 
-                    BAcadDrawing drawing = Assert.Single(foil.BaseObjectList.OfType<BAcadDrawing>());
-                    Assert.Equal(4, drawing.V2DObjects.Count);
+                    drawing = Assert.Single(foil.BaseObjectList.OfType<BAcadDrawing>());
                 });
             }
             finally
             {
                 File.Delete(file);
             }
+            return drawing;
         }
     }
 }

@@ -321,9 +321,10 @@ namespace Torvolio.PlugIns.DxfImport.Entities
 
 		public override V2DObject CreateV2DObject()
 		{
+			// UpdatePosition has turned the point into the box's top-left corner
 			V2DText result = new V2DText(new Vector2(mPoint), mText,
 				mWorldFont, mWorldHeight, mWorldWidth, mTextData.Scaled, mAngle, mTextData.Color, mLineCount,
-				mTextData.HAlign, mTextData.VAlign, V2DObjectBehaviorFlags.SnapAllowed | V2DObjectBehaviorFlags.SelectAllowed, cCurrVersion);
+				HAlignment.Left, VAlignment.Top, V2DObjectBehaviorFlags.SnapAllowed | V2DObjectBehaviorFlags.SelectAllowed, cCurrVersion);
 
 			if (mSwitches != null)
 			{

@@ -178,7 +178,8 @@ namespace Torvolio.PlugIns.DxfImport.Entities
 
         public override V2DObject CreateV2DObject()
         {
-            return new V2DText(new Vector2(this.pointField), this.textField, this.fontField, this.worldHeightField, this.worldWidthField, this.dataField.Scaled, this.worldAngleField, this.dataField.Color, 1, this.dataField.HAlign, this.dataField.VAlign, V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Printable | V2DObjectBehaviorFlags.Exportable, 10);
+            // UpdatePosition has turned the point into the box's top-left corner
+            return new V2DText(new Vector2(this.pointField), this.textField, this.fontField, this.worldHeightField, this.worldWidthField, this.dataField.Scaled, this.worldAngleField, this.dataField.Color, 1, HAlignment.Left, VAlignment.Top, V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Printable | V2DObjectBehaviorFlags.Exportable, 10);
         }
 
         /// <summary>
