@@ -57,9 +57,38 @@ namespace Torvolio.PlugIns.DxfImport.Tests
             Assert.Equal(line.min.y + 1.0, (mtext.min.y + mtext.max.y) / 2, 6);
         }
 
-        /// <summary>Imports a DXF of the given lines through the plug-in's File > Import command in a new document's
-        /// view (open dialog, import dialog) and places it at a point; answers the drawing placed.</summary>
+        /// <summary>A drawing in millimetres is imported in metres: in the import dialog the user opens Options, types
+        /// the scale 0.001 and leaves the field; a line of 4000 lands 4 m long (the options' popup is made by its
+        /// Opening handler on the first open).</summary>
+        [Fact]
+        public void TheOptionsScaleScalesTheImport()
+        {
+            BAcadDrawing drawing = Import(form =>
+            {
+                Infragistics.Win.Misc.UltraDropDownButton options = ProgramWindow.AllControls(form).OfType<Infragistics.Win.Misc.UltraDropDownButton>().Single();
+                options.PerformClick();
+                Control popup = ((Infragistics.Win.Misc.UltraPopupControlContainer)options.PopupItem).PopupControl;
+                TextBox scale = ProgramWindow.AllControls(popup).OfType<TextBox>().Single();
+                scale.Focus();
+                scale.Text = "0.001";
+                ProgramWindow.Key(scale, Keys.Tab);
+            },
+                "0", "SECTION", "2", "ENTITIES",
+                "0", "LINE", "8", "0", "10", "0.0", "20", "0.0", "30", "0.0", "11", "4000.0", "21", "0.0", "31", "0.0",
+                "0", "ENDSEC", "0", "EOF");
+            V2DBoundingBox line = drawing.V2DObjects.OfType<V2DLine>().Single().GetBoundingBox(null, null);
+            Assert.Equal(4.0, line.Width, 6);
+        }
+
         private static BAcadDrawing Import(params string[] lines)
+        {
+            return Import(null, lines);
+        }
+
+        /// <summary>Imports a DXF of the given lines through the plug-in's File > Import command in a new document's
+        /// view (open dialog, import dialog, where the user does <paramref name="inDialog"/> first) and places it at a
+        /// point; answers the drawing placed.</summary>
+        private static BAcadDrawing Import(Action<Form> inDialog, params string[] lines)
         {
             string file = Guid.NewGuid().ToString("N") + ".dxf";
             File.WriteAllText(file, string.Join("\n", lines) + "\n");
@@ -82,7 +111,10 @@ namespace Torvolio.PlugIns.DxfImport.Tests
                     ProgramWindow.Answering(form =>
                     {
                         if (!(form is CyOpenFileDialog))
+                        {
+                            inDialog?.Invoke(form);
                             return ProgramWindow.Confirm(form);
+                        }
                         ProgramWindow.AllControls(form).Single(c => c.Name == "cboFile").Text = file;
                         return ProgramWindow.AllControls(form).OfType<Button>().Single(b => b.Name == "btnOk");
                     }, () => command.Invoke(data.PlugIn, new object[] { Application.ActiveView, null }));

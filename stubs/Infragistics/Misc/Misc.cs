@@ -188,10 +188,10 @@ namespace Infragistics.Win.Misc
 
         public void Show(Point screenLocation)
         {
-            if (PopupControl == null) return;
+            // an Opening handler may make the popup control on its first open
             var args = new CancelEventArgs();
             Opening?.Invoke(this, args);
-            if (args.Cancel) return;
+            if (args.Cancel || PopupControl == null) return;
             Close();
             if (PopupControl.Parent != null) PopupControl.Parent.Controls.Remove(PopupControl);
             dropDown = new ToolStripDropDown { Padding = Padding.Empty };
