@@ -518,8 +518,8 @@ namespace Torvolio.ZenlaFen
             cyFileType2.Loaders.Add(new SymbolLoader());
             cyFileType2.Writers.Add(new SymbolWriter());
             // the chimney and the line pages pick symbols with the loaders of Symbol3D and BinaryFile, the catalog
-            // lists and opens them with those of cySymbol
-            foreach (CyFileType symbolFileType in new[] { CyFileType.Symbol3D, CyFileType.BinaryFile, CyFileType.cySymbol })
+            // lists and opens them with those of cySymbol, the plan places a dropped symbol with those of Symbol_2D
+            foreach (CyFileType symbolFileType in new[] { CyFileType.Symbol3D, CyFileType.BinaryFile, CyFileType.cySymbol, CyFileType.Symbol_2D })
                 IOManager.IORegistry[symbolFileType].Loaders.Add(new SymbolLoader());
 
             var cyFileType3 = IOManager.IORegistry[CyFileType.CyExport];

@@ -2493,7 +2493,7 @@ namespace Torvolio.CyCore
 				{
 					V2DObjectList v2DObjList = null;
 					IGraphics2DLoader graphics2DLoader =
-						IOManager.IORegistry[CyFileType.Symbol].FindLoaderByExtension(fileName) as
+						IOManager.IORegistry[CyFileType.Symbol_2D].FindLoaderByExtension(fileName) as
 							IGraphics2DLoader;
 					if(graphics2DLoader != null)
 					{
