@@ -652,7 +652,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
                 string createContourUndoText = string.Format("{0} ({1} 2//2)", toolText, stepText);
                 // Step two records the insertion of the new polygon as a second entry, giving the
                 // two undo steps shown in the texts.
-                document.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, createContourUndoText, null, false);
+                document.DocUndoManager.OpenEntry(UndoManager.UndoType.Undo, createContourUndoText, null, false);
 
 				// Arc and polygon sources pass on their filled properties. A line source falls
 				// back to the default polygon properties.

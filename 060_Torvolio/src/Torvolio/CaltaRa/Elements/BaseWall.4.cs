@@ -245,7 +245,7 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
 			base.OnDocumentUndoRedo (sender, undoRedoData);
 
 			if(undoRedoData==null || undoRedoData.UndoRedoEntry==null ||
-				undoRedoData.UndoRedoEntry.TheType!= CyCore.UndoRedo.UndoManager.UndoType.Deleted)
+				undoRedoData.UndoRedoEntry.TheType!= CyCore.UndoRedo.UndoManager.UndoType.Delete)
 				return;
 
 			// There is nothing to remap when neither reference is set.
