@@ -710,5 +710,34 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 AssertNear(windowAt, opening.Transformation.ExtractTranslate());
             });
         }
+
+        /// <summary>"Copy mirrored" of the building category makes a mirrored copy of the building, its walls and
+        /// window; one Undo takes the whole copy back, leaving the one building as it was.</summary>
+        [Fact]
+        public void UndoTakesBackAMirroredCopyOfTheBuilding()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                BaseWall wall;
+                RoomWithAWindow(window, view, out wall);
+                Document doc = view.Document;
+                Torvolio.CaltaRa.Model.BEnvironment env = Torvolio.CaltaRa.AECManager.GetEnvironment(doc);
+
+                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                PopupMenuTool categories = (PopupMenuTool)bars.Toolbars["Modification"].Tools["ModificationCategories"];
+                ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Edit building tool name")).Checked = true;
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("EditBuildingHow5").ToString());
+                ProgramWindow.Point(10, 0);
+                ProgramWindow.Point(10, 5);
+                Assert.Equal(2, env.Buildings.Count);
+                Assert.Equal(8, doc.FindBaseObjectsByType<BaseWall>(true).Count);
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Equal(1, env.Buildings.Count);
+                Assert.Equal(4, doc.FindBaseObjectsByType<BaseWall>(true).Count);
+                Assert.Single(doc.FindBaseObjectsByType<BaseOpening>(true));
+            });
+        }
     }
 }

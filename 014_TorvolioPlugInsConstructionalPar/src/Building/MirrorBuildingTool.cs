@@ -184,7 +184,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                 // Only building creation and the copied hierarchy share this undo entry; stories
                 // and foils are inserted with NoUndo, and the entry is closed before the mirror
                 // and post-processing run.
-                this.document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, Torvolio.CaltaRa.ResourceHelper.GetString("strBuildingSingular"));
+                this.document.DocUndoManager.OpenEntry(UndoManager.UndoType.Normal, Torvolio.CaltaRa.ResourceHelper.GetString("strBuildingSingular"));
                 var environment = AECManager.GetEnvironment(this.document);
                 BBuilding newBuilding = new BBuilding(this.document, environment);
                 this.document.Insert(newBuilding, environment.Foil, Document.UndoMode.UndoEnabled);

@@ -88,7 +88,7 @@ namespace Torvolio.CyCore.UndoRedo
 			Add, Additive, AddObject, CreateNewObjects, Delete, DeleteAElement, DeleteBObject, Deletion, Edit,
 			Element, Enclosed, eRegisterExecution, eRestoreElement, eTransformed, GeometryModification, grouping,
 			Insert, InsertAElement, Insertion, Modification, Modified, ModifyObject, Move, None, none,
-			NormalUndo, normalUndoEntry, Object, ObjectCreation, ObjectRedim, PropertyChange, Remove, Replay, Reshape,
+			Normal, NormalUndo, normalUndoEntry, Object, ObjectCreation, ObjectRedim, PropertyChange, Remove, Replay, Reshape,
 			SingleCommand, Standard, Transform, treeList, TreeMutation, UndoRedo, Update, User, UserData,
 			UTUpdateObjects, WriteAccessOpened,
 			/// <summary>The first commit's wall removal (060 CaltaRa/AECManager.4.cs:699) tests the current entry for (UndoType)4, Changed, where its twin for strip foundations (AECManager.5.cs:354) tests Modify, before the same DeleteWall(wall, !flag).</summary>
@@ -107,7 +107,7 @@ namespace Torvolio.CyCore.UndoRedo
 			{
 				case UndoType.Add: case UndoType.AddObject: case UndoType.CreateNewObjects: case UndoType.Insert:
 				case UndoType.InsertAElement: case UndoType.Insertion: case UndoType.None: case UndoType.none:
-				case UndoType.NormalUndo: case UndoType.ObjectCreation: case UndoType.Replay: case UndoType.treeList:
+				case UndoType.Normal: case UndoType.NormalUndo: case UndoType.ObjectCreation: case UndoType.Replay: case UndoType.treeList:
 				case UndoType.User:
 					return UndoType.Inserted;
 				case UndoType.Delete: case UndoType.DeleteAElement: case UndoType.DeleteBObject: case UndoType.Deletion:

@@ -112,7 +112,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools
                         // Group solid geometry is built after the windows are rebuilt, so their
                         // openings are already in place.
                         group.ConstructSolidGeometryEx(true);
-                        group.AddUndoEntry(Document.UndoMode.AddElement, UndoManager.UndoType.Inserted);
+                        group.AddUndoEntry(Document.UndoMode.AddElement, UndoManager.UndoType.Normal);
 
                         group.InsertTreeToDocument(TreeArgs.defaultTreeArgs, this.foil, true);
                         AECManager.EnableClipping();
@@ -151,7 +151,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools
                                 group1.RemoveTreeFromDocument(TreeArgs.defaultTreeArgs);
 
                                 group.ConstructSolidGeometryEx(true);
-                                group.AddUndoEntry(Document.UndoMode.AddElement, UndoManager.UndoType.Inserted);
+                                group.AddUndoEntry(Document.UndoMode.AddElement, UndoManager.UndoType.Normal);
 
                                 group.InsertTreeToDocument(TreeArgs.defaultTreeArgs, this.foil, true);
                                 AECManager.EnableClipping();
@@ -181,7 +181,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools
                                 group2.RemoveTreeFromDocument(TreeArgs.defaultTreeArgs);
 
                                 group.ConstructSolidGeometryEx(true);
-                                group.AddUndoEntry(Document.UndoMode.AddElement, UndoManager.UndoType.Inserted);
+                                group.AddUndoEntry(Document.UndoMode.AddElement, UndoManager.UndoType.Normal);
 
                                 group.InsertTreeToDocument(TreeArgs.defaultTreeArgs, this.foil, true);
                                 AECManager.EnableClipping();

@@ -95,7 +95,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools
                         roof2.RemoveTreeFromDocument(TreeArgs.defaultTreeArgs);
 
                         group.ConstructSolidGeometryEx(true);
-                        group.AddUndoEntry(Document.UndoMode.AddElement, UndoManager.UndoType.Inserted);
+                        group.AddUndoEntry(Document.UndoMode.AddElement, UndoManager.UndoType.Normal);
 
                         // The group goes into this tool's foil, so the merged roof can end up on a
                         // different layer than either source roof.
@@ -140,7 +140,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools
                                 group1.RemoveTreeFromDocument(TreeArgs.defaultTreeArgs);
 
                                 group.ConstructSolidGeometryEx(true);
-                                group.AddUndoEntry(Document.UndoMode.AddElement, UndoManager.UndoType.Inserted);
+                                group.AddUndoEntry(Document.UndoMode.AddElement, UndoManager.UndoType.Normal);
 
                                 group.InsertTreeToDocument(TreeArgs.defaultTreeArgs, this.foil, true);
                                 AECManager.EnableClipping();
@@ -171,7 +171,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools
                                 group2.RemoveTreeFromDocument(TreeArgs.defaultTreeArgs);
 
                                 group.ConstructSolidGeometryEx(true);
-                                group.AddUndoEntry(Document.UndoMode.AddElement, UndoManager.UndoType.Inserted);
+                                group.AddUndoEntry(Document.UndoMode.AddElement, UndoManager.UndoType.Normal);
 
                                 group.InsertTreeToDocument(TreeArgs.defaultTreeArgs, this.foil, true);
                                 AECManager.EnableClipping();
