@@ -1076,7 +1076,7 @@ namespace Torvolio.CaltaRa.Model
             bool enableAfterwardsDialog = Document.DisableAllViewMans(ViewMan.DefaultViewManUpdateFlags);
             BEnvironment env = AECManager.GetEnvironment(Document);
 
-            Document.DocUndoManager.OpenEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Inserted, ResourceHelper.GetString("strNewStory"));
+            Document.DocUndoManager.OpenEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Undo, ResourceHelper.GetString("strNewStory"));
             // The new story's level starts at the source story's level and moves by this offset.
             // Above, it moves up by the source story's height; below, it moves down by the new
             // story's own height. Example: source at 3.0 with height 2.8 and adding above gives
