@@ -90,7 +90,7 @@ namespace Torvolio.Plugins.Terrain
                 BaseTerrain baseTerrain = baseTerrainProperties.Parent as BaseTerrain;
                 if (baseTerrain != null)
                 {
-                    numNN.Value = ((Torvolio.CaltaRa.BFoilAEC)baseTerrain.Foil).Props.Level;
+                    numNN.Value = baseTerrain.Foil.FoilProps.LevelAboveSea;
                 }
             }
             base.OnInitDialogPage(sender, e);
@@ -221,7 +221,7 @@ namespace Torvolio.Plugins.Terrain
             {
                 // This is the only place the sea level is committed, since UpdateDialogData never
                 // writes numNN.
-                ((Torvolio.CaltaRa.BFoilAEC)baseTerrain.Foil).Props.Level = numNN.Value;
+                baseTerrain.Foil.FoilProps.LevelAboveSea = numNN.Value;
             }
         }
 

@@ -28,6 +28,7 @@ namespace Torvolio.CyCore
 		/// again) so that they are not lost. Null while there is none.
 		/// </summary>
 		internal FileChunkList objectBlackBox;
+		private BFoilProps foilProps = new BFoilProps();
 
 		public BFoil(Document doc, string name, WorkingPlane workingPlane)
 			: this(doc, name, workingPlane, true)
@@ -48,6 +49,7 @@ namespace Torvolio.CyCore
 			this.foilName = source.foilName;
 			this.workingPlane = new WorkingPlane(source.workingPlane);
 			this.isSelectable = source.isSelectable;
+			this.foilProps.LevelAboveSea = source.foilProps.LevelAboveSea;
 		}
 
 		protected BFoil(SerializationInfo info, StreamingContext context)
@@ -57,6 +59,10 @@ namespace Torvolio.CyCore
 			this.workingPlane = (WorkingPlane)info.GetValue("WorkingPlane", typeof(WorkingPlane));
 			this.isSelectable = info.GetBoolean("IsSelectable");
 			this.objectBlackBox = (FileChunkList)info.GetValue("ObjectBlackBox", typeof(FileChunkList));
+			// files written before foils had their settings hold none
+			foreach (SerializationEntry entry in info)
+				if (entry.Name == "LevelAboveSea")
+					this.foilProps.LevelAboveSea = (double)entry.Value;
 		}
 
 		#region properties
@@ -65,6 +71,14 @@ namespace Torvolio.CyCore
 		{
 			get { return this.foilName; }
 			set { this.foilName = value; }
+		}
+
+		/// <summary>
+		/// The foil's own settings (its level above sea).
+		/// </summary>
+		public BFoilProps FoilProps
+		{
+			get { return this.foilProps; }
 		}
 
 		public WorkingPlane WorkingPlane
@@ -214,6 +228,7 @@ namespace Torvolio.CyCore
 			info.AddValue("WorkingPlane", this.workingPlane);
 			info.AddValue("IsSelectable", this.isSelectable);
 			info.AddValue("ObjectBlackBox", this.objectBlackBox);
+			info.AddValue("LevelAboveSea", this.foilProps.LevelAboveSea);
 		}
 
 		/// <summary>

@@ -61,6 +61,31 @@ namespace Torvolio.PlugIns.Terrain.Tests
             });
         }
 
+        /// <summary>The terrain selected and its properties dialog opened with Edit/Properties: its page shows the
+        /// terrain's foil's level above sea; the user types a sea level of 245 and a width of 50 and confirms with
+        /// OK, and the terrain and its foil take them.</summary>
+        [Fact]
+        public void TheTerrainsDialogOpensFromEditProperties()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                BaseTerrain terrain = AECManager.GetEnvironment(doc).Terrain.TerrainObject;
+                doc.SelectObject(terrain, true);
+                var answered = ProgramWindow.Answering(dialog =>
+                {
+                    var numbers = ProgramWindow.AllControls(dialog).OfType<CyGUI.Controls.NumericEditor>().ToList();
+                    ProgramWindow.AllControls(numbers.Single(n => n.Name == "numNN")).OfType<TextBoxBase>().First().Text = "245";
+                    ProgramWindow.AllControls(numbers.Single(n => n.Name == "numWidth")).OfType<TextBoxBase>().First().Text = "50";
+                    return ProgramWindow.Confirm(dialog);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+
+                Assert.Single(answered);
+                Assert.Equal(245, terrain.Foil.FoilProps.LevelAboveSea, 6);
+                Assert.Equal(50, ((BaseTerrainProperties)terrain.Properties.GetTypedObject(typeof(BaseTerrainProperties))).Width, 6);
+            });
+        }
+
         /// <summary>The terrain volume (what its tool does on a click): the excavation dialog opens over the
         /// window with its three pages, each with its picture, and the volumes page lists the building and the
         /// terrain excavations with their sums.</summary>
