@@ -86,6 +86,39 @@ namespace Torvolio.PlugIns.Terrain.Tests
             });
         }
 
+        /// <summary>A width of 50 given to the terrain in its dialog, then Edit/Undo: the document's terrain is the one
+        /// in the document again, 100 wide and built, and the height point tool clicked then places its point on it.</summary>
+        [Fact]
+        public void UndoOfTheTerrainsDialogGivesTheTerrainBack()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                doc.SelectObject(AECManager.GetEnvironment(doc).Terrain.TerrainObject, true);
+                ProgramWindow.Answering(dialog =>
+                {
+                    var width = ProgramWindow.AllControls(dialog).OfType<CyGUI.Controls.NumericEditor>().Single(n => n.Name == "numWidth");
+                    ProgramWindow.AllControls(width).OfType<TextBoxBase>().First().Text = "50";
+                    return ProgramWindow.Confirm(dialog);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                window.InvokeToolClickEvent("Undo");
+
+                BaseTerrain terrain = AECManager.GetEnvironment(doc).Terrain.TerrainObject;
+                Assert.Same(doc.FoilShell, terrain.Foil);
+                Assert.Equal(100, ((BaseTerrainProperties)terrain.Properties.GetTypedObject(typeof(BaseTerrainProperties))).Width, 6);
+                double before = terrain.GetVolume();
+                Assert.True(before > 0);
+                window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("TerrainContoursHow1").ToString());
+                ProgramWindow.Answering(dialog =>
+                {
+                    var height = ProgramWindow.AllControls(dialog).OfType<CyGUI.Controls.NumericEditor>().Single(n => n.Name == "numHeight");
+                    ProgramWindow.AllControls(height).OfType<TextBoxBase>().First().Text = "3";
+                    return ProgramWindow.Confirm(dialog);
+                }, () => ProgramWindow.Point(10, 10));
+                Assert.True(AECManager.GetEnvironment(doc).Terrain.TerrainObject.GetVolume() > before);
+            });
+        }
+
         /// <summary>The terrain volume (what its tool does on a click): the excavation dialog opens over the
         /// window with its three pages, each with its picture, and the volumes page lists the building and the
         /// terrain excavations with their sums.</summary>

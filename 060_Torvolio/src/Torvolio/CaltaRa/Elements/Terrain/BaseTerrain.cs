@@ -1149,6 +1149,17 @@ using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
       ConstructSolidGeometry();
     }
 
+    /// <summary>
+    /// The terrain that Undo or Redo puts in place of a changed one is the environment's terrain,
+    /// built with its elements.
+    /// </summary>
+    public override void FinalizeInsert(bool sendEvents)
+    {
+      base.FinalizeInsert(sendEvents);
+      AECManager.GetEnvironment(Document).Terrain.TerrainObject = this;
+      Rebuild(false);
+    }
+
     public override void OnReconstructReferences()
     {
       base.OnReconstructReferences();
