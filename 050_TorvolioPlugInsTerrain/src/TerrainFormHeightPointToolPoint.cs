@@ -66,7 +66,12 @@ namespace Torvolio.Plugins.Terrain
                     BEnvironment environment = AECManager.GetEnvironment(document);
                     // The point goes on the current foil only if that foil belongs to the terrain
                     // group; otherwise it goes on the terrain's own foil.
-                    document.Insert(terrainHeightPoint, ((BGroup)environment.Terrain.TerrainObject.Foil).BaseObjectList.Contains(Foil) ? Foil : environment.Terrain.TerrainObject.Foil, ResourceHelper.GetString("strTerrainHeightTextSingular"));
+                    // The point and its height text are inserted (and undone) together; the text goes into the
+                    // point's foil, where the point looks for it.
+                    document.DocUndoManager.OpenEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Inserted, ResourceHelper.GetString("strTerrainHeightTextSingular"));
+                    document.Insert(terrainHeightPoint, ((BGroup)environment.Terrain.TerrainObject.Foil).BaseObjectList.Contains(Foil) ? Foil : environment.Terrain.TerrainObject.Foil, Document.UndoMode.CreateItem);
+                    document.Insert(text, terrainHeightPoint.Foil, Document.UndoMode.CreateItem);
+                    document.DocUndoManager.CloseEntry();
                     terrainHeightPoint.Props.TextProps.CopyValuesTo(text.TextProps);
                     // The label is taken out of the view manager and put back around RebuildText
                     // so the views pick up the new text.

@@ -119,6 +119,33 @@ namespace Torvolio.PlugIns.Terrain.Tests
             });
         }
 
+        /// <summary>A height point placed with the height point button at a height of 3 gets its height text in the
+        /// plan: a text of "3" metres belonging to the point, in the point's foil; one Undo takes both back.</summary>
+        [Fact]
+        public void AHeightPointGetsItsHeightTextAndUndoTakesBothBack()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("TerrainContoursHow1").ToString());
+                ProgramWindow.Answering(dialog =>
+                {
+                    var height = ProgramWindow.AllControls(dialog).OfType<CyGUI.Controls.NumericEditor>().Single(n => n.Name == "numHeight");
+                    ProgramWindow.AllControls(height).OfType<TextBoxBase>().First().Text = "3";
+                    return ProgramWindow.Confirm(dialog);
+                }, () => ProgramWindow.Point(10, 10));
+
+                TerrainFormHeightPoint point = doc.FindBaseObjectsByType<TerrainFormHeightPoint>(false).Single();
+                BHeightPointText text = doc.FindBaseObjectsByType<BHeightPointText>(false).Single();
+                Assert.Same(point, text.Parent);
+                Assert.Same(point.Foil, text.Foil);
+                Assert.StartsWith("3", text.TextProps.Text);
+                window.InvokeToolClickEvent("Undo");
+                Assert.Empty(doc.FindBaseObjectsByType<TerrainFormHeightPoint>(false));
+                Assert.Empty(doc.FindBaseObjectsByType<BHeightPointText>(false));
+            });
+        }
+
         /// <summary>The terrain volume (what its tool does on a click): the excavation dialog opens over the
         /// window with its three pages, each with its picture, and the volumes page lists the building and the
         /// terrain excavations with their sums.</summary>
