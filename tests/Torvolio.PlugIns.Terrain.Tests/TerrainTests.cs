@@ -146,6 +146,52 @@ namespace Torvolio.PlugIns.Terrain.Tests
             });
         }
 
+        /// <summary>A building pit: four walls drawn with the constructional parts' wall tool (10 x 8 m), the terrain
+        /// raised over them by a height point of 2 m at their middle, then the terrain volume button: its excavation
+        /// page shows the project's excavation (the building's part in the ground), each value beside its caption,
+        /// and none of the page's parts lies over another.</summary>
+        [Fact]
+        public void TheExcavationPageShowsTheBuildingPit()
+        {
+            ProgramWindow.Run(window =>
+            {
+                NewDocument(window);
+                // the walls are drawn in a plan view (Window/New 2D view)
+                window.InvokeToolClickEvent("New2DView");
+                var bars = window.Controls.OfType<Infragistics.Win.UltraWinToolbars.UltraToolbarsDockArea>().First().ToolbarsManager;
+                window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<Infragistics.Win.UltraWinToolbars.ToolBase>().First(t => t.SharedProps.Caption == "Constructional parts").Key);
+                window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<Infragistics.Win.UltraWinToolbars.ToolBase>().First(t => t.SharedProps.Caption == "Wall tool").Key);
+                window.InvokeToolClickEvent(bars.Toolbars["How"].Tools.Cast<Infragistics.Win.UltraWinToolbars.ToolBase>()
+                    .First(t => t.SharedProps.Caption == "Multi two points" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
+                foreach (double[] corner in new[] { new[] { 0.0, 0 }, new[] { 10.0, 0 }, new[] { 10.0, 8 }, new[] { 0.0, 8 }, new[] { 0.0, 0 } })
+                    ProgramWindow.Point(corner[0], corner[1]);
+                ProgramWindow.Key((Control)CyApp.ActiveView, Keys.Escape);
+                window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("TerrainContoursHow1").ToString());
+                ProgramWindow.Answering(dialog =>
+                {
+                    var height = ProgramWindow.AllControls(dialog).OfType<CyGUI.Controls.NumericEditor>().Single(n => n.Name == "numHeight");
+                    ProgramWindow.AllControls(height).OfType<TextBoxBase>().First().Text = "2";
+                    return ProgramWindow.Confirm(dialog);
+                }, () => ProgramWindow.Point(5, 4));
+
+                ExcavationPropertiesPage page = null;
+                double excavation = 0;
+                ProgramWindow.Answering(dialog =>
+                {
+                    page = ProgramWindow.AllControls(dialog).OfType<ExcavationPropertiesPage>().Single();
+                    excavation = ProgramWindow.AllControls(page).OfType<CyGUI.Controls.NumericEditor>().Single(n => n.Name == "numProjectExcavation").Value;
+                    return ProgramWindow.Confirm(dialog);
+                }, () => window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("TerrainVolume").ToString()));
+
+                Assert.True(excavation > 100, "excavation: " + excavation);
+                Control[] parts = page.Controls.Cast<Control>().ToArray();
+                Assert.Equal(4, parts.Length);
+                Assert.All(parts, a => Assert.DoesNotContain(parts, b => b != a && b.Bounds.IntersectsWith(a.Bounds)));
+                Control project = parts.Single(c => c.Name == "grpProjectVolume");
+                Assert.NotEmpty(project.Controls.Cast<Control>().Single(c => c.Name == "lblExcavationOverall").Text);
+            });
+        }
+
         /// <summary>The terrain volume (what its tool does on a click): the excavation dialog opens over the
         /// window with its three pages, each with its picture, and the volumes page lists the building and the
         /// terrain excavations with their sums.</summary>
