@@ -148,8 +148,8 @@ namespace Torvolio.PlugIns.Terrain.Tests
 
         /// <summary>A building pit: four walls drawn with the constructional parts' wall tool (10 x 8 m), the terrain
         /// raised over them by a height point of 2 m at their middle, then the terrain volume button: its excavation
-        /// page shows the project's excavation (the building's part in the ground), each value beside its caption,
-        /// and none of the page's parts lies over another.</summary>
+        /// page shows the project's excavation (the building's part in the ground) beside its caption, and on none of
+        /// the dialog's pages does one part lie over another.</summary>
         [Fact]
         public void TheExcavationPageShowsTheBuildingPit()
         {
@@ -174,21 +174,26 @@ namespace Torvolio.PlugIns.Terrain.Tests
                     return ProgramWindow.Confirm(dialog);
                 }, () => ProgramWindow.Point(5, 4));
 
+                CyUserDialogPage[] pages = null;
                 ExcavationPropertiesPage page = null;
                 double excavation = 0;
                 ProgramWindow.Answering(dialog =>
                 {
-                    page = ProgramWindow.AllControls(dialog).OfType<ExcavationPropertiesPage>().Single();
+                    pages = ProgramWindow.AllControls(dialog).OfType<CyDialogPageContainer>().Single().PageNodes
+                        .Cast<CyPageNode>().Select(node => node.DialogPage).ToArray();
+                    page = pages.OfType<ExcavationPropertiesPage>().Single();
                     excavation = ProgramWindow.AllControls(page).OfType<CyGUI.Controls.NumericEditor>().Single(n => n.Name == "numProjectExcavation").Value;
                     return ProgramWindow.Confirm(dialog);
                 }, () => window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("TerrainVolume").ToString()));
 
                 Assert.True(excavation > 100, "excavation: " + excavation);
-                Control[] parts = page.Controls.Cast<Control>().ToArray();
-                Assert.Equal(4, parts.Length);
-                Assert.All(parts, a => Assert.DoesNotContain(parts, b => b != a && b.Bounds.IntersectsWith(a.Bounds)));
-                Control project = parts.Single(c => c.Name == "grpProjectVolume");
-                Assert.NotEmpty(project.Controls.Cast<Control>().Single(c => c.Name == "lblExcavationOverall").Text);
+                Assert.NotEmpty(ProgramWindow.AllControls(page).Single(c => c.Name == "lblExcavationOverall").Text);
+                Assert.Equal(3, pages.Length);
+                foreach (Control parent in pages.SelectMany(p => new Control[] { p }.Concat(ProgramWindow.AllControls(p).OfType<GroupBox>())))
+                {
+                    Control[] parts = parent.Controls.Cast<Control>().ToArray();
+                    Assert.All(parts, a => Assert.DoesNotContain(parts, b => b != a && b.Bounds.IntersectsWith(a.Bounds)));
+                }
             });
         }
 
