@@ -61,6 +61,142 @@ namespace Torvolio.PlugIns.Terrain.Tests
             });
         }
 
+        /// <summary>The terrain selected and its properties dialog opened with Edit/Properties: its page shows the
+        /// terrain's foil's level above sea; the user types a sea level of 245 and a width of 50 and confirms with
+        /// OK, and the terrain and its foil take them.</summary>
+        [Fact]
+        public void TheTerrainsDialogOpensFromEditProperties()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                BaseTerrain terrain = AECManager.GetEnvironment(doc).Terrain.TerrainObject;
+                doc.SelectObject(terrain, true);
+                var answered = ProgramWindow.Answering(dialog =>
+                {
+                    var numbers = ProgramWindow.AllControls(dialog).OfType<CyGUI.Controls.NumericEditor>().ToList();
+                    ProgramWindow.AllControls(numbers.Single(n => n.Name == "numNN")).OfType<TextBoxBase>().First().Text = "245";
+                    ProgramWindow.AllControls(numbers.Single(n => n.Name == "numWidth")).OfType<TextBoxBase>().First().Text = "50";
+                    return ProgramWindow.Confirm(dialog);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+
+                Assert.Single(answered);
+                Assert.Equal(245, terrain.Foil.FoilProps.LevelAboveSea, 6);
+                Assert.Equal(50, ((BaseTerrainProperties)terrain.Properties.GetTypedObject(typeof(BaseTerrainProperties))).Width, 6);
+            });
+        }
+
+        /// <summary>A width of 50 given to the terrain in its dialog, then Edit/Undo: the document's terrain is the one
+        /// in the document again, 100 wide and built, and the height point tool clicked then places its point on it.</summary>
+        [Fact]
+        public void UndoOfTheTerrainsDialogGivesTheTerrainBack()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                doc.SelectObject(AECManager.GetEnvironment(doc).Terrain.TerrainObject, true);
+                ProgramWindow.Answering(dialog =>
+                {
+                    var width = ProgramWindow.AllControls(dialog).OfType<CyGUI.Controls.NumericEditor>().Single(n => n.Name == "numWidth");
+                    ProgramWindow.AllControls(width).OfType<TextBoxBase>().First().Text = "50";
+                    return ProgramWindow.Confirm(dialog);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                window.InvokeToolClickEvent("Undo");
+
+                BaseTerrain terrain = AECManager.GetEnvironment(doc).Terrain.TerrainObject;
+                Assert.Same(doc.FoilShell, terrain.Foil);
+                Assert.Equal(100, ((BaseTerrainProperties)terrain.Properties.GetTypedObject(typeof(BaseTerrainProperties))).Width, 6);
+                double before = terrain.GetVolume();
+                Assert.True(before > 0);
+                window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("TerrainContoursHow1").ToString());
+                ProgramWindow.Answering(dialog =>
+                {
+                    var height = ProgramWindow.AllControls(dialog).OfType<CyGUI.Controls.NumericEditor>().Single(n => n.Name == "numHeight");
+                    ProgramWindow.AllControls(height).OfType<TextBoxBase>().First().Text = "3";
+                    return ProgramWindow.Confirm(dialog);
+                }, () => ProgramWindow.Point(10, 10));
+                Assert.True(AECManager.GetEnvironment(doc).Terrain.TerrainObject.GetVolume() > before);
+            });
+        }
+
+        /// <summary>A height point placed with the height point button at a height of 3 gets its height text in the
+        /// plan: a text of "3" metres belonging to the point, in the point's foil; one Undo takes both back.</summary>
+        [Fact]
+        public void AHeightPointGetsItsHeightTextAndUndoTakesBothBack()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("TerrainContoursHow1").ToString());
+                ProgramWindow.Answering(dialog =>
+                {
+                    var height = ProgramWindow.AllControls(dialog).OfType<CyGUI.Controls.NumericEditor>().Single(n => n.Name == "numHeight");
+                    ProgramWindow.AllControls(height).OfType<TextBoxBase>().First().Text = "3";
+                    return ProgramWindow.Confirm(dialog);
+                }, () => ProgramWindow.Point(10, 10));
+
+                TerrainFormHeightPoint point = doc.FindBaseObjectsByType<TerrainFormHeightPoint>(false).Single();
+                BHeightPointText text = doc.FindBaseObjectsByType<BHeightPointText>(false).Single();
+                Assert.Same(point, text.Parent);
+                Assert.Same(point.Foil, text.Foil);
+                Assert.StartsWith("3", text.TextProps.Text);
+                window.InvokeToolClickEvent("Undo");
+                Assert.Empty(doc.FindBaseObjectsByType<TerrainFormHeightPoint>(false));
+                Assert.Empty(doc.FindBaseObjectsByType<BHeightPointText>(false));
+            });
+        }
+
+        /// <summary>A building pit: four walls drawn with the constructional parts' wall tool (10 x 8 m), the terrain
+        /// raised over them by a height point of 2 m at their middle, then the terrain volume button: its excavation
+        /// page shows the project's excavation (the building's part in the ground) beside its caption, and on none of
+        /// the dialog's pages does one part lie over another.</summary>
+        [Fact]
+        public void TheExcavationPageShowsTheBuildingPit()
+        {
+            ProgramWindow.Run(window =>
+            {
+                NewDocument(window);
+                // the walls are drawn in a plan view (Window/New 2D view)
+                window.InvokeToolClickEvent("New2DView");
+                var bars = window.Controls.OfType<Infragistics.Win.UltraWinToolbars.UltraToolbarsDockArea>().First().ToolbarsManager;
+                window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<Infragistics.Win.UltraWinToolbars.ToolBase>().First(t => t.SharedProps.Caption == "Constructional parts").Key);
+                window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<Infragistics.Win.UltraWinToolbars.ToolBase>().First(t => t.SharedProps.Caption == "Wall tool").Key);
+                window.InvokeToolClickEvent(bars.Toolbars["How"].Tools.Cast<Infragistics.Win.UltraWinToolbars.ToolBase>()
+                    .First(t => t.SharedProps.Caption == "Multi two points" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
+                foreach (double[] corner in new[] { new[] { 0.0, 0 }, new[] { 10.0, 0 }, new[] { 10.0, 8 }, new[] { 0.0, 8 }, new[] { 0.0, 0 } })
+                    ProgramWindow.Point(corner[0], corner[1]);
+                ProgramWindow.Key((Control)CyApp.ActiveView, Keys.Escape);
+                window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("TerrainContoursHow1").ToString());
+                ProgramWindow.Answering(dialog =>
+                {
+                    var height = ProgramWindow.AllControls(dialog).OfType<CyGUI.Controls.NumericEditor>().Single(n => n.Name == "numHeight");
+                    ProgramWindow.AllControls(height).OfType<TextBoxBase>().First().Text = "2";
+                    return ProgramWindow.Confirm(dialog);
+                }, () => ProgramWindow.Point(5, 4));
+
+                CyUserDialogPage[] pages = null;
+                ExcavationPropertiesPage page = null;
+                double excavation = 0;
+                ProgramWindow.Answering(dialog =>
+                {
+                    pages = ProgramWindow.AllControls(dialog).OfType<CyDialogPageContainer>().Single().PageNodes
+                        .Cast<CyPageNode>().Select(node => node.DialogPage).ToArray();
+                    page = pages.OfType<ExcavationPropertiesPage>().Single();
+                    excavation = ProgramWindow.AllControls(page).OfType<CyGUI.Controls.NumericEditor>().Single(n => n.Name == "numProjectExcavation").Value;
+                    return ProgramWindow.Confirm(dialog);
+                }, () => window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("TerrainVolume").ToString()));
+
+                Assert.True(excavation > 100, "excavation: " + excavation);
+                Assert.NotEmpty(ProgramWindow.AllControls(page).Single(c => c.Name == "lblExcavationOverall").Text);
+                Assert.Equal(3, pages.Length);
+                foreach (Control parent in pages.SelectMany(p => new Control[] { p }.Concat(ProgramWindow.AllControls(p).OfType<GroupBox>())))
+                {
+                    Control[] parts = parent.Controls.Cast<Control>().ToArray();
+                    Assert.All(parts, a => Assert.DoesNotContain(parts, b => b != a && b.Bounds.IntersectsWith(a.Bounds)));
+                }
+            });
+        }
+
         /// <summary>The terrain volume (what its tool does on a click): the excavation dialog opens over the
         /// window with its three pages, each with its picture, and the volumes page lists the building and the
         /// terrain excavations with their sums.</summary>
