@@ -42,6 +42,11 @@ namespace Torvolio.PlugIns.Graphics2D {
 		#region Construction & Destruction
 
 		/// <exclude/>
+		public Filled2DPropertyPage() {
+			InitializeComponent();
+		}
+
+		/// <exclude/>
 		protected override void Dispose( bool disposing ) {
 			if( disposing && components != null ) {
 				components.Dispose();

@@ -17,6 +17,11 @@ namespace Torvolio.PlugIns.Graphics2D
 	/// </summary>
 	public partial class Image2DPropertyPage : CyUserDialogPage
 	{
+		public Image2DPropertyPage()
+		{
+			this.InitializeComponent();
+		}
+
 		#region overriden methods
 		/// <summary>
 		/// Clean up any resources being used.

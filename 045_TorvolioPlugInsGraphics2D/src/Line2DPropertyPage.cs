@@ -97,6 +97,11 @@ public class Line2DPropertyPage : CyUserDialogPage
 
 	private IContainer components;
 
+	public Line2DPropertyPage()
+	{
+		InitializeComponent();
+	}
+
 	protected override void Dispose(bool disposing)
 	{
 		if (disposing && components != null)

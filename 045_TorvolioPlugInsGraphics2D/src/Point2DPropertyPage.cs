@@ -5,6 +5,11 @@ namespace Torvolio.PlugIns.Graphics2D
 {
   public partial class Point2DPropertyPage : CyUserDialogPage
   {
+    public Point2DPropertyPage()
+    {
+      this.InitializeComponent();
+    }
+
     protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
     {
       // Guards against re-entry while controls are being set, since setting them can raise change

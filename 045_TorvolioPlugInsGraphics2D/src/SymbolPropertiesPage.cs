@@ -44,6 +44,11 @@ namespace Torvolio.PlugIns.Graphics2D
 		private Label lblObjectName;
 		private BSymbol parentSymbol;
 
+		public SymbolPropertiesPage()
+		{
+			this.InitializeComponent();
+		}
+
 		protected override void Dispose(bool disposing)
 		{
 			if (disposing && components != null)

@@ -113,6 +113,19 @@ namespace Torvolio.CyCore
 		}
 
 		/// <summary>
+		/// The dialog pages of properties that add none of their own: the subscribers of
+		/// <see cref="AddingDialogPages"/> and <see cref="AddedDialogPages"/> add them (as
+		/// <see cref="Graphics2D.SymbolProperties"/> does).
+		/// </summary>
+		protected bool FireDialogPages(CyDialogPageArgs args)
+		{
+			AddDialogPagesEventArgs eventArgs = new AddDialogPagesEventArgs(args);
+			this.FireAddingDialogPages(eventArgs);
+			this.FireAddedDialogPages(eventArgs);
+			return true;
+		}
+
+		/// <summary>
 		/// Called after loading, when the properties can find the objects they refer to again.
 		/// </summary>
 		public virtual void OnReconstructReferences()

@@ -111,6 +111,87 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
             });
         }
 
+        /// <summary>A line drawn, selected by a click and its properties dialog opened with Edit/Properties: its page
+        /// shows the line, and the colour and pen width chosen there reach the line; Undo takes the change back.</summary>
+        [Fact]
+        public void ALinesColourAndWidthAreChangedInItsPropertiesDialog()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocumentWithTool(window, "Line");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(1, 0.5);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseLine line = Assert.Single(Drawn<BaseLine>(view));
+                Point onLine = ((ViewMap2D)view.ViewMap).WCtoDC(new Vector3(0.5, 0.25, 0));
+                ClickAt(view, onLine);
+                ProgramWindow.Wait(SystemInformation.DoubleClickTime + 300);
+                Assert.Contains(line, CyApp.ActiveDocument.SelectedObjects.Cast<IBaseObject>());
+                Color before = line.LineProps.LineProps.LineColor;
+
+                ProgramWindow.Answering(form =>
+                {
+                    List<Control> controls = ProgramWindow.AllControls(form).ToList();
+                    Torvolio.CyGUI.Controls.ColorSelection.ColorSelector colour = controls.OfType<Torvolio.CyGUI.Controls.ColorSelection.ColorSelector>().FirstOrDefault();
+                    if (colour != null)
+                    {
+                        colour.Color = Color.Red;
+                        controls.OfType<Torvolio.CyGUI.Controls.PenWidthComboBox>().Single().PenWidth = 0.5f;
+                    }
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                Assert.Equal(Color.Red.ToArgb(), line.LineProps.LineProps.LineColor.ToArgb());
+                Assert.Equal(0.5f, line.LineProps.LineProps.Width);
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Equal(before.ToArgb(), Assert.Single(Drawn<BaseLine>(view)).LineProps.LineProps.LineColor.ToArgb());
+            });
+        }
+
+        /// <summary>A polygon closed by a click on its first point, and Enter pressed after it (no new polygon begun):
+        /// one closed polygon, no empty one. Its properties dialog gets a hatch chosen in the fill dialog of its
+        /// filling preview, and the polygon is filled with it.</summary>
+        [Fact]
+        public void AClosedPolygonGetsAHatchInItsPropertiesDialog()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocumentWithTool(window, "Polygon");
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("PolygonHow1").ToString());
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(1, 0);
+                ProgramWindow.Point(1, 1);
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Key(view, Keys.Enter);
+                BasePoly poly = Assert.Single(Drawn<BasePoly>(view));
+                Assert.True(poly.Polygon.Closed);
+                Assert.Equal(3, poly.Polygon.PointCount);
+
+                CyApp.ActiveDocument.SelectObjects(new SelectionList { new Selection(poly, 0.0) }, true);
+                ProgramWindow.Answering(form =>
+                {
+                    List<Control> controls = ProgramWindow.AllControls(form).ToList();
+                    Infragistics.Win.UltraWinEditors.UltraOptionSet style = controls.OfType<Infragistics.Win.UltraWinEditors.UltraOptionSet>().FirstOrDefault();
+                    if (style != null)
+                    {
+                        style.Value = (int)Torvolio.CyGUI.Drawing.FillStyle.Hatch;
+                        return ProgramWindow.Confirm(form);
+                    }
+                    // the filling preview is clicked once; its fill dialog comes up over the properties dialog
+                    FillPropertiesPreview filling = controls.OfType<FillPropertiesPreview>().FirstOrDefault();
+                    if (filling != null && filling.Tag == null)
+                    {
+                        filling.Tag = filling;
+                        form.BeginInvoke((MethodInvoker)(() => typeof(Control).GetMethod("OnClick", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)
+                            .Invoke(filling, new object[] { EventArgs.Empty })));
+                        return null;
+                    }
+                    return System.Windows.Forms.Application.OpenForms.Cast<Form>().Count(f => f.Modal && f.Visible) == 1 ? ProgramWindow.Confirm(form) : null;
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                Assert.Equal(Torvolio.CyGUI.Drawing.FillStyle.Hatch, poly.Props2D.FillProps.FillStyle);
+            });
+        }
+
         /// <summary>A circle by its centre and a point on it; with the three-point kind three points on one line give
         /// no circle (the tool takes the next three), three others the circle through them. The tool goes on after
         /// each circle.</summary>

@@ -10,7 +10,7 @@ namespace Torvolio.CyCore.Graphics2D
 	/// corners take the same radius, and how many segments an arc is made of.
 	/// </summary>
 	[Serializable]
-	public class BaseRectRoundedProperties : BaseProperties
+	public class BaseRectRoundedProperties : BaseProperties, ICyDialogPageProvider
 	{
 		private double[] arcSize = new double[4];
 		private bool roundEdges;
@@ -73,6 +73,14 @@ namespace Torvolio.CyCore.Graphics2D
 				target.segmentsCount = this.segmentsCount;
 				target.allEdgesSameRadius = this.allEdgesSameRadius;
 			}
+		}
+
+		/// <summary>
+		/// The page of the 2D graphics plug-in that shows these properties.
+		/// </summary>
+		public bool AddDialogPages(CyDialogPageArgs args)
+		{
+			return this.FireDialogPages(args);
 		}
 
 		public override object Clone()

@@ -12,7 +12,7 @@ namespace Torvolio.CyCore.Graphics2D
 	/// dialog shows them; the object resizes and turns itself to the applied values).
 	/// </summary>
 	[Serializable]
-	public class Filled2DProperties : BaseProperties
+	public class Filled2DProperties : BaseProperties, ICyDialogPageProvider
 	{
 		private Filled2DType filled2DType;
 		private LineProperties lineProps;
@@ -154,6 +154,14 @@ namespace Torvolio.CyCore.Graphics2D
 				target.angle = this.angle;
 				target.numSegments = this.numSegments;
 			}
+		}
+
+		/// <summary>
+		/// The page of the 2D graphics plug-in that shows these properties.
+		/// </summary>
+		public bool AddDialogPages(CyDialogPageArgs args)
+		{
+			return this.FireDialogPages(args);
 		}
 
 		public override object Clone()

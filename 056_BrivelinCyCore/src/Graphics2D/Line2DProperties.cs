@@ -16,7 +16,7 @@ namespace Torvolio.CyCore.Graphics2D
 	/// line repeats.
 	/// </summary>
 	[Serializable]
-	public class Line2DProperties : BaseProperties
+	public class Line2DProperties : BaseProperties, ICyDialogPageProvider
 	{
 		private LineProperties lineProps;
 		private double length;
@@ -256,6 +256,14 @@ namespace Torvolio.CyCore.Graphics2D
 				target.deviationHeight = this.deviationHeight;
 				this.CopyArrowAndSymbol(this, target);
 			}
+		}
+
+		/// <summary>
+		/// The page of the 2D graphics plug-in that shows these properties.
+		/// </summary>
+		public bool AddDialogPages(CyDialogPageArgs args)
+		{
+			return this.FireDialogPages(args);
 		}
 
 		public override object Clone()

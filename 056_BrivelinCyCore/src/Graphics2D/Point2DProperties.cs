@@ -10,7 +10,7 @@ namespace Torvolio.CyCore.Graphics2D
 	/// The properties of a 2D point (<see cref="BasePoint"/>): the marker it is drawn with.
 	/// </summary>
 	[Serializable]
-	public class Point2DProperties : BaseProperties
+	public class Point2DProperties : BaseProperties, ICyDialogPageProvider
 	{
 		private MarkerProperties markerProps;
 		private PointDrawingType drawingType = PointDrawingType.CrossMark;
@@ -85,6 +85,14 @@ namespace Torvolio.CyCore.Graphics2D
 				target.drawingType = this.drawingType;
 				target.diameter = this.diameter;
 			}
+		}
+
+		/// <summary>
+		/// The page of the 2D graphics plug-in that shows these properties.
+		/// </summary>
+		public bool AddDialogPages(CyDialogPageArgs args)
+		{
+			return this.FireDialogPages(args);
 		}
 
 		public override object Clone()

@@ -150,6 +150,16 @@ namespace Torvolio.CyCore.Tools
 			return Result.Abort;
 		}
 
+		/// <summary>
+		/// Enter ends the input as <see cref="Finish"/> does: with too few points taken (none after a
+		/// polygon closed by a click on its first point) it aborts.
+		/// </summary>
+		public override Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
+		{
+			Result result = base.OnKeyDown(sender, e, viewMap);
+			return result == Result.Done && this.poly.PointCount < this.MinimumPointCount ? Result.Abort : result;
+		}
+
 		public override Result OnDoubleClick(object sender, EventArgs e, IViewMapGeo viewMap)
 		{
 			return this.Finish(false);
