@@ -1,13 +1,16 @@
 using System.Drawing;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
 
 namespace Torvolio.CyCore.Measurement
 {
 	/// <summary>
 	/// The cursor of the measure tool (<see cref="MeasureTool"/>): a cross-wire until the first
-	/// point is taken, then a rubber line from the last point to the cursor. The measure being
-	/// made is shown by the tool itself.
+	/// point is taken, then a rubber line from the last point to the cursor. Once a single or
+	/// automatic multi measure has its two points, the measured points moved across to the cursor
+	/// are the tool's <see cref="MeasureTool.MeasurePoints"/>: the tool takes the distance and side
+	/// of the measure line from them when the line's position is clicked.
 	/// </summary>
 	public class CursorMeasure : CursorStandard
 	{
@@ -25,6 +28,16 @@ namespace Torvolio.CyCore.Measurement
 			MeasureTool measureTool = this.tool as MeasureTool;
 			this.cursorType = measureTool != null && measureTool.Points.Count > 0 ?
 				CursorType.RubberLine : CursorType.CrossWire;
+			if (measureTool != null && measureTool.Points.Count == 2
+				&& (measureTool.Type == MeasureType.Single || measureTool.Type == MeasureType.MultiAuto))
+			{
+				Vector2 cursorPoint = new Vector2(point);
+				Vector2 foot = new Line2(new Vector2(measureTool.Points[0]), new Vector2(measureTool.Points[1])).PerpendicularPoint(cursorPoint);
+				Vector3 offset = new Vector3(cursorPoint.x - foot.x, cursorPoint.y - foot.y, 0);
+				measureTool.MeasurePoints.Clear();
+				measureTool.MeasurePoints.Add(measureTool.Points[0] + offset);
+				measureTool.MeasurePoints.Add(measureTool.Points[1] + offset);
+			}
 			base.Draw(graphics, viewMap, point);
 		}
 	}

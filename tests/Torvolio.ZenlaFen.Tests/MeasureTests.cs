@@ -1,0 +1,54 @@
+using System.Drawing;
+using System.Linq;
+using System.Windows.Forms;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Measurement;
+using Torvolio.CyMath;
+using Torvolio.Tests;
+using Xunit;
+using CyApp = Torvolio.CyCore.Application;
+
+namespace Torvolio.ZenlaFen.Tests
+{
+    public class MeasureTests
+    {
+        /// <summary>A single measure from its button: the first point clicked twice (the second is dropped), the second
+        /// point, then the mouse moved to the line's position and clicked there. The measure measures the two points
+        /// and its line lies where it was placed (one metre above them), where a click selects it; Undo takes it
+        /// back.</summary>
+        [Fact]
+        public void AMeasureLineLiesWhereItsPositionIsClicked()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
+                View2D view = (View2D)window.ActiveMdiChild;
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+
+                window.InvokeToolClickEvent("SingleMeasurementHow1");
+                Assert.IsType<MeasureTool>(CyApp.ActiveDocument.ToolStack.Peek());
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(4, 0);
+                Point position = map.WCtoDC(new Vector3(2, 1, 0));
+                ProgramWindow.Mouse(view, "MouseMove", position.X, position.Y, MouseButtons.None);
+                ProgramWindow.Point(2, 1);
+                ProgramWindow.Key(view, Keys.Escape);
+
+                BMeasure measure = Assert.Single(view.ActiveFoil.BaseObjectList.Cast<object>().OfType<BMeasure>());
+                Assert.True(measure.P1.GetDistanceTo(new Vector3(0, 0, 0)) < 1e-6 && measure.P2.GetDistanceTo(new Vector3(4, 0, 0)) < 1e-6);
+                // (the cursor's point is the mouse's, on the view's pixels)
+                Assert.Equal(1.0, measure.Distance, 1);
+                Assert.True(measure.OnLeftSide);
+                ProgramWindow.Click(view, position.X, position.Y);
+                ProgramWindow.Wait(SystemInformation.DoubleClickTime + 300);
+                Assert.Contains(measure, CyApp.ActiveDocument.SelectedObjects.Cast<IBaseObject>());
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Empty(view.ActiveFoil.BaseObjectList.Cast<object>().OfType<BMeasure>());
+            });
+        }
+    }
+}
