@@ -124,9 +124,12 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                 ProgramWindow.Key(view, Keys.Escape);
                 BaseLine line = Assert.Single(Drawn<BaseLine>(view));
                 Point onLine = ((ViewMap2D)view.ViewMap).WCtoDC(new Vector3(0.5, 0.25, 0));
-                ClickAt(view, onLine);
-                ProgramWindow.Wait(SystemInformation.DoubleClickTime + 300);
-                Assert.Contains(line, CyApp.ActiveDocument.SelectedObjects.Cast<IBaseObject>());
+                for (int click = 0; click < 2 && !CyApp.ActiveDocument.SelectedObjects.Contains(line); click++)
+                {
+                    ClickAt(view, onLine);
+                    ProgramWindow.Wait(SystemInformation.DoubleClickTime + 300);
+                }
+                Assert.Equal(new IBaseObject[] { line }, CyApp.ActiveDocument.SelectedObjects.Cast<IBaseObject>().ToArray());
                 Color before = line.LineProps.LineProps.LineColor;
 
                 ProgramWindow.Answering(form =>
@@ -315,6 +318,71 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                 GC.WaitForPendingFinalizers();
                 Assert.IsType<LineTool>(CyApp.ActiveDocument.ToolStack.Peek());
                 Assert.Equal(1, ((LineTool)CyApp.ActiveDocument.ToolStack.Peek()).Count);
+            });
+        }
+
+        /// <summary>A polyline whose corner is clicked twice: the repeated point is dropped, and a click on the polyline
+        /// selects it (an edge of no length left it without a hit outline).</summary>
+        [Fact]
+        public void APolylineWithAPointClickedTwiceIsSelectedByAClick()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocumentWithTool(window, "Polygon");
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("PolygonHow2").ToString());
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(1, 0);
+                ProgramWindow.Point(1, 0);
+                ProgramWindow.Point(1, 1);
+                ProgramWindow.Key(view, Keys.Enter);
+                BasePoly polyline = Assert.Single(Drawn<BasePoly>(view));
+                Assert.Equal(3, polyline.Polygon.PointCount);
+                // (the polygon tool started with the category runs below the polyline's how tool)
+                ProgramWindow.Key(view, Keys.Escape);
+                ProgramWindow.Key(view, Keys.Escape);
+                Assert.True(CyApp.ActiveDocument.ToolStack.IsEmpty);
+                // (a second click on the spot steps from the detail's area on to the next object there)
+                for (int click = 0; click < 2 && !CyApp.ActiveDocument.SelectedObjects.Contains(polyline); click++)
+                {
+                    ClickAt(view, ((ViewMap2D)view.ViewMap).WCtoDC(new Vector3(0.5, 0, 0)));
+                    ProgramWindow.Wait(SystemInformation.DoubleClickTime + 300);
+                }
+                Assert.Equal(new IBaseObject[] { polyline }, CyApp.ActiveDocument.SelectedObjects.Cast<IBaseObject>().ToArray());
+            });
+        }
+
+        /// <summary>The text tool in the drawing's view: an empty text answered first places none, the next text is
+        /// placed in the view (its own, as the view's lines), a click on it selects it and Undo takes it back.</summary>
+        [Fact]
+        public void ATextPlacedInTheViewIsSelectedByAClick()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocumentWithTool(window, null);
+                window.InvokeToolClickEvent("TextHow1");
+                foreach (string typed in new[] { "", "Entrance" })
+                {
+                    ProgramWindow.Answering(form =>
+                    {
+                        ProgramWindow.AllControls(form).OfType<TextBoxBase>().First().Text = typed;
+                        return ProgramWindow.AllControls(form).OfType<Button>().FirstOrDefault(b => b.DialogResult == DialogResult.OK);
+                    }, () => ProgramWindow.Point(0.1, 0.1));
+                    Assert.Equal(typed == "" ? 0 : 1, Drawn<BText>(view).Count);
+                }
+                ProgramWindow.Key(view, Keys.Escape);
+                BText text = Assert.Single(Drawn<BText>(view));
+
+                // the text hangs below and to the right of its point
+                Point onText = ((ViewMap2D)view.ViewMap).WCtoDC(text.Position) + new Size(10, 10);
+                for (int click = 0; click < 2 && !CyApp.ActiveDocument.SelectedObjects.Contains(text); click++)
+                {
+                    ClickAt(view, onText);
+                    ProgramWindow.Wait(SystemInformation.DoubleClickTime + 300);
+                }
+                Assert.Equal(new IBaseObject[] { text }, CyApp.ActiveDocument.SelectedObjects.Cast<IBaseObject>().ToArray());
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Empty(Drawn<BText>(view));
             });
         }
 

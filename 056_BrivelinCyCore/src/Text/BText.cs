@@ -140,11 +140,11 @@ namespace Torvolio.CyCore.Text
 		}
 
 		/// <summary>
-		/// The box of the text in the top view.
+		/// The box of the text in the views it is shown in (see <see cref="Insert2DRep"/>).
 		/// </summary>
 		public override Poly2 GetPoly2D(ViewMan2D viewMan)
 		{
-			if (!(viewMan is ViewManTopView))
+			if (!this.IsViewSpecific && !(viewMan is ViewManTopView))
 			{
 				return base.GetPoly2D(viewMan);
 			}

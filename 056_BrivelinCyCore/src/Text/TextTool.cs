@@ -123,8 +123,17 @@ namespace Torvolio.CyCore.Text
 			TextProperties props = new TextProperties(GetDefaultTextProperties(typeof(BText)));
 			props.Text = text;
 			IView view = this.currentViewMap != null ? this.currentViewMap.View : null;
-			BText textObject = new BText(this.document, view, false, new Vector3(this.currentPoint), props);
-			this.document.Insert(textObject, this.foil ?? this.document.FoilShell, this.undoText);
+			// as the 2D graphics' tools: a view that prefers them (a graphics view) gets texts of its own
+			ViewMan2D viewMan = this.currentViewMap != null ? this.currentViewMap.ViewMan as ViewMan2D : null;
+			BText textObject = new BText(this.document, view, viewMan != null && viewMan.PrefersViewSpecific, new Vector3(this.currentPoint), props);
+			if (textObject.IsViewSpecific)
+			{
+				this.document.InsertExclusively(textObject, this.currentViewMap, this.undoText);
+			}
+			else
+			{
+				this.document.Insert(textObject, this.foil ?? this.document.FoilShell, this.undoText);
+			}
 			this.resultingObject = textObject;
 			return Result.GoOn;
 		}

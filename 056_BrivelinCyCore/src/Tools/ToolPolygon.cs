@@ -121,7 +121,8 @@ namespace Torvolio.CyCore.Tools
 		}
 
 		/// <summary>
-		/// Adds the point; a click on the first point closes a closed kind and ends the input.
+		/// Adds the point; a click on the first point closes a closed kind and ends the input, one on the
+		/// last point taken is dropped (as the measure tool drops a repeated point).
 		/// </summary>
 		protected override Result TransferPoint(Vector3 point)
 		{
@@ -130,6 +131,12 @@ namespace Torvolio.CyCore.Tools
 			if (this.IsClosedType && this.poly.PointCount >= this.MinimumPointCount && newPoint.Equals(this.poly.Points[0]))
 			{
 				return Result.Done;
+			}
+
+			// a point on the last one taken (clicked twice) adds no edge of no length
+			if (this.poly.PointCount > 0 && newPoint.NearEqual(this.poly.Points[this.poly.PointCount - 1]))
+			{
+				return Result.GoOn;
 			}
 
 			this.poly.Points.Add(newPoint);
