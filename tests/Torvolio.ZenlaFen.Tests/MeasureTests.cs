@@ -12,6 +12,36 @@ namespace Torvolio.ZenlaFen.Tests
 {
     public class MeasureTests
     {
+        /// <summary>A cumulative measure along a line: its two points, the line's position (the mouse moved there and
+        /// clicked) and the point its chain is measured from. It used to stop at the position with an index out of
+        /// range: the tool read the position from the measure points that nothing filled.</summary>
+        [Fact]
+        public void ACumulativeMeasureAlongALineIsPlaced()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewPlan(window);
+                window.InvokeToolClickEvent("CumulativeMeasurementHow1");
+                foreach (Vector3 point in new[] { new Vector3(0, 0, 0), new Vector3(4, 0, 0), new Vector3(2, 1, 0), new Vector3(3, 1, 0) })
+                {
+                    Point pixel = ((ViewMap2D)view.ViewMap).WCtoDC(point);
+                    ProgramWindow.Mouse(view, "MouseMove", pixel.X, pixel.Y, MouseButtons.None);
+                    ProgramWindow.Point(point.x, point.y);
+                }
+                BMeasureCumulative measure = Assert.Single(view.ActiveFoil.BaseObjectList.Cast<object>().OfType<BMeasureCumulative>());
+                Assert.Equal(1.0, measure.Distance, 1);
+            });
+        }
+
+        /// <summary>File/New with a plan view of its own.</summary>
+        static View2D NewPlan(MDIParent window)
+        {
+            ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+            window.InvokeToolClickEvent("New2DView");
+            System.Windows.Forms.Application.DoEvents();
+            return (View2D)window.ActiveMdiChild;
+        }
+
         /// <summary>A single measure from its button: the first point clicked twice (the second is dropped), the second
         /// point, then the mouse moved to the line's position and clicked there. The measure measures the two points
         /// and its line lies where it was placed (one metre above them), where a click selects it; Undo takes it
@@ -21,10 +51,7 @@ namespace Torvolio.ZenlaFen.Tests
         {
             ProgramWindow.Run(window =>
             {
-                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
-                window.InvokeToolClickEvent("New2DView");
-                System.Windows.Forms.Application.DoEvents();
-                View2D view = (View2D)window.ActiveMdiChild;
+                View2D view = NewPlan(window);
                 ViewMap2D map = (ViewMap2D)view.ViewMap;
 
                 window.InvokeToolClickEvent("SingleMeasurementHow1");
