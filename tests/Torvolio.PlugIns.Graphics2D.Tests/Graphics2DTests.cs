@@ -111,6 +111,90 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
             });
         }
 
+        /// <summary>A line drawn, selected by a click and its properties dialog opened with Edit/Properties: its page
+        /// shows the line, and the colour and pen width chosen there reach the line; Undo takes the change back.</summary>
+        [Fact]
+        public void ALinesColourAndWidthAreChangedInItsPropertiesDialog()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocumentWithTool(window, "Line");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(1, 0.5);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseLine line = Assert.Single(Drawn<BaseLine>(view));
+                Point onLine = ((ViewMap2D)view.ViewMap).WCtoDC(new Vector3(0.5, 0.25, 0));
+                for (int click = 0; click < 2 && !CyApp.ActiveDocument.SelectedObjects.Contains(line); click++)
+                {
+                    ClickAt(view, onLine);
+                    ProgramWindow.Wait(SystemInformation.DoubleClickTime + 300);
+                }
+                Assert.Equal(new IBaseObject[] { line }, CyApp.ActiveDocument.SelectedObjects.Cast<IBaseObject>().ToArray());
+                Color before = line.LineProps.LineProps.LineColor;
+
+                ProgramWindow.Answering(form =>
+                {
+                    List<Control> controls = ProgramWindow.AllControls(form).ToList();
+                    Torvolio.CyGUI.Controls.ColorSelection.ColorSelector colour = controls.OfType<Torvolio.CyGUI.Controls.ColorSelection.ColorSelector>().FirstOrDefault();
+                    if (colour != null)
+                    {
+                        colour.Color = Color.Red;
+                        controls.OfType<Torvolio.CyGUI.Controls.PenWidthComboBox>().Single().PenWidth = 0.5f;
+                    }
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                Assert.Equal(Color.Red.ToArgb(), line.LineProps.LineProps.LineColor.ToArgb());
+                Assert.Equal(0.5f, line.LineProps.LineProps.Width);
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Equal(before.ToArgb(), Assert.Single(Drawn<BaseLine>(view)).LineProps.LineProps.LineColor.ToArgb());
+            });
+        }
+
+        /// <summary>A polygon closed by a click on its first point, and Enter pressed after it (no new polygon begun):
+        /// one closed polygon, no empty one. Its properties dialog gets a hatch chosen in the fill dialog of its
+        /// filling preview, and the polygon is filled with it.</summary>
+        [Fact]
+        public void AClosedPolygonGetsAHatchInItsPropertiesDialog()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocumentWithTool(window, "Polygon");
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("PolygonHow1").ToString());
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(1, 0);
+                ProgramWindow.Point(1, 1);
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Key(view, Keys.Enter);
+                BasePoly poly = Assert.Single(Drawn<BasePoly>(view));
+                Assert.True(poly.Polygon.Closed);
+                Assert.Equal(3, poly.Polygon.PointCount);
+
+                CyApp.ActiveDocument.SelectObjects(new SelectionList { new Selection(poly, 0.0) }, true);
+                ProgramWindow.Answering(form =>
+                {
+                    List<Control> controls = ProgramWindow.AllControls(form).ToList();
+                    Infragistics.Win.UltraWinEditors.UltraOptionSet style = controls.OfType<Infragistics.Win.UltraWinEditors.UltraOptionSet>().FirstOrDefault();
+                    if (style != null)
+                    {
+                        style.Value = (int)Torvolio.CyGUI.Drawing.FillStyle.Hatch;
+                        return ProgramWindow.Confirm(form);
+                    }
+                    // the filling preview is clicked once; its fill dialog comes up over the properties dialog
+                    FillPropertiesPreview filling = controls.OfType<FillPropertiesPreview>().FirstOrDefault();
+                    if (filling != null && filling.Tag == null)
+                    {
+                        filling.Tag = filling;
+                        form.BeginInvoke((MethodInvoker)(() => typeof(Control).GetMethod("OnClick", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)
+                            .Invoke(filling, new object[] { EventArgs.Empty })));
+                        return null;
+                    }
+                    return System.Windows.Forms.Application.OpenForms.Cast<Form>().Count(f => f.Modal && f.Visible) == 1 ? ProgramWindow.Confirm(form) : null;
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                Assert.Equal(Torvolio.CyGUI.Drawing.FillStyle.Hatch, poly.Props2D.FillProps.FillStyle);
+            });
+        }
+
         /// <summary>A circle by its centre and a point on it; with the three-point kind three points on one line give
         /// no circle (the tool takes the next three), three others the circle through them. The tool goes on after
         /// each circle.</summary>
@@ -234,6 +318,71 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                 GC.WaitForPendingFinalizers();
                 Assert.IsType<LineTool>(CyApp.ActiveDocument.ToolStack.Peek());
                 Assert.Equal(1, ((LineTool)CyApp.ActiveDocument.ToolStack.Peek()).Count);
+            });
+        }
+
+        /// <summary>A polyline whose corner is clicked twice: the repeated point is dropped, and a click on the polyline
+        /// selects it (an edge of no length left it without a hit outline).</summary>
+        [Fact]
+        public void APolylineWithAPointClickedTwiceIsSelectedByAClick()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocumentWithTool(window, "Polygon");
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("PolygonHow2").ToString());
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(1, 0);
+                ProgramWindow.Point(1, 0);
+                ProgramWindow.Point(1, 1);
+                ProgramWindow.Key(view, Keys.Enter);
+                BasePoly polyline = Assert.Single(Drawn<BasePoly>(view));
+                Assert.Equal(3, polyline.Polygon.PointCount);
+                // (the polygon tool started with the category runs below the polyline's how tool)
+                ProgramWindow.Key(view, Keys.Escape);
+                ProgramWindow.Key(view, Keys.Escape);
+                Assert.True(CyApp.ActiveDocument.ToolStack.IsEmpty);
+                // (a second click on the spot steps from the detail's area on to the next object there)
+                for (int click = 0; click < 2 && !CyApp.ActiveDocument.SelectedObjects.Contains(polyline); click++)
+                {
+                    ClickAt(view, ((ViewMap2D)view.ViewMap).WCtoDC(new Vector3(0.5, 0, 0)));
+                    ProgramWindow.Wait(SystemInformation.DoubleClickTime + 300);
+                }
+                Assert.Equal(new IBaseObject[] { polyline }, CyApp.ActiveDocument.SelectedObjects.Cast<IBaseObject>().ToArray());
+            });
+        }
+
+        /// <summary>The text tool in the drawing's view: an empty text answered first places none, the next text is
+        /// placed in the view (its own, as the view's lines), a click on it selects it and Undo takes it back.</summary>
+        [Fact]
+        public void ATextPlacedInTheViewIsSelectedByAClick()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocumentWithTool(window, null);
+                window.InvokeToolClickEvent("TextHow1");
+                foreach (string typed in new[] { "", "Entrance" })
+                {
+                    ProgramWindow.Answering(form =>
+                    {
+                        ProgramWindow.AllControls(form).OfType<TextBoxBase>().First().Text = typed;
+                        return ProgramWindow.AllControls(form).OfType<Button>().FirstOrDefault(b => b.DialogResult == DialogResult.OK);
+                    }, () => ProgramWindow.Point(0.1, 0.1));
+                    Assert.Equal(typed == "" ? 0 : 1, Drawn<BText>(view).Count);
+                }
+                ProgramWindow.Key(view, Keys.Escape);
+                BText text = Assert.Single(Drawn<BText>(view));
+
+                // the text hangs below and to the right of its point
+                Point onText = ((ViewMap2D)view.ViewMap).WCtoDC(text.Position) + new Size(10, 10);
+                for (int click = 0; click < 2 && !CyApp.ActiveDocument.SelectedObjects.Contains(text); click++)
+                {
+                    ClickAt(view, onText);
+                    ProgramWindow.Wait(SystemInformation.DoubleClickTime + 300);
+                }
+                Assert.Equal(new IBaseObject[] { text }, CyApp.ActiveDocument.SelectedObjects.Cast<IBaseObject>().ToArray());
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Empty(Drawn<BText>(view));
             });
         }
 

@@ -121,7 +121,8 @@ namespace Torvolio.CyCore.Tools
 		}
 
 		/// <summary>
-		/// Adds the point; a click on the first point closes a closed kind and ends the input.
+		/// Adds the point; a click on the first point closes a closed kind and ends the input, one on the
+		/// last point taken is dropped (as the measure tool drops a repeated point).
 		/// </summary>
 		protected override Result TransferPoint(Vector3 point)
 		{
@@ -130,6 +131,12 @@ namespace Torvolio.CyCore.Tools
 			if (this.IsClosedType && this.poly.PointCount >= this.MinimumPointCount && newPoint.Equals(this.poly.Points[0]))
 			{
 				return Result.Done;
+			}
+
+			// a point on the last one taken (clicked twice) adds no edge of no length
+			if (this.poly.PointCount > 0 && newPoint.NearEqual(this.poly.Points[this.poly.PointCount - 1]))
+			{
+				return Result.GoOn;
 			}
 
 			this.poly.Points.Add(newPoint);
@@ -148,6 +155,16 @@ namespace Torvolio.CyCore.Tools
 			}
 
 			return Result.Abort;
+		}
+
+		/// <summary>
+		/// Enter ends the input as <see cref="Finish"/> does: with too few points taken (none after a
+		/// polygon closed by a click on its first point) it aborts.
+		/// </summary>
+		public override Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
+		{
+			Result result = base.OnKeyDown(sender, e, viewMap);
+			return result == Result.Done && this.poly.PointCount < this.MinimumPointCount ? Result.Abort : result;
 		}
 
 		public override Result OnDoubleClick(object sender, EventArgs e, IViewMapGeo viewMap)
