@@ -295,8 +295,27 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
-        /// <summary>A wall with a window, written as the code's writer writes it behind the demo check (Save refuses in
-        /// the demo), closed and read back by File/Open (full path typed in the open dialog, OK): the window is in its
+        /// <summary>The document written as the code's writer writes it behind the demo check (Save refuses in the
+        /// demo) to the file (its extension the writer's), its views closed and the file read back by File/Open
+        /// (full path typed in the open dialog, OK); returns the document read.</summary>
+        static Document ReadBack(MDIParent window, Document doc, string file)
+        {
+            IDocumentWriter writer = (IDocumentWriter)IOManager.IORegistry[CyFileType.Document].Writers[0];
+            file += writer.SupportedFileTypes[0].DefaultExtension;
+            Assert.True(writer.Write(doc, file, true));
+            ProgramWindow.Answering(form => ProgramWindow.AllControls(form).OfType<Button>().OrderBy(b => b.Text.Replace("&", "") == "No" ? 0 : 1).First(),
+                () => { foreach (Form each in doc.Views.Cast<Form>().ToList()) each.Close(); });
+            ProgramWindow.Answering(form =>
+            {
+                if (!(form is CyOpenFileDialog))
+                    return ProgramWindow.AllControls(form).OfType<Button>().First();
+                ProgramWindow.AllControls(form).Single(c => c.Name == "cboFile").Text = file;
+                return ProgramWindow.AllControls(form).OfType<Button>().Single(b => b.Name == "btnOk");
+            }, () => window.InvokeToolClickEvent("Open"));
+            return CyApp.DocList.Cast<Document>().Single(d => d.DocumentFileName == file);
+        }
+
+        /// <summary>A wall with a window, written, closed and read back by File/Open: the window is in its
         /// wall's openings again with its properties, and the wall's solid has its hole.</summary>
         [Fact]
         public void AWallWithAWindowIsReadBackFromItsFile()
@@ -317,29 +336,63 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 Document doc = view.Document;
                 double cut = Assert.Single(Inserted<BaseWall>(view)).GetVolume();
 
-                IDocumentWriter writer = (IDocumentWriter)IOManager.IORegistry[CyFileType.Document].Writers[0];
                 // a folder of its own: the open dialog lists the folder it shows
                 string folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName;
-                string file = Path.Combine(folder, "house" + writer.SupportedFileTypes[0].DefaultExtension);
                 try
                 {
-                    Assert.True(writer.Write(doc, file, true));
-                    ProgramWindow.Answering(form => ProgramWindow.AllControls(form).OfType<Button>().OrderBy(b => b.Text.Replace("&", "") == "No" ? 0 : 1).First(),
-                        () => { foreach (Form each in doc.Views.Cast<Form>().ToList()) each.Close(); });
-                    List<string> boxes = ProgramWindow.Answering(form =>
-                    {
-                        if (!(form is CyOpenFileDialog))
-                            return ProgramWindow.AllControls(form).OfType<Button>().First();
-                        ProgramWindow.AllControls(form).Single(c => c.Name == "cboFile").Text = file;
-                        return ProgramWindow.AllControls(form).OfType<Button>().Single(b => b.Name == "btnOk");
-                    }, () => window.InvokeToolClickEvent("Open"));
-
-                    Document back = CyApp.DocList.Cast<Document>().Single(d => d.DocumentFileName == file);
+                    Document back = ReadBack(window, doc, Path.Combine(folder, "house"));
                     BaseWall wall = Assert.Single(back.FindBaseObjectsByType<BaseWall>(false));
                     BaseOpening opening = Assert.Single(wall.Openings.Cast<BaseOpening>());
                     Assert.Contains(opening, back.FindBaseObjectsByType<BaseOpening>(false));
                     Assert.NotNull(opening.OpeningProps);
                     Assert.Equal(cut, wall.GetVolume(), 6);
+                }
+                finally
+                {
+                    Directory.Delete(folder, true);
+                }
+            });
+        }
+
+        /// <summary>A window and a door in a wall, their shutter heights changed, written and read back, and the
+        /// document read written and read back again: each keeps its one additional elements entry with its values.
+        /// (The loading constructors of windows and doors add a default entry where they find none.)</summary>
+        [Fact]
+        public void AWindowAndADoorReadBackTwiceKeepTheirAdditionalElements()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(8, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(8, 0, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                ClickPlugInTool(window, view, "WindowToolConstruction", "WindowHowConstructionFree");
+                Click(view, map.WCtoDC(new Vector3(2, 0, 0)));
+                ProgramWindow.Key(view, Keys.Escape);
+                ClickPlugInTool(window, view, "DoorToolDefault", "DoorHowFree");
+                Click(view, map.WCtoDC(new Vector3(6, 0, 0)));
+                ProgramWindow.Key(view, Keys.Escape);
+                Document doc = view.Document;
+                Assert.Equal(2, doc.FindBaseObjectsByType<BaseOpening>(false).Count);
+                foreach (BaseOpening opening in doc.FindBaseObjectsByType<BaseOpening>(false))
+                    opening.AdditionalElementsProps.Height = opening is BaseDoor ? 0.3 : 0.4;
+                string folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName;
+                try
+                {
+                    foreach (string name in new[] { "first", "second" })
+                    {
+                        doc = ReadBack(window, doc, Path.Combine(folder, name));
+                        foreach (BaseOpening opening in doc.FindBaseObjectsByType<BaseOpening>(false))
+                        {
+                            var props = Assert.Single(opening.Properties.Cast<object>().OfType<CaltaRa.Elements.Openings.AdditionalElementsProperties>());
+                            Assert.Equal(opening is BaseDoor ? 0.3 : 0.4, props.Height);
+                        }
+                        Assert.Equal(2, doc.FindBaseObjectsByType<BaseOpening>(false).Count);
+                    }
                 }
                 finally
                 {

@@ -1,5 +1,6 @@
 using System;
 using System.Collections;
+using System.Runtime.Serialization;
 using System.Windows.Forms;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyCore;
@@ -19,7 +20,7 @@ namespace Torvolio.CyCore.Collections
 	/// A typed list of <see cref="BaseProperties"/> elements. With <see cref="IsUnique"/> set, an element is held only once.
 	/// </summary>
 	[Serializable]
-	public class BasePropertiesCollList : IList, ICollection, IEnumerable, ICloneable
+	public class BasePropertiesCollList : IList, ICollection, IEnumerable, ICloneable, ISerializable
 	{
 		private BaseProperties[] items;
 		private int count;
@@ -374,13 +375,29 @@ namespace Torvolio.CyCore.Collections
 		public IBasePropertiesEnumerator GetEnumerator() { return new Enumerator(this); }
 
 		/// <summary>
-		/// Writes the list with a free slot: a loaded owner's constructor that adds a missing default
-		/// element runs before Mono fills the read elements into the array, which must stay the same.
+		/// Reads a written list. Its elements are entries of their own, so a loaded owner's constructor runs
+		/// once they are read and finds them (an owner adds a default element when it finds none).
 		/// </summary>
-		[System.Runtime.Serialization.OnSerializing]
-		private void OnSerializing(System.Runtime.Serialization.StreamingContext context)
+		protected BasePropertiesCollList(SerializationInfo info, StreamingContext context) : this(info.GetInt32("count"))
 		{
-			this.EnsureCapacity(this.count + 1);
+			foreach (SerializationEntry entry in info)
+			{
+				// a list written by its fields (before its elements were entries of their own) holds them in its array
+				if (entry.Name == "items") { this.items = (BaseProperties[])entry.Value; this.count = info.GetInt32("count"); }
+				else if (entry.Name.StartsWith("item")) this.Add((BaseProperties)entry.Value);
+			}
+			this.isUnique = info.GetBoolean("isUnique");
+			this.isReadOnly = info.GetBoolean("isReadOnly");
+			this.propertiesBlackBox = (ArrayList)info.GetValue("propertiesBlackBox", typeof(ArrayList));
+		}
+
+		public virtual void GetObjectData(SerializationInfo info, StreamingContext context)
+		{
+			info.AddValue("count", this.count);
+			for (int i = 0; i < this.count; i++) info.AddValue("item" + i, this.items[i]);
+			info.AddValue("isUnique", this.isUnique);
+			info.AddValue("isReadOnly", this.isReadOnly);
+			info.AddValue("propertiesBlackBox", this.propertiesBlackBox);
 		}
 
 		private void EnsureCapacity(int minimum)
