@@ -189,6 +189,35 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
             });
         }
 
+        /// <summary>The constructional parts' chimney, placed free by its buttons in the middle of a drawn roof, is
+        /// assigned to the roof and reaches up through it, and the roof's surfaces get its cut-out at once (not only
+        /// after Undo and Redo); Undo takes the chimney and the cut-out back.</summary>
+        [Fact]
+        public void AChimneyPlacedInARoofCutsItsHoleInTheRoof()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseRoofShape roof = DrawRoof(window, out int pages);
+                Document doc = CyApp.ActiveDocument;
+                Func<int> holes = () => roof.FindChildren(typeof(BaseRoofSurface), true).Cast<BaseRoofSurface>()
+                    .Sum(s => s.RoofSurface.Holes == null ? 0 : s.RoofSurface.Holes.Count);
+                Assert.Equal(0, holes());
+                window.InvokeToolClickEvent("0fa0d621-f80e-5077-8d49-ea3eed096296");
+                window.InvokeToolClickEvent("b4495a41-b180-5292-921a-09b1674e36a0");
+                Assert.Equal(Tool.Result.Ok, ProgramWindow.Point(5, 4));
+                ProgramWindow.Key((Control)CyApp.ActiveView, Keys.Escape);
+
+                BaseChimney chimney = Assert.Single(doc.FindBaseObjectsByType<BaseChimney>(false, null));
+                Assert.Same(roof, chimney.ParentRoof);
+                Assert.True(chimney.Height > roof.ParentStory.Props.Height);
+                Assert.True(holes() > 0);
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Empty(doc.FindBaseObjectsByType<BaseChimney>(false, null));
+                Assert.Equal(0, holes());
+            });
+        }
+
         /// <summary>The timber list of a hipped roof, exported to PDF, lists the roof's beams: its ridge purlin and its
         /// four hip rafters.</summary>
         [Fact]

@@ -1362,7 +1362,14 @@ namespace Torvolio.CaltaRa.Elements
         if (this.IsRootOfTree && this.Foil != null)
           this.InsertTreeToDocument(new TreeArgs(Document.UndoMode.None, false, false, false), this.Foil, true);
         else
+        {
+          // A new element that no parent placed and that brings no children tells it was inserted, as Undo/Redo's
+          // re-insertion does (BaseObject.FinalizeInsert): its own Inserted handler runs (a chimney updates the roof
+          // its tool assigned it to); parents and children take Inserted only when Undo/Redo puts them back.
+          if (this.parent == null && this.children.Count == 0 && !this.Document.DocUndoManager.IsReplaying)
+            this.FireBaseObjectModifiedEvent(BaseObjectEventDescription.Inserted);
           AECManager.InsertElement(this);
+        }
       }
     }
 
