@@ -83,9 +83,22 @@ namespace Torvolio.PlugIns.RoofConstruction
             }
             else
             {
-                InitializeComponent();
+                InitializeRoofSectionPage();
             }
 		}
+
+        /// <summary>
+        /// Builds the page's controls and lists the section types the page accepts (rst; all types when none are
+        /// given) in its section type box.
+        /// </summary>
+        private void InitializeRoofSectionPage()
+        {
+            InitializeComponent();
+            if (rst != null)
+                cboSectionType.InitializeContent(rst);
+            else
+                cboSectionType.InitializeContent();
+        }
 
         /// <summary> 
         /// Clean up any resources being used.
@@ -563,7 +576,7 @@ namespace Torvolio.PlugIns.RoofConstruction
         public override void PostInitialize()
         {
             base.PostInitialize(); 
-            this.InitializeComponent();
+            this.InitializeRoofSectionPage();
         }
         #endregion
     }

@@ -14,6 +14,7 @@ using Torvolio.CyCore.PlugIn;
 using Torvolio.CyCore.Serialization;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyGUI;
+using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.CyNcStruct.Lib3D;
 using Torvolio.CyNcStruct.PartsList;
@@ -216,6 +217,56 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                 Assert.Empty(doc.FindBaseObjectsByType<BaseChimney>(false, null));
                 Assert.Equal(0, holes());
             });
+        }
+
+        /// <summary>The gable dormer, started by its buttons and placed by a click on the drawn roof's front surface in
+        /// the plan, shows its dialog with a page for each of its three sections, each listing the section types it
+        /// accepts; OK puts the dormer into the roof section under the click, and Undo takes it out again.</summary>
+        [Fact]
+        public void ADormerPlacedOnARoofGoesIntoTheRoofSectionUnderTheClick()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseRoofShape roof = DrawRoof(window, out int pages);
+                Document doc = CyApp.ActiveDocument;
+                var view = (Torvolio.ZenlaFen.View2D)CyApp.ActiveView;
+                var map = (Torvolio.CyCore.ViewMap2D)view.ViewMap;
+                ProgramWindow.Key(view, Keys.Escape);
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(10, 8, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                window.InvokeToolClickEvent("2ebceb20-911f-47da-9609-7f086902417a");
+                window.InvokeToolClickEvent("36ae329d-a416-4464-9ea2-f6d5412a7838");
+                System.Drawing.Point at = map.WCtoDC(new Vector3(5, 1.5, 0));
+                List<int> sectionTypes = null;
+                List<string> answered = ProgramWindow.Answering(form =>
+                {
+                    sectionTypes = Pages(((CyPageDialog)form).PageContainer.PageNodes).OfType<RoofSectionPage>()
+                        .Select(p => ProgramWindow.AllControls(p).OfType<RoofSectionTypeComboBox>().Single().Items.Count).ToList();
+                    return ProgramWindow.Confirm(form);
+                }, () =>
+                {
+                    ProgramWindow.Mouse(view, "MouseMove", at.X, at.Y, MouseButtons.None);
+                    ProgramWindow.Click(view, at.X, at.Y);
+                });
+                Assert.Single(answered);
+                Assert.Equal(new[] { 2, 2, 2 }, sectionTypes);
+                BaseDormer dormer = Assert.Single(doc.FindBaseObjectsByType<BaseDormer>(false, null));
+                Assert.Same(roof, ((BaseRoofSection)dormer.Parent).FindParent(typeof(BaseRoofShape)));
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Empty(doc.FindBaseObjectsByType<BaseDormer>(false, null));
+            });
+        }
+
+        /// <summary>The pages of a dialog's page tree, depth first.</summary>
+        static IEnumerable<CyUserDialogPage> Pages(CyPageNodeCollection nodes)
+        {
+            foreach (CyPageNode node in nodes)
+            {
+                yield return node.DialogPage;
+                foreach (CyUserDialogPage page in Pages(node.PageNodes))
+                    yield return page;
+            }
         }
 
         /// <summary>The timber list of a hipped roof, exported to PDF, lists the roof's beams: its ridge purlin and its

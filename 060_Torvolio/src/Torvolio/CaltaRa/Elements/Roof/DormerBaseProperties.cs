@@ -730,7 +730,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 		{
 			get
 			{
-				RoofSectionList roofSections = base.RoofSections;
+				RoofSectionList roofSections = RoofSections;
 				if (roofSections != null && roofSections.Count > 0)
 				{
 					return roofSections[0];
@@ -739,7 +739,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 			}
 			set
 			{
-				RoofSectionList roofSections = base.RoofSections;
+				RoofSectionList roofSections = RoofSections;
 				if (roofSections != null && roofSections.Count > 0)
 				{
 					roofSections[0] = value;
@@ -751,7 +751,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 		{
 			get
 			{
-				RoofSectionList roofSections = base.RoofSections;
+				RoofSectionList roofSections = RoofSections;
 				if (roofSections != null && roofSections.Count > 1)
 				{
 					return roofSections[1];
@@ -760,7 +760,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 			}
 			set
 			{
-				RoofSectionList roofSections = base.RoofSections;
+				RoofSectionList roofSections = RoofSections;
 				if (roofSections != null && roofSections.Count > 1)
 				{
 					roofSections[1] = value;
@@ -772,7 +772,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 		{
 			get
 			{
-				RoofSectionList roofSections = base.RoofSections;
+				RoofSectionList roofSections = RoofSections;
 				if (roofSections != null && roofSections.Count > 2)
 				{
 					return roofSections[2];
@@ -781,7 +781,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 			}
 			set
 			{
-				RoofSectionList roofSections = base.RoofSections;
+				RoofSectionList roofSections = RoofSections;
 				if (roofSections != null && roofSections.Count > 2)
 				{
 					roofSections[2] = value;
