@@ -14,6 +14,7 @@ using Torvolio.CyCore.PlugIn;
 using Torvolio.CyCore.Serialization;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyGUI;
+using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.CyNcStruct.Lib3D;
 using Torvolio.CyNcStruct.PartsList;
@@ -187,6 +188,85 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                 }
                 Assert.Same(roofWindow, Assert.Single(CyApp.ActiveDocument.SelectedObjects.Cast<object>()));
             });
+        }
+
+        /// <summary>The constructional parts' chimney, placed free by its buttons in the middle of a drawn roof, is
+        /// assigned to the roof and reaches up through it, and the roof's surfaces get its cut-out at once (not only
+        /// after Undo and Redo); Undo takes the chimney and the cut-out back.</summary>
+        [Fact]
+        public void AChimneyPlacedInARoofCutsItsHoleInTheRoof()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseRoofShape roof = DrawRoof(window, out int pages);
+                Document doc = CyApp.ActiveDocument;
+                Func<int> holes = () => roof.FindChildren(typeof(BaseRoofSurface), true).Cast<BaseRoofSurface>()
+                    .Sum(s => s.RoofSurface.Holes == null ? 0 : s.RoofSurface.Holes.Count);
+                Assert.Equal(0, holes());
+                window.InvokeToolClickEvent("0fa0d621-f80e-5077-8d49-ea3eed096296");
+                window.InvokeToolClickEvent("b4495a41-b180-5292-921a-09b1674e36a0");
+                Assert.Equal(Tool.Result.Ok, ProgramWindow.Point(5, 4));
+                ProgramWindow.Key((Control)CyApp.ActiveView, Keys.Escape);
+
+                BaseChimney chimney = Assert.Single(doc.FindBaseObjectsByType<BaseChimney>(false, null));
+                Assert.Same(roof, chimney.ParentRoof);
+                Assert.True(chimney.Height > roof.ParentStory.Props.Height);
+                Assert.True(holes() > 0);
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Empty(doc.FindBaseObjectsByType<BaseChimney>(false, null));
+                Assert.Equal(0, holes());
+            });
+        }
+
+        /// <summary>The gable dormer, started by its buttons and placed by a click on the drawn roof's front surface in
+        /// the plan, shows its dialog with a page for each of its three sections, each listing the section types it
+        /// accepts; OK puts the dormer into the roof section under the click, and Undo takes it out again.</summary>
+        [Fact]
+        public void ADormerPlacedOnARoofGoesIntoTheRoofSectionUnderTheClick()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseRoofShape roof = DrawRoof(window, out int pages);
+                Document doc = CyApp.ActiveDocument;
+                var view = (Torvolio.ZenlaFen.View2D)CyApp.ActiveView;
+                var map = (Torvolio.CyCore.ViewMap2D)view.ViewMap;
+                ProgramWindow.Key(view, Keys.Escape);
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(10, 8, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                window.InvokeToolClickEvent("2ebceb20-911f-47da-9609-7f086902417a");
+                window.InvokeToolClickEvent("36ae329d-a416-4464-9ea2-f6d5412a7838");
+                System.Drawing.Point at = map.WCtoDC(new Vector3(5, 1.5, 0));
+                List<int> sectionTypes = null;
+                List<string> answered = ProgramWindow.Answering(form =>
+                {
+                    sectionTypes = Pages(((CyPageDialog)form).PageContainer.PageNodes).OfType<RoofSectionPage>()
+                        .Select(p => ProgramWindow.AllControls(p).OfType<RoofSectionTypeComboBox>().Single().Items.Count).ToList();
+                    return ProgramWindow.Confirm(form);
+                }, () =>
+                {
+                    ProgramWindow.Mouse(view, "MouseMove", at.X, at.Y, MouseButtons.None);
+                    ProgramWindow.Click(view, at.X, at.Y);
+                });
+                Assert.Single(answered);
+                Assert.Equal(new[] { 2, 2, 2 }, sectionTypes);
+                BaseDormer dormer = Assert.Single(doc.FindBaseObjectsByType<BaseDormer>(false, null));
+                Assert.Same(roof, ((BaseRoofSection)dormer.Parent).FindParent(typeof(BaseRoofShape)));
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Empty(doc.FindBaseObjectsByType<BaseDormer>(false, null));
+            });
+        }
+
+        /// <summary>The pages of a dialog's page tree, depth first.</summary>
+        static IEnumerable<CyUserDialogPage> Pages(CyPageNodeCollection nodes)
+        {
+            foreach (CyPageNode node in nodes)
+            {
+                yield return node.DialogPage;
+                foreach (CyUserDialogPage page in Pages(node.PageNodes))
+                    yield return page;
+            }
         }
 
         /// <summary>The timber list of a hipped roof, exported to PDF, lists the roof's beams: its ridge purlin and its
