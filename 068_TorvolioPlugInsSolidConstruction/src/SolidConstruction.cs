@@ -76,10 +76,17 @@ namespace Torvolio.PlugIns.SolidConstruction
 
 			plugInHost.CategoryAddTools(category, ApplicationRibbonTabs.Building, BuildingRibbonGroups.Construction.ToString());
 
-			// The event is static: the pages are hooked once, however often the plug-in starts.
+			// The event is static: the pages are hooked once, however often the plug-in starts. The tools'
+			// properties are registered once too, as the other plug-ins register theirs: registering reads
+			// their defaults and gives them their material.
 			if (!pagesHooked)
 			{
 				BaseProperties.AddingDialogPages += new AddDialogPagesEventHandler(OnAddingDialogPages);
+				foreach (PrimitiveType primitive in new[] { PrimitiveType.Box, PrimitiveType.Cone, PrimitiveType.Cylinder, PrimitiveType.Sphere,
+					PrimitiveType.Torus, PrimitiveType.Wedge, PrimitiveType.Pyramid, PrimitiveType.Extrusion, PrimitiveType.Rotation, PrimitiveType.Sweep })
+					plugInHost.RegisterBasePropertiesObject(new SolidConstructionProperties(primitive));
+				plugInHost.RegisterBasePropertiesObject(new SolidSubtractionProperties(PrimitiveType.Box));
+				plugInHost.RegisterBasePropertiesObject(new SolidSubtractionProperties(PrimitiveType.Plane));
 				pagesHooked = true;
 			}
 		}

@@ -59,5 +59,44 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
                 Assert.Equal(box.BoxMin.x + width / 2, result.Solids.GetBounds().BoxMax.x, 6);
             });
         }
+            /// <summary>A box placed with the box tool opens its properties dialog (Edit/Properties); its width typed on
+        /// the box's own page of the dialog reaches the solid, which doubles its volume.</summary>
+        [Fact]
+        public void AWidthTypedInTheBoxPropertiesReachesTheSolid()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                BFoil foil = Application.ActiveFoil;
+                Click(window, "Box");
+                ProgramWindow.Point(2, 3);
+                Application.ActiveDocument.ToolStack.AbortAllTools();
+                BaseSolidConstruction box = foil.BaseObjectList.OfType<BaseSolidConstruction>().Single();
+                double volume = box.Solids[0].Volume(), width = ((Torvolio.CySolid.Csg.CsgNodeBox)box.SolidProps.SolidTree.Root).Width;
+                Application.ActiveDocument.SelectObject(box, true);
+                var answered = ProgramWindow.Answering(form =>
+                {
+                    Torvolio.CyGUI.Base.CyPageDialog dialog = (Torvolio.CyGUI.Base.CyPageDialog)form;
+                    dialog.PageContainer.SelectedPageNode = dialog.PageContainer.PageNodes[0].PageNodes[0];
+                    System.Windows.Forms.TextBox field = ProgramWindow.AllControls(ProgramWindow.AllControls(form)
+                        .Single(c => c.Name == "numWidth")).OfType<System.Windows.Forms.TextBox>().Single();
+                    Raise(field, "OnEnter");
+                    field.Text = (2 * width).ToString(System.Globalization.CultureInfo.CurrentCulture);
+                    Raise(field, "OnLeave");
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+
+                Assert.Single(answered);
+                Assert.Equal(2 * volume, foil.BaseObjectList.OfType<BaseSolidConstruction>().Single().Solids[0].Volume(), 6);
+            });
+        }
+
+        /// <summary>Raises a focus event of a control (OnEnter, OnLeave) as the window system raises it.</summary>
+        static void Raise(System.Windows.Forms.Control control, string what)
+        {
+            typeof(System.Windows.Forms.Control).GetMethod(what, System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic,
+                null, new[] { typeof(System.EventArgs) }, null).Invoke(control, new object[] { System.EventArgs.Empty });
+        }
     }
 }

@@ -176,6 +176,29 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 
 
 		/// <summary>
+		/// After the controls are filled, an edited size goes into the node as the numeric editors of the
+		/// other property pages report it (OnVisualParamChanged), and a chosen material to OnMaterialIndexChanged.
+		/// </summary>
+		protected override void OnInitDialogPage(object sender, CyInitDialogEventArgs e)
+		{
+			base.OnInitDialogPage(sender, e);
+			JoinEditors(this);
+		}
+
+		private void JoinEditors(Control parent)
+		{
+			foreach (Control control in parent.Controls)
+			{
+				if (control is NumericEditor)
+					((NumericEditor)control).ValueChanged += new EventHandler(OnVisualParamChanged);
+				else if (control is MaterialComboBox)
+					((MaterialComboBox)control).SelectedIndexChanged += new EventHandler(OnMaterialIndexChanged);
+				else
+					JoinEditors(control);
+			}
+		}
+
+		/// <summary>
 		/// Empty by default; pages with material combos override it to refill them.
 		/// </summary>
 		public virtual void UpdateMaterialCombos()
