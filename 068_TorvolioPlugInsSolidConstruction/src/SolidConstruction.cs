@@ -270,14 +270,17 @@ namespace Torvolio.PlugIns.SolidConstruction
 
 		/// <summary>
 		/// Splits the selected solid; without one, the solid is chosen first (a nested tool whose
-		/// object the split tool receives).
+		/// object the split tool receives). In a 2D view the split plane is drawn as a line (it holds
+		/// the line and the view direction), in a 3D view a face's plane is chosen.
 		/// </summary>
 		private static void OnSplitTool(IView view, Guid toolGuid)
 		{
 			if (!CanStart(view))
 				return;
 			BaseSolidConstruction subject = view.Document.SelectedObjects.Count == 1 ? view.Document.SelectedObjects[0] as BaseSolidConstruction : null;
-			SolidToolSplit3D tool = new SolidToolSplit3D(view.Document, view.ActiveFoil, subject);
+			Tool tool = view.ViewMap is ViewMap2D
+				? (Tool)new SolidToolSplit2D(view.Document, view.ActiveFoil, subject)
+				: new SolidToolSplit3D(view.Document, view.ActiveFoil, subject);
 			Push(view, tool);
 			if (subject == null)
 				view.Document.ToolStack.Push(new ToolChooseObject(view.Document, view.ActiveFoil, ResourceHelper.GetString("strEditObjectsSplit")), false);

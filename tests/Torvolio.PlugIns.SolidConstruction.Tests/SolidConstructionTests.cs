@@ -92,6 +92,32 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
             });
         }
 
+        /// <summary>The split tool started in a plan view with a box selected takes the split line's two points and
+        /// keeps the box's half behind the line.</summary>
+        [Fact]
+        public void TheSplitToolCutsTheSelectedBoxAlongALineInThePlan()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                BFoil foil = Application.ActiveFoil;
+                Click(window, "Box");
+                ProgramWindow.Point(0, 0);
+                Application.ActiveDocument.ToolStack.AbortAllTools();
+                BaseSolidConstruction box = foil.BaseObjectList.OfType<BaseSolidConstruction>().Single();
+                double volume = box.Solids[0].Volume();
+                Application.ActiveDocument.SelectObject(box, true);
+                Click(window, "Split solid");
+                ProgramWindow.Point(0, -5);
+                ProgramWindow.Point(0, 5);
+
+                BaseSolidConstruction half = foil.BaseObjectList.OfType<BaseSolidConstruction>().Single();
+                Assert.Equal(volume / 2, half.Solids[0].Volume(), 6);
+                Assert.Equal(0, half.Solids.GetBounds().BoxMax.x, 6);
+            });
+        }
+
         /// <summary>Raises a focus event of a control (OnEnter, OnLeave) as the window system raises it.</summary>
         static void Raise(System.Windows.Forms.Control control, string what)
         {
