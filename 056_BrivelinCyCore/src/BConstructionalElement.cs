@@ -217,10 +217,15 @@ namespace Torvolio.CyCore
 
 		/// <summary>
 		/// Draws the element's solids in a 2D view: in plan the faces that look up, elsewhere all
-		/// faces, with the given line and fill.
+		/// faces, with the given line and fill. Solids not built yet (the copy Undo puts back) are
+		/// built first, as for the scene node.
 		/// </summary>
 		public virtual void InsertSolid2DRep(ViewMan2D viewMan, LineProperties lineProperties, HatchFillProperties fillProperties)
 		{
+			if (this.solids == null || this.solids.Count == 0)
+			{
+				this.ConstructSolidGeometry();
+			}
 			if (this.solids == null || this.solids.Count == 0)
 			{
 				return;

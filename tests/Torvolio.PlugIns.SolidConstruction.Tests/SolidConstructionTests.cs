@@ -66,30 +66,65 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
         {
             ProgramWindow.Run(window =>
             {
-                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
-                window.InvokeToolClickEvent("New2DView");
-                BFoil foil = Application.ActiveFoil;
-                Click(window, "Box");
-                ProgramWindow.Point(2, 3);
-                Application.ActiveDocument.ToolStack.AbortAllTools();
-                BaseSolidConstruction box = foil.BaseObjectList.OfType<BaseSolidConstruction>().Single();
-                double volume = box.Solids[0].Volume(), width = ((Torvolio.CySolid.Csg.CsgNodeBox)box.SolidProps.SolidTree.Root).Width;
-                Application.ActiveDocument.SelectObject(box, true);
-                var answered = ProgramWindow.Answering(form =>
-                {
-                    Torvolio.CyGUI.Base.CyPageDialog dialog = (Torvolio.CyGUI.Base.CyPageDialog)form;
-                    dialog.PageContainer.SelectedPageNode = dialog.PageContainer.PageNodes[0].PageNodes[0];
-                    System.Windows.Forms.TextBox field = ProgramWindow.AllControls(ProgramWindow.AllControls(form)
-                        .Single(c => c.Name == "numWidth")).OfType<System.Windows.Forms.TextBox>().Single();
-                    Raise(field, "OnEnter");
-                    field.Text = (2 * width).ToString(System.Globalization.CultureInfo.CurrentCulture);
-                    Raise(field, "OnLeave");
-                    return ProgramWindow.Confirm(form);
-                }, () => window.InvokeToolClickEvent("EditProperties"));
-
-                Assert.Single(answered);
-                Assert.Equal(2 * volume, foil.BaseObjectList.OfType<BaseSolidConstruction>().Single().Solids[0].Volume(), 6);
+                BaseSolidConstruction box = PlaceBox(window, out double volume, out double width);
+                Assert.Single(TypeWidth(window, box, 2 * width));
+                Assert.Equal(2 * volume, Application.ActiveFoil.BaseObjectList.OfType<BaseSolidConstruction>().Single().Solids[0].Volume(), 6);
             });
+        }
+
+        /// <summary>Undo of a box's width changed in its properties puts the box back as it was, drawn in the plan:
+        /// a click on its old edge selects it.</summary>
+        [Fact]
+        public void UndoOfAChangedWidthPutsTheBoxBackIntoThePlan()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseSolidConstruction box = PlaceBox(window, out double volume, out double width);
+                IBounds bounds = box.Solids.GetBounds();
+                TypeWidth(window, box, 2 * width);
+                window.InvokeToolClickEvent("Undo");
+                Application.ActiveDocument.SelectObjects(new SelectionList(), true);
+
+                View2D view = (View2D)window.ActiveMdiChild;
+                System.Drawing.Point pixel = ((ViewMapGeo)view.ViewMap).WCtoDC(new Vector3(bounds.BoxMin.x + width / 4, bounds.BoxMin.y, 0));
+                ProgramWindow.Mouse(view, "MouseMove", pixel.X, pixel.Y, System.Windows.Forms.MouseButtons.None);
+                ProgramWindow.Click(view, pixel.X, pixel.Y);
+                ProgramWindow.Wait(System.Windows.Forms.SystemInformation.DoubleClickTime + 300);
+                BaseSolidConstruction back = Assert.Single(Application.ActiveDocument.SelectedObjects.Cast<object>().OfType<BaseSolidConstruction>());
+                Assert.Equal(volume, back.GetVolume(), 6);
+            });
+        }
+
+        /// <summary>A new document with a plan view holding one box placed by the box tool at (2, 3).</summary>
+        static BaseSolidConstruction PlaceBox(MDIParent window, out double volume, out double width)
+        {
+            ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+            window.InvokeToolClickEvent("New2DView");
+            Click(window, "Box");
+            ProgramWindow.Point(2, 3);
+            Application.ActiveDocument.ToolStack.AbortAllTools();
+            BaseSolidConstruction box = Application.ActiveFoil.BaseObjectList.OfType<BaseSolidConstruction>().Single();
+            volume = box.Solids[0].Volume();
+            width = ((Torvolio.CySolid.Csg.CsgNodeBox)box.SolidProps.SolidTree.Root).Width;
+            return box;
+        }
+
+        /// <summary>Opens the properties of a box (Edit/Properties), types a width on the box's page and confirms;
+        /// returns the dialogs answered.</summary>
+        static System.Collections.Generic.List<string> TypeWidth(MDIParent window, BaseSolidConstruction box, double width)
+        {
+            Application.ActiveDocument.SelectObject(box, true);
+            return ProgramWindow.Answering(form =>
+            {
+                Torvolio.CyGUI.Base.CyPageDialog dialog = (Torvolio.CyGUI.Base.CyPageDialog)form;
+                dialog.PageContainer.SelectedPageNode = dialog.PageContainer.PageNodes[0].PageNodes[0];
+                System.Windows.Forms.TextBox field = ProgramWindow.AllControls(ProgramWindow.AllControls(form)
+                    .Single(c => c.Name == "numWidth")).OfType<System.Windows.Forms.TextBox>().Single();
+                Raise(field, "OnEnter");
+                field.Text = width.ToString(System.Globalization.CultureInfo.CurrentCulture);
+                Raise(field, "OnLeave");
+                return ProgramWindow.Confirm(form);
+            }, () => window.InvokeToolClickEvent("EditProperties"));
         }
 
         /// <summary>The split tool started in a plan view with a box selected takes the split line's two points and
