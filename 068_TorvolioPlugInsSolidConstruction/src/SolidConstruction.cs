@@ -76,10 +76,17 @@ namespace Torvolio.PlugIns.SolidConstruction
 
 			plugInHost.CategoryAddTools(category, ApplicationRibbonTabs.Building, BuildingRibbonGroups.Construction.ToString());
 
-			// The event is static: the pages are hooked once, however often the plug-in starts.
+			// The event is static: the pages are hooked once, however often the plug-in starts. The tools'
+			// properties are registered once too, as the other plug-ins register theirs: registering reads
+			// their defaults and gives them their material.
 			if (!pagesHooked)
 			{
 				BaseProperties.AddingDialogPages += new AddDialogPagesEventHandler(OnAddingDialogPages);
+				foreach (PrimitiveType primitive in new[] { PrimitiveType.Box, PrimitiveType.Cone, PrimitiveType.Cylinder, PrimitiveType.Sphere,
+					PrimitiveType.Torus, PrimitiveType.Wedge, PrimitiveType.Pyramid, PrimitiveType.Extrusion, PrimitiveType.Rotation, PrimitiveType.Sweep })
+					plugInHost.RegisterBasePropertiesObject(new SolidConstructionProperties(primitive));
+				plugInHost.RegisterBasePropertiesObject(new SolidSubtractionProperties(PrimitiveType.Box));
+				plugInHost.RegisterBasePropertiesObject(new SolidSubtractionProperties(PrimitiveType.Plane));
 				pagesHooked = true;
 			}
 		}
@@ -263,14 +270,17 @@ namespace Torvolio.PlugIns.SolidConstruction
 
 		/// <summary>
 		/// Splits the selected solid; without one, the solid is chosen first (a nested tool whose
-		/// object the split tool receives).
+		/// object the split tool receives). In a 2D view the split plane is drawn as a line (it holds
+		/// the line and the view direction), in a 3D view a face's plane is chosen.
 		/// </summary>
 		private static void OnSplitTool(IView view, Guid toolGuid)
 		{
 			if (!CanStart(view))
 				return;
 			BaseSolidConstruction subject = view.Document.SelectedObjects.Count == 1 ? view.Document.SelectedObjects[0] as BaseSolidConstruction : null;
-			SolidToolSplit3D tool = new SolidToolSplit3D(view.Document, view.ActiveFoil, subject);
+			Tool tool = view.ViewMap is ViewMap2D
+				? (Tool)new SolidToolSplit2D(view.Document, view.ActiveFoil, subject)
+				: new SolidToolSplit3D(view.Document, view.ActiveFoil, subject);
 			Push(view, tool);
 			if (subject == null)
 				view.Document.ToolStack.Push(new ToolChooseObject(view.Document, view.ActiveFoil, ResourceHelper.GetString("strEditObjectsSplit")), false);
