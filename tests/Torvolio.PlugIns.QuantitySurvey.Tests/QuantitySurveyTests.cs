@@ -1,4 +1,7 @@
+using System.Globalization;
 using System.Linq;
+using System.Windows.Forms;
+using Infragistics.Win.UltraWinToolbars;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Layer;
@@ -14,6 +17,7 @@ using Torvolio.PrilaZo;
 using Torvolio.Tests;
 using Xunit;
 using Application = Torvolio.CyCore.Application;
+using View2D = Torvolio.ZenlaFen.View2D;
 
 namespace Torvolio.PlugIns.QuantitySurvey.Tests
 {
@@ -50,6 +54,46 @@ namespace Torvolio.PlugIns.QuantitySurvey.Tests
 
                 string volume = ((Unit)GlobalConfig.Units[(int)UnitType.Volume].Clone()).FormatValue(5 * wall.Thickness * wall.Height, false);
                 Assert.Equal(volume, node.OutDataList.Single(i => i.Text == "Volume").Content);
+            });
+        }
+            /// <summary>A 5 m outer wall drawn with the wall tool, its entry clicked in the survey's list (the dock window the
+        /// plug-in makes behind its host check): the wall's side area is the area of its two long sides.</summary>
+        [Fact]
+        public void ClickedWallEntryShowsTheWallsSideArea()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
+                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Constructional parts").Key);
+                window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Wall tool").Key);
+                window.InvokeToolClickEvent(bars.Toolbars["How"].Tools.Cast<ToolBase>()
+                    .First(t => t.SharedProps.Caption == "Multi two points" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
+                View2D view = (View2D)window.ActiveMdiChild;
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(5, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseWall wall = Application.ActiveDocument.FindBaseObjectsByType<BaseWall>(false).Single();
+
+                using (var host = new Form { Width = 400, Height = 600 })
+                {
+                    var dock = new QuantitySelectionControl { Dock = DockStyle.Fill };
+                    host.Controls.Add(dock);
+                    host.Show();
+                    dock.Document = Application.ActiveDocument;
+                    TreeView tree = ProgramWindow.AllControls(dock).OfType<TreeView>().Single();
+                    tree.ExpandAll();
+                    TreeNode node = tree.Nodes.Find(wall.ObjectGuid.ToString(), true).Single();
+                    node.EnsureVisible();
+                    ProgramWindow.Click(tree, node.Bounds.X + 5, node.Bounds.Y + node.Bounds.Height / 2);
+                    Assert.Same(wall, Application.ActiveDocument.SelectedObjects.Cast<object>().Single());
+                    ListViewItem sideArea = ProgramWindow.AllControls(dock).OfType<ListView>().Single(l => l.Columns.Count == 2)
+                        .Items.Cast<ListViewItem>().Single(i => i.Text == "Side area");
+                    Assert.Equal(wall.GetWallSideArea(0, true) + wall.GetWallSideArea(2, true),
+                        double.Parse(sideArea.SubItems[1].Text.Split(' ')[0], CultureInfo.CurrentCulture), 2);
+                }
             });
         }
     }
