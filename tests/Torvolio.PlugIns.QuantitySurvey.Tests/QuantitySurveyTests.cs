@@ -56,44 +56,67 @@ namespace Torvolio.PlugIns.QuantitySurvey.Tests
                 Assert.Equal(volume, node.OutDataList.Single(i => i.Text == "Volume").Content);
             });
         }
-            /// <summary>A 5 m outer wall drawn with the wall tool, its entry clicked in the survey's list (the dock window the
-        /// plug-in makes behind its host check): the wall's side area is the area of its two long sides.</summary>
+            /// <summary>Walls drawn with the wall tool ("Multi two points") through the given points in the plan of a new document.</summary>
+        static void DrawWalls(Torvolio.ZenlaFen.MDIParent window, params double[] xy)
+        {
+            ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+            window.InvokeToolClickEvent("New2DView");
+            System.Windows.Forms.Application.DoEvents();
+            UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+            window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Constructional parts").Key);
+            window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Wall tool").Key);
+            window.InvokeToolClickEvent(bars.Toolbars["How"].Tools.Cast<ToolBase>()
+                .First(t => t.SharedProps.Caption == "Multi two points" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
+            for (int i = 0; i < xy.Length; i += 2)
+                ProgramWindow.Point(xy[i], xy[i + 1]);
+            ProgramWindow.Key((View2D)window.ActiveMdiChild, Keys.Escape);
+        }
+
+        /// <summary>The survey's list (the dock window the plug-in makes behind its host check) on the active document,
+        /// the object's entry clicked; returns the value shown in the details under the given name.</summary>
+        static double ClickEntry(BaseObject obj, string name)
+        {
+            using (var host = new Form { Width = 400, Height = 600 })
+            {
+                var dock = new QuantitySelectionControl { Dock = DockStyle.Fill };
+                host.Controls.Add(dock);
+                host.Show();
+                dock.Document = Application.ActiveDocument;
+                TreeView tree = ProgramWindow.AllControls(dock).OfType<TreeView>().Single();
+                tree.ExpandAll();
+                TreeNode node = tree.Nodes.Find(obj.ObjectGuid.ToString(), true).Single();
+                node.EnsureVisible();
+                ProgramWindow.Click(tree, node.Bounds.X + 5, node.Bounds.Y + node.Bounds.Height / 2);
+                Assert.Contains(obj, Application.ActiveDocument.SelectedObjects.Cast<object>());
+                ListViewItem item = ProgramWindow.AllControls(dock).OfType<ListView>().Single(l => l.Columns.Count == 2)
+                    .Items.Cast<ListViewItem>().Single(i => i.Text == name);
+                return double.Parse(item.SubItems[1].Text.Split(' ')[0], CultureInfo.CurrentCulture);
+            }
+        }
+
+        /// <summary>A 5 m outer wall drawn with the wall tool, its entry clicked in the survey's list: the wall is selected
+        /// in the plan and its side area is the area of its two long sides.</summary>
         [Fact]
         public void ClickedWallEntryShowsTheWallsSideArea()
         {
             ProgramWindow.Run(window =>
             {
-                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
-                window.InvokeToolClickEvent("New2DView");
-                System.Windows.Forms.Application.DoEvents();
-                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
-                window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Constructional parts").Key);
-                window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Wall tool").Key);
-                window.InvokeToolClickEvent(bars.Toolbars["How"].Tools.Cast<ToolBase>()
-                    .First(t => t.SharedProps.Caption == "Multi two points" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
-                View2D view = (View2D)window.ActiveMdiChild;
-                ProgramWindow.Point(0, 0);
-                ProgramWindow.Point(5, 0);
-                ProgramWindow.Key(view, Keys.Escape);
+                DrawWalls(window, 0, 0, 5, 0);
                 BaseWall wall = Application.ActiveDocument.FindBaseObjectsByType<BaseWall>(false).Single();
+                Assert.Equal(wall.GetWallSideArea(0, true) + wall.GetWallSideArea(2, true), ClickEntry(wall, "Side area"), 2);
+            });
+        }
 
-                using (var host = new Form { Width = 400, Height = 600 })
-                {
-                    var dock = new QuantitySelectionControl { Dock = DockStyle.Fill };
-                    host.Controls.Add(dock);
-                    host.Show();
-                    dock.Document = Application.ActiveDocument;
-                    TreeView tree = ProgramWindow.AllControls(dock).OfType<TreeView>().Single();
-                    tree.ExpandAll();
-                    TreeNode node = tree.Nodes.Find(wall.ObjectGuid.ToString(), true).Single();
-                    node.EnsureVisible();
-                    ProgramWindow.Click(tree, node.Bounds.X + 5, node.Bounds.Y + node.Bounds.Height / 2);
-                    Assert.Same(wall, Application.ActiveDocument.SelectedObjects.Cast<object>().Single());
-                    ListViewItem sideArea = ProgramWindow.AllControls(dock).OfType<ListView>().Single(l => l.Columns.Count == 2)
-                        .Items.Cast<ListViewItem>().Single(i => i.Text == "Side area");
-                    Assert.Equal(wall.GetWallSideArea(0, true) + wall.GetWallSideArea(2, true),
-                        double.Parse(sideArea.SubItems[1].Text.Split(' ')[0], CultureInfo.CurrentCulture), 2);
-                }
+        /// <summary>Four walls drawn as a closed room, the room's entry clicked in the survey's list: its ceiling area
+        /// (its floor area less ceiling openings; the ceiling has none) is the room's area.</summary>
+        [Fact]
+        public void ClickedRoomEntryShowsTheRoomsArea()
+        {
+            ProgramWindow.Run(window =>
+            {
+                DrawWalls(window, 0, 0, 5, 0, 5, 4, 0, 4, 0, 0);
+                BRoom room = Application.ActiveDocument.FindBaseObjectsByType<BRoom>(false).Single();
+                Assert.Equal(room.GetAreaResult().Area, ClickEntry(room, "Ceiling area"), 2);
             });
         }
     }

@@ -2007,8 +2007,9 @@ namespace Torvolio.CaltaRa.Model
 
 		private Poly3ExList GetAreaPolygons (AreaType areaType)
 		{
-			// the room book's floor, DIN 277 net and WoFlV areas (021 RoomInfo's areaFloor, areaDin277, areaWoFlV)
-			areaType = areaType == AreaType.Floor ? AreaType.FloorArea : areaType == AreaType.Din277 ? AreaType.Din277NetAreaSum : areaType == AreaType.WoFlV ? AreaType.WoFlVArea : areaType;
+			// the room book's floor, DIN 277 net and WoFlV areas (021 RoomInfo's areaFloor, areaDin277, areaWoFlV); the
+			// quantity survey's net area is the floor area (072 RoomQuantityNode: "ceiling area = floor area")
+			areaType = areaType == AreaType.Floor || areaType == AreaType.Net ? AreaType.FloorArea : areaType == AreaType.Din277 ? AreaType.Din277NetAreaSum : areaType == AreaType.WoFlV ? AreaType.WoFlVArea : areaType;
 			// get environment
 			BEnvironment environ = AECManager.GetEnvironment (objectDocument);
 			if (environ == null)
