@@ -86,6 +86,28 @@ namespace Torvolio.PlugIns.Terrain.Tests
             });
         }
 
+        /// <summary>A width of 50 given to the 100 x 100 terrain in its dialog and confirmed with OK: the terrain's
+        /// solid is rebuilt at once, so its volume is half what it was.</summary>
+        [Fact]
+        public void AWidthTypedInTheTerrainsDialogRebuildsTheTerrain()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                BaseTerrain terrain = AECManager.GetEnvironment(doc).Terrain.TerrainObject;
+                double before = terrain.GetVolume();
+                doc.SelectObject(terrain, true);
+                ProgramWindow.Answering(dialog =>
+                {
+                    var width = ProgramWindow.AllControls(dialog).OfType<CyGUI.Controls.NumericEditor>().Single(n => n.Name == "numWidth");
+                    ProgramWindow.AllControls(width).OfType<TextBoxBase>().First().Text = "50";
+                    return ProgramWindow.Confirm(dialog);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+
+                Assert.Equal(before / 2, AECManager.GetEnvironment(doc).Terrain.TerrainObject.GetVolume(), 6);
+            });
+        }
+
         /// <summary>A width of 50 given to the terrain in its dialog, then Edit/Undo: the document's terrain is the one
         /// in the document again, 100 wide and built, and the height point tool clicked then places its point on it.</summary>
         [Fact]

@@ -162,6 +162,12 @@ using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
             break;
         }
       }
+      else
+      {
+        // The dialog's OK and Apply give no change args: a full apply, rebuilt as the terrain elements do.
+        ConstructSolidGeometry();
+        visualizationObject = CreateVisualizationObject();
+      }
     }
 
     /// <summary>
