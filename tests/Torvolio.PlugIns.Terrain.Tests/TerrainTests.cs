@@ -168,6 +168,25 @@ namespace Torvolio.PlugIns.Terrain.Tests
             });
         }
 
+        /// <summary>A height point placed with the height point button gets its cross in the plan at the size of its
+        /// text on paper times the plan's scale (in a plan view opened with its button): well under a metre across.</summary>
+        [Fact]
+        public void AHeightPointsCrossIsTheSizeOfItsTextInThePlan()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                window.InvokeToolClickEvent("New2DView");
+                window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("TerrainContoursHow1").ToString());
+                ProgramWindow.Answering(dialog => ProgramWindow.Confirm(dialog), () => ProgramWindow.Point(10, 10));
+
+                TerrainFormHeightPoint point = doc.FindBaseObjectsByType<TerrainFormHeightPoint>(false).Single();
+                // the label stands one half-arm of the cross below the point
+                double across = 2 * (point.Props.Point.y - point.GetAutoPosition(0).y);
+                Assert.InRange(across, 0.01, 1.0);
+            });
+        }
+
         /// <summary>A building pit: four walls drawn with the constructional parts' wall tool (10 x 8 m), the terrain
         /// raised over them by a height point of 2 m at their middle, then the terrain volume button: its excavation
         /// page shows the project's excavation (the building's part in the ground) beside its caption, and on none of

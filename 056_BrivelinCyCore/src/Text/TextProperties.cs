@@ -155,8 +155,7 @@ namespace Torvolio.CyCore.Text
 					return false;
 				}
 
-				// the font's size is in millimetres: on paper for a plain text, 20 per world unit
-				// for a scaled one
+				// a scaled text takes its height from its world height, keeping the measured proportions
 				if (this.textData.Scaled)
 				{
 					height = capScale * this.textData.WorldHeight;
@@ -164,8 +163,8 @@ namespace Torvolio.CyCore.Text
 				}
 				else
 				{
-					height = boxHeight / 1000.0;
-					width = boxWidth / 1000.0;
+					height = boxHeight;
+					width = boxWidth;
 				}
 				return true;
 			}

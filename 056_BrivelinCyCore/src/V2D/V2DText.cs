@@ -256,7 +256,7 @@ namespace Torvolio.CyCore.V2D
 		}
 
 		/// <summary>
-		/// The box of a text in the units of the font's size, measured as DIN measures texts: the
+		/// The box of a text in metres on paper, measured as DIN measures texts: the
 		/// height runs from the base line of the last line to the top of the capitals of the first
 		/// (and down to the descent when asked); the width is the widest line.
 		/// </summary>
@@ -292,8 +292,10 @@ namespace Torvolio.CyCore.V2D
 				}
 			}
 
-			width = emPixels > 0.0 ? maxWidth / emPixels * font.Size : 0.0;
-			height = (lines.Length - 1) * lineSpacing + capHeight + (addDescent ? descent : 0.0);
+			// metres per unit of the font's size (a point is 1/72 inch)
+			double metres = font.SizeInPoints / font.Size * 0.0254 / 72.0;
+			width = emPixels > 0.0 ? maxWidth / emPixels * font.Size * metres : 0.0;
+			height = ((lines.Length - 1) * lineSpacing + capHeight + (addDescent ? descent : 0.0)) * metres;
 			capScale = capHeight > 0.0 ? height / capHeight : 1.0;
 			return true;
 		}
