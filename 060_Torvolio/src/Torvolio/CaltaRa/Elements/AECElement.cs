@@ -1365,8 +1365,10 @@ namespace Torvolio.CaltaRa.Elements
         {
           // A new element that no parent placed and that brings no children tells it was inserted, as Undo/Redo's
           // re-insertion does (BaseObject.FinalizeInsert): its own Inserted handler runs (a chimney updates the roof
-          // its tool assigned it to); parents and children take Inserted only when Undo/Redo puts them back.
-          if (this.parent == null && this.children.Count == 0 && !this.Document.DocUndoManager.IsReplaying)
+          // its tool assigned it to). So does a new part of a tree (a dormer put into a roof section): its tree
+          // parent's handler inserts the bough and rebuilds the tree. Other parents and children take Inserted only
+          // when Undo/Redo puts them back.
+          if ((this.parent == null && this.children.Count == 0 || this.IsPartOfTree) && !this.Document.DocUndoManager.IsReplaying)
             this.FireBaseObjectModifiedEvent(BaseObjectEventDescription.Inserted);
           AECManager.InsertElement(this);
         }
