@@ -221,7 +221,8 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
 
         /// <summary>The gable dormer, started by its buttons and placed by a click on the drawn roof's front surface in
         /// the plan, shows its dialog with a page for each of its three sections, each listing the section types it
-        /// accepts; OK puts the dormer into the roof section under the click, and Undo takes it out again.</summary>
+        /// accepts; OK puts the dormer into the roof section under the click and rebuilds the roof's tree, which puts
+        /// the dormer's walls (front and cheeks) into the document; Undo takes the dormer and its walls out again.</summary>
         [Fact]
         public void ADormerPlacedOnARoofGoesIntoTheRoofSectionUnderTheClick()
         {
@@ -252,37 +253,6 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                 Assert.Equal(new[] { 2, 2, 2 }, sectionTypes);
                 BaseDormer dormer = Assert.Single(doc.FindBaseObjectsByType<BaseDormer>(false, null));
                 Assert.Same(roof, ((BaseRoofSection)dormer.Parent).FindParent(typeof(BaseRoofShape)));
-
-                window.InvokeToolClickEvent("Undo");
-                Assert.Empty(doc.FindBaseObjectsByType<BaseDormer>(false, null));
-            });
-        }
-
-        /// <summary>The gable dormer, placed on the drawn roof's front surface and confirmed in its dialog, rebuilds
-        /// its roof through the roof's tree, which puts the dormer's walls (front and cheeks) into the document at
-        /// once; Undo takes the dormer and its walls back.</summary>
-        [Fact]
-        public void ADormerPlacedOnARoofPutsItsWallsIntoTheDocument()
-        {
-            ProgramWindow.Run(window =>
-            {
-                DrawRoof(window, out int pages);
-                Document doc = CyApp.ActiveDocument;
-                var view = (Torvolio.ZenlaFen.View2D)CyApp.ActiveView;
-                var map = (Torvolio.CyCore.ViewMap2D)view.ViewMap;
-                ProgramWindow.Key(view, Keys.Escape);
-                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(10, 8, 0))); step++)
-                    window.InvokeToolClickEvent("ZoomOut");
-                window.InvokeToolClickEvent("2ebceb20-911f-47da-9609-7f086902417a");
-                window.InvokeToolClickEvent("36ae329d-a416-4464-9ea2-f6d5412a7838");
-                System.Drawing.Point at = map.WCtoDC(new Vector3(5, 1.5, 0));
-                ProgramWindow.Answering(form => ProgramWindow.Confirm(form), () =>
-                {
-                    ProgramWindow.Mouse(view, "MouseMove", at.X, at.Y, MouseButtons.None);
-                    ProgramWindow.Click(view, at.X, at.Y);
-                });
-
-                BaseDormer dormer = Assert.Single(doc.FindBaseObjectsByType<BaseDormer>(false, null));
                 Assert.Equal(3, doc.FindBaseObjectsByType<BaseWall>(false, null).Cast<BaseWall>().Count(w => w.Parent == dormer));
 
                 window.InvokeToolClickEvent("Undo");
