@@ -10,6 +10,7 @@ using Torvolio.CaltaRa.Collections;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
 using Torvolio.CyCore.PlugIn;
+using Torvolio.CyGUI.Base;
 using Torvolio.CyPlugIn;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
@@ -109,6 +110,45 @@ namespace Torvolio.PlugIns.Quantities.Tests
             {
                 Directory.Delete(folder, true);
             }
+        }
+
+        /// <summary>The quantities panel (made as the plug-in's start-up makes it, behind its host check) on a new
+        /// document: with the story and the walls' first area kind checked, Details lists that kind under its name.</summary>
+        [Fact]
+        public void DetailsListTheCheckedWallAreaUnderItsName()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                var defaults = new QuantitiesVisualizerProperties();
+                defaults.ReadDefaults(new CyDialogDefaultsEventArgs(defaults, false));
+                defaults.GetType().GetMethod("UpdateDissectionSettings", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(defaults, null);
+                typeof(Quantities).GetField("s_DefaultProps", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, defaults);
+                using (var host = new Form { Width = 400, Height = 600 })
+                {
+                    var viewer = new QuantitiesViewer { Dock = DockStyle.Fill };
+                    host.Controls.Add(viewer);
+                    host.Show();
+                    viewer.Document = CyApp.ActiveDocument;
+                    ProgramWindow.AllControls(viewer).OfType<AECModelTree>().Single().Nodes[0].Checked = true;
+                    TreeNode wallArea = Flatten(ProgramWindow.AllControls(viewer).OfType<QuantitiesVisibilityTree>().Single().Nodes)
+                        .First(n => n.Tag is Visibilities.WallVisibility);
+                    wallArea.Checked = true;
+                    string details = null;
+                    ProgramWindow.Answering(form =>
+                    {
+                        details = ProgramWindow.AllControls(form).OfType<TextBox>().Single().Text;
+                        form.BeginInvoke((MethodInvoker)form.Close);
+                        return null;
+                    }, () => ProgramWindow.AllControls(viewer).OfType<Button>().Single(b => b.Name == "btnDetails").PerformClick());
+                    Assert.Contains(ResourceHelper.GetString("strContactArea"), details);
+                }
+            });
+        }
+
+        static IEnumerable<TreeNode> Flatten(TreeNodeCollection nodes)
+        {
+            return nodes.Cast<TreeNode>().SelectMany(n => new[] { n }.Concat(Flatten(n.Nodes)));
         }
     }
 }

@@ -42,7 +42,10 @@ namespace Torvolio.CaltaRa.Elements {
             /// </summary>
             SurfaceArea,
             // The first commit's callers name these; each has its own value.
-            ContactAreaWithRoom, Loadbearing, NotLoadbearing, Support,
+            ContactAreaWithRoom, Support,
+            // 021 Quantities/QuantitiesVisualizerProperties.cs builds a support's two area kinds from these;
+            // Visibilities/SupportVisibility.cs takes only ContactAreaWithRoom (kind 0) and SurfaceArea (kind 1).
+            Loadbearing = ContactAreaWithRoom, NotLoadbearing = SurfaceArea,
         }
         /// <summary>
         /// Polygon representing the geometry of the support
