@@ -197,6 +197,9 @@ namespace Infragistics.Win.Misc
             dropDown = new ToolStripDropDown { Padding = Padding.Empty };
             var host = new ToolStripControlHost(PopupControl) { Margin = Padding.Empty, Padding = Padding.Empty, AutoSize = false, Size = PopupControl.Size };
             dropDown.Items.Add(host);
+            // not finalized: Mono's host would dispose the popup control on the finalizer thread, after the window system
+            GC.SuppressFinalize(host);
+            GC.SuppressFinalize(dropDown);
             dropDown.Closed += (s, e) => Closed?.Invoke(this, EventArgs.Empty);
             dropDown.Show(screenLocation);
             Opened?.Invoke(this, EventArgs.Empty);
