@@ -59,10 +59,7 @@ namespace Torvolio.CyCore
 			this.workingPlane = (WorkingPlane)info.GetValue("WorkingPlane", typeof(WorkingPlane));
 			this.isSelectable = info.GetBoolean("IsSelectable");
 			this.objectBlackBox = (FileChunkList)info.GetValue("ObjectBlackBox", typeof(FileChunkList));
-			// files written before foils had their settings hold none
-			foreach (SerializationEntry entry in info)
-				if (entry.Name == "LevelAboveSea")
-					this.foilProps.LevelAboveSea = (double)entry.Value;
+			this.foilProps.LevelAboveSea = info.GetDouble("LevelAboveSea");
 		}
 
 		#region properties
