@@ -771,8 +771,9 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 		{
 			switch (modification)
 			{
-				case ReshapeModifications.Move:
-				case ReshapeModifications.Resize:
+				case ReshapeModifications.MovePoint:
+				case ReshapeModifications.InsertPoint:
+				case ReshapeModifications.DeletePoint:
 					return true;
 				default:
 					return false;
