@@ -105,6 +105,8 @@ namespace Torvolio.CyMath
       // 057 StartWizard/NewRoofPage.cs:1191-1192: the outer faces "use positive winding", the inner "negative winding".
       GLU_TESS_WINDING_POSITIVE = Positive,
       GLU_TESS_WINDING_NEGATIVE = Negative,
+      // named by the first commit's drag cursor (056 Cursors/CursorDragging.cs); its own value
+      GL_WINDING_ODD = 21,
     }
 
     /// <summary>

@@ -162,7 +162,7 @@ namespace Torvolio.CyCore.Cursors
         }
 
         if ( poly.Points.Count > 2)
-        poly2.Winding = Torvolio.CyMath.Util.WindingRule.Odd;
+        poly2.Winding = Torvolio.CyMath.Util.WindingRule.GL_WINDING_ODD;
 
         foreach( Torvolio.CyMath.Vector2 p2 in poly2.Points)
         {
