@@ -178,7 +178,10 @@ namespace FenviVan.MelvaTix.IxreTia
 		/// <summary>
 		/// Latten stehen im Spererenquerschnitt auf der Sparerenachse.
 		/// </summary>
-		eOnEdge
+		eOnEdge,
+		/// <summary>Named by the first commit's battens form (037 RoofConsEx/RoofProfile/RoofBattensForm.cs); each has its own value.</summary>
+		Outside,
+		Inside
 	}
 
 	/// <summary>

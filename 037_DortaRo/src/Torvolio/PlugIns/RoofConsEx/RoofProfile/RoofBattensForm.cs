@@ -824,10 +824,10 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile
           // Items[0] of the option set stands for Outside and Items[1] for Inside. Any other
           // location leaves the option set as it is.
           switch (crease.Battens.FirstLathLocation) {
-            case eLathLocation.eFlat:
+            case eLathLocation.Outside:
               optFirstLathLocation.CheckedItem = optFirstLathLocation.Items[0];
               break;
-            case eLathLocation.eOnEdge:
+            case eLathLocation.Inside:
               optFirstLathLocation.CheckedItem = optFirstLathLocation.Items[1];
               break;
           }
@@ -855,9 +855,9 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile
           crease.Battens.EavesType = (eEavesType)cboEavesType.SelectedIndex;
           // If neither item is checked, the stored FirstLathLocation stays unchanged.
           if (optFirstLathLocation.Items[0] == optFirstLathLocation.CheckedItem)
-            crease.Battens.FirstLathLocation = eLathLocation.eFlat;
+            crease.Battens.FirstLathLocation = eLathLocation.Outside;
           if (optFirstLathLocation.Items[1] == optFirstLathLocation.CheckedItem)
-            crease.Battens.FirstLathLocation = eLathLocation.eOnEdge;
+            crease.Battens.FirstLathLocation = eLathLocation.Inside;
           eavesBoard.WithCreateEavesBoard = chkEavesBoardWith.Checked;
           eavesBoard.Width = numEavesboardWidth.Value;
           eavesBoard.Height = numEavesbordHeight.Value;
