@@ -101,7 +101,11 @@ namespace FenviVan.MelvaTix.Elements.Beams
 	{
 		Start,
 		Middle,
-		End
+		End,
+		/// <summary>Named by the first commit's beam area divide page (037 RoofConsEx/Pages/BeamAreaDividePage.cs); each has its own value.</summary>
+		Pa,
+		Pe,
+		Pm
 	}
 
 	/// <summary>

@@ -136,13 +136,13 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
 						// Radio index order Pa, Pe, Pm must match the write switch further down.
 						switch (defx.mSetParts)
 						{
-							case eParts.Start:
+							case eParts.Pa:
 								radioDividePoint.CheckedIndex = 0;
 								break;
-							case eParts.End:
+							case eParts.Pe:
 								radioDividePoint.CheckedIndex = 1;
 								break;
-							case eParts.Middle:
+							case eParts.Pm:
 								radioDividePoint.CheckedIndex = 2;
 								break;
 						}
@@ -190,13 +190,13 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
 						switch (radioDividePoint.CheckedIndex)
 						{
 							case 0:
-								defx.mSetParts = eParts.Start;
+								defx.mSetParts = eParts.Pa;
 								break;
 							case 1:
-								defx.mSetParts = eParts.End;
+								defx.mSetParts = eParts.Pe;
 								break;
 							case 2:
-								defx.mSetParts = eParts.Middle;
+								defx.mSetParts = eParts.Pm;
 								break;
 						}
 
