@@ -374,7 +374,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
         {
             // For start/end and inner points, one start/end drag point is returned with no link
             // points and no position.
-            if ((type == DragPoint.eType.change_coordinates) || (type == DragPoint.eType.touch_point))
+            if ((type == DragPoint.eType.StartOrEndPoint) || (type == DragPoint.eType.InnerPoint))
             {
                 DragPointList result = new DragPointList();
 
@@ -382,12 +382,12 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
                 points.Add(p1);
                 foreach (Vector3 p in points)
                 {
-                    result.Add(new DragPoint() { Type = DragPoint.eType.change_coordinates, LinkPoint1 = null, LinkPoint2 = null, IsModified = false });
+                    result.Add(new DragPoint() { Type = DragPoint.eType.StartOrEndPoint, LinkPoint1 = null, LinkPoint2 = null, IsModified = false });
                 }
 
                 return result;
             }
-            else if (type == DragPoint.eType.change_edge_coordinates)
+            else if (type == DragPoint.eType.Section)
             {
                 // One section drag point is made per edge, joining each corner to the next. The
                 // modulo closes the ring, so the fourth edge runs from p4 back to p1.

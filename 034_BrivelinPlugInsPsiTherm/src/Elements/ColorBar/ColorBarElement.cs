@@ -583,14 +583,14 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.ColorBar
         public override DragPointList GetDragPoints(DragPoint.eType type)
         {
             Poly3 P = GetBoxPoly3();
-            if (type == DragPoint.eType.change_coordinates || type == DragPoint.eType.touch_point)
+            if (type == DragPoint.eType.TYPE_FREE_POINT || type == DragPoint.eType.TYPE_VERTEX_2D_POLY)
             {
                 DragPointList V = new DragPointList();
                 foreach (Vector3 A in P.Points)
                 {
                     V.Add(new DragPoint
                     {
-                        Type = DragPoint.eType.change_coordinates,
+                        Type = DragPoint.eType.TYPE_FREE_POINT,
                         LinkPoint1 = null,
                         LinkPoint2 = null,
                         IsModified = false
@@ -599,7 +599,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.ColorBar
 
                 return V;
             }
-            else if (type == DragPoint.eType.change_edge_coordinates)
+            else if (type == DragPoint.eType.TYPE_LINE_2D_POLY)
             {
                 DragPointList B = new DragPointList();
                 int dxCntPoints = P.Points.Count;

@@ -270,12 +270,12 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 
 		public override DragPointList GetDragPoints(DragPoint.eType type)
 		{
-			if (type == DragPoint.eType.change_coordinates || type == DragPoint.eType.touch_point)
+			if (type == DragPoint.eType.Project || type == DragPoint.eType.Individual)
 			{
 				DragPointList dragPs = new DragPointList ();
-				dragPs.Add (new DragPoint () { Type = DragPoint.eType.change_coordinates, LinkPoint1 = point1, LinkPoint2 = null, IsModified = false });
-				dragPs.Add (new DragPoint () { Type = DragPoint.eType.change_coordinates, LinkPoint1 = point2, LinkPoint2 = null, IsModified = false });
-				dragPs.Add (new DragPoint () { Type = DragPoint.eType.change_coordinates, LinkPoint1 = point3, LinkPoint2 = null, IsModified = false });
+				dragPs.Add (new DragPoint () { Type = DragPoint.eType.Project, LinkPoint1 = point1, LinkPoint2 = null, IsModified = false });
+				dragPs.Add (new DragPoint () { Type = DragPoint.eType.Project, LinkPoint1 = point2, LinkPoint2 = null, IsModified = false });
+				dragPs.Add (new DragPoint () { Type = DragPoint.eType.Project, LinkPoint1 = point3, LinkPoint2 = null, IsModified = false });
 				dragPs.IsClosedPoly = false;
 
 				return dragPs;
