@@ -34,6 +34,7 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 		const string OutsideBoundaryLine = "fe580961-fa92-4bf2-a95b-3b046e2741ef";
 		const string MeshAndCalculate = "a2d9c9ef-38a4-4af2-8be1-8de6abac9724";
 		const string UValueSection = "d0e49760-dce1-11d5-98e9-00104b7a562d";
+		const string PrintBox = "491b8241-573f-4834-8e56-355704e0a491";
 
 		/// <summary>A new thermal bridge detail (File/New), its category's tools shown.</summary>
 		internal static PsiDetailElement NewDetail(MDIParent window)
@@ -120,6 +121,27 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 				Torvolio.CyMath.Vector3 point = CyApp.ActiveDocument.ToolStack.Peek().CurrentPoint;
 				Assert.Equal(0.5, point.x, 9);
 				Assert.Equal(0.5, point.y, 9);
+			});
+		}
+
+		/// <summary>A print box drawn with its tool and selected has no drag handle on its edge: it gives drag
+		/// points only for the kinds it names itself (StartOrEndPoint, InnerPoint, Section), and the window asks
+		/// for its own kinds (change_coordinates, insert, change_edge_coordinates).</summary>
+		[Fact]
+		public void ASelectedPrintBoxHasNoDragHandleOnItsEdge()
+		{
+			ProgramWindow.Run(window =>
+			{
+				PsiDetailElement detail = NewDetail(window);
+				window.InvokeToolClickEvent(PrintBox);
+				ProgramWindow.Point(0.0, 0.0);
+				ProgramWindow.Point(1.0, 1.0);
+				PsiPrintBoxElement box = detail.Foil.BaseObjectList.Cast<object>().OfType<PsiPrintBoxElement>().Single();
+				CyApp.ActiveDocument.SelectedObjectsWithDragging = true;
+				CyApp.ActiveDocument.SelectObject(box, true);
+				Torvolio.CyCore.ViewMap2D map = (Torvolio.CyCore.ViewMap2D)((View2D)window.ActiveMdiChild).ViewMap;
+				System.Drawing.Point onEdge = map.WCtoDC(new Torvolio.CyMath.Vector3(0.0, 0.3, 0));
+				Assert.Null(map.DragpointUnderCursor(onEdge, CyApp.ActiveDocument.SelectedObjects, null));
 			});
 		}
 
