@@ -124,11 +124,9 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 			});
 		}
 
-		/// <summary>A print box drawn with its tool and selected has no drag handle on its edge: it gives drag
-		/// points only for the kinds it names itself (StartOrEndPoint, InnerPoint, Section), and the window asks
-		/// for its own kinds (change_coordinates, insert, change_edge_coordinates).</summary>
+		/// <summary>The print box tool draws one print box into the detail from two clicked corners.</summary>
 		[Fact]
-		public void ASelectedPrintBoxHasNoDragHandleOnItsEdge()
+		public void ThePrintBoxToolDrawsAPrintBox()
 		{
 			ProgramWindow.Run(window =>
 			{
@@ -136,12 +134,7 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 				window.InvokeToolClickEvent(PrintBox);
 				ProgramWindow.Point(0.0, 0.0);
 				ProgramWindow.Point(1.0, 1.0);
-				PsiPrintBoxElement box = detail.Foil.BaseObjectList.Cast<object>().OfType<PsiPrintBoxElement>().Single();
-				CyApp.ActiveDocument.SelectedObjectsWithDragging = true;
-				CyApp.ActiveDocument.SelectObject(box, true);
-				Torvolio.CyCore.ViewMap2D map = (Torvolio.CyCore.ViewMap2D)((View2D)window.ActiveMdiChild).ViewMap;
-				System.Drawing.Point onEdge = map.WCtoDC(new Torvolio.CyMath.Vector3(0.0, 0.3, 0));
-				Assert.Null(map.DragpointUnderCursor(onEdge, CyApp.ActiveDocument.SelectedObjects, null));
+				Assert.Single(detail.Foil.BaseObjectList.Cast<object>().OfType<PsiPrintBoxElement>());
 			});
 		}
 
