@@ -1009,7 +1009,7 @@ namespace Torvolio.CyCore
 		private bool drawCustom;
 		private Color customDrawColor = Color.Black;
 		private Color customFillColor = Color.White;
-		private FillStyle customFillStyle = FillStyle.Empty;
+		private FillStyle customFillStyle = FillStyle.None;
 		private HatchStyle customHatchStyle = HatchStyle.Cross;
 
 		public virtual bool AllowDrawCustom

@@ -484,7 +484,7 @@ namespace Torvolio.CyCore
       // same line properties.
       Graphics2D.Filled2DProperties fProps = new Graphics2D.Filled2DProperties(typeof(Graphics2D.BasePoly),
         0, Graphics2D.Filled2DType.Poly,
-        new Torvolio.CyGUI.Drawing.LineProperties(Torvolio.CyGUI.Drawing.LineStyle.Solid,
+        new Torvolio.CyGUI.Drawing.LineProperties(Torvolio.CyGUI.Drawing.LineStyle.Continuous,
         0.0f, System.Drawing.Color.Black),
         new Torvolio.CyGUI.Drawing.FillProperties(Torvolio.CyGUI.Drawing.FillProperties.Empty));
       Graphics2D.Line2DProperties lProps = new Graphics2D.Line2DProperties(typeof(Graphics2D.BaseLine),

@@ -168,7 +168,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 				if(frameOutlines != null)   {
 					foreach(Poly3 poly in frameOutlines)   {
 						SketchPolygon sketchPoly =  new SketchPolygon(this, poly);
-						sketchPoly.Filling.FillStyle = FillStyle.Solid;
+						sketchPoly.Filling.FillStyle = FillStyle.Color;
 						sketchPoly.Filling.FillColor = this.colorFrame;
 						sketchPoly.LineProps.LineColor = this.colorOutline;
 						AddPrimitive(sketchPoly);
@@ -177,7 +177,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 						// per frame outline polygon.
 						foreach(var element in constructionProps.Construction.Frame.Elements)   {
 							var outlineElement = new SketchPolygon(this, element.CreateOutlinePoly2(0d));
-							outlineElement.Filling.FillStyle = FillStyle.Solid;
+							outlineElement.Filling.FillStyle = FillStyle.Color;
 							outlineElement.Filling.FillColor = this.colorFrame;
 							outlineElement.LineProps.LineColor = this.colorOutline;
 							// With a hosting control, primitives are linked to its property groups
@@ -206,7 +206,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 						if(list != null)   {
 							foreach(var poly3 in list)   {
 								var outlineElement = new SketchPolygon(this, poly3);
-								outlineElement.Filling.FillStyle = FillStyle.Solid;
+								outlineElement.Filling.FillStyle = FillStyle.Color;
 								outlineElement.Filling.FillColor = this.colorCasement;
 								outlineElement.LineProps.LineColor = this.colorOutline;
 								AddPrimitive(outlineElement);
@@ -216,7 +216,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 					// draw all other elements of the casement
 					foreach(var element in cas.Elements)   {
 						var outlineElement = new SketchPolygon(this, element.CreateOutlinePoly2(0d));
-						outlineElement.Filling.FillStyle = FillStyle.Solid;
+						outlineElement.Filling.FillStyle = FillStyle.Color;
 						outlineElement.Filling.FillColor = this.colorCasement;
 						outlineElement.LineProps.LineColor = this.colorOutline;
 						if(controlList != null)   {
@@ -234,7 +234,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 						SketchPolygon casPoly = new SketchPolygon( this, cas.Filling.Shape.Contour);
 						// Hatched gradient from the sketch background to the filling colour marks
 						// glazing apart from the solid frame and casement parts.
-						casPoly.Filling.FillStyle = FillStyle.LinearGradient;
+						casPoly.Filling.FillStyle = FillStyle.HatchedGradient;
 						casPoly.Filling.LinearGradientMode = LinearGradientMode.ForwardDiagonal;
 						casPoly.Filling.FillColor = this.BackColor;
 						casPoly.Filling.BackColor = this.colorFilling;
@@ -249,7 +249,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 						if(cas.Filling.BarArrangement != null && cas.Filling.BarArrangement.IsComputed)   {
 							foreach(Poly2 contour in cas.Filling.BarArrangement.BarContours)   {
 								SketchPolygon barPoly = new SketchPolygon( this, contour);
-								barPoly.Filling.FillStyle = FillStyle.Solid;
+								barPoly.Filling.FillStyle = FillStyle.Color;
 								barPoly.Filling.FillColor = this.colorBar;
 								// Bar areas are drawn without outlines; their edges come from
 								// BarEdges below.

@@ -225,7 +225,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			wallPoints.Add(new Vector2(wallPoints[0].x, 0.25));
 			Poly2 polygon = new Poly2(wallPoints);
             var spwall = new SketchPolygon(this.sketchSill, polygon);
-            spwall.Filling.FillStyle = Torvolio.CyGUI.Drawing.FillStyle.Hatch;
+            spwall.Filling.FillStyle = Torvolio.CyGUI.Drawing.FillStyle.Hatched;
             spwall.Filling.HatchStyle = HatchStyle.LightDownwardDiagonal;
 			this.sketchSill.AddPrimitive(spwall);
 			Vector2List concretePoints = new Vector2List();

@@ -66,7 +66,7 @@ namespace Torvolio.CyCore.V2D
 
 				// Custom fill uses a hatch texture built for the current view; other styles use
 				// the fill's own brush.
-				if (fillProperties.FillStyle == Torvolio.CyGUI.Drawing.FillStyle.CustomHatch)
+				if (fillProperties.FillStyle == Torvolio.CyGUI.Drawing.FillStyle.CYFS_CUSTOM)
 				{
 					Rectangle textureRect;
 					PointF referencePointDC;
@@ -114,7 +114,7 @@ namespace Torvolio.CyCore.V2D
 
 				// draw rand
 				Pen	linePen = null;
-				if (lineProperties.LineStyle == Torvolio.CyGUI.Drawing.LineStyle.DinLineStyle)
+				if (lineProperties.LineStyle == Torvolio.CyGUI.Drawing.LineStyle.CYLS_AES_EISENBAHN)
 				{
 					// This line style needs an object to scale against, so a 10-unit horizontal
 					// dummy line is passed.

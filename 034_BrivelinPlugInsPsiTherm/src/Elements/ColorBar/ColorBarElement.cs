@@ -194,10 +194,10 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.ColorBar
 
 					LineProperties lineProps = new LineProperties();
 					lineProps.LineColor = System.Drawing.Color.Empty;
-					lineProps.LineStyle = LineStyle.Solid;
+					lineProps.LineStyle = LineStyle.Default;
 					lineProps.FillProperties = new FillProperties();
 					lineProps.FillProperties.FillColor = bandColor;
-					lineProps.FillProperties.FillStyle = FillStyle.Solid;
+					lineProps.FillProperties.FillStyle = FillStyle.Fill;
 
 					V2DPolygon polygon = new V2DPolygon(band, lineProps.FillProperties, lineProps, V2DObjectBehaviorFlags.Selectable|V2DObjectBehaviorFlags.AdaptColor);
 					flowObjects.Add( polygon);
@@ -248,10 +248,10 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.ColorBar
 
 				LineProperties lineProps = new LineProperties();
 				lineProps.LineColor = System.Drawing.Color.Empty;
-				lineProps.LineStyle = LineStyle.Solid;
+				lineProps.LineStyle = LineStyle.Default;
 				lineProps.FillProperties = new FillProperties();
 				lineProps.FillProperties.FillColor = bandColor;
-				lineProps.FillProperties.FillStyle = FillStyle.Solid;
+				lineProps.FillProperties.FillStyle = FillStyle.Fill;
 
 				V2DPolygon polygon = new V2DPolygon(band, lineProps.FillProperties, lineProps, V2DObjectBehaviorFlags.Selectable|V2DObjectBehaviorFlags.AdaptColor);
 				objects.Add( polygon);

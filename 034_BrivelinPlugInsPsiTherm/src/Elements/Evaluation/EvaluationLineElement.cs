@@ -664,7 +664,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 					LineProperties lp		= new LineProperties();
 					lp.Width				= 0.18f;
 					lp.LineColor			= Color.Gray;
-					lp.LineStyle			= LineStyle.Solid;
+					lp.LineStyle			= LineStyle.Simple;
 					lp.FillProperties		= new FillProperties();
 					lp.FillProperties.FillColor = evColor;
 					lp.FillProperties.FillStyle = FillStyle.Solid;
@@ -758,7 +758,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 					LineProperties	lpb				= new LineProperties();
 					lpb.Width						= 0.18f;
 					lpb.LineColor					= Color.Black;
-					lpb.LineStyle					= LineStyle.Solid;
+					lpb.LineStyle					= LineStyle.Simple;
 					lpb.FillProperties				= new FillProperties();
 					lpb.FillProperties.FillColor	= Color.Empty;
 					lpb.FillProperties.FillStyle	= FillStyle.None;
@@ -806,7 +806,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 					LineProperties	lp1				= new LineProperties();
 					lp1.Width						= 0.18f;
 					lp1.LineColor					= Color.Black;
-					lp1.LineStyle					= LineStyle.Solid;
+					lp1.LineStyle					= LineStyle.Simple;
 					lp1.FillProperties				= new FillProperties();
 					lp1.FillProperties.FillColor	= evColor;
 					lp1.FillProperties.FillStyle	= FillStyle.Solid;
@@ -830,7 +830,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 				LineProperties	lsb					= new LineProperties();
 				lsb.Width							= 0.13f;
 				lsb.LineColor						= Color.Black;
-				lsb.LineStyle						= LineStyle.Solid;
+				lsb.LineStyle						= LineStyle.Simple;
 				lsb.FillProperties					= new FillProperties();
 				lsb.FillProperties.FillColor		= Color.White;
 				lsb.FillProperties.FillStyle		= FillStyle.Solid;

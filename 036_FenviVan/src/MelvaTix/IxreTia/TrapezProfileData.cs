@@ -73,7 +73,7 @@ namespace FenviVan.MelvaTix.IxreTia
         private void SetDefaultProfileProps()
         {
             this._LineProps.LineColor = Color.Blue;
-            this._LineProps.LineStyle = LineStyle.Solid;
+            this._LineProps.LineStyle = LineStyle.HDASHED;
             this._LineProps.PenStyle = Torvolio.CyGUI.Drawing.PenStyle.DASH_LARGE;
         }
 

@@ -157,8 +157,8 @@ namespace Torvolio.CaltaRa
       this.cbFillStyle.SelectedHatchStyle = FoilFillPropertiesDialog.lastSettings.HatchStyle;
       this.clrFilling.Color = FoilFillPropertiesDialog.lastSettings.FillColor;
 
-      this.chkWithFilling.Checked = FoilFillPropertiesDialog.lastSettings.FillStyle != FillStyle.Empty;
-      this.chkFillStyle.Checked = !(FoilFillPropertiesDialog.lastSettings.FillStyle == FillStyle.Solid);
+      this.chkWithFilling.Checked = FoilFillPropertiesDialog.lastSettings.FillStyle != FillStyle.None;
+      this.chkFillStyle.Checked = !(FoilFillPropertiesDialog.lastSettings.FillStyle == FillStyle.Color);
 
       this.view2DControl.MouseWheel += new MouseEventHandler(this.View2DControl_MouseWheel);
     }
@@ -537,7 +537,7 @@ namespace Torvolio.CaltaRa
 
         this.chkFillStyle.Checked = curBaseObject.CustomFillStyle == FillStyle.Hatch;
         this.cbFillStyle.SelectedHatchStyle = curBaseObject.CustomHatchStyle;
-        this.chkWithFilling.Checked = curBaseObject.CustomFillStyle != FillStyle.Empty;
+        this.chkWithFilling.Checked = curBaseObject.CustomFillStyle != FillStyle.None;
       }
       else
       {
@@ -566,7 +566,7 @@ namespace Torvolio.CaltaRa
 
         this.chkFillStyle.Checked = hatchObj.FillStyle == FillStyle.Hatch;
         this.cbFillStyle.SelectedHatchStyle = hatchObj.HatchStyle;
-        this.chkWithFilling.Checked = hatchObj.FillStyle != FillStyle.Empty;
+        this.chkWithFilling.Checked = hatchObj.FillStyle != FillStyle.None;
       }
       else
       {
@@ -813,9 +813,9 @@ namespace Torvolio.CaltaRa
       get
       {
         if (chkWithFilling.Checked)
-          return this.chkFillStyle.Checked ? FillStyle.Hatch : FillStyle.Solid;
+          return this.chkFillStyle.Checked ? FillStyle.Hatch : FillStyle.Color;
 
-        return FillStyle.Empty;
+        return FillStyle.None;
       }
     }
 

@@ -1361,7 +1361,7 @@ namespace Torvolio.CaltaRa
                 this.roofSurfaceLineProps.PenStyle = PenStyle.ByLayer;
 
                 this.roofSurfaceFillProps = new HatchFillProperties();
-                this.roofSurfaceFillProps.FillStyle = FillStyle.Solid;
+                this.roofSurfaceFillProps.FillStyle = FillStyle.WHHS;
                 this.roofSurfaceFillProps.BackColor = Color.WhiteSmoke;
                 this.roofSurfaceFillProps.FillColor = Color.WhiteSmoke;
 
@@ -1401,7 +1401,7 @@ namespace Torvolio.CaltaRa
                 this.wallsUnderRoofFillProps = new HatchFillProperties();
                 this.wallsUnderRoofFillProps.BackColor = Color.Gray;
                 this.wallsUnderRoofFillProps.FillColor = Color.Gray;
-                this.wallsUnderRoofFillProps.FillStyle = FillStyle.Solid;
+                this.wallsUnderRoofFillProps.FillStyle = FillStyle.WHHS;
 
                 this.roofIsobaricDraw = false;
 

@@ -32,7 +32,7 @@ namespace Torvolio.PlugIns.Quantities
 
     private static readonly LineProperties vAreaLineProperties = new LineProperties(0.35f,Color.LightBlue);
     private static readonly LineProperties sectionAreaLineProperties = new LineProperties(0,Color.Black);
-    private static readonly HatchFillProperties vAreaHatchFillProperties = new HatchFillProperties(FillStyle.Solid,AreaColor);
+    private static readonly HatchFillProperties vAreaHatchFillProperties = new HatchFillProperties(FillStyle.ByColor,AreaColor);
 	
 
     public BQuantitiesVisualizer(Document doc, QuantitiesVisualizerProperties properties)

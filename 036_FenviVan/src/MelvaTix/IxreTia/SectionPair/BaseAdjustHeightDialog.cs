@@ -186,14 +186,14 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 			PairMath.MirroringHor(mirroring, mirrorPos, poly);
 			SketchPolygon sketchPolygon = new SketchPolygon(this.sketchDynamic1, poly);
 			sketchPolygon.Filling.FillColor = fillColor;
-			sketchPolygon.Filling.FillStyle = FillStyle.Solid;
+			sketchPolygon.Filling.FillStyle = FillStyle.eSolid;
 			sketchPolygon.LineProps.Width = 1f;
 			this.sketchDynamic1.AddPrimitive(sketchPolygon);
 			poly = new Circle2(center, 0.08).Discretize();
 			PairMath.MirroringHor(mirroring, mirrorPos, poly);
 			sketchPolygon = new SketchPolygon(this.sketchDynamic1, poly);
 			sketchPolygon.Filling.FillColor = Color.FromArgb(80, Color.Turquoise.R, Color.Turquoise.G, Color.Turquoise.B);
-			sketchPolygon.Filling.FillStyle = FillStyle.Solid;
+			sketchPolygon.Filling.FillStyle = FillStyle.eSolid;
 			sketchPolygon.LineProps.Width = 1f;
 			this.sketchDynamic1.AddPrimitive(sketchPolygon);
 		}
@@ -206,7 +206,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 			PairMath.MirroringHor(mirroring, mirrorPos, poly);
 			SketchPolygon sketchPolygon = new SketchPolygon(this.sketchDynamic1, poly);
 			sketchPolygon.Filling.FillColor = col;
-			sketchPolygon.Filling.FillStyle = FillStyle.Solid;
+			sketchPolygon.Filling.FillStyle = FillStyle.eSolid;
 			sketchPolygon.LineProps.Width = 1f;
 			this.sketchDynamic1.AddPrimitive(sketchPolygon);
 		}

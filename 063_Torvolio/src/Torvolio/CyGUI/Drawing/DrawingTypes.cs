@@ -45,8 +45,25 @@ namespace Torvolio.CyGUI.Drawing
 		NoFill,
 		TransparentFill,
 		CustomShade,
+		// named by the first commit's sketches, visualizers, previews, element properties and the foil fill dialog; each has its own value
+		Color,
+		HatchedGradient,
+		Hatched,
+		ByColor,
+		Fill,
+		eSolid,
+		FillWithSolidColor,
+		Gradient,
+		WHHS,
+		SolidFill,
 		/// <summary>040 AcadDrawingWriter.cs Cast writes Hatch as the DXF pattern "LINE"; 043 Entities/AcadImportHatch.cs reads "LINE" back as Pattern, with the hatch style that only Hatch draws.</summary>
-		Pattern = Hatch
+		Pattern = Hatch,
+		/// <summary>056 V2D/V2DArc.cs draws CYFS_CUSTOM with the custom hatch brush where its twin, 056 V2D/V2DPolygon.cs Draw, tests CustomShade.</summary>
+		CYFS_CUSTOM = CustomShade,
+		/// <summary>072 Facade/FacadeProperties.cs fills the outline with the report colour and the holes white where its twin, 072 Roof/RoofInformationItem.cs, names SolidFill.</summary>
+		FromProperties = SolidFill,
+		/// <summary>060 Brivelin/CyAEC/Elements/Layer/BaseLayoutProperties.cs, the twin of the layer's default materials, sets the bearer's material fill to Transparent where the layer (CaltaRa.cs) names PureColorFill.</summary>
+		PureColorFill = Transparent
 	}
 
 	public enum HAlignment
@@ -103,7 +120,18 @@ namespace Torvolio.CyGUI.Drawing
 		NonEditable,
 		Null,
 		Arrow,
-		Invalid
+		Invalid,
+		// named by the first commit's colour bar, evaluation line, trapezoid profile, door and wall properties and the view manager; each has its own value
+		Default,
+		Simple,
+		HDASHED,
+		Continuous,
+		SolidLine,
+		Dotted,
+		/// <summary>056 V2D/V2DArc.cs scales the pen of CYLS_AES_EISENBAHN on a dummy horizontal line where its twin, 056 V2D/V2DPolygon.cs Draw (GetScalePen), does so for UseBackLine.</summary>
+		CYLS_AES_EISENBAHN = UseBackLine,
+		/// <summary>060 Brivelin/CyAEC/Elements/Layer/BaseLayoutProperties.cs, the twin of the layer preview, draws the end lines that stick out past the layers with Solid where the layer (CaltaRa.cs) names CenterDash.</summary>
+		CenterDash = Solid
 	}
 
 	public enum PenStyle

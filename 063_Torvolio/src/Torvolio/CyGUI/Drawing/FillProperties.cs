@@ -382,6 +382,13 @@ namespace Torvolio.CyGUI.Drawing
 				case FillStyle.Empty:
 					return null;
 				case FillStyle.Solid:
+				case FillStyle.Color:
+				case FillStyle.eSolid:
+				case FillStyle.ByColor:
+				case FillStyle.Fill:
+				case FillStyle.FillWithSolidColor:
+				case FillStyle.SolidFill:
+				case FillStyle.WHHS:
 					// The solid brush takes the colour as given; it does not apply Transparency
 					// here.
 					return new SolidBrush(curFillColor);
@@ -395,10 +402,13 @@ namespace Torvolio.CyGUI.Drawing
 						texBrush.RotateTransform ((float) (-this.rotation * 180.0 / Math.PI), MatrixOrder.Append);
 					return texBrush;
 				case FillStyle.Hatch:
+				case FillStyle.Hatched:
 					// The hatch background and the gradient end colour go through DrawBackColor,
 					// so they follow Transparency while the foreground colour is used unchanged.
 					return new HatchBrush(this.hatchStyle, curFillColor, DrawBackColor);
 				case FillStyle.LinearGradient:
+				case FillStyle.Gradient:
+				case FillStyle.HatchedGradient:
 					// With no reference rectangle the gradient spans a fixed 100 by 100 box, which
 					// TransformBrush can later scale onto the real bounds.
 					if (rect == Rectangle.Empty)

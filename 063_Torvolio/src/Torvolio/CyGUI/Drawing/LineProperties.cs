@@ -1108,6 +1108,12 @@ namespace Torvolio.CyGUI.Drawing
                     return null;
 
                 case LineStyle.Solid:
+                case LineStyle.Simple:
+                case LineStyle.HDASHED:
+                case LineStyle.Continuous:
+                case LineStyle.SolidLine:
+                case LineStyle.Dotted:
+                case LineStyle.Dash:
 
 
                     Pen pen = new Pen(curLineColor, penWidth);
@@ -1167,6 +1173,12 @@ namespace Torvolio.CyGUI.Drawing
                     return null;
 
                 case LineStyle.Solid:
+                case LineStyle.Simple:
+                case LineStyle.HDASHED:
+                case LineStyle.Continuous:
+                case LineStyle.SolidLine:
+                case LineStyle.Dotted:
+                case LineStyle.Dash:
 
                     // The pen comes from the shared GdiCache and is changed in place, so width and
                     // dash style stay on it for other users of the cache. LastCreatedPen is

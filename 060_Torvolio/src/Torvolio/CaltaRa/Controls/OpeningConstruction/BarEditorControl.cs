@@ -155,7 +155,7 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 
         private static HatchFillProperties BuildAreaFillProperties()
         {
-            return new HatchFillProperties(FillStyle.LinearGradient, Color.White)
+            return new HatchFillProperties(FillStyle.Gradient, Color.White)
             {
                 LinearGradientMode = LinearGradientMode.ForwardDiagonal, 
                 BackColor = Color.PowderBlue

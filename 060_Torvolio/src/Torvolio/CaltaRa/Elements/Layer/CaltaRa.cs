@@ -248,11 +248,11 @@ namespace Torvolio.CaltaRa.Elements.Layer
 					{
 						if (base.BaseObjectType == typeof(BaseBearer))
 						{
-							((FillProperties)aECMaterial.FillStyle).FillStyle = FillStyle.Solid;
+							((FillProperties)aECMaterial.FillStyle).FillStyle = FillStyle.PureColorFill;
 						}
 						else if (base.BaseObjectType == typeof(BaseStripFoundation) || base.BaseObjectType == typeof(BaseFoundation))
 						{
-							((FillProperties)aECMaterial.FillStyle).FillStyle = FillStyle.Solid;
+							((FillProperties)aECMaterial.FillStyle).FillStyle = FillStyle.PureColorFill;
 						}
 
 						materials.Add(aECMaterial);
@@ -509,7 +509,7 @@ namespace Torvolio.CaltaRa.Elements.Layer
 			// Line widths scale with the total thickness, so the preview looks the same at any
 			// size. Example: a thickness of 0.36 gives a dashed end-line width of 0.09 and a
 			// border width of 0.06.
-			LineProperties lineProperties = new LineProperties(LineStyle.Solid);
+			LineProperties lineProperties = new LineProperties(LineStyle.CenterDash);
 			lineProperties.PenStyle = PenStyle.Solid;
 			lineProperties.Width = (float)num / 4f;
 			LineProperties lineProperties2 = new LineProperties();

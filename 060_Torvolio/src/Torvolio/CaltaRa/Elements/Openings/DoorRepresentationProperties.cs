@@ -193,8 +193,8 @@ namespace Torvolio.CaltaRa.Elements.Openings
         public DoorRepresentationProperties()
             : base(typeof(BaseDoor), 0)
         {
-            base.InnerEdgeLineProps.LineStyle = Torvolio.CyGUI.Drawing.LineStyle.Solid;
-            base.OuterEdgeLineProps.LineStyle = Torvolio.CyGUI.Drawing.LineStyle.Solid;
+            base.InnerEdgeLineProps.LineStyle = Torvolio.CyGUI.Drawing.LineStyle.SolidLine;
+            base.OuterEdgeLineProps.LineStyle = Torvolio.CyGUI.Drawing.LineStyle.SolidLine;
             defaultMeasureLineLength = 0.5;
             MeasureLineLength = defaultMeasureLineLength;
         }

@@ -162,7 +162,7 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
          mountingResult = new RoofMountingResult( mountingData );
          mountingGrid = new MountingGridFieldFlags[countX, countY];
 
-         elementFillProps = new HatchFillProperties( FillStyle.LinearGradient, Color.SlateBlue );
+         elementFillProps = new HatchFillProperties( FillStyle.Gradient, Color.SlateBlue );
          elementFillProps.LinearGradientMode = System.Drawing.Drawing2D.LinearGradientMode.ForwardDiagonal;
          elementFillProps.BackColor = Color.DarkSlateBlue;
 

@@ -123,7 +123,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 			///////////////////////////////////////////////////////////////
 
 			fWallFaceLineProps = new BaseList<LineProperties>();
-			LineProperties lp = new LineProperties(LineStyle.Solid, 0.25F, Color.Black);
+			LineProperties lp = new LineProperties(LineStyle.Dotted, 0.25F, Color.Black);
 			lp.PenStyle = PenStyle.Solid;
 			lp.FillProperties = new FillProperties();
 

@@ -517,10 +517,10 @@ namespace Torvolio.PlugIns.QuantitySurvey.Facade {
 							var nPoly = normPoly3[i];
 							for (var j = 0; j < nPoly.Contours.Count; j++) {
 								var v2Pgon = j == 0
-									? new V2DPolygon(new Poly2(nPoly.Contours[0], Util.AxisType.Z), new HatchFillProperties(Torvolio.CyGUI.Drawing.FillStyle.Solid,
+									? new V2DPolygon(new Poly2(nPoly.Contours[0], Util.AxisType.Z), new HatchFillProperties(Torvolio.CyGUI.Drawing.FillStyle.FromProperties,
 										QuantitySurvey.PrintSelection.FillColor), new Torvolio.CyGUI.Drawing.LineProperties(),
 										V2DObjectBehaviorFlags.Printable | V2DObjectBehaviorFlags.Selectable)
-									: new V2DPolygon(new Poly2(nPoly.Contours[j], Util.AxisType.Z), new HatchFillProperties(Torvolio.CyGUI.Drawing.FillStyle.Solid,
+									: new V2DPolygon(new Poly2(nPoly.Contours[j], Util.AxisType.Z), new HatchFillProperties(Torvolio.CyGUI.Drawing.FillStyle.FromProperties,
 										Color.White), new Torvolio.CyGUI.Drawing.LineProperties(),
 										V2DObjectBehaviorFlags.Printable | V2DObjectBehaviorFlags.Selectable);
 								facadeDisplayList.Add(new FrontViewDisplayItem(v2Pgon, false));

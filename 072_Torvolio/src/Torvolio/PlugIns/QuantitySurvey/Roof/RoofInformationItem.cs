@@ -206,13 +206,13 @@ namespace Torvolio.PlugIns.QuantitySurvey.Roof
                     if (j == 0)
                     {
                         p = new V2DPolygon(new Poly2(pc[i].Contours[j], Util.AxisType.XY),
-                            new HatchFillProperties(FillStyle.Solid, QuantitySurvey.PrintSelection.FillColor),
+                            new HatchFillProperties(FillStyle.SolidFill, QuantitySurvey.PrintSelection.FillColor),
                             new LineProperties(), V2DObjectBehaviorFlags.Movable | V2DObjectBehaviorFlags.IsSelectable);
                     }
                     else
                     {
                         p = new V2DPolygon(new Poly2(pc[i].Contours[j], Util.AxisType.XY),
-                            new HatchFillProperties(FillStyle.Solid, Color.White),
+                            new HatchFillProperties(FillStyle.SolidFill, Color.White),
                             new LineProperties(), V2DObjectBehaviorFlags.Movable | V2DObjectBehaviorFlags.IsSelectable);
                     }
 

@@ -204,8 +204,8 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
           BorderColor = Color.FromArgb(120, 0, 0, 0);
         }
 
-        LineProperties lp = new LineProperties(LineStyle.DinLineStyle, BorderWidth, BorderColor);
-        HatchFillProperties hp = new HatchFillProperties(FillStyle.Solid, col);
+        LineProperties lp = new LineProperties(LineStyle.Dash, BorderWidth, BorderColor);
+        HatchFillProperties hp = new HatchFillProperties(FillStyle.FillWithSolidColor, col);
         vPreView.AddPoly(poly, drawingPriority, Filled2DType.PolygonWithBorder, lp, hp);
       }
       catch (Exception e1)
@@ -218,7 +218,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
     {
       try
       {
-        LineProperties lp = new LineProperties(LineStyle.DinLineStyle, width, col);
+        LineProperties lp = new LineProperties(LineStyle.Dash, width, col);
         // First set the pen style to dashdotted to avoid LineProperties invalid guard
         // when changing pen width to default one!
         lp.PenStyle = PenStyle.DashDot;
