@@ -1511,6 +1511,7 @@ namespace Torvolio.CyCore
 									// extended line is infinite.
 									case Line2.IntersectLineResult.Coincident:
 										continue;
+									case Line2.IntersectLineResult.LinesParallel:
 									case Line2.IntersectLineResult.LinesIntersect:
 										if(!((s.SnapObject is V2DLine && s.SnapObject.Infinite) || snapLine.OnLineSegment(sp))
 											|| !((t.SnapObject is V2DLine && t.SnapObject.Infinite) || snapLineWork.OnLineSegment(sp)))

@@ -57,6 +57,9 @@ namespace Torvolio.CyMath.Geo2D
       // The hit at the start or end of this line (036 IxreTia/Section.cs:289); IntersectLine gives no such answer.
       eStart = 4,
       eEnd = 5,
+      // The snap's case for a crossing that lies on neither segment (056 ViewMap2D.cs:1516), which it handles beside
+      // LinesIntersect; IntersectLine gives no such answer.
+      LinesParallel = 6,
     }
 
     #endregion // ENUMS
