@@ -1512,6 +1512,8 @@ namespace Torvolio.CyCore
 									case Line2.IntersectLineResult.Coincident:
 										continue;
 									case Line2.IntersectLineResult.LinesParallel:
+									case Line2.IntersectLineResult.LinesWork1AndWork2Intersect:
+									case Line2.IntersectLineResult.LinesLine1AndLine2Intersect:
 									case Line2.IntersectLineResult.LinesIntersect:
 										if(!((s.SnapObject is V2DLine && s.SnapObject.Infinite) || snapLine.OnLineSegment(sp))
 											|| !((t.SnapObject is V2DLine && t.SnapObject.Infinite) || snapLineWork.OnLineSegment(sp)))

@@ -57,9 +57,11 @@ namespace Torvolio.CyMath.Geo2D
       // The hit at the start or end of this line (036 IxreTia/Section.cs:289); IntersectLine gives no such answer.
       eStart = 4,
       eEnd = 5,
-      // The snap's case for a crossing that lies on neither segment (056 ViewMap2D.cs:1516), which it handles beside
-      // LinesIntersect; IntersectLine gives no such answer.
+      // The snap's cases for a crossing that lies on neither segment, or on one of them only (056 ViewMap2D.cs:1516, 1523,
+      // 1529), which it handles beside LinesIntersect; IntersectLine gives no such answers.
       LinesParallel = 6,
+      LinesWork1AndWork2Intersect = 7,
+      LinesLine1AndLine2Intersect = 8,
     }
 
     #endregion // ENUMS
