@@ -170,7 +170,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
 			this.txtPrintBorderTop.MaxValue = 9999.0;
 			this.txtPrintBorderTop.Name = "numericPrintBorderTop";
 			this.txtPrintBorderTop.Value = 1.0;
-			this.txtPrintBorderTop.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+			this.txtPrintBorderTop.ValueType = Torvolio.CyGUI.Controls.NumericValueType.dbl;
 			appearance.BackColor = System.Drawing.Color.Transparent;
 			appearance.BackColor2 = System.Drawing.Color.Transparent;
 			componentResourceManager.ApplyResources(appearance.FontData, "checkEditor1.Appearance.FontData");

@@ -469,7 +469,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor1.MaxValue = 10d;
             this.numericEditor1.Name = A.ZT.L(46125);
             this.numericEditor1.Value = 1d;
-            this.numericEditor1.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+            this.numericEditor1.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
             this.numericEditor1.ValueChanged += new System.EventHandler(this.OnValueChanged);
             // 
             // checkBox1
@@ -487,7 +487,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor2.MaxValue = 10000d;
             this.numericEditor2.Name = A.ZT.L(46189);
             this.numericEditor2.Value = 1d;
-            this.numericEditor2.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+            this.numericEditor2.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
             this.numericEditor2.ValueChanged += new System.EventHandler(this.OnGeneLengthValidated);
             this.numericEditor2.Enter += new System.EventHandler(this.OnGeneLengthEnter);
             this.numericEditor2.Leave += new System.EventHandler(this.OnGeneLengthReset);
@@ -851,7 +851,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor9.MinValue = -10000d;
             this.numericEditor9.Name = A.ZT.L(47522);
             this.numericEditor9.Value = 1d;
-            this.numericEditor9.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+            this.numericEditor9.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
             this.numericEditor9.ValueChanged += new System.EventHandler(this.OnFRsiValueChanged);
             // 
             // ultraLabel15
@@ -871,7 +871,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor10.MinValue = -10000d;
             this.numericEditor10.Name = A.ZT.L(47566);
             this.numericEditor10.Value = 1d;
-            this.numericEditor10.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+            this.numericEditor10.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
             this.numericEditor10.ValueChanged += new System.EventHandler(this.OnFRsiValueChanged);
             // 
             // ultraLabel16
@@ -947,7 +947,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor11.MaxValue = 10d;
             this.numericEditor11.Name = A.ZT.L(47839);
             this.numericEditor11.Value = 1d;
-            this.numericEditor11.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+            this.numericEditor11.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
             this.numericEditor11.ValueChanged += new System.EventHandler(this.OnHeatFlowArrowSettingsChanged);
             // 
             // ultraLabel17
@@ -966,7 +966,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor12.MaxValue = 10d;
             this.numericEditor12.Name = A.ZT.L(47911);
             this.numericEditor12.Value = 1d;
-            this.numericEditor12.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+            this.numericEditor12.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
             this.numericEditor12.ValueChanged += new System.EventHandler(this.OnHeatFlowArrowSettingsChanged);
             // 
             // ultraLabel18
@@ -1745,7 +1745,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor21.MaxValue = 10000d;
             this.numericEditor21.Name = A.ZT.L(51613);
             this.numericEditor21.Value = 1d;
-            this.numericEditor21.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+            this.numericEditor21.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
             // 
             // ultraGroupBox9
             // 
@@ -1965,7 +1965,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor23.MaxValue = 10d;
             this.numericEditor23.Name = A.ZT.L(52633);
             this.numericEditor23.Value = 1d;
-            this.numericEditor23.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+            this.numericEditor23.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
             // 
             // ultraLabel50
             // 

@@ -235,7 +235,7 @@ namespace Torvolio.CyCore.Settings
 			this.numericEditorShiftSpeedupFactor.MinValue = 0.1;
 			this.numericEditorShiftSpeedupFactor.Name = A.PP.L(43979);
 			this.numericEditorShiftSpeedupFactor.Value = 1d;
-			this.numericEditorShiftSpeedupFactor.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+			this.numericEditorShiftSpeedupFactor.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Movement;
 			// 
 			// labelShiftSpeedupFactor
 			// 
@@ -251,7 +251,7 @@ namespace Torvolio.CyCore.Settings
 			this.numericEditorRotationSensitivity.MinValue = 0.1;
 			this.numericEditorRotationSensitivity.Name = A.PP.L(44065);
 			this.numericEditorRotationSensitivity.Value = 1d;
-			this.numericEditorRotationSensitivity.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+			this.numericEditorRotationSensitivity.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Movement;
 			// 
 			// labelRotationSensitivity
 			// 
@@ -273,7 +273,7 @@ namespace Torvolio.CyCore.Settings
 			this.numericEditorRotationSpeed.MinValue = 0.05;
 			this.numericEditorRotationSpeed.Name = A.PP.L(44182);
 			this.numericEditorRotationSpeed.Value = 0.75;
-			this.numericEditorRotationSpeed.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+			this.numericEditorRotationSpeed.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Velocity;
 			// 
 			// labelShift
 			// 

@@ -434,7 +434,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			this.numericEditor5.Size = new System.Drawing.Size(177, 32);
 			this.numericEditor5.TabIndex = 34;
 			this.numericEditor5.Value = 1;
-			this.numericEditor5.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+			this.numericEditor5.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
 			// 
 			// lblfhoehemaxhoRr
 			// 
@@ -461,7 +461,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			this.numericEditor7.Size = new System.Drawing.Size(177, 32);
 			this.numericEditor7.TabIndex = 32;
 			this.numericEditor7.Value = 1;
-			this.numericEditor7.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+			this.numericEditor7.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
 			// 
 			// lblfhoehemaxhoRl
 			// 
@@ -488,7 +488,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			this.numericEditor8.Size = new System.Drawing.Size(177, 32);
 			this.numericEditor8.TabIndex = 21;
 			this.numericEditor8.Value = 1;
-			this.numericEditor8.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+			this.numericEditor8.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
 			// 
 			// textEditSectionText
 			// 
@@ -668,7 +668,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			this.numericEditor1.Size = new System.Drawing.Size(177, 32);
 			this.numericEditor1.TabIndex = 34;
 			this.numericEditor1.Value = 1;
-			this.numericEditor1.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+			this.numericEditor1.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
 			// 
 			// ultraToolTipManager1
 			// 
@@ -852,7 +852,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			this.numericEditor4.Size = new System.Drawing.Size(177, 32);
 			this.numericEditor4.TabIndex = 36;
 			this.numericEditor4.Value = 1;
-			this.numericEditor4.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+			this.numericEditor4.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
 			// 
 			// lblFullAmplitude
 			// 

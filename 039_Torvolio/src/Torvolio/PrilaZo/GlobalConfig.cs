@@ -1142,6 +1142,7 @@ namespace Torvolio.PrilaZo
                             break;
                         case UnitType.Ratio:
                         case UnitType.Double:
+                        case UnitType.dbl:
                         case UnitType.Decimal:
                         case UnitType.Real:
                         case UnitType.RealNumber:

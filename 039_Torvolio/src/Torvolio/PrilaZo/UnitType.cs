@@ -102,6 +102,9 @@ namespace Torvolio.PrilaZo {
 		angle = 88,
 		vt_Angle = 89,
 		MillimeterValue = 90,
-		DynamicViscosity = 91
+		DynamicViscosity = 91,
+		dbl = 92,
+		Movement = 93,
+		Velocity = 94
 	}
 }

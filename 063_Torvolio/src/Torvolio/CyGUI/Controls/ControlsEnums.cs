@@ -203,6 +203,11 @@ namespace Torvolio.CyGUI.Controls
 		// 029_TorvolioPlugInsRoofConstruction/src/RoofPanels/SolarPanelPropertiesPage.cs sets edtDepth, edtHeight and edtWidth to
 		// Dimension where its twin 028_TorvolioPlugInsSolarPlants/src/Plants/SolarPanelPropertiesPage.cs sets them to Distance
 		Dimension = Distance,
+		// named by the thermal bridge's print dialog (dbl) and the walkthrough settings (Movement, Velocity), each its own,
+		// with the value of its unit of the same name in UnitType
+		dbl = 92,
+		Movement = 93,
+		Velocity = 94,
 	}
 
 	internal enum ShellItemType
