@@ -219,9 +219,9 @@ Partial Public Class Form_Waermebruecke_bauen
             End If
 
             ' Komponenten beschriften
-            Text_einfuegen(psiDetail, Punkt(210), My.Resources.Text_Beheizt, Torvolio.CyGUI.Drawing.HAlignment.Center)
-            Text_einfuegen(psiDetail, Punkt(211), My.Resources.Text_Beheizt, Torvolio.CyGUI.Drawing.HAlignment.Center)
-            Text_einfuegen(psiDetail, Punkt(212), My.Resources.Name_Auswahl_109_008, Torvolio.CyGUI.Drawing.HAlignment.Center)
+            Text_einfuegen(psiDetail, Punkt(210), My.Resources.Text_Beheizt, Torvolio.CyGUI.Drawing.HAlignment.eCenter)
+            Text_einfuegen(psiDetail, Punkt(211), My.Resources.Text_Beheizt, Torvolio.CyGUI.Drawing.HAlignment.eCenter)
+            Text_einfuegen(psiDetail, Punkt(212), My.Resources.Name_Auswahl_109_008, Torvolio.CyGUI.Drawing.HAlignment.eCenter)
 
             ' Flags are drawn only when Beschriftung is True; dimension chains and text labels do
             ' not depend on it.

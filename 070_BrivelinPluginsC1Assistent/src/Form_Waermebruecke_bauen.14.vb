@@ -264,7 +264,7 @@ Partial Public Class Form_Waermebruecke_bauen
             'Texte
             Text_einfuegen(Psi_Ansicht, Punkt(43), My.Resources.Text_Beheizt)
             ' Punkt(100) is read here, so the Punkt array must reach at least index 100.
-            Text_einfuegen(Psi_Ansicht, Punkt(100), My.Resources.Name_Auswahl_4, Torvolio.CyGUI.Drawing.HAlignment.Left)
+            Text_einfuegen(Psi_Ansicht, Punkt(100), My.Resources.Name_Auswahl_4, Torvolio.CyGUI.Drawing.HAlignment.eLeft)
             'Dämmzeichen
             Daemmung_einfuegen(Psi_Ansicht, Punkt(26), Punkt(28), Punkt(27))
             Daemmung_einfuegen(Psi_Ansicht, Punkt(5), Punkt(17), Punkt(28))

@@ -361,7 +361,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Masskette_einfuegen(pth_det, Punkt(14), Punkt(28), -0.2, "AD")
 
             Text_einfuegen(pth_det, Punkt(44), My.Resources.Text_Beheizt)
-            Text_einfuegen(pth_det, Punkt(100), My.Resources.Name_Auswahl_130, Torvolio.CyGUI.Drawing.HAlignment.Center)
+            Text_einfuegen(pth_det, Punkt(100), My.Resources.Name_Auswahl_130, Torvolio.CyGUI.Drawing.HAlignment.center)
 
             'Luftschichten des Holzes eintragen
             Daemmung_einfuegen(pth_det, Punkt(14), Punkt(16), Punkt(10))

@@ -555,10 +555,10 @@ Partial Public Class Form_Waermebruecke_bauen
                 Masskette_einfuegen(Detail, Punkt(222), Punkt(223), -0.3, "AD")
             End If
 
-            Text_einfuegen(Detail, Punkt(210), My.Resources.Text_Beheizt, Torvolio.CyGUI.Drawing.HAlignment.Center)
-            Text_einfuegen(Detail, Punkt(211), My.Resources.Text_Beheizt, Torvolio.CyGUI.Drawing.HAlignment.Center)
+            Text_einfuegen(Detail, Punkt(210), My.Resources.Text_Beheizt, Torvolio.CyGUI.Drawing.HAlignment.HAlign_CENTER)
+            Text_einfuegen(Detail, Punkt(211), My.Resources.Text_Beheizt, Torvolio.CyGUI.Drawing.HAlignment.HAlign_CENTER)
 
-            Text_einfuegen(Detail, Punkt(212), My.Resources.Name_Auswahl_107_004, Torvolio.CyGUI.Drawing.HAlignment.Center)
+            Text_einfuegen(Detail, Punkt(212), My.Resources.Name_Auswahl_107_004, Torvolio.CyGUI.Drawing.HAlignment.HAlign_CENTER)
 
             ' ##### Beschriftung großes Detail #####
             If Beschriftung Then

@@ -313,7 +313,8 @@ namespace Torvolio.CyCore.V2D
 			switch (this.hAlign)
 			{
 				case HAlignment.Center: case HAlignment.Centre: case HAlignment.HACenter: case HAlignment.Middle: case HAlignment.eCenter:
-				case HAlignment.eHACenter: case HAlignment.enmCenter: case HAlignment.e1_HAlignCenter: dx = -0.5 * this.worldWidth; break;
+				case HAlignment.eHACenter: case HAlignment.enmCenter: case HAlignment.e1_HAlignCenter:
+				case HAlignment.HAlign_CENTER: dx = -0.5 * this.worldWidth; break;
 				case HAlignment.Right: case HAlignment.Far: dx = -this.worldWidth; break;
 			}
 			double dy = 0.0;

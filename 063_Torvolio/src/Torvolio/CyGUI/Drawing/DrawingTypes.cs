@@ -66,7 +66,10 @@ namespace Torvolio.CyGUI.Drawing
 		eHALeft,
 		eHAlignment_Left,
 		enmCenter,
-		e1_HAlignCenter
+		e1_HAlignCenter,
+		// named by the C1 assistant's forms 14 and 97, each its own
+		eLeft,
+		HAlign_CENTER
 	}
 
 	public interface IDrawingPropsTarget
