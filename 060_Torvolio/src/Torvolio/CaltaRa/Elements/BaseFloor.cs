@@ -199,6 +199,8 @@ namespace Torvolio.CaltaRa.Elements
 			}
 			switch (eventArgs.EventArgs.Reason)
 			{
+				case DialogChangeReason.Graphics:
+				case DialogChangeReason.Units:
 				case DialogChangeReason.VisualParamChanged:
 				case DialogChangeReason.NonVisualParamChanged:
 					UpdateVisualizationObject();

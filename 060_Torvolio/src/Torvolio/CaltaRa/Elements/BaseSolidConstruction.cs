@@ -204,7 +204,8 @@ namespace Torvolio.CaltaRa.Elements
                     if (solidProps.SelectedNode != null)
                         this.ShowTreeNodeSolidInfo(solidProps.SelectedNode);
                     break;
-                case DialogChangeReason.VisualParamChanged:              // Color has been changed.
+                case DialogChangeReason.Color:              // Color has been changed.
+                case DialogChangeReason.VisualParamChanged:
                     this.UpdateVisualizationObject();
                     break;
                 case DialogChangeReason.Material:           // Material has been changed.

@@ -113,6 +113,7 @@ namespace Torvolio.CaltaRa.Elements {
 				return;
 			}
 			switch (eventArgs.EventArgs.Reason) {
+			case DialogChangeReason.Material:
 			case DialogChangeReason.MaterialChanged:
 				UpdateVisualizationObject();
 				break;

@@ -230,8 +230,10 @@ namespace Torvolio.CaltaRa.Elements {
 
             switch (eventArgs.EventArgs.Reason) {
                 // If the style changed, just update it and return. The geometry has to remain the same
+                case DialogChangeReason.Style: 
                 case DialogChangeReason.VisualParamChanged: 
-                case DialogChangeReason.MaterialChanged: {
+                case DialogChangeReason.MaterialChanged:
+                case DialogChangeReason.Material: {
                         UpdateVisualizationObject();
                         break;
                     }

@@ -99,7 +99,11 @@ namespace Torvolio.CyGUI.Base
 		DataValueChanged,
 		StateChanged,
 		NodeSelected,
-		DialogPageActivated
+		DialogPageActivated,
+		// named by the floor (Graphics, Units) and the solid (Color) that handle them, each its own
+		Graphics,
+		Units,
+		Color
 	}
 
 	/// <summary>
