@@ -593,7 +593,12 @@ namespace Torvolio.PlugIns.Converter
 
         // Modal dialog: the tree label is updated only once it returns OK.
         CyListDialog dlg = new CyListDialog(
-          DialogCreateFlags.None);
+          DialogCreateFlags.Mixed |
+          DialogCreateFlags.Modal |
+          DialogCreateFlags.OKRemainsOpen |
+          DialogCreateFlags.DeleteButton |
+          DialogCreateFlags.ClearListButton |
+          DialogCreateFlags.AutoAdd);
 
         if (dlg.ShowDialog(this, matHandler) == DialogResult.OK) {
           this.sceneTree.SelectedNode.Text = mat.Name;
@@ -618,7 +623,9 @@ namespace Torvolio.PlugIns.Converter
           lprops.PreviewIndex = lightList.IndexOf(node);
         }
         CyListDialog dlg = new CyListDialog(
-          DialogCreateFlags.None);
+          DialogCreateFlags.Mixed |
+          DialogCreateFlags.Modal |
+          DialogCreateFlags.OKRemainsOpen);
         if (dlg.ShowDialog(this, lprops) == DialogResult.OK) {
           lprops.CopyValuesTo(node);
 

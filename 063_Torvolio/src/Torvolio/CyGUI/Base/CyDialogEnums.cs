@@ -157,6 +157,12 @@ namespace Torvolio.CyGUI.Base
 		AutoAdjustDialogSize = 1L << 37,
 		FloatingCaption = 1L << 38,
 		SizeableWithSizeGrip = 1L << 39,
+		// named by the converter's scene tree (053 SceneGraphTree.cs) for its material and light dialogs, each its own bit
+		Mixed = 1L << 40,
+		OKRemainsOpen = 1L << 41,
+		DeleteButton = 1L << 42,
+		ClearListButton = 1L << 43,
+		AutoAdd = 1L << 44,
 		All = ~None,
 	}
 
