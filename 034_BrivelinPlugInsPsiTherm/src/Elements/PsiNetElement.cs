@@ -298,7 +298,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             IList dlgDataList = AddDialogPages(args);
 
             // defines that all controls in the dialog obtain changed events and will result in the OnDataChanged event call to the pages
-            args.PageDialog.DataEventHandling = Torvolio.CyGUI.Base.PageEventHandlingType.FirstPageDataObject;
+            args.PageDialog.DataEventHandling = Torvolio.CyGUI.Base.PageEventHandlingType.MoveAndModify;
 
             return (dlgDataList);
         }

@@ -269,7 +269,9 @@ namespace Torvolio.CyGUI.Base
 		InitializeObject,
 		Dialog,
 		Validate,
-		DataEventAppliesAll
+		DataEventAppliesAll,
+		// named by the thermal bridge's net (034 PsiNetElement.cs), its own; the dialog treats it as its default
+		MoveAndModify
 	}
 
 	public enum TypeNameCase
