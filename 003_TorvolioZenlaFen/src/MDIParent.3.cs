@@ -149,7 +149,8 @@ namespace Torvolio.ZenlaFen
           if (this.mainToolbar.Tools["HelpMenu"] is PopupMenuTool ph)
           {
             if (menuEntry.SubCategory == SubMenuCategories.Help || menuEntry.SubCategory == SubMenuCategories.HelpPlugIn || menuEntry.SubCategory == SubMenuCategories.InfoWebLinks || menuEntry.SubCategory == SubMenuCategories.User_Pulgins || menuEntry.SubCategory == SubMenuCategories.All
-                || menuEntry.SubCategory == SubMenuCategories.PlugIn || menuEntry.SubCategory == SubMenuCategories.HelpPlugin || menuEntry.SubCategory == SubMenuCategories.Help_Plugins)
+                || menuEntry.SubCategory == SubMenuCategories.PlugIn || menuEntry.SubCategory == SubMenuCategories.HelpPlugin || menuEntry.SubCategory == SubMenuCategories.Help_Plugins
+                || menuEntry.SubCategory == SubMenuCategories.PlugIns)
             {
               p_popupMenu       = ph;
               p_addFirstInGroup = helpMenuEntries.Count == 1;

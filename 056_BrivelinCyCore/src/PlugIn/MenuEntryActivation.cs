@@ -15,6 +15,9 @@ namespace Torvolio.CyCore.PlugIn
 		NoDocOrWorksessions,
 		// named by the DXF import (043 DxfImport.cs) and the start wizard (057 StartWizard.cs), each its own
 		Always,
-		ActiveAndBlocked
+		ActiveAndBlocked,
+		// named by the ArCon XML import (024 ArConXmlImport.cs) for its entry that is enabled only while a document is open;
+		// its own value, which the window treats as every value but Active
+		DocumentAvailable
 	}
 }

@@ -21,17 +21,17 @@ namespace Brivelin.PlugIns.ArConXmlImport
 		public void Initialize(Torvolio.CyPlugIn.IPlugInHost plugInHost)
 		{
 			// add the menu entry
-			Torvolio.CyCore.PlugIn.PlugInMenuEntry theMenuEntry = new Torvolio.CyCore.PlugIn.PlugInMenuEntry(this, ResourceHelper.GetString("mnuFileImport"), Torvolio.CyCore.PlugIn.MenuCategories.File, Torvolio.CyCore.PlugIn.SubMenuCategories.FileImport, new Torvolio.CyCore.PlugIn.MenuEntryEventHandler(mnuFileImport_Click));
+			Torvolio.CyCore.PlugIn.PlugInMenuEntry theMenuEntry = new Torvolio.CyCore.PlugIn.PlugInMenuEntry(this, ResourceHelper.GetString("mnuFileImport"), Torvolio.CyCore.PlugIn.MenuCategories.File, Torvolio.CyCore.PlugIn.SubMenuCategories.Import, new Torvolio.CyCore.PlugIn.MenuEntryEventHandler(mnuFileImport_Click));
 			// The import entry is enabled only while a document is open, since loading targets the
 			// active document.
-			theMenuEntry.Activate = Torvolio.CyCore.PlugIn.MenuEntryActivation.None;
+			theMenuEntry.Activate = Torvolio.CyCore.PlugIn.MenuEntryActivation.DocumentAvailable;
 			plugInHost.MenuAddEntry(theMenuEntry); 
 
 			helpFileName = plugInHost.GetHelpFilePath(ResourceHelper.GetString("strHelpFile"));
 			// The help entry is added only when the host resolves a help file path.
 			if(helpFileName != null)
 			{
-				Torvolio.CyCore.PlugIn.PlugInMenuEntry menuHelp = new Torvolio.CyCore.PlugIn.PlugInMenuEntry(this, ResourceHelper.GetString("strPlugInName"), Torvolio.CyCore.PlugIn.MenuCategories.Help, Torvolio.CyCore.PlugIn.SubMenuCategories.HelpPlugIn, new Torvolio.CyCore.PlugIn.MenuEntryEventHandler(mnuShowHelp_Click));
+				Torvolio.CyCore.PlugIn.PlugInMenuEntry menuHelp = new Torvolio.CyCore.PlugIn.PlugInMenuEntry(this, ResourceHelper.GetString("strPlugInName"), Torvolio.CyCore.PlugIn.MenuCategories.Help, Torvolio.CyCore.PlugIn.SubMenuCategories.PlugIns, new Torvolio.CyCore.PlugIn.MenuEntryEventHandler(mnuShowHelp_Click));
 				plugInHost.MenuAddEntry(menuHelp); 
 			}
 
