@@ -27,6 +27,11 @@ namespace Torvolio.CyMath.Geo3D
 			// the user may correct the polygon, or only its extents, instead of having it rejected
 			AllowUserCorrection = 0x10,
 			AllowUserCorrectionOnlyMinMax = 0x20,
+			// named by the building's story extrusion (060 BBuilding.cs), each its own bit: the size and self-intersection
+			// checks run as ZeroSize's and SelfIntersecting's do; no check reads the walking direction
+			CheckSize = 0x40,
+			CheckIntersectionSelf = 0x80,
+			CheckWathlingsDirection = 0x100,
 		}
 
 		/// <summary>
@@ -1458,7 +1463,7 @@ namespace Torvolio.CyMath.Geo3D
 		/// </remarks>
 		public bool UserValidation(UserValidationFlags flags, bool showUserMessage)
 		{
-			if ((flags & UserValidationFlags.ZeroSize) != 0)
+			if ((flags & (UserValidationFlags.ZeroSize | UserValidationFlags.CheckSize)) != 0)
 			{
 				// Area reads 0 on failure, so a polygon with too few points also fails here.
 				if (Util.NearZero(this.Area))
@@ -1502,7 +1507,7 @@ namespace Torvolio.CyMath.Geo3D
 					return false;
 				}
 			}
-			if ((flags & UserValidationFlags.SelfIntersecting) != 0)
+			if ((flags & (UserValidationFlags.SelfIntersecting | UserValidationFlags.CheckIntersectionSelf)) != 0)
 			{
 				if (IsSelfIntersecting)
 				{

@@ -500,8 +500,9 @@ namespace Torvolio.CaltaRa.Model
 
                         // ext --> "extruded"
                         if (planeCont.UserValidation(
-                            Poly3.UserValidationFlags.ZeroSize |
-                            Poly3.UserValidationFlags.SelfIntersecting,
+                            Poly3.UserValidationFlags.CheckSize |
+                            Poly3.UserValidationFlags.CheckIntersectionSelf |
+                            Poly3.UserValidationFlags.CheckWathlingsDirection,
                             false
                             ))
                         {
