@@ -275,7 +275,7 @@ namespace Torvolio.CyCore.Graphics2D {
 		/// <returns>A string with the type name.</returns>
 		public override string GetTypeName(TypeNameCase nameCase) {
 			switch(nameCase) {
-				case TypeNameCase.Singular :
+				case TypeNameCase.UpperCase :
 					return ResourceHelper.GetString("BaseInterlineTypeNameL");
 				default :
 					return base.GetTypeName(nameCase);
