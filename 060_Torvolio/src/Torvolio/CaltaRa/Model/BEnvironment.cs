@@ -404,6 +404,7 @@ namespace Torvolio.CaltaRa.Model
 					break;
 				case ObjectSearchScope.GivenObject:
 				case ObjectSearchScope.WholeModel: case ObjectSearchScope.Storey: case ObjectSearchScope.SubTree: case ObjectSearchScope.ForFoil: // callers pass the building, storey or foil
+				case ObjectSearchScope.BaseStoryAndLessStories:
 					// With GivenObject, a null object searches the whole document; an object of a
 					// type not listed below matches no branch and the result is empty.
 					if (searchObject == null)

@@ -23,5 +23,7 @@ namespace Torvolio.CaltaRa.Model
 		Storey,
 		VisibleObjectsInCurrentAndUnderneathLevels,
 		Building,
+		// named by the quantity survey's facade walls (072 QuantitySurvey.cs), which passes the story; its own
+		BaseStoryAndLessStories,
 	}
 }

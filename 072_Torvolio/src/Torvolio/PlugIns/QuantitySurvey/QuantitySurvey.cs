@@ -550,7 +550,7 @@ namespace Torvolio.PlugIns.QuantitySurvey
 			{
 				// The search scope is the given story; should a wall still appear more than once
 				// in the result, the guid check in GetFacades filters out the repeats.
-				BaseObjectCollList wallCol = baseEnvironment.GetObjects( ObjectSearchScope.GivenObject, target, typeof( BaseWall ) );
+				BaseObjectCollList wallCol = baseEnvironment.GetObjects( ObjectSearchScope.BaseStoryAndLessStories, target, typeof( BaseWall ) );
 				if( wallCol.Count <= 0 )
 					continue;
 
