@@ -201,6 +201,7 @@ namespace Torvolio.CaltaRa.Elements
 			{
 				case DialogChangeReason.Graphics:
 				case DialogChangeReason.Units:
+				case DialogChangeReason.Visibility:
 				case DialogChangeReason.VisualParamChanged:
 				case DialogChangeReason.NonVisualParamChanged:
 					UpdateVisualizationObject();

@@ -205,6 +205,8 @@ namespace Torvolio.CaltaRa.Elements
                         this.ShowTreeNodeSolidInfo(solidProps.SelectedNode);
                     break;
                 case DialogChangeReason.Color:              // Color has been changed.
+                case DialogChangeReason.Transparency:       // Transparency has been changed.
+                case DialogChangeReason.ShowMaterial:       // Show material has been changed.
                 case DialogChangeReason.VisualParamChanged:
                     this.UpdateVisualizationObject();
                     break;

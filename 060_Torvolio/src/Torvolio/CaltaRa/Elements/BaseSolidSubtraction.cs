@@ -114,6 +114,8 @@ namespace Torvolio.CaltaRa.Elements {
 			}
 			switch (eventArgs.EventArgs.Reason) {
 			case DialogChangeReason.Material:
+			case DialogChangeReason.MaterialAssignment:
+			case DialogChangeReason.ReplaceMaterial:
 			case DialogChangeReason.MaterialChanged:
 				UpdateVisualizationObject();
 				break;

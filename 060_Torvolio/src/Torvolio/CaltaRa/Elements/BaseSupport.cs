@@ -231,6 +231,7 @@ namespace Torvolio.CaltaRa.Elements {
             switch (eventArgs.EventArgs.Reason) {
                 // If the style changed, just update it and return. The geometry has to remain the same
                 case DialogChangeReason.Style: 
+                case DialogChangeReason.Pen:
                 case DialogChangeReason.VisualParamChanged: 
                 case DialogChangeReason.MaterialChanged:
                 case DialogChangeReason.Material: {

@@ -100,10 +100,17 @@ namespace Torvolio.CyGUI.Base
 		StateChanged,
 		NodeSelected,
 		DialogPageActivated,
-		// named by the floor (Graphics, Units) and the solid (Color) that handle them, each its own
+		// named by the floor (Graphics, Units, Visibility), the solid (Color, Transparency, ShowMaterial), the subtraction
+		// (MaterialAssignment, ReplaceMaterial) and the support (Pen) that handle them, each its own
 		Graphics,
 		Units,
-		Color
+		Color,
+		Visibility,
+		Transparency,
+		ShowMaterial,
+		MaterialAssignment,
+		ReplaceMaterial,
+		Pen
 	}
 
 	/// <summary>
