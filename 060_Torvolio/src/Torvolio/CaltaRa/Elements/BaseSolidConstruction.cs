@@ -204,7 +204,10 @@ namespace Torvolio.CaltaRa.Elements
                     if (solidProps.SelectedNode != null)
                         this.ShowTreeNodeSolidInfo(solidProps.SelectedNode);
                     break;
-                case DialogChangeReason.VisualParamChanged:              // Color has been changed.
+                case DialogChangeReason.Color:              // Color has been changed.
+                case DialogChangeReason.Transparency:       // Transparency has been changed.
+                case DialogChangeReason.ShowMaterial:       // Show material has been changed.
+                case DialogChangeReason.VisualParamChanged:
                     this.UpdateVisualizationObject();
                     break;
                 case DialogChangeReason.Material:           // Material has been changed.

@@ -113,6 +113,9 @@ namespace Torvolio.CaltaRa.Elements {
 				return;
 			}
 			switch (eventArgs.EventArgs.Reason) {
+			case DialogChangeReason.Material:
+			case DialogChangeReason.MaterialAssignment:
+			case DialogChangeReason.ReplaceMaterial:
 			case DialogChangeReason.MaterialChanged:
 				UpdateVisualizationObject();
 				break;

@@ -99,7 +99,18 @@ namespace Torvolio.CyGUI.Base
 		DataValueChanged,
 		StateChanged,
 		NodeSelected,
-		DialogPageActivated
+		DialogPageActivated,
+		// named by the floor (Graphics, Units, Visibility), the solid (Color, Transparency, ShowMaterial), the subtraction
+		// (MaterialAssignment, ReplaceMaterial) and the support (Pen) that handle them, each its own
+		Graphics,
+		Units,
+		Color,
+		Visibility,
+		Transparency,
+		ShowMaterial,
+		MaterialAssignment,
+		ReplaceMaterial,
+		Pen
 	}
 
 	/// <summary>
@@ -153,6 +164,12 @@ namespace Torvolio.CyGUI.Base
 		AutoAdjustDialogSize = 1L << 37,
 		FloatingCaption = 1L << 38,
 		SizeableWithSizeGrip = 1L << 39,
+		// named by the converter's scene tree (053 SceneGraphTree.cs) for its material and light dialogs, each its own bit
+		Mixed = 1L << 40,
+		OKRemainsOpen = 1L << 41,
+		DeleteButton = 1L << 42,
+		ClearListButton = 1L << 43,
+		AutoAdd = 1L << 44,
 		All = ~None,
 	}
 
@@ -259,7 +276,9 @@ namespace Torvolio.CyGUI.Base
 		InitializeObject,
 		Dialog,
 		Validate,
-		DataEventAppliesAll
+		DataEventAppliesAll,
+		// named by the thermal bridge's net (034 PsiNetElement.cs), its own; the dialog treats it as its default
+		MoveAndModify
 	}
 
 	public enum TypeNameCase
