@@ -18,6 +18,10 @@ namespace Torvolio.CyCore.Grids
 		/// <summary>the field's element is not there</summary>
 		Absent,
 		/// <summary>the field's element is there</summary>
-		Present
+		Present,
+		/// <summary>the field is shown as a field node of its grid</summary>
+		Normal,
+		/// <summary>Brivelin/CyAEC/Elements/Wall/FacadeGrid/FacadeWallGridElement.cs builds its field nodes for Visible where its Torvolio twin tests Normal</summary>
+		Visible = Normal
 	}
 }

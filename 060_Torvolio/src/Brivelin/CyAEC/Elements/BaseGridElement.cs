@@ -113,7 +113,7 @@ namespace Torvolio.CaltaRa.Elements
                     // Indexes the column list with the field index, so a row with more fields than
                     // columns throws here.
                     _ = selectedGrid._columns[fieldIndex];
-                    if (((GridField)row.Fields.GridFields[fieldIndex]).State == FieldState.Present)
+                    if (((GridField)row.Fields.GridFields[fieldIndex]).State == FieldState.Visible)
                     {
                         if (childIndex == visibleIndex)
                         {
@@ -576,7 +576,7 @@ namespace Torvolio.CaltaRa.Elements
             {
                 foreach (var baseGridField in row.Fields.GridFields)
                 {
-                    if (baseGridField is GridField field && field.State == FieldState.Present)
+                    if (baseGridField is GridField field && field.State == FieldState.Visible)
                     {
                         foreach (var p in field.Surfaces)
                         {

@@ -260,7 +260,7 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
                         for (int j = 0; j < _row.GridFields.Count; j++)
                         {
                             var _row1 = (FacadeWallField)(BaseGridField)_row.GridFields[(int)j];
-                            if (_row1.State == FieldState.StateDefined)
+                            if (_row1.State == FieldState.Normal)
                             {
                                 var fieldPoly = new Poly3Ex(_row1.MainSurface);
                                 // The field is moved to mid-thickness and then centred at the
