@@ -83,7 +83,7 @@ namespace Torvolio.PlugIns.SolidConstruction
 			{
 				BaseProperties.AddingDialogPages += new AddDialogPagesEventHandler(OnAddingDialogPages);
 				foreach (PrimitiveType primitive in new[] { PrimitiveType.Box, PrimitiveType.Cone, PrimitiveType.Cylinder, PrimitiveType.Sphere,
-					PrimitiveType.Torus, PrimitiveType.Wedge, PrimitiveType.Pyramid, PrimitiveType.Extrusion, PrimitiveType.Rotation, PrimitiveType.Sweep })
+					PrimitiveType.Torus, PrimitiveType.Wedge, PrimitiveType.Pyramid, PrimitiveType.Extrusion, PrimitiveType.Polygon, PrimitiveType.Rotation, PrimitiveType.Sweep })
 					plugInHost.RegisterBasePropertiesObject(new SolidConstructionProperties(primitive));
 				plugInHost.RegisterBasePropertiesObject(new SolidSubtractionProperties(PrimitiveType.Box));
 				plugInHost.RegisterBasePropertiesObject(new SolidSubtractionProperties(PrimitiveType.Plane));

@@ -59,6 +59,10 @@ namespace Torvolio.CySolid.Csg
 		/// Complex type.
 		/// A complex solid is defined by its faces.
 		/// </summary>
-		Complex = 100
+		Complex = 100,
+		/// <summary>
+		/// Polygon type: a polygon extruded along its normal.
+		/// </summary>
+		Polygon
 	}
 }

@@ -58,6 +58,7 @@ namespace Torvolio.CySolid.Csg
 					_root = new CsgNodePyramid((CsgTreeNode)null);
 					break;
 				case PrimitiveType.Extrusion:
+				case PrimitiveType.Polygon:
 					_root = new CsgNodeExtrusion((CsgTreeNode)null);
 					break;
 				case PrimitiveType.Rotation:

@@ -32,17 +32,17 @@ public class SolidToolPolygon : ToolPolygon {
     /// see <see cref="ToolOnePoint.foil"/>
     /// </param>
     public SolidToolPolygon(Document doc, BFoil foil)
-        : base(doc, foil, SolidConstruction.GetString(PrimitiveType.Extrusion), null,
+        : base(doc, foil, SolidConstruction.GetString(PrimitiveType.Polygon), null,
               ExclusiveMode.None, PolyType.Concave) {
         // Polygons may lie in any plane, given by a reference plane or taken from the polygon
         // itself.
         restrictToWorkingPlane = false;
 
         propsList = CyCore.Application.BaseProps.FindBasePropertiesList(typeof(BaseSolidConstruction),
-            (int)PrimitiveType.Extrusion);
+            (int)PrimitiveType.Polygon);
         if (propsList.Count == 0) {
             // create a new list with a default constructed properties.
-            propsList.Add(new SolidConstructionProperties(PrimitiveType.Extrusion));
+            propsList.Add(new SolidConstructionProperties(PrimitiveType.Polygon));
         }
         CreateDefaultCursor(true);
     }
