@@ -320,7 +320,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 var msrangle = new SketchMeasureAngle(this.sketchSill, refPoint, -sill.Angle);
                 msrangle.Offset = outside ? new Vector2(5.0, -5.0) : new Vector2(-5.0, -5.0);
 				msrangle.Alignment = AngleAlignment.DOWN;
-				msrangle.Direction = (outside ? MoveDirection.Left : MoveDirection.Right);
+				msrangle.Direction = (outside ? MoveDirection.CounterClockWise : MoveDirection.ClockWise);
 				this.sketchSill.AddPrimitive(msrangle, this.edtAngle);
 			}
 		}

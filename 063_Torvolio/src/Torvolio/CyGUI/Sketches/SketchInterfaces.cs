@@ -143,6 +143,9 @@ namespace Torvolio.CyGUI.Sketches
 		Right = 1,
 		/// <summary>The twin DrawMeasureHeight methods turn the direction round for a mirrored measure: 036 MelvaTix/IxreTia/SectionPair/PairMath.cs:304-307 down to up (else down), 037 Torvolio/RoofDrawing/PreviewGeometry.cs:276-280 Left to Right (else Left).</summary>
 		down = Left,
-		up = Right
+		up = Right,
+		/// <summary>Turning directions of an angle measure; it opens its arc as for Left only under Left.</summary>
+		ClockWise = 2,
+		CounterClockWise = 3
 	}
 }
