@@ -140,8 +140,8 @@ namespace FenviVan.MelvaTix.Elements.Beams
 
         // Beams are regenerated only when neither manual-adapt flag is set; with either flag set
         // the existing children are kept and only the geometry is rebuilt.
-        if (!(FlagSet.AnyFlagsSet(DivideProperties.ManuelStatus, (int)ComponentManuelFlags.geometrical)
-          || FlagSet.AnyFlagsSet(DivideProperties.ManuelStatus, (int)ComponentManuelFlags.geometrical)))
+        if (!(FlagSet.AnyFlagsSet(DivideProperties.ManuelStatus, (int)ComponentManuelFlags.AreaNetPolyAdaptAll)
+          || FlagSet.AnyFlagsSet(DivideProperties.ManuelStatus, (int)ComponentManuelFlags.DividePosAdaptAll)))
         {
           // Old children are removed first so that regenerated beams never duplicate the previous
           // ones.
