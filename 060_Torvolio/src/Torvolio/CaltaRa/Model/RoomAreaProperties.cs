@@ -36,7 +36,11 @@ namespace Torvolio.CaltaRa.Model
 			// RoomAreaPropertiesPage.cs casts the index of "strRoomBoundaryTypeA", B and C (0, 1, 2) to BoundaryType
 			Enclosed = TypeA,
 			Shown = TypeB,
-			Unbounded = TypeC
+			Unbounded = TypeC,
+			/// <summary>021_Torvolio/src/Torvolio/PlugIns/Quantities/Export/RoomBookDIN277Report.cs lists the rooms BoundBy, ScaleBy and BoundByAndScaleBy, in that order, as the story's DIN 277 rooms, which the same export's StoryInfo.cs sums as boundary A, B and C (Enclosed, Shown, Unbounded)</summary>
+			BoundBy = TypeA,
+			ScaleBy = TypeB,
+			BoundByAndScaleBy = TypeC
 		};
 		
 		private double _contributionFactor;

@@ -117,15 +117,15 @@ namespace Torvolio.PlugIns.Quantities.Export
                                         // Rooms are grouped by boundary type: BoundBy first, then
                                         // ScaleBy, then BoundByAndScaleBy. Selected rooms of any
                                         // other type are left out.
-                                        if (room.AreaProps.Bounds == RoomAreaProperties.BoundaryType.TypeA)
+                                        if (room.AreaProps.Bounds == RoomAreaProperties.BoundaryType.BoundBy)
                                         {
                                             normalRooms.Add(roomInfo);
                                         }
-                                        else if (room.AreaProps.Bounds == RoomAreaProperties.BoundaryType.TypeB)
+                                        else if (room.AreaProps.Bounds == RoomAreaProperties.BoundaryType.ScaleBy)
                                         {
                                             zwischs.Add(roomInfo);
                                         }
-                                        else if (room.AreaProps.Bounds == RoomAreaProperties.BoundaryType.TypeC)
+                                        else if (room.AreaProps.Bounds == RoomAreaProperties.BoundaryType.BoundByAndScaleBy)
                                         {
                                             specialShapes.Add(roomInfo);
                                         }
