@@ -77,7 +77,9 @@ namespace FenviVan.MelvaTix.Elements.Beams
 		between_invariable,
 		/// <summary>The first commit's beam area divide page (037 RoofConsEx/Pages/BeamAreaDividePage.cs) shows tab 0 for a ParamDivideInvariable divider and tab 1 otherwise ("Tab 0 is the invariable divider and tab 1 the variable one"), and switches tab 0 to Invariable, tab 1 to VarFree.</summary>
 		Invariable = between_invariable,
-		VarFree = between_variable
+		VarFree = between_variable,
+		/// <summary>The kind the start wizard's special cladding data (057 SpecialCladdingData.cs) makes its beam division with; the divide properties make a divider for the two between kinds only.</summary>
+		NumberFormula = 2
 	}
 
 	/// <summary>

@@ -35,7 +35,7 @@ namespace Torvolio.PlugIns.StartWizard
         /// </summary>
         internal SpecialCladdingData(SpecialCladdingData source)
         {
-            m_BeamProps = new BeamDivideProperties(eDivideType.between_variable, typeof(BaseBeamArea), 0);
+            m_BeamProps = new BeamDivideProperties(eDivideType.NumberFormula, typeof(BaseBeamArea), 0);
             // The direct cast throws if the base properties found are not a RoofShapeProperties.
             FenviVan.MelvaTix.Elements.Roof.RoofShapeProperties def = (FenviVan.MelvaTix.Elements.Roof.RoofShapeProperties)Application.BaseProps.FindBaseProperties(typeof(FenviVan.MelvaTix.Elements.Roof.BaseRoofShape), 0);
             FenviVan.MelvaTix.Elements.Roof.RoofShapeProperties shape = new FenviVan.MelvaTix.Elements.Roof.RoofShapeProperties(def);
@@ -52,7 +52,7 @@ namespace Torvolio.PlugIns.StartWizard
             m_RoofCladdingType = RoofCladdingType.None;
             FenviVan.MelvaTix.Elements.Roof.RoofShapeProperties def = (FenviVan.MelvaTix.Elements.Roof.RoofShapeProperties)Application.BaseProps.FindBaseProperties(typeof(FenviVan.MelvaTix.Elements.Roof.BaseRoofShape), 0);
             FenviVan.MelvaTix.Elements.Roof.RoofShapeProperties shape = new FenviVan.MelvaTix.Elements.Roof.RoofShapeProperties(def);
-            m_BeamProps = new BeamDivideProperties(eDivideType.between_variable, typeof(BaseBeamArea), 0);
+            m_BeamProps = new BeamDivideProperties(eDivideType.NumberFormula, typeof(BaseBeamArea), 0);
             // The flag value 64 is passed as a raw ComponentManuelFlags value.
             m_BeamProps.SetManuelFlag((ComponentManuelFlags)64);
             m_TrussE = def.TrussE;
