@@ -132,7 +132,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             {
                 // An undo entry is recorded, and the element is then removed from and re-inserted
                 // into the view manager, so the views get rebuilt.
-                bool bOk = this.Document.DocUndoManager.AddOneEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Changed, this, ResourceHelper.GetString("undopsimod"));
+                bool bOk = this.Document.DocUndoManager.AddOneEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Modified, this, ResourceHelper.GetString("undopsimod"));
             }
 
             //infos zum ElementCollectionElement neu aufbauen
@@ -151,7 +151,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             // create undo info on the object itself
             if (createUndoEntry)
             {
-                bool bOk = this.Document.DocUndoManager.AddOneEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Changed, this, ResourceHelper.GetString("undopsimod"));
+                bool bOk = this.Document.DocUndoManager.AddOneEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Modified, this, ResourceHelper.GetString("undopsimod"));
             }
 
             //infos zum ElementCollectionElement neu aufbauen
