@@ -912,5 +912,82 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 Assert.Single(doc.FindBaseObjectsByType<BaseOpening>(true));
             });
         }
+
+        /// <summary>Clicks a tool of the wall editing category, chosen in the modification toolbar's category menu.</summary>
+        static void ClickEditWallTool(MDIParent window, string how)
+        {
+            UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+            PopupMenuTool categories = (PopupMenuTool)bars.Toolbars["Modification"].Tools["ModificationCategories"];
+            ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Edit wall tool name")).Checked = true;
+            window.InvokeToolClickEvent(ResourceHelper.GetGuid(how).ToString());
+        }
+
+        /// <summary>"Intersect" of the wall editing category: a click on a wall and a click on a wall parallel to it is
+        /// refused with a message; a click on a wall across it then joins the first wall and that one into a corner,
+        /// each wall lengthened to the point where their axes cross.</summary>
+        [Fact]
+        public void TheIntersectToolJoinsTwoWallsIntoACorner()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                foreach (Vector3[] ends in new[] { new[] { new Vector3(0, 0, 0), new Vector3(5, 0, 0) }, new[] { new Vector3(7, 1, 0), new Vector3(7, 5, 0) },
+                    new[] { new Vector3(0, 6, 0), new Vector3(5, 6, 0) } })
+                {
+                    ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                    ProgramWindow.Point(ends[0].x, ends[0].y);
+                    ProgramWindow.Point(ends[1].x, ends[1].y);
+                    ProgramWindow.Key(view, Keys.Escape);
+                }
+                List<BaseWall> walls = Inserted<BaseWall>(view);
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(7, 6, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                ClickEditWallTool(window, "EditWallHow5");
+                List<string> answered = ProgramWindow.Answering("OK", () =>
+                {
+                    Click(view, map.WCtoDC(new Vector3(2, 0, 0)));
+                    Click(view, map.WCtoDC(new Vector3(2, 6, 0)));
+                });
+                Assert.Single(answered);
+                Click(view, map.WCtoDC(new Vector3(7, 3, 0)));
+
+                AssertNear(new Vector3(7, 0, 0), walls[0].CenterLine.p2);
+                AssertNear(new Vector3(7, 0, 0), walls[1].CenterLine.p1);
+                Assert.True(walls[0].HasFixedIntersection(walls[1]));
+                AssertNear(new Vector3(5, 6, 0), walls[2].CenterLine.p2);
+            });
+        }
+
+        /// <summary>"Extend" of the wall editing category: a click near a wall's end and a click beyond it move that end
+        /// there along the wall; Escape after the first click leaves the wall as it is.</summary>
+        [Fact]
+        public void TheExtendToolMovesTheClickedEndOfAWall()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(4, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseWall wall = Assert.Single(Inserted<BaseWall>(view));
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(7, 0, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                ClickEditWallTool(window, "EditWallHow1");
+                Click(view, map.WCtoDC(new Vector3(3.5, 0, 0)));
+                ProgramWindow.Key(view, Keys.Escape);
+                Assert.Equal(4, wall.Length, 6);
+
+                ClickEditWallTool(window, "EditWallHow1");
+                Click(view, map.WCtoDC(new Vector3(3.5, 0, 0)));
+                Click(view, map.WCtoDC(new Vector3(6, 0, 0)));
+                AssertNear(new Vector3(0, 0, 0), wall.CenterLine.p1);
+                Assert.Equal(6, wall.CenterLine.p2.x, 1);
+                Assert.Equal(0, wall.CenterLine.p2.y, 6);
+            });
+        }
+
     }
 }

@@ -137,7 +137,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             // First click picks the wall; later clicks give the new end point.
             if (wall == null)
             {
-                if (ToolStack.Kind(base.TransferPoint(point)) == ToolStack.Kind(Result.Continue))
+                if (ToolStack.Kind(base.TransferPoint(point)) == ToolStack.Kind(Result.CHOOSE_FINISH))
                 {
                     if (CurrentWall == null)
                         return Result.InProgress;

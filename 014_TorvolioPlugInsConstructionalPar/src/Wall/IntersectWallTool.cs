@@ -43,7 +43,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 
 		protected override Tool.Result TransferPoint(Vector3 point)
 		{
-			if (ToolStack.Kind(base.TransferPoint(point)) == ToolStack.Kind(Tool.Result.Continue) && CurrentWall != null)
+			if (ToolStack.Kind(base.TransferPoint(point)) == ToolStack.Kind(Tool.Result.CHOOSE_FINISH) && CurrentWall != null)
 			{
 				if (CurrentWall.HasFixedIntersection())
 				{
