@@ -922,6 +922,41 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             window.InvokeToolClickEvent(ResourceHelper.GetGuid(how).ToString());
         }
 
+        /// <summary>"Split" of the wall editing category: a click beside the wall splits nothing, a click on the wall
+        /// splits it there into two walls end to end. Undo takes the two walls out again, a second Undo (the split's
+        /// removal of the wall is an entry of its own) brings the wall back.</summary>
+        [Fact]
+        public void TheSplitToolSplitsAWallWhereItIsClickedAndUndoBringsItBack()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(6, 0, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                ClickEditWallTool(window, "EditWallHow4");
+                Click(view, map.WCtoDC(new Vector3(3, 3, 0)));
+                Assert.Single(Inserted<BaseWall>(view));
+                Click(view, map.WCtoDC(new Vector3(2, 0, 0)));
+                ProgramWindow.Key(view, Keys.Escape);
+                List<BaseWall> halves = Inserted<BaseWall>(view).OrderBy(w => w.CenterLine.p1.x).ToList();
+                Assert.Equal(2, halves.Count);
+                Assert.Equal(2, halves[0].Length, 1);
+                AssertNear(halves[0].CenterLine.p2, halves[1].CenterLine.p1);
+                AssertNear(new Vector3(6, 0, 0), halves[1].CenterLine.p2);
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Empty(Inserted<BaseWall>(view));
+                window.InvokeToolClickEvent("Undo");
+                BaseWall wall = Assert.Single(Inserted<BaseWall>(view));
+                Assert.Equal(6, wall.Length, 6);
+            });
+        }
+
         /// <summary>"Intersect" of the wall editing category: a click on a wall and a click on a wall parallel to it is
         /// refused with a message; a click on a wall across it then joins the first wall and that one into a corner,
         /// each wall lengthened to the point where their axes cross.</summary>

@@ -108,16 +108,16 @@ namespace Torvolio.CyCore.UndoRedo
 				case UndoType.Add: case UndoType.AddObject: case UndoType.CreateNewObjects: case UndoType.Insert:
 				case UndoType.InsertAElement: case UndoType.Insertion: case UndoType.None: case UndoType.none:
 				case UndoType.Normal: case UndoType.NormalUndo: case UndoType.ObjectCreation: case UndoType.Replay: case UndoType.treeList:
-				case UndoType.SingleCommand: case UndoType.User:
+				case UndoType.SingleCommand: case UndoType.Standard: case UndoType.User:
 					return UndoType.Inserted;
 				case UndoType.Delete: case UndoType.DeleteAElement: case UndoType.DeleteBObject: case UndoType.Deletion:
-				case UndoType.eRestoreElement: case UndoType.Remove: case UndoType.UndoRedo:
+				case UndoType.eRestoreElement: case UndoType.Enclosed: case UndoType.Remove: case UndoType.UndoRedo:
 					return UndoType.Deleted;
-				case UndoType.Additive: case UndoType.Edit: case UndoType.Element: case UndoType.Enclosed:
+				case UndoType.Additive: case UndoType.Edit: case UndoType.Element:
 				case UndoType.eRegisterExecution: case UndoType.GeometryModification: case UndoType.Modification:
 				case UndoType.Modified: case UndoType.ModifyObject: case UndoType.normalUndoEntry:
 				case UndoType.Object: case UndoType.ObjectRedim: case UndoType.PropertyChange: case UndoType.Reshape:
-				case UndoType.Standard: case UndoType.TreeMutation: case UndoType.Update:
+				case UndoType.TreeMutation: case UndoType.Update:
 				case UndoType.UserData: case UndoType.UTUpdateObjects: case UndoType.WriteAccessOpened:
 					return UndoType.Changed;
 				case UndoType.grouping:
