@@ -1024,5 +1024,33 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>"Hole in a wall" placed "free" by a click on a wall cuts its hole through the wall where it stands
+        /// (a click beside the wall places none and ends the tool).</summary>
+        [Fact]
+        public void AHolePlacedInAWallCutsItWhereItStands()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseWall wall = Assert.Single(Inserted<BaseWall>(view));
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(6, 0, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                double whole = wall.GetVolume();
+                ClickPlugInTool(window, view, "HoleWallTool", "HoleHowFree");
+                Click(view, map.WCtoDC(new Vector3(3, 3, 0)));
+                Assert.Empty(wall.Openings);
+                Assert.True(CyApp.ActiveDocument.ToolStack.IsEmpty);
+                ClickPlugInTool(window, view, "HoleWallTool", "HoleHowFree");
+                Click(view, map.WCtoDC(new Vector3(3, 0, 0)));
+                BaseHole hole = Assert.IsType<BaseHole>(Assert.Single(wall.Openings.Cast<BaseOpening>()));
+                Assert.Equal(whole - hole.Width * hole.Height * wall.Thickness, wall.GetVolume(), 6);
+            });
+        }
+
     }
 }

@@ -200,6 +200,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 				hole.Transformation.Reset();
 				hole.Transformation.RotateZ(hole.RefNormalRotationZ);
 				hole.Transformation.Move(this.currentPoint + this.ToggleOffset);
+				// The clone's opening solid is the cursor's, built at the origin: it is built again at the
+				// hole's place before the wall cuts it.
+				hole.ConstructSolidGeometry();
 				document.Insert(hole, this.foil, this.undoText); // insert base attribute to parent as child
 				this.InsertionWall.AddChildElement(hole, false);
 				// show wall on the screen again
