@@ -1052,5 +1052,63 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>A wall's properties (Edit/Properties), its layout page: "New top" adds a layer, the width typed for it
+        /// is that layer's; after OK the wall has both layers and is as thick as the two together. Undo gives it back its
+        /// one layer.</summary>
+        [Fact]
+        public void ALayerAddedOnTheWallsLayoutPageMakesTheWallThicker()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                double thickness = Assert.Single(Inserted<BaseWall>(view)).Thickness;
+                CyApp.ActiveDocument.SelectObject(Inserted<BaseWall>(view).Single(), true);
+                List<string> answered = ProgramWindow.Answering(form =>
+                {
+                    Torvolio.CyGUI.Base.CyPageDialog dialog = form as Torvolio.CyGUI.Base.CyPageDialog;
+                    if (dialog == null)
+                        return null;
+                    dialog.PageContainer.SelectedPageNode = Nodes(dialog.PageContainer.PageNodes).Single(n => n.ToString() == "Layout properties");
+                    Control page = ProgramWindow.AllControls(form).Single(c => c.Name == "layoutControl");
+                    ProgramWindow.AllControls(page).OfType<Button>().Single(b => b.Name == "btnNewTop").PerformClick();
+                    TextBox width = ProgramWindow.AllControls(ProgramWindow.AllControls(page).Single(c => c.Name == "numWidth")).OfType<TextBox>().Single();
+                    Raise(width, "OnEnter");
+                    width.Text = 0.1.ToString(System.Globalization.CultureInfo.CurrentCulture);
+                    Raise(width, "OnLeave");
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                Assert.Single(answered);
+                BaseWall wall = Assert.Single(Inserted<BaseWall>(view));
+                Assert.Equal(2, wall.LayoutProps.Layers.Count);
+                Assert.Equal(thickness + 0.1, wall.Thickness, 6);
+                Assert.Equal(6 * wall.Height * (thickness + 0.1), wall.GetVolume(), 6);
+
+                window.InvokeToolClickEvent("Undo");
+                wall = Assert.Single(Inserted<BaseWall>(view));
+                Assert.Single(wall.LayoutProps.Layers);
+                Assert.Equal(thickness, wall.Thickness, 6);
+            });
+        }
+
+        static IEnumerable<Torvolio.CyGUI.Base.CyPageNode> Nodes(IEnumerable nodes)
+        {
+            foreach (Torvolio.CyGUI.Base.CyPageNode node in nodes)
+            {
+                yield return node;
+                foreach (Torvolio.CyGUI.Base.CyPageNode sub in Nodes(node.PageNodes))
+                    yield return sub;
+            }
+        }
+
+        /// <summary>Raises a focus event of a control (OnEnter, OnLeave) as the window system raises it.</summary>
+        static void Raise(Control control, string what)
+        {
+            typeof(Control).GetMethod(what, BindingFlags.Instance | BindingFlags.NonPublic, null, new[] { typeof(EventArgs) }, null)
+                .Invoke(control, new object[] { EventArgs.Empty });
+        }
     }
 }
