@@ -1104,6 +1104,32 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             }
         }
 
+        /// <summary>"Wall input numeric": the walls of its chain stand as interim walls while it runs; another tool
+        /// clicked in the middle of the chain ends it, takes the interim walls away and runs.</summary>
+        [Fact]
+        public void AnotherToolEndsANumericWallChainAndTakesItsInterimWallsAway()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "WallOuter", "WallNumeric");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(4, 0);
+                ProgramWindow.Point(4, 3);
+                List<BaseWall> walls = Inserted<BaseWall>(view);
+                Assert.Equal(2, walls.Count);
+                Assert.True(walls.All(w => w.IsInterim));
+
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                Assert.Empty(Inserted<BaseWall>(view));
+                Wall.WallTool tool = Assert.IsType<Wall.WallTool>(CyApp.ActiveDocument.ToolStack.Peek());
+                Assert.False(tool.NumericRefinish);
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 0);
+                Assert.False(Assert.Single(Inserted<BaseWall>(view)).IsInterim);
+            });
+        }
+
         /// <summary>Raises a focus event of a control (OnEnter, OnLeave) as the window system raises it.</summary>
         static void Raise(Control control, string what)
         {

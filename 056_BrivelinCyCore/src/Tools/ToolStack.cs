@@ -98,7 +98,7 @@ namespace Torvolio.CyCore.Tools
 				case Tool.ExclusiveMode.eFull: case Tool.ExclusiveMode.disableAll: case Tool.ExclusiveMode.With:
 				case Tool.ExclusiveMode.WindowsMouseEvents: case Tool.ExclusiveMode.UserActionExclusiveMoves:
 				case Tool.ExclusiveMode.SingleShot: case Tool.ExclusiveMode.Single: case Tool.ExclusiveMode.SelectRequested:
-				case Tool.ExclusiveMode.On: case Tool.ExclusiveMode.MODAL: case Tool.ExclusiveMode.ExclusiveToSplines:
+				case Tool.ExclusiveMode.On: case Tool.ExclusiveMode.ExclusiveToSplines:
 				case Tool.ExclusiveMode.ExclusivePrim: case Tool.ExclusiveMode.Document: case Tool.ExclusiveMode.Commanded:
 				case Tool.ExclusiveMode.ByType: case Tool.ExclusiveMode.Both: case Tool.ExclusiveMode.Active:
 					return true;
