@@ -912,5 +912,229 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 Assert.Single(doc.FindBaseObjectsByType<BaseOpening>(true));
             });
         }
+
+        /// <summary>Clicks a tool of the wall editing category, chosen in the modification toolbar's category menu.</summary>
+        static void ClickEditWallTool(MDIParent window, string how)
+        {
+            UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+            PopupMenuTool categories = (PopupMenuTool)bars.Toolbars["Modification"].Tools["ModificationCategories"];
+            ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Edit wall tool name")).Checked = true;
+            window.InvokeToolClickEvent(ResourceHelper.GetGuid(how).ToString());
+        }
+
+        /// <summary>"Split" of the wall editing category: a click beside the wall splits nothing, a click on the wall
+        /// splits it there into two walls end to end. Undo takes the two walls out again, a second Undo (the split's
+        /// removal of the wall is an entry of its own) brings the wall back.</summary>
+        [Fact]
+        public void TheSplitToolSplitsAWallWhereItIsClickedAndUndoBringsItBack()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(6, 0, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                ClickEditWallTool(window, "EditWallHow4");
+                Click(view, map.WCtoDC(new Vector3(3, 3, 0)));
+                Assert.Single(Inserted<BaseWall>(view));
+                Click(view, map.WCtoDC(new Vector3(2, 0, 0)));
+                ProgramWindow.Key(view, Keys.Escape);
+                List<BaseWall> halves = Inserted<BaseWall>(view).OrderBy(w => w.CenterLine.p1.x).ToList();
+                Assert.Equal(2, halves.Count);
+                Assert.Equal(2, halves[0].Length, 1);
+                AssertNear(halves[0].CenterLine.p2, halves[1].CenterLine.p1);
+                AssertNear(new Vector3(6, 0, 0), halves[1].CenterLine.p2);
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Empty(Inserted<BaseWall>(view));
+                window.InvokeToolClickEvent("Undo");
+                BaseWall wall = Assert.Single(Inserted<BaseWall>(view));
+                Assert.Equal(6, wall.Length, 6);
+            });
+        }
+
+        /// <summary>"Intersect" of the wall editing category: a click on a wall and a click on a wall parallel to it is
+        /// refused with a message; a click on a wall across it then joins the first wall and that one into a corner,
+        /// each wall lengthened to the point where their axes cross.</summary>
+        [Fact]
+        public void TheIntersectToolJoinsTwoWallsIntoACorner()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                foreach (Vector3[] ends in new[] { new[] { new Vector3(0, 0, 0), new Vector3(5, 0, 0) }, new[] { new Vector3(7, 1, 0), new Vector3(7, 5, 0) },
+                    new[] { new Vector3(0, 6, 0), new Vector3(5, 6, 0) } })
+                {
+                    ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                    ProgramWindow.Point(ends[0].x, ends[0].y);
+                    ProgramWindow.Point(ends[1].x, ends[1].y);
+                    ProgramWindow.Key(view, Keys.Escape);
+                }
+                List<BaseWall> walls = Inserted<BaseWall>(view);
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(7, 6, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                ClickEditWallTool(window, "EditWallHow5");
+                List<string> answered = ProgramWindow.Answering("OK", () =>
+                {
+                    Click(view, map.WCtoDC(new Vector3(2, 0, 0)));
+                    Click(view, map.WCtoDC(new Vector3(2, 6, 0)));
+                });
+                Assert.Single(answered);
+                Click(view, map.WCtoDC(new Vector3(7, 3, 0)));
+
+                AssertNear(new Vector3(7, 0, 0), walls[0].CenterLine.p2);
+                AssertNear(new Vector3(7, 0, 0), walls[1].CenterLine.p1);
+                Assert.True(walls[0].HasFixedIntersection(walls[1]));
+                AssertNear(new Vector3(5, 6, 0), walls[2].CenterLine.p2);
+            });
+        }
+
+        /// <summary>"Extend" of the wall editing category: a click near a wall's end and a click beyond it move that end
+        /// there along the wall; Escape after the first click leaves the wall as it is.</summary>
+        [Fact]
+        public void TheExtendToolMovesTheClickedEndOfAWall()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(4, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseWall wall = Assert.Single(Inserted<BaseWall>(view));
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(7, 0, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                ClickEditWallTool(window, "EditWallHow1");
+                Click(view, map.WCtoDC(new Vector3(3.5, 0, 0)));
+                ProgramWindow.Key(view, Keys.Escape);
+                Assert.Equal(4, wall.Length, 6);
+
+                ClickEditWallTool(window, "EditWallHow1");
+                Click(view, map.WCtoDC(new Vector3(3.5, 0, 0)));
+                Click(view, map.WCtoDC(new Vector3(6, 0, 0)));
+                AssertNear(new Vector3(0, 0, 0), wall.CenterLine.p1);
+                Assert.Equal(6, wall.CenterLine.p2.x, 1);
+                Assert.Equal(0, wall.CenterLine.p2.y, 6);
+            });
+        }
+
+        /// <summary>"Hole in a wall" placed "free" by a click on a wall cuts its hole through the wall where it stands
+        /// (a click beside the wall places none and ends the tool).</summary>
+        [Fact]
+        public void AHolePlacedInAWallCutsItWhereItStands()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseWall wall = Assert.Single(Inserted<BaseWall>(view));
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(6, 0, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                double whole = wall.GetVolume();
+                ClickPlugInTool(window, view, "HoleWallTool", "HoleHowFree");
+                Click(view, map.WCtoDC(new Vector3(3, 3, 0)));
+                Assert.Empty(wall.Openings);
+                Assert.True(CyApp.ActiveDocument.ToolStack.IsEmpty);
+                ClickPlugInTool(window, view, "HoleWallTool", "HoleHowFree");
+                Click(view, map.WCtoDC(new Vector3(3, 0, 0)));
+                BaseHole hole = Assert.IsType<BaseHole>(Assert.Single(wall.Openings.Cast<BaseOpening>()));
+                Assert.Equal(whole - hole.Width * hole.Height * wall.Thickness, wall.GetVolume(), 6);
+            });
+        }
+
+        /// <summary>A wall's properties (Edit/Properties), its layout page: "New top" adds a layer, the width typed for it
+        /// is that layer's; after OK the wall has both layers and is as thick as the two together. Undo gives it back its
+        /// one layer.</summary>
+        [Fact]
+        public void ALayerAddedOnTheWallsLayoutPageMakesTheWallThicker()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                double thickness = Assert.Single(Inserted<BaseWall>(view)).Thickness;
+                CyApp.ActiveDocument.SelectObject(Inserted<BaseWall>(view).Single(), true);
+                List<string> answered = ProgramWindow.Answering(form =>
+                {
+                    Torvolio.CyGUI.Base.CyPageDialog dialog = form as Torvolio.CyGUI.Base.CyPageDialog;
+                    if (dialog == null)
+                        return null;
+                    dialog.PageContainer.SelectedPageNode = Nodes(dialog.PageContainer.PageNodes).Single(n => n.ToString() == "Layout properties");
+                    Control page = ProgramWindow.AllControls(form).Single(c => c.Name == "layoutControl");
+                    ProgramWindow.AllControls(page).OfType<Button>().Single(b => b.Name == "btnNewTop").PerformClick();
+                    TextBox width = ProgramWindow.AllControls(ProgramWindow.AllControls(page).Single(c => c.Name == "numWidth")).OfType<TextBox>().Single();
+                    Raise(width, "OnEnter");
+                    width.Text = 0.1.ToString(System.Globalization.CultureInfo.CurrentCulture);
+                    Raise(width, "OnLeave");
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                Assert.Single(answered);
+                BaseWall wall = Assert.Single(Inserted<BaseWall>(view));
+                Assert.Equal(2, wall.LayoutProps.Layers.Count);
+                Assert.Equal(thickness + 0.1, wall.Thickness, 6);
+                Assert.Equal(6 * wall.Height * (thickness + 0.1), wall.GetVolume(), 6);
+
+                window.InvokeToolClickEvent("Undo");
+                wall = Assert.Single(Inserted<BaseWall>(view));
+                Assert.Single(wall.LayoutProps.Layers);
+                Assert.Equal(thickness, wall.Thickness, 6);
+            });
+        }
+
+        static IEnumerable<Torvolio.CyGUI.Base.CyPageNode> Nodes(IEnumerable nodes)
+        {
+            foreach (Torvolio.CyGUI.Base.CyPageNode node in nodes)
+            {
+                yield return node;
+                foreach (Torvolio.CyGUI.Base.CyPageNode sub in Nodes(node.PageNodes))
+                    yield return sub;
+            }
+        }
+
+        /// <summary>"Wall input numeric": the walls of its chain stand as interim walls while it runs; another tool
+        /// clicked in the middle of the chain ends it, takes the interim walls away and runs.</summary>
+        [Fact]
+        public void AnotherToolEndsANumericWallChainAndTakesItsInterimWallsAway()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "WallOuter", "WallNumeric");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(4, 0);
+                ProgramWindow.Point(4, 3);
+                List<BaseWall> walls = Inserted<BaseWall>(view);
+                Assert.Equal(2, walls.Count);
+                Assert.True(walls.All(w => w.IsInterim));
+
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                Assert.Empty(Inserted<BaseWall>(view));
+                Wall.WallTool tool = Assert.IsType<Wall.WallTool>(CyApp.ActiveDocument.ToolStack.Peek());
+                Assert.False(tool.NumericRefinish);
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 0);
+                Assert.False(Assert.Single(Inserted<BaseWall>(view)).IsInterim);
+            });
+        }
+
+        /// <summary>Raises a focus event of a control (OnEnter, OnLeave) as the window system raises it.</summary>
+        static void Raise(Control control, string what)
+        {
+            typeof(Control).GetMethod(what, BindingFlags.Instance | BindingFlags.NonPublic, null, new[] { typeof(EventArgs) }, null)
+                .Invoke(control, new object[] { EventArgs.Empty });
+        }
     }
 }
