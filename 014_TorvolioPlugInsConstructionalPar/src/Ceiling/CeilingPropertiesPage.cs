@@ -167,7 +167,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Ceiling
       // Same fixed-top rule as in UpdateDialogData, applied while the user types.
       if(blockEdit)
         edtLevel.Value = offset - edtHeight.Value;
-      OnDialogPageChanged(this, new CyDialogChangeEventArgs(DialogChangeReason.VisualParamChanged, this.Data));
+      OnDialogPageChanged(this, new CyDialogChangeEventArgs(DialogChangeReason.ObjectGraphicsPropertiesChanged, this.Data));
     }
 
     private void InitializeControls()

@@ -110,7 +110,9 @@ namespace Torvolio.CyGUI.Base
 		ShowMaterial,
 		MaterialAssignment,
 		ReplaceMaterial,
-		Pen
+		Pen,
+		// named by the ceiling page (014 CeilingPropertiesPage.cs) as its height changes, its own
+		ObjectGraphicsPropertiesChanged
 	}
 
 	/// <summary>
