@@ -322,7 +322,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 								construction.Width = props.Width;
 								construction.Height = props.Height;
 							}
-							props.InvokeEvent(DialogDataEventType.UpdateDialog, this, EventArgs.Empty);
+							props.InvokeEvent(DialogDataEventType.DataChanged, this, EventArgs.Empty);
 						}
 					}
 				}

@@ -184,7 +184,11 @@ namespace Torvolio.CyGUI.Base
 		DialogRequest,
 		// named by the solar yield pages (028 SolarResultParameterPage.cs, SolarResultPlantPage.cs), each its own
 		Update,
-		PageChanged
+		PageChanged,
+		// named by the window's settings toggles (003 MDIParent.10.cs) and the window construction page (014), each its own;
+		// the dialog data ignores them, as it ignores every type it does not list
+		UpdateSelectedValuesFromUI,
+		DataChanged
 	}
 
 	public enum DialogHelpType
