@@ -384,7 +384,7 @@ namespace Torvolio.ZenlaFen
                         // of the settings the dialog shows. SyncSnapToolStates runs after the
                         // dialog closes, so the snap buttons match any changes made there.
                         Application.Settings.ShowCommon = true;
-                        Application.Settings.ShowDialog(this, CyBaseDialog.minCreateFlags);
+                        Application.Settings.ShowDialog(this, DialogCreateFlags.HIDE_APPLY_BUTTON);
                         SyncSnapToolStates();
                     }
                     else if (buttons == MouseButtons.Right)
@@ -396,7 +396,7 @@ namespace Torvolio.ZenlaFen
                     {
                         // false opens the application part of the same settings dialog.
                         Application.Settings.ShowCommon = false;
-                        Application.Settings.ShowDialog(this, CyBaseDialog.minCreateFlags);
+                        Application.Settings.ShowDialog(this, DialogCreateFlags.HIDE_APPLY_BUTTON);
                         SyncSnapToolStates();
                     }
                     else if (buttons == MouseButtons.Right)
@@ -405,7 +405,7 @@ namespace Torvolio.ZenlaFen
                     break;
                 case "VisuSettings":
                     if (buttons == MouseButtons.Left)
-                        Application.VisuSettings.ShowDialog(this, CyBaseDialog.minCreateFlags);
+                        Application.VisuSettings.ShowDialog(this, DialogCreateFlags.HIDE_APPLY_BUTTON);
                     else if (buttons == MouseButtons.Right)
                     {
                     }
@@ -435,7 +435,7 @@ namespace Torvolio.ZenlaFen
                         // is index 1. SyncSnapToolStates then brings the toolbar buttons in line
                         // with whatever the dialog changed.
                         Application.Settings.ShowCommon = true;
-                        Application.Settings.ShowDialog(this, CyBaseDialog.minCreateFlags, 1); // click to grid page
+                        Application.Settings.ShowDialog(this, DialogCreateFlags.HIDE_APPLY_BUTTON, 1); // click to grid page
                         SyncSnapToolStates();
                     }
                     break;
@@ -455,7 +455,7 @@ namespace Torvolio.ZenlaFen
                     {
                         Application.Settings.ShowCommon = true;
                         // Snap and SnapOnObjects both open the common settings on page index 3.
-                        Application.Settings.ShowDialog(this, CyBaseDialog.minCreateFlags, 3); // click to snap page
+                        Application.Settings.ShowDialog(this, DialogCreateFlags.HIDE_APPLY_BUTTON, 3); // click to snap page
                         SyncSnapToolStates();
                     }
                     break;
@@ -472,7 +472,7 @@ namespace Torvolio.ZenlaFen
                     else if (buttons == MouseButtons.Right)
                     {
                         Application.Settings.ShowCommon = true;
-                        Application.Settings.ShowDialog(this, CyBaseDialog.minCreateFlags, 3); // click to snap page
+                        Application.Settings.ShowDialog(this, DialogCreateFlags.HIDE_APPLY_BUTTON, 3); // click to snap page
                         SyncSnapToolStates();
                     }
                     break;

@@ -90,7 +90,7 @@ namespace Torvolio.CyCatalog
 		/// <summary>Initializes a new instance of the <see cref="ChunkEditDialogGroups"/> class.</summary>
 		/// <param name="path">Thepath to the file that contains the chunks to edit.</param>
 		public ChunkEditDialogGroups(string path)
-			: base(DialogCreateFlags.Preview3DButton) {
+			: base(DialogCreateFlags.Nosearch | DialogCreateFlags.Postop | DialogCreateFlags.Preview) {
 			InitializeComponent();
 			this.Icon = VersionResources.AppIcon;
 			DataPath = path;

@@ -242,7 +242,7 @@ using CatalogTreeView = Torvolio.CyGUI.Controls.CatalogTreeView;
         /// Initializes a new instance of the <see cref="InfoGroup" /> class.
         /// </summary>
         public InfoGroup()
-            : base(DialogCreateFlags.None)
+            : base(DialogCreateFlags.DisableResizing | DialogCreateFlags.ApplyTORVOLIOSkin)
         {
             this.InitializeComponent();
             this.Icon = VersionResources.AppIcon;
@@ -257,7 +257,7 @@ using CatalogTreeView = Torvolio.CyGUI.Controls.CatalogTreeView;
         /// <param name="internalName">The internal name.</param>
         /// <param name="treeNode">The tree node.</param>
         public InfoGroup(string fileName, string internalName, TreeNode treeNode = null)
-            : base(DialogCreateFlags.None)
+            : base(DialogCreateFlags.DisableResizing | DialogCreateFlags.ApplyTORVOLIOSkin)
         {
             this.InitializeComponent();
             if (treeNode != null)
@@ -276,7 +276,7 @@ using CatalogTreeView = Torvolio.CyGUI.Controls.CatalogTreeView;
         /// <param name="internalName">The internal name.</param>
         /// <param name="itemCollection">The item collection.</param>
         public InfoGroup(string fileName, string internalName, List<CatalogListViewItem> itemCollection = null)
-            : base(DialogCreateFlags.None)
+            : base(DialogCreateFlags.DisableResizing | DialogCreateFlags.ApplyTORVOLIOSkin)
         {
             this.InitializeComponent();
 

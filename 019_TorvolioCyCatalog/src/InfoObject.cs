@@ -67,7 +67,7 @@ namespace Torvolio.CyCatalog
     /// <summary>
     /// XOR toggles ApplyResources relative to the default creation flags.
     /// </summary>
-    public InfoObject() : base(DialogCreateFlags.None)
+    public InfoObject() : base(DialogCreateFlags.Default ^ DialogCreateFlags.ApplyResources)
     {
       InitializeComponent();
       this.Icon = VersionResources.AppIcon;
@@ -77,7 +77,7 @@ namespace Torvolio.CyCatalog
     /// <summary>
     /// Constructor.
     /// </summary>
-    public InfoObject(string fileName, string internalName, TreeNode treeNode = null) : base(DialogCreateFlags.None)
+    public InfoObject(string fileName, string internalName, TreeNode treeNode = null) : base(DialogCreateFlags.Default ^ DialogCreateFlags.ApplyResources)
     {
       InitializeComponent();
 
@@ -92,7 +92,7 @@ namespace Torvolio.CyCatalog
       Start(fileName, internalName);
     }
 
-    public InfoObject(string fileName, string internalName, List<CatalogListViewItem> itemCollection = null) : base(DialogCreateFlags.None)
+    public InfoObject(string fileName, string internalName, List<CatalogListViewItem> itemCollection = null) : base(DialogCreateFlags.Default ^ DialogCreateFlags.ApplyResources)
     {
       InitializeComponent();
 

@@ -71,7 +71,8 @@ namespace Torvolio.CyCatalog
         /// Konstruktor
         /// </summary>
         public InfoRailing()
-            : base(DialogCreateFlags.SizableArrow)
+            : base(DialogCreateFlags.SizableBounds
+            | DialogCreateFlags.UseCurrentAppIcon)
         {
             InitializeComponent();
             this.Icon = VersionResources.AppIcon;
@@ -87,7 +88,8 @@ namespace Torvolio.CyCatalog
         /// <param name="internalName">Bezeichner</param>
         /// <param name="treeNode">Knoten für die Navigation</param>
         public InfoRailing(string fileName, string internalName, TreeNode treeNode = null)
-            : base(DialogCreateFlags.SizableArrow)
+            : base(DialogCreateFlags.SizableBounds
+            | DialogCreateFlags.UseCurrentAppIcon)
         {
             InitializeComponent();
             // Without a tree node the navigation buttons keep their designer state, and clicking
@@ -107,7 +109,8 @@ namespace Torvolio.CyCatalog
         /// <param name="internalName"></param>
         /// <param name="itemCollection"></param>
         public InfoRailing(string fileName, string internalName, List<CatalogListViewItem> itemCollection = null)
-            : base(DialogCreateFlags.SizableArrow)
+            : base(DialogCreateFlags.SizableBounds
+            | DialogCreateFlags.UseCurrentAppIcon)
         {
             InitializeComponent();
 

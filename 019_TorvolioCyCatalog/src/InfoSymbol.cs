@@ -59,7 +59,8 @@ namespace Torvolio.CyCatalog
         /// Standardkonstruktor.
         /// </summary>
         public InfoSymbol()
-            : base(DialogCreateFlags.None)
+            : base(DialogCreateFlags.Buttons_Cancel_OK |
+            DialogCreateFlags.Showing_Images)
         {
             InitializeComponent();
             Icon = VersionResources.AppIcon;
@@ -70,7 +71,8 @@ namespace Torvolio.CyCatalog
         /// </summary>
         /// <param name="fileName">Der Dateiname des Symbols.</param>
         /// <param name="treeNode">Der übergebene TreeNode.</param>
-        public InfoSymbol(string fileName, string internalName, TreeNode treeNode) : base(DialogCreateFlags.None)
+        public InfoSymbol(string fileName, string internalName, TreeNode treeNode) : base(DialogCreateFlags.Buttons_Cancel_OK |
+            DialogCreateFlags.Showing_Images)
         {
             InitializeComponent();
             Icon = VersionResources.AppIcon;
@@ -91,7 +93,8 @@ namespace Torvolio.CyCatalog
         /// </summary>
         /// <param name="fileName">Der Dateiname des Symbols.</param>
         /// <param name="itemCollection">Die ItemCollection enthält die nur Items des aktiven Katalogs.</param>
-        public InfoSymbol(string fileName, string internalName, List<CatalogListViewItem> itemCollection) : base(DialogCreateFlags.None)
+        public InfoSymbol(string fileName, string internalName, List<CatalogListViewItem> itemCollection) : base(DialogCreateFlags.Buttons_Cancel_OK |
+            DialogCreateFlags.Showing_Images)
         {
             InitializeComponent();
             Icon = VersionResources.AppIcon;

@@ -33,7 +33,7 @@ public partial class InfoTexture : CyDialog
     /// <summary>
     /// Initializes a new instance of the Torvolio.CyCatalog.InfoTexture class.
     /// </summary>
-    public InfoTexture() : base(DialogCreateFlags.None)
+    public InfoTexture() : base(DialogCreateFlags.Cancel | DialogCreateFlags.Ok)
     {
         this.InitializeComponent();
         this.Icon = VersionResources.AppIcon;
@@ -61,7 +61,7 @@ public partial class InfoTexture : CyDialog
     /// <param name="internalName">The internal texture name (if there is one).</param>
     /// <param name="imageDatabaseObject">The image data object from which internal values (width, height...) shall be read.</param>
     /// <param name="itemCollection">The collection of all items to where the navigation buttons shall skip.</param>
-    public InfoTexture(string fileName, string internalName, ImageData imageDatabaseObject, List<CatalogListViewItem> itemCollection = null) : base(DialogCreateFlags.None)
+    public InfoTexture(string fileName, string internalName, ImageData imageDatabaseObject, List<CatalogListViewItem> itemCollection = null) : base(DialogCreateFlags.Cancel | DialogCreateFlags.Ok)
     {
         var localFileName = fileName;
 

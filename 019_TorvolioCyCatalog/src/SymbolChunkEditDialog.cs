@@ -68,7 +68,7 @@ namespace Torvolio.CyCatalog
     #region SymbolChunkEditDialog(string path)
 
     public SymbolChunkEditDialog( string path )
-      : base( DialogCreateFlags.SizableArrow )
+      : base( DialogCreateFlags.Buttons_OkCancel | DialogCreateFlags.Maximizable | DialogCreateFlags.Resizable )
       {
       this.InitializeComponent();
 

@@ -217,7 +217,7 @@ namespace Torvolio.PlugIns.DxfImport
                     MessageBox.Show(ResourceHelper.GetString("msgNoContent"), this.name, MessageBoxButtons.OK, MessageBoxIcon.Hand);
                     return;
                 }
-                if (acadImportData.ShowDialog(Application.MDIWindow, DialogCreateFlags.SizableArrow) == DialogResult.OK)
+                if (acadImportData.ShowDialog(Application.MDIWindow, DialogCreateFlags.Resizable | DialogCreateFlags.Center | DialogCreateFlags.Title | DialogCreateFlags.NoMaximize) == DialogResult.OK)
                 {
                     try
                     {

@@ -54,7 +54,8 @@ namespace Torvolio.PlugIns.PlanComposition
     /// The standard constructor.
     /// </summary>
     public SelectViewDialog()
-      : base(DialogCreateFlags.None)
+      : base(DialogCreateFlags.CenterParentWindow
+      | DialogCreateFlags.AllowModalDialog)
     {
       this.InitializeComponent();
     }

@@ -1428,8 +1428,8 @@ namespace Torvolio.PlugIns.Converter
             // cloned onto every other selected node so none of them share an instance.
             MaterialHandler d = new MaterialHandler(selectedSceneNodes[selectedSceneNodes.Count-1].Material);
 
-            CyListDialog dlgp = new CyListDialog(DialogCreateFlags.ApplyButton |
-                Torvolio.CyGUI.Base.DialogCreateFlags.None);
+            CyListDialog dlgp = new CyListDialog(DialogCreateFlags.Ok | DialogCreateFlags.Cancel | DialogCreateFlags.Apply |
+                Torvolio.CyGUI.Base.DialogCreateFlags.ForceApply | Torvolio.CyGUI.Base.DialogCreateFlags.ForceCancel);
             DialogResult result = dlgp.ShowDialog(this, d);
             if (result == DialogResult.OK)
             {
@@ -1619,7 +1619,7 @@ namespace Torvolio.PlugIns.Converter
 
             // Now show dialog for all available light source options
             CyListDialog dlgList = new CyListDialog(
-                DialogCreateFlags.None);
+                DialogCreateFlags.Ok | DialogCreateFlags.Cancel | DialogCreateFlags.ForceCancel);
             
             if (dlgList.ShowDialog(this, properties) == DialogResult.OK)
             {

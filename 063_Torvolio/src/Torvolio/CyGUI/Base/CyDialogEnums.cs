@@ -173,6 +173,38 @@ namespace Torvolio.CyGUI.Base
 		ClearListButton = 1L << 43,
 		AutoAdd = 1L << 44,
 		All = ~None,
+		/// <summary>The window's settings clicks (003 MDIParent.10.cs) pass HIDE_APPLY_BUTTON where the twin clicks of 002 MDIParent.Events.cs pass Default.</summary>
+		HIDE_APPLY_BUTTON = Default,
+		/// <summary>The converter's material and light dialogs (053 ConvControl.cs) pass Ok where the twin dialogs of 041 ConvControl.cs pass OKButton.</summary>
+		Ok = OKButton,
+		/// <summary>The converter's material dialog (053 ConvControl.cs) passes Cancel where the twin dialog of 041 ConvControl.cs passes CancelButton.</summary>
+		Cancel = CancelButton,
+		// named by the catalog's info and edit dialogs, the DXF import, the converter, the dormer and the view selection, each
+		// its own bit (the free bits 8, 128 and 2048 and the bits above AutoAdd); no dialog reads them
+		DisableResizing = 1L << 3,
+		ApplyTORVOLIOSkin = 1L << 7,
+		ApplyResources = 1L << 11,
+		SizableBounds = 1L << 45,
+		UseCurrentAppIcon = 1L << 46,
+		Buttons_Cancel_OK = 1L << 47,
+		Showing_Images = 1L << 48,
+		Nosearch = 1L << 49,
+		Postop = 1L << 50,
+		Buttons_OkCancel = 1L << 51,
+		Maximizable = 1L << 52,
+		Resizable = 1L << 53,
+		Center = 1L << 54,
+		Title = 1L << 55,
+		NoMaximize = 1L << 56,
+		Apply = 1L << 57,
+		ForceApply = 1L << 58,
+		ForceCancel = 1L << 59,
+		DefaultsButton = 1L << 60,
+		OkButton = 1L << 61,
+		CenterParentWindow = 1L << 62,
+		AllowModalDialog = 1L << 63,
+		// every bit of the long is taken now: Statusbar (019 SnapEditDialog.cs), Close, CreatingScript, EvaluatingScript
+		// (043 AcadImportDialog.cs), StandardButtons, Flat and ModelessDialog (060 BarEditorDialog.cs) have none left
 	}
 
 	public enum DialogDataEventType

@@ -544,7 +544,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                 if (bd != null)
                 {
                     Form parent = base.CurrentViewMap.View as Form;
-                    CyTreeDialog dialog = new CyTreeDialog(DialogCreateFlags.DefaultButton);
+                    CyTreeDialog dialog = new CyTreeDialog(DialogCreateFlags.DefaultsButton | DialogCreateFlags.OkButton | DialogCreateFlags.CancelButton);
                     if (DialogResult.OK == dialog.ShowDialog(parent, bd))
                     {
                         // View managers and clipping are switched off during insertion. The
