@@ -514,7 +514,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             IList list = this.AddDialogPages(args);
 
             //handle adding and deleting automatically
-            args.PageDialog.DataEventHandling = PageEventHandlingType.AllPages;
+            args.PageDialog.DataEventHandling = PageEventHandlingType.GenericEventHandling | PageEventHandlingType.AllPossibleDataEventHandling;
             
             return list;
         }

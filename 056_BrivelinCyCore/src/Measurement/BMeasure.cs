@@ -1933,6 +1933,8 @@ namespace Torvolio.CyCore.Measurement
 
 			((Control)args.PageDialog).Text = ResourceHelper.GetString("DataDialogObjectTypeName");
 			var pagesToBeHidden = AddDialogPages(args);
+			args.PageDialog.DataEventHandling = PageEventHandlingType.OkButtonClicked |
+				PageEventHandlingType.ApplyButtonClicked;
 			return pagesToBeHidden;
 		}
 		#endregion

@@ -1632,7 +1632,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 
 			System.Collections.IList list = AddDialogPages(args);
 
-			args.PageDialog.DataEventHandling	= PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.DataEventHandling	= PageEventHandlingType.UseBaseObjectNamespace | PageEventHandlingType.NeedFoilRecalculation;
 
 			return list;
 		}

@@ -57,7 +57,7 @@ namespace Torvolio.DalbeNia
                 {
                     CustomizedDialogTitle = ResourceHelper.GetString("strNewBuilding")
                 };
-                (dialog).DataEventHandling = PageEventHandlingType.AllPages;
+                (dialog).DataEventHandling = PageEventHandlingType.Page | PageEventHandlingType.Dialog;
                 (dialog).DefaultsEventHandling = PageEventHandlingType.Shared;
                 // Nothing is inserted into the document unless the dialog returns OK. A cancelled
                 // dialog leaves the new building unused.
@@ -232,7 +232,7 @@ namespace Torvolio.DalbeNia
                 {
                     listDialog.CustomizedDialogTitle = ResourceHelper.GetString("strNewStoryBelow");
                 }
-                (listDialog).DataEventHandling = PageEventHandlingType.AllPages;
+                (listDialog).DataEventHandling = PageEventHandlingType.Page | PageEventHandlingType.Dialog;
                 (listDialog).DefaultsEventHandling = PageEventHandlingType.Shared;
                 if ((listDialog).ShowDialog((tree), (IList)propertiesList) == DialogResult.OK)
                 {

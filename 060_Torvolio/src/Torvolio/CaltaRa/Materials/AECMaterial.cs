@@ -396,8 +396,8 @@ namespace Torvolio.CaltaRa.Materials
 		public override IList PreparePageDialog(CyDialogPageArgs args)
 		{
 			args.PageDialog.Text = ResourceHelper.GetString("strAECMaterialDialogTitle");
-			args.PageDialog.DataEventHandling = PageEventHandlingType.SelectedPageDataObject;
-			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.SelectedPageDataObject;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.Page | PageEventHandlingType.Dialog;
+			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.Page | PageEventHandlingType.Dialog;
 			args.PageDialog.PreviewEventHandling = PageEventHandlingType.Dialog;
 
 			return base.PreparePageDialog(args);

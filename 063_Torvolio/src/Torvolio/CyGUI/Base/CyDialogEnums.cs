@@ -316,7 +316,35 @@ namespace Torvolio.CyGUI.Base
 		Validate,
 		DataEventAppliesAll,
 		// named by the thermal bridge's net (034 PsiNetElement.cs), its own; the dialog treats it as its default
-		MoveAndModify
+		MoveAndModify,
+		// named by the thermal bridge elements, the terrain elements and forms, the material, the document viewer and the
+		// measure, each its own; the dialog treats them, and what their combinations give, as its default
+		UseBaseObjectNamespace,
+		NeedFoilRecalculation,
+		GenericEventHandling,
+		AllPossibleDataEventHandling,
+		Page,
+		OkButtonClicked,
+		ApplyButtonClicked,
+		PreProcessData,
+		PostProcessData,
+		GeoChanges,
+		PropsChanges,
+		ValueChanged,
+		ListSelectionChanged,
+		PropChanged,
+		PropUserDataChanged,
+		Background,
+		RefreshLenient,
+		Children,
+		Event,
+		EventValueChanged,
+		CONFIRMED,
+		FIRE_APPLIED_DATA,
+		OnlyReceive,
+		SendReceive,
+		ApplyOnChange,
+		AlertOnChange
 	}
 
 	public enum TypeNameCase

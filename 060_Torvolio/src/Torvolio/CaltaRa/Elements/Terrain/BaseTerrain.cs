@@ -258,7 +258,7 @@ using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
 
       args.PageDialog.Text = ResourceHelper.GetString("strTerrainDlgTitle");
       IList addedPages = AddDialogPages(args);
-      args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
+      args.PageDialog.DataEventHandling = (PageEventHandlingType.PreProcessData | PageEventHandlingType.PostProcessData);
 
       return addedPages;
     }

@@ -201,7 +201,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
       args.PageDialog.Text = ResourceHelper.GetString("strTerrainDlgTitle");
       IList pages = AddDialogPages(args);
       // We need geo change events to update effects...
-      args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
+      args.PageDialog.DataEventHandling = PageEventHandlingType.GeoChanges | PageEventHandlingType.PropsChanges;
       return pages;
     }
 

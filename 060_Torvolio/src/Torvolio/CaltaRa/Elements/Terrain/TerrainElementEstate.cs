@@ -252,7 +252,8 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
 			// Pages are told to report value and list-selection changes, so the preview follows
 			// edits as they are made.
-			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.ValueChanged |
+				PageEventHandlingType.ListSelectionChanged;
 
 			return pageList;
 		}

@@ -210,7 +210,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
             IList pageList = AddDialogPages(args);
             // Dialog edits are applied immediately as they change, which drives the switch in
             // OnAppliedData.
-            args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
+            args.PageDialog.DataEventHandling = Torvolio.CyGUI.Base.PageEventHandlingType.ApplyOnChange | Torvolio.CyGUI.Base.PageEventHandlingType.AlertOnChange;
             return pageList;
         }
 

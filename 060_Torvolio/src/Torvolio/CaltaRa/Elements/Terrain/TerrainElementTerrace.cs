@@ -154,7 +154,7 @@ namespace  Torvolio.CaltaRa.Elements.Terrain
 			args.PageDialog.Text = ResourceHelper.GetString("strTerrainDlgTitle");
 
 			System.Collections.IList pages = AddDialogPages(args);
-			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.PropChanged | PageEventHandlingType.PropUserDataChanged;
 
 			return pages;
 		}

@@ -185,7 +185,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 
 			args.PageDialog.Text = ResourceHelper.GetString("strTerrainDlgTitle");
 			IList	addedPages = AddDialogPages(args);
-			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.Background | PageEventHandlingType.RefreshLenient;
 			return(addedPages);
 		}
 

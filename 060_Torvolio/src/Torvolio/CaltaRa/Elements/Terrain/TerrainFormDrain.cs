@@ -202,7 +202,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 
 			args.PageDialog.Text = ResourceHelper.GetString("strTerrainDlgTitle");
 			IList pageControls = AddDialogPages(args);
-			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.Data | PageEventHandlingType.Children;
 
 			return pageControls;
 		}

@@ -216,7 +216,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			System.Collections.IList l = this.AddDialogPages( args);
 
 			// Page changes are reported through events, including each value change.
-			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.Event | PageEventHandlingType.EventValueChanged;
 
 			return l;
 		}

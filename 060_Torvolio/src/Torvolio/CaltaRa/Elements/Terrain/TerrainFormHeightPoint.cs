@@ -200,7 +200,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
         return null;
       args.PageDialog.Text = ResourceHelper.GetString("strTerrainDlgTitle");
       System.Collections.IList	pageExtenders = this.AddDialogPages(args);
-      args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
+      args.PageDialog.DataEventHandling = PageEventHandlingType.CONFIRMED | PageEventHandlingType.FIRE_APPLIED_DATA;
       return pageExtenders;
     }
 

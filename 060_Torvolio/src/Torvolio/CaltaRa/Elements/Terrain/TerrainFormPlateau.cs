@@ -162,7 +162,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
       IList pages = this.AddDialogPages(args);
 
-      args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
+      args.PageDialog.DataEventHandling = PageEventHandlingType.OnlyReceive | PageEventHandlingType.SendReceive;
 
       return pages;
     }
