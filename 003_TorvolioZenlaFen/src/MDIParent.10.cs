@@ -384,7 +384,7 @@ namespace Torvolio.ZenlaFen
                         // of the settings the dialog shows. SyncSnapToolStates runs after the
                         // dialog closes, so the snap buttons match any changes made there.
                         Application.Settings.ShowCommon = true;
-                        Application.Settings.ShowDialog(this, CyBaseDialog.minCreateFlags);
+                        Application.Settings.ShowDialog(this, DialogCreateFlags.HIDE_APPLY_BUTTON);
                         SyncSnapToolStates();
                     }
                     else if (buttons == MouseButtons.Right)
@@ -396,7 +396,7 @@ namespace Torvolio.ZenlaFen
                     {
                         // false opens the application part of the same settings dialog.
                         Application.Settings.ShowCommon = false;
-                        Application.Settings.ShowDialog(this, CyBaseDialog.minCreateFlags);
+                        Application.Settings.ShowDialog(this, DialogCreateFlags.HIDE_APPLY_BUTTON);
                         SyncSnapToolStates();
                     }
                     else if (buttons == MouseButtons.Right)
@@ -405,7 +405,7 @@ namespace Torvolio.ZenlaFen
                     break;
                 case "VisuSettings":
                     if (buttons == MouseButtons.Left)
-                        Application.VisuSettings.ShowDialog(this, CyBaseDialog.minCreateFlags);
+                        Application.VisuSettings.ShowDialog(this, DialogCreateFlags.HIDE_APPLY_BUTTON);
                     else if (buttons == MouseButtons.Right)
                     {
                     }
@@ -421,7 +421,7 @@ namespace Torvolio.ZenlaFen
                         Application.Settings.Grid.Enabled = !Application.Settings.Grid.Enabled;
                         // The change is passed through the settings event with the whole settings
                         // object as data.
-                        Application.Settings.Grid.InvokeEvent(DialogDataEventType.UpdateDialog, Application.Settings, EventArgs.Empty);
+                        Application.Settings.Grid.InvokeEvent(DialogDataEventType.UpdateSelectedValuesFromUI, Application.Settings, EventArgs.Empty);
 
                         // set checked state
                         var stateButtonTool = snapToolbar.Tools["Grid"] as StateButtonTool;
@@ -435,7 +435,7 @@ namespace Torvolio.ZenlaFen
                         // is index 1. SyncSnapToolStates then brings the toolbar buttons in line
                         // with whatever the dialog changed.
                         Application.Settings.ShowCommon = true;
-                        Application.Settings.ShowDialog(this, CyBaseDialog.minCreateFlags, 1); // click to grid page
+                        Application.Settings.ShowDialog(this, DialogCreateFlags.HIDE_APPLY_BUTTON, 1); // click to grid page
                         SyncSnapToolStates();
                     }
                     break;
@@ -455,7 +455,7 @@ namespace Torvolio.ZenlaFen
                     {
                         Application.Settings.ShowCommon = true;
                         // Snap and SnapOnObjects both open the common settings on page index 3.
-                        Application.Settings.ShowDialog(this, CyBaseDialog.minCreateFlags, 3); // click to snap page
+                        Application.Settings.ShowDialog(this, DialogCreateFlags.HIDE_APPLY_BUTTON, 3); // click to snap page
                         SyncSnapToolStates();
                     }
                     break;
@@ -472,7 +472,7 @@ namespace Torvolio.ZenlaFen
                     else if (buttons == MouseButtons.Right)
                     {
                         Application.Settings.ShowCommon = true;
-                        Application.Settings.ShowDialog(this, CyBaseDialog.minCreateFlags, 3); // click to snap page
+                        Application.Settings.ShowDialog(this, DialogCreateFlags.HIDE_APPLY_BUTTON, 3); // click to snap page
                         SyncSnapToolStates();
                     }
                     break;
@@ -482,7 +482,7 @@ namespace Torvolio.ZenlaFen
                         // The line width display is toggled like Grid, including the settings
                         // event, and the button state is taken from the new value.
                         Application.Settings.Common.ShowLineWidth = !Application.Settings.Common.ShowLineWidth;
-                        Application.Settings.Common.InvokeEvent(DialogDataEventType.UpdateDialog, Application.Settings.Common, EventArgs.Empty);
+                        Application.Settings.Common.InvokeEvent(DialogDataEventType.UpdateSelectedValuesFromUI, Application.Settings.Common, EventArgs.Empty);
 
                         // set checked state
                         var stateButtonTool = snapToolbar.Tools["ShowLineWidth"] as StateButtonTool;
@@ -499,7 +499,7 @@ namespace Torvolio.ZenlaFen
                     {
                         // The guide display is toggled like ShowLineWidth.
                         Application.Settings.Common.ShowGuides = !Application.Settings.Common.ShowGuides;
-                        Application.Settings.Common.InvokeEvent(DialogDataEventType.UpdateDialog, Application.Settings.Common, EventArgs.Empty);
+                        Application.Settings.Common.InvokeEvent(DialogDataEventType.UpdateSelectedValuesFromUI, Application.Settings.Common, EventArgs.Empty);
 
                         // set checked state
                         var stateButtonTool = snapToolbar.Tools["ShowGuides"] as StateButtonTool;
