@@ -372,7 +372,7 @@ namespace Torvolio.ZenlaFen
                         // depend on spView.
                         var view = Application.ActiveView;
                         if (view != null && view.ViewMap != null)
-                            view.ViewMap.UpdateView(ViewUpdateReason.InvalidateView, null);
+                            view.ViewMap.UpdateView(ViewUpdateReason.EntireView, null);
                         break;
                     }
                 case "Settings":
@@ -1953,42 +1953,42 @@ namespace Torvolio.ZenlaFen
                     break;
                 case "RotateSelectionXAxis":    // Drehen um x-Achse: Mittelpunkt
                     if (buttons == MouseButtons.Left)
-                        document?.cmdRotateSelection(spView, Util.AxisType.X, false);
+                        document?.cmdRotateSelection(spView, Util.AxisType.AXIS_X, false);
                     else if (buttons == MouseButtons.Right)
                     {
                     }
                     break;
                 case "RotateSelectionXPointAxis": // Drehen um x-Achse: zwei Punkte
                     if (buttons == MouseButtons.Left)
-                        document?.cmdRotateSelection(spView, Util.AxisType.X, true);
+                        document?.cmdRotateSelection(spView, Util.AxisType.AXIS_X, true);
                     else if (buttons == MouseButtons.Right)
                     {
                     }
                     break;
                 case "RotateSelectionYAxis":    // Drehen um y-Achse: Mittelpunkt
                     if (buttons == MouseButtons.Left)
-                        document?.cmdRotateSelection(spView, Util.AxisType.Y, false);
+                        document?.cmdRotateSelection(spView, Util.AxisType.AXIS_Y, false);
                     else if (buttons == MouseButtons.Right)
                     {
                     }
                     break;
                 case "RotateSelectionYPointAxis": // Drehen um y-Achse: zwei Punkte
                     if (buttons == MouseButtons.Left)
-                        document?.cmdRotateSelection(spView, Util.AxisType.Y, true);
+                        document?.cmdRotateSelection(spView, Util.AxisType.AXIS_Y, true);
                     else if (buttons == MouseButtons.Right)
                     {
                     }
                     break;
                 case "RotateSelectionZAxis":    // Drehen um z-Achse: Mittelpunkt
                     if (buttons == MouseButtons.Left)
-                        document?.cmdRotateSelection(spView, Util.AxisType.Z, false);
+                        document?.cmdRotateSelection(spView, Util.AxisType.AXIS_Z, false);
                     else if (buttons == MouseButtons.Right)
                     {
                     }
                     break;
                 case "RotateSelectionZPointAxis": // Drehen um z-Achse: zwei Punkte
                     if (buttons == MouseButtons.Left)
-                        document?.cmdRotateSelection(spView, Util.AxisType.Z, true);
+                        document?.cmdRotateSelection(spView, Util.AxisType.AXIS_Z, true);
                     else if (buttons == MouseButtons.Right)
                     {
                     }

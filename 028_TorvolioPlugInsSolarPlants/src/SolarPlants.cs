@@ -492,7 +492,7 @@ namespace Torvolio.PlugIns.SolarPlants
             // A full view update is run only when the exclusion entry was first created. Later
             // toggles rely on AdjustVisibility alone.
             if (restartViews)
-                view.ViewMap.UpdateView(ViewUpdateReason.ObjectManipulation, view.ViewMap);
+                view.ViewMap.UpdateView(ViewUpdateReason.BaseObject, view.ViewMap);
         }
 
         private void Control_VisibleChanged(object sender, EventArgs e)
@@ -1360,7 +1360,7 @@ namespace Torvolio.PlugIns.SolarPlants
             int bcCnt = 0;
             foreach (Poly2 p2d in polygonIntersections)
             {
-                if (p2d.Winding == Util.WindingRule.CounterClockwise)
+                if (p2d.Winding == Util.WindingRule.ToTheLeft)
                 {
                     baseContour = p2d;
                     bcCnt++;

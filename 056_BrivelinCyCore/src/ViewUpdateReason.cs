@@ -116,6 +116,9 @@ namespace Torvolio.CyCore
 		structureEdit,
 		tool,
 		urAll,
+		// named by the first commit's window (003 MDIParent.10.cs, RefreshView) and solar plants (028 SolarPlants.cs), each its own
+		EntireView,
+		BaseObject,
 		// the same as another member, as a first-commit file shows:
 		/// <summary>061 ViewMapComp.cs UpdateView repaints for Invalidate as ViewMap2D.cs does for InvalidateView.</summary>
 		Invalidate = InvalidateView,

@@ -46,6 +46,12 @@ namespace Torvolio.CyMath
       AxisXY = 17,
       z = 18,
       ZX = 19,
+      /// <summary>003 MDIParent.10.cs rotates the selection about AXIS_X, AXIS_Y, AXIS_Z where its twin 002 MDIParent.Events.cs uses X, Y, Z, case for case.</summary>
+      AXIS_X = X,
+      AXIS_Y = Y,
+      AXIS_Z = Z,
+      /// <summary>060 OpeningConstruction/Elements.cs CreateOutlinePoly3 raises the outline with AxisTypeY into the XZ plane, "where it is swept along Y".</summary>
+      AxisTypeY = Y,
     }
 
     /// <summary>
@@ -107,6 +113,12 @@ namespace Torvolio.CyMath
       GLU_TESS_WINDING_NEGATIVE = Negative,
       // named by the first commit's drag cursor (056 Cursors/CursorDragging.cs); its own value
       GL_WINDING_ODD = 21,
+      /// <summary>060 OpeningConstruction/Elements.cs sets WindingRuleClockwise as the "Clockwise winding" of the outline.</summary>
+      WindingRuleClockwise = Clockwise,
+      /// <summary>028 SolarPlants.cs MakePolyFit calls the contour it tests for ToTheLeft "counter-clockwise (ToTheLeft)".</summary>
+      ToTheLeft = CounterClockwise,
+      // named by the first commit's fence handrail (060 Terrain/Fence2.cs); its own value
+      Opposite = 22,
     }
 
     /// <summary>

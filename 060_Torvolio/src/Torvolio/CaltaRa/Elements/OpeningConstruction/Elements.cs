@@ -464,9 +464,9 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
             Poly2 poly2 = CreateOutlinePoly2(0.0, false);
             // Clockwise winding is set before raising the outline into the XZ plane, where it is
             // swept along Y.
-            poly2.Winding = Util.WindingRule.Clockwise;
+            poly2.Winding = Util.WindingRule.WindingRuleClockwise;
 
-            return poly2.Raise(Util.AxisType.Y, Plane.planeXZ);
+            return poly2.Raise(Util.AxisType.AxisTypeY, Plane.planeXZ);
         }
 
         /// <summary>

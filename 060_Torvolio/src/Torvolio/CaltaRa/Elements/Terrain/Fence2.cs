@@ -307,7 +307,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			{
 				Handrail handrail = fenceProps.DefaultSegment.Handrail;
 				Poly2 profile = handrail.Profile.GetPoly2();
-				profile.Revert();
+				profile.Winding = CyMath.Util.WindingRule.Opposite;
 				profile.Rotate(profile.GetCenter(), Math.PI);
 				Solid handrailSolid = new Solid();
 				Poly3 railPoints = new Poly3();
