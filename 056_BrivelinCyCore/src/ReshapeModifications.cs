@@ -29,6 +29,8 @@ namespace Torvolio.CyCore
 		MovePoint = 1 << 15,
 		InsertPoint = 1 << 16,
 		DeletePoint = 1 << 17,
+		// named by the first commit's railing (060 CaltaRa/Elements/BaseRailing.cs IsModifiableBy), its own
+		Movable = 1 << 18,
 		/// <summary>The same statement of 060 Brivelin/CyAEC/Elements/BaseSolidConstruction.cs (IsModifiableBy) names Move.</summary>
 		Orten = Move,
 		/// <summary>The same statement of 051 ConstructionalParts/Building/ExtendBuildingTool.cs names Moving.</summary>

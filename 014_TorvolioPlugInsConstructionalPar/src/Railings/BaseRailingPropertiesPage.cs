@@ -625,7 +625,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 // Pole options are built as flags: start from Bounding or Normal, then add Right
                 // and Left. The adds assume Right and Left are separate bits that are not already
                 // set in the starting value.
-                this.props.PoleOptions = this.boundingPoles.Checked ? PoleSettings.WithPoles : (PoleSettings)0;
+                this.props.PoleOptions = this.boundingPoles.Checked ? PoleSettings.Bounding : PoleSettings.Normal;
                 if (this.poleRightSide.Checked)
                     this.props.PoleOptions += (int)PoleSettings.Right;
                 if (this.poleLeftSide.Checked)

@@ -535,7 +535,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         {
           this.activeSegment.UserChanged = this.chkUncomplete.Checked;
         }
-        this.renderPostProperties.PoleOptions = this.chkPoleProtruding.Checked ? PoleSettings.WithPoles : (PoleSettings)0;
+        this.renderPostProperties.PoleOptions = this.chkPoleProtruding.Checked ? PoleSettings.Protruding : PoleSettings.None;
         if (this.chkHexagons.Checked)
           this.renderPostProperties.PoleOptions |= PoleSettings.Hexagonal;
         if (this.chkPoleOnly.Checked)

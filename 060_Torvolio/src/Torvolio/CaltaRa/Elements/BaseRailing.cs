@@ -634,7 +634,7 @@ namespace Torvolio.CaltaRa.Elements
             SegmentPosition position = segment.IsLastSegment ? SegmentPosition.EndSegment : segment.LastInRow ? SegmentPosition.LastInRow : SegmentPosition.Normal;
 
             // Den Pole-Offset für den Füllungsstab bestimmen.
-            double poleS = props.PoleOptions != (PoleSettings)0 ? (segment.Pole.Size.x) : 0;
+            double poleS = props.PoleOptions != PoleSettings.NoPoles ? (segment.Pole.Size.x) : 0;
             double poleWidth = poleS;
             double offsex = poleS;
             double offset2 = 0;
@@ -1882,7 +1882,7 @@ namespace Torvolio.CaltaRa.Elements
 
         public bool IsModifiableBy(ReshapeModifications modification)
         {
-            if (Torvolio.PrilaZo.FlagSet.AnyFlagsSet(modification, ReshapeModifications.Move |
+            if (Torvolio.PrilaZo.FlagSet.AnyFlagsSet(modification, ReshapeModifications.Movable |
                                          ReshapeModifications.Moving))
                 return true;
 

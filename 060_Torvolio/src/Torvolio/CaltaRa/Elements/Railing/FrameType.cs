@@ -10,5 +10,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
 		Frame,
 		// The first commit's callers name these; each has its own value.
 		Inside, NoFrame, Outside, Mirrored, Standard, Upright, Void,
+		// named by the first commit's solid filling (060 Railing/SolidFilling.cs); its own value
+		None,
 	}
 }

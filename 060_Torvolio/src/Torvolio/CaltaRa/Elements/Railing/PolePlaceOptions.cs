@@ -11,6 +11,8 @@ namespace Torvolio.CaltaRa.Elements.Railing
 	{
 		None = 1 << 0,
 		Start = 1 << 1,
-		End = 1 << 2
+		End = 1 << 2,
+		/// <summary>060 Railing/RailingSegment.cs gives the last segment Both, "poles at both ends", and reads it as Start and End.</summary>
+		Both = Start | End
 	}
 }

@@ -15,5 +15,6 @@ namespace Torvolio.CaltaRa.Elements.Railing
 		Diagonal = 1 << 3,
 		// The first commit's callers name these; each has its own value.
 		Bounding = 1 << 4, Hexagonal = 1 << 5, Left = 1 << 6, PoleOnly = 1 << 7, Protruding = 1 << 8, Right = 1 << 9,
+		Normal = 1 << 10, None = 1 << 11, NoPoles = 1 << 12,
 	}
 }

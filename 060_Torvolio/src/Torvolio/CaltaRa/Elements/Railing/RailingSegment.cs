@@ -245,7 +245,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
 
             // Without a default segment, the last segment gets poles at both ends and every other
             // segment gets a start pole only.
-            PolePlaceOptions poleOption = (PolePlaceOptions)(props.PoleOptions.HasFlag(PoleSettings.WithPoles) ? (IsLastSegment ? PolePlaceOptions.Start | PolePlaceOptions.End : PolePlaceOptions.Start) : PolePlaceOptions.None);
+            PolePlaceOptions poleOption = (PolePlaceOptions)(props.PoleOptions.HasFlag(PoleSettings.WithPoles) ? (IsLastSegment ? PolePlaceOptions.Both : PolePlaceOptions.Start) : PolePlaceOptions.None);
 
             double poleOffset = poleOption.HasFlag(PolePlaceOptions.Start) ? (poleOption.HasFlag(PolePlaceOptions.End) ? _pole.Size.x * 2 : _pole.Size.x) : 0;
 

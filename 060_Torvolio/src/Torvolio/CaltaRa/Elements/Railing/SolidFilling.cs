@@ -333,7 +333,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
             {
                 // FastenerLayout reads as None when there is no frame, even if another layout is
                 // stored.
-                if (frameLayout != FrameType.Frame)
+                if (frameLayout == FrameType.None)
                     return FastenerType.None;
                 return fastenerLayout;
             }
@@ -586,8 +586,8 @@ namespace Torvolio.CaltaRa.Elements.Railing
             // Same height rule as the FillingHeight getter, worked out again here without storing
             // it. The two end insets are equal and apply whenever there is any frame layout.
             var height = size.z;
-            var innerTranslation = frameLayout == FrameType.Frame ? offset.x : 0.0;
-            var innerTranslation2 = frameLayout == FrameType.Frame ? offset.x : 0.0;
+            var innerTranslation = frameLayout != FrameType.None ? offset.x : 0.0;
+            var innerTranslation2 = frameLayout != FrameType.None ? offset.x : 0.0;
             if (frameLayout == FrameType.Frame)
             {
                 //translation of filling = frameSize + offsetBetweenFilling&Frame + framelayout
@@ -694,7 +694,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
             switch (type)
             {
                 case AxisType.X:
-                    result = FrameLayout != FrameType.Frame ? 0 : offset.x;
+                    result = FrameLayout == FrameType.None ? 0 : offset.x;
                     break;
                 case AxisType.Y:
                     result = depth/2.0;
