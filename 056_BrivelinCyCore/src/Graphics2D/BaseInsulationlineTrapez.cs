@@ -277,6 +277,10 @@ namespace Torvolio.CyCore.Graphics2D {
 			switch(nameCase) {
 				case TypeNameCase.UpperCase :
 					return ResourceHelper.GetString("BaseInterlineTypeNameL");
+				case TypeNameCase.LowerCase :
+					return ResourceHelper.GetString("BaseInterlineTypeNameL");
+				case TypeNameCase.CapitalizedCase :
+					return ResourceHelper.GetString("BaseInterlineTypeNameL");
 				default :
 					return base.GetTypeName(nameCase);
 				}

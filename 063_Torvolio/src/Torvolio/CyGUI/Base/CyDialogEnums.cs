@@ -369,6 +369,8 @@ namespace Torvolio.CyGUI.Base
 		SingularText,
 		UpperCase,
 		LocalizedUserName,
+		ALLWAYS_LOWER,
+		CapitalizedCase,
 		// 060_Torvolio/src/Torvolio/CaltaRa/Elements/BaseSolarPlant.cs answers CaseSensitivePlural and CaseSensitiveGenetive with the
 		// strings for which its twin 060_Torvolio/src/Brivelin/CyAEC/Elements/BaseSolarPlant.cs answers Plural and Genitive
 		CaseSensitivePlural = Plural,
