@@ -150,7 +150,7 @@ namespace Torvolio.ZenlaFen
           {
             if (menuEntry.SubCategory == SubMenuCategories.Help || menuEntry.SubCategory == SubMenuCategories.HelpPlugIn || menuEntry.SubCategory == SubMenuCategories.InfoWebLinks || menuEntry.SubCategory == SubMenuCategories.User_Pulgins || menuEntry.SubCategory == SubMenuCategories.All
                 || menuEntry.SubCategory == SubMenuCategories.PlugIn || menuEntry.SubCategory == SubMenuCategories.HelpPlugin || menuEntry.SubCategory == SubMenuCategories.Help_Plugins
-                || menuEntry.SubCategory == SubMenuCategories.PlugIns)
+                || menuEntry.SubCategory == SubMenuCategories.PlugIns || menuEntry.SubCategory == (SubMenuCategories.PlugIns | SubMenuCategories.TeachingMaterial))
             {
               p_popupMenu       = ph;
               p_addFirstInGroup = helpMenuEntries.Count == 1;

@@ -79,7 +79,7 @@ namespace Torvolio.PlugIns.AshWeb
 			var plugInMenuEntryCategory = new PlugInMenuEntry(this,
 				ResourceHelper.GetString("strTrainingVideos"),
 				MenuCategories.Help,
-				SubMenuCategories.HelpPlugIn,
+				SubMenuCategories.PlugIns | SubMenuCategories.TeachingMaterial,
 				OnMenuEntryTrainingVideosClick) { EntryIndex = 5, Activate = MenuEntryActivation.None };
 			plugInMenuEntryCategory.ImageIndex = plugInHost.MenuAddImage(ResourceHelper.LoadBitmap("imgVideo"));
 			plugInHost.MenuAddEntry(plugInMenuEntryCategory);
@@ -181,7 +181,7 @@ namespace Torvolio.PlugIns.AshWeb
 
 				var plugInEntry = new PlugInMenuEntry(this, Marshal.PtrToStringUni(menuText),
 					MenuCategories.Help,
-					SubMenuCategories.HelpPlugIn,
+					SubMenuCategories.PlugIns | SubMenuCategories.TeachingMaterial,
 					OnMenuEntryMenuWeb);
 
 				AshInet2Api64.ainet_FreeWideString(menuText);

@@ -200,7 +200,7 @@ namespace Torvolio.PlugIns.PlanComposition
 			categoryToolsData.CategoryTools.Add(tt);
 
             // add the category ribbon
-			plugInHost.CategoryAddTools(categoryToolsData, ApplicationRibbonTabs.Layout, CyCore.LayoutRibbonGroups.Apps.ToString());
+			plugInHost.CategoryAddTools(categoryToolsData, ApplicationRibbonTabs.Apps, CyCore.LayoutRibbonGroups.Apps.ToString());
 
             // help file
             helpFilePath = plugInHost.GetHelpFilePath(ResourceHelper.GetString("strHelpFile"));
