@@ -45,6 +45,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 			restrictToWorkingPlane = false;
 			restrictToStartViewMap = true;
 
+			flags |= ToolFlags.SupportsLtrSelection;
 
 			viewMan = startViewMap.ViewMan as ViewMan2D;
 			if(viewMan == null)

@@ -181,7 +181,10 @@ namespace Torvolio.CyCore.Tools
 			autoTransferPoint = 0x200,
 			autoRedraw = 0x400,
 			ReceivesMouseMove = 0x800,
-			RecurringToolOff = 0x1000
+			RecurringToolOff = 0x1000,
+			// named by the first commit's split lines tool (045) and boolean tool (068), each its own
+			SupportsLtrSelection = 0x2000,
+			AllowShift = 0x4000
 		}
 
 		public enum ExclusiveMode
@@ -207,6 +210,8 @@ namespace Torvolio.CyCore.Tools
 			DialogsOnly, normal, loop, eFull, disableAll, With, WindowsMouseEvents, UserActionExclusiveMoves, SingleShot,
 			Single, SelectRequested, On, MODAL, ExclusiveToSplines, ExclusivePrim, ExclusiveCooperative, Document,
 			Commanded, ByType, Both, Active,
+			// named by the first commit's free solid tool (068 SolidToolFree.cs), its own
+			SingleExclusive,
 			// 003_TorvolioZenlaFen/src/MDIParent.10.cs places the point-of-view and material editing tools with
 			// NO_EXCLUSIVE where its twin 002_BrivelinZenlaFen/src/MDIParent.Events.cs places them with Exclusive.
 			NO_EXCLUSIVE = Exclusive,
@@ -250,7 +255,10 @@ namespace Torvolio.CyCore.Tools
 			Wall = 0x20000,
 			Sides = 0x40000,
 			PolygonPoint = 0x80000,
-			SpecialSnapOnGeometry = 0x100000
+			SpecialSnapOnGeometry = 0x100000,
+			/// <summary>060 CaltaRa/Elements/Wall/ExtendWallTool.cs sets TransferParentControlPts | TransferFull where its twin 014 Wall/ExtendWallTool.cs sets StartPoint | EndPoint.</summary>
+			TransferParentControlPts = StartPoint,
+			TransferFull = EndPoint
 		}
 
 		// protected fields, properties

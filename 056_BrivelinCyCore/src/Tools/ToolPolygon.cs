@@ -30,7 +30,9 @@ namespace Torvolio.CyCore.Tools
 			POLY,
 			ptPolygon,
 			Whole,
-			Contour, Endless, Poly, tClosedPolyline, Lines, Rect, open, Opened, Filled, Regular, Half
+			Contour, Endless, Poly, tClosedPolyline, Lines, Rect, open, Opened, Filled, Regular, Half,
+			// named by the first commit's free solid tool (068 SolidToolFree.cs) for a closed outline (OpenPoly otherwise), its own
+			ClosedPoly
 		}
 
 		protected Poly3 poly;
@@ -91,6 +93,7 @@ namespace Torvolio.CyCore.Tools
 					case PolyType.Polygon: case PolyType.Closed: case PolyType.Concave:
 					case PolyType.Contour: case PolyType.Endless: case PolyType.Poly: case PolyType.tClosedPolyline:
 					case PolyType.Rect: case PolyType.Filled: case PolyType.Regular:
+					case PolyType.ClosedPoly:
 						return true;
 					default:
 						return false;

@@ -101,6 +101,7 @@ namespace Torvolio.CyCore.Tools
 				case Tool.ExclusiveMode.On: case Tool.ExclusiveMode.MODAL: case Tool.ExclusiveMode.ExclusiveToSplines:
 				case Tool.ExclusiveMode.ExclusivePrim: case Tool.ExclusiveMode.Document: case Tool.ExclusiveMode.Commanded:
 				case Tool.ExclusiveMode.ByType: case Tool.ExclusiveMode.Both: case Tool.ExclusiveMode.Active:
+				case Tool.ExclusiveMode.SingleExclusive:
 					return true;
 				default:
 					return false;

@@ -41,6 +41,11 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
             // Merge may collect many operands, so the list starts with room for 8; other
             // operations take a single second operand.
             otherOperands = new List<BaseSolidConstruction>(booleanOperation == Torvolio.CySolid.Csg.BooleanOperation.Merge ? 8 : 1);
+            if (booleanOperation == Torvolio.CySolid.Csg.BooleanOperation.Merge)
+            {
+                // Holding Shift lets Merge keep adding operands before performing the operation.
+                flags |= ToolFlags.AllowShift;
+            }
             detectionArgs.IncludeTypes.Add(typeof(BaseSolidConstruction));
             cursor = new CursorChooseSolid(this);
             // The cursor's own 3D node is ignored by hit detection so it cannot be picked as an

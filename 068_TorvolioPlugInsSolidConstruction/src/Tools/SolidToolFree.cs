@@ -33,7 +33,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
                        BFoil foil,
                        bool closedPoly,
                        bool showParamDialog)
-   : base(doc,foil,ResourceHelper.GetString("strSolidFree"),null,ExclusiveMode.Exclusive,(closedPoly)? PolyType.Closed : PolyType.OpenPoly)
+   : base(doc,foil,ResourceHelper.GetString("strSolidFree"),null,ExclusiveMode.SingleExclusive,(closedPoly)? PolyType.ClosedPoly : PolyType.OpenPoly)
   {
    _showParamDialog =showParamDialog;
    this.adjustAtObjectFlags = SnapOnObjectFlags.Face;

@@ -305,7 +305,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 
                 // From now on snapping passes on parent control points, so the new end can snap
                 // onto other objects.
-                this.adjustAtObjectFlags = SnapOnObjectFlags.Vertex;
+                this.adjustAtObjectFlags = SnapOnObjectFlags.TransferParentControlPts | SnapOnObjectFlags.TransferFull;
 
                 return Tool.Result.Standard;
             }
