@@ -431,7 +431,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
       torvolioPreview.SnapPointsVisible = false;
       torvolioPreview.SnapPointTransparency = 0.25D;
       torvolioPreview.SnapRadius = 0.3D;
-      torvolioPreview.SnapsOn = SnapFlags.SnapOnPoints | SnapFlags.SnapOnEdges | SnapFlags.SnapOnFaces;
+      torvolioPreview.SnapsOn = SnapFlags.Subpoints | SnapFlags.Edge | SnapFlags.Face | SnapFlags.Background;
       torvolioPreview.TextureBasePath = "";
       torvolioPreview.UIEnabled = true;
       torvolioPreview.ViewLocked = false;

@@ -585,7 +585,7 @@ namespace Torvolio.CyCore.Graphics3D
                     else if( writingType == FileEmbeddingType.None ) {
                         doWriteFile = false;
                     }
-                    else if( writingType == FileEmbeddingType.OnlyIfNotLocal ) {
+                    else if( writingType == FileEmbeddingType.NonStandard || writingType == FileEmbeddingType.AllowForeignFormat ) {
                         // embed if the file is not in one of the default directories
                         doWriteFile = ( IOManager.IORegistry[CyFileType.ObjectFile].DefaultPaths.GetAbsolutePath( fileName ) == null);
                     }

@@ -60,5 +60,17 @@ namespace Torvolio.CyVisu.Public
         PointInPlane = 0x8000,
         PointOnLine = 0x10000,
         None = 0x20000,
+
+        // *******************************************************************
+        // Named by the first commit's terrain elements page (050) and converter progress dialog (053); each has a bit of its own
+
+        Subpoints = 0x40000,
+        Edge = 0x80000,
+        Face = 0x100000,
+        Background = 0x200000,
+        Grid = 0x400000,
+        ObjectSnaps = 0x800000,
+        GridSnaps = 0x1000000,
+        ObjectBoundingBoxSnaps = 0x2000000,
     };
 }

@@ -23,5 +23,8 @@ namespace Torvolio.PrilaZo.IO {
         ForceInternalFile,
         Embedded,
         Internal,
+        // named by the first commit's mesh object (056 Graphics3D/BMeshObject.cs), each its own
+        NonStandard,
+        AllowForeignFormat,
     }
 }

@@ -510,7 +510,7 @@ namespace Torvolio.PlugIns.Converter
 			TorvolioPreview.SnapPointsVisible = false;
 			TorvolioPreview.SnapPointTransparency = 0.25;
 			TorvolioPreview.SnapRadius = 0.3;
-			TorvolioPreview.SnapsOn = SnapFlags.SnapOnAll;
+			TorvolioPreview.SnapsOn = SnapFlags.Grid | SnapFlags.ObjectSnaps | SnapFlags.GridSnaps | SnapFlags.ObjectBoundingBoxSnaps;
 			TorvolioPreview.TextureBasePath = "";
 			TorvolioPreview.UIEnabled = true;
 			TorvolioPreview.Zoom = 100.0;
