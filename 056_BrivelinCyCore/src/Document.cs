@@ -164,6 +164,9 @@ namespace Torvolio.CyCore
 				case TypeNameCase.LowerCase:
 					return ResourceHelper.GetString("Document.LowerCase.Name");
 
+				case TypeNameCase.UpperCase:
+					return ResourceHelper.GetString("Document.UpperCase.Name");
+
 				default:
 					return ResourceHelper.GetString("Document.TypeToString");
 				}

@@ -23,7 +23,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
     #region Constructors
 
     public ToolPlantHoleRectangle(Document doc, BFoil foil)
-      : base(doc, foil, Torvolio.PlugIns.SolarPlants.Resources.Strings.strSolarPlantHoleToolName, null, ExclusiveMode.Exclusive, 2, RectType.Rectangle2Point)
+      : base(doc, foil, Torvolio.PlugIns.SolarPlants.Resources.Strings.strSolarPlantHoleToolName, null, ExclusiveMode.Document, 2, RectType.Rectangle2Point)
     {
       restrictToWorkingPlane = false;
     }
