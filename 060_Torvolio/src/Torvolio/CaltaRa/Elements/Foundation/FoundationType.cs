@@ -9,6 +9,9 @@ namespace Torvolio.CaltaRa.Elements.Foundation
         BasePlate,
         BucketFoundation,
         // The first commit's callers name these; each has its own value.
-        BaseSlab, SingleFoundation, Slab, StripFoundation,
+        BaseSlab = 3, Slab = 5, StripFoundation,
+        // 014 ConstructionalParts.2.cs registers the foundation properties under SingleFoundation; the foundation
+        // tools find them with subtype 0.
+        SingleFoundation = Foundation,
     }
 }
