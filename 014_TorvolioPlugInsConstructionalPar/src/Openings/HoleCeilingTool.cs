@@ -35,7 +35,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             // Ceilings are made visible, since holes can only be placed into a visible ceiling.
             Tool.EnsureVisibiliy(Application.ActiveView, typeof(BaseCeiling));
 
-            BaseHole hole = new BaseHole(doc, null, (BaseOpeningElementContour)null, null, Vector3.unitZ, propsList, HoleType.Wall, true);
+            BaseHole hole = new BaseHole(doc, null, (BaseOpeningElementContour)null, null, Vector3.unitZ, propsList, HoleType.Ceiling, true);
             
             cursoringObject = hole;
             HoleCursor holeCursor = new HoleCursor(this);
@@ -130,6 +130,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 // A hole is only moved to the clicked point: no rotation and no toggle offset,
                 // unlike a door.
                 hole.Transformation.Move(currentPoint);
+                // The clone's opening solid is the cursor's, built at the origin: it is built again at the
+                // hole's place before the ceiling cuts it.
+                hole.ConstructSolidGeometry();
 
                 document.Insert(hole, foil, undoText);
 
