@@ -912,5 +912,48 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 Assert.Single(doc.FindBaseObjectsByType<BaseOpening>(true));
             });
         }
+
+        /// <summary>The single foundation's rectangle tool takes two corners and puts a foundation on that rectangle,
+        /// as thick as its properties say.</summary>
+        [Fact]
+        public void TheFoundationRectangleToolPutsAFoundationOnItsTwoCorners()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "FoundationToolData", "FoundationToolRect");
+                ProgramWindow.Point(1, 1);
+                ProgramWindow.Point(3, 2);
+                BaseFoundation foundation = Assert.Single(Inserted<BaseFoundation>(view));
+                Torvolio.CyVisu.Public.IBounds box = foundation.Solids.GetBounds();
+                AssertNear(new Vector3(1, 1, box.BoxMin.z), box.BoxMin);
+                AssertNear(new Vector3(3, 2, box.BoxMax.z), box.BoxMax);
+                Assert.Equal(foundation.FoundationProps.Thickness, box.BoxMax.z - box.BoxMin.z, 6);
+            });
+        }
+
+        /// <summary>A ceiling drawn with its rectangle tool gets a hole from the ceiling hole tool ("free") at a click
+        /// on it in the plan: the hole is one of the ceiling's openings and cuts the ceiling's solid.</summary>
+        [Fact]
+        public void AHolePlacedInACeilingCutsIt()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "CeilingTool", "CeilingHowRect");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 5);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseCeiling ceiling = Assert.Single(Inserted<BaseCeiling>(view));
+                double volume = ceiling.GetVolume();
+                Assert.Equal(30 * ceiling.Thickness, volume, 6);
+
+                ClickPlugInTool(window, view, "HoleCeilingTool", "HoleHowFree");
+                Click(view, ((ViewMapGeo)view.ViewMap).WCtoDC(new Vector3(2, 2, 0)));
+                BaseHole hole = Assert.Single(Inserted<BaseHole>(view));
+                Assert.Contains(hole, ceiling.Openings.Cast<object>());
+                Assert.True(ceiling.GetVolume() < volume - 1e-6);
+            });
+        }
     }
 }
