@@ -63,7 +63,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
       this.cursor = new BearerCursor(this);
     }
 
-    private void InsertBearer(Vector3 endPoint)
+    protected override void CreateWallAndInsert(Vector3 endPoint)
     {
       // Redraw is switched off during the insert and switched back on in finally only if this call
       // turned it off.
@@ -153,7 +153,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
       // TwoPointsSequenced chains the next bearer from this end point.
       if (Count == 2)
       {
-        InsertBearer(point);
+        CreateWallAndInsert(point);
         if (theCursorType == WallTool.CursorType.TwoPoints)
         {
           Count = 0;

@@ -88,7 +88,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
       this.cursor = new FoundationCursor(this);
     }
 
-    void Add(Vector3 endPoint)
+    protected override void CreateWallAndInsert(Vector3 endPoint)
     {
       // View updates are switched off while the element is built and inserted, and the finally
       // block switches them back on only if this call turned them off.
@@ -184,7 +184,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
       // end point the start of the next segment.
       if (Count == 2)
       {
-        Add(point);
+        CreateWallAndInsert(point);
         
         // reset ptCnt for next run to fix local coordinate origin
         if (theCursorType == CursorType.TwoPoints)
