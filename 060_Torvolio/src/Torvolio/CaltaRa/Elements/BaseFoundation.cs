@@ -397,16 +397,14 @@ namespace Torvolio.CaltaRa.Elements
 
         public override object CloneUndo()
         {
-            BaseFoundation clone = new BaseFoundation(this);
-            // A new identity keeps the clone from colliding with the source element.
-            clone.objectGuid = Guid.NewGuid();
-            return clone;
+            // The undo copy keeps the guid so undo and redo can match it to the same element.
+            return new BaseFoundation(this);
         }
 
 
         public override object Clone()
         {
-            // A Clone of a foundation element is identical to the CloneUndo operation
+            // A clone is a new element and gets its own identity.
             BaseFoundation clone = new BaseFoundation(this);
             clone.objectGuid = Guid.NewGuid();
             return clone;
