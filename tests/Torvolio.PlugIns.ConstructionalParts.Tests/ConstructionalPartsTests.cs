@@ -914,7 +914,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
         }
 
         /// <summary>The single foundation's rectangle tool takes two corners and puts a foundation on that rectangle,
-        /// as thick as its properties say.</summary>
+        /// as thick as its properties say; a thickness typed in its properties dialog reaches it, and Undo gives the
+        /// foundation its thickness back.</summary>
         [Fact]
         public void TheFoundationRectangleToolPutsAFoundationOnItsTwoCorners()
         {
@@ -928,7 +929,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 Torvolio.CyVisu.Public.IBounds box = foundation.Solids.GetBounds();
                 AssertNear(new Vector3(1, 1, box.BoxMin.z), box.BoxMin);
                 AssertNear(new Vector3(3, 2, box.BoxMax.z), box.BoxMax);
-                Assert.Equal(foundation.FoundationProps.Thickness, box.BoxMax.z - box.BoxMin.z, 6);
+                double thickness = foundation.FoundationProps.Thickness;
+                Assert.Equal(thickness, box.BoxMax.z - box.BoxMin.z, 6);
+
+                CyApp.ActiveDocument.SelectObject(foundation, true);
+                Assert.Single(TypeInProperties(window, "edtThickness", 0.5));
+                Assert.Equal(0.5, Assert.Single(Inserted<BaseFoundation>(view)).FoundationProps.Thickness, 6);
+                window.InvokeToolClickEvent("Undo");
+                Assert.Equal(thickness, Assert.Single(Inserted<BaseFoundation>(view)).FoundationProps.Thickness, 6);
             });
         }
 
@@ -953,6 +961,74 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 BaseHole hole = Assert.Single(Inserted<BaseHole>(view));
                 Assert.Contains(hole, ceiling.Openings.Cast<object>());
                 Assert.True(ceiling.GetVolume() < volume - 1e-6);
+            });
+        }
+
+        /// <summary>Edit/Properties of the selected object: the page that holds the named editor is chosen, the value
+        /// typed into it and the dialog confirmed; returns the dialogs answered.</summary>
+        static List<string> TypeInProperties(MDIParent window, string editor, double value)
+        {
+            return ProgramWindow.Answering(form =>
+            {
+                CyGUI.Base.CyPageDialog dialog = (CyGUI.Base.CyPageDialog)form;
+                NumericEditor field = null;
+                foreach (CyGUI.Base.CyPageNode node in dialog.PageContainer.PageNodes.Cast<CyGUI.Base.CyPageNode>()
+                    .SelectMany(n => new[] { n }.Concat(n.PageNodes.Cast<CyGUI.Base.CyPageNode>())))
+                {
+                    dialog.PageContainer.SelectedPageNode = node;
+                    field = ProgramWindow.AllControls(form).OfType<NumericEditor>().FirstOrDefault(c => c.Name == editor && c.Visible);
+                    if (field != null)
+                        break;
+                }
+                TextBox text = ProgramWindow.AllControls(field).OfType<TextBox>().Single();
+                typeof(Control).GetMethod("OnEnter", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(text, new object[] { EventArgs.Empty });
+                text.Text = value.ToString(System.Globalization.CultureInfo.CurrentCulture);
+                typeof(Control).GetMethod("OnLeave", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(text, new object[] { EventArgs.Empty });
+                return ProgramWindow.Confirm(form);
+            }, () => window.InvokeToolClickEvent("EditProperties"));
+        }
+
+        /// <summary>The under beam tool ("two points") puts a beam, not a wall, between its two points; its width typed
+        /// on the beam's page of its properties dialog widens its solid, and Undo takes the width back.</summary>
+        [Fact]
+        public void ABeamFromItsToolGetsItsWidthInItsPropertiesDialog()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "BearerUnderBeam", "BearerHow2");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(4, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseBearer beam = Assert.Single(Inserted<BaseWall>(view).OfType<BaseBearer>());
+                Assert.Equal(4, beam.Length, 6);
+                double width = beam.Thickness;
+
+                CyApp.ActiveDocument.SelectObject(beam, true);
+                Assert.Single(TypeInProperties(window, "edtWidth", 0.3));
+                beam = Assert.Single(Inserted<BaseBearer>(view));
+                Assert.Equal(0.3, beam.Thickness, 6);
+                Torvolio.CyVisu.Public.IBounds box = beam.Solids.GetBounds();
+                Assert.Equal(0.3, box.BoxMax.y - box.BoxMin.y, 6);
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Equal(width, Assert.Single(Inserted<BaseBearer>(view)).Thickness, 6);
+            });
+        }
+
+        /// <summary>The strip foundation tool ("two points") puts a strip foundation, not a wall, between its two
+        /// points.</summary>
+        [Fact]
+        public void TheStripFoundationToolPutsAStripFoundationBetweenItsPoints()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "FoundationToolDataStrip", "FoundationToolSingleStrip");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(4, 0);
+                BaseStripFoundation strip = Assert.Single(Inserted<BaseWall>(view).OfType<BaseStripFoundation>());
+                Assert.Equal(4, strip.Length, 6);
             });
         }
     }
