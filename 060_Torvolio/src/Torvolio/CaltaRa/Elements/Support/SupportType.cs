@@ -18,7 +18,10 @@ namespace Torvolio.CaltaRa.Elements.Support
 		Rectangular,
 		Elliptical,
 		// The first commit's callers name these; each has its own value.
-		Beam, Profile, Rect, elliptical,
+		Beam, Profile, Rect,
+		// 014 ConstructionalParts.2.cs registers the elliptical support properties under elliptical, and the
+		// elliptical support tool gives its supports that type: the supports read it as Elliptical.
+		elliptical = Elliptical,
 		// 014 ConstructionalParts.2.cs registers the support properties under rectangle and SupportRectToolOnePoint.cs
 		// finds them with subtype 0.
 		rectangle = Rectangular,
