@@ -1031,5 +1031,22 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 Assert.Equal(4, strip.Length, 6);
             });
         }
+
+        /// <summary>The elliptical support tool places an elliptical support at its click: the support counts its
+        /// footprint as an ellipse (contact area pi/4 * width * depth) and has the four axis ends as anchors.</summary>
+        [Fact]
+        public void TheEllipticalSupportToolPlacesAnEllipticalSupport()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "SupportEllipticalTool", "SupportHowFree");
+                ProgramWindow.Point(1, 1);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseSupport support = Assert.Single(Inserted<BaseSupport>(view));
+                Assert.Equal(Math.PI / 4 * support.Width * support.Depth, support.GetArea(BaseSupport.SupportAreaType.ContactArea), 6);
+                Assert.Equal(8, support.AnchorPoints.Count);
+            });
+        }
     }
 }
