@@ -927,11 +927,6 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
         /// removal of the wall is an entry of its own) brings the wall back.</summary>
         [Fact]
         public void TheSplitToolSplitsAWallWhereItIsClickedAndUndoBringsItBack()
-        /// <summary>The single foundation's rectangle tool takes two corners and puts a foundation on that rectangle,
-        /// as thick as its properties say; a thickness typed in its properties dialog reaches it, and Undo gives the
-        /// foundation its thickness back.</summary>
-        [Fact]
-        public void TheFoundationRectangleToolPutsAFoundationOnItsTwoCorners()
         {
             ProgramWindow.Run(window =>
             {
@@ -967,28 +962,6 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
         /// each wall lengthened to the point where their axes cross.</summary>
         [Fact]
         public void TheIntersectToolJoinsTwoWallsIntoACorner()
-                ClickPlugInTool(window, view, "FoundationToolData", "FoundationToolRect");
-                ProgramWindow.Point(1, 1);
-                ProgramWindow.Point(3, 2);
-                BaseFoundation foundation = Assert.Single(Inserted<BaseFoundation>(view));
-                Torvolio.CyVisu.Public.IBounds box = foundation.Solids.GetBounds();
-                AssertNear(new Vector3(1, 1, box.BoxMin.z), box.BoxMin);
-                AssertNear(new Vector3(3, 2, box.BoxMax.z), box.BoxMax);
-                double thickness = foundation.FoundationProps.Thickness;
-                Assert.Equal(thickness, box.BoxMax.z - box.BoxMin.z, 6);
-
-                CyApp.ActiveDocument.SelectObject(foundation, true);
-                Assert.Single(TypeInProperties(window, "edtThickness", 0.5));
-                Assert.Equal(0.5, Assert.Single(Inserted<BaseFoundation>(view)).FoundationProps.Thickness, 6);
-                window.InvokeToolClickEvent("Undo");
-                Assert.Equal(thickness, Assert.Single(Inserted<BaseFoundation>(view)).FoundationProps.Thickness, 6);
-            });
-        }
-
-        /// <summary>A ceiling drawn with its rectangle tool gets a hole from the ceiling hole tool ("free") at a click
-        /// on it in the plan: the hole is one of the ceiling's openings and cuts the ceiling's solid.</summary>
-        [Fact]
-        public void AHolePlacedInACeilingCutsIt()
         {
             ProgramWindow.Run(window =>
             {
@@ -1025,50 +998,6 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
         /// there along the wall; Escape after the first click leaves the wall as it is.</summary>
         [Fact]
         public void TheExtendToolMovesTheClickedEndOfAWall()
-                ClickPlugInTool(window, view, "CeilingTool", "CeilingHowRect");
-                ProgramWindow.Point(0, 0);
-                ProgramWindow.Point(6, 5);
-                ProgramWindow.Key(view, Keys.Escape);
-                BaseCeiling ceiling = Assert.Single(Inserted<BaseCeiling>(view));
-                double volume = ceiling.GetVolume();
-                Assert.Equal(30 * ceiling.Thickness, volume, 6);
-
-                ClickPlugInTool(window, view, "HoleCeilingTool", "HoleHowFree");
-                Click(view, ((ViewMapGeo)view.ViewMap).WCtoDC(new Vector3(2, 2, 0)));
-                BaseHole hole = Assert.Single(Inserted<BaseHole>(view));
-                Assert.Contains(hole, ceiling.Openings.Cast<object>());
-                Assert.True(ceiling.GetVolume() < volume - 1e-6);
-            });
-        }
-
-        /// <summary>Edit/Properties of the selected object: the page that holds the named editor is chosen, the value
-        /// typed into it and the dialog confirmed; returns the dialogs answered.</summary>
-        static List<string> TypeInProperties(MDIParent window, string editor, double value)
-        {
-            return ProgramWindow.Answering(form =>
-            {
-                CyGUI.Base.CyPageDialog dialog = (CyGUI.Base.CyPageDialog)form;
-                NumericEditor field = null;
-                foreach (CyGUI.Base.CyPageNode node in dialog.PageContainer.PageNodes.Cast<CyGUI.Base.CyPageNode>()
-                    .SelectMany(n => new[] { n }.Concat(n.PageNodes.Cast<CyGUI.Base.CyPageNode>())))
-                {
-                    dialog.PageContainer.SelectedPageNode = node;
-                    field = ProgramWindow.AllControls(form).OfType<NumericEditor>().FirstOrDefault(c => c.Name == editor && c.Visible);
-                    if (field != null)
-                        break;
-                }
-                TextBox text = ProgramWindow.AllControls(field).OfType<TextBox>().Single();
-                typeof(Control).GetMethod("OnEnter", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(text, new object[] { EventArgs.Empty });
-                text.Text = value.ToString(System.Globalization.CultureInfo.CurrentCulture);
-                typeof(Control).GetMethod("OnLeave", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(text, new object[] { EventArgs.Empty });
-                return ProgramWindow.Confirm(form);
-            }, () => window.InvokeToolClickEvent("EditProperties"));
-        }
-
-        /// <summary>The under beam tool ("two points") puts a beam, not a wall, between its two points; its width typed
-        /// on the beam's page of its properties dialog widens its solid, and Undo takes the width back.</summary>
-        [Fact]
-        public void ABeamFromItsToolGetsItsWidthInItsPropertiesDialog()
         {
             ProgramWindow.Run(window =>
             {
@@ -1179,6 +1108,118 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
         /// clicked in the middle of the chain ends it, takes the interim walls away and runs.</summary>
         [Fact]
         public void AnotherToolEndsANumericWallChainAndTakesItsInterimWallsAway()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "WallOuter", "WallNumeric");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(4, 0);
+                ProgramWindow.Point(4, 3);
+                List<BaseWall> walls = Inserted<BaseWall>(view);
+                Assert.Equal(2, walls.Count);
+                Assert.True(walls.All(w => w.IsInterim));
+
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                Assert.Empty(Inserted<BaseWall>(view));
+                Wall.WallTool tool = Assert.IsType<Wall.WallTool>(CyApp.ActiveDocument.ToolStack.Peek());
+                Assert.False(tool.NumericRefinish);
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 0);
+                Assert.False(Assert.Single(Inserted<BaseWall>(view)).IsInterim);
+            });
+        }
+
+        /// <summary>Raises a focus event of a control (OnEnter, OnLeave) as the window system raises it.</summary>
+        static void Raise(Control control, string what)
+        {
+            typeof(Control).GetMethod(what, BindingFlags.Instance | BindingFlags.NonPublic, null, new[] { typeof(EventArgs) }, null)
+                .Invoke(control, new object[] { EventArgs.Empty });
+        }
+
+        /// <summary>The single foundation's rectangle tool takes two corners and puts a foundation on that rectangle,
+        /// as thick as its properties say; a thickness typed in its properties dialog reaches it, and Undo gives the
+        /// foundation its thickness back.</summary>
+        [Fact]
+        public void TheFoundationRectangleToolPutsAFoundationOnItsTwoCorners()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "FoundationToolData", "FoundationToolRect");
+                ProgramWindow.Point(1, 1);
+                ProgramWindow.Point(3, 2);
+                BaseFoundation foundation = Assert.Single(Inserted<BaseFoundation>(view));
+                Torvolio.CyVisu.Public.IBounds box = foundation.Solids.GetBounds();
+                AssertNear(new Vector3(1, 1, box.BoxMin.z), box.BoxMin);
+                AssertNear(new Vector3(3, 2, box.BoxMax.z), box.BoxMax);
+                double thickness = foundation.FoundationProps.Thickness;
+                Assert.Equal(thickness, box.BoxMax.z - box.BoxMin.z, 6);
+
+                CyApp.ActiveDocument.SelectObject(foundation, true);
+                Assert.Single(TypeInProperties(window, "edtThickness", 0.5));
+                Assert.Equal(0.5, Assert.Single(Inserted<BaseFoundation>(view)).FoundationProps.Thickness, 6);
+                window.InvokeToolClickEvent("Undo");
+                Assert.Equal(thickness, Assert.Single(Inserted<BaseFoundation>(view)).FoundationProps.Thickness, 6);
+            });
+        }
+
+        /// <summary>A ceiling drawn with its rectangle tool gets a hole from the ceiling hole tool ("free") at a click
+        /// on it in the plan: the hole is one of the ceiling's openings and cuts the ceiling's solid.</summary>
+        [Fact]
+        public void AHolePlacedInACeilingCutsIt()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "CeilingTool", "CeilingHowRect");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 5);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseCeiling ceiling = Assert.Single(Inserted<BaseCeiling>(view));
+                double volume = ceiling.GetVolume();
+                Assert.Equal(30 * ceiling.Thickness, volume, 6);
+
+                ClickPlugInTool(window, view, "HoleCeilingTool", "HoleHowFree");
+                Click(view, ((ViewMapGeo)view.ViewMap).WCtoDC(new Vector3(2, 2, 0)));
+                BaseHole hole = Assert.Single(Inserted<BaseHole>(view));
+                Assert.Contains(hole, ceiling.Openings.Cast<object>());
+                Assert.True(ceiling.GetVolume() < volume - 1e-6);
+            });
+        }
+
+        /// <summary>Edit/Properties of the selected object: the page that holds the named editor is chosen, the value
+        /// typed into it and the dialog confirmed; returns the dialogs answered.</summary>
+        static List<string> TypeInProperties(MDIParent window, string editor, double value)
+        {
+            return ProgramWindow.Answering(form =>
+            {
+                CyGUI.Base.CyPageDialog dialog = (CyGUI.Base.CyPageDialog)form;
+                NumericEditor field = null;
+                foreach (CyGUI.Base.CyPageNode node in dialog.PageContainer.PageNodes.Cast<CyGUI.Base.CyPageNode>()
+                    .SelectMany(n => new[] { n }.Concat(n.PageNodes.Cast<CyGUI.Base.CyPageNode>())))
+                {
+                    dialog.PageContainer.SelectedPageNode = node;
+                    field = ProgramWindow.AllControls(form).OfType<NumericEditor>().FirstOrDefault(c => c.Name == editor && c.Visible);
+                    if (field != null)
+                        break;
+                }
+                TextBox text = ProgramWindow.AllControls(field).OfType<TextBox>().Single();
+                typeof(Control).GetMethod("OnEnter", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(text, new object[] { EventArgs.Empty });
+                text.Text = value.ToString(System.Globalization.CultureInfo.CurrentCulture);
+                typeof(Control).GetMethod("OnLeave", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(text, new object[] { EventArgs.Empty });
+                return ProgramWindow.Confirm(form);
+            }, () => window.InvokeToolClickEvent("EditProperties"));
+        }
+
+        /// <summary>The under beam tool ("two points") puts a beam, not a wall, between its two points; its width typed
+        /// on the beam's page of its properties dialog widens its solid, and Undo takes the width back.</summary>
+        [Fact]
+        public void ABeamFromItsToolGetsItsWidthInItsPropertiesDialog()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
                 ClickPlugInTool(window, view, "BearerUnderBeam", "BearerHow2");
                 ProgramWindow.Point(0, 0);
                 ProgramWindow.Point(4, 0);
@@ -1207,29 +1248,6 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             ProgramWindow.Run(window =>
             {
                 View2D view = NewDocument(window);
-                ClickPlugInTool(window, view, "WallOuter", "WallNumeric");
-                ProgramWindow.Point(0, 0);
-                ProgramWindow.Point(4, 0);
-                ProgramWindow.Point(4, 3);
-                List<BaseWall> walls = Inserted<BaseWall>(view);
-                Assert.Equal(2, walls.Count);
-                Assert.True(walls.All(w => w.IsInterim));
-
-                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
-                Assert.Empty(Inserted<BaseWall>(view));
-                Wall.WallTool tool = Assert.IsType<Wall.WallTool>(CyApp.ActiveDocument.ToolStack.Peek());
-                Assert.False(tool.NumericRefinish);
-                ProgramWindow.Point(0, 0);
-                ProgramWindow.Point(6, 0);
-                Assert.False(Assert.Single(Inserted<BaseWall>(view)).IsInterim);
-            });
-        }
-
-        /// <summary>Raises a focus event of a control (OnEnter, OnLeave) as the window system raises it.</summary>
-        static void Raise(Control control, string what)
-        {
-            typeof(Control).GetMethod(what, BindingFlags.Instance | BindingFlags.NonPublic, null, new[] { typeof(EventArgs) }, null)
-                .Invoke(control, new object[] { EventArgs.Empty });
                 ClickPlugInTool(window, view, "FoundationToolDataStrip", "FoundationToolSingleStrip");
                 ProgramWindow.Point(0, 0);
                 ProgramWindow.Point(4, 0);
