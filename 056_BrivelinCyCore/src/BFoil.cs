@@ -137,7 +137,7 @@ namespace Torvolio.CyCore
 
 		/// <summary>
 		/// Makes the foil the active foil (the one new objects go into) of every view of its
-		/// document.
+		/// document, then lets the foil know that it was activated.
 		/// </summary>
 		public void SetActive()
 		{
@@ -152,6 +152,7 @@ namespace Torvolio.CyCore
 					view.ViewMap.ActiveFoil = this;
 				}
 			}
+			this.OnActivation();
 		}
 
 		public override void AddBaseObject(BaseObject baseObject)

@@ -63,6 +63,42 @@ namespace Torvolio.DalbeNia.Tests
             });
         }
 
+        /// <summary>A new foil made in the explorer (its dialog answered OK) is the active one; Set current on the
+        /// story's first foil makes that one active, and hiding it (its check box cleared) hands the activation to
+        /// the new foil, which is shown: a line drawn with the 2D graphics' Line tool goes into the new foil, not
+        /// into the hidden one.</summary>
+        [Fact]
+        public void HidingTheCurrentFoilMakesAShownFoilTheOneDrawnOn()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
+                Document doc = Application.ActiveDocument;
+                BStory story = AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().Single();
+                BFoil first = story.CurrentFoil;
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                Click(viewer, doc, story, "NewFoil");
+                BFoil added = story.Foils.BaseObjectList.Cast<BFoil>().Single(f => f != first);
+                Assert.Same(added, Application.ActiveFoil);
+
+                Click(viewer, doc, first, "SetCurrent");
+                Assert.Same(first, Application.ActiveFoil);
+                Below(Tree(viewer).Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc)).Single(n => n.Tag == first).CheckedState = System.Windows.Forms.CheckState.Unchecked;
+                Assert.Same(added, Application.ActiveFoil);
+
+                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "2D Graphics").Key);
+                window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Line").Key);
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(3, 0);
+                ProgramWindow.Key(window.ActiveMdiChild, System.Windows.Forms.Keys.Escape);
+                Assert.Single(added.BaseObjectList.Cast<object>(), o => o.GetType().Name == "BaseLine");
+                Assert.Empty(first.BaseObjectList.Cast<object>());
+            });
+        }
+
         /// <summary>The explorer's Delete on a story of a building with three stories: the building keeps the two
         /// others, the document no longer holds the story nor its foils, the tree no longer lists it and the
         /// environment still lists the building once.</summary>
