@@ -82,6 +82,44 @@ namespace Torvolio.CyCore.Tests
             });
         }
 
+        /// <summary>Two lines selected and grouped with Edit > Group: a click on one of them in the plan view selects
+        /// both. Ungroup (with Ungroup tried first on nothing selected, which does nothing) dissolves the group, and
+        /// Undo of it groups the two lines again.</summary>
+        [Fact]
+        public void UndoOfUngroupGroupsTheObjectsAgain()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = Docs.New(window, out BFoil foil);
+                BaseLine a = Docs.Line(doc, 0, 0), b = Docs.Line(doc, 0, 3);
+                doc.Insert(a, foil);
+                doc.Insert(b, foil);
+                doc.SelectObjects(new SelectionList { new Selection(a, 0.0), new Selection(b, 0.0) }, true);
+                window.InvokeToolClickEvent("GroupObjects");
+                Assert.NotNull(a.Group);
+                Assert.Same(a.Group, b.Group);
+
+                doc.SelectObjects(null, true);
+                window.InvokeToolClickEvent("UngroupObjects");
+                Assert.NotNull(a.Group);
+                System.Windows.Forms.Control view = (System.Windows.Forms.Control)window.ActiveMdiChild;
+                System.Drawing.Point onA = ((IView)view).ViewMap.WCtoDC(new Vector3(1, 0.5, 0));
+                view.Focus();
+                ProgramWindow.Mouse(view, "MouseMove", onA.X, onA.Y, System.Windows.Forms.MouseButtons.None);
+                ProgramWindow.Click(view, onA.X, onA.Y);
+                ProgramWindow.Wait(System.Windows.Forms.SystemInformation.DoubleClickTime + 300);
+                Assert.Equal(new object[] { a, b }.OrderBy(o => o.GetHashCode()), doc.SelectedObjects.Cast<object>().OrderBy(o => o.GetHashCode()));
+
+                window.InvokeToolClickEvent("UngroupObjects");
+                Assert.Null(a.Group);
+                Assert.Null(b.Group);
+                window.InvokeToolClickEvent("Undo");
+                Assert.NotNull(a.Group);
+                Assert.Same(a.Group, b.Group);
+                Assert.Contains(a.Group, foil.BaseObjectList.Cast<object>());
+            });
+        }
+
         /// <summary>A missing file and a file that is no document load as null with the error kept.</summary>
         [Theory]
         [InlineData(false)]

@@ -538,9 +538,10 @@ namespace Torvolio.CyCore.UndoRedo
                             }
                             else
                             {
-                                // The group is rebuilt on its Foil from its own member list, with
+                                // The group is rebuilt on its foil (found by its guid once the group
+                                // was taken out of it) from its own member list, with
                                 // UndoMode.None so that nothing new is recorded.
-                                undoMan.Document.GroupObjects(obj.Foil, group.BaseObjectList, true, Document.UndoMode.None);
+                                undoMan.Document.GroupObjects(obj.Foil ?? undoMan.Document.FindBaseObjectByGuid(obj.FoilGuid) as BFoil, group.BaseObjectList, true, Document.UndoMode.None);
                             }
                         }
                             break;
@@ -553,7 +554,7 @@ namespace Torvolio.CyCore.UndoRedo
                             BGroup group = obj as BGroup;
                             if (isUndo)
                             {
-                                undoMan.Document.GroupObjects(obj.Foil, group.BaseObjectList, true, Document.UndoMode.None);
+                                undoMan.Document.GroupObjects(obj.Foil ?? undoMan.Document.FindBaseObjectByGuid(obj.FoilGuid) as BFoil, group.BaseObjectList, true, Document.UndoMode.None);
                             }
                             else
                             {
