@@ -421,7 +421,7 @@ namespace Torvolio.ZenlaFen
                         Application.Settings.Grid.Enabled = !Application.Settings.Grid.Enabled;
                         // The change is passed through the settings event with the whole settings
                         // object as data.
-                        Application.Settings.Grid.InvokeEvent(DialogDataEventType.UpdateDialog, Application.Settings, EventArgs.Empty);
+                        Application.Settings.Grid.InvokeEvent(DialogDataEventType.AppliedToObject, Application.Settings, EventArgs.Empty);
 
                         // set checked state
                         var stateButtonTool = snapToolbar.Tools["Grid"] as StateButtonTool;
@@ -482,7 +482,7 @@ namespace Torvolio.ZenlaFen
                         // The line width display is toggled like Grid, including the settings
                         // event, and the button state is taken from the new value.
                         Application.Settings.Common.ShowLineWidth = !Application.Settings.Common.ShowLineWidth;
-                        Application.Settings.Common.InvokeEvent(DialogDataEventType.UpdateDialog, Application.Settings.Common, EventArgs.Empty);
+                        Application.Settings.Common.InvokeEvent(DialogDataEventType.AppliedToObject, Application.Settings.Common, EventArgs.Empty);
 
                         // set checked state
                         var stateButtonTool = snapToolbar.Tools["ShowLineWidth"] as StateButtonTool;
@@ -499,7 +499,7 @@ namespace Torvolio.ZenlaFen
                     {
                         // The guide display is toggled like ShowLineWidth.
                         Application.Settings.Common.ShowGuides = !Application.Settings.Common.ShowGuides;
-                        Application.Settings.Common.InvokeEvent(DialogDataEventType.UpdateDialog, Application.Settings.Common, EventArgs.Empty);
+                        Application.Settings.Common.InvokeEvent(DialogDataEventType.AppliedToObject, Application.Settings.Common, EventArgs.Empty);
 
                         // set checked state
                         var stateButtonTool = snapToolbar.Tools["ShowGuides"] as StateButtonTool;
