@@ -138,6 +138,56 @@ namespace Torvolio.ZenlaFen.Tests
             });
         }
 
+        /// <summary>A line cut from one document (Edit > Cut) is pasted into a second one made with File/New; the
+        /// first document's tab brings its view back to the front, and Paste there puts the line back into the
+        /// first document.</summary>
+        [Fact]
+        public void ALineCutInOneDocumentIsPastedIntoAnotherAndBack()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document first = NewDocumentWithLine(window, out View2D firstView);
+                Assert.Empty(firstView.ActiveFoil.BaseObjectList.OfType<BaseLine>());
+
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
+                View2D secondView = (View2D)window.ActiveMdiChild;
+                window.InvokeToolClickEvent("Paste");
+                ProgramWindow.Key(secondView, Keys.Escape);
+                Assert.Same(secondView.Document, Assert.Single(secondView.ActiveFoil.BaseObjectList.OfType<BaseLine>()).Document);
+
+                TabControl tabs = window.Controls.OfType<TabControl>().Single();
+                tabs.SelectedTab = tabs.TabPages.Cast<TabPage>().Single(t => t.Tag == firstView);
+                System.Windows.Forms.Application.DoEvents();
+                Assert.Same(first, CyApp.ActiveDocument);
+                window.InvokeToolClickEvent("Paste");
+                ProgramWindow.Key(firstView, Keys.Escape);
+                Assert.Same(first, Assert.Single(firstView.ActiveFoil.BaseObjectList.OfType<BaseLine>()).Document);
+                Assert.Single(secondView.ActiveFoil.BaseObjectList.OfType<BaseLine>());
+            });
+        }
+
+        /// <summary>A new document with a plan view, a line drawn in it with the 2D graphics' Line tool, selected and
+        /// cut.</summary>
+        static Document NewDocumentWithLine(MDIParent window, out View2D view)
+        {
+            ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+            window.InvokeToolClickEvent("New2DView");
+            System.Windows.Forms.Application.DoEvents();
+            view = (View2D)window.ActiveMdiChild;
+            Infragistics.Win.UltraWinToolbars.UltraToolbarsManager bars = window.Controls.OfType<Infragistics.Win.UltraWinToolbars.UltraToolbarsDockArea>().First().ToolbarsManager;
+            window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<Infragistics.Win.UltraWinToolbars.ToolBase>().First(t => t.SharedProps.Caption == "2D Graphics").Key);
+            window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<Infragistics.Win.UltraWinToolbars.ToolBase>().Single(t => t.SharedProps.Caption == "Line").Key);
+            ProgramWindow.Point(0, 0);
+            ProgramWindow.Point(3, 0);
+            ProgramWindow.Key(view, Keys.Escape);
+            Document doc = view.Document;
+            doc.SelectObjects(new SelectionList { new Selection(view.ActiveFoil.BaseObjectList.OfType<BaseLine>().Single(), 0.0) }, true);
+            window.InvokeToolClickEvent("Cut");
+            return doc;
+        }
+
         /// <summary>Answers a box with No where it asks so, else with OK.</summary>
         static Button NoOrOK(Form form)
         {

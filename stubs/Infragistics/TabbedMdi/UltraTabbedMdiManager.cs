@@ -83,7 +83,9 @@ namespace Infragistics.Win.UltraWinTabbedMdi
                     if (!child.Visible) continue;
                     var page = new TabPage(TabCaption(child.Text)) { Tag = child };
                     strip.TabPages.Add(page);
-                    if (ReferenceEquals(child, mdiParent.ActiveMdiChild)) strip.SelectedTab = page;
+                    if (!ReferenceEquals(child, mdiParent.ActiveMdiChild)) continue;
+                    strip.SelectedTab = page;
+                    // Mono activates a child whose window is maximized: only the active child is, the others are maximized by Mono when activated
                     if (child.WindowState != FormWindowState.Maximized) child.WindowState = FormWindowState.Maximized;
                 }
                 strip.Visible = strip.TabPages.Count > 0;
