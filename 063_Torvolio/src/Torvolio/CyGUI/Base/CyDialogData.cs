@@ -161,6 +161,8 @@ namespace Torvolio.CyGUI.Base
                     FireAppliedToData();
                     break;
                 case DialogDataEventType.AppliedToObject:
+                // the window's grid, line width and guide toggles hand their changed settings on under this name
+                case DialogDataEventType.UpdateSelectedValuesFromUI:
                     FireAppliedToObject(target);
                     break;
                 case DialogDataEventType.DialogRequest:
