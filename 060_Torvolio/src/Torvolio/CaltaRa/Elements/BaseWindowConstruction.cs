@@ -353,7 +353,10 @@ namespace Torvolio.CaltaRa.Elements
 			double parapetHeight = 0;
 			windowConstructionProps?.Construction.CreateSolids(solids, sillDepth, parapetHeight);
 			CreateVisuSolid();
-			visuGroup = base.GetVisualizationObject();
+			// the group of the window's own solids (the base's node would start this construction again)
+			visuGroup = SceneManager.CreateGroupNode();
+			foreach (Solid solid in solids)
+				visuGroup.AddChild(solid.VisualizationObject(visualizationMaterials));
 			// finaly add shutter (any type) if requested
 			if (additionalElementsProps != null && additionalElementsProps.ShutterType == ShutterType.Lintel)
 			{
