@@ -268,6 +268,54 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>Edit/Properties of a window placed in a wall opens its dialog (its additional elements page shows the
+        /// window in a preview); a width of 1.5 typed into it and OK widen the window and its hole in the wall. Undo gives
+        /// the wall back the window as it was, with its hole of 1 x 1.</summary>
+        [Fact]
+        public void AWidthTypedInTheWindowsDialogWidensItsHoleAndUndoTakesItBack()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseWall wall = Assert.Single(Inserted<BaseWall>(view));
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(6, 0, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                double whole = wall.GetVolume();
+                ClickPlugInTool(window, view, "WindowToolConstruction", "WindowHowConstructionFree");
+                Click(view, map.WCtoDC(new Vector3(3, 0, 0)));
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseOpening opening = Assert.Single(wall.Openings.Cast<BaseOpening>());
+                double cut = wall.GetVolume();
+
+                CyApp.ActiveDocument.SelectObject(opening, true);
+                List<string> answered = ProgramWindow.Answering(dialog =>
+                {
+                    // the user types the width into its box and clicks OK (the box loses the focus)
+                    TextBoxBase width = ProgramWindow.AllControls(ProgramWindow.AllControls(dialog).OfType<NumericEditor>()
+                        .Single(n => n.Name == "edtWidth")).OfType<TextBoxBase>().First();
+                    width.Focus();
+                    width.Text = "1.5";
+                    Button ok = ProgramWindow.Confirm(dialog);
+                    ok.Focus();
+                    return ok;
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                Assert.Single(answered);
+                Assert.Equal(1.5, opening.Width, 6);
+                Assert.Equal(whole - 1.5 * opening.Height * wall.Thickness, wall.GetVolume(), 6);
+
+                window.InvokeToolClickEvent("Undo");
+                BaseOpening back = Assert.Single(wall.Openings.Cast<BaseOpening>());
+                Assert.Same(wall, back.Parent);
+                Assert.Equal(1.0, back.Width, 6);
+                Assert.Equal(cut, wall.GetVolume(), 6);
+            });
+        }
+
         /// <summary>The automatic roof (the roof plug-in's tool started by its button's handler): a click inside the closed
         /// outline of the story's walls puts a roof on that outline (a click beside them puts none).</summary>
         [Fact]
