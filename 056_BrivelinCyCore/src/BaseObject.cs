@@ -607,13 +607,14 @@ namespace Torvolio.CyCore
 
 		/// <summary>
 		/// Called for every object of the document when any object of it changed. An object that Undo
-		/// replaces by its copy tells the objects referring to it (they take the copy in its place).
+		/// replaces by its copy tells the objects referring to it that their reference is exchanged (they take
+		/// the copy in its place).
 		/// </summary>
 		protected internal virtual void OnDocumentBaseObjectModified(Document sender, BaseObjectEventArgs eventArgs)
 		{
 			if (eventArgs.Description == BaseObjectEventDescription.ObjectUndoChanged && this.HasReferenceTo(eventArgs.Sender))
 			{
-				this.OnBaseObjectNotification(eventArgs);
+				this.OnBaseObjectNotification(new BaseObjectEventArgs(eventArgs.Sender, BaseObjectEventDescription.ReferenceExchanged, eventArgs.Data));
 			}
 		}
 

@@ -70,7 +70,7 @@ namespace Torvolio.CyCore
 		ModifyElementScale, Move, Msg_AlignCutOut, Msg_AlignWall, Mutation, NewlyInserted, NoNotifiation,
 		ObjectAddedToJoint, ObjectCopy, ObjectDeleting, ObjectMove, ObjectRemoved, OnDelete, OwnerChanged, ParentChanged,
 		ParentGroupChanged, PropReferenceModify, Properties, PropertiesApplyingData, PropertiesChanged, PropertyChanged,
-		PropertyValueChanged, PropsChanged, REPLACE_SOLIDS, ReferenceAdded, Remove, RemovedChild,
+		PropertyValueChanged, PropsChanged, REPLACE_SOLIDS, ReferenceAdded, ReferenceExchanged, Remove, RemovedChild,
 		Removing, Replaced, Reshape, Restored, Rotate, Rotation, SECTION_VIEWS, Selected, Stretched, StructureChanged,
 		SurfacesModified, Taken, Transferred, TransformEnd, TransformedChildren, TransformedWire, Translation,
 		Undeterminded, UndoRedoNodeCreated, Undone, Unselected, Unspecified, Updated, UpdatedClipping,
@@ -83,8 +83,5 @@ namespace Torvolio.CyCore
 		/// <summary>A roof panel follows its parent: the same branch of 060's Brivelin twin
 		/// (Brivelin/CyAEC/Elements/BaseRoofPanel.cs, parent switch) is the case Moved.</summary>
 		ChildBorn = Moved,
-		/// <summary>An element's parent or child exchanged by Undo for its copy (the sender for the data): what the
-		/// document's UndoChangeReplaceObject raises.</summary>
-		ReferenceExchanged = ObjectUndoChanged,
 	}
 }
