@@ -9,6 +9,7 @@ using FenviVan.MelvaTix.Elements.Roof;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Model;
+using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CyCore;
 using Torvolio.CyCore.PlugIn;
 using Torvolio.CyCore.Serialization;
@@ -305,6 +306,93 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
             {
                 Directory.Delete(folder, true);
             }
+        }
+
+        /// <summary>The surfaces of a roof section that carry a surface (a verge carries none).</summary>
+        static List<CyRoofSurface> Surfaces(BaseRoofSection section)
+        {
+            return section.FindChildren(typeof(BaseRoofSurface), true).Cast<BaseRoofSurface>().Where(s => s.RoofSurface != null)
+                .Select(s => s.RoofSurface).ToList();
+        }
+
+        /// <summary>The pitch of a roof surface: the angle of its plane against the plan.</summary>
+        static double Pitch(CyRoofSurface surface)
+        {
+            Vector3 a = surface.Points[0], b = surface.Points[1], c = surface.Points[surface.Points.Count - 1];
+            Vector3 n = new Vector3((b.y - a.y) * (c.z - a.z) - (b.z - a.z) * (c.y - a.y), (b.z - a.z) * (c.x - a.x) - (b.x - a.x) * (c.z - a.z),
+                (b.x - a.x) * (c.y - a.y) - (b.y - a.y) * (c.x - a.x));
+            return Math.Acos(Math.Abs(n.z) / n.Length);
+        }
+
+        /// <summary>Edit/Properties on the selected roof, answered by <paramref name="edit"/> on the page of the given
+        /// section, then OK.</summary>
+        static void EditSection(Torvolio.ZenlaFen.MDIParent window, BaseRoofShape roof, int section, Action<RoofSectionPage> edit)
+        {
+            CyApp.ActiveDocument.SelectObject(roof, true);
+            List<string> answered = ProgramWindow.Answering(form =>
+            {
+                CyPageDialog dialog = (CyPageDialog)form;
+                CyPageNode node = Nodes(dialog.PageContainer.PageNodes).Where(n => n.DialogPage is RoofSectionPage).ElementAt(section);
+                dialog.PageContainer.SelectedPageNode = node;
+                edit((RoofSectionPage)node.DialogPage);
+                return ProgramWindow.Confirm(form);
+            }, () => window.InvokeToolClickEvent("EditProperties"));
+            Assert.Single(answered);
+        }
+
+        static IEnumerable<CyPageNode> Nodes(CyPageNodeCollection nodes)
+        {
+            foreach (CyPageNode node in nodes)
+            {
+                yield return node;
+                foreach (CyPageNode sub in Nodes(node.PageNodes))
+                    yield return sub;
+            }
+        }
+
+        /// <summary>A value typed into a numeric field of a page as a user types it (the field entered and left).</summary>
+        static void Type(Control page, string field, double value)
+        {
+            TextBox box = ProgramWindow.AllControls(ProgramWindow.AllControls(page).First(c => c.Name == field)).OfType<TextBox>().Single();
+            foreach (string focus in new[] { "OnEnter", "OnLeave" })
+            {
+                if (focus == "OnLeave")
+                    box.Text = value.ToString(System.Globalization.CultureInfo.CurrentCulture);
+                typeof(Control).GetMethod(focus, BindingFlags.Instance | BindingFlags.NonPublic, null, new[] { typeof(EventArgs) }, null)
+                    .Invoke(box, new object[] { EventArgs.Empty });
+            }
+        }
+
+        /// <summary>The roof's properties (Edit/Properties on the selected roof): a pitch of 30 degrees and a projection of
+        /// 0.8 m typed on the front section's page are taken by OK (the dialog's other pages of the same roof data do not
+        /// take the typing away first): the front surface lies at 30 degrees, its eaves 0.8 m before the wall, the side
+        /// surfaces keep their 45 degrees. Undo gives the front surface back its pitch and overhang.</summary>
+        [Fact]
+        public void PitchAndOverhangTypedForASectionChangeItsSurfaceAndUndoTakesThemBack()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseRoofShape roof = DrawRoof(window, out int pages);
+                Func<BaseRoofSection> front = () => roof.FindChildren(typeof(BaseRoofSection), false).Cast<BaseRoofSection>().First();
+                Assert.Equal(Math.PI / 4, Pitch(Assert.Single(Surfaces(front()))), 6);
+                EditSection(window, roof, 0, page =>
+                {
+                    Type(page, "numPitch", Math.PI / 6);
+                    Type(page, "numProjection", 0.8);
+                });
+
+                CyRoofSurface surface = Assert.Single(Surfaces(front()));
+                Assert.Equal(Math.PI / 6, Pitch(surface), 6);
+                Assert.Equal(-0.8, surface.Points.Cast<Vector3>().Min(p => p.y), 6);
+                Assert.All(roof.FindChildren(typeof(BaseRoofSection), false).Cast<BaseRoofSection>().Where(s => s != front()),
+                    s => Assert.Equal(Math.PI / 4, Pitch(Assert.Single(Surfaces(s))), 6));
+
+                window.InvokeToolClickEvent("Undo");
+                roof = Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false));
+                surface = Assert.Single(Surfaces(front()));
+                Assert.Equal(Math.PI / 4, Pitch(surface), 6);
+                Assert.Equal(-0.5, surface.Points.Cast<Vector3>().Min(p => p.y), 6);
+            });
         }
     }
 }

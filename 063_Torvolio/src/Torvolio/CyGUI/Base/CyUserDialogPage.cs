@@ -49,12 +49,13 @@ namespace Torvolio.CyGUI.Base
 		}
 
 		/// <summary>
-		/// Closing with OK: the last edits of the controls go into the data before it is applied.
+		/// Closing with OK: the last edits of the controls go into the data before it is applied. The pages of one
+		/// data each take theirs (the finish of the dialog clears the data's Changing once all of them did).
 		/// </summary>
 		protected virtual void OnFinishingDialogPage(object sender, CyFinishDialogEventArgs e)
 		{
 			if (e.Result == DialogResult.OK)
-				ApplyDataToUI();
+				OnDialogPageMayChanged(this, null);
 		}
 
 		protected virtual void OnFinishedDialogPage(object sender, CyFinishDialogEventArgs e)
