@@ -1095,7 +1095,12 @@ namespace Torvolio.CyCore
 				return false;
 			}
 
+			UndoRedo.UndoManager undoManager = this.objectDocument.DocUndoManager;
+			bool entryOpen = undoManager != null && undoManager.CurrentEntry != null;
 			this.InitializeUpdateUndo();
+			// an override that opened an entry of its own (the roof's elements record their roof in it) has it
+			// closed by FinalizeUpdate too
+			this.updateEntryOpened |= !entryOpen && undoManager != null && undoManager.CurrentEntry != null;
 			this.updatingObject = true;
 			return this.objectDocument.DisableAllViewMans(this.ViewManUpdateFlags);
 		}

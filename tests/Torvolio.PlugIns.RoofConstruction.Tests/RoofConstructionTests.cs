@@ -422,5 +422,46 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                 Assert.Equal(Math.PI / 4, Pitch(hip), 6);
             });
         }
+
+        /// <summary>A roof window placed by its buttons on the front surface of a drawn roof, its properties (Edit/Properties
+        /// on the selected window) given a width of 1.2 m: after OK the window is as wide and the roof keeps its hole for
+        /// it, as wide as the window now; Undo gives the window its width of 1 m back and leaves it in the roof with its
+        /// hole.</summary>
+        [Fact]
+        public void ARoofWindowWidenedInItsDialogKeepsItsHoleAndUndoTakesTheWidthBack()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Assert.NotNull(DrawRoof(window, out int pages));
+                Document doc = CyApp.ActiveDocument;
+                window.InvokeToolClickEvent("099b6712-d9be-4395-b819-d6535407663d");
+                window.InvokeToolClickEvent("01637c14-2f42-46b2-862f-938380843f0c");
+                Assert.Equal(Tool.Result.Ok, ProgramWindow.Point(5, 1.5));
+                ProgramWindow.Key((Control)CyApp.ActiveView, Keys.Escape);
+                Func<List<Vector3>> hole = () => Assert.Single(Assert.Single(doc.FindBaseObjectsByType<BaseRoofShape>(false)).FindChildren(typeof(BaseRoofSurface), true)
+                    .Cast<BaseRoofSurface>().Where(s => s.RoofSurface != null && s.RoofSurface.Holes != null).SelectMany(s => s.RoofSurface.Holes.Cast<Torvolio.CyMath.Geo3D.Poly3>()))
+                    .Points.Cast<Vector3>().ToList();
+                double before = hole().Max(p => p.x) - hole().Min(p => p.x);
+                BaseRoofWindow roofWindow = Assert.Single(doc.FindBaseObjectsByType<BaseRoofWindow>(false, null).Cast<BaseRoofWindow>());
+                Assert.Equal(1.0, roofWindow.Width, 6);
+
+                doc.SelectObject(roofWindow, true);
+                List<string> answered = ProgramWindow.Answering(form =>
+                {
+                    CyPageDialog dialog = (CyPageDialog)form;
+                    CyPageNode node = Nodes(dialog.PageContainer.PageNodes).Single(n => n.DialogPage is Openings.RoofWindowPropertiesPage);
+                    dialog.PageContainer.SelectedPageNode = node;
+                    Type(node.DialogPage, "edtWidth", 1.2);
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                Assert.Single(answered);
+                Assert.Equal(1.2, Assert.Single(doc.FindBaseObjectsByType<BaseRoofWindow>(false, null).Cast<BaseRoofWindow>()).Width, 6);
+                Assert.Equal(before + 0.2, hole().Max(p => p.x) - hole().Min(p => p.x), 6);
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Equal(1.0, Assert.Single(doc.FindBaseObjectsByType<BaseRoofWindow>(false, null).Cast<BaseRoofWindow>()).Width, 6);
+                Assert.Equal(before, hole().Max(p => p.x) - hole().Min(p => p.x), 6);
+            });
+        }
     }
 }

@@ -1381,9 +1381,9 @@ namespace Torvolio.CaltaRa.Elements.Roof
         }
 
         /// <summary>
-        /// A window already in this crease's list refreshes all hole positions. Otherwise its old
-        /// hole, found anywhere on the roof, is removed before a new one is added here. Only the
-        /// first matching hole is removed.
+        /// A window already in this crease's list whose hole is in the roof refreshes all hole positions. Otherwise
+        /// its old hole, found anywhere on the roof, is removed before a new one is added here (also for a window of
+        /// the list whose hole the rebuilt surfaces lost). Only the first matching hole is removed.
         /// </summary>
         public virtual bool PlaceRoofWindow(BaseRoofWindow roofWindow)
         {
@@ -1392,13 +1392,14 @@ namespace Torvolio.CaltaRa.Elements.Roof
             {
                 num = this.roofWindowList.IndexOf(roofWindow);
             }
-            if (num >= 0)
+            CyRoofSurface outerSurface;
+            CyRoofSurface cyRoofSurface;
+            bool holed = FindRoofWindowHole(roofWindow, out outerSurface, out cyRoofSurface);
+            if (num >= 0 && holed)
             {
                 return UpdateRoofWindowHoles();
             }
-            CyRoofSurface outerSurface;
-            CyRoofSurface cyRoofSurface;
-            if (FindRoofWindowHole(roofWindow, out outerSurface, out cyRoofSurface))
+            if (holed)
             {
                 outerSurface.Holes.Remove(cyRoofSurface);
             }
@@ -1410,7 +1411,8 @@ namespace Torvolio.CaltaRa.Elements.Roof
             {
                 this.roofWindowList = new BaseOpeningList();
             }
-            this.roofWindowList.Add(roofWindow);
+            if (num < 0)
+                this.roofWindowList.Add(roofWindow);
             return true;
         }
 
