@@ -324,7 +324,6 @@ namespace Torvolio.CaltaRa.Elements.Roof
 				switch (this.roofSectionType)
 				{
 					case RoofSectionType.Hipped:
-					case RoofSectionType.Roof:
 						rc = this.NewCrease();
 						rc.Height = 0.5;
 						rc.Pitch = 45d / 180 * Math.PI;
@@ -364,7 +363,6 @@ namespace Torvolio.CaltaRa.Elements.Roof
 						break;
 
 					case RoofSectionType.GableEnd:
-					case RoofSectionType.Gable:
 						rc = this.NewCrease();
 						rc.Height = 0.0;
 						rc.Pitch = 90d / 180 * Math.PI;
