@@ -100,6 +100,44 @@ namespace Torvolio.ZenlaFen.Tests
             });
         }
 
+        /// <summary>A document opened with File/Open is in the File menu's recent files; closed, its entry opens it
+        /// again. Once the file is gone, the entry says which file was not found and opens nothing.</summary>
+        [Fact]
+        public void ARecentFileOpensFromTheFileMenuAndAGoneOneIsNamed()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                IDocumentWriter writer = (IDocumentWriter)IOManager.IORegistry[CyFileType.Document].Writers[0];
+                string file = Path.Combine(Folder, Guid.NewGuid().ToString("N") + writer.SupportedFileTypes[0].DefaultExtension);
+                Assert.True(writer.Write(CyApp.ActiveDocument, file, true));
+                ProgramWindow.Answering(NoOrOK, () => window.InvokeToolClickEvent("Close"));
+                ProgramWindow.Answering(TypeInOpenDialog(file), () => window.InvokeToolClickEvent("Open"));
+                ProgramWindow.Answering(NoOrOK, () => window.InvokeToolClickEvent("Close"));
+
+                ProgramWindow.Answering("OK", () => ClickRecentFile(window, file));
+                Document back = Assert.Single(CyApp.DocList.Cast<Document>(), d => d.DocumentFileName == file);
+                Assert.Same(back, CyApp.ActiveDocument);
+                ProgramWindow.Answering(NoOrOK, () => window.InvokeToolClickEvent("Close"));
+
+                File.Delete(file);
+                int documents = CyApp.DocList.Count;
+                List<string> boxes = ProgramWindow.Answering("OK", () => ClickRecentFile(window, file));
+                Assert.Contains(boxes, b => b.Contains(Torvolio.CyCore.ResourceHelper.GetString("CyDoc_DocumentOpenErrorMsg")) && b.Contains(file));
+                Assert.Equal(documents, CyApp.DocList.Count);
+            });
+        }
+
+        /// <summary>Opens the main menu's File menu and clicks the file's entry in its recent files.</summary>
+        static void ClickRecentFile(MDIParent window, string file)
+        {
+            MenuStrip menus = ProgramWindow.AllControls(window).OfType<MenuStrip>().First(m => m.Items.Cast<ToolStripItem>().Any(i => i.Text == "&File"));
+            ToolStripMenuItem fileMenu = menus.Items.OfType<ToolStripMenuItem>().Single(i => i.Text == "&File");
+            fileMenu.ShowDropDown();
+            fileMenu.DropDownItems.Cast<ToolStripItem>().Single(i => i.Text == Path.GetFileName(file)).PerformClick();
+            fileMenu.HideDropDown();
+        }
+
         /// <summary>Closing a document's last view takes the document out of the list (its save question
         /// answered No); the active document is no longer it.</summary>
         [Fact]
