@@ -440,10 +440,12 @@ namespace Torvolio.CyCore
             if (ProjectStartCategorieList.Count > 0)
             {
                ProjectStartCategorieDlg dlg = new ProjectStartCategorieDlg(ProjectStartCategorieList, doc);
-               // Cancelling the category dialog returns early, but the document stays in the list
-               // with no view.
+               // Cancelling the category dialog closes the document again, before it has a view.
                if (dlg.ShowDialog(Application.MDIWindow) != DialogResult.OK)
+               {
+                  OnDocumentClosed(doc);
                   return;
+               }
                else
                {
                   category = ProjectStartCategorieList[dlg.SelectedStartProjectCategorie];

@@ -138,6 +138,22 @@ namespace Torvolio.ZenlaFen.Tests
             fileMenu.HideDropDown();
         }
 
+        /// <summary>File/New cancelled in its project dialog adds no document: none without a view is left in the
+        /// list, to be asked about when the program closes.</summary>
+        [Fact]
+        public void ANewProjectCancelledLeavesNoDocument()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document[] before = CyApp.DocList.Cast<Document>().ToArray();
+                // The project dialog is cancelled; a warning of the thermal bridge plug-in, when more details are open, is OKed.
+                List<string> asked = ProgramWindow.Answering(form => ProgramWindow.AllControls(form).OfType<Button>().OrderBy(b => b.Text.Replace("&", "") == "Cancel" ? 0 : 1)
+                    .FirstOrDefault(b => b.Text.Replace("&", "") == "Cancel" || b.Text.Replace("&", "") == "OK"), () => window.InvokeToolClickEvent("New"));
+                Assert.Contains(asked, b => b.StartsWith("New project"));
+                Assert.Equal(before, CyApp.DocList.Cast<Document>().ToArray());
+            });
+        }
+
         /// <summary>Closing a document's last view takes the document out of the list (its save question
         /// answered No); the active document is no longer it.</summary>
         [Fact]
