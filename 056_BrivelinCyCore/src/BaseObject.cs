@@ -1157,11 +1157,13 @@ namespace Torvolio.CyCore
 
 		/// <summary>
 		/// An object that Undo or Redo puts back tells the objects referring to it that it was inserted again
-		/// (its wall takes a window back, a window comes back with its wall).
+		/// (its wall takes a window back, a window comes back with its wall). A changed object's copy that Undo or
+		/// Redo puts in its place was already told to them as exchanged for it (ReferenceExchanged).
 		/// </summary>
 		public virtual void FinalizeInsert(bool sendEvents)
 		{
-			if (sendEvents && this.objectDocument != null && this.objectDocument.DocUndoManager.IsReplaying)
+			if (sendEvents && this.objectDocument != null && this.objectDocument.DocUndoManager.IsReplaying
+				&& this.objectDocument.DocUndoManager.CurrentEntry.TheType < UndoRedo.UndoManager.UndoType.Changed)
 				this.FireBaseObjectModifiedEvent(BaseObjectEventDescription.Inserted);
 		}
 
@@ -1171,13 +1173,15 @@ namespace Torvolio.CyCore
 		}
 
 		/// <summary>
-		/// Puts the object into the foil of the document (no undo entry).
+		/// Puts the object into the foil of the document (no undo entry, no events: its caller initializes and
+		/// finalizes the insertion); it takes up its references again (Undo's copy of a window is told of its wall).
 		/// </summary>
 		public virtual void InsertToFoil(Document doc, BFoil foil)
 		{
 			if (doc != null)
 			{
-				doc.Insert(this, foil, Document.UndoMode.None);
+				doc.Insert(this, foil, Document.UndoMode.None, false, false);
+				this.ReAttachReferences();
 			}
 		}
 

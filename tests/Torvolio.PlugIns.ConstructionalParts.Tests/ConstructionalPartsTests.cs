@@ -316,6 +316,81 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>A wall of 6 with a window placed at its middle, whose width is typed as 1.5 into its dialog (OK), and
+        /// Undo of that change; the wall's volume with the hole of width 1 comes back in cut.</summary>
+        static BaseWall WindowWidenedAndUndone(MDIParent window, View2D view, out double cut)
+        {
+            ViewMap2D map = (ViewMap2D)view.ViewMap;
+            ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+            ProgramWindow.Point(0, 0);
+            ProgramWindow.Point(6, 0);
+            ProgramWindow.Key(view, Keys.Escape);
+            BaseWall wall = Assert.Single(Inserted<BaseWall>(view));
+            for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(6, 0, 0))); step++)
+                window.InvokeToolClickEvent("ZoomOut");
+            ClickPlugInTool(window, view, "WindowToolConstruction", "WindowHowConstructionFree");
+            Click(view, map.WCtoDC(new Vector3(3, 0, 0)));
+            ProgramWindow.Key(view, Keys.Escape);
+            cut = wall.GetVolume();
+            CyApp.ActiveDocument.SelectObject(Assert.Single(wall.Openings.Cast<BaseOpening>()), true);
+            Assert.Single(ProgramWindow.Answering(dialog =>
+            {
+                TextBoxBase width = ProgramWindow.AllControls(ProgramWindow.AllControls(dialog).OfType<NumericEditor>()
+                    .Single(n => n.Name == "edtWidth")).OfType<TextBoxBase>().First();
+                width.Focus();
+                width.Text = "1.5";
+                Button ok = ProgramWindow.Confirm(dialog);
+                ok.Focus();
+                return ok;
+            }, () => window.InvokeToolClickEvent("EditProperties")));
+            window.InvokeToolClickEvent("Undo");
+            return wall;
+        }
+
+        /// <summary>Redo of a window's width typed into its dialog and taken back with Undo: the window of width 1.5 is in
+        /// its wall again (once, with its widened hole), and a second Undo gives back the one of width 1.</summary>
+        [Fact]
+        public void RedoOfAWindowsWidthPutsTheWideWindowBackIntoItsWall()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                double cut;
+                BaseWall wall = WindowWidenedAndUndone(window, view, out cut);
+                window.InvokeToolClickEvent("Redo");
+                BaseOpening wide = Assert.Single(wall.Openings.Cast<BaseOpening>());
+                Assert.Same(wide, Assert.Single(Inserted<BaseOpening>(view)));
+                Assert.Same(wall, wide.Parent);
+                Assert.Equal(1.5, wide.Width, 6);
+                Assert.Equal(cut - 0.5 * wide.Height * wall.Thickness, wall.GetVolume(), 6);
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Equal(1.0, Assert.Single(wall.Openings.Cast<BaseOpening>()).Width, 6);
+                Assert.Equal(cut, wall.GetVolume(), 6);
+            });
+        }
+
+        /// <summary>A window that Undo of its changed width gave back to its wall, selected and deleted, leaves the wall:
+        /// the wall has no opening left and its hole is closed.</summary>
+        [Fact]
+        public void AWindowThatUndoGaveBackLeavesItsWallWhenDeleted()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                double cut;
+                BaseWall wall = WindowWidenedAndUndone(window, view, out cut);
+                BaseOpening back = Assert.Single(wall.Openings.Cast<BaseOpening>());
+                double whole = cut + back.Width * back.Height * wall.Thickness;
+                CyApp.ActiveDocument.SelectObject(back, true);
+                view.Focus();
+                window.InvokeToolClickEvent("Delete");
+                Assert.Empty(Inserted<BaseOpening>(view));
+                Assert.Empty(wall.Openings);
+                Assert.Equal(whole, wall.GetVolume(), 6);
+            });
+        }
+
         /// <summary>The automatic roof (the roof plug-in's tool started by its button's handler): a click inside the closed
         /// outline of the story's walls puts a roof on that outline (a click beside them puts none).</summary>
         [Fact]

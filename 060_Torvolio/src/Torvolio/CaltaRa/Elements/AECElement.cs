@@ -974,7 +974,7 @@ namespace Torvolio.CaltaRa.Elements
 
                     insertingAecElement.Parent = this;
                     if(!this.IsTreeElement && !this.HasReferenceTo(insertingAecElement))
-                        insertingAecElement.AddReferenceTo(this);
+                        this.AddReferenceTo(insertingAecElement);
                     if (insertingObject is BaseOpening)
                         this.openings.Add((BaseOpening)insertingObject);
                     this.children.Add(insertingAecElement);
