@@ -278,9 +278,10 @@ namespace Torvolio.CyCore.UndoRedo
         public BaseObjectCollList UndoRedo(bool isUndo)
 		{
             BaseObjectCollList returnList = new BaseObjectCollList();	// list of changed / added objects that are returned for the changed objects 
-			// This count is taken before the loop pops the stacks; each pass pops one element from
-			// each stack.
+			// The stacks are read in pop order and kept, so the objects and documents told of the
+			// undo or redo afterwards (OnDocumentUndoRedo) still find its objects in them.
 			int cnt = ObjsStack.Count;
+			object[] objs = ObjsStack.ToArray(), clones = CloneProperties.ToArray();
 			// This index runs from the end of a per-object data list, because elements are popped
 			// in the reverse order in which they were added; for example with 3 objects the first
 			// pop uses index 2.
@@ -336,8 +337,8 @@ namespace Torvolio.CyCore.UndoRedo
                         Guid undoGuid;
                         Guid menuGuid;
 
-                        undoGuid = (Guid)ObjsStack.Pop();
-                        menuGuid = (Guid)CloneProperties.Pop();
+                        undoGuid = (Guid)objs[i];
+                        menuGuid = (Guid)clones[i];
                         // The object in the scene is looked up by Guid, so an object that no
                         // longer exists is skipped without error.
                         sceneObj = undoMan.Document.FindBaseObjectByGuid(menuGuid) as BaseObject;
@@ -348,8 +349,8 @@ namespace Torvolio.CyCore.UndoRedo
                     }
                     else
                     {
-                        obj = (BaseObject)ObjsStack.Pop();
-                        stackObj = (BaseObject)CloneProperties.Pop();
+                        obj = (BaseObject)objs[i];
+                        stackObj = (BaseObject)clones[i];
                             
                         // stackObj is a clone for Changed entries, but for Inserted and Deleted it
                         // is the recorded object itself.

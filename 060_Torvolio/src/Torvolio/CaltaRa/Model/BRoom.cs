@@ -553,6 +553,30 @@ namespace Torvolio.CaltaRa.Model
 		}
 
 		/// <summary>
+		/// Undo and redo of a room change put the room's copy in its place: before this room leaves the
+		/// document, the story's room list and the objects referring to it (its text, its floor slab) are
+		/// handed to the copy.
+		/// </summary>
+		protected override void OnDocumentBaseObjectModified (Document sender, BaseObjectEventArgs eventArgs)
+		{
+			base.OnDocumentBaseObjectModified (sender, eventArgs);
+			BRoom copy = eventArgs.Data as BRoom;
+			if (eventArgs.Sender != this || eventArgs.Description != BaseObjectEventDescription.ObjectUndoChanged || copy == null)
+			{
+				return;
+			}
+			int index = Story.Rooms.IndexOf (this);
+			if (index >= 0)
+			{
+				Story.Rooms[index] = copy;
+			}
+			foreach (BaseObject referencing in new BaseObjectCollList (ReferencingObjects))
+			{
+				referencing.ExChangeReference (this, copy);
+			}
+		}
+
+		/// <summary>
 		/// Gets the absolute level of the room.
 		/// </summary>
 		public override double Level
