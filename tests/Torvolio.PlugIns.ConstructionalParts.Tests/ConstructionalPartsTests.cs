@@ -609,6 +609,40 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>A room of four outer walls ("Multi two points"), and a room-dividing wall drawn across it with its
+        /// own tool ("Two points") from the middle of one long wall to the middle of the other: the story then holds
+        /// two rooms, each with half the room's floor area, its own text in the plan and its own floor slab.</summary>
+        [Fact]
+        public void ADivideRoomWallDrawnAcrossARoomSplitsItIntoTwoRooms()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                foreach (Vector3 corner in new[] { new Vector3(0, 0, 0), new Vector3(6, 0, 0), new Vector3(6, 4, 0), new Vector3(0, 4, 0), new Vector3(0, 0, 0) })
+                    ProgramWindow.Point(corner.x, corner.y);
+                ProgramWindow.Key(view, Keys.Escape);
+                Torvolio.CaltaRa.Model.BStory story = Torvolio.CaltaRa.AECManager.GetStoryFromFoil(CyApp.ActiveDocument, view.ActiveFoil);
+                double area = Assert.Single(story.Rooms.Cast<Torvolio.CaltaRa.Model.BRoom>()).GetArea(Torvolio.CaltaRa.Model.BRoom.AreaType.FloorArea);
+
+                ClickPlugInTool(window, view, "WallDivideRoom", "WallHow2");
+                ProgramWindow.Point(3, 0);
+                ProgramWindow.Point(3, 4);
+                ProgramWindow.Key(view, Keys.Escape);
+
+                Assert.Single(Inserted<DivideRoomWall>(view));
+                List<Torvolio.CaltaRa.Model.BRoom> rooms = story.Rooms.Cast<Torvolio.CaltaRa.Model.BRoom>().ToList();
+                Assert.Equal(2, rooms.Count);
+                Assert.All(rooms, room =>
+                {
+                    Assert.Equal(area / 2, room.GetArea(Torvolio.CaltaRa.Model.BRoom.AreaType.FloorArea), 3);
+                    Assert.Equal(room.Props.ObjectName, room.FindChildText().TextProps.Text);
+                    Assert.Same(room, Inserted<BaseFloor>(view).Single(floor => floor.Room == room).Room);
+                });
+                Assert.NotEqual(rooms[0].Props.ObjectName, rooms[1].Props.ObjectName);
+            });
+        }
+
         /// <summary>Four walls of a room and a window placed "free" by a click on the first wall; that wall and its window.</summary>
         static BaseOpening RoomWithAWindow(MDIParent window, View2D view, out BaseWall wall)
         {

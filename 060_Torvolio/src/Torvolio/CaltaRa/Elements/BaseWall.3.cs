@@ -835,9 +835,10 @@ namespace Torvolio.CaltaRa.Elements
 			{
 				BaseWallProperties props = (BaseWallProperties)Props;
 				// This depends on the enum order: every WallType value from Basement to FinWindow
-				// counts.
+				// counts, here the kinds up to the room-dividing wall, so that a dividing wall is
+				// joined to the walls it meets like the others.
 				if((props.WallType >= WallType.Outer)
-					&& (props.WallType <= WallType.Moveable))
+					&& (props.WallType <= WallType.DivideRoom))
 				{
 					return true;
 				}
