@@ -643,6 +643,43 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>The room-dividing wall across a 6 x 4 room, selected and moved 1 to the left with the window's move
+        /// command: the two rooms are built again at its new place, the left one smaller and the right one larger by
+        /// the strip it moved over, each text in the middle of its room.</summary>
+        [Fact]
+        public void MovingADivideRoomWallResizesItsTwoRooms()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                foreach (Vector3 corner in new[] { new Vector3(0, 0, 0), new Vector3(6, 0, 0), new Vector3(6, 4, 0), new Vector3(0, 4, 0), new Vector3(0, 0, 0) })
+                    ProgramWindow.Point(corner.x, corner.y);
+                ProgramWindow.Key(view, Keys.Escape);
+                ClickPlugInTool(window, view, "WallDivideRoom", "WallHow2");
+                ProgramWindow.Point(3, 0);
+                ProgramWindow.Point(3, 4);
+                ProgramWindow.Key(view, Keys.Escape);
+                Torvolio.CaltaRa.Model.BStory story = Torvolio.CaltaRa.AECManager.GetStoryFromFoil(CyApp.ActiveDocument, view.ActiveFoil);
+                double half = story.Rooms[0].GetArea(Torvolio.CaltaRa.Model.BRoom.AreaType.FloorArea);
+
+                DivideRoomWall divider = Assert.Single(Inserted<DivideRoomWall>(view));
+                CyApp.ActiveDocument.SelectObject(divider, true);
+                window.InvokeToolClickEvent("MoveSelectionPoint");
+                ProgramWindow.Point(3, 2);
+                ProgramWindow.Point(2, 2);
+
+                AssertNear(new Vector3(2, 0, 0), divider.CenterLine.p1);
+                List<Torvolio.CaltaRa.Model.BRoom> rooms = story.Rooms.Cast<Torvolio.CaltaRa.Model.BRoom>()
+                    .OrderBy(room => room.Contour.Points.Cast<Vector2>().Min(p => p.x)).ToList();
+                Assert.Equal(2, rooms.Count);
+                double strip = half / (3 - 0.5 * Inserted<BaseWall>(view).First().Thickness);
+                Assert.Equal(half - strip, rooms[0].GetArea(Torvolio.CaltaRa.Model.BRoom.AreaType.FloorArea), 3);
+                Assert.Equal(half + strip, rooms[1].GetArea(Torvolio.CaltaRa.Model.BRoom.AreaType.FloorArea), 3);
+                Assert.Equal(1.0 + 0.25 * Inserted<BaseWall>(view).First().Thickness, rooms[0].FindChildText().Transformation.ExtractTranslate().x, 3);
+            });
+        }
+
         /// <summary>Four walls of a room and a window placed "free" by a click on the first wall; that wall and its window.</summary>
         static BaseOpening RoomWithAWindow(MDIParent window, View2D view, out BaseWall wall)
         {

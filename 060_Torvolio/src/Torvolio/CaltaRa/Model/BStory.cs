@@ -558,7 +558,11 @@ namespace Torvolio.CaltaRa.Model
 			segments.Clear();
 			segments.Add(startSeg);
 			roomContour.Points.Clear();
-			roomContour.Points.Add(startSeg.p1);
+			// A zero-length start segment is a help point, which adds no corner, as in the walk below.
+			if (!Util.NearZero(startSeg.Length, 0.001))
+			{
+				roomContour.Points.Add(startSeg.p1);
+			}
 			BaseList<WallSegment> handledSegments = new BaseList<WallSegment>()
 			{
 				startSeg
