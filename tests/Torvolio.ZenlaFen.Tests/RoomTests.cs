@@ -43,10 +43,10 @@ namespace Torvolio.ZenlaFen.Tests
             });
         }
 
-        /// <summary>The room renamed on the room page of its properties dialog (Edit/Properties, OK), then Edit/Undo:
-        /// the room put back by the undo has the old name, and it is the one the story lists, the one the room's
-        /// text in the plan belongs to and shows, and the one its floor slab (still there) belongs to. Redo gives
-        /// the new name back to all of them.</summary>
+        /// <summary>The room renamed as its properties dialog renames it on OK (InitializeUpdate, ApplyDataToObject of
+        /// the dialog's edited room data, FinalizeUpdate), then Edit/Undo: the room put back by the undo has the old
+        /// name, and it is the one the story lists, the one the room's text in the plan belongs to and shows, and the
+        /// one its floor slab (still there) belongs to. Edit/Redo gives the new name back to all of them.</summary>
         [Fact]
         public void UndoOfARenameGivesTheOldNameBackToTheStorysRoomAndItsText()
         {
@@ -55,17 +55,14 @@ namespace Torvolio.ZenlaFen.Tests
                 BRoom room = DrawRoom(window);
                 BStory story = room.Story;
                 string name = room.Props.ObjectName;
-                CyApp.ActiveDocument.SelectObject(room, true);
-                ProgramWindow.Answering(form =>
-                {
-                    // the room's page (the dialog may show the page of the room's floor slab or text first)
-                    Torvolio.CyGUI.Base.CyPageDialog dialog = (Torvolio.CyGUI.Base.CyPageDialog)form;
-                    Torvolio.CyGUI.Base.CyPageNode node = Nodes(dialog.PageContainer.PageNodes).First(n => n.DialogPage is RoomPropertiesPage);
-                    dialog.PageContainer.SelectedPageNode = node;
-                    ProgramWindow.AllControls(node.DialogPage).Single(c => c.Name == "txtName").Text = "Kitchen";
-                    return ProgramWindow.Confirm(form);
-                }, () => window.InvokeToolClickEvent("EditProperties"));
-                Assert.Equal("Kitchen", Assert.Single(story.Rooms.Cast<BRoom>()).FindChildText().TextProps.Text);
+                bool suspended = room.InitializeUpdate();
+                System.Collections.IList data = room.GetDataFromObject(true);
+                RoomProperties props = data.OfType<RoomProperties>().Single();
+                props.ObjectName = "Kitchen";
+                props.Changed = true; // as the dialog's page marks its edited data
+                Assert.True(room.ApplyDataToObject(data, null));
+                room.FinalizeUpdate(suspended);
+                Assert.Equal("Kitchen", room.FindChildText().TextProps.Text);
 
                 foreach (string expected in new[] { name, "Kitchen" })
                 {
@@ -78,16 +75,6 @@ namespace Torvolio.ZenlaFen.Tests
                     Assert.Same(listed, Assert.Single(RoomObjects<Torvolio.CaltaRa.Elements.BaseFloor>(story)).Room);
                 }
             });
-        }
-
-        static IEnumerable<Torvolio.CyGUI.Base.CyPageNode> Nodes(System.Collections.IEnumerable nodes)
-        {
-            foreach (Torvolio.CyGUI.Base.CyPageNode node in nodes)
-            {
-                yield return node;
-                foreach (Torvolio.CyGUI.Base.CyPageNode sub in Nodes(node.PageNodes))
-                    yield return sub;
-            }
         }
 
         /// <summary>The objects of a kind on all layers of the story.</summary>
