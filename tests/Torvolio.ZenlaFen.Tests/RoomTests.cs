@@ -43,6 +43,46 @@ namespace Torvolio.ZenlaFen.Tests
             });
         }
 
+        /// <summary>The room renamed as its properties dialog renames it on OK (InitializeUpdate, ApplyDataToObject of
+        /// the dialog's edited room data, FinalizeUpdate), then Edit/Undo: the room put back by the undo has the old
+        /// name, and it is the one the story lists, the one the room's text in the plan belongs to and shows, and the
+        /// one its floor slab (still there) belongs to. Edit/Redo gives the new name back to all of them.</summary>
+        [Fact]
+        public void UndoOfARenameGivesTheOldNameBackToTheStorysRoomAndItsText()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BRoom room = DrawRoom(window);
+                BStory story = room.Story;
+                string name = room.Props.ObjectName;
+                bool suspended = room.InitializeUpdate();
+                System.Collections.IList data = room.GetDataFromObject(true);
+                RoomProperties props = data.OfType<RoomProperties>().Single();
+                props.ObjectName = "Kitchen";
+                props.Changed = true; // as the dialog's page marks its edited data
+                Assert.True(room.ApplyDataToObject(data, null));
+                room.FinalizeUpdate(suspended);
+                Assert.Equal("Kitchen", room.FindChildText().TextProps.Text);
+
+                foreach (string expected in new[] { name, "Kitchen" })
+                {
+                    window.InvokeToolClickEvent(expected == name ? "Undo" : "Redo");
+                    BRoom listed = Assert.Single(story.Rooms.Cast<BRoom>());
+                    Assert.Equal(expected, listed.Props.ObjectName);
+                    Assert.Same(listed, Assert.Single(RoomObjects<BRoom>(story)));
+                    Assert.Equal(expected, Assert.Single(RoomObjects<BRoomText>(story)).TextProps.Text);
+                    Assert.Same(listed, listed.FindChildText().Parent);
+                    Assert.Same(listed, Assert.Single(RoomObjects<Torvolio.CaltaRa.Elements.BaseFloor>(story)).Room);
+                }
+            });
+        }
+
+        /// <summary>The objects of a kind on all layers of the story.</summary>
+        static List<T> RoomObjects<T>(BStory story)
+        {
+            return story.Foils.BaseObjectList.Cast<BFoil>().SelectMany(f => f.BaseObjectList.Cast<object>().OfType<T>()).ToList();
+        }
+
         /// <summary>A new document whose plan holds four walls drawn as a closed room; the room found in its story.</summary>
         static BRoom DrawRoom(MDIParent window)
         {
