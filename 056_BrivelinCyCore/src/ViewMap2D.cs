@@ -455,9 +455,10 @@ namespace Torvolio.CyCore
 			{
 				return;
 			}
-			// InvalidateView repaints synchronously with Invalidate followed by Update. The other
-			// reasons draw the cursor directly on a temporary Graphics.
-			if(reason == ViewUpdateReason.InvalidateView)
+			// InvalidateView and EntireView (the window's Refresh view button) repaint synchronously
+			// with Invalidate followed by Update. The other reasons draw the cursor directly on a
+			// temporary Graphics.
+			if(reason == ViewUpdateReason.InvalidateView || reason == ViewUpdateReason.EntireView)
 			{
 				control.Invalidate();
 				control.Update();

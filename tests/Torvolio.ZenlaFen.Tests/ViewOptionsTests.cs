@@ -37,5 +37,22 @@ namespace Torvolio.ZenlaFen.Tests
                 Assert.Equal(shown, viewMan.ObjectV2DDictionary.ContainsKey(guide));
             });
         }
+
+        /// <summary>View > Refresh view repaints the active plan view.</summary>
+        [Fact]
+        public void RefreshViewRepaintsTheActiveView()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
+                View2D view = (View2D)window.ActiveMdiChild;
+                int paints = 0;
+                ((ViewMap2D)view.ViewMap).ViewControl.Paint += (sender, e) => paints++;
+                window.InvokeToolClickEvent("RefreshView");
+                Assert.True(paints > 0);
+            });
+        }
     }
 }
