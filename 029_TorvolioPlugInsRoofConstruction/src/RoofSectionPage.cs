@@ -348,9 +348,9 @@ namespace Torvolio.PlugIns.RoofConstruction
                 if (dat == null)
                     return;
 
-                // This compares a list position with the enum value. It only holds while the combo
-                // box lists the types in enum order, as the parameterless InitializeContent does.
-                if(cboSectionType.SelectedIndex == (int)dat.RoofSections[sIdx].Type)
+                // The entry chosen carries its section type (the list is not in enum order).
+                RoofSectionType chosen = (RoofSectionType)((ImageComboBoxItem)cboSectionType.SelectedItem).Tag;
+                if(chosen == dat.RoofSections[sIdx].Type)
                     return;
 
                 RoofSection rs = dat.RoofSections[this.sIdx];
@@ -358,7 +358,7 @@ namespace Torvolio.PlugIns.RoofConstruction
                 // change and compared after it. For example, 5.0 before and 5.5 after shifts the
                 // purlin support by +0.5.
                 double oldRidgeHeight = rs.RoofCreases[0].Height;
-                rs.Type = (Torvolio.CaltaRa.Elements.Roof.RoofSectionType) this.cboSectionType.SelectedIndex;
+                rs.Type = chosen;
                 double heightDiff = rs.RoofCreases[0].Height - oldRidgeHeight; 
 
                 //adjust height of all supports and top z height

@@ -435,5 +435,33 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                 Assert.Equal(before, hole().Max(p => p.x) - hole().Min(p => p.x), 6);
             });
         }
+
+        /// <summary>A roof section turned into a gable on its page (the section type chosen in its list) stands as a verge
+        /// with no surface; the roof's properties show it as a gable again, and "roof" chosen there makes it a hipped
+        /// section with its surface again.</summary>
+        [Fact]
+        public void ASectionTurnedIntoAGableIsTurnedBackIntoAHip()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseRoofShape roof = DrawRoof(window, out int pages);
+                Func<BaseRoofSection> right = () => roof.FindChildren(typeof(BaseRoofSection), false).Cast<BaseRoofSection>().ElementAt(1);
+                Func<RoofSectionPage, RoofSectionTypeComboBox> types = page => ProgramWindow.AllControls(page).OfType<RoofSectionTypeComboBox>().Single();
+                Func<RoofSectionPage, RoofSectionType, int> entry = (page, type) => types(page).Items.Cast<Torvolio.CyGUI.Controls.ImageComboBoxItem>()
+                    .ToList().FindIndex(i => (RoofSectionType)i.Tag == type);
+                Assert.Single(Surfaces(right()));
+                EditSection(window, roof, 1, page => types(page).SelectedIndex = entry(page, RoofSectionType.Gable));
+                Assert.Empty(Surfaces(right()));
+                Assert.Equal(3, roof.FindChildren(typeof(BaseRoofSurface), true).Cast<BaseRoofSurface>().Count(s => s.RoofSurface != null));
+
+                EditSection(window, roof, 1, page =>
+                {
+                    Assert.Equal(entry(page, RoofSectionType.Gable), types(page).SelectedIndex);
+                    types(page).SelectedIndex = entry(page, RoofSectionType.Roof);
+                });
+                CyRoofSurface hip = Assert.Single(Surfaces(right()));
+                Assert.Equal(Math.PI / 4, Pitch(hip), 6);
+            });
+        }
     }
 }

@@ -505,6 +505,8 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 sectionData.Init();
 
                 Section secProps = this.SectionProperties.Data;
+                // the section keeps the type chosen for it (gable, roof...), which its page shows again
+                secProps.Type = sectionData.Type;
 
                 secProps.Init();
                 secProps.JampPurlProps.CopyValuesFrom(sectionData.JampPurlProps);

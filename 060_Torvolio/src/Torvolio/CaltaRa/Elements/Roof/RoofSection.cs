@@ -324,6 +324,9 @@ namespace Torvolio.CaltaRa.Elements.Roof
 				switch (this.roofSectionType)
 				{
 					case RoofSectionType.Hipped:
+					case RoofSectionType.Roof:
+					case RoofSectionType.Quad:
+					case RoofSectionType.Quad2:
 						rc = this.NewCrease();
 						rc.Height = 0.5;
 						rc.Pitch = 45d / 180 * Math.PI;
@@ -363,6 +366,8 @@ namespace Torvolio.CaltaRa.Elements.Roof
 						break;
 
 					case RoofSectionType.GableEnd:
+					case RoofSectionType.Gable:
+					case RoofSectionType.Triangle:
 						rc = this.NewCrease();
 						rc.Height = 0.0;
 						rc.Pitch = 90d / 180 * Math.PI;
