@@ -74,12 +74,12 @@ namespace Torvolio.PlugIns.ConstructionalParts
                 // bearer type depends on the guid.
                 if (guid == ResourceHelper.GetGuid("BearerUnderBeam"))
                 {
-                    Tool tool = new BearerTool(v.Document, v.ActiveFoil, Strings.strBearerUnderBeam, null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPointsSequenced, CaltaRa.Elements.WallType.UnderBeam, false, false);
+                    Tool tool = new BearerTool(v.Document, v.ActiveFoil, Strings.strBearerUnderBeam, null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPointsSequenced, CaltaRa.Elements.WallType.Bearer, false, false);
                     v.Document.ToolStack.Push(tool, true);
                 }
                 else if (guid == ResourceHelper.GetGuid("BearerUpstandBeam"))
                 {
-                    Tool tool = new BearerTool(v.Document, v.ActiveFoil, Strings.strBearerUpstandBeam, null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPointsSequenced, CaltaRa.Elements.WallType.UpstandBeam, false, false);
+                    Tool tool = new BearerTool(v.Document, v.ActiveFoil, Strings.strBearerUpstandBeam, null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPointsSequenced, CaltaRa.Elements.WallType.BearerUpstand, false, false);
                     v.Document.ToolStack.Push(tool, true);
                 }
                 else
@@ -96,12 +96,12 @@ namespace Torvolio.PlugIns.ConstructionalParts
             {
                 if (guid == ResourceHelper.GetGuid("BearerUnderBeam"))
                 {
-                    Tool tool = new BearerTool(v.Document, v.ActiveFoil, Strings.strBearerUnderBeam, null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPoints, CaltaRa.Elements.WallType.UnderBeam, false, false);
+                    Tool tool = new BearerTool(v.Document, v.ActiveFoil, Strings.strBearerUnderBeam, null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPoints, CaltaRa.Elements.WallType.Bearer, false, false);
                     v.Document.ToolStack.Push(tool, true);
                 }
                 else if (guid == ResourceHelper.GetGuid("BearerUpstandBeam"))
                 {
-                    Tool tool = new BearerTool(v.Document, v.ActiveFoil, Strings.strBearerUpstandBeam, null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPoints, CaltaRa.Elements.WallType.UpstandBeam, false, false);
+                    Tool tool = new BearerTool(v.Document, v.ActiveFoil, Strings.strBearerUpstandBeam, null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPoints, CaltaRa.Elements.WallType.BearerUpstand, false, false);
                     v.Document.ToolStack.Push(tool, true);
                 }
                 else
