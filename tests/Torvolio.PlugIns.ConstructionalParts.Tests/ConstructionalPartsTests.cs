@@ -632,6 +632,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 Vector3 start = map.DCtoWC(new Point(100, 200)), end = map.DCtoWC(new Point(300, 200));
                 ProgramWindow.Point(start.x, start.y);
                 ProgramWindow.Point(end.x, end.y);
+                // the first Escape ends the chain of walls, the second the wall tool
+                ProgramWindow.Key(view, Keys.Escape);
                 ProgramWindow.Key(view, Keys.Escape);
                 BaseWall wall = Assert.Single(Inserted<BaseWall>(view));
                 Assert.False(wall.IsMutableBy(Modifications.Stretch));
@@ -1321,6 +1323,42 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 ProgramWindow.Point(0, 0);
                 ProgramWindow.Point(6, 0);
                 Assert.False(Assert.Single(Inserted<BaseWall>(view)).IsInterim);
+            });
+        }
+
+        /// <summary>"Wall input numeric": Escape ends the chain of clicked walls and opens the numeric panel on its first
+        /// wall; a length typed there (letters change nothing) moves the end of the wall and the walls after it, and OK
+        /// puts the walls into the model with that length.</summary>
+        [Fact]
+        public void ALengthTypedInTheNumericWallPanelIsTheWallsLength()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "WallOuter", "WallNumeric");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(4, 0);
+                ProgramWindow.Point(4, 3);
+                ProgramWindow.Key(view, Keys.Escape);
+                Form panel = System.Windows.Forms.Application.OpenForms.Cast<Form>().Single(f => f is Torvolio.CyCore.Tools.ToolOptionsWindow && f.Visible);
+                NumericEditor length = ProgramWindow.AllControls(panel).OfType<NumericEditor>().Single(c => c.Name == "edtLength");
+                Assert.Equal(4.0, length.Value, 6);
+                TextBox text = ProgramWindow.AllControls(length).OfType<TextBox>().Single();
+                foreach (string typed in new[] { "6.5", "abc" })
+                {
+                    Raise(text, "OnEnter");
+                    text.Text = typed;
+                    Raise(text, "OnLeave");
+                }
+                Assert.Equal(6.5, length.Value, 6);
+                ProgramWindow.AllControls(panel).OfType<Button>().Single(b => b.Name == "btnOK").PerformClick();
+
+                List<BaseWall> walls = Inserted<BaseWall>(view);
+                Assert.Equal(2, walls.Count);
+                Assert.True(walls.All(w => !w.IsInterim));
+                BaseWall first = walls.Single(w => Math.Abs(w.CenterLine.p1.y) < 1e-6 && Math.Abs(w.CenterLine.p2.y) < 1e-6);
+                Assert.Equal(6.5, first.Length, 6);
+                Assert.Equal(3.0, walls.Single(w => w != first).Length, 6);
             });
         }
 

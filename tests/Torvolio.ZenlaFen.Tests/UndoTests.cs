@@ -28,6 +28,8 @@ namespace Torvolio.ZenlaFen.Tests
                     new System.Drawing.Point(300, 250), new System.Drawing.Point(100, 250) }.Select(p => map.DCtoWC(p)).ToArray();
                 foreach (Vector3 corner in corners.Concat(new[] { corners[0] }))
                     ProgramWindow.Point(corner.x, corner.y);
+                // the first Escape ends the chain of walls, the second the wall tool
+                ProgramWindow.Key(view, Keys.Escape);
                 ProgramWindow.Key(view, Keys.Escape);
                 List<BaseWall> drawn = Walls(view);
                 Assert.Equal(4, drawn.Count);
@@ -70,6 +72,8 @@ namespace Torvolio.ZenlaFen.Tests
                     new System.Drawing.Point(300, 250), new System.Drawing.Point(100, 250) }.Select(p => map.DCtoWC(p)).ToArray();
                 foreach (Vector3 corner in corners.Concat(new[] { corners[0] }))
                     ProgramWindow.Point(corner.x, corner.y);
+                // the first Escape ends the chain of walls, the second the wall tool
+                ProgramWindow.Key(view, Keys.Escape);
                 ProgramWindow.Key(view, Keys.Escape);
                 Assert.Single(Floors(view));
 

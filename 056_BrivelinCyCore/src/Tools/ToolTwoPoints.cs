@@ -144,6 +144,21 @@ namespace Torvolio.CyCore.Tools
 			get { return this.points; }
 		}
 
+		/// <summary>
+		/// Escape while a point is taken ends the input under way (a chain of segments ends there) and the tool
+		/// goes on from its first point; Escape with no point taken ends the tool.
+		/// </summary>
+		public override Result OnKeyDown(object sender, System.Windows.Forms.KeyEventArgs e, IViewMapGeo viewMap)
+		{
+			if (e.KeyCode == System.Windows.Forms.Keys.Escape && this.count > 0)
+			{
+				UpdateAllViews(ViewUpdateReason.ClearCursor);
+				this.count = 0;
+				return Result.GoOn;
+			}
+			return base.OnKeyDown(sender, e, viewMap);
+		}
+
 		public override Result MouseDownResult()
 		{
 			return this.count >= 2 ? Result.Done : Result.GoOn;
