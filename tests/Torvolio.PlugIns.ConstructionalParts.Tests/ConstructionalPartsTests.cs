@@ -766,6 +766,31 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>A room-dividing wall drawn across a 6 x 4 room and taken back with Undo: the story holds the one
+        /// room again, and the plan its one text, the room's (the texts of the two rooms undone go with them).</summary>
+        [Fact]
+        public void UndoOfADivideRoomWallLeavesTheRoomWithItsOneText()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                foreach (Vector3 corner in new[] { new Vector3(0, 0, 0), new Vector3(6, 0, 0), new Vector3(6, 4, 0), new Vector3(0, 4, 0), new Vector3(0, 0, 0) })
+                    ProgramWindow.Point(corner.x, corner.y);
+                ProgramWindow.Key(view, Keys.Escape);
+                ClickPlugInTool(window, view, "WallDivideRoom", "WallHow2");
+                ProgramWindow.Point(3, 0);
+                ProgramWindow.Point(3, 4);
+                ProgramWindow.Key(view, Keys.Escape);
+                Torvolio.CaltaRa.Model.BStory story = Torvolio.CaltaRa.AECManager.GetStoryFromFoil(CyApp.ActiveDocument, view.ActiveFoil);
+                Assert.Equal(2, story.Rooms.Count);
+
+                window.InvokeToolClickEvent("Undo");
+                Torvolio.CaltaRa.Model.BRoom room = Assert.Single(story.Rooms.Cast<Torvolio.CaltaRa.Model.BRoom>());
+                Assert.Same(room, Assert.Single(Inserted<Torvolio.CaltaRa.Model.BRoomText>(view)).Parent);
+            });
+        }
+
         /// <summary>The room-dividing wall across a 6 x 4 room, selected and moved 1 to the left with the window's move
         /// command: the two rooms are built again at its new place, the left one smaller and the right one larger by
         /// the strip it moved over, each text in the middle of its room.</summary>

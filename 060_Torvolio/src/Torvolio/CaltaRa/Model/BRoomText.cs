@@ -131,14 +131,16 @@ namespace Torvolio.CaltaRa.Model
 						break;
 					}
 
-					// Tell the room through RemoveTextFellow before it is deleted, while the room is still
-					// reachable through Parent.
-					case BaseObjectEventDescription.ObjectDeleting:
+					// The room is deleted: the text tells it through RemoveTextFellow, while the room is still
+					// reachable through Parent, and leaves the plan with it (a rebuilt room that reuses the
+					// text puts it back).
+					case BaseObjectEventDescription.Deleted:
 					{
 						if (this.Parent is BRoom)
 						{
 							((BRoom) this.Parent).RemoveTextFellow(this);
 						}
+						this.Document.Remove(this, Document.UndoMode.Silent);
 						break;
 					}
 
