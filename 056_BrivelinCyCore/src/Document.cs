@@ -3476,9 +3476,21 @@ namespace Torvolio.CyCore
 					}
 				}
 
-			if (this.selectedObjects.Count == 1)
+			// A fellow selected with its dialog object (a room's text and floor slab with the room) is
+			// edited in that object's dialog.
+			BaseObjectCollList dialogObjects = new BaseObjectCollList();
+			foreach (BaseObject selected in this.selectedObjects)
 				{
-				BaseObject baseObject = this.selectedObjects[0] as BaseObject;
+				ICyDialogFellowObject fellow = selected as ICyDialogFellowObject;
+				if (fellow == null || !this.selectedObjects.Contains(fellow.ParentDialogObject as BaseObject))
+					{
+					dialogObjects.Add(selected);
+					}
+				}
+
+			if (dialogObjects.Count == 1)
+				{
+				BaseObject baseObject = dialogObjects[0] as BaseObject;
 
 				IDefaultTaskCustomizer defCustomizer = baseObject as IDefaultTaskCustomizer;
 
@@ -3497,7 +3509,7 @@ namespace Torvolio.CyCore
 				{
 				CyTreeDialog treeDialog = new CyTreeDialog();
 				treeDialog.CustomizedDialogTitle = ResourceHelper.GetString("CyCore.SelectedObjects.DialogTitle");
-				DialogResult myResult = treeDialog.ShowDialog(Application.MDIWindow, null, this.selectedObjects);
+				DialogResult myResult = treeDialog.ShowDialog(Application.MDIWindow, null, dialogObjects);
 				}
 			}
 

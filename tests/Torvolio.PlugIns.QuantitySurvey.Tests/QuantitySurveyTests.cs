@@ -119,5 +119,39 @@ namespace Torvolio.PlugIns.QuantitySurvey.Tests
                 Assert.Equal(room.GetAreaResult().Area, ClickEntry(room, "Ceiling area"), 2);
             });
         }
+
+        /// <summary>Four walls drawn as a closed room and the survey's list open: a click into the room in the plan
+        /// selects the room with its floor slab and its text, and Edit/Properties opens the room's dialog once. The
+        /// name typed there on OK is the room's, and its text in the plan shows it.</summary>
+        [Fact]
+        public void ARoomClickedInThePlanIsRenamedInItsOwnDialogWithItsText()
+        {
+            ProgramWindow.Run(window =>
+            {
+                DrawWalls(window, 0, 0, 5, 0, 5, 4, 0, 4, 0, 0);
+                BRoom room = Application.ActiveDocument.FindBaseObjectsByType<BRoom>(false).Single();
+                using (var host = new Form { Width = 400, Height = 600 })
+                {
+                    host.Controls.Add(new QuantitySelectionControl { Dock = DockStyle.Fill, Document = Application.ActiveDocument });
+                    host.Show();
+                    var view = (View2D)window.ActiveMdiChild;
+                    System.Drawing.Point inside = view.ViewMap.WCtoDC(new Vector3(1, 3, 0));
+                    view.Focus();
+                    ProgramWindow.Mouse(view, "MouseMove", inside.X, inside.Y, MouseButtons.None);
+                    ProgramWindow.Click(view, inside.X, inside.Y);
+                    ProgramWindow.Wait(SystemInformation.DoubleClickTime + 300);
+                    Assert.Equal(3, Application.ActiveDocument.SelectedObjects.Count);
+
+                    var answered = ProgramWindow.Answering(form =>
+                    {
+                        ProgramWindow.AllControls(form).OfType<TextBox>().Single(box => box.Name == "txtName").Text = "Kitchen";
+                        return ProgramWindow.Confirm(form);
+                    }, () => window.InvokeToolClickEvent("EditProperties"));
+                    Assert.Single(answered);
+                }
+                Assert.Equal("Kitchen", room.Props.ObjectName);
+                Assert.Equal("Kitchen", room.FindChildText().TextProps.Text);
+            });
+        }
     }
 }

@@ -29,8 +29,8 @@ namespace Torvolio.ZenlaFen.Tests
 
         /// <summary>The room selected and its properties dialog opened with Edit/Properties: the dialog comes up
         /// with the room's name (its pages, with the area page, are built) and is answered with OK. Once the
-        /// quantities control has been made, selecting a room selects its floor and text too, and the dialog is the
-        /// one for several objects.</summary>
+        /// quantities control has been made, selecting a room selects its floor and text too, and the dialog is still
+        /// the room's own.</summary>
         [Fact]
         public void TheRoomsDialogOpensFromEditProperties()
         {

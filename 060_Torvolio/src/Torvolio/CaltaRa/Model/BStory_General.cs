@@ -1207,6 +1207,8 @@ namespace Torvolio.CaltaRa.Model
 
             AddRoom(bRoom, this.CurrentFoil, Document.UndoMode.IgnoreUndo);
             if (roomText.Foil == null) Document.Insert(roomText, this.CurrentFoil, Document.UndoMode.IgnoreUndo);
+            // the room's text is edited with the room, as its floor slab is
+            bRoom.SetTextFellow(roomText);
 
             UpdateWallLayouts(bRoom, segmentList);
             return bRoom;
