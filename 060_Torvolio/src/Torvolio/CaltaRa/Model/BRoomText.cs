@@ -131,9 +131,11 @@ namespace Torvolio.CaltaRa.Model
 						break;
 					}
 
-					// The room is deleted: the text tells it through RemoveTextFellow, while the room is still
-					// reachable through Parent, and leaves the plan with it (a rebuilt room that reuses the
-					// text puts it back).
+					// Tell the room through RemoveTextFellow before it is deleted, while the room is still
+					// reachable through Parent.
+					// The core announces the deletion as Deleted; the text leaves the plan with its room (a
+					// rebuilt room that reuses the text puts it back).
+					case BaseObjectEventDescription.ObjectDeleting:
 					case BaseObjectEventDescription.Deleted:
 					{
 						if (this.Parent is BRoom)
