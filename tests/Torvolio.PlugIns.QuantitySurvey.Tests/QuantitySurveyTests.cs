@@ -69,6 +69,8 @@ namespace Torvolio.PlugIns.QuantitySurvey.Tests
                 .First(t => t.SharedProps.Caption == "Multi two points" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
             for (int i = 0; i < xy.Length; i += 2)
                 ProgramWindow.Point(xy[i], xy[i + 1]);
+            // the first Escape ends the chain of walls, the second the wall tool
+            ProgramWindow.Key((View2D)window.ActiveMdiChild, Keys.Escape);
             ProgramWindow.Key((View2D)window.ActiveMdiChild, Keys.Escape);
         }
 
