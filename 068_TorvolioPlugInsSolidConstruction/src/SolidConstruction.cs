@@ -1,5 +1,6 @@
 using System;
 using System.Drawing;
+using System.Linq;
 using System.Windows.Forms;
 
 using Torvolio.CaltaRa.Elements;
@@ -66,7 +67,8 @@ namespace Torvolio.PlugIns.SolidConstruction
 			category.CategoryTools.Add(CreateToolsData("Free", ResourceHelper.GetString("strSolidFree"), imageIndex, OnFreeTool));
 			category.CategoryTools.Add(CreateToolsData("Plane", GetString(PrimitiveType.Plane), imageIndex, OnPlaneTool));
 			category.CategoryTools.Add(CreateToolsData("Catalog", ResourceHelper.GetString("strSolidConstruction"), imageIndex, OnCatalogTool));
-			foreach (BooleanOperation operation in Enum.GetValues(typeof(BooleanOperation)))
+			// Clear and Subtraction name the values of Merge and Difference: each operation gets one tool.
+			foreach (BooleanOperation operation in Enum.GetValues(typeof(BooleanOperation)).Cast<BooleanOperation>().Distinct())
 			{
 				category.CategoryTools.Add(CreateToolsData("EditObjects" + operation, ResourceHelper.GetString("strEditObjects" + operation), imageIndex, OnBooleanTool));
 			}

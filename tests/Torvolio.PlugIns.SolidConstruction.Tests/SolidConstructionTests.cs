@@ -153,6 +153,25 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
             });
         }
 
+        /// <summary>The Solid constructions category offers each boolean operation once: Clear and Subtraction, the
+        /// other names of Merge and Difference, add no second button.</summary>
+        [Fact]
+        public void TheCategoryOffersEachBooleanOperationOnce()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                UltraToolbarsManager toolbars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                window.InvokeToolClickEvent(toolbars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Solid constructions").Key);
+                string[] captions = toolbars.Toolbars["What"].Tools.Cast<ToolBase>().Where(t => t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False)
+                    .SelectMany(t => t is PopupMenuTool menu ? new[] { t }.Concat(menu.Tools.Cast<ToolBase>()) : new[] { t })
+                    .Select(t => t.SharedProps.Caption).ToArray();
+                foreach (string operation in new[] { "Merge solids", "Union of solids", "Intersection of solids", "Difference of solids" })
+                    Assert.Single(captions, operation);
+            });
+        }
+
         /// <summary>Raises a focus event of a control (OnEnter, OnLeave) as the window system raises it.</summary>
         static void Raise(System.Windows.Forms.Control control, string what)
         {
