@@ -193,5 +193,39 @@ namespace Torvolio.DalbeNia.Tests
                 Assert.Empty(foils.Where(foil => doc.DocumentGroup.BaseObjectList.Contains(foil)));
             });
         }
+
+        /// <summary>The explorer's Delete on a story's second layer: the story, the document and the tree no longer
+        /// hold it, and the layer drawn on is one the story keeps; Undo puts the layer back into its story and the
+        /// tree, Redo takes it out of both again.</summary>
+        [Fact]
+        public void UndoAfterDeletingALayerInTheExplorerPutsItBackInItsStory()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                Document doc = Application.ActiveDocument;
+                BStory story = AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().Single();
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                Click(viewer, doc, story, "NewFoil");
+                BFoil added = story.Foils.BaseObjectList.Cast<BFoil>().Last();
+                System.Func<IEnumerable<object>> listed = () => Below(Tree(viewer).Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc)).Select(node => node.Tag);
+                Click(viewer, doc, added, "Delete");
+                Assert.DoesNotContain(added, story.Foils.BaseObjectList.Cast<BFoil>());
+                Assert.DoesNotContain(added, doc.DocumentGroup.BaseObjectList.Cast<BFoil>());
+                Assert.DoesNotContain(added, listed());
+                Assert.Contains(Application.ActiveFoil, story.Foils.BaseObjectList.Cast<BFoil>());
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Contains(added, story.Foils.BaseObjectList.Cast<BFoil>());
+                Assert.Contains(added, doc.DocumentGroup.BaseObjectList.Cast<BFoil>());
+                Assert.Contains(added, listed());
+
+                window.InvokeToolClickEvent("Redo");
+                Assert.DoesNotContain(added, story.Foils.BaseObjectList.Cast<BFoil>());
+                Assert.DoesNotContain(added, doc.DocumentGroup.BaseObjectList.Cast<BFoil>());
+                Assert.DoesNotContain(added, listed());
+            });
+        }
+
     }
 }

@@ -128,7 +128,8 @@ namespace Torvolio.DalbeNia
 				if (args.Sender is BBuilding || args.Sender is BStory || args.Sender.GetType().IsSubclassOf(typeof(BFoil)))
 				{
 					// isUpdating makes OnActiveViewFoilChanged and OnTreeAfterSelect skip the
-					// events fired while ActiveFoil is reassigned below.
+					// events fired meanwhile. A removed foil is not made the views' active foil:
+					// its story has already made another one current.
 					isUpdating = true;
 					BFoil foil = args.Sender as BFoil;
 					if (foil != null)
@@ -141,10 +142,6 @@ namespace Torvolio.DalbeNia
 							{
 								building.CurrentStory = story;
 							}
-						}
-						foreach (IView view in foil.Document.Views)
-						{
-							view.ViewMap.ActiveFoil = foil;
 						}
 					}
 					RefreshDocumentNode(doc);
@@ -267,6 +264,8 @@ namespace Torvolio.DalbeNia
 				BFoilAEC oldFoil = args.Sender as BFoilAEC;
 				if (oldFoil != null)
 				{
+					// Redo of a layer's deletion takes it out of its story again.
+					oldFoil.Story.RemoveFoil(oldFoil, true, Document.UndoMode.None);
 					bool callRebuildEnv = true;
 					// With no foil on the story, the terrain rebuild is skipped as soon as another
 					// AEC foil of the document group still belongs to that story.
@@ -332,6 +331,13 @@ namespace Torvolio.DalbeNia
 						view.ViewMap.ActiveFoil = story.CurrentFoil;
 					}
 					RefreshDocumentNode(story.Document);
+				}
+				// Undo of a layer's deletion puts it back into its story.
+				BFoilAEC foil = args.Sender as BFoilAEC;
+				if (foil != null && foil.Story != null)
+				{
+					foil.Story.AddFoil(foil);
+					RefreshDocumentNode(doc);
 				}
 				#endregion
 			}
