@@ -227,5 +227,32 @@ namespace Torvolio.DalbeNia.Tests
             });
         }
 
+        /// <summary>A layer renamed in the explorer (Rename, the name typed into its label and Enter), then Undo: the
+        /// story, the tree and the active layer hold the layer that Undo put into the document, with its old name.</summary>
+        [Fact]
+        public void UndoAfterRenamingALayerInTheExplorerGivesTheStoryItsLayerBack()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                Document doc = Application.ActiveDocument;
+                BStory story = AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().Single();
+                BFoil foil = story.Foils.BaseObjectList.Cast<BFoil>().Single();
+                string name = foil.Name;
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                Click(viewer, doc, foil, "Rename");
+                System.Windows.Forms.TextBox label = ProgramWindow.AllControls(Tree(viewer)).OfType<System.Windows.Forms.TextBox>().Single(t => t.Visible);
+                label.Text = "Ground floor walls";
+                ProgramWindow.Key(label, System.Windows.Forms.Keys.Enter);
+                Assert.Equal("Ground floor walls", foil.Name);
+
+                window.InvokeToolClickEvent("Undo");
+                BFoil undone = (BFoil)doc.FindBaseObjectByGuid(foil.ObjectGuid);
+                Assert.Equal(name, undone.Name);
+                Assert.Same(undone, story.Foils.BaseObjectList.Cast<BFoil>().Single());
+                Assert.Same(undone, Application.ActiveFoil);
+                Assert.Contains(undone, Below(Tree(viewer).Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc)).Select(node => node.Tag));
+            });
+        }
     }
 }

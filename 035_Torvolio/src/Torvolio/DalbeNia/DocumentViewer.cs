@@ -148,7 +148,7 @@ namespace Torvolio.DalbeNia
 					isUpdating = false;
 				}
 			}
-			else if (args.Description == BaseObjectEventDescription.ValuesChanged)
+			else if (args.Description == BaseObjectEventDescription.ValuesChanged || args.Description == BaseObjectEventDescription.ObjectUndoChanged) // the document's undo change
 			{
 				#region FoilSetCurrent
 				// This event only for
