@@ -43,9 +43,13 @@ namespace Torvolio.CyCore
 			this.isSelectable = selectable;
 		}
 
+		/// <summary>
+		/// The copy holds the objects of the source (Undo's copy of a renamed foil keeps them).
+		/// </summary>
 		public BFoil(BFoil source)
 			: base(source)
 		{
+			this.baseObjectList.AddRange(source.baseObjectList);
 			this.foilName = source.foilName;
 			this.workingPlane = new WorkingPlane(source.workingPlane);
 			this.isSelectable = source.isSelectable;
@@ -162,6 +166,18 @@ namespace Torvolio.CyCore
 			if (baseObject.Document == null)
 			{
 				baseObject.Document = this.Document;
+			}
+		}
+
+		/// <summary>
+		/// Undo's copy of a foil, put back into the document, is the foil of its objects again.
+		/// </summary>
+		public override void ReAttachReferences()
+		{
+			base.ReAttachReferences();
+			foreach (IBaseObject member in this.BaseObjectList)
+			{
+				((BaseObject)member).Foil = this;
 			}
 		}
 

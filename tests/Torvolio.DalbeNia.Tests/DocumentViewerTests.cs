@@ -227,18 +227,28 @@ namespace Torvolio.DalbeNia.Tests
             });
         }
 
-        /// <summary>A layer renamed in the explorer (Rename, the name typed into its label and Enter), then Undo: the
-        /// story, the tree and the active layer hold the layer that Undo put into the document, with its old name.</summary>
+        /// <summary>A layer with a line drawn on it (2D graphics' Line tool) renamed in the explorer (Rename, the name typed
+        /// into its label and Enter), then Undo: the story, the tree and the active layer hold the layer that Undo put
+        /// into the document, with its old name and the line, whose layer it is.</summary>
         [Fact]
         public void UndoAfterRenamingALayerInTheExplorerGivesTheStoryItsLayerBack()
         {
             ProgramWindow.Run(window =>
             {
                 ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
                 Document doc = Application.ActiveDocument;
                 BStory story = AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().Single();
                 BFoil foil = story.Foils.BaseObjectList.Cast<BFoil>().Single();
                 string name = foil.Name;
+                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "2D Graphics").Key);
+                window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Line").Key);
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(3, 0);
+                ProgramWindow.Key(window.ActiveMdiChild, System.Windows.Forms.Keys.Escape);
+                BaseObject line = foil.BaseObjectList.Cast<BaseObject>().Single();
                 DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
                 Click(viewer, doc, foil, "Rename");
                 System.Windows.Forms.TextBox label = ProgramWindow.AllControls(Tree(viewer)).OfType<System.Windows.Forms.TextBox>().Single(t => t.Visible);
@@ -251,6 +261,8 @@ namespace Torvolio.DalbeNia.Tests
                 Assert.Equal(name, undone.Name);
                 Assert.Same(undone, story.Foils.BaseObjectList.Cast<BFoil>().Single());
                 Assert.Same(undone, Application.ActiveFoil);
+                Assert.Same(line, undone.BaseObjectList.Cast<BaseObject>().Single());
+                Assert.Same(undone, line.Foil);
                 Assert.Contains(undone, Below(Tree(viewer).Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc)).Select(node => node.Tag));
             });
         }
