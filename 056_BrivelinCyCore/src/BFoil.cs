@@ -181,6 +181,30 @@ namespace Torvolio.CyCore
 			}
 		}
 
+		/// <summary>
+		/// A foil taken out of the views takes its objects with it (a deleted layer's walls leave the plan)...
+		/// </summary>
+		public override void RemoveRepresentation(ViewMan viewMan, bool updateOnly)
+		{
+			base.RemoveRepresentation(viewMan, updateOnly);
+			foreach (IBaseObject member in this.BaseObjectList)
+			{
+				((BaseObject)member).RemoveRepresentation(viewMan, updateOnly);
+			}
+		}
+
+		/// <summary>
+		/// ...and brings them back when it is put back (Undo of the deletion).
+		/// </summary>
+		public override void Insert2DRep(ViewMan2D viewMan)
+		{
+			base.Insert2DRep(viewMan);
+			foreach (IBaseObject member in this.BaseObjectList)
+			{
+				viewMan.InsertRepresentation((BaseObject)member);
+			}
+		}
+
 		public override void RemoveBaseObject(BaseObject baseObject)
 		{
 			base.RemoveBaseObject(baseObject);

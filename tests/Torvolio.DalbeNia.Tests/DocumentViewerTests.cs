@@ -194,9 +194,10 @@ namespace Torvolio.DalbeNia.Tests
             });
         }
 
-        /// <summary>The explorer's Delete on a story's second layer: the story, the document and the tree no longer
-        /// hold it, and the layer drawn on is one the story keeps; Undo puts the layer back into its story and the
-        /// tree, Redo takes it out of both again.</summary>
+        /// <summary>The explorer's Delete on a story's second layer, a line drawn on it (2D graphics' Line tool): the story,
+        /// the document and the tree no longer hold it, the plan view no longer draws its line, and the layer drawn on
+        /// is one the story keeps; Undo puts the layer back into its story and the tree and its line into the plan,
+        /// Redo takes them out again.</summary>
         [Fact]
         public void UndoAfterDeletingALayerInTheExplorerPutsItBackInItsStory()
         {
@@ -206,24 +207,39 @@ namespace Torvolio.DalbeNia.Tests
                 Document doc = Application.ActiveDocument;
                 BStory story = AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().Single();
                 DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
+                ViewMan2D plan = (ViewMan2D)Application.ActiveViewMap.ViewMan;
                 Click(viewer, doc, story, "NewFoil");
                 BFoil added = story.Foils.BaseObjectList.Cast<BFoil>().Last();
+                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "2D Graphics").Key);
+                window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Line").Key);
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(3, 0);
+                ProgramWindow.Key(window.ActiveMdiChild, System.Windows.Forms.Keys.Escape);
+                BaseObject line = added.BaseObjectList.Cast<BaseObject>().Single();
+                System.Func<bool> drawn = () => plan.ObjectV2DDictionary[line] != null;
+                Assert.True(drawn());
                 System.Func<IEnumerable<object>> listed = () => Below(Tree(viewer).Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc)).Select(node => node.Tag);
                 Click(viewer, doc, added, "Delete");
                 Assert.DoesNotContain(added, story.Foils.BaseObjectList.Cast<BFoil>());
                 Assert.DoesNotContain(added, doc.DocumentGroup.BaseObjectList.Cast<BFoil>());
                 Assert.DoesNotContain(added, listed());
+                Assert.False(drawn());
                 Assert.Contains(Application.ActiveFoil, story.Foils.BaseObjectList.Cast<BFoil>());
 
                 window.InvokeToolClickEvent("Undo");
                 Assert.Contains(added, story.Foils.BaseObjectList.Cast<BFoil>());
                 Assert.Contains(added, doc.DocumentGroup.BaseObjectList.Cast<BFoil>());
                 Assert.Contains(added, listed());
+                Assert.True(drawn());
 
                 window.InvokeToolClickEvent("Redo");
                 Assert.DoesNotContain(added, story.Foils.BaseObjectList.Cast<BFoil>());
                 Assert.DoesNotContain(added, doc.DocumentGroup.BaseObjectList.Cast<BFoil>());
                 Assert.DoesNotContain(added, listed());
+                Assert.False(drawn());
             });
         }
 
