@@ -43,9 +43,13 @@ namespace Torvolio.CyCore
 			this.isSelectable = selectable;
 		}
 
+		/// <summary>
+		/// The copy holds the objects of the source (Undo's copy of a renamed foil keeps them).
+		/// </summary>
 		public BFoil(BFoil source)
 			: base(source)
 		{
+			this.baseObjectList.AddRange(source.baseObjectList);
 			this.foilName = source.foilName;
 			this.workingPlane = new WorkingPlane(source.workingPlane);
 			this.isSelectable = source.isSelectable;
@@ -162,6 +166,42 @@ namespace Torvolio.CyCore
 			if (baseObject.Document == null)
 			{
 				baseObject.Document = this.Document;
+			}
+		}
+
+		/// <summary>
+		/// Undo's copy of a foil, put back into the document, is the foil of its objects again.
+		/// </summary>
+		public override void ReAttachReferences()
+		{
+			base.ReAttachReferences();
+			foreach (IBaseObject member in this.BaseObjectList)
+			{
+				((BaseObject)member).Foil = this;
+			}
+		}
+
+		/// <summary>
+		/// A foil taken out of the views takes its objects with it (a deleted layer's walls leave the plan)...
+		/// </summary>
+		public override void RemoveRepresentation(ViewMan viewMan, bool updateOnly)
+		{
+			base.RemoveRepresentation(viewMan, updateOnly);
+			foreach (IBaseObject member in this.BaseObjectList)
+			{
+				((BaseObject)member).RemoveRepresentation(viewMan, updateOnly);
+			}
+		}
+
+		/// <summary>
+		/// ...and brings them back when it is put back (Undo of the deletion).
+		/// </summary>
+		public override void Insert2DRep(ViewMan2D viewMan)
+		{
+			base.Insert2DRep(viewMan);
+			foreach (IBaseObject member in this.BaseObjectList)
+			{
+				viewMan.InsertRepresentation((BaseObject)member);
 			}
 		}
 

@@ -193,5 +193,94 @@ namespace Torvolio.DalbeNia.Tests
                 Assert.Empty(foils.Where(foil => doc.DocumentGroup.BaseObjectList.Contains(foil)));
             });
         }
+
+        /// <summary>The explorer's Delete on a story's second layer, a line drawn on it (2D graphics' Line tool): the story,
+        /// the document and the tree no longer hold it, the plan view no longer draws its line, and the layer drawn on
+        /// is one the story keeps; Undo puts the layer back into its story and the tree and its line into the plan,
+        /// Redo takes them out again.</summary>
+        [Fact]
+        public void UndoAfterDeletingALayerInTheExplorerPutsItBackInItsStory()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                Document doc = Application.ActiveDocument;
+                BStory story = AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().Single();
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
+                ViewMan2D plan = (ViewMan2D)Application.ActiveViewMap.ViewMan;
+                Click(viewer, doc, story, "NewFoil");
+                BFoil added = story.Foils.BaseObjectList.Cast<BFoil>().Last();
+                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "2D Graphics").Key);
+                window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Line").Key);
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(3, 0);
+                ProgramWindow.Key(window.ActiveMdiChild, System.Windows.Forms.Keys.Escape);
+                BaseObject line = added.BaseObjectList.Cast<BaseObject>().Single();
+                System.Func<bool> drawn = () => plan.ObjectV2DDictionary[line] != null;
+                Assert.True(drawn());
+                System.Func<IEnumerable<object>> listed = () => Below(Tree(viewer).Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc)).Select(node => node.Tag);
+                Click(viewer, doc, added, "Delete");
+                Assert.DoesNotContain(added, story.Foils.BaseObjectList.Cast<BFoil>());
+                Assert.DoesNotContain(added, doc.DocumentGroup.BaseObjectList.Cast<BFoil>());
+                Assert.DoesNotContain(added, listed());
+                Assert.False(drawn());
+                Assert.Contains(Application.ActiveFoil, story.Foils.BaseObjectList.Cast<BFoil>());
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Contains(added, story.Foils.BaseObjectList.Cast<BFoil>());
+                Assert.Contains(added, doc.DocumentGroup.BaseObjectList.Cast<BFoil>());
+                Assert.Contains(added, listed());
+                Assert.True(drawn());
+
+                window.InvokeToolClickEvent("Redo");
+                Assert.DoesNotContain(added, story.Foils.BaseObjectList.Cast<BFoil>());
+                Assert.DoesNotContain(added, doc.DocumentGroup.BaseObjectList.Cast<BFoil>());
+                Assert.DoesNotContain(added, listed());
+                Assert.False(drawn());
+            });
+        }
+
+        /// <summary>A layer with a line drawn on it (2D graphics' Line tool) renamed in the explorer (Rename, the name typed
+        /// into its label and Enter), then Undo: the story, the tree and the active layer hold the layer that Undo put
+        /// into the document, with its old name and the line, whose layer it is.</summary>
+        [Fact]
+        public void UndoAfterRenamingALayerInTheExplorerGivesTheStoryItsLayerBack()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
+                Document doc = Application.ActiveDocument;
+                BStory story = AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().Single();
+                BFoil foil = story.Foils.BaseObjectList.Cast<BFoil>().Single();
+                string name = foil.Name;
+                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "2D Graphics").Key);
+                window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Line").Key);
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(3, 0);
+                ProgramWindow.Key(window.ActiveMdiChild, System.Windows.Forms.Keys.Escape);
+                BaseObject line = foil.BaseObjectList.Cast<BaseObject>().Single();
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                Click(viewer, doc, foil, "Rename");
+                System.Windows.Forms.TextBox label = ProgramWindow.AllControls(Tree(viewer)).OfType<System.Windows.Forms.TextBox>().Single(t => t.Visible);
+                label.Text = "Ground floor walls";
+                ProgramWindow.Key(label, System.Windows.Forms.Keys.Enter);
+                Assert.Equal("Ground floor walls", foil.Name);
+
+                window.InvokeToolClickEvent("Undo");
+                BFoil undone = (BFoil)doc.FindBaseObjectByGuid(foil.ObjectGuid);
+                Assert.Equal(name, undone.Name);
+                Assert.Same(undone, story.Foils.BaseObjectList.Cast<BFoil>().Single());
+                Assert.Same(undone, Application.ActiveFoil);
+                Assert.Same(line, undone.BaseObjectList.Cast<BaseObject>().Single());
+                Assert.Same(undone, line.Foil);
+                Assert.Contains(undone, Below(Tree(viewer).Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc)).Select(node => node.Tag));
+            });
+        }
     }
 }
