@@ -246,5 +246,61 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
                 Assert.NotEmpty(stair.Solids);
             });
         }
+
+        /// <summary>A stair under a ceiling widened to 1.2 m on its Stair page (Edit/Properties, OK), then Undo: the
+        /// stair is back at 0.95 m with its opening of that width, which the ceiling holds and which is cut out of the
+        /// ceiling's solid; Redo gives the wide stair its wide opening in the ceiling.</summary>
+        [Fact]
+        public void UndoOfAWidthTypedInTheDialogGivesTheStairBackWithItsOpening()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                doc.ToolStack.Push(new CeilingToolRectangle(doc, CyApp.ActiveView.ActiveFoil, "Ceiling", null, Tool.ExclusiveMode.Exclusive), true);
+                ProgramWindow.Point(-1, -2);
+                ProgramWindow.Point(6, 3);
+                doc.ToolStack.Pop(Tool.Result.Exit);
+                BaseCeiling ceiling = Assert.Single(doc.FindBaseObjectsByType<BaseCeiling>(false));
+                DrawStair(window, "StairConObjectHow1", 0, 0, 3.5, 0);
+                doc.ToolStack.AbortAllTools();
+                double volume = ceiling.GetVolume();
+
+                doc.SelectObject(Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false)), true);
+                ProgramWindow.Answering(form =>
+                {
+                    CyGUI.Base.CyPageDialog dialog = (CyGUI.Base.CyPageDialog)form;
+                    CyGUI.Base.CyPageNode node = dialog.PageContainer.PageNodes.Cast<CyGUI.Base.CyPageNode>().First(n => n.DialogPage is BaseStairPropertiesPage);
+                    dialog.PageContainer.SelectedPageNode = node;
+                    TextBox width = ProgramWindow.AllControls(ProgramWindow.AllControls(node.DialogPage).First(c => c.Name == "numStairWidth")).OfType<TextBox>().Single();
+                    Focus(width, "OnEnter");
+                    width.Text = 1.2.ToString(System.Globalization.CultureInfo.CurrentCulture);
+                    Focus(width, "OnLeave");
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                Assert.Equal(1.2, PropsOf(Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false))).StairWidth, 6);
+                Assert.Equal(1.2, Assert.Single(doc.FindBaseObjectsByType<BaseHole>(false)).Height, 6);
+
+                window.InvokeToolClickEvent("Undo");
+                BaseStair stair = Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false));
+                Assert.Equal(0.95, PropsOf(stair).StairWidth, 6);
+                BaseHole hole = Assert.IsType<BaseHole>(stair.Aperture);
+                Assert.Same(hole, Assert.Single(doc.FindBaseObjectsByType<BaseHole>(false)));
+                Assert.Same(hole, Assert.Single(ceiling.Openings.Cast<object>()));
+                Assert.Equal(0.95, hole.Height, 6);
+                Assert.Equal(volume, ceiling.GetVolume(), 6);
+
+                window.InvokeToolClickEvent("Redo");
+                stair = Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false));
+                Assert.Equal(1.2, PropsOf(stair).StairWidth, 6);
+                hole = Assert.IsType<BaseHole>(stair.Aperture);
+                Assert.Same(hole, Assert.Single(ceiling.Openings.Cast<object>()));
+                Assert.Equal(1.2, hole.Height, 6);
+            });
+        }
+
+        /// <summary>A field of a dialog page entered or left, as the window system raises it.</summary>
+        static void Focus(Control control, string what) =>
+            typeof(Control).GetMethod(what, System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic, null, new[] { typeof(EventArgs) }, null)
+                .Invoke(control, new object[] { EventArgs.Empty });
     }
 }

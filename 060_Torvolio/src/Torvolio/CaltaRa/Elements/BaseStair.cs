@@ -536,7 +536,9 @@ namespace Torvolio.CaltaRa.Elements
                     }
                     break;
                 case BaseObjectEventDescription.Added:
+                case BaseObjectEventDescription.ObjectUndoInserted: // Undo and Redo of a change put the stair's copy in its place (the replaced stair as data)
                     // On a reactive add, the opening that belongs to the source stair is removed.
+                    bool stairAperture = Props.StairAperture;
                     if (e.Reactive && e.Data != null)
                     {
                         BaseStair baseStair = e.Data as BaseStair;
@@ -547,6 +549,7 @@ namespace Torvolio.CaltaRa.Elements
                                             true, true);
                         }
                     }
+                    Props.StairAperture = stairAperture; // that opening, handed to this copy as its child, switched it off as it went
                     BaseOpening other = null;
                     foreach (IAECElement childElement in Children)
                     {
