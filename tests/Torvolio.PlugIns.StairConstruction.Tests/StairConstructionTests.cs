@@ -298,6 +298,48 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
             });
         }
 
+        /// <summary>A stair under a ceiling whose opening is switched off on its Aperture page (the check box clicked,
+        /// OK): no ceiling hole is left, the ceiling is whole again; Undo gives the stair its opening back in the
+        /// ceiling.</summary>
+        [Fact]
+        public void OpeningSwitchedOffOnTheAperturePageClosesTheCeiling()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                doc.ToolStack.Push(new CeilingToolRectangle(doc, CyApp.ActiveView.ActiveFoil, "Ceiling", null, Tool.ExclusiveMode.Exclusive), true);
+                ProgramWindow.Point(-1, -2);
+                ProgramWindow.Point(6, 3);
+                doc.ToolStack.Pop(Tool.Result.Exit);
+                BaseCeiling ceiling = Assert.Single(doc.FindBaseObjectsByType<BaseCeiling>(false));
+                double whole = ceiling.GetVolume();
+                DrawStair(window, "StairConObjectHow1", 0, 0, 3.5, 0);
+                doc.ToolStack.AbortAllTools();
+                double cut = ceiling.GetVolume();
+
+                doc.SelectObject(Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false)), true);
+                ProgramWindow.Answering(form =>
+                {
+                    CyGUI.Base.CyPageDialog dialog = (CyGUI.Base.CyPageDialog)form;
+                    CyGUI.Base.CyPageNode node = dialog.PageContainer.PageNodes.Cast<CyGUI.Base.CyPageNode>().First(n => n.DialogPage is StairAperturePage);
+                    dialog.PageContainer.SelectedPageNode = node;
+                    ProgramWindow.AllControls(node.DialogPage).OfType<CheckBox>().Single(c => c.Name == "chkStairAperture").Checked = false;
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                BaseStair stair = Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false));
+                Assert.False(PropsOf(stair).StairAperture);
+                Assert.Empty(doc.FindBaseObjectsByType<BaseHole>(false));
+                Assert.Empty(ceiling.Openings);
+                Assert.Equal(whole, ceiling.GetVolume(), 6);
+
+                window.InvokeToolClickEvent("Undo");
+                stair = Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false));
+                BaseHole hole = Assert.IsType<BaseHole>(stair.Aperture);
+                Assert.Same(hole, Assert.Single(ceiling.Openings.Cast<object>()));
+                Assert.Equal(cut, ceiling.GetVolume(), 6);
+            });
+        }
+
         /// <summary>A field of a dialog page entered or left, as the window system raises it.</summary>
         static void Focus(Control control, string what) =>
             typeof(Control).GetMethod(what, System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic, null, new[] { typeof(EventArgs) }, null)

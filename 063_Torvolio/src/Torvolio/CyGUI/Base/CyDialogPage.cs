@@ -763,7 +763,7 @@ namespace Torvolio.CyGUI.Base
 		}
 
 		/// <summary>
-		/// A text typed into a text box of the page, or an entry chosen in a combo box, also in its group boxes
+		/// A text typed into a text box of the page, an entry chosen in a combo box or a check box clicked, also in its group boxes
 		/// and panels, raises the page's DialogPageChanging, so closing or applying the page copies it into the data.
 		/// </summary>
 		protected override void OnControlAdded(ControlEventArgs e)
@@ -780,6 +780,8 @@ namespace Torvolio.CyGUI.Base
 				control.TextChanged += delegate(object sender, EventArgs e) { DialogPageChanging(sender, e); };
 			if (control is ComboBox)
 				((ComboBox)control).SelectedIndexChanged += delegate(object sender, EventArgs e) { DialogPageChanging(sender, e); };
+			if (control is CheckBox)
+				((CheckBox)control).CheckedChanged += delegate(object sender, EventArgs e) { DialogPageChanging(sender, e); };
 			control.ControlAdded += delegate(object sender, ControlEventArgs e) { JoinTextBoxes(e.Control); };
 			foreach (Control child in control.Controls)
 				JoinTextBoxes(child);
