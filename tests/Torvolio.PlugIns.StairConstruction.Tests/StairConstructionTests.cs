@@ -247,9 +247,10 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
             });
         }
 
-        /// <summary>A stair under a ceiling widened to 1.2 m on its Stair page (Edit/Properties, OK), then Undo: the
-        /// stair is back at 0.95 m with its opening of that width, which the ceiling holds and which is cut out of the
-        /// ceiling's solid; Redo gives the wide stair its wide opening in the ceiling.</summary>
+        /// <summary>A stair under a ceiling widened to 1.2 m on its Stair page (Edit/Properties, OK): its opening
+        /// widens with it and the ceiling's solid is cut by the wider opening. Then Undo: the stair is back at 0.95 m
+        /// with its opening of that width, which the ceiling holds and which is cut out of the ceiling's solid; Redo
+        /// gives the wide stair its wide opening in the ceiling.</summary>
         [Fact]
         public void UndoOfAWidthTypedInTheDialogGivesTheStairBackWithItsOpening()
         {
@@ -278,7 +279,9 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
                     return ProgramWindow.Confirm(form);
                 }, () => window.InvokeToolClickEvent("EditProperties"));
                 Assert.Equal(1.2, PropsOf(Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false))).StairWidth, 6);
-                Assert.Equal(1.2, Assert.Single(doc.FindBaseObjectsByType<BaseHole>(false)).Height, 6);
+                BaseHole wide = Assert.Single(doc.FindBaseObjectsByType<BaseHole>(false));
+                Assert.Equal(1.2, wide.Height, 6);
+                Assert.Equal(volume - wide.Width * 0.25 * ceiling.Thickness, ceiling.GetVolume(), 6);
 
                 window.InvokeToolClickEvent("Undo");
                 BaseStair stair = Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false));

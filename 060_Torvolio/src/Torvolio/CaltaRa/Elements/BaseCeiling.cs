@@ -781,6 +781,7 @@ namespace Torvolio.CaltaRa.Elements
                         // Case 1.1.
                         // (MODIFIED/CYMATHMODIFIED/ELEMENTATTACHED/ELEMENTDETACHED/ELEMENTVISIBILITYCHANGED), refresh everything
                         case BaseObjectEventDescription.ChildElementModified:
+                        case BaseObjectEventDescription.Modified: // the MODIFIED of an opening reshaped in place (a stair's hole)
                         case BaseObjectEventDescription.ModifiedPropertyReactive:
                         case BaseObjectEventDescription.ChildElementAttached:
                         case BaseObjectEventDescription.ChildElementDetached:
