@@ -246,5 +246,106 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
                 Assert.NotEmpty(stair.Solids);
             });
         }
+
+        /// <summary>A stair under a ceiling widened to 1.2 m on its Stair page (Edit/Properties, OK): its opening
+        /// widens with it and the ceiling's solid is cut by the wider opening. Then Undo: the stair is back at 0.95 m
+        /// with its opening of that width, which the ceiling holds and which is cut out of the ceiling's solid; Redo
+        /// gives the wide stair its wide opening in the ceiling.</summary>
+        [Fact]
+        public void UndoOfAWidthTypedInTheDialogGivesTheStairBackWithItsOpening()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                doc.ToolStack.Push(new CeilingToolRectangle(doc, CyApp.ActiveView.ActiveFoil, "Ceiling", null, Tool.ExclusiveMode.Exclusive), true);
+                ProgramWindow.Point(-1, -2);
+                ProgramWindow.Point(6, 3);
+                doc.ToolStack.Pop(Tool.Result.Exit);
+                BaseCeiling ceiling = Assert.Single(doc.FindBaseObjectsByType<BaseCeiling>(false));
+                DrawStair(window, "StairConObjectHow1", 0, 0, 3.5, 0);
+                doc.ToolStack.AbortAllTools();
+                double volume = ceiling.GetVolume();
+
+                doc.SelectObject(Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false)), true);
+                ProgramWindow.Answering(form =>
+                {
+                    CyGUI.Base.CyPageDialog dialog = (CyGUI.Base.CyPageDialog)form;
+                    CyGUI.Base.CyPageNode node = dialog.PageContainer.PageNodes.Cast<CyGUI.Base.CyPageNode>().First(n => n.DialogPage is BaseStairPropertiesPage);
+                    dialog.PageContainer.SelectedPageNode = node;
+                    TextBox width = ProgramWindow.AllControls(ProgramWindow.AllControls(node.DialogPage).First(c => c.Name == "numStairWidth")).OfType<TextBox>().Single();
+                    Focus(width, "OnEnter");
+                    width.Text = 1.2.ToString(System.Globalization.CultureInfo.CurrentCulture);
+                    Focus(width, "OnLeave");
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                Assert.Equal(1.2, PropsOf(Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false))).StairWidth, 6);
+                BaseHole wide = Assert.Single(doc.FindBaseObjectsByType<BaseHole>(false));
+                Assert.Equal(1.2, wide.Height, 6);
+                Assert.Equal(volume - wide.Width * 0.25 * ceiling.Thickness, ceiling.GetVolume(), 6);
+
+                window.InvokeToolClickEvent("Undo");
+                BaseStair stair = Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false));
+                Assert.Equal(0.95, PropsOf(stair).StairWidth, 6);
+                BaseHole hole = Assert.IsType<BaseHole>(stair.Aperture);
+                Assert.Same(hole, Assert.Single(doc.FindBaseObjectsByType<BaseHole>(false)));
+                Assert.Same(hole, Assert.Single(ceiling.Openings.Cast<object>()));
+                Assert.Equal(0.95, hole.Height, 6);
+                Assert.Equal(volume, ceiling.GetVolume(), 6);
+
+                window.InvokeToolClickEvent("Redo");
+                stair = Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false));
+                Assert.Equal(1.2, PropsOf(stair).StairWidth, 6);
+                hole = Assert.IsType<BaseHole>(stair.Aperture);
+                Assert.Same(hole, Assert.Single(ceiling.Openings.Cast<object>()));
+                Assert.Equal(1.2, hole.Height, 6);
+            });
+        }
+
+        /// <summary>A stair under a ceiling whose opening is switched off on its Aperture page (the check box clicked,
+        /// OK): no ceiling hole is left, the ceiling is whole again; Undo gives the stair its opening back in the
+        /// ceiling.</summary>
+        [Fact]
+        public void OpeningSwitchedOffOnTheAperturePageClosesTheCeiling()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                doc.ToolStack.Push(new CeilingToolRectangle(doc, CyApp.ActiveView.ActiveFoil, "Ceiling", null, Tool.ExclusiveMode.Exclusive), true);
+                ProgramWindow.Point(-1, -2);
+                ProgramWindow.Point(6, 3);
+                doc.ToolStack.Pop(Tool.Result.Exit);
+                BaseCeiling ceiling = Assert.Single(doc.FindBaseObjectsByType<BaseCeiling>(false));
+                double whole = ceiling.GetVolume();
+                DrawStair(window, "StairConObjectHow1", 0, 0, 3.5, 0);
+                doc.ToolStack.AbortAllTools();
+                double cut = ceiling.GetVolume();
+
+                doc.SelectObject(Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false)), true);
+                ProgramWindow.Answering(form =>
+                {
+                    CyGUI.Base.CyPageDialog dialog = (CyGUI.Base.CyPageDialog)form;
+                    CyGUI.Base.CyPageNode node = dialog.PageContainer.PageNodes.Cast<CyGUI.Base.CyPageNode>().First(n => n.DialogPage is StairAperturePage);
+                    dialog.PageContainer.SelectedPageNode = node;
+                    ProgramWindow.AllControls(node.DialogPage).OfType<CheckBox>().Single(c => c.Name == "chkStairAperture").Checked = false;
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                BaseStair stair = Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false));
+                Assert.False(PropsOf(stair).StairAperture);
+                Assert.Empty(doc.FindBaseObjectsByType<BaseHole>(false));
+                Assert.Empty(ceiling.Openings);
+                Assert.Equal(whole, ceiling.GetVolume(), 6);
+
+                window.InvokeToolClickEvent("Undo");
+                stair = Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false));
+                BaseHole hole = Assert.IsType<BaseHole>(stair.Aperture);
+                Assert.Same(hole, Assert.Single(ceiling.Openings.Cast<object>()));
+                Assert.Equal(cut, ceiling.GetVolume(), 6);
+            });
+        }
+
+        /// <summary>A field of a dialog page entered or left, as the window system raises it.</summary>
+        static void Focus(Control control, string what) =>
+            typeof(Control).GetMethod(what, System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic, null, new[] { typeof(EventArgs) }, null)
+                .Invoke(control, new object[] { EventArgs.Empty });
     }
 }
