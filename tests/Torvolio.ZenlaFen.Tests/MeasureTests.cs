@@ -33,6 +33,31 @@ namespace Torvolio.ZenlaFen.Tests
             });
         }
 
+        /// <summary>A multi measure through picked points: three points (the middle one clicked twice, the second click is
+        /// dropped), Enter, then the mouse moved one metre above them and clicked to place the measure line. The measure
+        /// has the three points and its line lies where it was placed; it used to lie on the points, as nothing moved the
+        /// chain to the mouse while its line was placed.</summary>
+        [Fact]
+        public void AMultiMeasureOfPickedPointsLiesWhereItsLineIsPlaced()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewPlan(window);
+                window.InvokeToolClickEvent("MultiMeasurementHow2");
+                foreach (Vector3 point in new[] { new Vector3(0, 0, 0), new Vector3(1, 0, 0), new Vector3(1, 0, 0), new Vector3(3, 0, 0) })
+                    ProgramWindow.Point(point.x, point.y);
+                ProgramWindow.Key(view, Keys.Enter);
+                Point position = ((ViewMap2D)view.ViewMap).WCtoDC(new Vector3(1, 1, 0));
+                ProgramWindow.Mouse(view, "MouseMove", position.X, position.Y, MouseButtons.None);
+                ProgramWindow.Point(1, 1);
+
+                BMeasure measure = Assert.Single(view.ActiveFoil.BaseObjectList.Cast<object>().OfType<BMeasure>());
+                Assert.Equal(new[] { 0.0, 1.0, 3.0 }, measure.Points.Cast<Vector3>().Select(p => p.x).ToArray());
+                Assert.Equal(1.0, measure.Distance, 1);
+                Assert.True(measure.OnLeftSide);
+            });
+        }
+
         /// <summary>File/New with a plan view of its own.</summary>
         static View2D NewPlan(MDIParent window)
         {
