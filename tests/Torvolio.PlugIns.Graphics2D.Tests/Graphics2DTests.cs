@@ -112,7 +112,8 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
         }
 
         /// <summary>A line drawn, selected by a click and its properties dialog opened with Edit/Properties: its page
-        /// shows the line, and the colour and pen width chosen there reach the line; Undo takes the change back.</summary>
+        /// shows the line, and the colour and pen width chosen there reach the line; Undo takes the change back, the next
+        /// Undo the line, and Redo brings the line back.</summary>
         [Fact]
         public void ALinesColourAndWidthAreChangedInItsPropertiesDialog()
         {
@@ -148,6 +149,12 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
 
                 window.InvokeToolClickEvent("Undo");
                 Assert.Equal(before.ToArgb(), Assert.Single(Drawn<BaseLine>(view)).LineProps.LineProps.LineColor.ToArgb());
+                // the next Undo takes the line away (the dialog's preview had emptied the window's undo list, and
+                // this Undo stopped on it), Redo brings it back
+                window.InvokeToolClickEvent("Undo");
+                Assert.Empty(Drawn<BaseLine>(view));
+                window.InvokeToolClickEvent("Redo");
+                Assert.Single(Drawn<BaseLine>(view));
             });
         }
 

@@ -10,7 +10,8 @@ namespace Torvolio.CyCore.Measurement
 	/// point is taken, then a rubber line from the last point to the cursor. Once a single or
 	/// automatic multi or cumulative measure has its two points (a measure of picked points: once
 	/// its line is being placed), the measured points moved across to the cursor are the tool's
-	/// <see cref="MeasureTool.MeasurePoints"/>: the tool takes the distance and side of the measure line from them when the line's position is clicked.
+	/// <see cref="MeasureTool.MeasurePoints"/>: the tool takes the distance and side of the measure
+	/// line from them when the line's position is clicked.
 	/// </summary>
 	public class CursorMeasure : CursorStandard
 	{

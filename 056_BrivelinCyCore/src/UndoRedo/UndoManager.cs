@@ -171,10 +171,6 @@ namespace Torvolio.CyCore.UndoRedo
 			 
 			// Setup the unlimited undo depth 
 			undoDepth = 0;
-
-            // The list boxes mirror the stacks, so they must start empty like the new stacks.
-            Application.ClearUndoListBox();
-            Application.ClearRedoListBox();
 		}
 
 		/// <summary>
