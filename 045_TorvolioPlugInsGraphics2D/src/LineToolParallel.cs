@@ -37,7 +37,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
     protected override Tool.Result TransferPoint(Torvolio.CyMath.Vector3 point)
     {
-      if (base.TransferPoint(point) == Tool.Result.Exit)
+      if (ToolStack.Kind(base.TransferPoint(point)) == Tool.Result.Done)
       {
         this.InsertParallelLine();
         this.optionsControl = (ToolOptionsControl) null;

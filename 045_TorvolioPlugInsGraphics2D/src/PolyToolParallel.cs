@@ -51,10 +51,10 @@ namespace Torvolio.PlugIns.Graphics2D
 
     public override Tool.Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
     {
-      // The base handles the key first; only its Exit result is turned into an insert, so the tool
+      // The base handles the key first; only its done answer is turned into an insert, so the tool
       // stays active for the next polyline.
       Tool.Result result = base.OnKeyDown(sender, e, viewMap);
-      if (result == Tool.Result.Exit)
+      if (ToolStack.Kind(result) == Tool.Result.Done)
       {
         this.InsertParallelPoly();
         this.optionsControl = (ToolOptionsControl) null;
@@ -69,7 +69,7 @@ namespace Torvolio.PlugIns.Graphics2D
     public override Tool.Result Finish(bool aborted)
     {
       Tool.Result result = base.Finish(aborted);
-      if (result == Tool.Result.Exit)
+      if (ToolStack.Kind(result) == Tool.Result.Done)
       {
         this.InsertParallelPoly();
         this.optionsControl = (ToolOptionsControl) null;
@@ -82,7 +82,7 @@ namespace Torvolio.PlugIns.Graphics2D
     protected override Tool.Result TransferPoint(Torvolio.CyMath.Vector3 point)
     {
       Tool.Result result = base.TransferPoint(point);
-      if (result == Tool.Result.Exit)
+      if (ToolStack.Kind(result) == Tool.Result.Done)
       {
         this.InsertParallelPoly();
         this.optionsControl = (ToolOptionsControl) null;

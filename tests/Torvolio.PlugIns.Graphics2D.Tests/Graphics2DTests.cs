@@ -283,6 +283,45 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
             });
         }
 
+        /// <summary>The parallel line and parallel polyline how tools draw beside the points clicked, at the tool's distance
+        /// (0.25): two points give a line, the points of a polyline and Enter a polyline, and the tools go on. Nothing was
+        /// drawn: they waited for their base tools to answer with a name those never send when the input is done.</summary>
+        [Fact]
+        public void ParallelLineAndPolylineAreDrawnBesideTheirPoints()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocumentWithTool(window, "Line");
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("LineHow2").ToString());
+                foreach (Vector3 point in new[] { new Vector3(0, 0, 0), new Vector3(1, 0, 0) })
+                {
+                    // (the tool draws its parallel where the mouse is)
+                    Point pixel = map.WCtoDC(point);
+                    ProgramWindow.Mouse(view, "MouseMove", pixel.X, pixel.Y, MouseButtons.None);
+                    ProgramWindow.Point(point.x, point.y);
+                }
+                BaseLine line = Assert.Single(Drawn<BaseLine>(view));
+                Assert.Equal(0.25, Math.Abs(line.StartPoint.y), 2);
+                Assert.Equal(line.StartPoint.y, line.EndPoint.y, 2);
+                Assert.Equal(1.0, Math.Abs(line.EndPoint.x - line.StartPoint.x), 2);
+                Assert.IsType<LineToolParallel>(CyApp.ActiveDocument.ToolStack.Peek());
+
+                StartTool(window, "Polygon");
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("PolygonHow3").ToString());
+                foreach (Vector3 point in new[] { new Vector3(0, 2, 0), new Vector3(1, 2, 0), new Vector3(1, 3, 0) })
+                {
+                    Point pixel = map.WCtoDC(point);
+                    ProgramWindow.Mouse(view, "MouseMove", pixel.X, pixel.Y, MouseButtons.None);
+                    ProgramWindow.Point(point.x, point.y);
+                }
+                ProgramWindow.Key(view, Keys.Enter);
+                BasePoly polyline = Assert.Single(Drawn<BasePoly>(view));
+                Assert.Equal(3, polyline.Polygon.PointCount);
+                Assert.IsType<PolyToolParallel>(CyApp.ActiveDocument.ToolStack.Peek());
+            });
+        }
+
         /// <summary>The triangle tool makes a triangle of its points and goes on with the next one: its base
         /// tool answers the last point as Success, the name the triangle tool takes a complete triangle under.</summary>
         [Fact]
