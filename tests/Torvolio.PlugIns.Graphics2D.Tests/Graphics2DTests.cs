@@ -319,6 +319,10 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                 BasePoly polyline = Assert.Single(Drawn<BasePoly>(view));
                 Assert.Equal(3, polyline.Polygon.PointCount);
                 Assert.IsType<PolyToolParallel>(CyApp.ActiveDocument.ToolStack.Peek());
+                // (the window's line and polygon tools start the how tool chosen last: the plain ones are chosen again)
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("PolygonHow1").ToString());
+                StartTool(window, "Line");
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("LineHow1").ToString());
             });
         }
 
