@@ -326,6 +326,44 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
             });
         }
 
+        /// <summary>The corner tool (trim of two lines) of the 2D graphics' editing tools, from the modification toolbar: the same
+        /// line clicked as both lines changes nothing (it threw, building its preview from a corner that two such lines do
+        /// not have), and a click ends the tool; a line and one that stops short of it are then brought to their corner.</summary>
+        [Fact]
+        public void TheCornerToolLeavesOneLineChosenTwiceAndJoinsTwoLines()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocumentWithTool(window, "Line");
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(2, 0);
+                ProgramWindow.Point(2.5, 0.5);
+                ProgramWindow.Point(2.5, 2);
+                ProgramWindow.Key(view, Keys.Escape);
+                ProgramWindow.Key(view, Keys.Escape);
+                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                PopupMenuTool categories = (PopupMenuTool)bars.Toolbars["Modification"].Tools["ModificationCategories"];
+                ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == ResourceHelper.GetString("strEditTools"))).Checked = true;
+
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("ToolTrimTwoLines").ToString());
+                ClickAt(view, map.WCtoDC(new Vector3(1.3, 0, 0)));
+                ClickAt(view, map.WCtoDC(new Vector3(1.7, 0, 0)));
+                Assert.IsType<Editing.ToolTrimTwoLines>(CyApp.ActiveDocument.ToolStack.Peek());
+                ClickAt(view, map.WCtoDC(new Vector3(1.5, 0.3, 0)));
+                Assert.True(CyApp.ActiveDocument.ToolStack.IsEmpty);
+                BaseLine first = Drawn<BaseLine>(view).Single(l => l.StartPoint.y == 0);
+                AssertNear(new Vector3(2, 0, 0), first.EndPoint);
+
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("ToolTrimTwoLines").ToString());
+                ClickAt(view, map.WCtoDC(new Vector3(1.3, 0, 0)));
+                ClickAt(view, map.WCtoDC(new Vector3(2.5, 1.3, 0)));
+                Assert.True(CyApp.ActiveDocument.ToolStack.IsEmpty);
+                AssertNear(new Vector3(2.5, 0, 0), first.EndPoint);
+                AssertNear(new Vector3(2.5, 0, 0), Drawn<BaseLine>(view).Single(l => l != first).StartPoint);
+            });
+        }
+
         /// <summary>The triangle tool makes a triangle of its points and goes on with the next one: its base
         /// tool answers the last point as Success, the name the triangle tool takes a complete triangle under.</summary>
         [Fact]

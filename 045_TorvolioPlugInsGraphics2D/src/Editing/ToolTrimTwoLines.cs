@@ -250,7 +250,10 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 				intResults.Add(res);
 				if (!res.IsIntersecting)
 				{
+					// lines that do not meet (the same line chosen twice) show nothing and leave a click nothing to trim
 					trimResult = TrimResultState.NoIntersection;
+					intResults.Clear();
+					return;
 				}
 				else
 				{
