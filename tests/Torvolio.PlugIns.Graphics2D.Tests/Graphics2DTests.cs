@@ -112,7 +112,8 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
         }
 
         /// <summary>A line drawn, selected by a click and its properties dialog opened with Edit/Properties: its page
-        /// shows the line, and the colour and pen width chosen there reach the line; Undo takes the change back.</summary>
+        /// shows the line, and the colour and pen width chosen there reach the line; Undo takes the change back, the next
+        /// Undo the line, and Redo brings the line back.</summary>
         [Fact]
         public void ALinesColourAndWidthAreChangedInItsPropertiesDialog()
         {
@@ -148,6 +149,12 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
 
                 window.InvokeToolClickEvent("Undo");
                 Assert.Equal(before.ToArgb(), Assert.Single(Drawn<BaseLine>(view)).LineProps.LineProps.LineColor.ToArgb());
+                // the next Undo takes the line away (the dialog's preview had emptied the window's undo list, and
+                // this Undo stopped on it), Redo brings it back
+                window.InvokeToolClickEvent("Undo");
+                Assert.Empty(Drawn<BaseLine>(view));
+                window.InvokeToolClickEvent("Redo");
+                Assert.Single(Drawn<BaseLine>(view));
             });
         }
 
@@ -273,6 +280,87 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                 ProgramWindow.Point(2.5, 0);
                 ProgramWindow.Point(2, 0.5);
                 Assert.Single(Drawn<BaseArc>(view));
+            });
+        }
+
+        /// <summary>The parallel line and parallel polyline how tools draw beside the points clicked, at the tool's distance
+        /// (0.25): two points give a line, the points of a polyline and Enter a polyline, and the tools go on. Nothing was
+        /// drawn: they waited for their base tools to answer with a name those never send when the input is done.</summary>
+        [Fact]
+        public void ParallelLineAndPolylineAreDrawnBesideTheirPoints()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocumentWithTool(window, "Line");
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("LineHow2").ToString());
+                foreach (Vector3 point in new[] { new Vector3(0, 0, 0), new Vector3(1, 0, 0) })
+                {
+                    // (the tool draws its parallel where the mouse is)
+                    Point pixel = map.WCtoDC(point);
+                    ProgramWindow.Mouse(view, "MouseMove", pixel.X, pixel.Y, MouseButtons.None);
+                    ProgramWindow.Point(point.x, point.y);
+                }
+                BaseLine line = Assert.Single(Drawn<BaseLine>(view));
+                Assert.Equal(0.25, Math.Abs(line.StartPoint.y), 2);
+                Assert.Equal(line.StartPoint.y, line.EndPoint.y, 2);
+                Assert.Equal(1.0, Math.Abs(line.EndPoint.x - line.StartPoint.x), 2);
+                Assert.IsType<LineToolParallel>(CyApp.ActiveDocument.ToolStack.Peek());
+
+                StartTool(window, "Polygon");
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("PolygonHow3").ToString());
+                foreach (Vector3 point in new[] { new Vector3(0, 2, 0), new Vector3(1, 2, 0), new Vector3(1, 3, 0) })
+                {
+                    Point pixel = map.WCtoDC(point);
+                    ProgramWindow.Mouse(view, "MouseMove", pixel.X, pixel.Y, MouseButtons.None);
+                    ProgramWindow.Point(point.x, point.y);
+                }
+                ProgramWindow.Key(view, Keys.Enter);
+                BasePoly polyline = Assert.Single(Drawn<BasePoly>(view));
+                Assert.Equal(3, polyline.Polygon.PointCount);
+                Assert.IsType<PolyToolParallel>(CyApp.ActiveDocument.ToolStack.Peek());
+                // (the window's line and polygon tools start the how tool chosen last: the plain ones are chosen again)
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("PolygonHow1").ToString());
+                StartTool(window, "Line");
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("LineHow1").ToString());
+            });
+        }
+
+        /// <summary>The corner tool (trim of two lines) of the 2D graphics' editing tools, from the modification toolbar: the same
+        /// line clicked as both lines changes nothing (it threw, building its preview from a corner that two such lines do
+        /// not have), and a click ends the tool; a line and one that stops short of it are then brought to their corner.</summary>
+        [Fact]
+        public void TheCornerToolLeavesOneLineChosenTwiceAndJoinsTwoLines()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocumentWithTool(window, "Line");
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(2, 0);
+                ProgramWindow.Point(2.5, 0.5);
+                ProgramWindow.Point(2.5, 2);
+                ProgramWindow.Key(view, Keys.Escape);
+                ProgramWindow.Key(view, Keys.Escape);
+                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                PopupMenuTool categories = (PopupMenuTool)bars.Toolbars["Modification"].Tools["ModificationCategories"];
+                ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == ResourceHelper.GetString("strEditTools"))).Checked = true;
+
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("ToolTrimTwoLines").ToString());
+                ClickAt(view, map.WCtoDC(new Vector3(1.3, 0, 0)));
+                ClickAt(view, map.WCtoDC(new Vector3(1.7, 0, 0)));
+                Assert.IsType<Editing.ToolTrimTwoLines>(CyApp.ActiveDocument.ToolStack.Peek());
+                ClickAt(view, map.WCtoDC(new Vector3(1.5, 0.3, 0)));
+                Assert.True(CyApp.ActiveDocument.ToolStack.IsEmpty);
+                BaseLine first = Drawn<BaseLine>(view).Single(l => l.StartPoint.y == 0);
+                AssertNear(new Vector3(2, 0, 0), first.EndPoint);
+
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("ToolTrimTwoLines").ToString());
+                ClickAt(view, map.WCtoDC(new Vector3(1.3, 0, 0)));
+                ClickAt(view, map.WCtoDC(new Vector3(2.5, 1.3, 0)));
+                Assert.True(CyApp.ActiveDocument.ToolStack.IsEmpty);
+                AssertNear(new Vector3(2.5, 0, 0), first.EndPoint);
+                AssertNear(new Vector3(2.5, 0, 0), Drawn<BaseLine>(view).Single(l => l != first).StartPoint);
             });
         }
 
