@@ -296,7 +296,7 @@ namespace Torvolio.CyCore.V2D
 			double metres = font.SizeInPoints / font.Size * 0.0254 / 72.0;
 			width = emPixels > 0.0 ? maxWidth / emPixels * font.Size * metres : 0.0;
 			height = ((lines.Length - 1) * lineSpacing + capHeight + (addDescent ? descent : 0.0)) * metres;
-			capScale = capHeight > 0.0 ? height / capHeight : 1.0;
+			capScale = capHeight > 0.0 ? height / (capHeight * metres) : 1.0;
 			return true;
 		}
 
