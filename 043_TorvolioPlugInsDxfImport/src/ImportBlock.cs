@@ -475,6 +475,13 @@ namespace Torvolio.PlugIns.DxfImport
 					entity.RestoreReferences(this, layers);
 				}
 			}
+			foreach (AcadImportEntity reference in m_References)
+			{
+				if (reference != null)
+				{
+					reference.RestoreReferences(this, layers);
+				}
+			}
 		}
 		#endregion
 		

@@ -80,6 +80,32 @@ namespace Torvolio.PlugIns.DxfImport.Tests
             Assert.Equal(4.0, line.Width, 6);
         }
 
+        /// <summary>A layer the user unchecks in the import dialog's layer list is left out with its block insert
+        /// (the insert's layer is linked like its drawing's); a text on the other layer comes in as high as the file
+        /// sets it.</summary>
+        [Fact]
+        public void AnUncheckedLayerLeavesOutItsBlockInsert()
+        {
+            BAcadDrawing drawing = Import(form =>
+            {
+                CheckedListBox layers = ProgramWindow.AllControls(form).OfType<CheckedListBox>().First();
+                layers.SetItemChecked(layers.Items.Cast<object>().Select(l => l.ToString()).ToList().IndexOf("NOTES"), false);
+            },
+                "0", "SECTION", "2", "TABLES", "0", "TABLE", "2", "LAYER",
+                "0", "LAYER", "2", "WALLS", "62", "1", "0", "LAYER", "2", "NOTES", "62", "3", "0", "ENDTAB", "0", "ENDSEC",
+                "0", "SECTION", "2", "BLOCKS",
+                "0", "BLOCK", "8", "0", "2", "DOOR", "70", "0", "10", "0.0", "20", "0.0", "30", "0.0",
+                "0", "LINE", "8", "0", "10", "0.0", "20", "0.0", "30", "0.0", "11", "1.0", "21", "0.0", "31", "0.0",
+                "0", "ENDBLK", "8", "0", "0", "ENDSEC",
+                "0", "SECTION", "2", "ENTITIES",
+                "0", "LINE", "8", "WALLS", "10", "0.0", "20", "0.0", "30", "0.0", "11", "4.0", "21", "0.0", "31", "0.0",
+                "0", "TEXT", "8", "WALLS", "10", "1.0", "20", "1.0", "30", "0.0", "40", "0.25", "1", "Room 1",
+                "0", "INSERT", "8", "NOTES", "2", "DOOR", "10", "2.0", "20", "2.0", "30", "0.0",
+                "0", "ENDSEC", "0", "EOF");
+            Assert.Single(drawing.V2DObjects.OfType<V2DLine>());
+            Assert.Equal(0.25, drawing.V2DObjects.OfType<V2DText>().Single().GetBoundingBox(null, null).Height, 3);
+        }
+
         private static BAcadDrawing Import(params string[] lines)
         {
             return Import(null, lines);
