@@ -2379,7 +2379,7 @@ namespace Torvolio.CyCatalog
     private void ShowCatalogItem(string fileName, string text, List<CatalogListViewItem> items = null)
     {
       CyFileType fileType = IOManager.GetTypeOfFile( fileName );
-      if ( fileType == CyFileType.cyObject )
+      if ( fileType == CyFileType.cyObject || fileType == CyFileType.SceneNode )
       {
         var infoObject = new InfoObject( fileName, text, items );
         if ( infoObject.ShowDialog() == DialogResult.OK )

@@ -126,6 +126,29 @@ namespace Torvolio.CyCatalog.Tests
             });
         }
 
+        /// <summary>The shipped object, double-clicked in the objects tab, opens its info page with its name and
+        /// file.</summary>
+        [Fact]
+        public void AnObjectsInfoPageShowsItsData()
+        {
+            ProgramWindow.Run(window =>
+            {
+                CatalogListView list = ShowCategory(window, "Objects");
+                list.CurrentPath = Path.Combine(Root, "Objects", "Basics");
+                CatalogListViewItem box = list.Items.Cast<CatalogListViewItem>().Single(item => !item.IsDirUp && !item.IsDir && Path.GetFileName(item.FileName) == "Box.cyg");
+                box.Selected = true;
+                Control[] page = null;
+                ProgramWindow.Answering(form =>
+                {
+                    page = ProgramWindow.AllControls(form).ToArray();
+                    return (Button)form.CancelButton;
+                }, () => typeof(Control).GetMethod("OnDoubleClick", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(list, new object[] { EventArgs.Empty }));
+                Assert.NotNull(page);
+                Assert.Equal(box.Text, page.Single(c => c.Name == "lblProductValue").Text);
+                Assert.Equal(box.FileName, page.Single(c => c.Name == "lblPathValue").Text);
+            });
+        }
+
         /// <summary>A file of no kind the plan takes is refused: the drag over the plan shows no drop, and nothing
         /// is started or added.</summary>
         [Fact]
