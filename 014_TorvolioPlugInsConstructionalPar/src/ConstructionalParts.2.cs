@@ -255,6 +255,9 @@ namespace Torvolio.PlugIns.ConstructionalParts
             plugInHost.RegisterBasePropertiesObject(new BaseLayoutProperties(typeof(BaseWall), 3, false));
             plugInHost.RegisterBasePropertiesObject(new BaseLayoutProperties(typeof(BaseWall), 4, false));
             plugInHost.RegisterBasePropertiesObject(new BaseLayoutProperties(typeof(DivideRoomWall), 5, false));
+            plugInHost.RegisterBasePropertiesObject(new BaseWallProperties(typeof(FacadeWall), 9, false));
+            plugInHost.RegisterBasePropertiesObject(new BaseLayoutProperties(typeof(FacadeWall), 9, false));
+            plugInHost.RegisterBasePropertiesObject(new Torvolio.CaltaRa.Elements.Wall.FacadeGrid.FacadeWallGridProperties(typeof(FacadeWall), 9));
 
             #endregion
 

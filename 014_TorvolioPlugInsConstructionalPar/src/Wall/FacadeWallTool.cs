@@ -230,6 +230,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 layoutProps.ReadDefaults(e);
             }
             layoutProps.Materials.InstantiateVisuMaterials(true);
+            this.additionalWallProperties = new System.Collections.Generic.List<BaseProperties>();
 
             this.Properties.AddRange(properties);
             cursor = new WallCursor(this);

@@ -946,22 +946,22 @@ namespace Torvolio.CaltaRa.Elements.Grids
 			double maxX = double.MinValue;
 			foreach (Poly3 current2 in poly3List)
 			{
-				double y = current2.GetPointMin(AxisType.YZPlane).y;
+				double y = current2.GetPointMin(AxisType.Y).y;
 				if (minY > y)
 				{
 					minY = y;
 				}
-				double x = current2.GetPointMin(AxisType.XZPlane).x;
+				double x = current2.GetPointMin(AxisType.X).x;
 				if (minX > x)
 				{
 					minX = x;
 				}
-				double y2 = current2.GetPointMax(AxisType.YZPlane).y;
+				double y2 = current2.GetPointMax(AxisType.Y).y;
 				if (maxY < y2)
 				{
 					maxY = y2;
 				}
-				double x2 = current2.GetPointMax(AxisType.XZPlane).x;
+				double x2 = current2.GetPointMax(AxisType.X).x;
 				if (maxX < x2)
 				{
 					maxX = x2;
