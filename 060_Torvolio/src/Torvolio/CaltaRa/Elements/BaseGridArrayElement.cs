@@ -704,9 +704,9 @@ namespace Torvolio.CaltaRa.Elements
 		{
 			base.CreateVisualizationObject();
 
-			if( visualizationObject.ChildCount == 0 ) return null;
-			// The first child of the visualization object is taken as the selection marker; with
-			// no children the marker keeps its previous value and null is returned.
+			// The first child of the visualization object is taken as the selection marker; a node
+			// without children (the node of a single solid) is the element's node, without a marker.
+			if( visualizationObject.ChildCount == 0 ) return visualizationObject;
 			arrayMarker = visualizationObject.GetChild( 0 );
 			return visualizationObject;
 		}
