@@ -48,6 +48,20 @@ namespace Torvolio.PlugIns.ConstructionalParts
         /// </summary>
         private static void OnAddDialogPages(object dialogData, AddDialogPagesEventArgs e)
         {
+            // The facade grid's own properties (of the facade grid and of the facade wall tool) get
+            // the page that the facade wall's dialog shows.
+            var facadeWallGridProperties = dialogData as Torvolio.CaltaRa.Elements.Wall.FacadeGrid.FacadeWallGridProperties;
+            if (facadeWallGridProperties != null && !(facadeWallGridProperties.Parent is FacadeWall))
+            {
+                var facadeWallGridPropertiesPage = new FacadeWallGridPropertiesPage();
+                facadeWallGridPropertiesPage.SetDataReference(facadeWallGridProperties);
+                facadeWallGridPropertiesPage.TreeImage = ResourceHelper.LoadBitmap("imgWall16");
+                facadeWallGridPropertiesPage.ListImage = ResourceHelper.LoadBitmap("imgWall32");
+                if (e.ParentPageNode != null)
+                    e.ParentPageNode.PageNodes.Add(facadeWallGridPropertiesPage);
+                else
+                    e.PageContainer.PageNodes.Add(facadeWallGridPropertiesPage);
+            }
             {
                 // Layout properties are tested first and handled in the last else-if. Every other
                 // type is only checked when dialogData is not a BaseLayoutProperties. A null
@@ -133,7 +147,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
                             else if (baseWallProperties2.Parent is FacadeWall)
                             {
                                 var facadeWallGridPropertiesPage = new FacadeWallGridPropertiesPage();
-                                facadeWallGridPropertiesPage.SetDataReference(baseWallProperties2);
+                                facadeWallGridPropertiesPage.SetDataReference(((FacadeWall)baseWallProperties2.Parent).FacadeProps);
                                 facadeWallGridPropertiesPage.TreeImage = ResourceHelper.LoadBitmap("imgWall16");
                                 facadeWallGridPropertiesPage.ListImage = ResourceHelper.LoadBitmap("imgWall32");
                                 if (e.ParentPageNode != null)
