@@ -121,10 +121,11 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
 
             BasePropertiesCollList propsList =
                 Application.BaseProps.FindBasePropertiesList(typeof(FacadeWallGridElement), 0);
-            // When no stored properties exist for the grid type, a default set is added, so
+            // When no stored properties exist for the grid type, the first wall's grid properties
+            // (the field sizes of the facade wall tool's dialog) or a default set are added, so
             // GetTypedObject below has something to return.
             if (propsList.Count == 0)
-                propsList.Add(new FacadeWallGridProperties(typeof(FacadeWallGridElement), 0));
+                propsList.Add(((FacadeWall) data[0].Wall).FacadeProps ?? new FacadeWallGridProperties(typeof(FacadeWallGridElement), 0));
 
             FacadeWallGridProperties wallGridProp = (FacadeWallGridProperties) propsList.GetTypedObject(typeof(FacadeWallGridProperties));
             // The grid's parent depth comes from the first wall's thickness only.
