@@ -653,10 +653,10 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
             bool flag = doc.DisableAllViewMans(ViewManEnableToggleFlags.Insert);
             // The insert and its child inserts are recorded in one undo entry, so a single undo
             // removes the whole facade grid.
-            doc.DocUndoManager.OpenEntry(UndoManager.UndoType.PropertyChange,
+            doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted,
                 ResourceHelper.GetString("strInsertFacade"));
 
-            doc.Insert(facadeElem, facadeWall.Foil);
+            doc.Insert(facadeElem, facadeWall.Foil, Document.UndoMode.AddToUndo);
             facadeElem.InsertChildrenToDocument(Document.UndoMode.AddToUndo, true);
 
             facadeElem.IsSelected = false;
