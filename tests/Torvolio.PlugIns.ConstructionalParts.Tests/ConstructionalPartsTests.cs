@@ -619,6 +619,46 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>The facade wall tool asks for the facade grid's field sizes at its first point; a field width of 2
+        /// typed there and OK, then a wall of 6 and Escape twice: the facade wall stands in the plan with a facade grid of
+        /// 2 wide fields and its rows and columns. Undo takes the grid away with its rows and columns and keeps the
+        /// wall.</summary>
+        [Fact]
+        public void TheFacadeWallToolBuildsAGridOfTheTypedFieldWidthAndUndoTakesItAway()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "WallFacade", "WallHow1");
+                List<string> asked = ProgramWindow.Answering(dialog =>
+                {
+                    TextBoxBase width = ProgramWindow.AllControls(ProgramWindow.AllControls(dialog).OfType<NumericEditor>()
+                        .Single(n => n.Name == "numElementWidth")).OfType<TextBoxBase>().First();
+                    width.Focus();
+                    width.Text = "2";
+                    Button ok = ProgramWindow.Confirm(dialog);
+                    ok.Focus();
+                    return ok;
+                }, () => ProgramWindow.Point(0, 0));
+                Assert.Single(asked);
+                ProgramWindow.Point(6, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                ProgramWindow.Key(view, Keys.Escape);
+                FacadeWall wall = Assert.Single(Inserted<FacadeWall>(view));
+                Assert.Equal(6.0, wall.Length, 6);
+                BaseGridElement grid = Assert.Single(Inserted<BaseGridElement>(view));
+                Assert.Equal(2.0, ((Torvolio.CaltaRa.Elements.Grids.BaseGridProperties)grid.Props).ElementWidth, 6);
+                Assert.NotEmpty(Inserted<BaseGridRowElement>(view));
+                Assert.NotEmpty(Inserted<BaseGridColumnElement>(view));
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Empty(Inserted<BaseGridElement>(view));
+                Assert.Empty(Inserted<BaseGridRowElement>(view));
+                Assert.Empty(Inserted<BaseGridColumnElement>(view));
+                Assert.Same(wall, Assert.Single(Inserted<FacadeWall>(view)));
+            });
+        }
+
         /// <summary>A wall clicked in the plan is selected and brings up the window's edit tab with the buttons of
         /// what a wall allows (moving, rotating, mirroring); it refuses stretching alone.</summary>
         [Fact]
