@@ -121,10 +121,11 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
 
             BasePropertiesCollList propsList =
                 Application.BaseProps.FindBasePropertiesList(typeof(FacadeWallGridElement), 0);
-            // When no stored properties exist for the grid type, a default set is added, so
+            // When no stored properties exist for the grid type, the first wall's grid properties
+            // (the field sizes of the facade wall tool's dialog) or a default set are added, so
             // GetTypedObject below has something to return.
             if (propsList.Count == 0)
-                propsList.Add(new FacadeWallGridProperties(typeof(FacadeWallGridElement), 0));
+                propsList.Add(((FacadeWall) data[0].Wall).FacadeProps ?? new FacadeWallGridProperties(typeof(FacadeWallGridElement), 0));
 
             FacadeWallGridProperties wallGridProp = (FacadeWallGridProperties) propsList.GetTypedObject(typeof(FacadeWallGridProperties));
             // The grid's parent depth comes from the first wall's thickness only.
@@ -652,10 +653,10 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
             bool flag = doc.DisableAllViewMans(ViewManEnableToggleFlags.Insert);
             // The insert and its child inserts are recorded in one undo entry, so a single undo
             // removes the whole facade grid.
-            doc.DocUndoManager.OpenEntry(UndoManager.UndoType.PropertyChange,
+            doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted,
                 ResourceHelper.GetString("strInsertFacade"));
 
-            doc.Insert(facadeElem, facadeWall.Foil);
+            doc.Insert(facadeElem, facadeWall.Foil, Document.UndoMode.AddToUndo);
             facadeElem.InsertChildrenToDocument(Document.UndoMode.AddToUndo, true);
 
             facadeElem.IsSelected = false;
