@@ -1,5 +1,6 @@
 using System;
 using System.Collections;
+using System.Collections.Generic;
 using System.Linq;
 using System.Reflection;
 using Infragistics.Win.UltraWinToolbars;
@@ -71,6 +72,27 @@ namespace Torvolio.PlugIns.PowerPlan.Tests
                 Assert.Equal(PowerSymbolType.Socket1, placed.PowerSymbolType);
                 Assert.True(placed.IsPlaced && placed.IsSocket);
                 Assert.True(placed.Transformation.ExtractTranslate().NearEqual(new Vector3(2, 3, 0)));
+            });
+        }
+
+        /// <summary>The power plan's "Settings" tool clicked in the window opens the power plan settings, which show the
+        /// 2D symbols of the shipped socket and switch; the user closes them with OK.</summary>
+        [Fact]
+        public void SettingsToolOpensThePowerPlanSettings()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                string socket = null, symbolSwitch = null;
+                List<string> shown = ProgramWindow.Answering(form =>
+                {
+                    socket = ProgramWindow.AllControls(form).Single(c => c.Name == "ctlSymbolSocketCommen").Text;
+                    symbolSwitch = ProgramWindow.AllControls(form).Single(c => c.Name == "ctlSymbolSwitch").Text;
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("6b0c5d3e-8e51-4a0f-9c8b-2f1d7a4e5c04"));
+                Assert.Equal("Power plan settings", Assert.Single(shown).Split(':')[0]);
+                Assert.Equal("Socket1", socket);
+                Assert.Equal("Switch", symbolSwitch);
             });
         }
     }

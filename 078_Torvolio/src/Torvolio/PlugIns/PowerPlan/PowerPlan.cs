@@ -73,6 +73,8 @@ namespace Torvolio.PlugIns.PowerPlan
 			toolGlobalSettings.ToolTipText = toolGlobalSettings.ToolName;
 			toolGlobalSettings.SubOrHowTools = new ToolsDataList();
 			toolGlobalSettings.ToolClickHandler += new ToolClickEventHandler(ToolGlobalSettings_Click);
+			catTools.CategoryTools.Add(toolGlobalSettings);
+			ribbonGroup.ToolsDataList.Add(toolGlobalSettings);
 			plugInHost.CategoryAddTools(catTools, ApplicationRibbonTabs.None, "");
 			plugInHost.AddRibbonTabWithGroupsAndTools(ribbon);
 			string categoryName = Resources.strCategoryName;
