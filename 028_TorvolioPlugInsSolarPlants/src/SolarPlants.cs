@@ -1309,11 +1309,19 @@ namespace Torvolio.PlugIns.SolarPlants
         }
 
         /// <summary>
+        /// TryCut cuts the hole out of the field outline poly, as MakePolyFit trims it.
+        /// </summary>
+        internal static bool TryCut(Poly3Ex poly, Poly3 hole)
+        {
+            return MakePolyFit(poly, hole, Poly2Clipper.OperationType.Difference);
+        }
+
+        /// <summary>
         /// MakePolyFit trims the field outline poly to the area it shares with topClip and replaces
         /// its contours in place. It returns false, with poly untouched, when topClip is null or
         /// invalid, when poly has no contours, or when no single outer contour results.
         /// </summary>
-        internal static bool MakePolyFit(Poly3Ex poly, Poly3 topClip)
+        internal static bool MakePolyFit(Poly3Ex poly, Poly3 topClip, Poly2Clipper.OperationType operation = Poly2Clipper.OperationType.Intersection)
         {
             if (topClip == null || !topClip.IsValid || poly.ContourCount == 0)
             {
@@ -1347,7 +1355,7 @@ namespace Torvolio.PlugIns.SolarPlants
 
             clip2DList.Add(clip2D);
 
-            Poly2List polygonIntersections = Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, poly2D, clip2DList);
+            Poly2List polygonIntersections = Poly2Clipper.Clip(operation, poly2D, clip2DList);
             if (polygonIntersections == null)
             {
                 return false;

@@ -21,7 +21,8 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
         const string RoofCategory = "be556621-0999-4459-87d1-b2b834912d68", OnRoof = "4d4e054d-7c30-5d4a-ad9a-2b0dd9ee38e3",
             OnRoofHow = "721a0c2f-11dc-5993-8c87-b5aeca32d2fe", Evaluation = "500023ba-d15b-4f2d-a097-b9cb6f473520",
             SolarCategory = "ce8dd134-87eb-5c2f-92a7-af3b8f2c0a30", AreaRectangle = "fd0c97b8-e599-5d2e-bfa8-6774bba6e7fb",
-            GridStandard = "6b909ab9-db41-5f31-9957-c216388b8e15", InsertRoof = "56c000f1-aa5e-424f-8d23-2e0c7e879532";
+            GridStandard = "6b909ab9-db41-5f31-9957-c216388b8e15", InsertRoof = "56c000f1-aa5e-424f-8d23-2e0c7e879532",
+            AreaHole = "0c05e636-b4d3-51d2-bea0-74d8d184e08d", AreaHoleRectangle = "2cfe7b78-dd29-5130-9b94-9e07bec5e206";
 
         /// <summary>The mouse moved to a point of the plan in the view and clicked there, as a user does.</summary>
         static void ClickAt(View2D view, double x, double y)
@@ -208,6 +209,53 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
                 Assert.Equal("0.00", energy);
                 Assert.Equal("0.00", peak);
                 Assert.Empty(CyApp.ActiveDocument.FoilInternal.BaseObjectList.OfType<BaseSolarData>());
+            });
+        }
+
+        /// <summary>A flat roof solar area of about 10 m x 6 m with a module grid; the hole drop-down's rectangle entry
+        /// (the area chosen on its edge, two corners clicked inside it) cuts a 3 m x 2 m hole out of the area: the
+        /// area keeps its outline and gets the hole as a second contour, and the grid loses the modules the hole
+        /// covers; Undo gives the area back without the hole.</summary>
+        [Fact]
+        public void HoleRectangleIsCutOutOfTheFlatRoofArea()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                Document doc = CyApp.ActiveDocument;
+                window.InvokeToolClickEvent("New2DView");
+                View2D view = (View2D)window.ActiveMdiChild;
+                for (int i = 0; i < 6; i++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                window.InvokeToolClickEvent(SolarCategory);
+                window.InvokeToolClickEvent(AreaRectangle);
+                ClickAt(view, 1, 1);
+                ClickAt(view, 1, 1);
+                ClickAt(view, 11, 7);
+                BaseSolarArea area = Assert.Single(doc.FindBaseObjectsByType<BaseSolarArea>(false, null));
+                double edge = area.Props.Contour.Contours[0].GetBBox().min.y;
+                window.InvokeToolClickEvent(GridStandard);
+                ClickAt(view, 6, edge);
+                ProgramWindow.Answering(form => ProgramWindow.Confirm(form), () => ClickAt(view, 1.5, 1.5));
+                double outline = area.Props.Contour.Contours[0].Area;
+                int modules = area.Props.Grid.ModuleCntCommon;
+
+                window.InvokeToolClickEvent(AreaHole);
+                window.InvokeToolClickEvent(AreaHoleRectangle);
+                ClickAt(view, 6, edge);
+                ClickAt(view, 4, 3);
+                ClickAt(view, 7, 5);
+
+                Assert.Equal(2, area.Props.Contour.Contours.Count);
+                Assert.Equal(outline, area.Props.Contour.Contours[0].Area, 6);
+                Assert.InRange(area.Props.Contour.Contours[1].Area, 5.0, 7.0);
+                Assert.InRange(area.Props.Grid.ModuleCntCommon, 1, modules - 1);
+
+                doc.ToolStack.AbortAllTools();
+                window.InvokeToolClickEvent("Undo");
+                area = Assert.Single(doc.FindBaseObjectsByType<BaseSolarArea>(false, null));
+                Assert.Single(area.Props.Contour.Contours);
+                Assert.Equal(modules, area.Props.Grid.ModuleCntCommon);
             });
         }
     }

@@ -172,7 +172,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
             Poly3Ex poly3Ex = new Poly3Ex(mArea.Props.Contour);
             // poly3Ex is a working copy of the contour. The area is changed only after TryCut
             // succeeds.
-            if (!poly.IsValid || poly.IsSelfIntersecting || !SolarPlants.MakePolyFit(poly3Ex, poly))
+            if (!poly.IsValid || poly.IsSelfIntersecting || !SolarPlants.TryCut(poly3Ex, poly))
                 return false;
 
             try

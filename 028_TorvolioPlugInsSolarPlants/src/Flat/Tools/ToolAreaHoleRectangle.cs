@@ -56,7 +56,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                 poly.MoveEdgesParallel(mDistance, referencePlane);
 
                 Poly3Ex poly3Ex = new Poly3Ex(mArea.Props.Contour);
-                if (!poly.IsValid || poly.IsSelfIntersecting || !SolarPlants.MakePolyFit(poly3Ex, poly))
+                if (!poly.IsValid || poly.IsSelfIntersecting || !SolarPlants.TryCut(poly3Ex, poly))
                 {
                     // If the cut fails, both Points and Count are reset so the rectangle starts
                     // over from its first corner.
