@@ -395,6 +395,40 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
             });
         }
 
+        /// <summary>The roof's wood dimensions (Edit/Properties on the selected roof): a ridge purlin 0.3 m high and hip
+        /// rafters 0.2 m wide typed on the page are taken by OK into the roof's timber structure; Undo gives the ridge
+        /// purlin and the hip rafters their cross sections back (the dialog works on a copy of the roof, so the roof's
+        /// sections keep their values until OK).</summary>
+        [Fact]
+        public void WoodDimensionsTypedForTheRoofChangeItsTimbersAndUndoTakesThemBack()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseRoofShape roof = DrawRoof(window, out int pages);
+                Func<int, TimberPart> part = typ => Assert.Single(new TimberList(Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false))
+                    .CreateRoofStructureTree()).Create().Cast<TimberPart>(), p => p.NodeRef.Typ == typ && (typ != 10008 || p.NodeRef.Name == Torvolio.CaltaRa.ResourceHelper.GetString("strRidgePurlin")));
+                Assert.Equal(0.22, part(10008).Size.z, 6);
+                Assert.Equal(0.12, part(10019).Size.y, 6);
+                CyApp.ActiveDocument.SelectObject(roof, true);
+                List<string> answered = ProgramWindow.Answering(form =>
+                {
+                    CyPageDialog dialog = (CyPageDialog)form;
+                    CyPageNode node = Nodes(dialog.PageContainer.PageNodes).Single(n => n.DialogPage is WoodDimensionsPage);
+                    dialog.PageContainer.SelectedPageNode = node;
+                    Type(node.DialogPage, "numRidgePurlinHeight", 0.3);
+                    Type(node.DialogPage, "numRidgeValleyRafterWidth", 0.2);
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                Assert.Single(answered);
+                Assert.Equal(0.3, part(10008).Size.z, 6);
+                Assert.Equal(0.2, part(10019).Size.y, 6);
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Equal(0.22, part(10008).Size.z, 6);
+                Assert.Equal(0.12, part(10019).Size.y, 6);
+            });
+        }
+
         /// <summary>A roof window placed by its buttons on the front surface of a drawn roof, its properties (Edit/Properties
         /// on the selected window) given a width of 1.2 m: after OK the window is as wide and the roof keeps its hole for
         /// it, as wide as the window now; Undo gives the window its width of 1 m back and leaves it in the roof with its

@@ -1720,6 +1720,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 // The dialog edits a full clone in the buffer, so cancelling leaves this roof
                 // untouched.
                 ShapeProps.TheRoofBuffer = CloneWithChildren(null, true, null, true) as BaseRoofShape;
+                ShapeProps.InternRoofBuffer = true;
                 ShapeProps.isInteractiveDialog = true;
                 return base.PreparePageDialog(args);
             }
