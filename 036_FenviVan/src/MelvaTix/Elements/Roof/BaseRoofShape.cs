@@ -1720,9 +1720,12 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 // The dialog edits a full clone in the buffer, so cancelling leaves this roof
                 // untouched.
                 ShapeProps.TheRoofBuffer = CloneWithChildren(null, true, null, true) as BaseRoofShape;
-                ShapeProps.InternRoofBuffer = true;
                 ShapeProps.isInteractiveDialog = true;
-                return base.PreparePageDialog(args);
+                // the dialog's copy of the properties takes its sections from the buffer; the roof itself keeps its own
+                ShapeProps.InternRoofBuffer = true;
+                IList pageData = base.PreparePageDialog(args);
+                ShapeProps.InternRoofBuffer = false;
+                return pageData;
             }
             else
             {
