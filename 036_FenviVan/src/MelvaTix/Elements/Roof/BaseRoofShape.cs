@@ -1721,7 +1721,11 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 // untouched.
                 ShapeProps.TheRoofBuffer = CloneWithChildren(null, true, null, true) as BaseRoofShape;
                 ShapeProps.isInteractiveDialog = true;
-                return base.PreparePageDialog(args);
+                // the dialog's copy of the properties takes its sections from the buffer; the roof itself keeps its own
+                ShapeProps.InternRoofBuffer = true;
+                IList pageData = base.PreparePageDialog(args);
+                ShapeProps.InternRoofBuffer = false;
+                return pageData;
             }
             else
             {
