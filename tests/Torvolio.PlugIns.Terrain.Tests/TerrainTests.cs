@@ -266,5 +266,34 @@ namespace Torvolio.PlugIns.Terrain.Tests
                 Assert.True(rows >= 4, "volume rows: " + rows);
             });
         }
+
+        /// <summary>A fence drawn with the fence polygon button: three points clicked, the mouse moved over the plan
+        /// and Enter pressed; its dialog is confirmed with OK and the fence stands in the model along the two edges,
+        /// built with its segments; Undo takes it back.</summary>
+        [Fact]
+        public void AFenceDrawnAlongAPolygonIsBuiltAndUndone()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("FencePolyHorizontal").ToString());
+                var answered = ProgramWindow.Answering(dialog => ProgramWindow.Confirm(dialog), () =>
+                {
+                    ProgramWindow.Point(10, 10);
+                    ProgramWindow.Point(30, 10);
+                    ProgramWindow.Point(30, 20);
+                    ProgramWindow.Mouse((Control)CyApp.ActiveView, "MouseMove", 200, 200, MouseButtons.None);
+                    ProgramWindow.Key((Control)CyApp.ActiveView, Keys.Enter);
+                });
+
+                Assert.Single(answered);
+                BaseFence fence = doc.FindBaseObjectsByType<BaseFence>(true).Single();
+                Assert.Equal(2, fence.FenceProps.Path.Count);
+                Assert.Equal(2, fence.FenceProps.SegmentedPath.Count);
+                Assert.NotEmpty(fence.FenceProps.Segments);
+                window.InvokeToolClickEvent("Undo");
+                Assert.Empty(doc.FindBaseObjectsByType<BaseFence>(true));
+            });
+        }
     }
 }

@@ -201,9 +201,9 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 								}
 							}
 						}
-						// Segment points are only regenerated when neither a user edit nor a full
-						// rebuild is pending.
-						if (!fenceProps.UserChanged && !reconstructing)
+						// Segment points are regenerated unless the user has edited them, and always
+						// on a full rebuild.
+						if (!fenceProps.UserChanged || reconstructing)
 						{
 							Poly3 poly;
 							if (fenceProps.PlaneType != PathPlaneType.WallAxis)
