@@ -41,8 +41,10 @@ namespace Torvolio.CyMath
       Front = 12,
       XYZ = 13,
       XYPlane = 14,
-      YZPlane = 15,
-      XZPlane = 16,
+      // 060 Torvolio/CaltaRa/Elements/Grids/BaseGridProperties.cs measures its contours' box with GetPointMin/Max(YZPlane).y
+      // and (XZPlane).x where its twin 060 Brivelin/CyAEC/Elements/Grids/BaseGridProperties.cs reads (Oy).y and (Ox).x.
+      YZPlane = Y,
+      XZPlane = X,
       AxisXY = 17,
       z = 18,
       ZX = 19,

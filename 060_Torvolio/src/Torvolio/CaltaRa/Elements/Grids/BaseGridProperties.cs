@@ -946,22 +946,22 @@ namespace Torvolio.CaltaRa.Elements.Grids
 			double maxX = double.MinValue;
 			foreach (Poly3 current2 in poly3List)
 			{
-				double y = current2.GetPointMin(AxisType.Y).y;
+				double y = current2.GetPointMin(AxisType.YZPlane).y;
 				if (minY > y)
 				{
 					minY = y;
 				}
-				double x = current2.GetPointMin(AxisType.X).x;
+				double x = current2.GetPointMin(AxisType.XZPlane).x;
 				if (minX > x)
 				{
 					minX = x;
 				}
-				double y2 = current2.GetPointMax(AxisType.Y).y;
+				double y2 = current2.GetPointMax(AxisType.YZPlane).y;
 				if (maxY < y2)
 				{
 					maxY = y2;
 				}
-				double x2 = current2.GetPointMax(AxisType.X).x;
+				double x2 = current2.GetPointMax(AxisType.XZPlane).x;
 				if (maxX < x2)
 				{
 					maxX = x2;
