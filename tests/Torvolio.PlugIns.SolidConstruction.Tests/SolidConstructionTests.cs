@@ -24,9 +24,10 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
         }
 
         /// <summary>In a plan view the box tool places a box per click; the difference tool, given the two boxes
-        /// overlapping by half (a click on an edge of each), replaces them by one solid of half a box's volume.</summary>
+        /// overlapping by half (a click on an edge of each), replaces them by one solid of half a box's volume, which
+        /// the separate tool takes apart again.</summary>
         [Fact]
-        public void BoxToolPlacesBoxesAndTheDifferenceToolCutsOneFromTheOther()
+        public void BoxToolPlacesBoxesAndTheDifferenceToolCutsOneFromTheOtherWhichSeparateTakesApart()
         {
             ProgramWindow.Run(window =>
             {
@@ -57,6 +58,22 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
                 Assert.Equal(volume / 2, result.Solids[0].Volume(), 6);
                 Assert.Equal(box.BoxMin.x, result.Solids.GetBounds().BoxMin.x, 6);
                 Assert.Equal(box.BoxMin.x + width / 2, result.Solids.GetBounds().BoxMax.x, 6);
+
+                // The separate tool, given the cut by a click on its edge, puts each box of it back as a solid of its
+                // own; Undo takes both steps back to the cut and Redo makes them again.
+                Click(window, ResourceHelper.GetString("strEditObjectsSeparate"));
+                System.Drawing.Point at = ((ViewMapGeo)view.ViewMap).WCtoDC(new Vector3(box.BoxMin.x + width / 4, box.BoxMin.y, 0));
+                ProgramWindow.Mouse(view, "MouseMove", at.X, at.Y, System.Windows.Forms.MouseButtons.None);
+                ProgramWindow.Click(view, at.X, at.Y);
+                Assert.Equal(2, foil.BaseObjectList.OfType<BaseSolidConstruction>().Count());
+                Application.ActiveDocument.ToolStack.AbortAllTools();
+                window.InvokeToolClickEvent("Undo");
+                window.InvokeToolClickEvent("Undo");
+                Assert.Same(result, foil.BaseObjectList.OfType<BaseSolidConstruction>().Single());
+                window.InvokeToolClickEvent("Redo");
+                window.InvokeToolClickEvent("Redo");
+                Assert.Equal(2, foil.BaseObjectList.OfType<BaseSolidConstruction>().Count());
+                Assert.DoesNotContain(result, foil.BaseObjectList.OfType<BaseSolidConstruction>());
             });
         }
             /// <summary>A box placed with the box tool opens its properties dialog (Edit/Properties); its width typed on

@@ -145,7 +145,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 // The undo entry records the wall before any geometry is touched, so that undo
                 // restores the old centre line and length. The entry is closed even if the lines
                 // turn out not to intersect, in which case nothing changes.
-                document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, wallToTrim.GetTypeName(TypeNameCase.ALLWAYS_LOWER));
+                document.DocUndoManager.OpenEntry(UndoManager.UndoType.CHANGE, wallToTrim.GetTypeName(TypeNameCase.ALLWAYS_LOWER));
                 document.DocUndoManager.AddElement(wallToTrim);
                 document.DocUndoManager.CloseEntry();
                 Line2 line2 = new Line2(wallToTrim.CenterLine);

@@ -90,7 +90,7 @@ namespace Torvolio.CyCore.UndoRedo
 			Insert, InsertAElement, Insertion, Modification, Modified, ModifyObject, Move, None, none,
 			Normal, NormalUndo, normalUndoEntry, Object, ObjectCreation, ObjectRedim, PropertyChange, Remove, Replay, Reshape,
 			SingleCommand, Standard, Transform, treeList, TreeMutation, UndoRedo, Update, User, UserData,
-			UTUpdateObjects, WriteAccessOpened,
+			UTUpdateObjects, WriteAccessOpened, CHANGE,
 			/// <summary>The first commit's wall removal (060 CaltaRa/AECManager.4.cs:699) tests the current entry for (UndoType)4, Changed, where its twin for strip foundations (AECManager.5.cs:354) tests Modify, before the same DeleteWall(wall, !flag).</summary>
 			Modify = Changed,
 			/// <summary>The twin copies of ToolPlaceProfile (060 Torvolio/CaltaRa/Elements/Profile/ToolPlaceProfile.cs:83 and Brivelin/CyAEC/Elements/Profile/ToolPlaceProfile.cs:109) open the same entry before inserting the placed profile, one as SingleCommand, the other as Undo.</summary>
@@ -118,7 +118,7 @@ namespace Torvolio.CyCore.UndoRedo
 				case UndoType.Modified: case UndoType.ModifyObject: case UndoType.normalUndoEntry:
 				case UndoType.Object: case UndoType.ObjectRedim: case UndoType.PropertyChange: case UndoType.Reshape:
 				case UndoType.TreeMutation: case UndoType.Update:
-				case UndoType.UserData: case UndoType.UTUpdateObjects: case UndoType.WriteAccessOpened:
+				case UndoType.UserData: case UndoType.UTUpdateObjects: case UndoType.WriteAccessOpened: case UndoType.CHANGE:
 					return UndoType.Changed;
 				case UndoType.grouping:
 					return UndoType.GroupObjects;

@@ -564,16 +564,18 @@ namespace Torvolio.CyCore.UndoRedo
                         }
                             break;
                         case UndoManager.UndoType.Inserted: // One or serveral objects were added to the data base, remove the object
-                            if (sceneObj == null)
-                            {
-                                continue;
-                            }
-                            removeObjs.Add(sceneObj);
-                            break;
                         case UndoManager.UndoType.Deleted: // One or serveral objects were deleted from the data base, re-insert the object
-                            // The stored object itself is re-inserted, not a looked-up scene
-                            // object.
-                            insertObjs.Add(obj);
+                            // An entry that a caller opened under another name may also hold objects that were
+                            // removed after they were recorded (or, replayed the other way, put back): what is
+                            // in the document is taken out, and the stored object itself is re-inserted.
+                            if (sceneObj != null)
+                            {
+                                removeObjs.Add(sceneObj);
+                            }
+                            else
+                            {
+                                insertObjs.Add(obj);
+                            }
                             break;
                         default: // One or serveral objects were modified, the object is replaced by the original object
                         {
@@ -651,10 +653,15 @@ namespace Torvolio.CyCore.UndoRedo
 
                         break;
                     case UndoManager.UndoType.Deleted:
-                        undoMan.Document.ReInsertDeletedObjects(insertObjs);
-                        break;
                     case UndoManager.UndoType.Inserted:
-                        undoMan.Document.UndoRemove(removeObjs);
+                        if (removeObjs.Count > 0)
+                        {
+                            undoMan.Document.UndoRemove(removeObjs);
+                        }
+                        if (insertObjs.Count > 0)
+                        {
+                            undoMan.Document.ReInsertDeletedObjects(insertObjs);
+                        }
                         break;
                 }
             }

@@ -165,7 +165,7 @@ public class SeparateTool : ToolChooseObject {
             string separateStep = ResourceHelper.GetString("strToolStep");
             string separateUndoText = ResourceHelper.GetString("strEditObjectsSeparate");
             string undoSubject1 = string.Format("{0} ({1} 1//2)", separateUndoText, separateStep);
-            doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Deleted, undoSubject1);
+            doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Normal, undoSubject1);
             // The original is removed before the parts are inserted, so the original and its parts
             // never exist in the document at the same time.
             doc.Remove(subject, Document.UndoMode.UndoAndRedo);
@@ -240,7 +240,7 @@ public class SeparateTool : ToolChooseObject {
             string dissolveStep = ResourceHelper.GetString("strToolStep");
             string dissolveUndoText = ResourceHelper.GetString("strEditObjectsDissolve");
             string undoSubject1 = string.Format("{0} ({1} 1//2)", dissolveUndoText, dissolveStep);
-            doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Deleted, undoSubject1);
+            doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Normal, undoSubject1);
             doc.Remove(subject, Document.UndoMode.UndoAndRedo);
             doc.DocUndoManager.CloseEntry();
 

@@ -84,7 +84,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools
                     {
                         this.undoText = ResourceHelper.GetString("strAddRoofToConflateGroup"); ;
                         // Both originals share one undo entry, so a single undo restores them.
-                        Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Deleted, undoText);
+                        Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Undo, undoText);
                         Document.DocUndoManager.AddElement(roof1);
                         Document.DocUndoManager.AddElement(roof2);
                         Document.DocUndoManager.CloseEntry();
@@ -142,7 +142,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools
                             if (group.RebuildSurfaces(true, true))
                             {
                                 this.undoText = ResourceHelper.GetString("strAddRoofToConflateGroup"); ;
-                                Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Deleted, undoText);
+                                Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Undo, undoText);
                                 Document.DocUndoManager.AddElement(group1);
                                 Document.DocUndoManager.AddElement(roof2);
                                 Document.DocUndoManager.CloseEntry();
@@ -172,7 +172,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools
                             if (group.RebuildSurfaces(true, true))
                             {
                                 this.undoText = ResourceHelper.GetString("strAddRoofToConflateGroup"); ;
-                                Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Deleted, undoText);
+                                Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Undo, undoText);
                                 Document.DocUndoManager.AddElement(group2);
                                 Document.DocUndoManager.AddElement(roof1);
                                 Document.DocUndoManager.CloseEntry();

@@ -86,7 +86,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools
                         this.undoText = ResourceHelper.GetString("strAddRoofToConflateGroup"); ;
                         // The originals go into one undo entry before they leave the document, so
                         // undo can restore both together.
-                        Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Deleted, undoText);
+                        Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Undo, undoText);
                         Document.DocUndoManager.AddElement(roof1);
                         Document.DocUndoManager.AddElement(roof2);
                         Document.DocUndoManager.CloseEntry();
@@ -129,7 +129,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools
                             if (group.RebuildSurfaces(true, true))
                             {
                                 this.undoText = ResourceHelper.GetString("strAddRoofToConflateGroup"); ;
-                                Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Deleted, undoText);
+                                Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Undo, undoText);
                                 Document.DocUndoManager.AddElement(group1);
                                 Document.DocUndoManager.AddElement(roof2);
                                 Document.DocUndoManager.CloseEntry();
@@ -162,7 +162,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools
                             if (group.RebuildSurfaces(true, true))
                             {
                                 this.undoText = ResourceHelper.GetString("strAddRoofToConflateGroup"); ;
-                                Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Deleted, undoText);
+                                Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Undo, undoText);
                                 Document.DocUndoManager.AddElement(group2);
                                 Document.DocUndoManager.AddElement(roof1);
                                 Document.DocUndoManager.CloseEntry();
