@@ -429,6 +429,43 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
             });
         }
 
+        /// <summary>The roof's properties (Edit/Properties on the selected roof): the wood dimensions page shows the common
+        /// purlins' own width (0.12 m, not the rafters' 0.08 m), and "With common purlin" unticked on the wood construction
+        /// page takes the common purlins out of the roof's timber structure on OK, leaving the ridge purlin; Undo puts them
+        /// back.</summary>
+        [Fact]
+        public void CommonPurlinsSwitchedOffInTheRoofsPropertiesLeaveItsTimbersAndUndoPutsThemBack()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseRoofShape roof = DrawRoof(window, out int pages);
+                string common = Torvolio.CaltaRa.ResourceHelper.GetString("strCommonPurlin");
+                Func<List<string>> names = () => new TimberList(Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false))
+                    .CreateRoofStructureTree()).Create().Cast<TimberPart>().SelectMany(p => Enumerable.Repeat(p.NodeRef.Name, p.Cnt)).ToList();
+                Assert.Equal(4, names().Count(n => n == common));
+                string shownWidth = null;
+                CyApp.ActiveDocument.SelectObject(roof, true);
+                List<string> answered = ProgramWindow.Answering(form =>
+                {
+                    CyPageDialog dialog = (CyPageDialog)form;
+                    CyPageNode dimensions = Nodes(dialog.PageContainer.PageNodes).Single(n => n.DialogPage is WoodDimensionsPage);
+                    dialog.PageContainer.SelectedPageNode = dimensions;
+                    shownWidth = ProgramWindow.AllControls(ProgramWindow.AllControls(dimensions.DialogPage).First(c => c.Name == "numCommonPurlinWidth")).OfType<TextBox>().Single().Text;
+                    CyPageNode construction = Nodes(dialog.PageContainer.PageNodes).Single(n => n.DialogPage is WoodConstructionPage);
+                    dialog.PageContainer.SelectedPageNode = construction;
+                    ProgramWindow.AllControls(construction.DialogPage).OfType<CheckBox>().Single(c => c.Name == "chkWithCommonPurlin").Checked = false;
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                Assert.Single(answered);
+                Assert.Equal(0.12, double.Parse(shownWidth, System.Globalization.CultureInfo.CurrentCulture), 6);
+                Assert.DoesNotContain(common, names());
+                Assert.Contains(Torvolio.CaltaRa.ResourceHelper.GetString("strRidgePurlin"), names());
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Equal(4, names().Count(n => n == common));
+            });
+        }
+
         /// <summary>A roof window placed by its buttons on the front surface of a drawn roof, its properties (Edit/Properties
         /// on the selected window) given a width of 1.2 m: after OK the window is as wide and the roof keeps its hole for
         /// it, as wide as the window now; Undo gives the window its width of 1 m back and leaves it in the roof with its

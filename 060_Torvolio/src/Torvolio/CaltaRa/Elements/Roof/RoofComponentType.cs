@@ -19,6 +19,10 @@ namespace Torvolio.CaltaRa.Elements.Roof
         HipValleyRafter = 5,
         CollarBoard = 6,
         // The first commit's callers name these; each has its own value.
-        Collar, CollarBlocks, CommonPurlin, Eaves, HallPurlin, MiddlePurlin, Purlin, RidgeBeam, RidgeValleyRafter, eCollarBeam, eCut, ePurlin,
+        Eaves = 10, HallPurlin, MiddlePurlin, RidgeBeam = 14, RidgeValleyRafter, eCollarBeam, eCut, ePurlin,
+        // The roof's wood construction and wood dimensions pages (029) switch and size the collar beams and the common
+        // purlins under these names; the timber structure builds the collars under CollarBeam (at the collar height the
+        // same page sets) and the purlin it calls "Common purlin" under CentrePurlin, so the names are the same parts.
+        Collar = CollarBeam, CollarBlocks = CollarBeam, CommonPurlin = CentrePurlin, Purlin = CentrePurlin,
     }
 }
