@@ -20,9 +20,10 @@ namespace Torvolio.CaltaRa.Elements.Roof
         CollarBoard = 6,
         // The first commit's callers name these; each has its own value.
         Eaves = 10, HallPurlin, MiddlePurlin, RidgeBeam = 14, RidgeValleyRafter, eCollarBeam, eCut, ePurlin,
-        // The roof's wood construction and wood dimensions pages (029) switch and size the collar beams and the common
-        // purlins under these names; the timber structure builds the collars under CollarBeam (at the collar height the
-        // same page sets) and the purlin it calls "Common purlin" under CentrePurlin, so the names are the same parts.
+        // The same parts: the wood construction page (029 WoodConstructionPage.Brivelin.cs:102-110) shows the common
+        // purlin's height from CentrePurlinHeightBE and the collar blocks' from CollarBeamHeightBE and CollarBeamOpt; the
+        // wood dimensions page (029 WoodDimensionsPage.cs:224-231) fills the collar beam's fields from Collar and the
+        // common purlin's from Purlin; 060 ad/B.cs:1171 lists the centre purlin as "strCommonPurlin".
         Collar = CollarBeam, CollarBlocks = CollarBeam, CommonPurlin = CentrePurlin, Purlin = CentrePurlin,
     }
 }
