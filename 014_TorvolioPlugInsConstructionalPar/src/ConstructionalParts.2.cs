@@ -86,8 +86,8 @@ namespace Torvolio.PlugIns.ConstructionalParts
             toolType.ToolImageIndex = imgWallOuter;
             // The number passed here is the sub-type index of BaseWall. It must match the index of
             // the BaseWallProperties and BaseLayoutProperties registered further down for the same
-            // type, or the tool gets no property pages. Wall indices are 0 to 4 on BaseWall and 5
-            // on DivideRoomWall.
+            // type, or the tool gets no property pages. Wall indices are 0 to 4 on BaseWall, 5
+            // on DivideRoomWall and 9 on FacadeWall.
             toolType.AttachToBaseObjectType(typeof(BaseWall), 0);
             toolsData.SubOrHowTools.Add(toolType);
 
@@ -131,6 +131,14 @@ namespace Torvolio.PlugIns.ConstructionalParts
             // Room-dividing walls use their own type but continue the wall index sequence with 5.
             // Several loops below skip this entry by ID so it gets fewer input modes.
             toolType.AttachToBaseObjectType(typeof(DivideRoomWall), 5);
+            toolsData.SubOrHowTools.Add(toolType);
+
+            toolType = new ToolsData(ResourceHelper.GetGuid("WallFacade"));
+            toolType.ToolType = ToolsData.TypeOfTool.SpecializedTool;
+            toolType.ToolName = Resources.Strings.strWallFacade;
+            toolType.ToolTipText = toolType.ToolName;
+            toolType.ToolImageIndex = imgWallFacade;
+            toolType.AttachToBaseObjectType(typeof(FacadeWall), 9);
             toolsData.SubOrHowTools.Add(toolType);
 
             // additional numeric input window togglebutton
@@ -179,7 +187,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             xWallHow1.ToolTipText = xWallHow1.ToolName;
             xWallHow1.ToolImageIndex = imgWallHow1;
             xWallHow1.ToolClickHandler += new ToolClickEventHandler(StartWallChain);
-            // Multi two-point mode goes to all six wall types, including the room-dividing wall.
+            // Multi two-point mode goes to all wall types, including the room-dividing wall.
             foreach (ToolsData tool in toolsData.SubOrHowTools)
             {
                 if (tool.SubOrHowTools == null) tool.SubOrHowTools = new ToolsDataList();
@@ -192,7 +200,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             xWallHow2.ToolTipText = xWallHow2.ToolName;
             xWallHow2.ToolImageIndex = imgWallHow2;
             xWallHow2.ToolClickHandler += new ToolClickEventHandler(StartWallTwoPoints);
-            // Two-point mode also goes to all six wall types, after multi two-point, which sets
+            // Two-point mode also goes to all wall types, after multi two-point, which sets
             // their order in the list.
             foreach (ToolsData tool in toolsData.SubOrHowTools)
             {

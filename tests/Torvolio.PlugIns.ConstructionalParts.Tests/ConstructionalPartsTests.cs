@@ -659,6 +659,34 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>The facade wall has its button among the wall tool's kinds in the window (Constructional parts,
+        /// Wall tool, Wall facade); clicked, and "Multi two points" after it, it draws a facade wall with its grid. An
+        /// Escape after the first point of a second wall ends that chain and keeps the tool.</summary>
+        [Fact]
+        public void TheFacadeWallIsClickedUnderTheWallToolAndDrawsAFacadeWall()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                UltraToolbarsManager toolbars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("ConstructionalParts").ToString());
+                PopupMenuTool walls = (PopupMenuTool)toolbars.Toolbars["What"].Tools[ResourceHelper.GetGuid("WallTool").ToString()];
+                ToolBase facade = walls.Tools.Cast<ToolBase>().Single(t => t.Key == ResourceHelper.GetGuid("WallFacade").ToString());
+                Assert.Equal("Wall facade", facade.SharedProps.Caption);
+                window.InvokeToolClickEvent(facade.Key);
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("WallHow1").ToString());
+                Assert.IsType<Wall.FacadeWallTool>(CyApp.ActiveDocument.ToolStack.Peek());
+                Assert.Single(ProgramWindow.Answering(dialog => ProgramWindow.Confirm(dialog), () => ProgramWindow.Point(0, 0)));
+                ProgramWindow.Point(4, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                Assert.IsType<Wall.FacadeWallTool>(CyApp.ActiveDocument.ToolStack.Peek());
+                ProgramWindow.Key(view, Keys.Escape);
+                FacadeWall wall = Assert.Single(Inserted<FacadeWall>(view));
+                Assert.Equal(4.0, wall.Length, 6);
+                Assert.Equal(wall.GridGuid, Assert.Single(Inserted<BaseGridElement>(view)).ObjectGuid);
+            });
+        }
+
         /// <summary>A wall clicked in the plan is selected and brings up the window's edit tab with the buttons of
         /// what a wall allows (moving, rotating, mirroring); it refuses stretching alone.</summary>
         [Fact]
