@@ -687,6 +687,31 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>A facade wall whose second point is clicked on its first is a wall of no length, which has no face
+        /// for a grid: the chain goes on from there to a wall of 6, and when the tool ends only that wall gets a
+        /// grid.</summary>
+        [Fact]
+        public void AFacadeWallOfNoLengthGetsNoGridAndTheNextOneDoes()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "WallFacade", "WallHow1");
+                Assert.Single(ProgramWindow.Answering(dialog => ProgramWindow.Confirm(dialog), () => ProgramWindow.Point(0, 0)));
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                ProgramWindow.Key(view, Keys.Escape);
+                Assert.True(CyApp.ActiveDocument.ToolStack.IsEmpty);
+                List<FacadeWall> walls = Inserted<FacadeWall>(view);
+                Assert.Equal(2, walls.Count);
+                FacadeWall none = walls.Single(w => w.Length < 1e-6), six = walls.Single(w => w != none);
+                BaseGridElement grid = Assert.Single(Inserted<BaseGridElement>(view));
+                Assert.Equal(six.GridGuid, grid.ObjectGuid);
+                Assert.Equal(Guid.Empty, none.GridGuid);
+            });
+        }
+
         /// <summary>A wall clicked in the plan is selected and brings up the window's edit tab with the buttons of
         /// what a wall allows (moving, rotating, mirroring); it refuses stretching alone.</summary>
         [Fact]

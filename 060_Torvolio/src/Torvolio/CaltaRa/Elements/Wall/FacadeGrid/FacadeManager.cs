@@ -79,7 +79,8 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
         public static void GetFacadeFront(List<List<WallSideData>> facadeItems, FacadeWall facadeWall, Document doc)
         {
             // A wall already in a group is skipped, so each coplanar group is built only once,
-            // from the first of its walls found.
+            // from the first of its walls found. A wall without solids (of zero length) has no
+            // faces and joins no group, as in GetWallsInPlane.
             bool listed = false;
             foreach (var items in facadeItems)
             {
@@ -89,7 +90,7 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
                     break;
                 }
             }
-            if (listed)
+            if (listed || facadeWall.Solids.Count == 0)
                 return;
 
             Poly3ExList sidePolys = facadeWall.GetWallSideFacePolys(facadeWall.WallSides[0].IsOutside() ? 2 : 0, 0, false);
