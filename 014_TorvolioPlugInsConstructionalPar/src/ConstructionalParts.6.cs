@@ -48,10 +48,10 @@ namespace Torvolio.PlugIns.ConstructionalParts
         /// </summary>
         private static void OnAddDialogPages(object dialogData, AddDialogPagesEventArgs e)
         {
-            // The facade grid's own properties (of the facade grid and of the facade wall tool) get
-            // the page that the facade wall's dialog shows.
+            // The facade grid's properties (of the facade grid, of the facade wall tool and of a facade
+            // wall) get the facade grid page; in a dialog it edits the dialog's copy, which OK applies.
             var facadeWallGridProperties = dialogData as Torvolio.CaltaRa.Elements.Wall.FacadeGrid.FacadeWallGridProperties;
-            if (facadeWallGridProperties != null && !(facadeWallGridProperties.Parent is FacadeWall))
+            if (facadeWallGridProperties != null)
             {
                 var facadeWallGridPropertiesPage = new FacadeWallGridPropertiesPage();
                 facadeWallGridPropertiesPage.SetDataReference(facadeWallGridProperties);
@@ -146,18 +146,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
                             }
                             else if (baseWallProperties2.Parent is FacadeWall)
                             {
-                                var facadeWallGridPropertiesPage = new FacadeWallGridPropertiesPage();
-                                facadeWallGridPropertiesPage.SetDataReference(((FacadeWall)baseWallProperties2.Parent).FacadeProps);
-                                facadeWallGridPropertiesPage.TreeImage = ResourceHelper.LoadBitmap("imgWall16");
-                                facadeWallGridPropertiesPage.ListImage = ResourceHelper.LoadBitmap("imgWall32");
-                                if (e.ParentPageNode != null)
-                                {
-                                    e.ParentPageNode.PageNodes.Add(facadeWallGridPropertiesPage);
-                                }
-                                else
-                                {
-                                    e.PageContainer.PageNodes.Add(facadeWallGridPropertiesPage);
-                                }
+                                // The facade wall's page comes with its grid properties (above).
                             }
                             else if (baseWallProperties2.Parent is BaseBearer)
                             {

@@ -712,6 +712,48 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>A facade wall of 6 with a grid of 2 wide fields; a field width of 1 typed into the wall's own dialog
+        /// (OK) builds its grid anew with 6 columns. Undo gives back the grid of 2 wide fields and the wall stays linked
+        /// to it.</summary>
+        [Fact]
+        public void TheFacadeWallsDialogBuildsItsGridAnewWithTheTypedFieldWidth()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                Func<Form, Button> typeWidth(string text) => dialog =>
+                {
+                    TextBoxBase width = ProgramWindow.AllControls(ProgramWindow.AllControls(dialog).OfType<NumericEditor>()
+                        .Single(n => n.Name == "numElementWidth")).OfType<TextBoxBase>().First();
+                    width.Focus();
+                    width.Text = text;
+                    Button ok = ProgramWindow.Confirm(dialog);
+                    ok.Focus();
+                    return ok;
+                };
+                ClickPlugInTool(window, view, "WallFacade", "WallHow1");
+                ProgramWindow.Answering(typeWidth("2"), () => ProgramWindow.Point(0, 0));
+                ProgramWindow.Point(6, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                ProgramWindow.Key(view, Keys.Escape);
+                FacadeWall wall = Assert.Single(Inserted<FacadeWall>(view));
+                BaseGridElement grid = Assert.Single(Inserted<BaseGridElement>(view));
+                Assert.Equal(4, grid.Columns.Count);
+
+                CyApp.ActiveDocument.SelectObject(wall, true);
+                Assert.Single(ProgramWindow.Answering(typeWidth("1"), () => window.InvokeToolClickEvent("EditProperties")));
+                Assert.Equal(1.0, ((Torvolio.CaltaRa.Elements.Grids.BaseGridProperties)grid.Props).ElementWidth, 6);
+                Assert.Equal(6, grid.Columns.Count);
+                Assert.Equal(6, Inserted<BaseGridColumnElement>(view).Count);
+
+                window.InvokeToolClickEvent("Undo");
+                grid = Assert.Single(Inserted<BaseGridElement>(view));
+                Assert.Equal(2.0, ((Torvolio.CaltaRa.Elements.Grids.BaseGridProperties)grid.Props).ElementWidth, 6);
+                Assert.Equal(4, grid.Columns.Count);
+                Assert.Equal(grid.ObjectGuid, Assert.Single(Inserted<FacadeWall>(view)).GridGuid);
+            });
+        }
+
         /// <summary>A wall clicked in the plan is selected and brings up the window's edit tab with the buttons of
         /// what a wall allows (moving, rotating, mirroring); it refuses stretching alone.</summary>
         [Fact]

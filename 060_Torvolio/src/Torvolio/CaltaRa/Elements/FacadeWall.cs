@@ -9,6 +9,7 @@ using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CaltaRa.Elements.Wall.FacadeGrid;
 using Torvolio.CaltaRa.Resources;
 using Torvolio.CyCore;
+using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Grids;
 using Torvolio.CyCore.Editing;
 using Torvolio.CyCore.Editing.AssignProperties;
@@ -39,7 +40,10 @@ namespace Torvolio.CaltaRa.Elements
         public FacadeWall(Torvolio.CyCore.Document doc, IAECModelNode parentNode, Vector3 p1, Vector3 p2, double ll, double ul,
             IList propsList) : base( doc, parentNode, p1, p2, ll, ul, propsList) {}
 
-        public FacadeWall(FacadeWall source) : base(source) {}
+        public FacadeWall(FacadeWall source) : base(source) {
+            // the copy (also the one Undo puts back) stays linked to the wall's grid
+            gridGuid = source.gridGuid;
+        }
 
         protected FacadeWall(SerializationInfo info, StreamingContext context) : base(info, context) {
             // gridGuid is only stored from object version 4 on. Older files leave it as
@@ -139,6 +143,22 @@ namespace Torvolio.CaltaRa.Elements
             args.PageDialog.PreviewEventHandling = PageEventHandlingType.None;
 
             return stripDialog;
+        }
+
+        /// <summary>
+        /// The facade grid built along the wall takes the grid sizes of the wall's dialog and is built anew
+        /// with them, as in its own dialog; it keeps its contours, and the open undo entry keeps the grid.
+        /// </summary>
+        protected override void OnAppliedData(AppliedDataEventArgs eventArgs) {
+            base.OnAppliedData(eventArgs);
+            FacadeWallGridElement grid = Document.FindBaseObjectByGuid(gridGuid) as FacadeWallGridElement;
+            if (grid == null)
+                return;
+            FacadeWallGridProperties sizes = new FacadeWallGridProperties(FacadeProps);
+            sizes.Contours.Clear();
+            sizes.Contours.AddRange(grid.FacadeProps.Contours);
+            Document.DocUndoManager.AddElement(grid);
+            grid.ApplyDataToObject(new BasePropertiesCollList { sizes }, eventArgs.EventArgs);
         }
 
         public Guid GridGuid {
