@@ -659,6 +659,101 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>The facade wall has its button among the wall tool's kinds in the window (Constructional parts,
+        /// Wall tool, Wall facade); clicked, and "Multi two points" after it, it draws a facade wall with its grid. An
+        /// Escape after the first point of a second wall ends that chain and keeps the tool.</summary>
+        [Fact]
+        public void TheFacadeWallIsClickedUnderTheWallToolAndDrawsAFacadeWall()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                UltraToolbarsManager toolbars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("ConstructionalParts").ToString());
+                PopupMenuTool walls = (PopupMenuTool)toolbars.Toolbars["What"].Tools[ResourceHelper.GetGuid("WallTool").ToString()];
+                ToolBase facade = walls.Tools.Cast<ToolBase>().Single(t => t.Key == ResourceHelper.GetGuid("WallFacade").ToString());
+                Assert.Equal("Wall facade", facade.SharedProps.Caption);
+                window.InvokeToolClickEvent(facade.Key);
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("WallHow1").ToString());
+                Assert.IsType<Wall.FacadeWallTool>(CyApp.ActiveDocument.ToolStack.Peek());
+                Assert.Single(ProgramWindow.Answering(dialog => ProgramWindow.Confirm(dialog), () => ProgramWindow.Point(0, 0)));
+                ProgramWindow.Point(4, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                Assert.IsType<Wall.FacadeWallTool>(CyApp.ActiveDocument.ToolStack.Peek());
+                ProgramWindow.Key(view, Keys.Escape);
+                FacadeWall wall = Assert.Single(Inserted<FacadeWall>(view));
+                Assert.Equal(4.0, wall.Length, 6);
+                Assert.Equal(wall.GridGuid, Assert.Single(Inserted<BaseGridElement>(view)).ObjectGuid);
+            });
+        }
+
+        /// <summary>A facade wall whose second point is clicked on its first is a wall of no length, which has no face
+        /// for a grid: the chain goes on from there to a wall of 6, and when the tool ends only that wall gets a
+        /// grid.</summary>
+        [Fact]
+        public void AFacadeWallOfNoLengthGetsNoGridAndTheNextOneDoes()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "WallFacade", "WallHow1");
+                Assert.Single(ProgramWindow.Answering(dialog => ProgramWindow.Confirm(dialog), () => ProgramWindow.Point(0, 0)));
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                ProgramWindow.Key(view, Keys.Escape);
+                Assert.True(CyApp.ActiveDocument.ToolStack.IsEmpty);
+                List<FacadeWall> walls = Inserted<FacadeWall>(view);
+                Assert.Equal(2, walls.Count);
+                FacadeWall none = walls.Single(w => w.Length < 1e-6), six = walls.Single(w => w != none);
+                BaseGridElement grid = Assert.Single(Inserted<BaseGridElement>(view));
+                Assert.Equal(six.GridGuid, grid.ObjectGuid);
+                Assert.Equal(Guid.Empty, none.GridGuid);
+            });
+        }
+
+        /// <summary>A facade wall of 6 with a grid of 2 wide fields; a field width of 1 typed into the wall's own dialog
+        /// (OK) builds its grid anew with 6 columns. Undo gives back the grid of 2 wide fields and the wall stays linked
+        /// to it.</summary>
+        [Fact]
+        public void TheFacadeWallsDialogBuildsItsGridAnewWithTheTypedFieldWidth()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                Func<Form, Button> typeWidth(string text) => dialog =>
+                {
+                    TextBoxBase width = ProgramWindow.AllControls(ProgramWindow.AllControls(dialog).OfType<NumericEditor>()
+                        .Single(n => n.Name == "numElementWidth")).OfType<TextBoxBase>().First();
+                    width.Focus();
+                    width.Text = text;
+                    Button ok = ProgramWindow.Confirm(dialog);
+                    ok.Focus();
+                    return ok;
+                };
+                ClickPlugInTool(window, view, "WallFacade", "WallHow1");
+                ProgramWindow.Answering(typeWidth("2"), () => ProgramWindow.Point(0, 0));
+                ProgramWindow.Point(6, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                ProgramWindow.Key(view, Keys.Escape);
+                FacadeWall wall = Assert.Single(Inserted<FacadeWall>(view));
+                BaseGridElement grid = Assert.Single(Inserted<BaseGridElement>(view));
+                Assert.Equal(4, grid.Columns.Count);
+
+                CyApp.ActiveDocument.SelectObject(wall, true);
+                Assert.Single(ProgramWindow.Answering(typeWidth("1"), () => window.InvokeToolClickEvent("EditProperties")));
+                Assert.Equal(1.0, ((Torvolio.CaltaRa.Elements.Grids.BaseGridProperties)grid.Props).ElementWidth, 6);
+                Assert.Equal(6, grid.Columns.Count);
+                Assert.Equal(6, Inserted<BaseGridColumnElement>(view).Count);
+
+                window.InvokeToolClickEvent("Undo");
+                grid = Assert.Single(Inserted<BaseGridElement>(view));
+                Assert.Equal(2.0, ((Torvolio.CaltaRa.Elements.Grids.BaseGridProperties)grid.Props).ElementWidth, 6);
+                Assert.Equal(4, grid.Columns.Count);
+                Assert.Equal(grid.ObjectGuid, Assert.Single(Inserted<FacadeWall>(view)).GridGuid);
+            });
+        }
+
         /// <summary>A wall clicked in the plan is selected and brings up the window's edit tab with the buttons of
         /// what a wall allows (moving, rotating, mirroring); it refuses stretching alone.</summary>
         [Fact]
