@@ -25,6 +25,12 @@ namespace Torvolio.DalbeNia.Tests
         /// tree's context menu; the forms it opens are answered with OK.</summary>
         static void Click(DocumentViewer viewer, Document doc, object tag, string key)
         {
+            Click(viewer, doc, tag, key, form => ProgramWindow.AllControls(form).OfType<System.Windows.Forms.Button>().FirstOrDefault(b => b.Text.Replace("&", "") == "OK"));
+        }
+
+        /// <summary>The same, the forms answered by <paramref name="answer"/>.</summary>
+        static void Click(DocumentViewer viewer, Document doc, object tag, string key, System.Func<System.Windows.Forms.Form, System.Windows.Forms.Button> answer)
+        {
             UltraTree tree = Tree(viewer);
             tree.ActiveNode = new[] { tree.Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc) }
                 .SelectMany(n => new[] { n }.Concat(Below(n))).First(n => n.Tag == tag);
@@ -37,7 +43,7 @@ namespace Torvolio.DalbeNia.Tests
                 item = tree.ContextMenuStrip.Items.Cast<ToolStripItem>().First(i => i.Tag is ToolBase t && t.Key == key);
                 tree.ContextMenuStrip.Close();
             }
-            ProgramWindow.Answering("OK", item.PerformClick);
+            ProgramWindow.Answering(answer, item.PerformClick);
         }
 
         /// <summary>A document of File/New is listed in the window's document viewer: its node holds the building,
@@ -281,6 +287,56 @@ namespace Torvolio.DalbeNia.Tests
                 Assert.Same(undone, line.Foil);
                 Assert.Contains(undone, Below(Tree(viewer).Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc)).Select(node => node.Tag));
             });
+        }
+
+        /// <summary>A story's height typed on its properties dialog (the explorer's Properties, OK), then Undo: the
+        /// building's story has its old height and its layer, which is in the document, in the tree and the one drawn
+        /// on; Redo gives the new height back with the layer still in the document.</summary>
+        [Fact]
+        public void UndoAfterChangingAStorysHeightKeepsItsLayer()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
+                Document doc = Application.ActiveDocument;
+                BBuilding building = AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single();
+                BStory story = building.Stories.Cast<BStory>().Single();
+                BFoil foil = story.Foils.BaseObjectList.Cast<BFoil>().Single();
+                double height = story.Height;
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                Click(viewer, doc, story, "Properties", form =>
+                {
+                    System.Windows.Forms.Control field = ProgramWindow.AllControls(form).FirstOrDefault(c => c.Name == "numHeight");
+                    if (field == null)
+                        return null;
+                    System.Windows.Forms.TextBox box = ProgramWindow.AllControls(field).OfType<System.Windows.Forms.TextBox>().First();
+                    Raise(box, "OnEnter");
+                    box.Text = "3.1";
+                    Raise(box, "OnLeave");
+                    return ProgramWindow.Confirm(form);
+                });
+                Assert.Equal(3.1, story.Height, 6);
+
+                window.InvokeToolClickEvent("Undo");
+                BStory undone = building.Stories.Cast<BStory>().Single();
+                Assert.Equal(height, undone.Height, 6);
+                Assert.Same(foil, undone.Foils.BaseObjectList.Cast<BFoil>().Single());
+                Assert.Contains(foil, doc.DocumentGroup.BaseObjectList.Cast<BFoil>());
+                Assert.Same(foil, Application.ActiveFoil);
+                Assert.Contains(foil, Below(Tree(viewer).Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc)).Select(node => node.Tag));
+
+                window.InvokeToolClickEvent("Redo");
+                Assert.Equal(3.1, building.Stories.Cast<BStory>().Single().Height, 6);
+                Assert.Contains(foil, doc.DocumentGroup.BaseObjectList.Cast<BFoil>());
+            });
+        }
+
+        /// <summary>Raises a focus event of a control (OnEnter, OnLeave) as the window system raises it.</summary>
+        static void Raise(System.Windows.Forms.Control control, string what)
+        {
+            typeof(System.Windows.Forms.Control).GetMethod(what, BindingFlags.Instance | BindingFlags.NonPublic).Invoke(control, new object[] { System.EventArgs.Empty });
         }
     }
 }

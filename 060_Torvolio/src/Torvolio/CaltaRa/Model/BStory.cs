@@ -265,6 +265,7 @@ namespace Torvolio.CaltaRa.Model
 				this.currentRoom = this.rooms[0];
 			}
 			this.foils = source.Foils.Clone() as BGroup;
+			this.foils.BaseObjectList.AddRange(source.Foils.BaseObjectList);
 			if (this.foils.BaseObjectList.Count > 0)
 			{
 				this.currentFoil = this.foils.BaseObjectList[0] as BFoil;
@@ -707,6 +708,12 @@ namespace Torvolio.CaltaRa.Model
 		/// </summary>
 		public override void UpdateModified(BaseObjectEventArgs eventArgs)
 		{
+			// Undo's copy of a changed storey hands its undo insert on to the document, where the copy
+			// hears it and puts the storey's layers back.
+			if (eventArgs.Description == BaseObjectEventDescription.ObjectUndoInserted)
+			{
+				base.UpdateModified(eventArgs);
+			}
 			if (eventArgs.Description == BaseObjectEventDescription.Moved)
 			{
 				BaseCeiling ceiling = this.GetCeiling();
