@@ -333,6 +333,43 @@ namespace Torvolio.DalbeNia.Tests
             });
         }
 
+        /// <summary>A building renamed on its properties dialog (the explorer's Properties, OK), then Undo: the
+        /// environment and the tree list the building once, with its old name; Redo lists it once with the new name.</summary>
+        [Fact]
+        public void UndoAfterRenamingABuildingOnItsDialogListsItOnce()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                Document doc = Application.ActiveDocument;
+                BEnvironment env = AECManager.GetEnvironment(doc);
+                BBuilding building = env.Buildings.Cast<BBuilding>().Single();
+                string name = building.Props.ObjectName;
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                Click(viewer, doc, building, "Properties", form =>
+                {
+                    System.Windows.Forms.Control field = ProgramWindow.AllControls(form).FirstOrDefault(c => c.Name == "txtName");
+                    if (field == null)
+                        return null;
+                    field.Text = "Main house";
+                    return ProgramWindow.Confirm(form);
+                });
+                Assert.Equal("Main house", env.Buildings.Cast<BBuilding>().Single().Props.ObjectName);
+                System.Func<IEnumerable<BBuilding>> listed = () =>
+                    Below(Tree(viewer).Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc)).Select(node => node.Tag).OfType<BBuilding>();
+
+                window.InvokeToolClickEvent("Undo");
+                BBuilding undone = env.Buildings.Cast<BBuilding>().Single();
+                Assert.Equal(name, undone.Props.ObjectName);
+                Assert.Same(undone, doc.FindBaseObjectByGuid(building.ObjectGuid));
+                Assert.Equal(new[] { undone }, listed());
+
+                window.InvokeToolClickEvent("Redo");
+                Assert.Equal("Main house", env.Buildings.Cast<BBuilding>().Single().Props.ObjectName);
+                Assert.Single(listed());
+            });
+        }
+
         /// <summary>Raises a focus event of a control (OnEnter, OnLeave) as the window system raises it.</summary>
         static void Raise(System.Windows.Forms.Control control, string what)
         {

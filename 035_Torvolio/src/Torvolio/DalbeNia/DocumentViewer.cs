@@ -231,9 +231,9 @@ namespace Torvolio.DalbeNia
 					BEnvironment env = oldBuild.Parent as BEnvironment;
 					if (env != null)
 					{
-						// The same building is removed first and then added again.
+						// The replaced building leaves the environment; the building that takes its
+						// place is listed by the document's undo insert.
 						env.RemoveBuilding(oldBuild);
-						env.AddBuilding(oldBuild);
 					}
 					// Set ActiveFoil
 					foreach (IView view in doc.Views)
