@@ -207,7 +207,7 @@ namespace Torvolio.ZenlaFen
         {
           tb = toolbarsManager.Toolbars["SimplePlugIn"];
         } //if
-        else if (toolBar == ApplicationToolbars.View || toolBar == ApplicationToolbars.ViewZoom)
+        else if (toolBar == ApplicationToolbars.View || toolBar == ApplicationToolbars.ViewZoom || toolBar == ApplicationToolbars.FoilToolbar)
         {
           tb = viewToolbar;
         } //if

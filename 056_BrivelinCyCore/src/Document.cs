@@ -296,8 +296,7 @@ namespace Torvolio.CyCore
 		/// <summary>
 		/// Moves the objects into another foil of the document: each is taken out of its foil and
 		/// put into the destination foil (sendEvents: the remove and insert events are raised).
-		/// The undo manager has no entry kind that restores an object's foil, so no undo entry is
-		/// made.
+		/// Undo gives the foils back as they were before the move.
 		/// </summary>
 		public void ChangeObjectFoil(BaseObjectCollList objects, BFoil destinationFoil, bool sendEvents)
 			{
@@ -312,6 +311,26 @@ namespace Torvolio.CyCore
 				moving[i] = objects[i] as BaseObject;
 				}
 
+			// The move is one undo step: the foils it takes objects from and the one it puts them into are
+			// recorded as they are, and Undo puts them back with their objects.
+			List<BFoil> foils = new List<BFoil>();
+			foreach (BaseObject baseObject in moving)
+				{
+				if (baseObject != null && baseObject.Foil != null && !foils.Contains(baseObject.Foil))
+					{
+					foils.Add(baseObject.Foil);
+					}
+				}
+			if (!foils.Contains(destinationFoil))
+				{
+				foils.Add(destinationFoil);
+				}
+			this.docUndoManager.OpenEntry(UndoManager.UndoType.Changed, null);
+			foreach (BFoil foil in foils)
+				{
+				this.docUndoManager.AddElement(foil);
+				}
+
 			bool viewMansAreDisabled = this.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
 			try
 				{
@@ -324,6 +343,7 @@ namespace Torvolio.CyCore
 					this.Remove(baseObject, UndoMode.None, false, sendEvents);
 					this.Insert(baseObject, destinationFoil, UndoMode.None, false, sendEvents);
 					}
+				this.docUndoManager.CloseEntry();
 				}
 			finally
 				{

@@ -370,6 +370,60 @@ namespace Torvolio.DalbeNia.Tests
             });
         }
 
+        /// <summary>A wall drawn on the story's first layer (the wall tool), selected, and moved with the window's
+        /// "Move objects to foil" (the explorer's tool on the view toolbar) to a new layer chosen in its dialog: the new
+        /// layer holds the wall; Undo puts it back on the first layer, which the story and the tree hold, and the plan
+        /// draws it.</summary>
+        [Fact]
+        public void AWallMovedToAnotherLayerGoesBackWithUndo()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
+                Document doc = Application.ActiveDocument;
+                BStory story = AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().Single();
+                BFoil first = story.CurrentFoil;
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                Click(viewer, doc, story, "NewFoil");
+                BFoil added = story.Foils.BaseObjectList.Cast<BFoil>().Single(f => f != first);
+                Click(viewer, doc, first, "SetCurrent");
+                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Constructional parts").Key);
+                window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Wall tool").Key);
+                window.InvokeToolClickEvent(bars.Toolbars["How"].Tools.Cast<ToolBase>()
+                    .First(t => t.SharedProps.Caption == "Multi two points" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(4, 0);
+                ProgramWindow.Key(window.ActiveMdiChild, System.Windows.Forms.Keys.Escape);
+                ProgramWindow.Key(window.ActiveMdiChild, System.Windows.Forms.Keys.Escape);
+                BaseObject wall = first.BaseObjectList.Cast<BaseObject>().Single(o => o.GetType().Name.EndsWith("Wall"));
+                doc.SelectObject(wall, true);
+
+                string move = bars.Toolbars["Window"].Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Move objects to foil").Key;
+                ProgramWindow.Answering(form =>
+                {
+                    UltraTree layers = ProgramWindow.AllControls(form).OfType<UltraTree>().FirstOrDefault();
+                    if (layers == null)
+                        return null;
+                    Below(layers.Nodes[0]).Single(n => n.Tag == added).CheckedState = System.Windows.Forms.CheckState.Checked;
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent(move));
+                Assert.Same(added, wall.Foil);
+                Assert.DoesNotContain(wall, first.BaseObjectList.Cast<BaseObject>());
+
+                window.InvokeToolClickEvent("Undo");
+                BFoil back = (BFoil)doc.FindBaseObjectByGuid(first.ObjectGuid);
+                Assert.Same(back, wall.Foil);
+                Assert.Contains(wall, back.BaseObjectList.Cast<BaseObject>());
+                Assert.DoesNotContain(wall, ((BFoil)doc.FindBaseObjectByGuid(added.ObjectGuid)).BaseObjectList.Cast<BaseObject>());
+                Assert.Contains(back, story.Foils.BaseObjectList.Cast<BFoil>());
+                Assert.Contains(back, Below(Tree(viewer).Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc)).Select(node => node.Tag));
+                Assert.NotNull(((ViewMan2D)Application.ActiveViewMap.ViewMan).ObjectV2DDictionary[wall]);
+            });
+        }
+
         /// <summary>Raises a focus event of a control (OnEnter, OnLeave) as the window system raises it.</summary>
         static void Raise(System.Windows.Forms.Control control, string what)
         {
