@@ -334,7 +334,8 @@ namespace Torvolio.DalbeNia.Tests
         }
 
         /// <summary>A building renamed on its properties dialog (the explorer's Properties, OK), then Undo: the
-        /// environment and the tree list the building once, with its old name; Redo lists it once with the new name.</summary>
+        /// environment and the tree list the building once, with its old name, and its story names it as its building;
+        /// Redo lists it once with the new name.</summary>
         [Fact]
         public void UndoAfterRenamingABuildingOnItsDialogListsItOnce()
         {
@@ -363,6 +364,7 @@ namespace Torvolio.DalbeNia.Tests
                 Assert.Equal(name, undone.Props.ObjectName);
                 Assert.Same(undone, doc.FindBaseObjectByGuid(building.ObjectGuid));
                 Assert.Equal(new[] { undone }, listed());
+                Assert.Same(undone, undone.Stories.Cast<BStory>().Single().Building);
 
                 window.InvokeToolClickEvent("Redo");
                 Assert.Equal("Main house", env.Buildings.Cast<BBuilding>().Single().Props.ObjectName);

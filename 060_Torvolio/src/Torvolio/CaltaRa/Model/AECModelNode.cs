@@ -48,6 +48,7 @@ namespace Torvolio.CaltaRa.Model
 		public IAECModelNode Parent
 		{
 			get { return this.parent; }
+			internal set { this.parent = value; }
 		}
 
 		public bool IsRoot

@@ -1551,6 +1551,8 @@ namespace Torvolio.CaltaRa.Model
 
             foreach (BStory story in _stories)
             {
+                // The stories are this building's (Undo's copy of a changed building takes them over).
+                story.Parent = this;
                 // When undoing a deletion, UndoInsert avoids a refresh that would call this
                 // handler again.
                 if (eventArgs != null &&  eventArgs.Description == BaseObjectEventDescription.obedReorderedChildrenAdded)
