@@ -290,8 +290,8 @@ namespace Torvolio.DalbeNia.Tests
         }
 
         /// <summary>A story's height typed on its properties dialog (the explorer's Properties, OK), then Undo: the
-        /// building's story has its old height and its layer, which is in the document, in the tree and the one drawn
-        /// on; Redo gives the new height back with the layer still in the document.</summary>
+        /// building's story has its old height and its layer, which names it as its story and is in the document, in the
+        /// tree and the one drawn on; Redo gives the new height back with the layer still in the document.</summary>
         [Fact]
         public void UndoAfterChangingAStorysHeightKeepsItsLayer()
         {
@@ -323,6 +323,7 @@ namespace Torvolio.DalbeNia.Tests
                 BStory undone = building.Stories.Cast<BStory>().Single();
                 Assert.Equal(height, undone.Height, 6);
                 Assert.Same(foil, undone.Foils.BaseObjectList.Cast<BFoil>().Single());
+                Assert.Same(undone, ((BFoilAEC)foil).Story);
                 Assert.Contains(foil, doc.DocumentGroup.BaseObjectList.Cast<BFoil>());
                 Assert.Same(foil, Application.ActiveFoil);
                 Assert.Contains(foil, Below(Tree(viewer).Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc)).Select(node => node.Tag));

@@ -614,7 +614,7 @@ namespace Torvolio.CaltaRa
 
 		/// <summary>Gets the related story.</summary>
 		public BStory Story
-		{ get { return m_Story; } }
+		{ get { return m_Story; } internal set { m_Story = value; } }
 
 
 		/// <summary>>This member overrides BaseObject.IgnoreOtherFoils.</summary>

@@ -34,6 +34,11 @@ namespace Torvolio.CaltaRa.Model
                 {
                     Document.AddFoil((BFoil)foil, true);
                 }
+                // The layers are this storey's (Undo's copy of a changed storey takes them over).
+                if (foil is BFoilAEC)
+                {
+                    ((BFoilAEC)foil).Story = this;
+                }
             }
         }
 
