@@ -25,6 +25,12 @@ namespace Torvolio.DalbeNia.Tests
         /// tree's context menu; the forms it opens are answered with OK.</summary>
         static void Click(DocumentViewer viewer, Document doc, object tag, string key)
         {
+            Click(viewer, doc, tag, key, form => ProgramWindow.AllControls(form).OfType<System.Windows.Forms.Button>().FirstOrDefault(b => b.Text.Replace("&", "") == "OK"));
+        }
+
+        /// <summary>The same, the forms answered by <paramref name="answer"/>.</summary>
+        static void Click(DocumentViewer viewer, Document doc, object tag, string key, System.Func<System.Windows.Forms.Form, System.Windows.Forms.Button> answer)
+        {
             UltraTree tree = Tree(viewer);
             tree.ActiveNode = new[] { tree.Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc) }
                 .SelectMany(n => new[] { n }.Concat(Below(n))).First(n => n.Tag == tag);
@@ -37,7 +43,7 @@ namespace Torvolio.DalbeNia.Tests
                 item = tree.ContextMenuStrip.Items.Cast<ToolStripItem>().First(i => i.Tag is ToolBase t && t.Key == key);
                 tree.ContextMenuStrip.Close();
             }
-            ProgramWindow.Answering("OK", item.PerformClick);
+            ProgramWindow.Answering(answer, item.PerformClick);
         }
 
         /// <summary>A document of File/New is listed in the window's document viewer: its node holds the building,
@@ -281,6 +287,150 @@ namespace Torvolio.DalbeNia.Tests
                 Assert.Same(undone, line.Foil);
                 Assert.Contains(undone, Below(Tree(viewer).Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc)).Select(node => node.Tag));
             });
+        }
+
+        /// <summary>A story's height typed on its properties dialog (the explorer's Properties, OK), then Undo: the
+        /// building's story has its old height and its layer, which names it as its story and is in the document, in the
+        /// tree and the one drawn on; Redo gives the new height back with the layer still in the document.</summary>
+        [Fact]
+        public void UndoAfterChangingAStorysHeightKeepsItsLayer()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
+                Document doc = Application.ActiveDocument;
+                BBuilding building = AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single();
+                BStory story = building.Stories.Cast<BStory>().Single();
+                BFoil foil = story.Foils.BaseObjectList.Cast<BFoil>().Single();
+                double height = story.Height;
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                Click(viewer, doc, story, "Properties", form =>
+                {
+                    System.Windows.Forms.Control field = ProgramWindow.AllControls(form).FirstOrDefault(c => c.Name == "numHeight");
+                    if (field == null)
+                        return null;
+                    System.Windows.Forms.TextBox box = ProgramWindow.AllControls(field).OfType<System.Windows.Forms.TextBox>().First();
+                    Raise(box, "OnEnter");
+                    box.Text = "3.1";
+                    Raise(box, "OnLeave");
+                    return ProgramWindow.Confirm(form);
+                });
+                Assert.Equal(3.1, story.Height, 6);
+
+                window.InvokeToolClickEvent("Undo");
+                BStory undone = building.Stories.Cast<BStory>().Single();
+                Assert.Equal(height, undone.Height, 6);
+                Assert.Same(foil, undone.Foils.BaseObjectList.Cast<BFoil>().Single());
+                Assert.Same(undone, ((BFoilAEC)foil).Story);
+                Assert.Contains(foil, doc.DocumentGroup.BaseObjectList.Cast<BFoil>());
+                Assert.Same(foil, Application.ActiveFoil);
+                Assert.Contains(foil, Below(Tree(viewer).Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc)).Select(node => node.Tag));
+
+                window.InvokeToolClickEvent("Redo");
+                Assert.Equal(3.1, building.Stories.Cast<BStory>().Single().Height, 6);
+                Assert.Contains(foil, doc.DocumentGroup.BaseObjectList.Cast<BFoil>());
+            });
+        }
+
+        /// <summary>A building renamed on its properties dialog (the explorer's Properties, OK), then Undo: the
+        /// environment and the tree list the building once, with its old name, and its story names it as its building;
+        /// Redo lists it once with the new name.</summary>
+        [Fact]
+        public void UndoAfterRenamingABuildingOnItsDialogListsItOnce()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                Document doc = Application.ActiveDocument;
+                BEnvironment env = AECManager.GetEnvironment(doc);
+                BBuilding building = env.Buildings.Cast<BBuilding>().Single();
+                string name = building.Props.ObjectName;
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                Click(viewer, doc, building, "Properties", form =>
+                {
+                    System.Windows.Forms.Control field = ProgramWindow.AllControls(form).FirstOrDefault(c => c.Name == "txtName");
+                    if (field == null)
+                        return null;
+                    field.Text = "Main house";
+                    return ProgramWindow.Confirm(form);
+                });
+                Assert.Equal("Main house", env.Buildings.Cast<BBuilding>().Single().Props.ObjectName);
+                System.Func<IEnumerable<BBuilding>> listed = () =>
+                    Below(Tree(viewer).Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc)).Select(node => node.Tag).OfType<BBuilding>();
+
+                window.InvokeToolClickEvent("Undo");
+                BBuilding undone = env.Buildings.Cast<BBuilding>().Single();
+                Assert.Equal(name, undone.Props.ObjectName);
+                Assert.Same(undone, doc.FindBaseObjectByGuid(building.ObjectGuid));
+                Assert.Equal(new[] { undone }, listed());
+                Assert.Same(undone, undone.Stories.Cast<BStory>().Single().Building);
+
+                window.InvokeToolClickEvent("Redo");
+                Assert.Equal("Main house", env.Buildings.Cast<BBuilding>().Single().Props.ObjectName);
+                Assert.Single(listed());
+            });
+        }
+
+        /// <summary>A wall drawn on the story's first layer (the wall tool), selected, and moved with the window's
+        /// "Move objects to foil" (the explorer's tool on the view toolbar) to a new layer chosen in its dialog: the new
+        /// layer holds the wall; Undo puts it back on the first layer, which the story and the tree hold, and the plan
+        /// draws it.</summary>
+        [Fact]
+        public void AWallMovedToAnotherLayerGoesBackWithUndo()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
+                Document doc = Application.ActiveDocument;
+                BStory story = AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().Single();
+                BFoil first = story.CurrentFoil;
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                Click(viewer, doc, story, "NewFoil");
+                BFoil added = story.Foils.BaseObjectList.Cast<BFoil>().Single(f => f != first);
+                Click(viewer, doc, first, "SetCurrent");
+                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Constructional parts").Key);
+                window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Wall tool").Key);
+                window.InvokeToolClickEvent(bars.Toolbars["How"].Tools.Cast<ToolBase>()
+                    .First(t => t.SharedProps.Caption == "Multi two points" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(4, 0);
+                ProgramWindow.Key(window.ActiveMdiChild, System.Windows.Forms.Keys.Escape);
+                ProgramWindow.Key(window.ActiveMdiChild, System.Windows.Forms.Keys.Escape);
+                BaseObject wall = first.BaseObjectList.Cast<BaseObject>().Single(o => o.GetType().Name.EndsWith("Wall"));
+                doc.SelectObject(wall, true);
+
+                string move = bars.Toolbars["Window"].Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Move objects to foil").Key;
+                ProgramWindow.Answering(form =>
+                {
+                    UltraTree layers = ProgramWindow.AllControls(form).OfType<UltraTree>().FirstOrDefault();
+                    if (layers == null)
+                        return null;
+                    Below(layers.Nodes[0]).Single(n => n.Tag == added).CheckedState = System.Windows.Forms.CheckState.Checked;
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent(move));
+                Assert.Same(added, wall.Foil);
+                Assert.DoesNotContain(wall, first.BaseObjectList.Cast<BaseObject>());
+
+                window.InvokeToolClickEvent("Undo");
+                BFoil back = (BFoil)doc.FindBaseObjectByGuid(first.ObjectGuid);
+                Assert.Same(back, wall.Foil);
+                Assert.Contains(wall, back.BaseObjectList.Cast<BaseObject>());
+                Assert.DoesNotContain(wall, ((BFoil)doc.FindBaseObjectByGuid(added.ObjectGuid)).BaseObjectList.Cast<BaseObject>());
+                Assert.Contains(back, story.Foils.BaseObjectList.Cast<BFoil>());
+                Assert.Contains(back, Below(Tree(viewer).Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc)).Select(node => node.Tag));
+                Assert.NotNull(((ViewMan2D)Application.ActiveViewMap.ViewMan).ObjectV2DDictionary[wall]);
+            });
+        }
+
+        /// <summary>Raises a focus event of a control (OnEnter, OnLeave) as the window system raises it.</summary>
+        static void Raise(System.Windows.Forms.Control control, string what)
+        {
+            typeof(System.Windows.Forms.Control).GetMethod(what, BindingFlags.Instance | BindingFlags.NonPublic).Invoke(control, new object[] { System.EventArgs.Empty });
         }
     }
 }
