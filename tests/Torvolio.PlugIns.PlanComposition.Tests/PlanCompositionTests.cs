@@ -48,8 +48,74 @@ namespace Torvolio.PlugIns.PlanComposition.Tests
                 frame.ViewMapChild.GetType().GetMethod("GetViewPort").Invoke(frame.ViewMapChild, new object[] { min, max });
                 Assert.Equal(5.0, max.x - min.x, 6);
                 Assert.Equal(3.0, max.y - min.y, 6);
+
+                // Undo takes the frame and its view out; Redo puts both back
+                window.InvokeToolClickEvent("Undo");
+                Assert.Empty(foil.BaseObjectList.OfType<BPlanChild2D>());
+                Assert.DoesNotContain(frame.ViewMapChild.ViewMan, doc.ViewManContainer.Cast<ViewMan>());
+                window.InvokeToolClickEvent("Redo");
+                Assert.Same(frame, Assert.Single(foil.BaseObjectList.OfType<BPlanChild2D>()));
+                Assert.Contains(frame.ViewMapChild.ViewMan, doc.ViewManContainer.Cast<ViewMan>());
                 ProgramWindow.Answering("OK", ((Form)view).Close);
             });
+        }
+
+        /// <summary>A frame clicked in the sheet is the active one, and the plug-in's delete tool takes it out with
+        /// its view; Undo puts both back, Redo takes them out again.</summary>
+        [Fact]
+        public void TheDeleteToolTakesTheClickedFrameOutAndUndoPutsItBack()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc;
+                IView view = NewSheet(window, out doc);
+                var plan = (ViewMapPlan)view.ViewMap;
+                var foil = (BViewPlan)plan.ViewFoil;
+                BPlanChild2D frame = Frame(view, 5, 5, 15, 11);
+                ViewMan frameView = frame.ViewMapChild.ViewMan;
+                System.Drawing.Rectangle rect = frame.ChildRect;
+                Control form = (Control)view;
+                form.Focus();
+                ProgramWindow.Mouse(form, "MouseMove", rect.X + rect.Width / 2, rect.Y + rect.Height / 2, MouseButtons.None);
+                ProgramWindow.Click(form, rect.X + rect.Width / 2, rect.Y + rect.Height / 2);
+                ProgramWindow.Wait(SystemInformation.DoubleClickTime + 300);
+                Assert.Same(frame, plan.ActivePlanChild);
+
+                typeof(PlanComposition).GetMethod("OnPlanChildDeleteTool", BindingFlags.NonPublic | BindingFlags.Static).Invoke(null, new object[] { view, Guid.Empty });
+                Assert.Empty(foil.BaseObjectList.OfType<BPlanChild2D>());
+                Assert.DoesNotContain(frameView, doc.ViewManContainer.Cast<ViewMan>());
+                window.InvokeToolClickEvent("Undo");
+                Assert.Same(frame, Assert.Single(foil.BaseObjectList.OfType<BPlanChild2D>()));
+                Assert.Contains(frameView, doc.ViewManContainer.Cast<ViewMan>());
+                window.InvokeToolClickEvent("Redo");
+                Assert.Empty(foil.BaseObjectList.OfType<BPlanChild2D>());
+                Assert.DoesNotContain(frameView, doc.ViewManContainer.Cast<ViewMan>());
+                ProgramWindow.Answering("OK", ((Form)view).Close);
+            });
+        }
+
+        /// <summary>A new document with a sheet at 1:100 made by the plan tool.</summary>
+        static IView NewSheet(Torvolio.ZenlaFen.MDIParent window, out Document doc)
+        {
+            PlugInData data = CyPlugInHost.PlugIns.Cast<PlugInData>().Single(d => d.PlugIn is PlanComposition);
+            ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+            doc = Application.ActiveDocument;
+            ProgramWindow.Answering(form =>
+            {
+                ProgramWindow.AllControls(form).OfType<ComboBox>().Single(c => c.Name == "cboScale").SelectedItem = "1:100";
+                return ProgramWindow.Confirm(form);
+            }, () => typeof(PlanComposition).GetMethod("OnPlanTool", BindingFlags.NonPublic | BindingFlags.Instance)
+                .Invoke(data.PlugIn, new object[] { Application.ActiveView, Guid.Empty }));
+            return Application.ActiveView;
+        }
+
+        /// <summary>A frame drawn with the 2D frame tool between two corners.</summary>
+        static BPlanChild2D Frame(IView view, double x1, double y1, double x2, double y2)
+        {
+            typeof(PlanComposition).GetMethod("OnPlanChild2DTool", BindingFlags.NonPublic | BindingFlags.Static).Invoke(null, new object[] { view, Guid.Empty });
+            ProgramWindow.Point(x1, y1);
+            ProgramWindow.Point(x2, y2);
+            return ((BViewPlan)((ViewMapPlan)view.ViewMap).ViewFoil).BaseObjectList.OfType<BPlanChild2D>().Single();
         }
     }
 }

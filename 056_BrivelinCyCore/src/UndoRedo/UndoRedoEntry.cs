@@ -579,6 +579,13 @@ namespace Torvolio.CyCore.UndoRedo
                             break;
                         default: // One or serveral objects were modified, the object is replaced by the original object
                         {
+                            // A changed entry's object that was removed after it was recorded is put back by Undo,
+                            // and Redo, which finds that same object in the document again, takes it out.
+                            if (theType == UndoManager.UndoType.Changed && (sceneObj == null || sceneObj == stackObj))
+                            {
+                                (sceneObj == null ? insertObjs : removeObjs).Add(sceneObj ?? obj);
+                                break;
+                            }
                             if (sceneObj != null)
                             {
                                 undoMan.Document.UndoChangeReplaceObject(sceneObj, stackObj);
@@ -596,6 +603,14 @@ namespace Torvolio.CyCore.UndoRedo
                         if (redomanObjs != null)
                         {
                             undoMan.Document.FinalizeUndoReplaceObjects(redomanObjs);
+                        }
+                        if (removeObjs.Count > 0)
+                        {
+                            undoMan.Document.UndoRemove(removeObjs);
+                        }
+                        if (insertObjs.Count > 0)
+                        {
+                            undoMan.Document.ReInsertDeletedObjects(insertObjs);
                         }
 
                         break;

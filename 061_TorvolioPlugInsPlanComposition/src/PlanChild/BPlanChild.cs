@@ -221,6 +221,18 @@ public abstract class BPlanChild : BaseObject
         }
     }
 
+    /// <summary>
+    /// Undo and Redo that put the child back tell it so as an event of its document.
+    /// </summary>
+    protected override void OnDocumentBaseObjectModified(Document sender, BaseObjectEventArgs eventArgs)
+    {
+        base.OnDocumentBaseObjectModified(sender, eventArgs);
+        if (eventArgs.Sender == this && eventArgs.Description == BaseObjectEventDescription.ObjectUndoInserted)
+        {
+            UpdateModified(eventArgs);
+        }
+    }
+
     [PublicAPI]
     public override void GetObjectData(SerializationInfo info, StreamingContext context)
     {
