@@ -4,6 +4,7 @@ using System.Reflection;
 using System.Windows.Forms;
 using Torvolio.CyCore;
 using Torvolio.CyCore.PlugIn;
+using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.PlugIns.PlanComposition.Plan;
 using Torvolio.PlugIns.PlanComposition.PlanChild;
@@ -90,6 +91,43 @@ namespace Torvolio.PlugIns.PlanComposition.Tests
                 window.InvokeToolClickEvent("Redo");
                 Assert.Empty(foil.BaseObjectList.OfType<BPlanChild2D>());
                 Assert.DoesNotContain(frameView, doc.ViewManContainer.Cast<ViewMan>());
+                ProgramWindow.Answering("OK", ((Form)view).Close);
+            });
+        }
+
+        /// <summary>The frame's properties dialog (Edit/Properties on the selected frame) sets its scale to 1:25:
+        /// the 10 x 6 frame on the 1:100 sheet shows 2.5 x 1.5 of the model; Undo shows the 1:50 view of 5 x 3
+        /// again, Redo the 1:25 one.</summary>
+        [Fact]
+        public void UndoTakesBackTheScaleChosenInTheFramesDialog()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc;
+                IView view = NewSheet(window, out doc);
+                var foil = (BViewPlan)((ViewMapPlan)view.ViewMap).ViewFoil;
+                BPlanChild2D frame = Frame(view, 5, 5, 15, 11);
+                doc.SelectObject(frame, true);
+                ProgramWindow.Answering(form =>
+                {
+                    var dialog = (CyPageDialog)form;
+                    dialog.PageContainer.SelectedPageNode = dialog.PageContainer.PageNodes.Cast<CyPageNode>().Single(n => n.DialogPage is PlanChild2DPropertiesPage);
+                    ProgramWindow.AllControls(form).OfType<ComboBox>().Single(c => c.Name == "cboScale").SelectedItem = "1:25";
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                Func<double> shown = () =>
+                {
+                    BPlanChild2D current = foil.BaseObjectList.OfType<BPlanChild2D>().Single();
+                    Vector3 min = new Vector3(), max = new Vector3();
+                    current.ViewMapChild.GetType().GetMethod("GetViewPort").Invoke(current.ViewMapChild, new object[] { min, max });
+                    Assert.Equal((max.x - min.x) * 100 / 10, ((ViewMan2D)current.ViewMapChild.ViewMan).Scale, 6);
+                    return max.x - min.x;
+                };
+                Assert.Equal(2.5, shown(), 6);
+                window.InvokeToolClickEvent("Undo");
+                Assert.Equal(5.0, shown(), 6);
+                window.InvokeToolClickEvent("Redo");
+                Assert.Equal(2.5, shown(), 6);
                 ProgramWindow.Answering("OK", ((Form)view).Close);
             });
         }

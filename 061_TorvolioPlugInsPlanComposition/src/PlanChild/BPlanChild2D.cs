@@ -456,6 +456,19 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
         }
 
         /// <summary>
+        /// Undo and Redo put this child in the changed child's place: the view it shares with it takes its scale.
+        /// </summary>
+        /// <param name="eventArgs">Event Arguments</param>
+        public override void UpdateModified(BaseObjectEventArgs eventArgs)
+        {
+            base.UpdateModified(eventArgs);
+            if (eventArgs.Description == BaseObjectEventDescription.ObjectUndoInserted)
+            {
+                this.OnAppliedData(null);
+            }
+        }
+
+        /// <summary>
         /// This method is called after any insert, move and resize operation.
         /// Inserts the objects into their corresponding view menager,
         /// move or resize details will be handled inside and comes
