@@ -132,6 +132,40 @@ namespace Torvolio.PlugIns.PlanComposition.Tests
             });
         }
 
+        /// <summary>A click on a corner of the active 10 x 6 frame starts its resize, and the corner point taken makes
+        /// it 20 x 10: at 1:50 on the 1:100 sheet it shows 10 x 5 of the model; Undo shows the 5 x 3 of the frame
+        /// as it was again, Redo the 10 x 5.</summary>
+        [Fact]
+        public void UndoTakesBackAFramesNewSize()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc;
+                IView view = NewSheet(window, out doc);
+                var plan = (ViewMapPlan)view.ViewMap;
+                BPlanChild2D frame = Frame(view, 5, 5, 15, 11);
+                plan.ActivePlanChild = frame;
+                System.Drawing.Point corner = plan.WCtoDC(new Vector3(15, 11, 0));
+                ProgramWindow.Mouse((Control)view, "MouseMove", corner.X, corner.Y, MouseButtons.None);
+                ProgramWindow.Click((Control)view, corner.X, corner.Y);
+                ProgramWindow.Wait(SystemInformation.DoubleClickTime + 300);
+                ProgramWindow.Point(25, 15);
+                Func<double> shown = () =>
+                {
+                    BPlanChild2D current = ((BViewPlan)plan.ViewFoil).BaseObjectList.OfType<BPlanChild2D>().Single();
+                    Vector3 min = new Vector3(), max = new Vector3();
+                    current.ViewMapChild.GetType().GetMethod("GetViewPort").Invoke(current.ViewMapChild, new object[] { min, max });
+                    return max.x - min.x;
+                };
+                Assert.Equal(10.0, shown(), 6);
+                window.InvokeToolClickEvent("Undo");
+                Assert.Equal(5.0, shown(), 6);
+                window.InvokeToolClickEvent("Redo");
+                Assert.Equal(10.0, shown(), 6);
+                ProgramWindow.Answering("OK", ((Form)view).Close);
+            });
+        }
+
         /// <summary>A new document with a sheet at 1:100 made by the plan tool.</summary>
         static IView NewSheet(Torvolio.ZenlaFen.MDIParent window, out Document doc)
         {

@@ -456,7 +456,8 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
         }
 
         /// <summary>
-        /// Undo and Redo put this child in the changed child's place: the view it shares with it takes its scale.
+        /// Undo and Redo put this child in the changed child's place: the view it shares with it takes its scale
+        /// and its frame.
         /// </summary>
         /// <param name="eventArgs">Event Arguments</param>
         public override void UpdateModified(BaseObjectEventArgs eventArgs)
@@ -465,6 +466,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
             if (eventArgs.Description == BaseObjectEventDescription.ObjectUndoInserted)
             {
                 this.OnAppliedData(null);
+                this.UpdateContent(this.Corner1, this.Corner2, false);
             }
         }
 
