@@ -4,9 +4,12 @@ using System.Reflection;
 using System.Windows.Forms;
 using Torvolio.CyCore;
 using Torvolio.CyCore.PlugIn;
+using Torvolio.CyCore.Serialization;
+using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.PlugIns.PlanComposition.Plan;
+using Torvolio.PrilaZo.IO;
 using Torvolio.PlugIns.PlanComposition.PlanChild;
 using Torvolio.Tests;
 using Xunit;
@@ -163,6 +166,49 @@ namespace Torvolio.PlugIns.PlanComposition.Tests
                 window.InvokeToolClickEvent("Redo");
                 Assert.Equal(10.0, shown(), 6);
                 ProgramWindow.Answering("OK", ((Form)view).Close);
+            });
+        }
+
+        /// <summary>A document with a sheet and a 10 x 6 frame on it is written as the program's writer writes it
+        /// (Save itself refuses in the demo), closed, and read back by File/Open through the open dialog: the sheet
+        /// holds the frame again, its view registered and showing 5 x 3 at 1:50.</summary>
+        [Fact]
+        public void ASheetWithAFrameIsWrittenAndReadBack()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc;
+                NewSheet(window, out doc);
+                Frame(Application.ActiveView, 5, 5, 15, 11);
+                IDocumentWriter writer = (IDocumentWriter)IOManager.IORegistry[CyFileType.Document].Writers[0];
+                string file = System.IO.Path.Combine(System.IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") + writer.SupportedFileTypes[0].DefaultExtension);
+                try
+                {
+                    Assert.True(writer.Write(doc, file, true));
+                    ProgramWindow.Answering("No", () => window.InvokeToolClickEvent("Close"));
+                    ProgramWindow.Answering(form =>
+                    {
+                        if (!(form is CyOpenFileDialog))
+                            return ProgramWindow.AllControls(form).OfType<Button>().First();
+                        ProgramWindow.AllControls(form).Single(c => c.Name == "cboFile").Text = file;
+                        return ProgramWindow.AllControls(form).OfType<Button>().Single(b => b.Name == "btnOk");
+                    }, () => window.InvokeToolClickEvent("Open"));
+
+                    Document back = Application.ActiveDocument;
+                    Assert.Equal(file, back.DocumentFileName);
+                    BPlanChild2D frame = Assert.Single(back.Views.Cast<IView>().Select(v => v.ViewMap.ViewFoil).OfType<BViewPlan>()
+                        .SelectMany(sheet => sheet.BaseObjectList.OfType<BPlanChild2D>()));
+                    Assert.Contains(frame.ViewMapChild.ViewMan, back.ViewManContainer.Cast<ViewMan>());
+                    Vector3 min = new Vector3(), max = new Vector3();
+                    frame.ViewMapChild.GetType().GetMethod("GetViewPort").Invoke(frame.ViewMapChild, new object[] { min, max });
+                    Assert.Equal(5.0, max.x - min.x, 6);
+                    Assert.Equal(3.0, max.y - min.y, 6);
+                    ProgramWindow.Answering("No", () => window.InvokeToolClickEvent("Close"));
+                }
+                finally
+                {
+                    System.IO.File.Delete(file);
+                }
             });
         }
 

@@ -98,8 +98,9 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
             source = (DefinitionSource)info.GetValue("DefSource", typeof(DefinitionSource));
             size = (SizeF)info.GetValue("SheetSize", typeof(SizeF));
             show = (bool)info.GetValue("ShowSheet", typeof(bool));
-            printerSettings = (PrinterSettings)info.GetValue("PrinterSettings", typeof(PrinterSettings));
-            pageSettings = (PageSettings)info.GetValue("PageSettings", typeof(PageSettings));
+            // A sheet saved without its printer takes the default printer's settings.
+            printerSettings = (PrinterSettings)info.GetValue("PrinterSettings", typeof(PrinterSettings)) ?? new PrinterSettings();
+            pageSettings = (PageSettings)info.GetValue("PageSettings", typeof(PageSettings)) ?? printerSettings.DefaultPageSettings;
         }
 
         /// <summary>
@@ -114,8 +115,11 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
             info.AddValue("DefSource", source);
             info.AddValue("SheetSize", size);
             info.AddValue("ShowSheet", show);
-            info.AddValue("PrinterSettings", printerSettings);
-            info.AddValue("PageSettings", pageSettings);
+            // Mono's printer and page settings hold lists that cannot be serialized: there the sheet is saved
+            // without them.
+            bool mono = Type.GetType("Mono.Runtime") != null;
+            info.AddValue("PrinterSettings", mono ? null : printerSettings);
+            info.AddValue("PageSettings", mono ? null : pageSettings);
         }
 
         #endregion
