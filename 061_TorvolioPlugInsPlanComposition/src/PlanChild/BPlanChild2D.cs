@@ -456,6 +456,21 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
         }
 
         /// <summary>
+        /// Undo and Redo put this child in the changed child's place: the view it shares with it takes its scale
+        /// and its frame.
+        /// </summary>
+        /// <param name="eventArgs">Event Arguments</param>
+        public override void UpdateModified(BaseObjectEventArgs eventArgs)
+        {
+            base.UpdateModified(eventArgs);
+            if (eventArgs.Description == BaseObjectEventDescription.ObjectUndoInserted)
+            {
+                this.OnAppliedData(null);
+                this.UpdateContent(this.Corner1, this.Corner2, false);
+            }
+        }
+
+        /// <summary>
         /// This method is called after any insert, move and resize operation.
         /// Inserts the objects into their corresponding view menager,
         /// move or resize details will be handled inside and comes
