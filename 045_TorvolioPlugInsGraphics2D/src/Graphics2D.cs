@@ -981,7 +981,7 @@ namespace Torvolio.PlugIns.Graphics2D
             if (activeView == null || !activeView.IsGraphicView || activeView.Document == null)
                 return;
 
-            Tool tool = new TriangleTool(activeView.Document, activeView.ActiveFoil, CyCore.ResourceHelper.GetString("strTriangle"), TriangleType.EQUILATERAL);
+            Tool tool = new TriangleTool(activeView.Document, activeView.ActiveFoil, CyCore.ResourceHelper.GetString("strTriangle"), TriangleType.ISOCELES);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -990,7 +990,7 @@ namespace Torvolio.PlugIns.Graphics2D
             if (activeView == null || !activeView.IsGraphicView || activeView.Document == null)
                 return;
 
-            Tool tool = new TriangleTool(activeView.Document, activeView.ActiveFoil, CyCore.ResourceHelper.GetString("strTriangle"), TriangleType.ISOCELES);
+            Tool tool = new TriangleTool(activeView.Document, activeView.ActiveFoil, CyCore.ResourceHelper.GetString("strTriangle"), TriangleType.EQUILATERAL);
             activeView.Document.ToolStack.Push(tool);
         }
 

@@ -372,18 +372,42 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
             ProgramWindow.Run(window =>
             {
                 View2D view = NewDocumentWithTool(window, ResourceHelper.GetGuid("TriangleTool").ToString());
-                window.InvokeToolClickEvent(ResourceHelper.GetGuid("TriangleIsosceles").ToString());
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("TriangleEquilateral").ToString());
                 TriangleTool tool = Assert.IsType<TriangleTool>(CyApp.ActiveDocument.ToolStack.Peek());
-                // the first how tool draws the triangle over its base line: two points
+                // the equilateral triangle is drawn over its base line: two points
                 Assert.Equal(Tool.Result.GoOn, ProgramWindow.Point(0, 0));
                 Assert.Empty(Drawn<BaseTriangle>(view));
                 Assert.Equal(Tool.Result.None, ProgramWindow.Point(0.4, 0));
-                Assert.Single(Drawn<BaseTriangle>(view));
+                AssertNear(new Vector3(0.2, 0.4 * Math.Sqrt(3) / 2, 0), Assert.Single(Drawn<BaseTriangle>(view)).Polygon.Points[2]);
                 Assert.Same(tool, CyApp.ActiveDocument.ToolStack.Peek());
                 Assert.Equal(0, tool.Count);
                 // Enter with no new triangle begun makes none
                 ProgramWindow.Key(view, Keys.Enter);
                 Assert.Single(Drawn<BaseTriangle>(view));
+            });
+        }
+
+        /// <summary>The isosceles triangle button draws an isosceles triangle (it drew the equilateral one, and the
+        /// equilateral button this one): the base of two points and a third point whose distance from the base is the
+        /// height, the apex over the base's middle; the tool goes on.</summary>
+        [Fact]
+        public void TheIsoscelesTriangleButtonDrawsOverItsBaseToTheHeightClicked()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocumentWithTool(window, ResourceHelper.GetGuid("TriangleTool").ToString());
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("TriangleIsosceles").ToString());
+                TriangleTool tool = Assert.IsType<TriangleTool>(CyApp.ActiveDocument.ToolStack.Peek());
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(1, 0);
+                Assert.Empty(Drawn<BaseTriangle>(view));
+                ProgramWindow.Point(0.3, 0.6);
+                BaseTriangle triangle = Assert.Single(Drawn<BaseTriangle>(view));
+                Assert.Equal(TriangleType.ISOCELES, triangle.TriangleType);
+                AssertNear(new Vector3(0, 0, 0), triangle.Polygon.Points[0]);
+                AssertNear(new Vector3(1, 0, 0), triangle.Polygon.Points[1]);
+                AssertNear(new Vector3(0.5, 0.6, 0), triangle.Polygon.Points[2]);
+                Assert.Same(tool, CyApp.ActiveDocument.ToolStack.Peek());
             });
         }
 
