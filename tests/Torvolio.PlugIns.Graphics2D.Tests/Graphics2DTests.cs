@@ -364,6 +364,55 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
             });
         }
 
+        /// <summary>The trim tool of the 2D graphics' editing tools cuts a polyline at a line: the polyline chosen, a click
+        /// beside every line finds no cutting line and changes nothing, a click on the line takes it, and a click on one
+        /// side takes away what of the polyline lies there, its edge parallel to the line too (that edge was kept and
+        /// stood alone). Undo gives the polyline back, step by step.</summary>
+        [Fact]
+        public void TrimmingAPolylineTakesAwayItsEdgeParallelToTheCuttingLine()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocumentWithTool(window, "Polygon");
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("PolygonHow2").ToString());
+                foreach (Vector3 point in new[] { new Vector3(0, 0, 0), new Vector3(2, 0, 0), new Vector3(2, 2, 0), new Vector3(0, 2, 0) })
+                    ProgramWindow.Point(point.x, point.y);
+                ProgramWindow.Key(view, Keys.Enter);
+                BasePoly polyline = Assert.Single(Drawn<BasePoly>(view));
+                StartTool(window, "Line");
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("LineHow1").ToString());
+                ProgramWindow.Point(1, -1);
+                ProgramWindow.Point(1, 3);
+                // Escape until no tool runs (the category's tools run below their how tools)
+                while (!CyApp.ActiveDocument.ToolStack.IsEmpty)
+                    ProgramWindow.Key(view, Keys.Escape);
+                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                PopupMenuTool categories = (PopupMenuTool)bars.Toolbars["Modification"].Tools["ModificationCategories"];
+                ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == ResourceHelper.GetString("strEditTools"))).Checked = true;
+
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("ToolTrimLines").ToString());
+                ClickAt(view, map.WCtoDC(new Vector3(0.5, 0, 0)));
+                ClickAt(view, map.WCtoDC(new Vector3(3.3, 1.1, 0)));
+                Assert.IsType<Editing.ToolTrimLines>(CyApp.ActiveDocument.ToolStack.Peek());
+                Assert.Equal(4, polyline.Polygon.PointCount);
+                ClickAt(view, map.WCtoDC(new Vector3(1, 1, 0)));
+                ClickAt(view, map.WCtoDC(new Vector3(1.5, 1, 0)));
+                Assert.True(CyApp.ActiveDocument.ToolStack.IsEmpty);
+                List<BasePoly> pieces = Drawn<BasePoly>(view);
+                Assert.Equal(2, pieces.Count);
+                foreach (BasePoly piece in pieces)
+                {
+                    Assert.Equal(2, piece.Polygon.PointCount);
+                    Assert.All(piece.Polygon.Points.Cast<Vector3>(), p => Assert.True(p.x < 1 + 1e-9, "a point at " + p));
+                }
+
+                window.InvokeToolClickEvent("Undo");
+                window.InvokeToolClickEvent("Undo");
+                AssertNear(new Vector3(2, 2, 0), Assert.Single(Drawn<BasePoly>(view)).Polygon.Points[2]);
+            });
+        }
+
         /// <summary>The triangle tool makes a triangle of its points and goes on with the next one: its base
         /// tool answers the last point as Success, the name the triangle tool takes a complete triangle under.</summary>
         [Fact]

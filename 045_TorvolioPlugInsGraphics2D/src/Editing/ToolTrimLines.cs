@@ -373,11 +373,9 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
         for (int i = 0; i < lines.Count; i++)
         {
           Line2 edge = lines[i];
+          // An edge parallel to the cutting edge has no hit (its lambda stays 0): like an edge that
+          // does not reach the cutting edge, it is removed on the cursor's side.
           IntersectionResult intersectionResult = edge.Intersection(clipLine);
-          if (!intersectionResult.IsIntersecting || intersectionResult.Intersection2 == null)
-          {
-            continue;
-          }
 
           // Only the first and last edge of an open poly may be extended, and only outward from
           // their free ends.
@@ -553,11 +551,8 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
             Line2 edge = lines[i];
             IntersectionResult intersectionResult = edge.Intersection(clipLine);
 
-            if (!intersectionResult.IsIntersecting || intersectionResult.Intersection2 == null)
-            {
-              newLinesWhileTrimming.Add(edge);
-            }
-            else if (!polyToClip.Closed && i == 0 && intersectionResult.LambdaA < 0)
+            // (an edge parallel to the cutting edge goes by its side, as in the preview)
+            if (!polyToClip.Closed && i == 0 && intersectionResult.LambdaA < 0)
             {
               Line2 lineAdded = new Line2(intersectionResult.Intersection2, edge.p2);
 
