@@ -228,9 +228,13 @@ namespace Torvolio.PlugIns.StairConstruction
                 {
                     TextProperties textProps = new TextProperties(typeof(BStairText), 0);
                     textProps.ReadDefaults(new CyDialogDefaultsEventArgs(textProps, false));
-                    new BStairText(document, lastCreatedElement, currentViewMap.View, textProps);
+                    BStairText text = new BStairText(document, lastCreatedElement, currentViewMap.View, textProps);
 
-                    document.Insert(lastCreatedElement, foil, undoText);
+                    // the stair and its label go into the plan as one step to undo
+                    document.DocUndoManager.OpenEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Inserted, undoText);
+                    document.Insert(lastCreatedElement, foil, Document.UndoMode.CreateItem);
+                    document.Insert(text, foil, Document.UndoMode.CreateItem);
+                    document.DocUndoManager.CloseEntry();
 
                     lastCreatedElement.CreateAndInsertAperture();
                 }

@@ -279,8 +279,11 @@ namespace Torvolio.PlugIns.StairConstruction
                     // The label is built before the stair is inserted so that it is linked to this
                     // stair.
                     BStairText textObj = new BStairText(this.document, drawStair, this.currentViewMap.View, textProps);
-                    // process creation
-                    this.document.Insert(drawStair, this.foil, this.undoText);
+                    // process creation: the stair and its label go into the plan as one step to undo
+                    this.document.DocUndoManager.OpenEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Inserted, this.undoText);
+                    this.document.Insert(drawStair, this.foil, Document.UndoMode.CreateItem);
+                    this.document.Insert(textObj, this.foil, Document.UndoMode.CreateItem);
+                    this.document.DocUndoManager.CloseEntry();
                     // The floor opening is cut only after the stair has been inserted into the
                     // document.
                     drawStair.CreateAndInsertAperture();

@@ -343,6 +343,33 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
             });
         }
 
+        /// <summary>A polygonal stair drawn on (0,0), (4,0), (4,0) clicked twice, (4,3): the point clicked twice counts
+        /// once, and the stair shows its label in the plan (its steps, rise and going, as the stair gives them). One Undo
+        /// takes the stair and its label away.</summary>
+        [Fact]
+        public void PolygonalStairShowsItsLabelAndUndoTakesBoth()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                DrawStair(window, "StairConObjectHow2", 0, 0, 4, 0, 4, 0, 4, 3);
+                doc.ToolStack.AbortAllTools();
+
+                BaseStair stair = Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false));
+                Assert.Equal(3, PropsOf(stair).InputPolygon.PointCount);
+                BStairText label = Assert.Single(doc.FindBaseObjectsByType<BStairText>(false));
+                Assert.Same(stair, label.Parent);
+                Assert.Same(label, stair.FindStairText());
+                Assert.Equal(stair.GetAutoText(0), label.TextProps.Text);
+                Assert.StartsWith(PropsOf(stair).StairSteps + " x ", label.TextProps.Text);
+
+                ((Control)CyApp.ActiveView).Focus();
+                window.InvokeToolClickEvent("Undo");
+                Assert.Empty(doc.FindBaseObjectsByType<BaseStair>(false));
+                Assert.Empty(doc.FindBaseObjectsByType<BStairText>(false));
+            });
+        }
+
         /// <summary>A field of a dialog page entered or left, as the window system raises it.</summary>
         static void Focus(Control control, string what) =>
             typeof(Control).GetMethod(what, System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic, null, new[] { typeof(EventArgs) }, null)
