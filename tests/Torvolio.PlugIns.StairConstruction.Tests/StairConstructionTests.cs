@@ -344,26 +344,47 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
         }
 
         /// <summary>A polygonal stair drawn on (0,0), (4,0), (4,0) clicked twice, (4,3): the point clicked twice counts
-        /// once, and the stair shows its label in the plan (its steps, rise and going, as the stair gives them). One Undo
-        /// takes the stair and its label away.</summary>
+        /// once, and the stair shows its label in the plan (its steps, rise and going, as the stair gives them). Its
+        /// goings typed on its Stair page (Edit/Properties, OK) give the label the new steps; Undo gives the label back
+        /// its first steps with the stair, and a second Undo takes the stair and its label away.</summary>
         [Fact]
-        public void PolygonalStairShowsItsLabelAndUndoTakesBoth()
+        public void PolygonalStairShowsItsLabelThroughAnEditAndUndo()
         {
             ProgramWindow.Run(window =>
             {
                 Document doc = NewDocument(window);
                 DrawStair(window, "StairConObjectHow2", 0, 0, 4, 0, 4, 0, 4, 3);
                 doc.ToolStack.AbortAllTools();
-
                 BaseStair stair = Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false));
                 Assert.Equal(3, PropsOf(stair).InputPolygon.PointCount);
                 BStairText label = Assert.Single(doc.FindBaseObjectsByType<BStairText>(false));
                 Assert.Same(stair, label.Parent);
-                Assert.Same(label, stair.FindStairText());
-                Assert.Equal(stair.GetAutoText(0), label.TextProps.Text);
-                Assert.StartsWith(PropsOf(stair).StairSteps + " x ", label.TextProps.Text);
+                string first = label.TextProps.Text;
+                int steps = PropsOf(stair).StairSteps;
+                Assert.Equal(stair.GetAutoText(0), first);
+                Assert.StartsWith(steps + " x ", first);
 
-                ((Control)CyApp.ActiveView).Focus();
+                doc.SelectObject(stair, true);
+                ProgramWindow.Answering(form =>
+                {
+                    CyGUI.Base.CyPageDialog dialog = (CyGUI.Base.CyPageDialog)form;
+                    CyGUI.Base.CyPageNode node = dialog.PageContainer.PageNodes.Cast<CyGUI.Base.CyPageNode>().First(n => n.DialogPage is BaseStairPropertiesPage);
+                    dialog.PageContainer.SelectedPageNode = node;
+                    TextBox goings = ProgramWindow.AllControls(ProgramWindow.AllControls(node.DialogPage).First(c => c.Name == "numStepCount")).OfType<TextBox>().Single();
+                    Focus(goings, "OnEnter");
+                    goings.Text = steps.ToString();
+                    Focus(goings, "OnLeave");
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                Assert.Equal(steps + 1, PropsOf(stair).StairSteps);
+                Assert.StartsWith(steps + 1 + " x ", label.TextProps.Text);
+
+                window.InvokeToolClickEvent("Undo");
+                stair = Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false));
+                Assert.Same(stair, label.Parent);
+                Assert.Same(label, stair.FindStairText());
+                Assert.Equal(first, label.TextProps.Text);
+
                 window.InvokeToolClickEvent("Undo");
                 Assert.Empty(doc.FindBaseObjectsByType<BaseStair>(false));
                 Assert.Empty(doc.FindBaseObjectsByType<BStairText>(false));

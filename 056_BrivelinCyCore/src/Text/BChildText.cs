@@ -202,6 +202,13 @@ namespace Torvolio.CyCore.Text
 				case BaseObjectEventDescription.ObjectDocRemoved:
 				case BaseObjectEventDescription.ObjectUndoRemoved:
 					break;
+				// a parent that Undo or Redo replaces by its copy hands the text on to the copy
+				case BaseObjectEventDescription.ReferenceExchanged:
+					if (eventArgs.Data is BaseObject inserting)
+					{
+						this.ExChangeReference(this.parent, inserting);
+					}
+					goto default;
 				default:
 					this.updatingObject = true;
 					try
