@@ -8,6 +8,9 @@ using Torvolio.CaltaRa.Elements.Stair;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Tools;
+using Torvolio.CyCore.Serialization;
+using Torvolio.CyGUI;
+using Torvolio.PrilaZo.IO;
 using Torvolio.CyGUI.Controls;
 using Torvolio.DalbeNia;
 using Infragistics.Win.UltraWinToolbars;
@@ -388,6 +391,44 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
                 window.InvokeToolClickEvent("Undo");
                 Assert.Empty(doc.FindBaseObjectsByType<BaseStair>(false));
                 Assert.Empty(doc.FindBaseObjectsByType<BStairText>(false));
+            });
+        }
+
+        /// <summary>A stair whose label was deleted (clicked in the plan, Delete), written to a file, its views closed and
+        /// the file read back by File/Open (the path typed in the open dialog, OK): the stair read back shows its label
+        /// in the plan again, one label, made for it when the file was read.</summary>
+        [Fact]
+        public void StairReadFromAFileWithoutItsLabelShowsItsLabel()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                DrawStair(window, "StairConObjectHow1", 0, 0, 3.5, 0);
+                doc.ToolStack.AbortAllTools();
+                doc.SelectObject(Assert.Single(doc.FindBaseObjectsByType<BStairText>(false)), true);
+                ((Control)CyApp.ActiveView).Focus();
+                window.InvokeToolClickEvent("Delete");
+                Assert.Empty(doc.FindBaseObjectsByType<BStairText>(false));
+
+                IDocumentWriter writer = (IDocumentWriter)IOManager.IORegistry[CyFileType.Document].Writers[0];
+                string file = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "stair" + Guid.NewGuid().ToString("N")) + writer.SupportedFileTypes[0].DefaultExtension;
+                Assert.True(writer.Write(doc, file, true));
+                ProgramWindow.Answering(form => ProgramWindow.AllControls(form).OfType<Button>().OrderBy(b => b.Text.Replace("&", "") == "No" ? 0 : 1).First(),
+                    () => { foreach (Form each in doc.Views.Cast<Form>().ToList()) each.Close(); });
+                ProgramWindow.Answering(form =>
+                {
+                    if (!(form is CyOpenFileDialog))
+                        return ProgramWindow.AllControls(form).OfType<Button>().First();
+                    ProgramWindow.AllControls(form).Single(c => c.Name == "cboFile").Text = file;
+                    return ProgramWindow.AllControls(form).OfType<Button>().Single(b => b.Name == "btnOk");
+                }, () => window.InvokeToolClickEvent("Open"));
+                Document back = CyApp.DocList.Cast<Document>().Single(d => d.DocumentFileName == file);
+
+                BaseStair stair = Assert.Single(back.FindBaseObjectsByType<BaseStair>(false));
+                BStairText label = Assert.Single(back.FindBaseObjectsByType<BStairText>(false));
+                Assert.Same(stair, label.Parent);
+                Assert.Same(stair.Foil, label.Foil);
+                Assert.Equal(stair.GetAutoText(0), label.TextProps.Text);
             });
         }
 

@@ -869,8 +869,9 @@ namespace Torvolio.CaltaRa.Elements
             TextProperties properties = 
                 new TextProperties(typeof(BStairText));
             properties.ReadDefaults(new CyDialogDefaultsEventArgs(properties, false));
-            new BStairText(base.objectDocument, this, Application.ActiveView, 
+            BStairText text = new BStairText(base.objectDocument, this, Application.ActiveView, 
                            properties);
+            base.objectDocument.Insert(text, this.Foil, Document.UndoMode.NONE);
             base.FireBaseObjectModifiedEvent(BaseObjectEventDescription.Modified, null);
             Application.DocManager.DocumentLoaded -= this.OnDocumentLoaded;
         }
