@@ -432,6 +432,33 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
             });
         }
 
+        /// <summary>A stair copied (Edit/Copy) and pasted (Edit/Paste, its place clicked): the pasted stair comes with a
+        /// label of its own, which belongs to it (the stair finds it as its label), while the first stair keeps its own.</summary>
+        [Fact]
+        public void PastedStairBringsItsOwnLabel()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                DrawStair(window, "StairConObjectHow1", 0, 0, 3.5, 0);
+                doc.ToolStack.AbortAllTools();
+                BaseStair stair = Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false));
+                BStairText label = stair.FindStairText();
+
+                doc.SelectObject(stair, true);
+                ((Control)CyApp.ActiveView).Focus();
+                window.InvokeToolClickEvent("Copy");
+                window.InvokeToolClickEvent("Paste");
+                ProgramWindow.Point(2, 3);
+
+                BaseStair pasted = Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false), s => s != stair);
+                BStairText pastedLabel = Assert.Single(doc.FindBaseObjectsByType<BStairText>(false), t => t != label);
+                Assert.Same(pasted, pastedLabel.Parent);
+                Assert.Same(pastedLabel, pasted.FindStairText());
+                Assert.Same(stair, label.Parent);
+            });
+        }
+
         /// <summary>A field of a dialog page entered or left, as the window system raises it.</summary>
         static void Focus(Control control, string what) =>
             typeof(Control).GetMethod(what, System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic, null, new[] { typeof(EventArgs) }, null)

@@ -2,6 +2,7 @@ using System;
 using System.Runtime.Serialization;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo;
+using Torvolio.CyCore.Collections;
 
 namespace Torvolio.CyCore.Text
 {
@@ -253,6 +254,33 @@ namespace Torvolio.CyCore.Text
 		#endregion
 
 		#region cloning / serialization
+
+		/// <summary>
+		/// The copy of a text copied with its parent belongs to the parent's copy (origs[i] is the original of
+		/// copies[i]).
+		/// </summary>
+		public override bool PrepareForCopying(bool notifyDereferencedObjects, BaseObjectCollList origs, BaseObjectCollList copies)
+		{
+			this.TakeCopiedParent(origs, copies);
+			return base.PrepareForCopying(notifyDereferencedObjects, origs, copies);
+		}
+
+		public override bool PrepareForPasting(Document document, BFoil foil, BaseObjectCollList copyObjects, BaseObjectCollList pasteObjects)
+		{
+			this.TakeCopiedParent(copyObjects, pasteObjects);
+			return base.PrepareForPasting(document, foil, copyObjects, pasteObjects);
+		}
+
+		private void TakeCopiedParent(BaseObjectCollList origs, BaseObjectCollList copies)
+		{
+			int index = copies.IndexOf(this);
+			BChildText source = index >= 0 ? origs[index] as BChildText : null;
+			int parentIndex = source != null && source.parent != null ? origs.IndexOf(source.parent) : -1;
+			if (parentIndex >= 0)
+			{
+				this.Parent = copies[parentIndex] as BaseObject;
+			}
+		}
 
 		public override object Clone()
 		{
