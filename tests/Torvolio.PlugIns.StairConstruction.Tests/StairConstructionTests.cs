@@ -8,6 +8,9 @@ using Torvolio.CaltaRa.Elements.Stair;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Tools;
+using Torvolio.CyCore.Serialization;
+using Torvolio.CyGUI;
+using Torvolio.PrilaZo.IO;
 using Torvolio.CyGUI.Controls;
 using Torvolio.DalbeNia;
 using Infragistics.Win.UltraWinToolbars;
@@ -340,6 +343,119 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
                 BaseHole hole = Assert.IsType<BaseHole>(stair.Aperture);
                 Assert.Same(hole, Assert.Single(ceiling.Openings.Cast<object>()));
                 Assert.Equal(cut, ceiling.GetVolume(), 6);
+            });
+        }
+
+        /// <summary>A polygonal stair drawn on (0,0), (4,0), (4,0) clicked twice, (4,3): the point clicked twice counts
+        /// once, and the stair shows its label in the plan (its steps, rise and going, as the stair gives them). Its
+        /// goings typed on its Stair page (Edit/Properties, OK) give the label the new steps; Undo gives the label back
+        /// its first steps with the stair, and a second Undo takes the stair and its label away.</summary>
+        [Fact]
+        public void PolygonalStairShowsItsLabelThroughAnEditAndUndo()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                DrawStair(window, "StairConObjectHow2", 0, 0, 4, 0, 4, 0, 4, 3);
+                doc.ToolStack.AbortAllTools();
+                BaseStair stair = Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false));
+                Assert.Equal(3, PropsOf(stair).InputPolygon.PointCount);
+                BStairText label = Assert.Single(doc.FindBaseObjectsByType<BStairText>(false));
+                Assert.Same(stair, label.Parent);
+                string first = label.TextProps.Text;
+                int steps = PropsOf(stair).StairSteps;
+                Assert.Equal(stair.GetAutoText(0), first);
+                Assert.StartsWith(steps + " x ", first);
+
+                doc.SelectObject(stair, true);
+                ProgramWindow.Answering(form =>
+                {
+                    CyGUI.Base.CyPageDialog dialog = (CyGUI.Base.CyPageDialog)form;
+                    CyGUI.Base.CyPageNode node = dialog.PageContainer.PageNodes.Cast<CyGUI.Base.CyPageNode>().First(n => n.DialogPage is BaseStairPropertiesPage);
+                    dialog.PageContainer.SelectedPageNode = node;
+                    TextBox goings = ProgramWindow.AllControls(ProgramWindow.AllControls(node.DialogPage).First(c => c.Name == "numStepCount")).OfType<TextBox>().Single();
+                    Focus(goings, "OnEnter");
+                    goings.Text = steps.ToString();
+                    Focus(goings, "OnLeave");
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                Assert.Equal(steps + 1, PropsOf(stair).StairSteps);
+                Assert.StartsWith(steps + 1 + " x ", label.TextProps.Text);
+
+                window.InvokeToolClickEvent("Undo");
+                stair = Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false));
+                Assert.Same(stair, label.Parent);
+                Assert.Same(label, stair.FindStairText());
+                Assert.Equal(first, label.TextProps.Text);
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Empty(doc.FindBaseObjectsByType<BaseStair>(false));
+                Assert.Empty(doc.FindBaseObjectsByType<BStairText>(false));
+            });
+        }
+
+        /// <summary>A stair whose label was deleted (clicked in the plan, Delete), written to a file, its views closed and
+        /// the file read back by File/Open (the path typed in the open dialog, OK): the stair read back shows its label
+        /// in the plan again, one label, made for it when the file was read.</summary>
+        [Fact]
+        public void StairReadFromAFileWithoutItsLabelShowsItsLabel()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                DrawStair(window, "StairConObjectHow1", 0, 0, 3.5, 0);
+                doc.ToolStack.AbortAllTools();
+                doc.SelectObject(Assert.Single(doc.FindBaseObjectsByType<BStairText>(false)), true);
+                ((Control)CyApp.ActiveView).Focus();
+                window.InvokeToolClickEvent("Delete");
+                Assert.Empty(doc.FindBaseObjectsByType<BStairText>(false));
+
+                IDocumentWriter writer = (IDocumentWriter)IOManager.IORegistry[CyFileType.Document].Writers[0];
+                string file = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "stair" + Guid.NewGuid().ToString("N")) + writer.SupportedFileTypes[0].DefaultExtension;
+                Assert.True(writer.Write(doc, file, true));
+                ProgramWindow.Answering(form => ProgramWindow.AllControls(form).OfType<Button>().OrderBy(b => b.Text.Replace("&", "") == "No" ? 0 : 1).First(),
+                    () => { foreach (Form each in doc.Views.Cast<Form>().ToList()) each.Close(); });
+                ProgramWindow.Answering(form =>
+                {
+                    if (!(form is CyOpenFileDialog))
+                        return ProgramWindow.AllControls(form).OfType<Button>().First();
+                    ProgramWindow.AllControls(form).Single(c => c.Name == "cboFile").Text = file;
+                    return ProgramWindow.AllControls(form).OfType<Button>().Single(b => b.Name == "btnOk");
+                }, () => window.InvokeToolClickEvent("Open"));
+                Document back = CyApp.DocList.Cast<Document>().Single(d => d.DocumentFileName == file);
+
+                BaseStair stair = Assert.Single(back.FindBaseObjectsByType<BaseStair>(false));
+                BStairText label = Assert.Single(back.FindBaseObjectsByType<BStairText>(false));
+                Assert.Same(stair, label.Parent);
+                Assert.Same(stair.Foil, label.Foil);
+                Assert.Equal(stair.GetAutoText(0), label.TextProps.Text);
+            });
+        }
+
+        /// <summary>A stair copied (Edit/Copy) and pasted (Edit/Paste, its place clicked): the pasted stair comes with a
+        /// label of its own, which belongs to it (the stair finds it as its label), while the first stair keeps its own.</summary>
+        [Fact]
+        public void PastedStairBringsItsOwnLabel()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                DrawStair(window, "StairConObjectHow1", 0, 0, 3.5, 0);
+                doc.ToolStack.AbortAllTools();
+                BaseStair stair = Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false));
+                BStairText label = stair.FindStairText();
+
+                doc.SelectObject(stair, true);
+                ((Control)CyApp.ActiveView).Focus();
+                window.InvokeToolClickEvent("Copy");
+                window.InvokeToolClickEvent("Paste");
+                ProgramWindow.Point(2, 3);
+
+                BaseStair pasted = Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false), s => s != stair);
+                BStairText pastedLabel = Assert.Single(doc.FindBaseObjectsByType<BStairText>(false), t => t != label);
+                Assert.Same(pasted, pastedLabel.Parent);
+                Assert.Same(pastedLabel, pasted.FindStairText());
+                Assert.Same(stair, label.Parent);
             });
         }
 
