@@ -3,6 +3,7 @@ using System.Collections;
 using System.Collections.Generic;
 using System.Linq;
 using System.Reflection;
+using System.Windows.Forms;
 using Infragistics.Win.UltraWinToolbars;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Model;
@@ -10,6 +11,7 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Graphics2D;
 using Torvolio.CyCore.Serialization;
 using Torvolio.CyCore.Tools;
+using Torvolio.CyCore.V2D;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo.IO;
 using Torvolio.Tests;
@@ -72,6 +74,61 @@ namespace Torvolio.PlugIns.PowerPlan.Tests
                 Assert.Equal(PowerSymbolType.Socket1, placed.PowerSymbolType);
                 Assert.True(placed.IsPlaced && placed.IsSocket);
                 Assert.True(placed.Transformation.ExtractTranslate().NearEqual(new Vector3(2, 3, 0)));
+            });
+        }
+
+        /// <summary>Two catalog sockets placed on the story in a plan view; in the first one's properties (Edit/Properties)
+        /// the user frees its aspect ratio, types a word in the width field (it keeps the width shown), then 0.8 m and a
+        /// height of 0.4 m, lets the change go to the symbols of the story and confirms: both sockets are drawn in the
+        /// plan at 0.8 m x 0.4 m, the other one reshaped by the transfer.</summary>
+        [Fact]
+        public void ASymbolResizedInItsPropertiesIsDrawnAtItsNewSizeWithTheSymbolsOfItsStory()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                Document doc = CyApp.ActiveDocument;
+                BStory story = AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().First();
+                string socket = PowerPlan.PowerItemList.Single(i => i.Name == "Socket1").File;
+                string file = IOManager.IORegistry[CyFileType.SymbolFile].DefaultPaths.GetAbsolutePath(socket);
+                Type toolType = ToolPlaceObject.SpecializedToolTypes[IOManager.IOCategories[AECCategoryType.InteriorObjects]];
+                foreach (double x in new[] { 2.0, 5.0 })
+                {
+                    doc.ToolStack.Push((Tool)Activator.CreateInstance(toolType, new BSymbol(doc, new SymbolLoader().Load(file), socket), doc, story.CurrentFoil, "", Tool.ExclusiveMode.Exclusive));
+                    ProgramWindow.Point(x, 3);
+                    doc.ToolStack.AbortAllTools();
+                }
+                List<PowerSymbol> sockets = doc.FindBaseObjectsByType<PowerSymbol>(true).OrderBy(s => s.Transformation.ExtractTranslate().x).ToList();
+                Assert.Equal(2, sockets.Count);
+
+                doc.SelectObject(sockets[0], true);
+                string before = null, afterWord = null;
+                ProgramWindow.Answering(form =>
+                {
+                    List<Control> controls = ProgramWindow.AllControls(form).ToList();
+                    controls.OfType<CheckBox>().Single(c => c.Name == "chkDistortedSymbol").Checked = true;
+                    controls.OfType<RadioButton>().Single(c => c.Name == "optStory").Checked = true;
+                    foreach (var typed in new[] { ("numSymbolWidth", "abc"), ("numSymbolWidth", "0.8"), ("numSymbolHeight", "0.4") })
+                    {
+                        TextBox field = ProgramWindow.AllControls(controls.Single(c => c.Name == typed.Item1)).OfType<TextBox>().Single();
+                        before = before ?? field.Text;
+                        field.Focus();
+                        field.Text = typed.Item2;
+                        ProgramWindow.Key(field, Keys.Tab);
+                        afterWord = afterWord ?? field.Text;
+                    }
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                Assert.Equal(before, afterWord);
+
+                ViewMan2D plan = (ViewMan2D)CyApp.ActiveView.ViewMap.ViewMan;
+                foreach (PowerSymbol symbol in sockets)
+                {
+                    V2DBoundingBox drawn = plan.ObjectV2DDictionary[symbol].GetBoundingBox();
+                    Assert.Equal(0.8, drawn.Width, 6);
+                    Assert.Equal(0.4, drawn.Height, 6);
+                }
             });
         }
 

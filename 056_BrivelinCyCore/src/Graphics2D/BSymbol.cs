@@ -285,6 +285,36 @@ namespace Torvolio.CyCore.Graphics2D
 			return base.IsMutableBy(modification);
 		}
 
+		/// <summary>
+		/// A symbol reshaped from one box to another (Rect3): its objects are stretched by the ratio of the
+		/// boxes and its properties take the new size.
+		/// </summary>
+		public override void Reshape(BaseObjectEventDataReshaped reshapeData, bool createUndoEntry)
+		{
+			Rect3 from = reshapeData != null ? reshapeData.oldGeo as Rect3 : null;
+			Rect3 to = reshapeData != null ? reshapeData.newGeo as Rect3 : null;
+			if (from != null && to != null && !Util.NearZero(from.Width) && !Util.NearZero(from.Height) && this.Props != null)
+			{
+				this.v2DObjects.Transform(Matrix4.Scaling(to.Width / from.Width, to.Height / from.Height, 1.0));
+				this.Props.Width = to.Width;
+				this.Props.Height = to.Height;
+			}
+			base.Reshape(reshapeData, createUndoEntry);
+		}
+
+		/// <summary>
+		/// The views draw the symbol as its dialog left it (size, angle, line).
+		/// </summary>
+		public override void FinalizeUpdate(bool initializeResult)
+		{
+			if (this.Document != null)
+			{
+				this.Document.ViewManRemove(this);
+				this.Document.ViewManInsert(this);
+			}
+			base.FinalizeUpdate(initializeResult);
+		}
+
 		public void RotateInViewPlane(Vector3 center, double angle)
 		{
 			this.Rotate(center, Vector3.unitZ, angle, false);
