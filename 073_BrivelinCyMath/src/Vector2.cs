@@ -78,7 +78,6 @@ namespace Torvolio.CyMath
           this.y = v.z;
           break;
         case Util.AxisType.Y:
-        case Util.AxisType.XZ:
         case Util.AxisType.X_Z:
         case Util.AxisType.Front:
         // 068 Tools/SolidToolRotation.cs:125-181 keeps x along the axis and lifts by the projection's y along Z
@@ -86,6 +85,9 @@ namespace Torvolio.CyMath
           this.x = v.x;
           this.y = v.z;
           break;
+        // XZ keeps x and y as Z does: the solar plant's grid (060 CaltaRa BaseSolarPlantProperties) projects its
+        // area with XZ where its twin (060 Brivelin/CyAEC) projects with Z, and the roof structure tests plan
+        // points (x, y) against surfaces projected with XZ
         default:
           this.x = v.x;
           this.y = v.y;

@@ -22,7 +22,8 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
             OnRoofHow = "721a0c2f-11dc-5993-8c87-b5aeca32d2fe", Evaluation = "500023ba-d15b-4f2d-a097-b9cb6f473520",
             SolarCategory = "ce8dd134-87eb-5c2f-92a7-af3b8f2c0a30", AreaRectangle = "fd0c97b8-e599-5d2e-bfa8-6774bba6e7fb",
             GridStandard = "6b909ab9-db41-5f31-9957-c216388b8e15", InsertRoof = "56c000f1-aa5e-424f-8d23-2e0c7e879532",
-            AreaHole = "0c05e636-b4d3-51d2-bea0-74d8d184e08d", AreaHoleRectangle = "2cfe7b78-dd29-5130-9b94-9e07bec5e206";
+            AreaHole = "0c05e636-b4d3-51d2-bea0-74d8d184e08d", AreaHoleRectangle = "2cfe7b78-dd29-5130-9b94-9e07bec5e206",
+            PlantHole = "03e97c3a-3815-53d5-9d7a-8a937acfe958", PlantHoleRectangle = "f05a8b40-e44f-5cb0-a6dc-b7041a0f6f4b";
 
         /// <summary>The mouse moved to a point of the plan in the view and clicked there, as a user does.</summary>
         static void ClickAt(View2D view, double x, double y)
@@ -72,6 +73,37 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
                 Assert.Equal(count.ToString(), modules);
                 Assert.Equal((count * 300.0).ToString("0.00"), peak);
                 Assert.True(double.Parse(energy) > 0);
+            });
+        }
+
+        /// <summary>Modules on a roof surface (the "On roof" entry); the roof plant hole drop-down's rectangle entry (the
+        /// plant chosen by a click on it, then two corners): a click beside the roof chooses nothing and the chooser goes
+        /// on; the corners (4, 1) and (6, 2.5) cut a hole into the plant, and the grid loses the modules the hole covers,
+        /// keeping others.</summary>
+        [Fact]
+        public void HoleRectangleOnARoofPlantTakesAwayTheModulesItCovers()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocumentWithRoof(window);
+                View2D view = (View2D)window.ActiveMdiChild;
+                window.InvokeToolClickEvent(OnRoof);
+                window.InvokeToolClickEvent(OnRoofHow);
+                ProgramWindow.Point(5, 1.5);
+                doc.ToolStack.AbortAllTools();
+                BaseSolarPlant plant = Assert.Single(doc.FindBaseObjectsByType<BaseSolarPlant>(false, null));
+                int modules = plant.PlantProps.GetNumberOfModules();
+
+                window.InvokeToolClickEvent(PlantHole);
+                window.InvokeToolClickEvent(PlantHoleRectangle);
+                ClickAt(view, 20, 20);
+                Assert.IsType<ToolChooseObject>(doc.ToolStack.Peek());
+                ClickAt(view, 5, 1.5);
+                ClickAt(view, 4, 1);
+                ClickAt(view, 6, 2.5);
+
+                Assert.Single(plant.UserPlantHoles);
+                Assert.InRange(plant.PlantProps.GetNumberOfModules(), 1, modules - 1);
             });
         }
 

@@ -2466,8 +2466,9 @@ namespace Torvolio.CyMath.Geo2D
       for (int i = 0; i < this.PointCount; i++)
       {
         Vector2 v = points[i];
-        // Axes other than X and Y match nothing, so the result is null, as it is for an empty
-        // polygon. A found point is returned as a copy.
+        // Z reads the second axis as Y does (the solar plant's grid asks for Z where its twin asks
+        // for Y); other axes match nothing, so the result is null, as it is for an empty polygon. A
+        // found point is returned as a copy.
         switch (axis)
         {
           case Util.AxisType.XAxis:
@@ -2478,6 +2479,7 @@ namespace Torvolio.CyMath.Geo2D
             }
             break;
           case Util.AxisType.YAxis:
+          case Util.AxisType.ZAxis:
             if (v.y < val)
             {
               val = v.y;
@@ -2515,7 +2517,7 @@ namespace Torvolio.CyMath.Geo2D
             index = i;
           }
         }
-        else if (axis == Util.AxisType.YAxis)
+        else if (axis == Util.AxisType.YAxis || axis == Util.AxisType.ZAxis)
         {
           if (v.y > val)
           {

@@ -1122,8 +1122,7 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
             // unchanged.
             Poly3 poly3 = new Poly3( plantArea );
             poly3.Transform( m );
-            // The roof lies in the local x-z plane, so its z-values become the y-values of the 2D
-            // polygon.
+            // The roof lies in the plant's local x-y plane, in which its modules are laid.
             BBox2 bbox = new Poly2( poly3, Util.AxisType.XZ ).GetBBox();
 
             double maxX = Util.Max( Util.Abs( bbox.min.x ), Util.Abs( bbox.max.x ) );
