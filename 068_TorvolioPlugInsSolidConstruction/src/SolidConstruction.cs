@@ -221,10 +221,16 @@ namespace Torvolio.PlugIns.SolidConstruction
 				Push(view, new SolidToolRotation(view.Document, view.ActiveFoil));
 		}
 
+		/// <summary>
+		/// The path is drawn after a plane is chosen (a nested tool whose plane the sweep tool
+		/// receives as the reference plane of its path points).
+		/// </summary>
 		private static void OnSweepTool(IView view, Guid toolGuid)
 		{
-			if (CanStart(view))
-				Push(view, new SolidToolSweep(view.Document, view.ActiveFoil, false));
+			if (!CanStart(view))
+				return;
+			Push(view, new SolidToolSweep(view.Document, view.ActiveFoil, false));
+			view.Document.ToolStack.Push(new ToolChoosePlane(view.Document, view.ActiveFoil, GetString(PrimitiveType.Sweep)), false);
 		}
 
 		private static void OnFreeTool(IView view, Guid toolGuid)

@@ -170,6 +170,41 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
             });
         }
 
+        /// <summary>The sweep tool takes its plane with a first click in the plan, then the path's points (one clicked
+        /// twice counts once) and sweeps the stored profile, 0.2 wide and 0.3 high, along the path when Enter ends it.</summary>
+        [Fact]
+        public void TheSweepToolTakesAPlaneAndSweepsTheStoredProfileAlongTheClickedPath()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                View2D view = (View2D)window.ActiveMdiChild;
+                Torvolio.CyMath.Geo2D.Poly2 section = new Torvolio.CyMath.Geo2D.Poly2();
+                foreach (Vector2 corner in new[] { new Vector2(0, 0), new Vector2(0.2, 0), new Vector2(0.2, 0.3), new Vector2(0, 0.3) })
+                    section.Points.Add(corner);
+                section.Closed = true;
+                Torvolio.CaltaRa.Elements.SolidConstruction.SolidConstructionProperties stored = (Torvolio.CaltaRa.Elements.SolidConstruction.SolidConstructionProperties)
+                    Application.BaseProps.FindBasePropertiesList(typeof(BaseSolidConstruction), (int)Torvolio.CySolid.Csg.PrimitiveType.Sweep)
+                    .GetTypedObject(typeof(Torvolio.CaltaRa.Elements.SolidConstruction.SolidConstructionProperties));
+                ((Torvolio.CySolid.Csg.CsgNodeSweep)stored.SolidTree.Root).Profile.CopyValuesFrom(new Torvolio.CyMath.Geo2D.Profile2(section));
+
+                Click(window, "Sweep along a path");
+                foreach (Vector3 point in new[] { new Vector3(1, 1, 0), new Vector3(0, 0, 0), new Vector3(3, 0, 0), new Vector3(3, 0, 0), new Vector3(3, 3, 0) })
+                {
+                    System.Drawing.Point pixel = ((ViewMapGeo)view.ViewMap).WCtoDC(point);
+                    ProgramWindow.Mouse(view, "MouseMove", pixel.X, pixel.Y, System.Windows.Forms.MouseButtons.None);
+                    ProgramWindow.Click(view, pixel.X, pixel.Y);
+                }
+                ProgramWindow.Key(view, System.Windows.Forms.Keys.Enter);
+
+                BaseSolidConstruction sweep = Application.ActiveFoil.BaseObjectList.OfType<BaseSolidConstruction>().Single();
+                Assert.Equal(3, ((Torvolio.CyMath.Geo3D.Poly3)((Torvolio.CySolid.Csg.CsgNodeSweep)sweep.SolidProps.SolidTree.Root).Path).PointCount);
+                Assert.InRange(sweep.Solids[0].Volume(), 0.06 * 6 * 0.95, 0.06 * 6 * 1.1);
+                Assert.Equal(0.3, sweep.Solids.GetBounds().BoxMax.z - sweep.Solids.GetBounds().BoxMin.z, 6);
+            });
+        }
+
         /// <summary>The Solid constructions category offers each boolean operation once: Clear and Subtraction, the
         /// other names of Merge and Difference, add no second button.</summary>
         [Fact]
