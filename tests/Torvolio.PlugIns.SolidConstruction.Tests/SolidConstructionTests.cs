@@ -171,7 +171,8 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
         }
 
         /// <summary>The sweep tool takes its plane with a first click in the plan, then the path's points (one clicked
-        /// twice counts once) and sweeps the stored profile, 0.2 wide and 0.3 high, along the path when Enter ends it.</summary>
+        /// twice counts once) and sweeps the stored profile, 0.2 wide and 0.3 high, along the path when Enter ends it; a
+        /// profile twice as high, chosen from the profile catalog on the sweep's page of its properties, makes it twice as high.</summary>
         [Fact]
         public void TheSweepToolTakesAPlaneAndSweepsTheStoredProfileAlongTheClickedPath()
         {
@@ -202,6 +203,36 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
                 Assert.Equal(3, ((Torvolio.CyMath.Geo3D.Poly3)((Torvolio.CySolid.Csg.CsgNodeSweep)sweep.SolidProps.SolidTree.Root).Path).PointCount);
                 Assert.InRange(sweep.Solids[0].Volume(), 0.06 * 6 * 0.95, 0.06 * 6 * 1.1);
                 Assert.Equal(0.3, sweep.Solids.GetBounds().BoxMax.z - sweep.Solids.GetBounds().BoxMin.z, 6);
+
+                // A profile saved in the catalog, chosen from the profile list of the sweep's page in its properties.
+                string folder = System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.IO.Path.GetRandomFileName());
+                System.IO.Directory.CreateDirectory(folder);
+                section.Scale(1, 2);
+                Assert.True(new Torvolio.CaltaRa.Elements.Profile.ProfileWriter().Write(new Torvolio.CyMath.Geo2D.Profile2(section), System.IO.Path.Combine(folder, "High.profile")));
+                Application.ActiveDocument.SelectObject(sweep, true);
+                bool selecting = false;
+                ProgramWindow.Answering(form =>
+                {
+                    Torvolio.CyGUI.Base.CyPageDialog dialog = (Torvolio.CyGUI.Base.CyPageDialog)form;
+                    Torvolio.CyGUI.Base.CyPageNode page = dialog.PageContainer.PageNodes[0].PageNodes[0];
+                    if (dialog.PageContainer.SelectedPageNode != page)
+                    {
+                        if (!selecting)
+                            form.BeginInvoke((System.Windows.Forms.MethodInvoker)(() => dialog.PageContainer.SelectedPageNode = page));
+                        selecting = true;
+                        return null;
+                    }
+                    Torvolio.CyGUI.Controls.CatalogFileSelector profiles = ProgramWindow.AllControls(form).OfType<Torvolio.CyGUI.Controls.CatalogFileSelector>().Single();
+                    ProgramWindow.Key(profiles, System.Windows.Forms.Keys.F4);
+                    Torvolio.CyGUI.Controls.CatalogCategoryListView list = ((Torvolio.CyGUI.Controls.CatalogFileSelectionControl)profiles.ControlContainer.Control).CategoryListView;
+                    list.CurrentPath = folder;
+                    list.Items.OfType<Torvolio.CyGUI.Controls.CatalogListViewItem>().Single(i => !i.IsDir).Selected = true;
+                    typeof(System.Windows.Forms.Control).GetMethod("OnDoubleClick", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)
+                        .Invoke(list, new object[] { System.EventArgs.Empty });
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                BaseSolidConstruction high = Application.ActiveFoil.BaseObjectList.OfType<BaseSolidConstruction>().Single();
+                Assert.Equal(0.6, high.Solids.GetBounds().BoxMax.z - high.Solids.GetBounds().BoxMin.z, 6);
             });
         }
 

@@ -94,6 +94,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
         throw new BaseInvalidOperationException ("This page is intended for 'SolidConstructionProperties' only!");
       }
       this.UpdateMaterialCombos();
+      this.catalogFileSelector.FileTypeCategory = IOManager.IOCategories[Torvolio.CaltaRa.AECCategoryType.Profiles];
 
       // Call base class method as last operation as Transformation fields 
       // need to be populated first!
