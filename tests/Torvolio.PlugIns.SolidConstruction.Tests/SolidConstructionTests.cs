@@ -231,6 +231,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
                         .Invoke(list, new object[] { System.EventArgs.Empty });
                     return ProgramWindow.Confirm(form);
                 }, () => window.InvokeToolClickEvent("EditProperties"));
+                System.IO.Directory.Delete(folder, true);
                 BaseSolidConstruction high = Application.ActiveFoil.BaseObjectList.OfType<BaseSolidConstruction>().Single();
                 Assert.Equal(0.6, high.Solids.GetBounds().BoxMax.z - high.Solids.GetBounds().BoxMin.z, 6);
             });
