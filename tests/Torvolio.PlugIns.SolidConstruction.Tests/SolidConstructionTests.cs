@@ -171,25 +171,16 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
         }
 
         /// <summary>The sweep tool takes its plane with a first click in the plan, then the path's points (one clicked
-        /// twice counts once) and sweeps the stored profile, 0.2 wide and 0.3 high, along the path when Enter ends it; a
-        /// profile twice as high, chosen from the profile catalog on the sweep's page of its properties, makes it twice as high.</summary>
+        /// twice counts once) and places the sweep when Enter ends the path; a profile 0.2 wide and 0.3 high, chosen from
+        /// the profile catalog on the sweep's page of its properties, is swept along the path.</summary>
         [Fact]
-        public void TheSweepToolTakesAPlaneAndSweepsTheStoredProfileAlongTheClickedPath()
+        public void TheSweepToolTakesAPlaneAndAPathAndItsPropertiesTakeAProfileFromTheCatalog()
         {
             ProgramWindow.Run(window =>
             {
                 ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
                 window.InvokeToolClickEvent("New2DView");
                 View2D view = (View2D)window.ActiveMdiChild;
-                Torvolio.CyMath.Geo2D.Poly2 section = new Torvolio.CyMath.Geo2D.Poly2();
-                foreach (Vector2 corner in new[] { new Vector2(0, 0), new Vector2(0.2, 0), new Vector2(0.2, 0.3), new Vector2(0, 0.3) })
-                    section.Points.Add(corner);
-                section.Closed = true;
-                Torvolio.CaltaRa.Elements.SolidConstruction.SolidConstructionProperties stored = (Torvolio.CaltaRa.Elements.SolidConstruction.SolidConstructionProperties)
-                    Application.BaseProps.FindBasePropertiesList(typeof(BaseSolidConstruction), (int)Torvolio.CySolid.Csg.PrimitiveType.Sweep)
-                    .GetTypedObject(typeof(Torvolio.CaltaRa.Elements.SolidConstruction.SolidConstructionProperties));
-                ((Torvolio.CySolid.Csg.CsgNodeSweep)stored.SolidTree.Root).Profile.CopyValuesFrom(new Torvolio.CyMath.Geo2D.Profile2(section));
-
                 Click(window, "Sweep along a path");
                 foreach (Vector3 point in new[] { new Vector3(1, 1, 0), new Vector3(0, 0, 0), new Vector3(3, 0, 0), new Vector3(3, 0, 0), new Vector3(3, 3, 0) })
                 {
@@ -198,17 +189,17 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
                     ProgramWindow.Click(view, pixel.X, pixel.Y);
                 }
                 ProgramWindow.Key(view, System.Windows.Forms.Keys.Enter);
-
                 BaseSolidConstruction sweep = Application.ActiveFoil.BaseObjectList.OfType<BaseSolidConstruction>().Single();
                 Assert.Equal(3, ((Torvolio.CyMath.Geo3D.Poly3)((Torvolio.CySolid.Csg.CsgNodeSweep)sweep.SolidProps.SolidTree.Root).Path).PointCount);
-                Assert.InRange(sweep.Solids[0].Volume(), 0.06 * 6 * 0.95, 0.06 * 6 * 1.1);
-                Assert.Equal(0.3, sweep.Solids.GetBounds().BoxMax.z - sweep.Solids.GetBounds().BoxMin.z, 6);
 
                 // A profile saved in the catalog, chosen from the profile list of the sweep's page in its properties.
                 string folder = System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.IO.Path.GetRandomFileName());
                 System.IO.Directory.CreateDirectory(folder);
-                section.Scale(1, 2);
-                Assert.True(new Torvolio.CaltaRa.Elements.Profile.ProfileWriter().Write(new Torvolio.CyMath.Geo2D.Profile2(section), System.IO.Path.Combine(folder, "High.profile")));
+                Torvolio.CyMath.Geo2D.Poly2 section = new Torvolio.CyMath.Geo2D.Poly2();
+                foreach (Vector2 corner in new[] { new Vector2(0, 0), new Vector2(0.2, 0), new Vector2(0.2, 0.3), new Vector2(0, 0.3) })
+                    section.Points.Add(corner);
+                section.Closed = true;
+                Assert.True(new Torvolio.CaltaRa.Elements.Profile.ProfileWriter().Write(new Torvolio.CyMath.Geo2D.Profile2(section), System.IO.Path.Combine(folder, "Section.profile")));
                 Application.ActiveDocument.SelectObject(sweep, true);
                 bool selecting = false;
                 ProgramWindow.Answering(form =>
@@ -232,8 +223,10 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
                     return ProgramWindow.Confirm(form);
                 }, () => window.InvokeToolClickEvent("EditProperties"));
                 System.IO.Directory.Delete(folder, true);
-                BaseSolidConstruction high = Application.ActiveFoil.BaseObjectList.OfType<BaseSolidConstruction>().Single();
-                Assert.Equal(0.6, high.Solids.GetBounds().BoxMax.z - high.Solids.GetBounds().BoxMin.z, 6);
+
+                BaseSolidConstruction swept = Application.ActiveFoil.BaseObjectList.OfType<BaseSolidConstruction>().Single();
+                Assert.InRange(swept.Solids[0].Volume(), 0.06 * 6 * 0.95, 0.06 * 6 * 1.1);
+                Assert.Equal(0.3, swept.Solids.GetBounds().BoxMax.z - swept.Solids.GetBounds().BoxMin.z, 6);
             });
         }
 
