@@ -170,6 +170,66 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
             });
         }
 
+        /// <summary>The sweep tool takes its plane with a first click in the plan, then the path's points (one clicked
+        /// twice counts once) and places the sweep when Enter ends the path; a profile 0.2 wide and 0.3 high, chosen from
+        /// the profile catalog on the sweep's page of its properties, is swept along the path.</summary>
+        [Fact]
+        public void TheSweepToolTakesAPlaneAndAPathAndItsPropertiesTakeAProfileFromTheCatalog()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                View2D view = (View2D)window.ActiveMdiChild;
+                Click(window, "Sweep along a path");
+                foreach (Vector3 point in new[] { new Vector3(1, 1, 0), new Vector3(0, 0, 0), new Vector3(3, 0, 0), new Vector3(3, 0, 0), new Vector3(3, 3, 0) })
+                {
+                    System.Drawing.Point pixel = ((ViewMapGeo)view.ViewMap).WCtoDC(point);
+                    ProgramWindow.Mouse(view, "MouseMove", pixel.X, pixel.Y, System.Windows.Forms.MouseButtons.None);
+                    ProgramWindow.Click(view, pixel.X, pixel.Y);
+                }
+                ProgramWindow.Key(view, System.Windows.Forms.Keys.Enter);
+                BaseSolidConstruction sweep = Application.ActiveFoil.BaseObjectList.OfType<BaseSolidConstruction>().Single();
+                Assert.Equal(3, ((Torvolio.CyMath.Geo3D.Poly3)((Torvolio.CySolid.Csg.CsgNodeSweep)sweep.SolidProps.SolidTree.Root).Path).PointCount);
+
+                // A profile saved in the catalog, chosen from the profile list of the sweep's page in its properties.
+                string folder = System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.IO.Path.GetRandomFileName());
+                System.IO.Directory.CreateDirectory(folder);
+                Torvolio.CyMath.Geo2D.Poly2 section = new Torvolio.CyMath.Geo2D.Poly2();
+                foreach (Vector2 corner in new[] { new Vector2(0, 0), new Vector2(0.2, 0), new Vector2(0.2, 0.3), new Vector2(0, 0.3) })
+                    section.Points.Add(corner);
+                section.Closed = true;
+                Assert.True(new Torvolio.CaltaRa.Elements.Profile.ProfileWriter().Write(new Torvolio.CyMath.Geo2D.Profile2(section), System.IO.Path.Combine(folder, "Section.profile")));
+                Application.ActiveDocument.SelectObject(sweep, true);
+                bool selecting = false;
+                ProgramWindow.Answering(form =>
+                {
+                    Torvolio.CyGUI.Base.CyPageDialog dialog = (Torvolio.CyGUI.Base.CyPageDialog)form;
+                    Torvolio.CyGUI.Base.CyPageNode page = dialog.PageContainer.PageNodes[0].PageNodes[0];
+                    if (dialog.PageContainer.SelectedPageNode != page)
+                    {
+                        if (!selecting)
+                            form.BeginInvoke((System.Windows.Forms.MethodInvoker)(() => dialog.PageContainer.SelectedPageNode = page));
+                        selecting = true;
+                        return null;
+                    }
+                    Torvolio.CyGUI.Controls.CatalogFileSelector profiles = ProgramWindow.AllControls(form).OfType<Torvolio.CyGUI.Controls.CatalogFileSelector>().Single();
+                    ProgramWindow.Key(profiles, System.Windows.Forms.Keys.F4);
+                    Torvolio.CyGUI.Controls.CatalogCategoryListView list = ((Torvolio.CyGUI.Controls.CatalogFileSelectionControl)profiles.ControlContainer.Control).CategoryListView;
+                    list.CurrentPath = folder;
+                    list.Items.OfType<Torvolio.CyGUI.Controls.CatalogListViewItem>().Single(i => !i.IsDir).Selected = true;
+                    typeof(System.Windows.Forms.Control).GetMethod("OnDoubleClick", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)
+                        .Invoke(list, new object[] { System.EventArgs.Empty });
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                System.IO.Directory.Delete(folder, true);
+
+                BaseSolidConstruction swept = Application.ActiveFoil.BaseObjectList.OfType<BaseSolidConstruction>().Single();
+                Assert.InRange(swept.Solids[0].Volume(), 0.06 * 6 * 0.95, 0.06 * 6 * 1.1);
+                Assert.Equal(0.3, swept.Solids.GetBounds().BoxMax.z - swept.Solids.GetBounds().BoxMin.z, 6);
+            });
+        }
+
         /// <summary>The Solid constructions category offers each boolean operation once: Clear and Subtraction, the
         /// other names of Merge and Difference, add no second button.</summary>
         [Fact]
