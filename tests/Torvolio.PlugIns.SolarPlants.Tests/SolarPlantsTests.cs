@@ -23,7 +23,8 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
             SolarCategory = "ce8dd134-87eb-5c2f-92a7-af3b8f2c0a30", AreaRectangle = "fd0c97b8-e599-5d2e-bfa8-6774bba6e7fb",
             GridStandard = "6b909ab9-db41-5f31-9957-c216388b8e15", InsertRoof = "56c000f1-aa5e-424f-8d23-2e0c7e879532",
             AreaHole = "0c05e636-b4d3-51d2-bea0-74d8d184e08d", AreaHoleRectangle = "2cfe7b78-dd29-5130-9b94-9e07bec5e206",
-            PlantHole = "03e97c3a-3815-53d5-9d7a-8a937acfe958", PlantHoleRectangle = "f05a8b40-e44f-5cb0-a6dc-b7041a0f6f4b";
+            PlantHole = "03e97c3a-3815-53d5-9d7a-8a937acfe958", PlantHoleRectangle = "f05a8b40-e44f-5cb0-a6dc-b7041a0f6f4b",
+            RemoveModule = "78d5d5a5-5779-5ad4-8dbe-fb84c22d8fdd";
 
         /// <summary>The mouse moved to a point of the plan in the view and clicked there, as a user does.</summary>
         static void ClickAt(View2D view, double x, double y)
@@ -214,6 +215,46 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
                 Assert.Equal(count.ToString(), modules);
                 Assert.Equal((count * ((GenericFlatProperties)area.Properties.GetTypedObject(typeof(GenericFlatProperties))).PeakPower).ToString("0.00"), peak);
                 Assert.True(double.Parse(energy) > 0);
+            });
+        }
+
+        /// <summary>A flat roof solar area of about 10 m x 6 m with a module grid; the module grid drop-down's remove
+        /// entry: a click beside the area takes nothing and the tool goes on; a click on a module in the middle of the
+        /// area takes it off, and it stays off when the tool is ended with Escape; Undo gives it back.</summary>
+        [Fact]
+        public void RemoveModuleToolTakesAModuleOffTheFlatRoofArea()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                Document doc = CyApp.ActiveDocument;
+                window.InvokeToolClickEvent("New2DView");
+                View2D view = (View2D)window.ActiveMdiChild;
+                for (int i = 0; i < 6; i++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                window.InvokeToolClickEvent(SolarCategory);
+                window.InvokeToolClickEvent(AreaRectangle);
+                ClickAt(view, 1, 1);
+                ClickAt(view, 1, 1);
+                ClickAt(view, 11, 7);
+                BaseSolarArea area = Assert.Single(doc.FindBaseObjectsByType<BaseSolarArea>(false, null));
+                window.InvokeToolClickEvent(GridStandard);
+                ClickAt(view, 6, area.Props.Contour.Contours[0].GetBBox().min.y);
+                ProgramWindow.Answering(form => ProgramWindow.Confirm(form), () => ClickAt(view, 1.5, 1.5));
+                int modules = area.Props.Grid.ModuleCntCommon;
+
+                window.InvokeToolClickEvent(RemoveModule);
+                ClickAt(view, 20, 20);
+                Assert.IsType<Flat.Tools.ToolRemoveModule>(doc.ToolStack.Peek());
+                Assert.Equal(modules, area.Props.Grid.ModuleCntCommon);
+                ClickAt(view, 6, 4);
+                ProgramWindow.Key(view, Keys.Escape);
+                Assert.Null(doc.ToolStack.Peek());
+                Assert.Equal(modules - 1, area.Props.Grid.ModuleCntCommon);
+
+                window.InvokeToolClickEvent("Undo");
+                area = Assert.Single(doc.FindBaseObjectsByType<BaseSolarArea>(false, null));
+                Assert.Equal(modules, area.Props.Grid.ModuleCntCommon);
             });
         }
 

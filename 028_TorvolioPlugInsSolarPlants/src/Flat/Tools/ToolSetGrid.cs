@@ -103,6 +103,8 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                     referenceArea.Props.Grid.Systems.Clear();
 
                 referenceArea.Props.Grid.Initialize(referencePlane, pos, dirX, dirY);
+                // The new grid is applied from code, so FinalizeUpdate computes the area's modules.
+                referenceArea.ApplyDataToObject((System.Collections.IList)null, null);
             }
             catch (Exception ex)
             {

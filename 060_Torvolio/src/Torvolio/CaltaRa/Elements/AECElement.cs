@@ -1252,7 +1252,7 @@ namespace Torvolio.CaltaRa.Elements
     {
       // Clipping stays off during the edit until FinalizeUpdate turns it back on.
       AECManager.DisableClipping();
-      this.dataApplied = true;
+      this.dataApplied = false;
 
       if (this.IsTreeElement || this.IsPartOfTree)
         this.InitDelegates(TreeMutationReason.Changed);
@@ -1283,13 +1283,13 @@ namespace Torvolio.CaltaRa.Elements
       base.InitializeUpdateUndo();
     }
 
-    // Whether the update applies data (code changing the element, a dialog's OK/Apply), not only a
-    // preview change: ApplyDataToObject sets it by the reason of the change.
+    // Set by ApplyDataToObject: the data came from the dialog's OK/Apply (or from code), not only
+    // from a preview change.
     [NonSerialized]
     private bool dataApplied;
 
     /// <summary>
-    /// Whether the element's data was applied in this update, not only changed in preview.
+    /// Whether data was applied to the element since InitializeUpdate (not only changed in preview).
     /// </summary>
     protected bool DataApplied
     {
