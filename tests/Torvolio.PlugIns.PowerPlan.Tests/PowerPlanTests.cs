@@ -132,6 +132,57 @@ namespace Torvolio.PlugIns.PowerPlan.Tests
             });
         }
 
+        /// <summary>Two catalog sockets placed on the story in a plan view; the first one resized to 0.8 m x 0.4 m in its
+        /// properties with the change going to the symbols of the story: one Undo gives both sockets back their
+        /// size of 0.2 m x 0.2 m.</summary>
+        [Fact]
+        public void OneUndoRestoresASymbolResizedWithTheSymbolsOfItsStory()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                Document doc = CyApp.ActiveDocument;
+                BStory story = AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().First();
+                string socket = PowerPlan.PowerItemList.Single(i => i.Name == "Socket1").File;
+                string file = IOManager.IORegistry[CyFileType.SymbolFile].DefaultPaths.GetAbsolutePath(socket);
+                Type toolType = ToolPlaceObject.SpecializedToolTypes[IOManager.IOCategories[AECCategoryType.InteriorObjects]];
+                foreach (double x in new[] { 2.0, 5.0 })
+                {
+                    doc.ToolStack.Push((Tool)Activator.CreateInstance(toolType, new BSymbol(doc, new SymbolLoader().Load(file), socket), doc, story.CurrentFoil, "", Tool.ExclusiveMode.Exclusive));
+                    ProgramWindow.Point(x, 3);
+                    doc.ToolStack.AbortAllTools();
+                }
+                PowerSymbol first = doc.FindBaseObjectsByType<PowerSymbol>(true).OrderBy(s => s.Transformation.ExtractTranslate().x).First();
+
+                doc.SelectObject(first, true);
+                ProgramWindow.Answering(form =>
+                {
+                    List<Control> controls = ProgramWindow.AllControls(form).ToList();
+                    controls.OfType<CheckBox>().Single(c => c.Name == "chkDistortedSymbol").Checked = true;
+                    controls.OfType<RadioButton>().Single(c => c.Name == "optStory").Checked = true;
+                    foreach (var typed in new[] { ("numSymbolWidth", "0.8"), ("numSymbolHeight", "0.4") })
+                    {
+                        TextBox field = ProgramWindow.AllControls(controls.Single(c => c.Name == typed.Item1)).OfType<TextBox>().Single();
+                        field.Focus();
+                        field.Text = typed.Item2;
+                        ProgramWindow.Key(field, Keys.Tab);
+                    }
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                Assert.All(doc.FindBaseObjectsByType<PowerSymbol>(true), s => Assert.Equal(0.8, s.PowerProps.Width, 6));
+
+                window.InvokeToolClickEvent("Undo");
+                List<PowerSymbol> sockets = doc.FindBaseObjectsByType<PowerSymbol>(true);
+                Assert.Equal(2, sockets.Count);
+                foreach (PowerSymbol symbol in sockets)
+                {
+                    Assert.Equal(0.2, symbol.PowerProps.Width, 6);
+                    Assert.Equal(0.2, symbol.PowerProps.Height, 6);
+                }
+            });
+        }
+
         /// <summary>The power plan's "Settings" tool clicked in the window opens the power plan settings, which show the
         /// 2D symbols of the shipped socket and switch; the user closes them with OK.</summary>
         [Fact]

@@ -313,8 +313,11 @@ namespace Torvolio.PlugIns.PowerPlan
 		public static void CopyPowerSymbolProps(PowerSymbol source)
 		{
 			// One undo entry covers every symbol changed in this call. It is closed after the
-			// loop.
-			source.Document.DocUndoManager.OpenEntry(UndoManager.UndoType.UserData, Resources.strPowerSymbolSingular);
+			// loop. Inside the properties dialog's entry (it holds the edited symbol) the symbols
+			// are added to that entry, so one Undo restores them all.
+			bool entryOpened = source.Document.DocUndoManager.CurrentEntry == null;
+			if (entryOpened)
+				source.Document.DocUndoManager.OpenEntry(UndoManager.UndoType.UserData, Resources.strPowerSymbolSingular);
 			PowerSymbolProperties srcProps = source.PowerProps;
 			BRoom room = null;
 			// If several referenced objects are rooms, the last one found is used.
@@ -385,7 +388,8 @@ namespace Torvolio.PlugIns.PowerPlan
 				}
 				source.Document.ViewManInsert(symbol, true);
 			}
-			source.Document.DocUndoManager.CloseEntry();
+			if (entryOpened)
+				source.Document.DocUndoManager.CloseEntry();
 			source.Document.EnableAllViewMans(true);
 		}
 
