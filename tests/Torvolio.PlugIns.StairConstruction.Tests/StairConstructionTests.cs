@@ -459,6 +459,32 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
             });
         }
 
+        /// <summary>A stair selected and deleted with the Delete tool takes its label out of the plan with it; Undo
+        /// brings back the stair with its label, which still belongs to it.</summary>
+        [Fact]
+        public void DeletedStairTakesItsLabelWithIt()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                DrawStair(window, "StairConObjectHow1", 0, 0, 3.5, 0);
+                doc.ToolStack.AbortAllTools();
+                BaseStair stair = Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false));
+                BStairText label = Assert.Single(doc.FindBaseObjectsByType<BStairText>(false));
+
+                doc.SelectObject(stair, true);
+                ((Control)CyApp.ActiveView).Focus();
+                window.InvokeToolClickEvent("Delete");
+                Assert.Empty(doc.FindBaseObjectsByType<BaseStair>(false));
+                Assert.Empty(doc.FindBaseObjectsByType<BStairText>(false));
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Same(stair, Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false)));
+                Assert.Same(label, Assert.Single(doc.FindBaseObjectsByType<BStairText>(false)));
+                Assert.Same(label, stair.FindStairText());
+            });
+        }
+
         /// <summary>A field of a dialog page entered or left, as the window system raises it.</summary>
         static void Focus(Control control, string what) =>
             typeof(Control).GetMethod(what, System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic, null, new[] { typeof(EventArgs) }, null)

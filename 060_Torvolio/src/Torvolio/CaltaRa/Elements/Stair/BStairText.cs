@@ -59,6 +59,18 @@ namespace Torvolio.CaltaRa.Elements.Stair
             return new BStairText(this);
         }
 
+        /// <summary>
+        /// The label leaves the plan with its deleted stair, in the deletion's undo entry, so Undo puts both back.
+        /// </summary>
+        protected override void OnBaseObjectNotification(BaseObjectEventArgs eventArgs)
+        {
+            base.OnBaseObjectNotification(eventArgs);
+            if (eventArgs.Sender == this.Parent && eventArgs.Description == BaseObjectEventDescription.Deleted && this.Foil != null)
+            {
+                this.Document.Remove(this, Document.UndoMode.CreateItem);
+            }
+        }
+
         /// <inheritdoc />
         public override string GetTypeName(TypeNameCase nameCase)
         {
