@@ -64,6 +64,24 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
         static BaseStairProperties PropsOf(BaseStair stair) =>
             (BaseStairProperties)stair.Properties.GetTypedObject(typeof(BaseStairProperties));
 
+        /// <summary>The storey's node made active in the explorer's tree, then the explorer's Properties: the height
+        /// typed on the storey's page, OK.</summary>
+        static void SetStoryHeight(MDIParent window, BStory story, double height)
+        {
+            DocumentViewer explorer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+            Func<IEnumerable<UltraTreeNode>, IEnumerable<UltraTreeNode>> all = null;
+            all = nodes => nodes.SelectMany(n => new[] { n }.Concat(all(n.Nodes.Cast<UltraTreeNode>())));
+            UltraTreeNode node = ProgramWindow.AllControls(explorer).OfType<UltraTree>().SelectMany(t => all(t.Nodes.Cast<UltraTreeNode>())).First(n => n.Tag == story);
+            node.Control.ActiveNode = node;
+            ToolStripItem properties = ProgramWindow.AllControls(explorer).OfType<ToolStrip>().SelectMany(s => s.Items.Cast<ToolStripItem>())
+                .First(i => i.Tag is ToolBase t && t.Key == "Properties" && i.Available);
+            ProgramWindow.Answering(form =>
+            {
+                ProgramWindow.AllControls(form).OfType<NumericEditor>().Single(n => n.Name == "numHeight").Value = height;
+                return ProgramWindow.AllControls(form).OfType<Button>().First(b => b.Text.Replace("&", "") == "OK");
+            }, properties.PerformClick);
+        }
+
         /// <summary>A ceiling drawn over the storey (with the ceiling tool of the constructional parts), then a
         /// straight stair of 3.5 m by two points: its steps follow 2 * rise + going = 0.63 (15 risers on goings of
         /// 0.25) and it cuts its opening into the ceiling: a ceiling hole that the ceiling holds, cut out of the
@@ -200,19 +218,7 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
                 Assert.Equal(2, stairs.Length);
                 BStory story = stairs[0].ParentStory;
 
-                // The storey's node made active in the explorer's tree, then the explorer's Properties.
-                DocumentViewer explorer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
-                Func<IEnumerable<UltraTreeNode>, IEnumerable<UltraTreeNode>> all = null;
-                all = nodes => nodes.SelectMany(n => new[] { n }.Concat(all(n.Nodes.Cast<UltraTreeNode>())));
-                UltraTreeNode node = ProgramWindow.AllControls(explorer).OfType<UltraTree>().SelectMany(t => all(t.Nodes.Cast<UltraTreeNode>())).First(n => n.Tag == story);
-                node.Control.ActiveNode = node;
-                ToolStripItem properties = ProgramWindow.AllControls(explorer).OfType<ToolStrip>().SelectMany(s => s.Items.Cast<ToolStripItem>())
-                    .First(i => i.Tag is ToolBase t && t.Key == "Properties" && i.Available);
-                ProgramWindow.Answering(form =>
-                {
-                    ProgramWindow.AllControls(form).OfType<NumericEditor>().Single(n => n.Name == "numHeight").Value = 3.0;
-                    return ProgramWindow.AllControls(form).OfType<Button>().First(b => b.Text.Replace("&", "") == "OK");
-                }, properties.PerformClick);
+                SetStoryHeight(window, story, 3.0);
 
                 Assert.Equal(3.0, story.Height, 6);
                 List<BaseHole> holes = doc.FindBaseObjectsByType<BaseHole>(false);
@@ -482,6 +488,39 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
                 Assert.Same(stair, Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false)));
                 Assert.Same(label, Assert.Single(doc.FindBaseObjectsByType<BStairText>(false)));
                 Assert.Same(label, stair.FindStairText());
+            });
+        }
+
+        /// <summary>A stair's storey set to 3 m on the storey's page: the stair's label shows the new rise. Undo gives
+        /// back the storey of 2.8 m, and with it the stair's former rise, which its label shows again, the stair
+        /// standing on the storey Undo put back.</summary>
+        [Fact]
+        public void StairLabelFollowsTheStoryHeightAndItsUndo()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                DrawStair(window, "StairConObjectHow1", 0, 0, 3.5, 0);
+                doc.ToolStack.AbortAllTools();
+                BaseStair stair = Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false));
+                BStairText label = stair.FindStairText();
+                string first = label.TextProps.Text;
+
+                SetStoryHeight(window, stair.ParentStory, 3.0);
+                Assert.Equal(3.0 / 15, PropsOf(stair).StepHeight, 6);
+                Assert.Equal(stair.GetAutoText(0), label.TextProps.Text);
+                Assert.NotEqual(first, label.TextProps.Text);
+
+                ((Control)CyApp.ActiveView).Focus();
+                window.InvokeToolClickEvent("Undo");
+                BStory story = Assert.Single(doc.FindBaseObjectsByType<BStory>(false));
+                Assert.Equal(2.8, story.Height, 6);
+                stair = Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false));
+                Assert.Equal(2.8 / 15, PropsOf(stair).StepHeight, 6);
+                Assert.Equal(2.8, PropsOf(stair).LevelEnd, 6);
+                Assert.Same(story, stair.ParentStory);
+                Assert.Same(label, stair.FindStairText());
+                Assert.Equal(first, label.TextProps.Text);
             });
         }
 

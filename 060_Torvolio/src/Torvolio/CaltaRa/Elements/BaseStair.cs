@@ -542,6 +542,7 @@ namespace Torvolio.CaltaRa.Elements
                     if (e.Reactive && e.Data != null)
                     {
                         BaseStair baseStair = e.Data as BaseStair;
+                        baseStair = baseStair?.Aperture != null ? baseStair : null; // a stair with no ceiling over it has no opening to take away
                         if (baseStair != null && baseStair.Props.StairAperture)
                         {
                             Document.Remove(baseStair.Aperture, 
@@ -749,6 +750,7 @@ namespace Torvolio.CaltaRa.Elements
             this.Props.StepHeight = story.Height / this.Props.StairSteps;
             this.UpdateStair();
             this.CreateAndInsertAperture();
+            this.FireBaseObjectModifiedEvent(BaseObjectEventDescription.Modified, null); // its label shows the new rise
         }
 
         public override void OnFoilLevelChanged(BStory story, double offset)

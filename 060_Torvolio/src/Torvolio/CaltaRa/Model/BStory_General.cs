@@ -1,5 +1,6 @@
 using System;
 using System.Collections;
+using System.Linq;
 using Torvolio.CySolid;
 using Torvolio.CySolid.Collections;
 using Torvolio.CyMath;
@@ -38,6 +39,13 @@ namespace Torvolio.CaltaRa.Model
                 if (foil is BFoilAEC)
                 {
                     ((BFoilAEC)foil).Story = this;
+                    // and of their stairs, which take its height again (Undo put them back on the storey it replaced)
+                    foreach (BaseStair stair in ((BFoilAEC)foil).BaseObjectList.OfType<BaseStair>().ToList())
+                    {
+                        stair.ParentStory = this;
+                        stair.ConstructSolidGeometry();
+                        stair.CreateAndInsertAperture();
+                    }
                 }
             }
         }
@@ -500,6 +508,11 @@ namespace Torvolio.CaltaRa.Model
                             if (aecModel.Parent == null)
                             {
                                 Document.ViewManRemove(baseObject, false);
+                                if (aecModel is BaseStair)
+                                {
+                                    // the storey's change holds the stair as it was: Undo gives back its steps
+                                    Document.DocUndoManager.AddElement(aecModel);
+                                }
                                 aecModel.OnStoryHeightChanged(this, offset);
                                 Document.ViewManInsert(baseObject, false);
                             }
