@@ -268,15 +268,17 @@ namespace Brivelin.PlugIns.PsiTherm
                 }
 
                 // Success means a calculation result exists with a total base heat flow above
-                // 0.001; for psi results at least one heat-flow arrow position is also required.
-                // For example, a total of 0.0005 counts as failure.
+                // 0.001 (set by the convergence check) or, for a run without it, with boundary
+                // flows; for psi results at least one heat-flow arrow position is also required.
                 if (detailElem.ResultsPsiCalc != null)
                 {
                     if (detailElem.GetHeatFlowArrowPositions().Count < 1) return false;
+                    if (detailElem.ResultsPsiCalc.BoundaryListPsiValues.Count > 0) return true;
                     return detailElem.ResultsPsiCalc.TotalHeatFlowBase > 0.001;
                 }
                 else if (detailElem.ResultsFValCalc != null)
                 {
+                    if (detailElem.ResultsFValCalc.BoundaryListFValues.Count > 0) return true;
                     return detailElem.ResultsFValCalc.TotalHeatFlowBase > 0.001;
                 }
 

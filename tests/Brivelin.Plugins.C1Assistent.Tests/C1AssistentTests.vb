@@ -66,15 +66,16 @@ Public Class C1AssistentTests
         Return toolbars.Toolbars("What").Tools.Cast(Of ToolBase)().Single(Function(t) t.SharedProps.Caption = caption AndAlso TypeOf t Is ButtonTool).Key
     End Function
 
-    ''' <summary>The catalogue tool, "Keller", the template at the given place, calculation on, "build".</summary>
-    Private Shared Sub BuildTemplate(window As MDIParent, toolbars As UltraToolbarsManager, template As Integer)
+    ''' <summary>The catalogue tool, the area (basement unless given), the template at the given place, calculation on,
+    ''' "build"; returns the messages answered.</summary>
+    Private Shared Function BuildTemplate(window As MDIParent, toolbars As UltraToolbarsManager, template As Integer, Optional area As String = "Button_Keller") As List(Of String)
         Dim stage = 0
-        ProgramWindow.Answering(
+        Dim answered = ProgramWindow.Answering(
             Function(f As Form) As Button
                 If stage = 0 AndAlso f.Name = "Form_Waermebruecke_Bereich_Auswahl" Then
                     stage = 1
                     ' Clicks are posted, so that the user's tick ends before the next modal loop starts.
-                    f.BeginInvoke(New Action(AddressOf CType(Find(f, "Button_Keller"), Button).PerformClick))
+                    f.BeginInvoke(New Action(AddressOf CType(Find(f, area), Button).PerformClick))
                 ElseIf stage = 1 AndAlso f.Name = "Form_Waermebruecke_bauen" Then
                     stage = 2
                     CType(Find(f, "Auswahl_Berechnung_Starten"), CheckBox).Checked = True
@@ -89,7 +90,8 @@ Public Class C1AssistentTests
             End Function,
             Sub() window.InvokeToolClickEvent(Tool(toolbars, Category)))
         Assert.Equal(2, stage)
-    End Sub
+        Return answered
+    End Function
 
     ''' <summary>Two basement templates build two different details with material areas of the database's materials: the
     ''' first in the new document's empty detail, the second in a new thermal bridge view that becomes the active one; each
@@ -125,6 +127,24 @@ Public Class C1AssistentTests
                 Next
             End Sub)
     End Sub
+    ''' <summary>The ceiling template, built and calculated (without the convergence check), reports no failed calculation;
+    ''' its psi is L2D less the U-value section's U·l.</summary>
+    <Fact>
+    Public Sub ACalculatedTemplateReportsNoFailure()
+        ProgramWindow.Run(
+            Sub(window)
+                Dim answered = BuildTemplate(window, Start(window), 0, "Button_Decke")
+                Assert.DoesNotContain(answered, Function(a) a.Contains("fehlgeschlagen"))
+                Dim detail = CType(PsiThermPlugIn.PsiThermObject.GetCurrentDetail(CyApp.ActiveView), PsiDetailElement)
+                Dim section = detail.Foil.BaseObjectList.Cast(Of Object)().OfType(Of UValueSectionElement)().Single()
+                Dim flags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public
+                Dim results = GetType(PsiDetailElement).GetProperty("ResultsPsiCalc", flags).GetValue(detail)
+                Dim l2d = CDbl(results.GetType().GetProperty("Value_L2D").GetValue(results))
+                Assert.True(l2d > 1)
+                Assert.Equal(l2d - section.UValProps.UValue * section.UValProps.UValueLenght, CDbl(results.GetType().GetProperty("Value_Psi").GetValue(results)), 4)
+            End Sub)
+    End Sub
+
     ''' <summary>The supplement 2 form lists the entries of its navigation data in each of its five trees; selecting one (in
     ''' another construction tab than the one shown first) shows its details, OK opens its detail in the builder of its area; Cancel closes the form
     ''' without opening one.</summary>
