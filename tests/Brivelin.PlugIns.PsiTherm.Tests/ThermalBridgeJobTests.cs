@@ -243,6 +243,34 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 			return q;
 		}
 
+		/// <summary>After the wall is calculated, the panel's "show protocol" button shows the calculation's protocol:
+		/// the lines the calculation wrote, kept with the detail.</summary>
+		[Fact]
+		public void TheCalculationProtocolIsShownAfterTheCalculation()
+		{
+			ProgramWindow.Run(window =>
+			{
+				PsiDetailElement detail = CalculatedWall(window);
+				UltraToolbarsManager toolbars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+				PopupMenuTool settings = (PopupMenuTool)toolbars.Toolbars["MainMenubar"].Tools["Settings"];
+				window.InvokeToolClickEvent(settings.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Thermal bridge settings...").Key);
+				PsiThermMainCrtl panel = ProgramWindow.AllControls(window).OfType<PsiThermMainCrtl>().Single();
+				Button showProtocol = (Button)typeof(PsiThermMainCrtl).GetField("ultraButton1", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(panel);
+				Control group = showProtocol.Parent;
+				while (!(group is Infragistics.Win.Misc.UltraExpandableGroupBox))
+					group = group.Parent;
+				ProgramWindow.Mouse(group, "MouseClick", 10, 5);
+				int shown = -1;
+				ProgramWindow.Answering(form =>
+				{
+					shown = ProgramWindow.AllControls(form).OfType<ListBox>().Single().Items.Count;
+					return ProgramWindow.AllControls(form).OfType<Button>().Single(b => b.Visible && b.Text == "OK");
+				}, showProtocol.PerformClick);
+				Assert.True(shown > 10);
+				Assert.Equal(detail.PsiProps.CalcProtocolStrings.Count, shown);
+			});
+		}
+
 		/// <summary>Settings > thermal bridge settings shows the plug-in's panel; its short PDF report of the calculated
 		/// wall, saved under a name the user types, is written through the report engine with the wall's L2D.</summary>
 		[Fact]

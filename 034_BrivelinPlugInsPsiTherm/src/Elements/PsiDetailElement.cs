@@ -3324,6 +3324,8 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 						DialogResult dialogResult2 = psiThermCalcProtocol.ShowDialog();
 						protoForm = psiThermCalcProtocol;
 					}
+					else
+						protoForm = psiThermCalcProtocol; // not shown, but kept: DoWorkFEM stores its lines as the detail's protocol
 				}
 			}
 			catch
