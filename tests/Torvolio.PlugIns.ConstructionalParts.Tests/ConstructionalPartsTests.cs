@@ -1522,6 +1522,32 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>"Wall input numeric": Escape ends the chain of clicked walls and opens the numeric panel; Escape pressed in
+        /// the plan while the panel is open cancels it as its Cancel button does: the unfinished walls are taken away and
+        /// the wall tool goes on, until a further Escape ends it.</summary>
+        [Fact]
+        public void EscapeInTheNumericWallPanelTakesItsUnfinishedWallsAway()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "WallOuter", "WallNumeric");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(4, 0);
+                ProgramWindow.Point(4, 3);
+                ProgramWindow.Key(view, Keys.Escape);
+                Assert.IsType<Wall.NumInputWallTool>(CyApp.ActiveDocument.ToolStack.Peek());
+                Assert.Equal(2, Inserted<BaseWall>(view).Count);
+
+                ProgramWindow.Key(view, Keys.Escape);
+                Assert.Empty(Inserted<BaseWall>(view));
+                Assert.IsType<Wall.WallTool>(CyApp.ActiveDocument.ToolStack.Peek());
+                Assert.DoesNotContain(System.Windows.Forms.Application.OpenForms.Cast<Form>(), f => f is Torvolio.CyCore.Tools.ToolOptionsWindow && f.Visible);
+                ProgramWindow.Key(view, Keys.Escape);
+                Assert.True(CyApp.ActiveDocument.ToolStack.IsEmpty);
+            });
+        }
+
         /// <summary>Raises a focus event of a control (OnEnter, OnLeave) as the window system raises it.</summary>
         static void Raise(Control control, string what)
         {

@@ -306,7 +306,22 @@ namespace Torvolio.CyCore.Tools
 		public Tool.Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
 		{
 			Tool tool = this.Peek();
-			return tool != null ? this.Handle(tool.OnKeyDown(sender, e, viewMap)) : Tool.Result.GoOn;
+			if (tool == null)
+			{
+				return Tool.Result.GoOn;
+			}
+			Tool.Result result = tool.OnKeyDown(sender, e, viewMap);
+			// A key that aborts the tool (Escape) runs its cancel step, Finish(true), as the Cancel entry
+			// does; a tool that took itself off the stack there is not taken off again.
+			if (Kind(result) == Tool.Result.Abort)
+			{
+				tool.Finish(true);
+				if (this.Peek() != tool)
+				{
+					return result;
+				}
+			}
+			return this.Handle(result);
 		}
 
 		public Tool.Result OnKeyUp(object sender, KeyEventArgs e, IViewMapGeo viewMap)
