@@ -391,6 +391,45 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>The window tool: a click beside the wall places nothing and the tool goes on; a click on the wall places
+        /// a window with its hole. Undo takes the window out of the wall and closes the hole (the wall stays); Redo puts it
+        /// back into the wall with its hole.</summary>
+        [Fact]
+        public void UndoTakesAPlacedWindowOutOfItsWallAndRedoPutsItBack()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseWall wall = Assert.Single(Inserted<BaseWall>(view));
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(6, 0, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                double whole = wall.GetVolume();
+                ClickPlugInTool(window, view, "WindowToolConstruction", "WindowHowConstructionFree");
+                Click(view, map.WCtoDC(new Vector3(3, 3, 0)));
+                Assert.Empty(Inserted<BaseOpening>(view));
+                Click(view, map.WCtoDC(new Vector3(3, 0, 0)));
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseOpening opening = Assert.Single(wall.Openings.Cast<BaseOpening>());
+                double cut = wall.GetVolume();
+                Assert.True(cut < whole - 0.1, "cut " + cut + " of " + whole);
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Same(wall, Assert.Single(Inserted<BaseWall>(view)));
+                Assert.Empty(Inserted<BaseOpening>(view));
+                Assert.Empty(wall.Openings);
+                Assert.Equal(whole, wall.GetVolume(), 6);
+
+                window.InvokeToolClickEvent("Redo");
+                Assert.Same(Assert.Single(Inserted<BaseOpening>(view)), Assert.Single(wall.Openings.Cast<BaseOpening>()));
+                Assert.Equal(cut, wall.GetVolume(), 6);
+            });
+        }
+
         /// <summary>The automatic roof (the roof plug-in's tool started by its button's handler): a click inside the closed
         /// outline of the story's walls puts a roof on that outline (a click beside them puts none).</summary>
         [Fact]

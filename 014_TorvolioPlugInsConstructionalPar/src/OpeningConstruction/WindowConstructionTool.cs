@@ -304,9 +304,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
                     }
                 }
 
-                // The whole placement is recorded as one undo entry, so the insert itself uses
-                // NoUndo to avoid a second, nested entry.
+                // The whole placement is recorded as one undo entry: the insert itself uses NoUndo,
+                // which records nothing, so the window is added to the open entry here, as the window
+                // tool's insert into its open entry records its window.
                 document.Insert(window, foil, Document.UndoMode.NoUndo);
+                document.DocUndoManager.AddElement(window);
                 InsertionWall.AddChildElement(window, false);
                 if (sillText != null)
                 {
