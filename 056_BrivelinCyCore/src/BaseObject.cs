@@ -1427,9 +1427,14 @@ namespace Torvolio.CyCore
 			return true;
 		}
 
+		/// <summary>
+		/// Where the object stands (its transformation's translation): the point a move of it starts from, which its
+		/// constraints keep in place (e.g. a window on its wall line), and whose height the dropped objects replace
+		/// (060 BMeshObject.GetMutationOrigin).
+		/// </summary>
 		public virtual Vector3 GetMutationOrigin(Modifications modification)
 		{
-			return new Vector3();
+			return this.transformation.ExtractTranslate();
 		}
 
 		public virtual ToolConstraint GetMutationConstraint(Tool tool, Modifications modification)

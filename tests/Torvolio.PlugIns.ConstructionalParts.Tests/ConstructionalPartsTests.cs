@@ -430,6 +430,59 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>The part of a wall's solids in the box from min to max (the wall's material there).</summary>
+        static double WallIn(BaseWall wall, Vector3 min, Vector3 max)
+        {
+            Torvolio.CySolid.Solid box = new Torvolio.CySolid.Solid();
+            box.Box(max - min);
+            box.Translate(min);
+            return wall.Solids.Sum(s => (s * box).Volume());
+        }
+
+        /// <summary>A window selected alone and moved 2 m along its wall with the window's move command (reference point,
+        /// target) stays at its height and takes its hole along: the wall is whole where the window stood and open where it
+        /// stands now. Undo brings the window and its hole back.</summary>
+        [Fact]
+        public void AWindowMovedAlongItsWallTakesItsHoleAlong()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseWall wall = Assert.Single(Inserted<BaseWall>(view));
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(6, 0, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                ClickPlugInTool(window, view, "WindowToolConstruction", "WindowHowConstructionFree");
+                Click(view, map.WCtoDC(new Vector3(2, 0, 0)));
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseOpening opening = Assert.Single(wall.Openings.Cast<BaseOpening>());
+                Vector3 start = opening.Transformation.ExtractTranslate();
+                double cut = wall.GetVolume();
+                Vector3 half = new Vector3(0.4, 1, 0.4);
+                Func<Vector3, double> material = at => WallIn(wall, at - half, at + half);
+                Assert.Equal(0.0, material(start), 6);
+
+                CyApp.ActiveDocument.SelectObject(opening, true);
+                window.InvokeToolClickEvent("MoveSelectionPoint");
+                ProgramWindow.Point(2, 0);
+                ProgramWindow.Point(4, 0);
+                AssertNear(start + new Vector3(2, 0, 0), opening.Transformation.ExtractTranslate());
+                Assert.Same(opening, Assert.Single(wall.Openings.Cast<BaseOpening>()));
+                Assert.Equal(cut, wall.GetVolume(), 6);
+                Assert.Equal(0.0, material(start + new Vector3(2, 0, 0)), 6);
+                Assert.Equal(0.8 * 0.8 * wall.Thickness, material(start), 6);
+
+                window.InvokeToolClickEvent("Undo");
+                AssertNear(start, opening.Transformation.ExtractTranslate());
+                Assert.Equal(0.0, material(start), 6);
+                Assert.Equal(cut, wall.GetVolume(), 6);
+            });
+        }
+
         /// <summary>The automatic roof (the roof plug-in's tool started by its button's handler): a click inside the closed
         /// outline of the story's walls puts a roof on that outline (a click beside them puts none).</summary>
         [Fact]
