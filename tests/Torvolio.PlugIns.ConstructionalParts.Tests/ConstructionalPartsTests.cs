@@ -391,6 +391,98 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>The window tool: a click beside the wall places nothing and the tool goes on; a click on the wall places
+        /// a window with its hole. Undo takes the window out of the wall and closes the hole (the wall stays); Redo puts it
+        /// back into the wall with its hole.</summary>
+        [Fact]
+        public void UndoTakesAPlacedWindowOutOfItsWallAndRedoPutsItBack()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseWall wall = Assert.Single(Inserted<BaseWall>(view));
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(6, 0, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                double whole = wall.GetVolume();
+                ClickPlugInTool(window, view, "WindowToolConstruction", "WindowHowConstructionFree");
+                Click(view, map.WCtoDC(new Vector3(3, 3, 0)));
+                Assert.Empty(Inserted<BaseOpening>(view));
+                Click(view, map.WCtoDC(new Vector3(3, 0, 0)));
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseOpening opening = Assert.Single(wall.Openings.Cast<BaseOpening>());
+                double cut = wall.GetVolume();
+                Assert.True(cut < whole - 0.1, "cut " + cut + " of " + whole);
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Same(wall, Assert.Single(Inserted<BaseWall>(view)));
+                Assert.Empty(Inserted<BaseOpening>(view));
+                Assert.Empty(wall.Openings);
+                Assert.Equal(whole, wall.GetVolume(), 6);
+
+                window.InvokeToolClickEvent("Redo");
+                Assert.Same(Assert.Single(Inserted<BaseOpening>(view)), Assert.Single(wall.Openings.Cast<BaseOpening>()));
+                Assert.Equal(cut, wall.GetVolume(), 6);
+            });
+        }
+
+        /// <summary>The part of a wall's solids in the box from min to max (the wall's material there).</summary>
+        static double WallIn(BaseWall wall, Vector3 min, Vector3 max)
+        {
+            Torvolio.CySolid.Solid box = new Torvolio.CySolid.Solid();
+            box.Box(max - min);
+            box.Translate(min);
+            return wall.Solids.Sum(s => (s * box).Volume());
+        }
+
+        /// <summary>A window selected alone and moved 2 m along its wall with the window's move command (reference point,
+        /// target) stays at its height and takes its hole along: the wall is whole where the window stood and open where it
+        /// stands now. Undo brings the window and its hole back.</summary>
+        [Fact]
+        public void AWindowMovedAlongItsWallTakesItsHoleAlong()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseWall wall = Assert.Single(Inserted<BaseWall>(view));
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(6, 0, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                ClickPlugInTool(window, view, "WindowToolConstruction", "WindowHowConstructionFree");
+                Click(view, map.WCtoDC(new Vector3(2, 0, 0)));
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseOpening opening = Assert.Single(wall.Openings.Cast<BaseOpening>());
+                Vector3 start = opening.Transformation.ExtractTranslate();
+                double cut = wall.GetVolume();
+                Vector3 half = new Vector3(0.4, 1, 0.4);
+                Func<Vector3, double> material = at => WallIn(wall, at - half, at + half);
+                Assert.Equal(0.0, material(start), 6);
+
+                CyApp.ActiveDocument.SelectObject(opening, true);
+                window.InvokeToolClickEvent("MoveSelectionPoint");
+                ProgramWindow.Point(2, 0);
+                ProgramWindow.Point(4, 0);
+                AssertNear(start + new Vector3(2, 0, 0), opening.Transformation.ExtractTranslate());
+                Assert.Same(opening, Assert.Single(wall.Openings.Cast<BaseOpening>()));
+                Assert.Equal(cut, wall.GetVolume(), 6);
+                Assert.Equal(0.0, material(start + new Vector3(2, 0, 0)), 6);
+                Assert.Equal(0.8 * 0.8 * wall.Thickness, material(start), 6);
+
+                window.InvokeToolClickEvent("Undo");
+                AssertNear(start, opening.Transformation.ExtractTranslate());
+                Assert.Equal(0.0, material(start), 6);
+                Assert.Equal(cut, wall.GetVolume(), 6);
+            });
+        }
+
         /// <summary>The automatic roof (the roof plug-in's tool started by its button's handler): a click inside the closed
         /// outline of the story's walls puts a roof on that outline (a click beside them puts none).</summary>
         [Fact]
@@ -1519,6 +1611,32 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 BaseWall first = walls.Single(w => Math.Abs(w.CenterLine.p1.y) < 1e-6 && Math.Abs(w.CenterLine.p2.y) < 1e-6);
                 Assert.Equal(6.5, first.Length, 6);
                 Assert.Equal(3.0, walls.Single(w => w != first).Length, 6);
+            });
+        }
+
+        /// <summary>"Wall input numeric": Escape ends the chain of clicked walls and opens the numeric panel; Escape pressed in
+        /// the plan while the panel is open cancels it as its Cancel button does: the unfinished walls are taken away and
+        /// the wall tool goes on, until a further Escape ends it.</summary>
+        [Fact]
+        public void EscapeInTheNumericWallPanelTakesItsUnfinishedWallsAway()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "WallOuter", "WallNumeric");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(4, 0);
+                ProgramWindow.Point(4, 3);
+                ProgramWindow.Key(view, Keys.Escape);
+                Assert.IsType<Wall.NumInputWallTool>(CyApp.ActiveDocument.ToolStack.Peek());
+                Assert.Equal(2, Inserted<BaseWall>(view).Count);
+
+                ProgramWindow.Key(view, Keys.Escape);
+                Assert.Empty(Inserted<BaseWall>(view));
+                Assert.IsType<Wall.WallTool>(CyApp.ActiveDocument.ToolStack.Peek());
+                Assert.DoesNotContain(System.Windows.Forms.Application.OpenForms.Cast<Form>(), f => f is Torvolio.CyCore.Tools.ToolOptionsWindow && f.Visible);
+                ProgramWindow.Key(view, Keys.Escape);
+                Assert.True(CyApp.ActiveDocument.ToolStack.IsEmpty);
             });
         }
 
