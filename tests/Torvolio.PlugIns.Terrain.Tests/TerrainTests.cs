@@ -168,6 +168,27 @@ namespace Torvolio.PlugIns.Terrain.Tests
             });
         }
 
+        /// <summary>A height point placed with the height point button, selected and deleted with Edit/Delete: its
+        /// height text leaves the plan with it; Undo brings back both, the text belonging to the point.</summary>
+        [Fact]
+        public void ADeletedHeightPointTakesItsHeightTextWithIt()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("TerrainContoursHow1").ToString());
+                ProgramWindow.Answering(dialog => ProgramWindow.Confirm(dialog), () => ProgramWindow.Point(10, 10));
+                doc.SelectObject(doc.FindBaseObjectsByType<TerrainFormHeightPoint>(false).Single(), true);
+                window.InvokeToolClickEvent("Delete");
+
+                Assert.Empty(doc.FindBaseObjectsByType<TerrainFormHeightPoint>(false));
+                Assert.Empty(doc.FindBaseObjectsByType<BHeightPointText>(false));
+                window.InvokeToolClickEvent("Undo");
+                TerrainFormHeightPoint point = doc.FindBaseObjectsByType<TerrainFormHeightPoint>(false).Single();
+                Assert.Same(point, doc.FindBaseObjectsByType<BHeightPointText>(false).Single().Parent);
+            });
+        }
+
         /// <summary>A height point placed with the height point button gets its cross in the plan at the size of its
         /// text on paper times the plan's scale (in a plan view opened with its button): well under a metre across.</summary>
         [Fact]

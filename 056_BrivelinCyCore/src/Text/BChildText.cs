@@ -196,7 +196,8 @@ namespace Torvolio.CyCore.Text
 
 			switch (eventArgs.Description)
 			{
-				// a parent that goes away leaves the text as it is
+				// a parent that goes away is not asked for its text again; a room's or a height point's text goes
+				// with it (BRoomText, BHeightPointText)
 				case BaseObjectEventDescription.Removed:
 				case BaseObjectEventDescription.Deleted:
 				case BaseObjectEventDescription.ObjectDeleted:

@@ -68,6 +68,19 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 		{
 			base.OnAppliedData( eventArgs );
 		}
+
+		/// <summary>
+		/// The label goes with its height point when the point is deleted, in the same undo step; the
+		/// label selected with the point is deleted with the selection, and Undo and Redo take out and put
+		/// back the label they recorded with the point.
+		/// </summary>
+		protected override void OnBaseObjectNotification(BaseObjectEventArgs eventArgs)
+		{
+			base.OnBaseObjectNotification(eventArgs);
+			if (eventArgs.Sender == this.Parent && eventArgs.Description == BaseObjectEventDescription.Deleted
+				&& this.Foil != null && !this.IsSelected && !this.Document.DocUndoManager.IsReplaying)
+				this.Document.Remove(this, Torvolio.CyCore.Document.UndoMode.CreateItem);
+		}
 		
 		#endregion
 		#region properties
