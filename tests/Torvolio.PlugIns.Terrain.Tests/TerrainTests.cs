@@ -189,6 +189,34 @@ namespace Torvolio.PlugIns.Terrain.Tests
             });
         }
 
+        /// <summary>A path drawn with the path polygon button along 20 m and 10 m (three points clicked, Enter
+        /// pressed) at its width of 1 m: its properties dialog, opened with Edit/Properties, shows its area of 30 m².</summary>
+        [Fact]
+        public void APathsDialogShowsItsArea()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("TerrainElementPathToolPolygon").ToString());
+                ProgramWindow.Point(10, 10);
+                ProgramWindow.Point(30, 10);
+                ProgramWindow.Point(30, 20);
+                ProgramWindow.Mouse((Control)CyApp.ActiveView, "MouseMove", 200, 200, MouseButtons.None);
+                ProgramWindow.Key((Control)CyApp.ActiveView, Keys.Enter);
+                TerrainElementPath path = doc.FindBaseObjectsByType<TerrainElementPath>(false).Single();
+                Assert.Equal(1, path.Props.Width, 6);
+                doc.SelectObject(path, true);
+                double area = 0;
+                ProgramWindow.Answering(dialog =>
+                {
+                    area = ProgramWindow.AllControls(dialog).OfType<CyGUI.Controls.NumericEditor>().Single(n => n.Name == "numArea").Value;
+                    return ProgramWindow.Confirm(dialog);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+
+                Assert.Equal(30, area, 3);
+            });
+        }
+
         /// <summary>A height point placed with the height point button gets its cross in the plan at the size of its
         /// text on paper times the plan's scale (in a plan view opened with its button): well under a metre across.</summary>
         [Fact]

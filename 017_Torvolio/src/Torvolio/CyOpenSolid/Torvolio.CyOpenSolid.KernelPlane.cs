@@ -8,9 +8,11 @@ namespace Torvolio.CyOpenSolid
     internal sealed class KernelPlane
     {
         /// <summary>
-        /// Distance (in kernel units) within which a point counts as lying on a plane.
+        /// Distance (in kernel units) within which a point counts as lying on a plane. It is below the 1e-05
+        /// kernel units (1e-06 m) by which the terrain lifts a terrain element's base slab over the ground,
+        /// whose half surface is the element's area (BaseTerrain).
         /// </summary>
-        public const double Epsilon = 1E-05;
+        public const double Epsilon = 1E-06;
 
         public double nx;
         public double ny;
