@@ -3496,15 +3496,20 @@ namespace Torvolio.CyCore
 					}
 				}
 
-			// A fellow selected with its dialog object (a room's text and floor slab with the room) is
-			// edited in that object's dialog.
+			// A fellow (a room's text and floor slab) is edited in its dialog object's dialog (the room's),
+			// selected with it or alone.
 			BaseObjectCollList dialogObjects = new BaseObjectCollList();
 			foreach (BaseObject selected in this.selectedObjects)
 				{
 				ICyDialogFellowObject fellow = selected as ICyDialogFellowObject;
-				if (fellow == null || !this.selectedObjects.Contains(fellow.ParentDialogObject as BaseObject))
+				BaseObject owner = fellow != null ? fellow.ParentDialogObject as BaseObject : null;
+				if (owner == null)
 					{
 					dialogObjects.Add(selected);
+					}
+				else if (!this.selectedObjects.Contains(owner) && !dialogObjects.Contains(owner))
+					{
+					dialogObjects.Add(owner);
 					}
 				}
 

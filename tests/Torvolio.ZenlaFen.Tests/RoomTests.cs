@@ -43,6 +43,27 @@ namespace Torvolio.ZenlaFen.Tests
             });
         }
 
+        /// <summary>The room's text selected alone and Edit/Properties: the room's dialog opens (the text is one of
+        /// the room's dialog fellows), and a name typed there and OK rename the room and its text.</summary>
+        [Fact]
+        public void ARoomsTextSelectedAloneOpensItsRoomsDialog()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BRoom room = DrawRoom(window);
+                CyApp.ActiveDocument.SelectObject(room.FindChildText(), true);
+                List<string> answered = ProgramWindow.Answering(form =>
+                {
+                    ProgramWindow.AllControls(form).Single(c => c.Name == "txtName").Text = "Kitchen";
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+
+                Assert.Single(answered);
+                Assert.Equal("Kitchen", room.Props.ObjectName);
+                Assert.Equal("Kitchen", room.FindChildText().TextProps.Text);
+            });
+        }
+
         /// <summary>The room renamed as its properties dialog renames it on OK (InitializeUpdate, ApplyDataToObject of
         /// the dialog's edited room data, FinalizeUpdate), then Edit/Undo: the room put back by the undo has the old
         /// name, and it is the one the story lists, the one the room's text in the plan belongs to and shows, and the
