@@ -12,7 +12,7 @@ namespace Torvolio.CyCore
 	/// counterclockwise), its size and its scale against its first size.
 	/// </summary>
 	[Serializable]
-	public class NorthArrowProperties : BaseProperties
+	public class NorthArrowProperties : BaseProperties, ICyDialogPageProvider
 	{
 		/// <summary>
 		/// The size of a new north arrow (world units).
@@ -31,6 +31,14 @@ namespace Torvolio.CyCore
 			this.rotation = 0.0;
 			this.size = new Vector2(DefaultSize, DefaultSize);
 			this.scale = new Vector2(1.0, 1.0);
+		}
+
+		/// <summary>
+		/// The north arrow's page is added by the terrain plug-in, a subscriber of the pages event.
+		/// </summary>
+		public bool AddDialogPages(CyDialogPageArgs args)
+		{
+			return this.FireDialogPages(args);
 		}
 
 		public NorthArrowProperties(NorthArrowProperties source)

@@ -217,6 +217,26 @@ namespace Torvolio.PlugIns.Terrain.Tests
             });
         }
 
+        /// <summary>The north arrow button in a plan view (Window/New 2D view) opens the north arrow's dialog with its
+        /// page; the direction of 90° chosen in its list and OK turn the document's north arrow to 90°.</summary>
+        [Fact]
+        public void TheNorthArrowButtonOpensItsDialog()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                window.InvokeToolClickEvent("New2DView");
+                ProgramWindow.Answering(dialog =>
+                {
+                    ProgramWindow.AllControls(dialog).OfType<ComboBox>().Single(c => c.Name == "cboRot").SelectedIndex = 90 / 5;
+                    return ProgramWindow.Confirm(dialog);
+                }, () => window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("NorthArrow").ToString()));
+
+                BNorthArrow arrow = doc.FindBaseObjectsByType<BNorthArrow>(false).Single();
+                Assert.Equal(90, Util.RadiansToDegrees(((NorthArrowProperties)arrow.Properties.GetTypedObject(typeof(NorthArrowProperties))).Rotation), 6);
+            });
+        }
+
         /// <summary>A height point placed with the height point button gets its cross in the plan at the size of its
         /// text on paper times the plan's scale (in a plan view opened with its button): well under a metre across.</summary>
         [Fact]
