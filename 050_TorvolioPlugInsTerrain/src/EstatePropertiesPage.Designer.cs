@@ -67,6 +67,8 @@ namespace Torvolio.Plugins.Terrain
 			resources.ApplyResources(this.labelArea, "labelArea");
 			this.labelArea.AutoSize = true;
 			this.numericEditorArea.Name = "numericEditorArea";
+			this.numericEditorArea.MaxValue = 500000000D;
+			this.numericEditorArea.ValueType = NumericValueType.Area;
 			this.labelMaterialGround.Name = "labelMaterialGround";
 			resources.ApplyResources(this.labelMaterialGround, "labelMaterialGround");
 			this.labelMaterialGround.AutoSize = true;
@@ -76,6 +78,7 @@ namespace Torvolio.Plugins.Terrain
 			resources.ApplyResources(this.labelPerimeter, "labelPerimeter");
 			this.labelPerimeter.AutoSize = true;
 			this.numericEditorPerimeter.Name = "numericEditorPerimeter";
+			this.numericEditorPerimeter.MaxValue = 500000000D;
 			this.labelSegmentLength.Name = "labelSegmentLength";
 			resources.ApplyResources(this.labelSegmentLength, "labelSegmentLength");
 			this.labelSegmentLength.AutoSize = true;

@@ -1,5 +1,6 @@
 using System;
 using System.ComponentModel;
+using System.Linq;
 using System.Drawing;
 using System.Resources;
 using System.Windows.Forms;
@@ -110,6 +111,9 @@ namespace Torvolio.PlugIns.Terrain
 			this.ag.Name = "ag";
 			this.v.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList;
 			this.v.Items.AddRange(new object[] { "Rectangle", "Circle", "Profile", "3D object" });
+			// the page selects the border's profile type by its value: the types after the four above (the border's
+			// Normal, the Complex one) are listed by their names, in their order
+			this.v.Items.AddRange(Enum.GetNames(typeof(ProfileType)).Skip(this.v.Items.Count).ToArray<object>());
 			flowPanel.Dock = System.Windows.Forms.DockStyle.Fill;
 			flowPanel.AutoScroll = true;
 			flowPanel.Controls.Add(this.d);

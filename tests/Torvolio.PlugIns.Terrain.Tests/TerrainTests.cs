@@ -237,6 +237,36 @@ namespace Torvolio.PlugIns.Terrain.Tests
             });
         }
 
+        /// <summary>An estate drawn with the estate rectangle button from (0, 0) to (20, 15), selected and Edit/Properties:
+        /// its dialog opens with its border page and shows the estate's area of 300 m² and its perimeter of 70 m.</summary>
+        [Fact]
+        public void AnEstatesDialogShowsItsAreaAndBorder()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("EstateHowRectangle").ToString());
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(20, 15);
+                doc.SelectObject(doc.FindBaseObjectsByType<BEstate>(true).Single(), true);
+                double area = 0, perimeter = 0;
+                int borderPages = 0;
+                ProgramWindow.Answering(dialog =>
+                {
+                    var numbers = ProgramWindow.AllControls(dialog).OfType<CyGUI.Controls.NumericEditor>().ToList();
+                    area = numbers.Single(n => n.Name == "numericEditorArea").Value;
+                    perimeter = numbers.Single(n => n.Name == "numericEditorPerimeter").Value;
+                    borderPages = ProgramWindow.AllControls(dialog).OfType<CyDialogPageContainer>().Single().PageNodes
+                        .Cast<CyPageNode>().Count(node => node.DialogPage is TerrainBorderPropertiesPage);
+                    return ProgramWindow.Confirm(dialog);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+
+                Assert.Equal(1, borderPages);
+                Assert.Equal(300, area, 6);
+                Assert.Equal(70, perimeter, 6);
+            });
+        }
+
         /// <summary>A height point placed with the height point button gets its cross in the plan at the size of its
         /// text on paper times the plan's scale (in a plan view opened with its button): well under a metre across.</summary>
         [Fact]
