@@ -168,6 +168,105 @@ namespace Torvolio.PlugIns.Terrain.Tests
             });
         }
 
+        /// <summary>A height point placed with the height point button, selected and deleted with Edit/Delete: its
+        /// height text leaves the plan with it; Undo brings back both, the text belonging to the point.</summary>
+        [Fact]
+        public void ADeletedHeightPointTakesItsHeightTextWithIt()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("TerrainContoursHow1").ToString());
+                ProgramWindow.Answering(dialog => ProgramWindow.Confirm(dialog), () => ProgramWindow.Point(10, 10));
+                doc.SelectObject(doc.FindBaseObjectsByType<TerrainFormHeightPoint>(false).Single(), true);
+                window.InvokeToolClickEvent("Delete");
+
+                Assert.Empty(doc.FindBaseObjectsByType<TerrainFormHeightPoint>(false));
+                Assert.Empty(doc.FindBaseObjectsByType<BHeightPointText>(false));
+                window.InvokeToolClickEvent("Undo");
+                TerrainFormHeightPoint point = doc.FindBaseObjectsByType<TerrainFormHeightPoint>(false).Single();
+                Assert.Same(point, doc.FindBaseObjectsByType<BHeightPointText>(false).Single().Parent);
+            });
+        }
+
+        /// <summary>A path drawn with the path polygon button along 20 m and 10 m (three points clicked, Enter
+        /// pressed) at its width of 1 m: its properties dialog, opened with Edit/Properties, shows its area of 30 m².</summary>
+        [Fact]
+        public void APathsDialogShowsItsArea()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("TerrainElementPathToolPolygon").ToString());
+                ProgramWindow.Point(10, 10);
+                ProgramWindow.Point(30, 10);
+                ProgramWindow.Point(30, 20);
+                ProgramWindow.Mouse((Control)CyApp.ActiveView, "MouseMove", 200, 200, MouseButtons.None);
+                ProgramWindow.Key((Control)CyApp.ActiveView, Keys.Enter);
+                TerrainElementPath path = doc.FindBaseObjectsByType<TerrainElementPath>(false).Single();
+                Assert.Equal(1, path.Props.Width, 6);
+                doc.SelectObject(path, true);
+                double area = 0;
+                ProgramWindow.Answering(dialog =>
+                {
+                    area = ProgramWindow.AllControls(dialog).OfType<CyGUI.Controls.NumericEditor>().Single(n => n.Name == "numArea").Value;
+                    return ProgramWindow.Confirm(dialog);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+
+                Assert.Equal(30, area, 3);
+            });
+        }
+
+        /// <summary>The north arrow button in a plan view (Window/New 2D view) opens the north arrow's dialog with its
+        /// page; the direction of 90° chosen in its list and OK turn the document's north arrow to 90°.</summary>
+        [Fact]
+        public void TheNorthArrowButtonOpensItsDialog()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                window.InvokeToolClickEvent("New2DView");
+                ProgramWindow.Answering(dialog =>
+                {
+                    ProgramWindow.AllControls(dialog).OfType<ComboBox>().Single(c => c.Name == "cboRot").SelectedIndex = 90 / 5;
+                    return ProgramWindow.Confirm(dialog);
+                }, () => window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("NorthArrow").ToString()));
+
+                BNorthArrow arrow = doc.FindBaseObjectsByType<BNorthArrow>(false).Single();
+                Assert.Equal(90, Util.RadiansToDegrees(((NorthArrowProperties)arrow.Properties.GetTypedObject(typeof(NorthArrowProperties))).Rotation), 6);
+            });
+        }
+
+        /// <summary>An estate drawn with the estate rectangle button from (0, 0) to (20, 15), selected and Edit/Properties:
+        /// its dialog opens with its border page and shows the estate's area of 300 m² and its perimeter of 70 m.</summary>
+        [Fact]
+        public void AnEstatesDialogShowsItsAreaAndBorder()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("EstateHowRectangle").ToString());
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(20, 15);
+                doc.SelectObject(doc.FindBaseObjectsByType<BEstate>(true).Single(), true);
+                double area = 0, perimeter = 0;
+                int borderPages = 0;
+                ProgramWindow.Answering(dialog =>
+                {
+                    var numbers = ProgramWindow.AllControls(dialog).OfType<CyGUI.Controls.NumericEditor>().ToList();
+                    area = numbers.Single(n => n.Name == "numericEditorArea").Value;
+                    perimeter = numbers.Single(n => n.Name == "numericEditorPerimeter").Value;
+                    borderPages = ProgramWindow.AllControls(dialog).OfType<CyDialogPageContainer>().Single().PageNodes
+                        .Cast<CyPageNode>().Count(node => node.DialogPage is TerrainBorderPropertiesPage);
+                    return ProgramWindow.Confirm(dialog);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+
+                Assert.Equal(1, borderPages);
+                Assert.Equal(300, area, 6);
+                Assert.Equal(70, perimeter, 6);
+            });
+        }
+
         /// <summary>A height point placed with the height point button gets its cross in the plan at the size of its
         /// text on paper times the plan's scale (in a plan view opened with its button): well under a metre across.</summary>
         [Fact]
