@@ -14,6 +14,8 @@ using Torvolio.CyGUI.Base;
 using Torvolio.CyPlugIn;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
+using Torvolio.PrilaZo;
+using Infragistics.Win.UltraWinToolbars;
 using Torvolio.PlugIns.Quantities.Export;
 using Torvolio.Tests;
 using Xunit;
@@ -142,6 +144,55 @@ namespace Torvolio.PlugIns.Quantities.Tests
                         return null;
                     }, () => ProgramWindow.AllControls(viewer).OfType<Button>().Single(b => b.Name == "btnDetails").PerformClick());
                     Assert.Contains(ResourceHelper.GetString("strContactArea"), details);
+                }
+            });
+        }
+
+        /// <summary>A 5 m wall drawn with the wall tool ("Multi two points") in the plan of a new document, and the
+        /// quantities panel on it: with the story and the walls' contact area checked, Details lists the wall's
+        /// footprint, its length times its thickness.</summary>
+        [Fact]
+        public void DetailsListTheContactAreaOfADrawnWall()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
+                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Constructional parts").Key);
+                window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Wall tool").Key);
+                window.InvokeToolClickEvent(bars.Toolbars["How"].Tools.Cast<ToolBase>()
+                    .First(t => t.SharedProps.Caption == "Multi two points" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(5, 0);
+                var view = (Torvolio.ZenlaFen.View2D)window.ActiveMdiChild;
+                ProgramWindow.Key(view, Keys.Escape);
+                ProgramWindow.Key(view, Keys.Escape);
+                var wall = CyApp.ActiveDocument.FindBaseObjectsByType<Torvolio.CaltaRa.Elements.BaseWall>(false).Single();
+
+                var defaults = new QuantitiesVisualizerProperties();
+                defaults.ReadDefaults(new CyDialogDefaultsEventArgs(defaults, false));
+                defaults.GetType().GetMethod("UpdateDissectionSettings", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(defaults, null);
+                typeof(Quantities).GetField("s_DefaultProps", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, defaults);
+                using (var host = new Form { Width = 400, Height = 600 })
+                {
+                    var viewer = new QuantitiesViewer { Dock = DockStyle.Fill };
+                    host.Controls.Add(viewer);
+                    host.Show();
+                    viewer.Document = CyApp.ActiveDocument;
+                    ProgramWindow.AllControls(viewer).OfType<AECModelTree>().Single().Nodes[0].Checked = true;
+                    Flatten(ProgramWindow.AllControls(viewer).OfType<QuantitiesVisibilityTree>().Single().Nodes)
+                        .First(n => n.Tag is Visibilities.WallVisibility).Checked = true;
+                    string details = null;
+                    ProgramWindow.Answering(form =>
+                    {
+                        details = ProgramWindow.AllControls(form).OfType<TextBox>().Single().Text;
+                        form.BeginInvoke((MethodInvoker)form.Close);
+                        return null;
+                    }, () => ProgramWindow.AllControls(viewer).OfType<Button>().Single(b => b.Name == "btnDetails").PerformClick());
+                    string area = ((Unit)GlobalConfig.Units[(int)UnitType.Area].Clone()).FormatValue(5 * wall.Thickness, false);
+                    Assert.Contains("= " + area, details);
                 }
             });
         }

@@ -735,6 +735,9 @@ public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureInter
         double area = 0.0d;
         switch (typedAreaType)
         {
+            // The quantities panel asks for the contact area it draws in plan views under ContactAreaWithRoom
+            // (021 Visibilities/WallVisibility.cs).
+            case WallAreaType.ContactAreaWithRoom:
             case WallAreaType.ContactArea:
                 // The contact area is the plan footprint of the intersected outline.
                 area = topViewEdgesIntersected.Area;
@@ -800,6 +803,7 @@ public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureInter
 
         switch (typedAreaType)
         {
+            case WallAreaType.ContactAreaWithRoom:
             case WallAreaType.ContactArea:
                 Poly3Ex contactPoly = new (new Poly3(topViewEdgesIntersected, lowerLevel));
                 return FormulaCreator.CreateAreaResult(contactPoly);
