@@ -21,6 +21,9 @@ namespace Torvolio.CyGUI.Controls
 			Padding = Padding.Empty;
 			Margin = Padding.Empty;
 			host = new ToolStripControlHost(control);
+			// Mono's host disposes its control from its finalizer too, on the finalizer thread, where the control's
+			// images may be finalized already: the host is disposed with the drop-down's items, as on Windows.
+			GC.SuppressFinalize(host);
 			host.AutoSize = false;
 			host.Padding = Padding.Empty;
 			host.Margin = Padding.Empty;
