@@ -955,7 +955,7 @@ namespace Torvolio.Plugins.Terrain
 								false,
 								true,
 								PathPlaneType.HORIZONTAL);
-			view.Document.ToolStack.Push(fenceTool, true);
+			view.Document.ToolStack.Push(fenceTool, false);
 
 			// Pushed after the fence tool, so the plane chooser sits on top of the stack and runs
 			// first. The empty caption means this tool shows no prompt text of its own.

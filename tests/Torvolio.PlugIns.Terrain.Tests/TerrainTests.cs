@@ -394,5 +394,32 @@ namespace Torvolio.PlugIns.Terrain.Tests
                 Assert.Empty(doc.FindBaseObjectsByType<BaseFence>(true));
             });
         }
+
+        /// <summary>The fence button that offers a plane: the plane chooser on top of the fence tool takes a click in
+        /// the plan, and the fence tool goes on under it; three points clicked, Enter pressed and its dialog confirmed
+        /// with OK: the fence stands in the model along the two edges.</summary>
+        [Fact]
+        public void AFenceIsDrawnOnAChosenPlane()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("FencePolyPlane").ToString());
+                ProgramWindow.Mouse((Control)CyApp.ActiveView, "MouseMove", 100, 100, MouseButtons.None);
+                ProgramWindow.Point(5, 5);
+                Assert.IsType<Torvolio.PlugIns.Terrain.PathConstruction.FenceToolPolygon>(doc.ToolStack.Peek());
+                var answered = ProgramWindow.Answering(dialog => ProgramWindow.Confirm(dialog), () =>
+                {
+                    ProgramWindow.Point(10, 10);
+                    ProgramWindow.Point(30, 10);
+                    ProgramWindow.Point(30, 20);
+                    ProgramWindow.Mouse((Control)CyApp.ActiveView, "MouseMove", 200, 200, MouseButtons.None);
+                    ProgramWindow.Key((Control)CyApp.ActiveView, Keys.Enter);
+                });
+
+                Assert.Single(answered);
+                Assert.Equal(2, doc.FindBaseObjectsByType<BaseFence>(true).Single().FenceProps.Path.Count);
+            });
+        }
     }
 }
