@@ -168,6 +168,9 @@ internal static unsafe class Module1
                 target.AddLoop(ToLoop(polygons[i], KernelScale), areaSfs != null ? areaSfs[i] : areaSf);
             }
         }
+        // Faces given in the kernel's own convention (wound clockwise seen from outside, as GetGeometry hands
+        // them back) are turned outward, as the kernel's primitives turn theirs.
+        target.Orient();
     }
 
     /// <summary>
