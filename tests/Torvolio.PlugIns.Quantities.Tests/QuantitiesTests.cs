@@ -197,6 +197,56 @@ namespace Torvolio.PlugIns.Quantities.Tests
             });
         }
 
+        /// <summary>Four walls drawn with the wall tool as a closed room in the plan of a new document, and the quantities
+        /// panel on it: with the story and the floors' volume checked, Details lists the room's floor slab with its
+        /// area times its thickness, a positive volume.</summary>
+        [Fact]
+        public void DetailsListThePositiveVolumeOfARoomsFloor()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
+                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Constructional parts").Key);
+                window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Wall tool").Key);
+                window.InvokeToolClickEvent(bars.Toolbars["How"].Tools.Cast<ToolBase>()
+                    .First(t => t.SharedProps.Caption == "Multi two points" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
+                foreach (var p in new[] { new Vector2(0, 0), new Vector2(5, 0), new Vector2(5, 4), new Vector2(0, 4), new Vector2(0, 0) })
+                    ProgramWindow.Point(p.x, p.y);
+                var view = (Torvolio.ZenlaFen.View2D)window.ActiveMdiChild;
+                ProgramWindow.Key(view, Keys.Escape);
+                ProgramWindow.Key(view, Keys.Escape);
+                BRoom room = CyApp.ActiveDocument.FindBaseObjectsByType<BRoom>(false).Single();
+
+                var defaults = new QuantitiesVisualizerProperties();
+                defaults.ReadDefaults(new CyDialogDefaultsEventArgs(defaults, false));
+                defaults.GetType().GetMethod("UpdateDissectionSettings", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(defaults, null);
+                typeof(Quantities).GetField("s_DefaultProps", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, defaults);
+                using (var host = new Form { Width = 400, Height = 600 })
+                {
+                    var viewer = new QuantitiesViewer { Dock = DockStyle.Fill };
+                    host.Controls.Add(viewer);
+                    host.Show();
+                    viewer.Document = CyApp.ActiveDocument;
+                    ProgramWindow.AllControls(viewer).OfType<AECModelTree>().Single().Nodes[0].Checked = true;
+                    Flatten(ProgramWindow.AllControls(viewer).OfType<QuantitiesVisibilityTree>().Single().Nodes)
+                        .First(n => n.Tag is Visibilities.FloorVisibility && ((QuantitiesVisibility)n.Tag).QuantitiesType == QuantitiesType.Volume).Checked = true;
+                    string details = null;
+                    ProgramWindow.Answering(form =>
+                    {
+                        details = ProgramWindow.AllControls(form).OfType<TextBox>().Single().Text;
+                        form.BeginInvoke((MethodInvoker)form.Close);
+                        return null;
+                    }, () => ProgramWindow.AllControls(viewer).OfType<Button>().Single(b => b.Name == "btnDetails").PerformClick());
+                    string volume = ((Unit)GlobalConfig.Units[(int)UnitType.Volume].Clone()).FormatValue(room.Floor.GetArea() * room.Floor.Thickness, false);
+                    Assert.Contains("= " + volume, details);
+                    Assert.DoesNotContain("= -", details);
+                }
+            });
+        }
+
         static IEnumerable<TreeNode> Flatten(TreeNodeCollection nodes)
         {
             return nodes.Cast<TreeNode>().SelectMany(n => new[] { n }.Concat(Flatten(n.Nodes)));

@@ -134,7 +134,7 @@ namespace Torvolio.PlugIns.Quantities
 		}
 
 		/// <summary>
-		/// Takes the Visible flag of each kind from the kind with the same VisibilityID in source;
+		/// Takes the Visible flag of each kind from the kind with the same VisibilityID and QuantitiesType in source;
 		/// kinds that source does not hold keep their flag.
 		/// </summary>
 		public void CopyVisibleFlagsFrom(QuantitiesVisibilityCollList source)
@@ -145,7 +145,8 @@ namespace Torvolio.PlugIns.Quantities
 			{
 				foreach (QuantitiesVisibility sourceItem in source.items)
 				{
-					if (item.VisibilityID == sourceItem.VisibilityID)
+					// a floor's, ceiling's or foundation's area and volume share their ID
+					if (item.VisibilityID == sourceItem.VisibilityID && item.QuantitiesType == sourceItem.QuantitiesType)
 					{
 						item.Visible = sourceItem.Visible;
 						break;
