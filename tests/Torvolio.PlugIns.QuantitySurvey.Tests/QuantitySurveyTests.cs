@@ -109,6 +109,38 @@ namespace Torvolio.PlugIns.QuantitySurvey.Tests
             });
         }
 
+        /// <summary>Four walls drawn as a closed room (its ceiling cuts into their inner half), the first wall's entry
+        /// clicked in the survey's list: its outer side, the wall's length plus its thickness at the two corners, shows
+        /// that length times the wall's height as its area.</summary>
+        [Fact]
+        public void ClickedEntryOfARoomsWallShowsTheAreaOfItsOuterSide()
+        {
+            ProgramWindow.Run(window =>
+            {
+                DrawWalls(window, 0, 0, 5, 0, 5, 4, 0, 4, 0, 0);
+                BaseWall wall = Application.ActiveDocument.FindBaseObjectsByType<BaseWall>(false).First(w => w.Length > 4.5);
+                using (var host = new Form { Width = 400, Height = 600 })
+                {
+                    var dock = new QuantitySelectionControl { Dock = DockStyle.Fill };
+                    host.Controls.Add(dock);
+                    host.Show();
+                    dock.Document = Application.ActiveDocument;
+                    TreeView tree = ProgramWindow.AllControls(dock).OfType<TreeView>().Single();
+                    tree.ExpandAll();
+                    TreeNode node = tree.Nodes.Find(wall.ObjectGuid.ToString(), true).Single();
+                    node.EnsureVisible();
+                    ProgramWindow.Click(tree, node.Bounds.X + 5, node.Bounds.Y + node.Bounds.Height / 2);
+                    var rows = ProgramWindow.AllControls(dock).OfType<ListView>().Single(l => l.Columns.Count == 2)
+                        .Items.Cast<ListViewItem>().Select(i => i.SubItems[1].Text.Trim()).ToList();
+                    int outer = rows.FindIndex(r => r.StartsWith("Right side"));
+                    double length = double.Parse(rows[outer].Split(' ')[2], CultureInfo.CurrentCulture);
+                    double area = double.Parse(rows[outer + 1].Split(' ')[1], CultureInfo.CurrentCulture);
+                    Assert.Equal(wall.Length + wall.Thickness, length, 2);
+                    Assert.Equal(length * wall.Height, area, 1);
+                }
+            });
+        }
+
         /// <summary>Four walls drawn as a closed room, the room's entry clicked in the survey's list: its ceiling area
         /// (its floor area less ceiling openings; the ceiling has none) is the room's area.</summary>
         [Fact]

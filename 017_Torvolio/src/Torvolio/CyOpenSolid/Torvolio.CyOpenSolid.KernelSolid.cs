@@ -215,6 +215,7 @@ namespace Torvolio.CyOpenSolid
             a.Build(b.AllPolygons());
             a.Invert();
             this.Polygons = a.AllPolygons();
+            this.Optimize();
         }
 
         public void Intersection(KernelSolid other)
