@@ -193,41 +193,113 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
                 Assert.Equal(3, ((Torvolio.CyMath.Geo3D.Poly3)((Torvolio.CySolid.Csg.CsgNodeSweep)sweep.SolidProps.SolidTree.Root).Path).PointCount);
 
                 // A profile saved in the catalog, chosen from the profile list of the sweep's page in its properties.
-                string folder = System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.IO.Path.GetRandomFileName());
-                System.IO.Directory.CreateDirectory(folder);
-                Torvolio.CyMath.Geo2D.Poly2 section = new Torvolio.CyMath.Geo2D.Poly2();
-                foreach (Vector2 corner in new[] { new Vector2(0, 0), new Vector2(0.2, 0), new Vector2(0.2, 0.3), new Vector2(0, 0.3) })
-                    section.Points.Add(corner);
-                section.Closed = true;
-                Assert.True(new Torvolio.CaltaRa.Elements.Profile.ProfileWriter().Write(new Torvolio.CyMath.Geo2D.Profile2(section), System.IO.Path.Combine(folder, "Section.profile")));
+                string folder = SaveSection();
                 Application.ActiveDocument.SelectObject(sweep, true);
-                bool selecting = false;
-                ProgramWindow.Answering(form =>
-                {
-                    Torvolio.CyGUI.Base.CyPageDialog dialog = (Torvolio.CyGUI.Base.CyPageDialog)form;
-                    Torvolio.CyGUI.Base.CyPageNode page = dialog.PageContainer.PageNodes[0].PageNodes[0];
-                    if (dialog.PageContainer.SelectedPageNode != page)
-                    {
-                        if (!selecting)
-                            form.BeginInvoke((System.Windows.Forms.MethodInvoker)(() => dialog.PageContainer.SelectedPageNode = page));
-                        selecting = true;
-                        return null;
-                    }
-                    Torvolio.CyGUI.Controls.CatalogFileSelector profiles = ProgramWindow.AllControls(form).OfType<Torvolio.CyGUI.Controls.CatalogFileSelector>().Single();
-                    ProgramWindow.Key(profiles, System.Windows.Forms.Keys.F4);
-                    Torvolio.CyGUI.Controls.CatalogCategoryListView list = ((Torvolio.CyGUI.Controls.CatalogFileSelectionControl)profiles.ControlContainer.Control).CategoryListView;
-                    list.CurrentPath = folder;
-                    list.Items.OfType<Torvolio.CyGUI.Controls.CatalogListViewItem>().Single(i => !i.IsDir).Selected = true;
-                    typeof(System.Windows.Forms.Control).GetMethod("OnDoubleClick", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)
-                        .Invoke(list, new object[] { System.EventArgs.Empty });
-                    return ProgramWindow.Confirm(form);
-                }, () => window.InvokeToolClickEvent("EditProperties"));
+                ProgramWindow.Answering(ProfileChooser(folder), () => window.InvokeToolClickEvent("EditProperties"));
                 System.IO.Directory.Delete(folder, true);
 
                 BaseSolidConstruction swept = Application.ActiveFoil.BaseObjectList.OfType<BaseSolidConstruction>().Single();
                 Assert.InRange(swept.Solids[0].Volume(), 0.06 * 6 * 0.95, 0.06 * 6 * 1.1);
                 Assert.Equal(0.3, swept.Solids.GetBounds().BoxMax.z - swept.Solids.GetBounds().BoxMin.z, 6);
             });
+        }
+
+        /// <summary>The sweep tool's own properties, opened from its menu (a right click in the plan) once its plane is
+        /// clicked, take a profile 0.2 wide and 0.3 high from the profile catalog, and the path clicked after it is swept
+        /// with that profile; Cancel in its properties first leaves the tool drawing.</summary>
+        [Fact]
+        public void TheSweepToolTakesAProfileFromItsOwnProperties()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                View2D view = (View2D)window.ActiveMdiChild;
+                Click(window, "Sweep along a path");
+                ClickAt(view, new Vector3(1, 1, 0), System.Windows.Forms.MouseButtons.Left);
+                string folder = SaveSection();
+                ProgramWindow.Answering("Cancel", () => ToolProperties(view));
+                Assert.IsType<Tools.SolidToolSweep>(Application.ActiveDocument.ToolStack.Peek());
+                ProgramWindow.Answering(ProfileChooser(folder), () => ToolProperties(view));
+                System.IO.Directory.Delete(folder, true);
+                foreach (Vector3 point in new[] { new Vector3(0, 0, 0), new Vector3(3, 0, 0), new Vector3(3, 3, 0) })
+                    ClickAt(view, point, System.Windows.Forms.MouseButtons.Left);
+                ProgramWindow.Key(view, System.Windows.Forms.Keys.Enter);
+
+                BaseSolidConstruction swept = Application.ActiveFoil.BaseObjectList.OfType<BaseSolidConstruction>().Single();
+                Assert.InRange(swept.Solids[0].Volume(), 0.06 * 6 * 0.95, 0.06 * 6 * 1.1);
+                Assert.Equal(0.3, swept.Solids.GetBounds().BoxMax.z - swept.Solids.GetBounds().BoxMin.z, 6);
+            });
+        }
+
+        /// <summary>A click with a mouse button at a point of the plan.</summary>
+        static void ClickAt(View2D view, Vector3 point, System.Windows.Forms.MouseButtons button)
+        {
+            System.Drawing.Point pixel = ((ViewMapGeo)view.ViewMap).WCtoDC(point);
+            ProgramWindow.Mouse(view, "MouseMove", pixel.X, pixel.Y, System.Windows.Forms.MouseButtons.None);
+            ProgramWindow.Click(view, pixel.X, pixel.Y, button);
+        }
+
+        /// <summary>Opens the running tool's properties as a user does: a right click in the plan shows the tool's menu,
+        /// and its Properties entry is clicked (the menu closes first, as a click on an entry closes it).</summary>
+        static void ToolProperties(View2D view)
+        {
+            Torvolio.CyCore.Tools.Tool tool = Application.ActiveDocument.ToolStack.Peek();
+            System.Windows.Forms.Timer user = new System.Windows.Forms.Timer { Interval = 100 };
+            user.Tick += (sender, e) =>
+            {
+                if (tool.Menu == null)
+                    return;
+                user.Stop();
+                System.Windows.Forms.MenuItem properties = tool.Menu.MenuItems.Cast<System.Windows.Forms.MenuItem>().Single(i => i.Text == "Properties");
+                typeof(System.Windows.Forms.ContextMenu).GetMethod("Hide", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).Invoke(tool.Menu, null);
+                view.BeginInvoke((System.Windows.Forms.MethodInvoker)properties.PerformClick);
+            };
+            user.Start();
+            System.Drawing.Point pixel = ((ViewMapGeo)view.ViewMap).WCtoDC(new Vector3(0, 0, 0));
+            ProgramWindow.Click(view, pixel.X, pixel.Y, System.Windows.Forms.MouseButtons.Right);
+            ProgramWindow.Wait(1000);
+            user.Dispose();
+        }
+
+        /// <summary>Saves a profile 0.2 wide and 0.3 high in a new catalog folder; returns the folder.</summary>
+        static string SaveSection()
+        {
+            string folder = System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.IO.Path.GetRandomFileName());
+            System.IO.Directory.CreateDirectory(folder);
+            Torvolio.CyMath.Geo2D.Poly2 section = new Torvolio.CyMath.Geo2D.Poly2();
+            foreach (Vector2 corner in new[] { new Vector2(0, 0), new Vector2(0.2, 0), new Vector2(0.2, 0.3), new Vector2(0, 0.3) })
+                section.Points.Add(corner);
+            section.Closed = true;
+            Assert.True(new Torvolio.CaltaRa.Elements.Profile.ProfileWriter().Write(new Torvolio.CyMath.Geo2D.Profile2(section), System.IO.Path.Combine(folder, "Section.profile")));
+            return folder;
+        }
+
+        /// <summary>A user in a solid's properties: selects the sweep's page, opens its profile list, goes to the folder,
+        /// double-clicks the profile there and confirms.</summary>
+        static System.Func<System.Windows.Forms.Form, System.Windows.Forms.Button> ProfileChooser(string folder)
+        {
+            bool selecting = false;
+            return form =>
+            {
+                Torvolio.CyGUI.Base.CyPageDialog dialog = (Torvolio.CyGUI.Base.CyPageDialog)form;
+                Torvolio.CyGUI.Base.CyPageNode page = dialog.PageContainer.PageNodes[0].PageNodes[0];
+                if (dialog.PageContainer.SelectedPageNode != page)
+                {
+                    if (!selecting)
+                        form.BeginInvoke((System.Windows.Forms.MethodInvoker)(() => dialog.PageContainer.SelectedPageNode = page));
+                    selecting = true;
+                    return null;
+                }
+                Torvolio.CyGUI.Controls.CatalogFileSelector profiles = ProgramWindow.AllControls(form).OfType<Torvolio.CyGUI.Controls.CatalogFileSelector>().Single();
+                ProgramWindow.Key(profiles, System.Windows.Forms.Keys.F4);
+                Torvolio.CyGUI.Controls.CatalogCategoryListView list = ((Torvolio.CyGUI.Controls.CatalogFileSelectionControl)profiles.ControlContainer.Control).CategoryListView;
+                list.CurrentPath = folder;
+                list.Items.OfType<Torvolio.CyGUI.Controls.CatalogListViewItem>().Single(i => !i.IsDir).Selected = true;
+                typeof(System.Windows.Forms.Control).GetMethod("OnDoubleClick", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)
+                    .Invoke(list, new object[] { System.EventArgs.Empty });
+                return ProgramWindow.Confirm(form);
+            };
         }
 
         /// <summary>The Solid constructions category offers each boolean operation once: Clear and Subtraction, the

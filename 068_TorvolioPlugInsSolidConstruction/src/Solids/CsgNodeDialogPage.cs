@@ -66,6 +66,11 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 			if (treeNode.SolidInfo == null)
 				solidProps.CreatePreviewObject();
 
+			// A node that gives no solid yet (a sweep without a profile) has no bounds to show, as
+			// OnBoundsChanged has none to take.
+			if (treeNode.SolidInfo == null)
+				return;
+
 			boundsSel.Boundaries		= treeNode.SolidInfo.Bounds;
 		}
 

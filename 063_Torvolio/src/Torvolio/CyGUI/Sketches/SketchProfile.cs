@@ -333,7 +333,7 @@ namespace Torvolio.CyGUI.Sketches
 
                 // create a filled polygon
                 Poly3 poly = profile.GetPoly3(false);
-                if (poly != null)
+                if (poly != null && poly.PointCount > 0)
                 {
                     SketchPolygon polyItem = new SketchPolygon(this, poly);
                     polyItem.Filling.FillStyle = Drawing.FillStyle.Solid;
