@@ -232,6 +232,30 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
             });
         }
 
+        /// <summary>Escape at the sweep tool's plane step leaves the tool drawing its path in the plan: Enter places the
+        /// sweep, each point of its path on the plan's plane.</summary>
+        [Fact]
+        public void AfterEscapeAtThePlaneStepTheSweepToolPlacesItsPathInThePlan()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                View2D view = (View2D)window.ActiveMdiChild;
+                Click(window, "Sweep along a path");
+                ProgramWindow.Key(view, System.Windows.Forms.Keys.Escape);
+                foreach (Vector3 point in new[] { new Vector3(0, 0, 0), new Vector3(3, 0, 0), new Vector3(3, 3, 0) })
+                    ClickAt(view, point, System.Windows.Forms.MouseButtons.Left);
+                ProgramWindow.Key(view, System.Windows.Forms.Keys.Enter);
+
+                Torvolio.CySolid.Csg.CsgNodeSweep node = (Torvolio.CySolid.Csg.CsgNodeSweep)Application.ActiveFoil.BaseObjectList
+                    .OfType<BaseSolidConstruction>().Single().SolidProps.SolidTree.Root;
+                Assert.Equal(3, ((Torvolio.CyMath.Geo3D.Poly3)node.Path).PointCount);
+                Assert.Equal(3, node.Planes.Count);
+                Assert.All(node.Planes, plane => Assert.True(plane.Normal.NearEqual(Vector3.unitZ)));
+            });
+        }
+
         /// <summary>A click with a mouse button at a point of the plan.</summary>
         static void ClickAt(View2D view, Vector3 point, System.Windows.Forms.MouseButtons button)
         {

@@ -112,8 +112,10 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
       if (this.planes.Count > this.Poly.PointCount)
         this.planes.Clear ();
 
+      // Without a chosen plane (Escape at the plane step) a point takes the XY plane, as the
+      // sweep node pads its planes.
       while (this.Poly.PointCount > this.planes.Count)
-        this.planes.Add (this.referencePlane);
+        this.planes.Add (this.referencePlane ?? Plane.planeXY);
 
       // An invalid polygon never creates a solid, even when the base reports Finished.
       if (Torvolio.CyCore.Tools.ToolStack.Kind(Torvolio.CyCore.Tools.Tool.Result.Finished) == Torvolio.CyCore.Tools.ToolStack.Kind(result) && this.Poly.IsValid)
