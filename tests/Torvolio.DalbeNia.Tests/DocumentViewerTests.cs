@@ -334,6 +334,78 @@ namespace Torvolio.DalbeNia.Tests
             });
         }
 
+        /// <summary>A building of three stories (New story above, twice), four walls drawn with the wall tool around a
+        /// room on the middle one, which gets its ceiling, and copied onto the top one. The middle story's height typed
+        /// as 3.1 on its properties dialog, the story above stretched in the dialog that follows: the story above starts
+        /// at 5.9 and is 2.5 high, the walls follow their stories' heights and the ceiling the middle story's top. Undo
+        /// gives back both stories, all walls and the ceiling as they were; Redo the new heights again.</summary>
+        [Fact]
+        public void UndoAfterChangingAStorysHeightGivesBackTheStoryAboveTheWallsAndTheCeiling()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
+                Document doc = Application.ActiveDocument;
+                BBuilding building = AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single();
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                Click(viewer, doc, building, "NewStoryAbove");
+                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Constructional parts").Key);
+                window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Wall tool").Key);
+                window.InvokeToolClickEvent(bars.Toolbars["How"].Tools.Cast<ToolBase>()
+                    .First(t => t.SharedProps.Caption == "Multi two points" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
+                foreach (double[] p in new[] { new[] { 0.0, 0 }, new[] { 4.0, 0 }, new[] { 4.0, 4 }, new[] { 0.0, 4 }, new[] { 0.0, 0 } })
+                    ProgramWindow.Point(p[0], p[1]);
+                ProgramWindow.Key(window.ActiveMdiChild, System.Windows.Forms.Keys.Escape);
+                ProgramWindow.Key(window.ActiveMdiChild, System.Windows.Forms.Keys.Escape);
+                Click(viewer, doc, building, "NewStoryAbove");
+                List<BStory> stories = building.Stories.Cast<BStory>().ToList();
+                BStory middle = stories[1], top = stories[2];
+                System.Func<BStory, double[]> walls = story => story.Foils.BaseObjectList.Cast<BFoil>().SelectMany(f => f.BaseObjectList.Cast<BaseObject>())
+                    .OfType<Torvolio.CaltaRa.Elements.BaseWall>().Select(w => w.Height).ToArray();
+                System.Func<double> ceiling = () => building.Stories.Cast<BStory>().ElementAt(1).GetCeiling().Transformation.ExtractTranslate().z;
+                Assert.Equal(4, walls(middle).Length);
+                Assert.NotEmpty(walls(top));
+                double thickness = middle.GetCeiling().Thickness;
+                Assert.Equal(5.6 - thickness, ceiling(), 6);
+
+                Click(viewer, doc, middle, "Properties", form =>
+                {
+                    System.Windows.Forms.Control field = ProgramWindow.AllControls(form).FirstOrDefault(c => c.Name == "numHeight");
+                    if (field != null)
+                    {
+                        System.Windows.Forms.TextBox box = ProgramWindow.AllControls(field).OfType<System.Windows.Forms.TextBox>().First();
+                        Raise(box, "OnEnter");
+                        box.Text = "3.1";
+                        Raise(box, "OnLeave");
+                    }
+                    return ProgramWindow.Confirm(form);
+                });
+                Assert.Equal(5.9, top.Level, 6);
+                Assert.Equal(2.5, top.Height, 6);
+                Assert.All(walls(middle), h => Assert.Equal(3.1, h, 6));
+                Assert.All(walls(top), h => Assert.Equal(2.5, h, 6));
+                Assert.Equal(5.9 - thickness, ceiling(), 6);
+
+                window.InvokeToolClickEvent("Undo");
+                middle = building.Stories.Cast<BStory>().ElementAt(1);
+                Assert.Equal(2.8, middle.Height, 6);
+                Assert.Equal(5.6, top.Level, 6);
+                Assert.Equal(2.8, top.Height, 6);
+                Assert.All(walls(middle), h => Assert.Equal(2.8, h, 6));
+                Assert.All(walls(top), h => Assert.Equal(2.8, h, 6));
+                Assert.Equal(5.6 - thickness, ceiling(), 6);
+
+                window.InvokeToolClickEvent("Redo");
+                Assert.Equal(3.1, building.Stories.Cast<BStory>().ElementAt(1).Height, 6);
+                Assert.Equal(5.9, top.Level, 6);
+                Assert.All(walls(top), h => Assert.Equal(2.5, h, 6));
+                Assert.Equal(5.9 - thickness, ceiling(), 6);
+            });
+        }
+
         /// <summary>A building renamed on its properties dialog (the explorer's Properties, OK), then Undo: the
         /// environment and the tree list the building once, with its old name, and its story names it as its building;
         /// Redo lists it once with the new name.</summary>

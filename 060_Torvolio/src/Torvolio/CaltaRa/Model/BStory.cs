@@ -746,9 +746,9 @@ namespace Torvolio.CaltaRa.Model
 					if (ceiling1 != null && data != null)
 					{
 						ceiling1.Thickness = data.Props.CeilingHeightPreset;
-						// Ceiling sits so its top meets the storey top: e.g. level 3.0, height
-						// 2.8, ceiling preset 0.2 gives 5.6.
-						ceiling1.CeilingProps.Level = data.Level + data.Height - data.Props.CeilingHeightPreset;
+						// Ceiling sits so its top meets the storey top, its level taken from the storey's
+						// level: e.g. height 2.8 and ceiling preset 0.2 gives 2.6.
+						ceiling1.CeilingProps.Level = data.Height - data.Props.CeilingHeightPreset;
 					}
 					this.UpdateCeiling();
 					AECManager.UpdateClipping(base.Document);
@@ -994,6 +994,11 @@ namespace Torvolio.CaltaRa.Model
 				case BaseObjectEventDescription.ObjectUndoInserted: // the document's undo insert of the storey
 				{
 					this.reinsertFoils = true;
+					break;
+				}
+				case BaseObjectEventDescription.ObjectUndoChanged: // Undo puts its copy in its place: the copy's properties are applied again
+				{
+					this.UpdateModified(new BaseObjectEventArgs(this, BaseObjectEventDescription.PropertiesApplyingData, eventArgs.Data));
 					break;
 				}
 			}

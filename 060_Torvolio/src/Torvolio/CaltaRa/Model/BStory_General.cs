@@ -43,8 +43,7 @@ namespace Torvolio.CaltaRa.Model
                     foreach (BaseStair stair in ((BFoilAEC)foil).BaseObjectList.OfType<BaseStair>().ToList())
                     {
                         stair.ParentStory = this;
-                        stair.ConstructSolidGeometry();
-                        stair.CreateAndInsertAperture();
+                        stair.OnStoryHeightChanged(this, 0);
                     }
                 }
             }
@@ -508,11 +507,6 @@ namespace Torvolio.CaltaRa.Model
                             if (aecModel.Parent == null)
                             {
                                 Document.ViewManRemove(baseObject, false);
-                                if (aecModel is BaseStair)
-                                {
-                                    // the storey's change holds the stair as it was: Undo gives back its steps
-                                    Document.DocUndoManager.AddElement(aecModel);
-                                }
                                 aecModel.OnStoryHeightChanged(this, offset);
                                 Document.ViewManInsert(baseObject, false);
                             }
