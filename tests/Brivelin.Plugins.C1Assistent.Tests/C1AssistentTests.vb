@@ -145,6 +145,20 @@ Public Class C1AssistentTests
             End Sub)
     End Sub
 
+    ''' <summary>The first basement ceiling template is meshed and calculated: its net, refined where its cells are
+    ''' too slender, no longer keeps a link to a cell the refinement replaced (the calculation failed with an error
+    ''' message and left the detail uncalculated).</summary>
+    <Fact>
+    Public Sub TheBasementCeilingTemplateIsCalculated()
+        ProgramWindow.Run(
+            Sub(window)
+                Dim answered = BuildTemplate(window, Start(window), 0, "Button_Kellerdecke")
+                Assert.DoesNotContain(answered, Function(a) a.Contains("#20914") OrElse a.Contains("fehlgeschlagen"))
+                Dim detail = CType(PsiThermPlugIn.PsiThermObject.GetCurrentDetail(CyApp.ActiveView), PsiDetailElement)
+                Assert.True(detail.IsCalculated())
+            End Sub)
+    End Sub
+
     ''' <summary>The supplement 2 form lists the entries of its navigation data in each of its five trees; selecting one (in
     ''' another construction tab than the one shown first) shows its details, OK opens its detail in the builder of its area; Cancel closes the form
     ''' without opening one.</summary>

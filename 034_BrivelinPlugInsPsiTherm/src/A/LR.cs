@@ -1095,6 +1095,19 @@ namespace A
 					}
 				}
 			}
+			// A neighbour whose edge met no part within the tolerance still points at the edge of a
+			// replaced element: that link is dropped, as no element of the net holds that edge.
+			HashSet<KM> net = new HashSet<KM>(elements);
+			foreach (KM element in elements)
+			{
+				foreach (WM edge in element.hm)
+				{
+					if (edge.hf != null && !net.Contains(edge.hf.he))
+					{
+						edge.hf = null;
+					}
+				}
+			}
 			return longest.Count;
 		}
 
