@@ -256,6 +256,33 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
             });
         }
 
+        /// <summary>Escape at the plane step of the box by rectangle and the solid subtraction by rectangle leaves each tool
+        /// taking its rectangle in the plan: two corners clicked place a box 4 by 2 on the plan's plane, and a subtraction.</summary>
+        [Fact]
+        public void AfterEscapeAtThePlaneStepTheRectangleToolsPlaceTheirSolidInThePlan()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                View2D view = (View2D)window.ActiveMdiChild;
+                foreach (string tool in new[] { "Box by rectangle", "Solid subtraction by rectangle" })
+                {
+                    Click(window, tool);
+                    ProgramWindow.Key(view, System.Windows.Forms.Keys.Escape);
+                    ClickAt(view, new Vector3(0, 0, 0), System.Windows.Forms.MouseButtons.Left);
+                    ClickAt(view, new Vector3(4, 2, 0), System.Windows.Forms.MouseButtons.Left);
+                }
+
+                BaseSolidConstruction box = Application.ActiveFoil.BaseObjectList.OfType<BaseSolidConstruction>().Single();
+                IBounds bounds = box.Solids.GetBounds();
+                Assert.Equal(4, bounds.BoxMax.x - bounds.BoxMin.x, 1);
+                Assert.Equal(2, bounds.BoxMax.y - bounds.BoxMin.y, 1);
+                Assert.Equal(0, bounds.BoxMin.z, 6);
+                Assert.Single(Application.ActiveFoil.BaseObjectList.OfType<BaseSolidSubtraction>());
+            });
+        }
+
         /// <summary>A click with a mouse button at a point of the plan.</summary>
         static void ClickAt(View2D view, Vector3 point, System.Windows.Forms.MouseButtons button)
         {

@@ -95,6 +95,10 @@ public class SolidToolRectangle : ToolRectangle {
             // A rectangle needs two corner points, and the solid is centred on the midpoint
             // between them.
             if (Points.Count >= 2) {
+                // Without a chosen plane (Escape at the plane step) the rectangle lies in the XY
+                // plane, as the rectangle tools of the solar areas take it.
+                if (rectanglePlane == null)
+                    rectanglePlane = Plane.planeXY;
                 Vector3 placementVector = Points[0].MidPoint(Points[1]);
                 // set the width/depth of the BaseSolidConstruction
                 // and adjust the placement vector to result in
