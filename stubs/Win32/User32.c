@@ -13,10 +13,15 @@
  * of a window (of the screen for 0), ReleaseDC gives it back (1 when it was handed out for
  * that window, else 0).
  * GetActiveWindow answers that the thread has no active Win32 window.
+ * Icons are what Mono's System.Drawing takes for icon and bitmap handles, libgdiplus bitmaps (as
+ * the shell32.dll stand-in hands them out): GetIconInfo gives a copy of an icon's image as its
+ * colour bitmap and a blank bitmap of its size as its mask (hot spot in the middle), DestroyIcon
+ * frees an icon or such a bitmap.
  */
 #include <stdlib.h>
 #include <string.h>
 #include <strings.h>
+#include <dlfcn.h>
 
 #define FIRSTMESSAGE 0xC000
 #define LASTMESSAGE 0xFFFF
@@ -120,4 +125,52 @@ int ReleaseDC(void *hWnd, void *hDC)
 void *GetActiveWindow(void)
 {
     return NULL;
+}
+
+/* ICONINFO as User32Api declares it. */
+typedef struct {
+    int fIcon;
+    int xHotspot, yHotspot;
+    void *hbmMask, *hbmColor;
+} ICONINFO;
+
+static void *Gdiplus(const char *name)
+{
+    static void *gdiplus;
+    if (!gdiplus) gdiplus = dlopen("libgdiplus.so.0", RTLD_LAZY);
+    if (!gdiplus) gdiplus = dlopen("libgdiplus.so", RTLD_LAZY);
+    return gdiplus ? dlsym(gdiplus, name) : NULL;
+}
+
+int DestroyIcon(void *hIcon);
+
+int GetIconInfo(void *hIcon, ICONINFO *piconinfo)
+{
+    int (*clone)(void *, void **) = (int (*)(void *, void **))Gdiplus("GdipCloneImage");
+    int (*width)(void *, unsigned int *) = (int (*)(void *, unsigned int *))Gdiplus("GdipGetImageWidth");
+    int (*height)(void *, unsigned int *) = (int (*)(void *, unsigned int *))Gdiplus("GdipGetImageHeight");
+    int (*create)(int, int, int, int, void *, void **) =
+        (int (*)(int, int, int, int, void *, void **))Gdiplus("GdipCreateBitmapFromScan0");
+    unsigned int w, h;
+    void *color = NULL, *mask = NULL;
+    if (!hIcon || !piconinfo || !clone || !width || !height || !create) return 0;
+    if (width(hIcon, &w) != 0 || height(hIcon, &h) != 0) return 0;
+    if (clone(hIcon, &color) != 0) return 0;
+    if (create((int)w, (int)h, 0, 0x26200A, NULL, &mask) != 0) {
+        DestroyIcon(color);
+        return 0;
+    }
+    piconinfo->fIcon = 1;
+    piconinfo->xHotspot = (int)w / 2;
+    piconinfo->yHotspot = (int)h / 2;
+    piconinfo->hbmMask = mask;
+    piconinfo->hbmColor = color;
+    return 1;
+}
+
+int DestroyIcon(void *hIcon)
+{
+    int (*dispose)(void *) = (int (*)(void *))Gdiplus("GdipDisposeImage");
+    if (!hIcon || !dispose) return 0;
+    return dispose(hIcon) == 0;
 }

@@ -4,8 +4,13 @@
  * "kernel32.dll"). SetErrorMode keeps the process error mode; LoadLibrary loads a library with
  * dlopen (the name as given, else lib<name>.so) and hands out a small module number, 0 when the
  * library is not found; FreeLibrary releases it again. Critical sections: see below.
+ * GetDriveType (the 3D object converter's file browser) tells the kind of a drive root, here a
+ * mount point: 1 (no root directory) when the path is no folder; else by the file system that
+ * /proc/mounts names for it: network file systems 4 (remote), CD file systems 5 (CD-ROM), memory
+ * file systems 6 (RAM disk), any other 3 (fixed).
  */
 #include <dlfcn.h>
+#include <sys/stat.h>
 #include <stdio.h>
 #include <string.h>
 
@@ -97,4 +102,33 @@ void LeaveCriticalSection(CRITICAL_SECTION *cs)
     cs->lockCount--;
     if (--cs->recursionCount == 0) cs->owningThread = 0;
     pthread_mutex_unlock(cs->mutex);
+}
+
+unsigned int GetDriveType(const char *lpRootPathName)
+{
+    static const char *remote[] = { "nfs", "nfs4", "cifs", "smbfs", "smb3", "sshfs", "fuse.sshfs", "9p", NULL };
+    static const char *cdrom[] = { "iso9660", "udf", NULL };
+    static const char *ram[] = { "tmpfs", "ramfs", NULL };
+    char root[512], dir[512], type[64];
+    struct stat st;
+    size_t n;
+    FILE *mounts;
+    unsigned int kind = 3;
+    int i;
+    if (!lpRootPathName || !*lpRootPathName) return 1;
+    strncpy(root, lpRootPathName, sizeof root - 1);
+    root[sizeof root - 1] = '\0';
+    for (n = strlen(root); n > 1 && (root[n - 1] == '/' || root[n - 1] == '\\'); n--) root[n - 1] = '\0';
+    if (stat(root, &st) != 0 || !S_ISDIR(st.st_mode)) return 1;
+    mounts = fopen("/proc/mounts", "r");
+    if (!mounts) return kind;
+    while (fscanf(mounts, "%*s %511s %63s %*[^\n]", dir, type) == 2) {
+        if (strcmp(dir, root) != 0) continue;
+        kind = 3;
+        for (i = 0; remote[i]; i++) if (strcmp(type, remote[i]) == 0) kind = 4;
+        for (i = 0; cdrom[i]; i++) if (strcmp(type, cdrom[i]) == 0) kind = 5;
+        for (i = 0; ram[i]; i++) if (strcmp(type, ram[i]) == 0) kind = 6;
+    }
+    fclose(mounts);
+    return kind;
 }
