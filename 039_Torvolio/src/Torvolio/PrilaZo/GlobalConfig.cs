@@ -1233,6 +1233,8 @@ namespace Torvolio.PrilaZo
             IOManager.IORegistry[CyFileType.Object].DefaultPaths.UserPath = Path.Combine(appFilesDir, objectsPath);
             foreach (CyFileType objectFileType in ObjectFileTypes)
                 IOManager.IORegistry[objectFileType].DefaultPaths.UserPath = Path.Combine(appFilesDir, objectsPath);
+            // the object converter's browser shows the user's objects folder of the scene register
+            IOManager.IORegistry[CyFileType.Scene].DefaultPaths.UserPath = Path.Combine(appFilesDir, objectsPath);
 
             // Textures
             string texturePath = ConfigurationManager.AppSettings["User-ImagesPath"];
