@@ -1,9 +1,13 @@
 using System;
 using System.IO;
+using System.Collections.Generic;
 using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
 using Torvolio.CyCore.PlugIn;
 using Torvolio.CyVisu.Public;
 using Torvolio.PrilaZo.IO;
+using Torvolio.Tests;
 using Xunit;
 using Application = Torvolio.CyCore.Application;
 
@@ -62,6 +66,61 @@ namespace Torvolio.PlugIns.Converter.Tests
             finally
             {
                 File.Delete(file);
+            }
+        }
+
+        /// <summary>The converter's browser, opened from the plug-in object the host created (its host check refuses
+        /// this application; its settings are registered as its start-up registers them behind that check): the
+        /// user's objects folder lists an object file, which is picked, shown and converted with the "Convert file"
+        /// button of the preview's overflow; the existing file is overwritten on Yes and the saved object loads.</summary>
+        [Fact]
+        public void BrowserListsPicksAndConvertsAnObjectFile()
+        {
+            const BindingFlags any = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Static | BindingFlags.Instance;
+            string file = null;
+            try
+            {
+                ProgramWindow.Run(window =>
+                {
+                    object plugIn = CyPlugInHost.PlugIns.Cast<PlugInData>().Select(d => d.PlugIn).First(p => p.GetType().FullName == typeof(Converter).FullName);
+                    plugIn.GetType().GetField("_settings", any).SetValue(null, Application.PlugInHost.RegisterConfigCategory(plugIn));
+                    file = Path.Combine(IOManager.IORegistry[CyFileType.Scene].DefaultPaths.UserPath, "Chair.cyg");
+                    File.Copy(Path.Combine(ProgramWindow.ProgramFolder, "..", "Objects", "Basics", "Box.cyg"), file, true);
+
+                    List<string> opened = ProgramWindow.Answering("OK", () =>
+                        plugIn.GetType().GetMethod("OnConverterStart", any).Invoke(plugIn, new object[] { null, Guid.Empty }));
+                    Assert.Empty(opened);
+                    Control conv = ProgramWindow.AllControls(window.MdiChildren.Single(f => f.GetType().Name == "ConvBrowser"))
+                        .Single(c => c.GetType().Name == "ConvControl");
+                    TreeView tree = (TreeView)conv.GetType().GetField("treeFiles", any).GetValue(conv);
+                    ListView list = (ListView)conv.GetType().GetField("listFiles", any).GetValue(conv);
+                    tree.SelectedNode = tree.Nodes.Cast<TreeNode>().Single(n => n.Text == "User object path");
+                    ListViewItem item = list.Items.Cast<ListViewItem>().Single();
+                    Assert.Equal("Chair.cyg", item.Text);
+                    item.Selected = true;
+                    ProgramWindow.Wait(1000);
+
+                    ToolStripButton convert = (ToolStripButton)conv.GetType().GetField("tbConvertFile", any).GetValue(conv);
+                    ToolStrip overflow = ((ToolStrip)convert.Owner).OverflowButton.DropDown;
+                    List<string> answered = ProgramWindow.Answering(f => ProgramWindow.AllControls(f).OfType<Button>()
+                        .FirstOrDefault(b => b.Text.Replace("&", "") == "Yes" || b.Text == "OK"), () =>
+                    {
+                        ((ToolStrip)convert.Owner).OverflowButton.ShowDropDown();
+                        System.Drawing.Rectangle button = convert.Bounds;
+                        ProgramWindow.Mouse(overflow, "MouseMove", button.X + 5, button.Y + 5, MouseButtons.None);
+                        ProgramWindow.Click(overflow, button.X + 5, button.Y + 5);
+                        ProgramWindow.Wait(1000);
+                    });
+                    Assert.Equal(2, answered.Count);
+                    Assert.Contains("Object file exists", answered[0]);
+                    Assert.Contains("has been saved as", answered[1]);
+                    Assert.NotNull(SceneManager.LoadSceneNode(file));
+                });
+            }
+            finally
+            {
+                if (file != null)
+                    File.Delete(file);
             }
         }
     }

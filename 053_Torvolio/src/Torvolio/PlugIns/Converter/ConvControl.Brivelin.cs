@@ -797,6 +797,9 @@ namespace Torvolio.PlugIns.Converter
             this.btnRotateRight});
             this.tbAppearenceStyle.Name = "tbAppearenceStyle";
             this.tbAppearenceStyle.ItemClicked += new System.Windows.Forms.ToolStripItemClickedEventHandler(this.tbConvert_ButtonClick);
+            // Mono raises the click of a button shown in the overflow only on the overflow, Windows on the tool strip too
+            if (Type.GetType("Mono.Runtime") != null)
+                this.tbAppearenceStyle.OverflowButton.DropDown.ItemClicked += new System.Windows.Forms.ToolStripItemClickedEventHandler(this.tbConvert_ButtonClick);
             // 
             // btnAppearenceGouroudTextured
             // 
