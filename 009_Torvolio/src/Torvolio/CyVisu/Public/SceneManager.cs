@@ -2316,9 +2316,8 @@ namespace Torvolio.CyVisu.Public
 					// railings, fences, the converter and the catalog read their .cyg files through these types' registers
 					foreach (CyFileType meshFileType in new[] { CyFileType.TriangularGrid, CyFileType.Geometry, CyFileType.Sweep, CyFileType.DirectX, CyFileType.CyFile, CyFileType.cyObject })
 						IOManager.IORegistry[meshFileType].Loaders.Add(new CygSceneNodeLoader());
-					// the object converter's browser loads and writes its objects through the scene register
+					// the object converter's browser loads its objects through the scene register
 					IOManager.IORegistry[CyFileType.Scene].Loaders.Add(new CygSceneNodeLoader());
-					IOManager.IORegistry[CyFileType.Scene].Writers.Add(new CYGObjectWriter());
 
 					// Registering factories to create renderer implementations
 					ms_rendererFactories.Add(new BaseRendererFactory());
