@@ -159,24 +159,25 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 			});
 		}
 
-		/// <summary>A concrete strip (0.1 m) through the wall's insulation is a thermal bridge. The U-value section
-		/// tool's polygon picks the inside surface: its section cuts across the undisturbed wall (the wall's
-		/// one-dimensional U, for the surface's 1 m), and the program's psi = L2D - U·l is that of an independent
-		/// finite-volume solution of the same detail on a 0.5 cm grid.</summary>
+		/// <summary>A concrete strip (0.1 m) through the middle of the wall's insulation is a thermal bridge. The
+		/// U-value section tool's polygon picks the inside surface, one of its points on the surface beside the strip:
+		/// the section cuts there across the undisturbed wall (the wall's one-dimensional U, for the surface's 1 m),
+		/// and the program's psi = L2D - U·l is that of an independent finite-volume solution of the same detail on
+		/// a 0.5 cm grid.</summary>
 		[Fact]
 		public void AConcreteStripThroughTheInsulationGivesThePsiOfAnIndependentGrid()
 		{
 			ProgramWindow.Run(window =>
 			{
 				PsiDetailElement detail = NewDetail(window);
-				foreach (double[] r in new[] { new[] { 0.0, 0.0, 0.2, 1.0 }, new[] { 0.2, 0.7, 0.36, 0.8 } })
+				foreach (double[] r in new[] { new[] { 0.0, 0.0, 0.2, 1.0 }, new[] { 0.2, 0.45, 0.36, 0.55 } })
 				{
 					window.InvokeToolClickEvent(RectangularArea);
 					UseMaterial("Beiblatt 2 - Stahlbeton");
 					ProgramWindow.Point(r[0], r[1]);
 					ProgramWindow.Point(r[2], r[3]);
 				}
-				foreach (double[] y in new[] { new[] { 0.0, 0.7 }, new[] { 0.8, 1.0 } })
+				foreach (double[] y in new[] { new[] { 0.0, 0.45 }, new[] { 0.55, 1.0 } })
 				{
 					window.InvokeToolClickEvent(PolygonalArea);
 					UseMaterial("Beiblatt 2 - Dämmung");
@@ -193,7 +194,7 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 				ProgramWindow.Point(0.36, 1.0);
 				ProgramWindow.Answering(OkButCalculation, () => window.InvokeToolClickEvent(MeshAndCalculate));
 				window.InvokeToolClickEvent(UValueSection);
-				foreach (double[] p in new[] { new[] { -0.05, -0.05 }, new[] { 0.05, -0.05 }, new[] { 0.05, 1.05 }, new[] { -0.05, 1.05 }, new[] { -0.05, -0.05 } })
+				foreach (double[] p in new[] { new[] { -0.05, -0.05 }, new[] { 0.05, -0.05 }, new[] { 0.05, 1.05 }, new[] { -0.05, 1.05 }, new[] { 0.0, 0.25 }, new[] { -0.05, -0.05 } })
 					ProgramWindow.Point(p[0], p[1]);
 				double u = 1.0 / (0.13 + 0.2 / 2.3 + 0.16 / 0.04 + 0.04);
 				UValueSectionElement section = detail.Foil.BaseObjectList.Cast<object>().OfType<UValueSectionElement>().Single();
@@ -201,8 +202,8 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 				Assert.Equal(u, section.UValProps.UValue, 3);
 				ProgramWindow.Answering(OkButCalculation, () => window.InvokeToolClickEvent(MeshAndCalculate));
 
-				double psi = GridCoupling(0.005, 0.36, 1.0, (x, y) => x < 0.2 || (y > 0.7 && y < 0.8) ? 2.3 : 0.04, 0.13, 0.04) - u * 1.0;
-				// the grid gives 0.557 (0.558 on a 0.25 cm grid), the program's mesh about 0.565
+				double psi = GridCoupling(0.005, 0.36, 1.0, (x, y) => x < 0.2 || (y > 0.45 && y < 0.55) ? 2.3 : 0.04, 0.13, 0.04) - u * 1.0;
+				// the grid gives 0.570 (0.572 on a 0.25 cm grid), the program's mesh about 0.579
 				Assert.InRange(detail.ResultsPsiCalc.Value_Psi, psi - 0.015, psi + 0.015);
 			});
 		}

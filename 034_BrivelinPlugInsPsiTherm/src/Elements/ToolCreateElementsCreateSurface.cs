@@ -38,9 +38,10 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 
 		/// <summary>
 		/// Gives each outline edge whose both ends the filter takes a free boundary, or with
-		/// withUValue a U-value section across the material standing for the edge's length.
+		/// withUValue a U-value section across the material standing for the edge's length,
+		/// cutting where one of the picked points lies on the edge.
 		/// </summary>
-		internal static void CreateBoundaries(PsiDetailElement detail, Predicate<Vector2> inside, bool withUValue)
+		internal static void CreateBoundaries(PsiDetailElement detail, Predicate<Vector2> inside, bool withUValue, Poly2 picked = null)
 		{
 			if (detail == null || detail.BoundContur == null)
 				return;
@@ -63,9 +64,14 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 								continue;
 							if (withUValue)
 							{
-								// The section cuts across the material from the edge's middle to the far
-								// surface (its layers give the U-value); it stands for the edge's length.
+								// The section cuts across the material from where the user picked on the
+								// edge (without a pick between its ends: its middle) to the far surface (its
+								// layers give the U-value); it stands for the edge's length.
 								Vector2 start = (p1 + p2) * 0.5;
+								if (picked != null)
+									foreach (Vector2 pick in picked.Points)
+										if (Vector2.IsPointOnLine(pick, p1, p2, 1e-6) && pick.GetDistanceTo(p1) > 1e-6 && pick.GetDistanceTo(p2) > 1e-6)
+											start = pick;
 								Vector2 end = FarSurface(detail.BoundContur, start, p2 - p1);
 								if (end != null)
 									detail.CreateUValueSection(start, end, data.name2, p1.GetDistanceTo(p2), 1.0);

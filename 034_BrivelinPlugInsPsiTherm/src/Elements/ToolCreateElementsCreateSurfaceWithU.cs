@@ -8,7 +8,8 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 {
 	/// <summary>
 	/// Puts U-value sections on the surfaces of a detail: each edge of the material outline inside
-	/// the picked polygon gets a U-value section across the material, standing for the edge's length.
+	/// the picked polygon gets a U-value section across the material, standing for the edge's length;
+	/// it cuts at the polygon's point picked on the edge.
 	/// </summary>
 	public class ToolCreateElementsCreateSurfaceWithU : ToolPolygon
 	{
@@ -59,7 +60,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 			if (area.Points.Count < 3)
 				return;
 			ToolCreateElementsCreateSurface.CreateBoundaries(PsiDetailElement.Find(foil),
-				delegate(Vector2 p) { return area.IsPointInside(p) || area.IsPointOnBorder(p, 1e-6); }, true);
+				delegate(Vector2 p) { return area.IsPointInside(p) || area.IsPointOnBorder(p, 1e-6); }, true, area);
 		}
 	}
 }
