@@ -44,11 +44,17 @@ namespace DevComponents.DotNetBar
     public class BaseItem : Component
     {
         private readonly SubItemsCollection subItems = new SubItemsCollection();
+        private string text = string.Empty;
+        private bool enabled = true;
+        private bool visible = true;
+
+        /// <summary>Raised when the text, enabled or visible state changes, so that the control showing the item follows.</summary>
+        internal event EventHandler Changed;
 
         public string Name { get; set; } = string.Empty;
-        public virtual string Text { get; set; } = string.Empty;
-        public bool Enabled { get; set; } = true;
-        public bool Visible { get; set; } = true;
+        public virtual string Text { get { return text; } set { text = value; Changed?.Invoke(this, EventArgs.Empty); } }
+        public bool Enabled { get { return enabled; } set { enabled = value; Changed?.Invoke(this, EventArgs.Empty); } }
+        public bool Visible { get { return visible; } set { visible = value; Changed?.Invoke(this, EventArgs.Empty); } }
         public bool GlobalItem { get; set; } = true;
         public SubItemsCollection SubItems { get { return subItems; } }
 
@@ -191,7 +197,21 @@ namespace DevComponents.DotNetBar
             strip.Dock = DockStyle.Top;
             strip.AutoSize = true;
             Controls.Add(strip);
-            tabs.Changed += (s, e) => RebuildStrip();
+            tabs.Changed += (s, e) =>
+            {
+                // The texts of the tabs are often set after the tabs are added.
+                foreach (BaseItem tab in tabs)
+                {
+                    tab.Changed -= OnTabChanged;
+                    tab.Changed += OnTabChanged;
+                }
+                RebuildStrip();
+            };
+        }
+
+        private void OnTabChanged(object sender, EventArgs e)
+        {
+            RebuildStrip();
         }
 
         public SubItemsCollection Tabs { get { return tabs; } }

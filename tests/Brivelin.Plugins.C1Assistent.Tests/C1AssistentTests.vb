@@ -159,9 +159,9 @@ Public Class C1AssistentTests
             End Sub)
     End Sub
 
-    ''' <summary>The supplement 2 form lists the entries of its navigation data in each of its five trees; selecting one (in
-    ''' another construction tab than the one shown first) shows its details, OK opens its detail in the builder of its area; Cancel closes the form
-    ''' without opening one.</summary>
+    ''' <summary>The supplement 2 form lists the entries of its navigation data in each of its five trees, its construction
+    ''' tabs captioned; selecting one (in another construction tab than the one shown first, clicked by its caption) shows its
+    ''' details, OK opens its detail in the builder of its area; Cancel closes the form without opening one.</summary>
     <Fact>
     Public Sub Supplement2FormListsEntriesAndOpensTheChosenDetail()
         ProgramWindow.Run(
@@ -172,6 +172,7 @@ Public Class C1AssistentTests
                 Dim chosen As String = Nothing
                 Dim shown As String = Nothing
                 Dim opened As String = Nothing
+                Dim captions As String = Nothing
                 ProgramWindow.Answering(
                     Function(f As Form) As Button
                         If f.Name = "Form_Beiblatt2" AndAlso counts.Count = 0 Then
@@ -179,10 +180,11 @@ Public Class C1AssistentTests
                                 counts.Add(CType(Find(f, name), AdvTree).Nodes.Count)
                             Next
                             If counts(1) = 0 Then f.Close() : Return Nothing
-                            ' the user clicks the next construction tab and chooses its first entry
+                            ' the user clicks the two-leaf wall tab and chooses its first entry
                             Dim tabs = CType(Find(f, "TabControlBauweise"), DevComponents.DotNetBar.SuperTabControl)
                             Dim strip = tabs.Controls.OfType(Of FlowLayoutPanel)().Single()
-                            CType(strip.Controls((tabs.SelectedTabIndex + 1) Mod tabs.Tabs.Count), Button).PerformClick()
+                            captions = String.Join(" ", strip.Controls.Cast(Of Control)().Select(Function(b) b.Text))
+                            strip.Controls.OfType(Of Button)().FirstOrDefault(Function(b) b.Text = "Zweischalig")?.PerformClick()
                             System.Windows.Forms.Application.DoEvents()
                             Dim tree = ProgramWindow.AllControls(tabs.SelectedTab.AttachedControl).OfType(Of AdvTree)().Single()
                             chosen = tree.Nodes(0).Text
@@ -198,6 +200,7 @@ Public Class C1AssistentTests
                         Return Nothing
                     End Function,
                     Sub() window.InvokeToolClickEvent(Tool(toolbars, "DIN 4108 - Beiblatt 2")))
+                Assert.Equal("Innenwand Monolithisch Außengedämmt Zweischalig Holzbauweise", captions)
                 Assert.All(counts, Sub(c) Assert.True(c > 0))
                 Assert.Equal(5, counts.Count)
                 Assert.Equal(chosen, shown)
