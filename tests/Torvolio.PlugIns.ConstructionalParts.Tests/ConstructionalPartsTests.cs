@@ -26,7 +26,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
     /// the program's window.</summary>
     public class ConstructionalPartsTests
     {
-        static View2D NewDocument(MDIParent window)
+        internal static View2D NewDocument(MDIParent window)
         {
             ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
             // The user draws building elements in a plan view of the new document (Window/New 2D view): its own
@@ -41,7 +41,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
         /// <summary>Clicks a tool of the plug-in's category as the window hands the click on: to the handler of the
         /// "how" tool, with the id of the "what" tool it belongs to. (The window keeps the categories the plug-ins
         /// give it; it does not show this category's tools in its bars yet.)</summary>
-        static void ClickPlugInTool(MDIParent window, View2D view, string what, string how)
+        internal static void ClickPlugInTool(MDIParent window, View2D view, string what, string how)
         {
             Hashtable categories = (Hashtable)typeof(MDIParent).GetField("categoriesById", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(window);
             Guid howId = ResourceHelper.GetGuid(how);
@@ -66,7 +66,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             ProgramWindow.Click(view, p.X, p.Y);
         }
 
-        static List<T> Inserted<T>(View2D view)
+        internal static List<T> Inserted<T>(View2D view)
         {
             return view.ActiveFoil.BaseObjectList.Cast<object>().OfType<T>().ToList();
         }

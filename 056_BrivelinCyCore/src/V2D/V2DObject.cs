@@ -504,14 +504,15 @@ namespace Torvolio.CyCore.V2D
 		{
 			// Each flag property reads and writes a single bit of behaviorFlags and leaves the
 			// other bits as they are. Displayable, VisibleInLinework and VisisbleInFill are the names under which the
-			// roof's and the supports' plan drawings and the floor slabs set it.
-			get { return (behaviorFlags & (V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Displayable | V2DObjectBehaviorFlags.VisibleInLinework | V2DObjectBehaviorFlags.VisisbleInFill)) != 0; }
+			// roof's and the supports' plan drawings and the floor slabs set it, ObofResponsibleForDrawing the one of
+			// the walls' plan drawing.
+			get { return (behaviorFlags & (V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Displayable | V2DObjectBehaviorFlags.VisibleInLinework | V2DObjectBehaviorFlags.VisisbleInFill | V2DObjectBehaviorFlags.ObofResponsibleForDrawing)) != 0; }
 			set 
 			{
 				if (value)
 					behaviorFlags |= V2DObjectBehaviorFlags.Visible;
 				else
-					behaviorFlags &= ~(V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Displayable | V2DObjectBehaviorFlags.VisibleInLinework | V2DObjectBehaviorFlags.VisisbleInFill);
+					behaviorFlags &= ~(V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Displayable | V2DObjectBehaviorFlags.VisibleInLinework | V2DObjectBehaviorFlags.VisisbleInFill | V2DObjectBehaviorFlags.ObofResponsibleForDrawing);
 			}
 		}						
 
