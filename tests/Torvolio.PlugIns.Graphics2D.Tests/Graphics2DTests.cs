@@ -365,9 +365,10 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
         }
 
         /// <summary>The trim tool of the 2D graphics' editing tools cuts a polyline at a line: the polyline chosen, a click
-        /// beside every line finds no cutting line and changes nothing, a click on the line takes it, and a click on one
-        /// side takes away what of the polyline lies there, its edge parallel to the line too (that edge was kept and
-        /// stood alone). Undo gives the polyline back, step by step.</summary>
+        /// beside every line finds no cutting line and changes nothing, a click on the line takes it (also where a dynamic
+        /// reference line crosses it and the click snaps as an intersection: that took none), and a click on one side takes
+        /// away what of the polyline lies there, its edge parallel to the line too (that edge was kept and stood alone).
+        /// Undo gives the polyline back, step by step.</summary>
         [Fact]
         public void TrimmingAPolylineTakesAwayItsEdgeParallelToTheCuttingLine()
         {
@@ -396,7 +397,10 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                 ClickAt(view, map.WCtoDC(new Vector3(3.3, 1.1, 0)));
                 Assert.IsType<Editing.ToolTrimLines>(CyApp.ActiveDocument.ToolStack.Peek());
                 Assert.Equal(4, polyline.Polygon.PointCount);
-                ClickAt(view, map.WCtoDC(new Vector3(1, 1, 0)));
+                Point onLine = map.WCtoDC(new Vector3(1, 0.5, 0));
+                ProgramWindow.Mouse(view, "MouseMove", onLine.X, onLine.Y, MouseButtons.None);
+                Assert.Equal(SnapData.SnapType.Intersection, CyApp.ActiveDocument.ToolStack.Peek().SnapInfo[0].Type);
+                ClickAt(view, onLine);
                 ClickAt(view, map.WCtoDC(new Vector3(1.5, 1, 0)));
                 Assert.True(CyApp.ActiveDocument.ToolStack.IsEmpty);
                 List<BasePoly> pieces = Drawn<BasePoly>(view);

@@ -185,8 +185,10 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
       if (state == 0) //Clipping line selection
       {
-        // Only a curve snap can serve as cutting edge; any other snap clears the preview edge.
-        if (snapInfo != null && snapInfo.Count > 0 && (snapInfo[0].Type == SnapData.SnapType.Curve || snapInfo[0].Type == SnapData.SnapType.Line))
+        // Only a snap onto a line can serve as cutting edge (a line snap that a dynamic reference line moved along
+        // its line is reported as an intersection and keeps the line); any other snap clears the preview edge.
+        if (snapInfo != null && snapInfo.Count > 0 && (snapInfo[0].Type == SnapData.SnapType.Curve || snapInfo[0].Type == SnapData.SnapType.Line
+            || (snapInfo[0].Type == SnapData.SnapType.Intersection && snapInfo[0].SnapLine != null)))
         {
           trimLinesCursor.ClipLine = snapInfo[0].SnapLine;
         }
