@@ -159,8 +159,9 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
         }
 
         /// <summary>A polygon closed by a click on its first point, and Enter pressed after it (no new polygon begun):
-        /// one closed polygon, no empty one. Its properties dialog gets a hatch chosen in the fill dialog of its
-        /// filling preview, and the polygon is filled with it.</summary>
+        /// one closed polygon, no empty one. Its properties dialog comes up without an error (the fill page's size was
+        /// missing, and the dialog's layout threw), gets a hatch chosen in the fill dialog of its filling preview, and
+        /// the polygon is filled with it; Undo gives back the polygon without its fill.</summary>
         [Fact]
         public void AClosedPolygonGetsAHatchInItsPropertiesDialog()
         {
@@ -178,6 +179,9 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                 Assert.Equal(3, poly.Polygon.PointCount);
 
                 CyApp.ActiveDocument.SelectObjects(new SelectionList { new Selection(poly, 0.0) }, true);
+                // (the window's error handler writes what the window throws to the program's log)
+                string log = Torvolio.PrilaZo.LogFileWriter.GetLogFileName();
+                int logged = System.IO.File.Exists(log) ? System.IO.File.ReadAllText(log).Length : 0;
                 ProgramWindow.Answering(form =>
                 {
                     List<Control> controls = ProgramWindow.AllControls(form).ToList();
@@ -198,7 +202,11 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                     }
                     return System.Windows.Forms.Application.OpenForms.Cast<Form>().Count(f => f.Modal && f.Visible) == 1 ? ProgramWindow.Confirm(form) : null;
                 }, () => window.InvokeToolClickEvent("EditProperties"));
+                Assert.DoesNotContain("OnThreadException", System.IO.File.Exists(log) ? System.IO.File.ReadAllText(log).Substring(logged) : "");
                 Assert.Equal(Torvolio.CyGUI.Drawing.FillStyle.Hatch, poly.Props2D.FillProps.FillStyle);
+                // (Undo puts back a copy of the polygon as it was)
+                window.InvokeToolClickEvent("Undo");
+                Assert.Equal(Torvolio.CyGUI.Drawing.FillStyle.Empty, Assert.Single(Drawn<BasePoly>(view)).Props2D.FillProps.FillStyle);
             });
         }
 
