@@ -18,7 +18,7 @@ using CyApp = Torvolio.CyCore.Application;
 namespace Torvolio.PlugIns.Graphics2D.Tests
 {
     /// <summary>Drawing and editing in the 2D view of a new document, in the program's window.</summary>
-    public class Graphics2DTests
+    public partial class Graphics2DTests
     {
         /// <summary>File/New, then the tool of the 2D graphics category with the given caption.</summary>
         static View2D NewDocumentWithTool(MDIParent window, string caption)

@@ -473,7 +473,9 @@ namespace Torvolio.CyCore.Graphics2D
 			info.AddValue(A.PP.L(126747), this.deviationStyle);
 		}		
 		public void RotateInViewPlane(Vector3 center, double angle)
-		{}
+		{
+			this.Rotate(center, Vector3.unitZ, angle, false);
+		}
 		                        
 		                        
 

@@ -261,7 +261,9 @@ namespace Torvolio.CyCore.Graphics2D
 			info.AddValue(A.PP.L(35443), this.lines);
 		}		
 		public void RotateInViewPlane(Vector3 center, double angle)
-		{}
+		{
+			this.Rotate(center, Vector3.unitZ, angle, false);
+		}
 		                        
 		                        
 

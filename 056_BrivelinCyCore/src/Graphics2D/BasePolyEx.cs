@@ -251,6 +251,7 @@ namespace Torvolio.CyCore.Graphics2D {
         }
         public void TransformToggleOffset (Vector3 toggleOffset) { }
         public void RotateInViewPlane (Vector3 center, double angle ) {
+            this.Rotate (center, Vector3.unitZ, angle, false);
         }
 
         #region Public Properties
