@@ -61,5 +61,24 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                 AssertAt(line, poly, 0, 0, 0, 1, 0, 2, 0, 3, -1, 3);
             });
         }
+
+        /// <summary>Mirror at the axis through (5,0) and (5,1): the line and the polygon land on the other side;
+        /// Undo puts them back, Redo mirrors them again.</summary>
+        [Fact]
+        public void ALineAndAPolygonMirroredAtAnAxisWithUndoAndRedo()
+        {
+            ProgramWindow.Run(window =>
+            {
+                LineAndPolygon(window, out BaseLine line, out BasePoly poly);
+                window.InvokeToolClickEvent("MirrorAxis");
+                ProgramWindow.Point(5, 0);
+                ProgramWindow.Point(5, 1);
+                AssertAt(line, poly, 10, 0, 9, 0, 8, 0, 7, 0, 7, 1);
+                window.InvokeToolClickEvent("Undo");
+                AssertAt(line, poly, 0, 0, 1, 0, 2, 0, 3, 0, 3, 1);
+                window.InvokeToolClickEvent("Redo");
+                AssertAt(line, poly, 10, 0, 9, 0, 8, 0, 7, 0, 7, 1);
+            });
+        }
     }
 }

@@ -191,6 +191,14 @@ namespace Torvolio.CyCore.Graphics2D {
 			base.Transform(matrix, createUndoEntry);
 			this.secendLine.Transform(matrix);
 			}
+
+		/// <summary>
+		/// Mirrors the object at the plane through center with the normal axis.
+		/// </summary>
+		public override void Mirror(Vector3 center, Vector3 axis, bool createUndoEntry) {
+			base.Mirror(center, axis, createUndoEntry);
+			this.secendLine.Transform(Matrix4.Mirror(new Plane(axis, center)));
+			}
 #endregion
 		
 #region "IViewable"

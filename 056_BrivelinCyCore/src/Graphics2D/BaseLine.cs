@@ -142,6 +142,16 @@ namespace Torvolio.CyCore.Graphics2D
 			startPoint.Transform(matrix);
 			endPoint.Transform(matrix);
 		}
+		
+		public override void Mirror(Vector3 center, Vector3 axis, bool createUndoEntry)
+		{
+			base.Mirror(center, axis, createUndoEntry);
+			
+			// apply changes (axis is the mirror plane's normal)
+			Matrix4 matrix = Matrix4.Mirror(new Plane(axis, center));
+			startPoint.Transform(matrix);
+			endPoint.Transform(matrix);
+		}
 						
 		public override void Insert2DRep(ViewMan2D viewMan)
 		{

@@ -120,6 +120,18 @@ namespace Torvolio.CyCore.Graphics2D
 			}
 		}
 		
+		public override void Mirror(Vector3 center, Vector3 axis, bool createUndoEntry)
+		{
+			base.Mirror(center, axis, createUndoEntry);
+			
+			// apply changes (axis is the mirror plane's normal)
+			Matrix4 matrix = Matrix4.Mirror(new Plane(axis, center));
+			foreach(Line3 line in this.lines)
+			{
+				line.Transform(matrix);
+			}
+		}
+		
 		public override void Insert2DRep(ViewMan2D viewMan)
 		{
 			// Objects that are not view-specific appear only in the top view.

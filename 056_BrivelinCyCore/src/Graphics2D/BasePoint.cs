@@ -129,6 +129,12 @@ namespace Torvolio.CyCore.Graphics2D
 			this.point.Transform(matrix);
 		}
 
+		public override void Mirror(Vector3 center, Vector3 axis, bool createUndoEntry)
+		{
+			base.Mirror(center, axis, createUndoEntry);
+			this.point.Transform(Matrix4.Mirror(new Plane(axis, center)));
+		}
+
 		public override void GetObjectData(SerializationInfo info, StreamingContext context)
 		{
 			base.GetObjectData(info, context);

@@ -85,6 +85,12 @@ namespace Torvolio.CyCore.Graphics2D {
             poly.Transform (matrix);
         }
 
+        public override void Mirror (Vector3 center, Vector3 axis, bool createUndoEntry) {
+            base.Mirror (center, axis, createUndoEntry);
+            // axis is the mirror plane's normal
+            poly.Transform (Matrix4.Mirror (new Plane (axis, center)));
+        }
+
         /// <summary>
         /// Rotations about X, Y or Z are refused for this element; every other modification is
         /// allowed.

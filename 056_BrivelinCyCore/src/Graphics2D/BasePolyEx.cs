@@ -78,6 +78,12 @@ namespace Torvolio.CyCore.Graphics2D {
             poly.Transform (matrix);
         }
 
+        public override void Mirror (Vector3 center, Vector3 axis, bool createUndoEntry) {
+            base.Mirror (center, axis, createUndoEntry);
+            // axis is the mirror plane's normal
+            poly.Transform (Matrix4.Mirror (new Plane (axis, center)));
+        }
+
         public override bool IsMutableBy (Modifications modification) {
             if (FlagSet.AnyFlagsSet (modification, Modifications.RotateX | Modifications.RotateY | Modifications.RotateZ)) {
                 return false;
