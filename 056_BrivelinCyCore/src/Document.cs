@@ -1645,9 +1645,7 @@ namespace Torvolio.CyCore
 				ToolMove toolMove = new ToolMove(
 					this,
 					activeFoil,
-					withReferencePoint,
-					false,
-					false);
+					(withReferencePoint ? ToolMove.ToolMoveFlags.WithReferencePoint : ToolMove.ToolMoveFlags.None) | ToolMove.ToolMoveFlags.Pasted);
 
 				view.Document.ToolStack.Push(toolMove, true);
 				}

@@ -80,5 +80,28 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                 AssertAt(line, poly, 10, 0, 9, 0, 8, 0, 7, 0, 7, 1);
             });
         }
+
+        /// <summary>Copy by two points from (0,0) to (0,2): a copy of the line lies 2 above it; Undo takes the copy
+        /// out and leaves the line, Redo puts the copy back where it was placed.</summary>
+        [Fact]
+        public void UndoOfACopyByTwoPointsTakesTheCopyOut()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = LineAndPolygon(window, out BaseLine line, out BasePoly poly);
+                CyApp.ActiveDocument.SelectObjects(new SelectionList { new Selection(line, 0.0) }, true);
+                window.InvokeToolClickEvent("CopySelectionPoint");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(0, 2);
+                BaseLine copy = Drawn<BaseLine>(view).Single(l => l != line);
+                AssertNear(new Vector3(1, 2, 0), copy.EndPoint);
+                window.InvokeToolClickEvent("Undo");
+                Assert.Same(line, Assert.Single(Drawn<BaseLine>(view)));
+                AssertNear(new Vector3(1, 0, 0), line.EndPoint);
+                window.InvokeToolClickEvent("Redo");
+                Assert.Equal(2, Drawn<BaseLine>(view).Count);
+                AssertNear(new Vector3(1, 2, 0), Drawn<BaseLine>(view).Single(l => l != line).EndPoint);
+            });
+        }
     }
 }

@@ -28,7 +28,10 @@ namespace Torvolio.CyCore.Tools
 			/// <summary>The move has no start point yet: it starts at the first point given.</summary>
 			UndefinedMove = 1 << 3,
 			/// <summary>The moved object keeps its rotation to the wall it snaps to.</summary>
-			ConstrainedRotationToWall = 1 << 4
+			ConstrainedRotationToWall = 1 << 4,
+			/// <summary>The objects were just pasted: their insertion's undo step takes them out with the move, which
+			/// records no step of its own.</summary>
+			Pasted = 1 << 5
 		}
 
 		protected List<MultiSelectionModification> transformableObjects = new List<MultiSelectionModification>();
@@ -174,7 +177,7 @@ namespace Torvolio.CyCore.Tools
 
 			this.translation.CopyValuesFrom(this.currentPoint - this.startPoint);
 			if (this.DisableZ) this.translation.z = 0;
-			MoveSelectedObjects(new Vector3());
+			MoveSelectedObjects(new Vector3(), (this.toolMoveFlags & ToolMoveFlags.Pasted) == 0);
 			return Result.Done;
 		}
 
