@@ -17,6 +17,7 @@
  * the shell32.dll stand-in hands them out): GetIconInfo gives a copy of an icon's image as its
  * colour bitmap and a blank bitmap of its size as its mask (hot spot in the middle), DestroyIcon
  * frees an icon or such a bitmap.
+ * MessageBeep plays no sound (there is no speaker to reach) and answers success.
  */
 #include <stdlib.h>
 #include <string.h>
@@ -125,6 +126,13 @@ int ReleaseDC(void *hWnd, void *hDC)
 void *GetActiveWindow(void)
 {
     return NULL;
+}
+
+/* The program beeps as acoustic feedback only (e.g. a zoom past its limit): nothing to play here. */
+int MessageBeep(unsigned int uType)
+{
+    (void)uType;
+    return 1;
 }
 
 /* ICONINFO as User32Api declares it. */

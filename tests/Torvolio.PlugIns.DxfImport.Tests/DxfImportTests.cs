@@ -15,7 +15,7 @@ using Application = Torvolio.CyCore.Application;
 
 namespace Torvolio.PlugIns.DxfImport.Tests
 {
-    public class DxfImportTests
+    public partial class DxfImportTests
     {
         /// <summary>The plug-in the program loaded refuses this application. Behind its check (the drawing server and
         /// the DXF loader as Initialize makes them), its File > Import command in a new document's view takes a DXF
