@@ -35,6 +35,13 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
             return view;
         }
 
+        /// <summary>Nothing selected at the end: the selection's commands in the window's bars would give the next
+        /// test's new view another size.</summary>
+        static void Deselect()
+        {
+            CyApp.ActiveDocument.SelectObjects(new SelectionList(), true);
+        }
+
         static void AssertAt(BaseLine line, BasePoly poly, params double[] xy)
         {
             AssertNear(new Vector3(xy[0], xy[1], 0), line.StartPoint);
@@ -59,6 +66,7 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                 AssertAt(line, poly, 0, 0, 1, 0, 2, 0, 3, 0, 3, 1);
                 window.InvokeToolClickEvent("Redo");
                 AssertAt(line, poly, 0, 0, 0, 1, 0, 2, 0, 3, -1, 3);
+                Deselect();
             });
         }
 
@@ -78,6 +86,7 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                 AssertAt(line, poly, 0, 0, 1, 0, 2, 0, 3, 0, 3, 1);
                 window.InvokeToolClickEvent("Redo");
                 AssertAt(line, poly, 10, 0, 9, 0, 8, 0, 7, 0, 7, 1);
+                Deselect();
             });
         }
 
@@ -101,6 +110,7 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                 window.InvokeToolClickEvent("Redo");
                 Assert.Equal(2, Drawn<BaseLine>(view).Count);
                 AssertNear(new Vector3(1, 2, 0), Drawn<BaseLine>(view).Single(l => l != line).EndPoint);
+                Deselect();
             });
         }
     }
