@@ -1248,7 +1248,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
         }
 
         /// <summary>A wall with a window, copied with the window's Copy at point command (reference point, target): the copy
-        /// stands at the target with a copy of the window in it, which cuts its hole; Undo takes back the move, then the copy.</summary>
+        /// stands at the target with a copy of the window in it, which cuts its hole; one Undo takes the copy out.</summary>
         [Fact]
         public void AWallCopiedAtAPointGetsACopyOfItsWindow()
         {
@@ -1266,7 +1266,6 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 BaseOpening copied = Assert.Single(copy.Openings.Cast<BaseOpening>());
                 AssertNear(opening.Transformation.ExtractTranslate() + new Vector3(0, -3, 0), copied.Transformation.ExtractTranslate());
                 Assert.Equal((copy.Length * copy.Height - opening.Width * opening.Height) * copy.Thickness, copy.GetVolume(), 6);
-                window.InvokeToolClickEvent("Undo");
                 window.InvokeToolClickEvent("Undo");
                 Assert.Equal(4, Inserted<BaseWall>(view).Count);
                 Assert.Same(opening, Assert.Single(Inserted<BaseOpening>(view)));
