@@ -85,6 +85,12 @@ namespace Torvolio.CyCore.Graphics2D {
             poly.Transform (matrix);
         }
 
+        public override void Mirror (Vector3 center, Vector3 axis, bool createUndoEntry) {
+            base.Mirror (center, axis, createUndoEntry);
+            // axis is the mirror plane's normal
+            poly.Transform (Matrix4.Mirror (new Plane (axis, center)));
+        }
+
         /// <summary>
         /// Rotations about X, Y or Z are refused for this element; every other modification is
         /// allowed.
@@ -299,6 +305,7 @@ namespace Torvolio.CyCore.Graphics2D {
         }
         public void TransformToggleOffset (Vector3 toggleOffset) { }
         public void RotateInViewPlane (Vector3 center, double angle ) {
+            this.Rotate (center, Vector3.unitZ, angle, false);
         }
 
         #region Public Properties

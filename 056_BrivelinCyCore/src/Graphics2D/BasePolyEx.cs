@@ -78,6 +78,12 @@ namespace Torvolio.CyCore.Graphics2D {
             poly.Transform (matrix);
         }
 
+        public override void Mirror (Vector3 center, Vector3 axis, bool createUndoEntry) {
+            base.Mirror (center, axis, createUndoEntry);
+            // axis is the mirror plane's normal
+            poly.Transform (Matrix4.Mirror (new Plane (axis, center)));
+        }
+
         public override bool IsMutableBy (Modifications modification) {
             if (FlagSet.AnyFlagsSet (modification, Modifications.RotateX | Modifications.RotateY | Modifications.RotateZ)) {
                 return false;
@@ -251,6 +257,7 @@ namespace Torvolio.CyCore.Graphics2D {
         }
         public void TransformToggleOffset (Vector3 toggleOffset) { }
         public void RotateInViewPlane (Vector3 center, double angle ) {
+            this.Rotate (center, Vector3.unitZ, angle, false);
         }
 
         #region Public Properties
