@@ -137,21 +137,21 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(31))
                 .AddPoint(Punkt(32))
             End With
-            TmpPsiDetail.CreateHeatBoundary(BoundaryType.StreetFrontBezug, B6_strich_R6_Rand, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            TmpPsiDetail.CreateHeatBoundary(BoundaryType.outside, B6_strich_R6_Rand, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
             'Adiabat-Fenster
             Dim R2_Rand As New Geo2D.Poly2
             With R2_Rand
                 .AddPoint(Punkt(23))
                 .AddPoint(Punkt(1))
             End With
-            TmpPsiDetail.CreateHeatBoundary(BoundaryType.Normal, R2_Rand, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            TmpPsiDetail.CreateHeatBoundary(BoundaryType.inside, R2_Rand, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             'Adiabat- Boden
             Dim R3_Rand As New Geo2D.Poly2
             With R3_Rand
                 .AddPoint(Punkt(1))
                 .AddPoint(Punkt(3))
             End With
-            TmpPsiDetail.CreateHeatBoundary(BoundaryType.Normal, R3_Rand, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+            TmpPsiDetail.CreateHeatBoundary(BoundaryType.inside, R3_Rand, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
             'RB 4-Erdreich
             Dim B4_strich_R4_Rand As New Geo2D.Poly2
             With B4_strich_R4_Rand
@@ -524,7 +524,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(31))
                 .AddPoint(Punkt(32))
             End With
-            TmpPsiDetail.CreateHeatBoundary(BoundaryType.StreetFrontBezug, B6_strich_R6_Rand, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            TmpPsiDetail.CreateHeatBoundary(BoundaryType.outside, B6_strich_R6_Rand, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             'Adiabat-Fenster
             Dim R2_Rand As New Geo2D.Poly2
@@ -532,7 +532,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(23))
                 .AddPoint(Punkt(1))
             End With
-            TmpPsiDetail.CreateHeatBoundary(BoundaryType.Normal, R2_Rand, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            TmpPsiDetail.CreateHeatBoundary(BoundaryType.inside, R2_Rand, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Adiabat- Boden
             Dim R3_Rand As New Geo2D.Poly2
@@ -540,7 +540,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(1))
                 .AddPoint(Punkt(3))
             End With
-            TmpPsiDetail.CreateHeatBoundary(BoundaryType.Normal, R3_Rand, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+            TmpPsiDetail.CreateHeatBoundary(BoundaryType.inside, R3_Rand, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
             'RB 4-Erdreich
             Dim B4_strich_R4_Rand As New Geo2D.Poly2

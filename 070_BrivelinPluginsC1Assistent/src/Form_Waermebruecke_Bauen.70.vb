@@ -249,7 +249,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Aussen1.AddPoint(Punkt(85))
             Aussen1.AddPoint(Punkt(84))
             Aussen1.AddPoint(Punkt(52))
-            PsiDetail.CreateHeatBoundary(BoundaryType.Radiation, Aussen1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.outside, Aussen1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim Innen2 As New Poly2
             Innen2.AddPoint(Punkt(23))
@@ -257,17 +257,17 @@ Partial Public Class Form_Waermebruecke_bauen
             ' All four inner boundary pieces carry the same RB_Innen_2 values. The pieces chain
             ' end to start: Innen2 ends at Punkt(1) where Innen2_1 begins, and Innen2_2 ends at
             ' Punkt(60) where Innen2_3 begins.
-            PsiDetail.CreateHeatBoundary(BoundaryType.Temperature, Innen2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.inside, Innen2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Innen2_1 As New Poly2
             Innen2_1.AddPoint(Punkt(1))
             Innen2_1.AddPoint(Punkt(3))
-            PsiDetail.CreateHeatBoundary(BoundaryType.Temperature, Innen2_1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.inside, Innen2_1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Innen2_2 As New Poly2
             Innen2_2.AddPoint(Punkt(103))
             Innen2_2.AddPoint(Punkt(60))
-            PsiDetail.CreateHeatBoundary(BoundaryType.Temperature, Innen2_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.inside, Innen2_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Innen2_3 As New Poly2
             Innen2_3.AddPoint(Punkt(60))
@@ -277,7 +277,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Innen2_3.AddPoint(Punkt(64))
             Innen2_3.AddPoint(Punkt(63))
 
-            PsiDetail.CreateHeatBoundary(BoundaryType.Temperature, Innen2_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.inside, Innen2_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' Only Wirkungslaenge(1) to (3) are read, so the array needs at least four entries.
             PsiDetail.CreateUValueSection(Punkt(200), Punkt(201), "U1", Wirkungslaenge(1), 1.0)

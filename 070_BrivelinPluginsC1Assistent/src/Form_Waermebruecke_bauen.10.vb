@@ -183,21 +183,21 @@ Partial Public Class Form_Waermebruecke_bauen
                         RB_1.AddPoint(Punkt(7))
                         RB_1.AddPoint(Punkt(9))
                         RB_1.AddPoint(Punkt(10))
-                    ' The outer edge 3-7-9-10 is created as adiabatic, and the RB_Aussen_1 colour,
-                    ' text and factor values are passed along with it.
-                    Detail_el.CreateHeatBoundary(BoundaryType.Adiabatic, RB_1,
+                    ' The outer edge 3-7-9-10 is an outside boundary with the RB_Aussen_1 colour,
+                    ' text and factor values.
+                    Detail_el.CreateHeatBoundary(BoundaryType.outside, RB_1,
                                                  RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
                         Dim RB_2 As New Poly2
                         RB_2.AddPoint(Punkt(1))
                     RB_2.AddPoint(Punkt(24))
-                    Detail_el.CreateHeatBoundary(BoundaryType.Room, RB_2,
+                    Detail_el.CreateHeatBoundary(BoundaryType.inside, RB_2,
                                                  RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
                     Dim RB_3 As New Poly2
                     RB_3.AddPoint(Punkt(24))
                     RB_3.AddPoint(Punkt(29))
-                    Detail_el.CreateHeatBoundary(BoundaryType.Room, RB_3,
+                    Detail_el.CreateHeatBoundary(BoundaryType.inside, RB_3,
                                                      RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
                     Dim RB_4 As New Poly2
@@ -218,19 +218,19 @@ Partial Public Class Form_Waermebruecke_bauen
                     RB_1.AddPoint(Punkt(3))
                     RB_1.AddPoint(Punkt(6))
                     RB_1.AddPoint(Punkt(21))
-                    Detail_el.CreateHeatBoundary(BoundaryType.Adiabatic, RB_1,
+                    Detail_el.CreateHeatBoundary(BoundaryType.outside, RB_1,
                                                  RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
                     Dim RB_2 As New Poly2
                     RB_2.AddPoint(Punkt(1))
                     RB_2.AddPoint(Punkt(24))
-                    Detail_el.CreateHeatBoundary(BoundaryType.Room, RB_2,
+                    Detail_el.CreateHeatBoundary(BoundaryType.inside, RB_2,
                                                  RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
                     Dim RB_3 As New Poly2
                     RB_3.AddPoint(Punkt(24))
                     RB_3.AddPoint(Punkt(29))
-                    Detail_el.CreateHeatBoundary(BoundaryType.Room, RB_3,
+                    Detail_el.CreateHeatBoundary(BoundaryType.inside, RB_3,
                                                      RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
 

@@ -162,23 +162,23 @@ Partial Public Class Form_Waermebruecke_bauen
             Dim Drempel_umriss_1 As New CyMath.Geo2D.Poly2
             Drempel_umriss_1.AddPoint(Punkt(42))
             Drempel_umriss_1.AddPoint(Punkt(123))
-            PsiThermObj.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.btGeometry, Drempel_umriss_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            PsiThermObj.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.outside, Drempel_umriss_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim Drempel_umriss_2 As New CyMath.Geo2D.Poly2
             Drempel_umriss_2.AddPoint(Punkt(123))
             Drempel_umriss_2.AddPoint(Punkt(90))
-            PsiThermObj.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.btGeometry, Drempel_umriss_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            PsiThermObj.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.outside, Drempel_umriss_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             ' The inside edges meet at Punkt(10). Edge 111 to 10 gets RB_Innen_1 and edge 10 to 11
-            ' gets RB_Innen_2, both as constant temperature.
+            ' gets RB_Innen_2, both as inside boundaries.
             Dim Drempel_umriss_3 As New CyMath.Geo2D.Poly2
             Drempel_umriss_3.AddPoint(Punkt(111))
             Drempel_umriss_3.AddPoint(Punkt(10))
-            PsiThermObj.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.btConstantTemperature, Drempel_umriss_3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            PsiThermObj.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, Drempel_umriss_3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
             Dim Drempel_umriss_4 As New CyMath.Geo2D.Poly2
             Drempel_umriss_4.AddPoint(Punkt(10))
             Drempel_umriss_4.AddPoint(Punkt(11))
-            PsiThermObj.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.btConstantTemperature, Drempel_umriss_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiThermObj.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, Drempel_umriss_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 
             Dim U_1_1 As CyMath.Vector2 = Punkt(200)

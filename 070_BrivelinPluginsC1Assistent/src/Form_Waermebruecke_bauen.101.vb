@@ -173,9 +173,9 @@ Partial Public Class Form_Waermebruecke_bauen
             Rand_aussen_1.AddPoint(Punkt(42))
             Rand_aussen_1.AddPoint(Punkt(43))
 
-            ' Outer edges use rbMitLambda_W and inner edges use rbMitRsi, each with its own
+            ' Outer edges are outside and inner edges inside boundaries, each with its own
             ' six-value RB group in this argument order.
-            PsiT_Detail.CreateHeatBoundary(BoundaryType.rbMitLambda_W, Rand_aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            PsiT_Detail.CreateHeatBoundary(BoundaryType.outside, Rand_aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim Rand_aussen_2 As New Poly2
 
@@ -184,21 +184,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Rand_aussen_2.AddPoint(Punkt(25))
             Rand_aussen_2.AddPoint(Punkt(90))
 
-            PsiT_Detail.CreateHeatBoundary(BoundaryType.rbMitLambda_W, Rand_aussen_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            PsiT_Detail.CreateHeatBoundary(BoundaryType.outside, Rand_aussen_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             Dim Rand_innen_1 As New Poly2
 
             Rand_innen_1.AddPoint(Punkt(111))
             Rand_innen_1.AddPoint(Punkt(10))
 
-            PsiT_Detail.CreateHeatBoundary(BoundaryType.rbMitRsi, Rand_innen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            PsiT_Detail.CreateHeatBoundary(BoundaryType.inside, Rand_innen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             Dim Rand_innen_2 As New Poly2
 
             Rand_innen_2.AddPoint(Punkt(10))
             Rand_innen_2.AddPoint(Punkt(11))
 
-            PsiT_Detail.CreateHeatBoundary(BoundaryType.rbMitRsi, Rand_innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiT_Detail.CreateHeatBoundary(BoundaryType.inside, Rand_innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Punkt_Oben_Links As Vector2
             Dim Punkt_Oben_Rechts As Vector2

@@ -160,26 +160,26 @@ Partial Public Class Form_Waermebruecke_bauen
             Dim RB10 As Poly2 = New Poly2
             RB10.AddPoint(Punkt(42))
             RB10.AddPoint(Punkt(43))
-            ' Outer edges are air-gap boundaries and inner edges constant ones, each with its own
+            ' Outer edges are outside boundaries and inner edges inside ones, each with its own
             ' colour, text and Psi and f values.
-            DE.CreateHeatBoundary(BoundaryType.AirGap, RB10, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            DE.CreateHeatBoundary(BoundaryType.outside, RB10, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim RB11 As Poly2 = New Poly2
             RB11.AddPoint(Punkt(43))
             RB11.AddPoint(Punkt(24))
             RB11.AddPoint(Punkt(25))
             RB11.AddPoint(Punkt(90))
-            DE.CreateHeatBoundary(BoundaryType.AirGap, RB11, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            DE.CreateHeatBoundary(BoundaryType.outside, RB11, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             Dim RB12 As Poly2 = New Poly2
             RB12.AddPoint(Punkt(111))
             RB12.AddPoint(Punkt(10))
-            DE.CreateHeatBoundary(BoundaryType.Constant, RB12, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            DE.CreateHeatBoundary(BoundaryType.inside, RB12, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             Dim RB13 As Poly2 = New Poly2
             RB13.AddPoint(Punkt(10))
             RB13.AddPoint(Punkt(11))
-            DE.CreateHeatBoundary(BoundaryType.Constant, RB13, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            DE.CreateHeatBoundary(BoundaryType.inside, RB13, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim UWert1 As Vector2
             UWert1 = Punkt(200)

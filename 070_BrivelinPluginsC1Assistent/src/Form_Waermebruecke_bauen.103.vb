@@ -267,7 +267,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' from 171 through 32 to 91.
             Poly_RB_AUSSEN_1.AddPoint(Punkt(171))
             Poly_RB_AUSSEN_1.AddPoint(Punkt(32))
-            Detail.CreateHeatBoundary(BoundaryType.AussenErdreich, Poly_RB_AUSSEN_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.outside, Poly_RB_AUSSEN_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             '-------------------------------------------------------------------------
             'Außere Randbedingung
@@ -277,7 +277,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly_RB_AUSSEN_2.AddPoint(Punkt(93))
             Poly_RB_AUSSEN_2.AddPoint(Punkt(92))
             Poly_RB_AUSSEN_2.AddPoint(Punkt(91))
-            Detail.CreateHeatBoundary(BoundaryType.AussenErdreich, Poly_RB_AUSSEN_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.outside, Poly_RB_AUSSEN_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
 
             '-------------------------------------------------------------------------
@@ -288,7 +288,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly_RB_Innen_1.AddPoint(Punkt(1))
             Poly_RB_Innen_1.AddPoint(Punkt(65))
             Poly_RB_Innen_1.AddPoint(Punkt(64))
-            Detail.CreateHeatBoundary(BoundaryType.Innen, Poly_RB_Innen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.inside, Poly_RB_Innen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             '-------------------------------------------------------------------------
             'Innere Randbedingung unterer Bereich
@@ -296,7 +296,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Dim Poly_RB_Innen_2 As New Poly2
             Poly_RB_Innen_2.AddPoint(Punkt(1))
             Poly_RB_Innen_2.AddPoint(Punkt(3))
-            Detail.CreateHeatBoundary(BoundaryType.Innen, Poly_RB_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.inside, Poly_RB_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             '-------------------------------------------------------------------------
             'Innere Randbedingung unterer Bereich
@@ -307,7 +307,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly_RB_Innen_50.AddPoint(Punkt(150))
             Poly_RB_Innen_50.AddPoint(Punkt(153))
             Poly_RB_Innen_50.AddPoint(Punkt(103))
-            Detail.CreateHeatBoundary(BoundaryType.Innen, Poly_RB_Innen_50, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.inside, Poly_RB_Innen_50, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 
             '-------------------------------------------------------------------------

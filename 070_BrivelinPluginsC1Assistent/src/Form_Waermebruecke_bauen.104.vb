@@ -209,14 +209,14 @@ Partial Public Class Form_Waermebruecke_bauen
 
             ' Boundaries are open polylines along surfaces. The second external line starts at
             ' Punkt(183), where the first one ends, so the external surface is continuous.
-            Detail_Neu.CreateHeatBoundary(BoundaryType.eExternalSurface, Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Detail_Neu.CreateHeatBoundary(BoundaryType.outside, Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim Aussen_2 As New Poly2
 
             Aussen_2.AddPoint(Punkt(183))
             Aussen_2.AddPoint(Punkt(92))
 
-            Detail_Neu.CreateHeatBoundary(BoundaryType.eExternalSurface, Aussen_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            Detail_Neu.CreateHeatBoundary(BoundaryType.outside, Aussen_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
 
             Dim Innen_1 As New Poly2
@@ -225,14 +225,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Innen_1.AddPoint(Punkt(65))
             Innen_1.AddPoint(Punkt(64))
 
-            Detail_Neu.CreateHeatBoundary(BoundaryType.eInternalSurface, Innen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            Detail_Neu.CreateHeatBoundary(BoundaryType.inside, Innen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             Dim Innen_2 As New Poly2
 
             Innen_2.AddPoint(Punkt(1))
             Innen_2.AddPoint(Punkt(3))
 
-            Detail_Neu.CreateHeatBoundary(BoundaryType.eInternalSurface, Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail_Neu.CreateHeatBoundary(BoundaryType.inside, Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Innen_3 As New Poly2
 
@@ -241,7 +241,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Innen_3.AddPoint(Punkt(103))
 
             ' The third internal surface reuses the settings of the second one.
-            Detail_Neu.CreateHeatBoundary(BoundaryType.eInternalSurface, Innen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail_Neu.CreateHeatBoundary(BoundaryType.inside, Innen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             '---------------------------------------------------------------------
             '---------------------------------------------------------------------

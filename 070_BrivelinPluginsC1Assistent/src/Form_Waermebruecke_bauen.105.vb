@@ -54,13 +54,13 @@ Partial Public Class Form_Waermebruecke_bauen
 
             '---------------------------------------------------------------------
 
-            Dim l1 As New Torvolio.CyMath.Geo2D.Poly2 : l1.AddPoint(Punkt(32)) : l1.AddPoint(Punkt(31)) : psiv.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.Outdoor, l1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
-            Dim l2 As New Torvolio.CyMath.Geo2D.Poly2 : l2.AddPoint(Punkt(31)) : l2.AddPoint(Punkt(73)) : psiv.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.Outdoor, l2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            Dim l1 As New Torvolio.CyMath.Geo2D.Poly2 : l1.AddPoint(Punkt(32)) : l1.AddPoint(Punkt(31)) : psiv.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.outside, l1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Dim l2 As New Torvolio.CyMath.Geo2D.Poly2 : l2.AddPoint(Punkt(31)) : l2.AddPoint(Punkt(73)) : psiv.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.outside, l2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             ' Both indoor boundaries start at the inner corner Punkt(0). One runs along the
             ' ceiling underside and the other down the wall face.
-            Dim l3 As New Torvolio.CyMath.Geo2D.Poly2 : l3.AddPoint(Punkt(0)) : l3.AddPoint(Punkt(1)) : psiv.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.Indoor, l3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
-            Dim l4 As New Torvolio.CyMath.Geo2D.Poly2 : l4.AddPoint(Punkt(0)) : l4.AddPoint(Punkt(5)) : psiv.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.Indoor, l4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Dim l3 As New Torvolio.CyMath.Geo2D.Poly2 : l3.AddPoint(Punkt(0)) : l3.AddPoint(Punkt(1)) : psiv.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.inside, l3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            Dim l4 As New Torvolio.CyMath.Geo2D.Poly2 : l4.AddPoint(Punkt(0)) : l4.AddPoint(Punkt(5)) : psiv.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.inside, l4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             '---------------------------------------------------------------------
 

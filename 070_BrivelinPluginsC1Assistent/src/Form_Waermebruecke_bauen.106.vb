@@ -184,23 +184,23 @@ Partial Public Class Form_Waermebruecke_bauen
             aa.AddPoint(Punkt(31))
             ' The outer boundaries cover edge 32-31 and edge 31-73 with separate conditions. Inner
             ' boundaries follow on edges 0-1 and 0-5.
-            Detail.CreateHeatBoundary(BoundaryType.ExternalSurfaceReferencedToExternalTemperature, aa, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.outside, aa, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim Bereich_11C = New Poly2
             Bereich_11C.AddPoint(Punkt(31))
             Bereich_11C.AddPoint(Punkt(73))
-            Detail.CreateHeatBoundary(BoundaryType.ExternalSurfaceReferencedToExternalTemperature, Bereich_11C, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.outside, Bereich_11C, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             ' Membranundichtheit
             Dim Membran = New Poly2
             Membran.AddPoint(Punkt(0))
             Membran.AddPoint(Punkt(1))
-            Detail.CreateHeatBoundary(BoundaryType.InternalSurfaceReferencedToInternalTemperature, Membran, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.inside, Membran, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             Dim Bereich_17 = New Poly2
             Bereich_17.AddPoint(Punkt(0))
             Bereich_17.AddPoint(Punkt(5))
-            Detail.CreateHeatBoundary(BoundaryType.InternalSurfaceReferencedToInternalTemperature, Bereich_17, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.inside, Bereich_17, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' Wirkungslaenge räumlicher Wärmedurchgangskoeffizient
 
@@ -505,7 +505,7 @@ Partial Public Class Form_Waermebruecke_bauen
             aa.AddPoint(Punkt(46))
             aa.AddPoint(Punkt(45))
             aa.AddPoint(Punkt(44))
-            Detail.CreateHeatBoundary(BoundaryType.ExternalSurfaceReferencedToExternalTemperature, aa, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.outside, aa, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
 
             ' Membranundichtheit
@@ -517,7 +517,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Membran.AddPoint(Punkt(5))
             Membran.AddPoint(Punkt(0))
             Membran.AddPoint(Punkt(1))
-            Detail.CreateHeatBoundary(BoundaryType.InternalSurfaceReferencedToInternalTemperature, Membran, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.inside, Membran, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             '_____________________________________________________________________
             ' Wirkungslaenge räumlicher Wärmedurchgangskoeffizient

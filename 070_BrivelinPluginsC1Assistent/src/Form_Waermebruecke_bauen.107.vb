@@ -228,26 +228,26 @@ Partial Public Class Form_Waermebruecke_bauen
             ' the edges 1-6 and 2-1 at the origin. Each takes its own colour, text and values from
             ' the matching RB_ fields.
             psiDetail.CreateHeatBoundary(
-                PlugIns.PsiTherm.BoundaryType.AussenVerweis, Außen_Unit_1,
+                PlugIns.PsiTherm.BoundaryType.outside, Außen_Unit_1,
                 RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
             Dim Außen_Unit_2 As New CyMath.Geo2D.Poly2
             Außen_Unit_2.AddPoint(Punkt(62))
             Außen_Unit_2.AddPoint(Punkt(43))
             psiDetail.CreateHeatBoundary(
-                PlugIns.PsiTherm.BoundaryType.AussenVerweis, Außen_Unit_2,
+                PlugIns.PsiTherm.BoundaryType.outside, Außen_Unit_2,
                 RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
             'Verweis auf vorherigen unit
             Dim Innen_Unit_1 As New CyMath.Geo2D.Poly2
             Innen_Unit_1.AddPoint(Punkt(1))
             Innen_Unit_1.AddPoint(Punkt(6))
             psiDetail.CreateHeatBoundary(
-                PlugIns.PsiTherm.BoundaryType.InnenVerweis, Innen_Unit_1,
+                PlugIns.PsiTherm.BoundaryType.inside, Innen_Unit_1,
                 RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
             Dim Innen_Unit_2 As New CyMath.Geo2D.Poly2
             Innen_Unit_2.AddPoint(Punkt(2))
             Innen_Unit_2.AddPoint(Punkt(1))
             psiDetail.CreateHeatBoundary(
-                PlugIns.PsiTherm.BoundaryType.InnenVerweis, Innen_Unit_2,
+                PlugIns.PsiTherm.BoundaryType.inside, Innen_Unit_2,
                 RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             'U-Wert-Wärmeflussabschnitt
             Dim Wirkungslaenge_Schnitt1_Anfang As CyMath.Vector2 = Punkt(200)

@@ -157,28 +157,28 @@ Partial Public Class Form_Waermebruecke_bauen
             PR1.AddPoint(Punkt(42))
             PR1.AddPoint(Punkt(43))
 
-            PsiThermView.CreateHeatBoundary(BoundaryType.Exterior, PR1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            PsiThermView.CreateHeatBoundary(BoundaryType.outside, PR1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim PR2 As New Poly2
 
             PR2.AddPoint(Punkt(62))
             PR2.AddPoint(Punkt(43))
 
-            PsiThermView.CreateHeatBoundary(BoundaryType.Exterior, PR2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            PsiThermView.CreateHeatBoundary(BoundaryType.outside, PR2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             Dim PR3 As New Poly2
 
             PR3.AddPoint(Punkt(1))
             PR3.AddPoint(Punkt(6))
 
-            PsiThermView.CreateHeatBoundary(BoundaryType.Interior, PR3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            PsiThermView.CreateHeatBoundary(BoundaryType.inside, PR3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             Dim PR4 As New Poly2
 
             PR4.AddPoint(Punkt(2))
             PR4.AddPoint(Punkt(1))
 
-            PsiThermView.CreateHeatBoundary(BoundaryType.Interior, PR4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiThermView.CreateHeatBoundary(BoundaryType.inside, PR4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' In Detail_108021_Abmessungen these lengths are the distances 220-221 and 222-223.
             ' Those are the same pairs dimensioned below, so the U-value length always matches the

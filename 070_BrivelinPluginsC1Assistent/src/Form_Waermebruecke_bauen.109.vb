@@ -226,28 +226,26 @@ Partial Public Class Form_Waermebruecke_bauen
             polygon_RB_Aussen_1.AddPoint(punkt(183))
             polygon_RB_Aussen_1.AddPoint(punkt(182))
             polygon_RB_Aussen_1.AddPoint(punkt(143))
-            ' Outer edges use constant heat flux and interior edges use constant temperature, each
-            ' with the enum names as the library spells them.
-            PsiTherm.CreateHeatBoundary(BoundaryType.BTConstantHeatFlux, polygon_RB_Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            PsiTherm.CreateHeatBoundary(BoundaryType.outside, polygon_RB_Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             ' Balkon Außen
             Dim polygon_RB_Aussen_2 As New Poly2
             polygon_RB_Aussen_2.AddPoint(punkt(143))
             polygon_RB_Aussen_2.AddPoint(punkt(92))
-            PsiTherm.CreateHeatBoundary(BoundaryType.BTConstantHeatFlux, polygon_RB_Aussen_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            PsiTherm.CreateHeatBoundary(BoundaryType.outside, polygon_RB_Aussen_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             ' Innen
             Dim polygon_RB_Innen_1 As New Poly2
             polygon_RB_Innen_1.AddPoint(punkt(1))
             polygon_RB_Innen_1.AddPoint(punkt(65))
             polygon_RB_Innen_1.AddPoint(punkt(64))
-            PsiTherm.CreateHeatBoundary(BoundaryType.BTConstantTempreture, polygon_RB_Innen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            PsiTherm.CreateHeatBoundary(BoundaryType.inside, polygon_RB_Innen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             ' Innen links
             Dim polygon_RB_Innen_2 As New Poly2
             polygon_RB_Innen_2.AddPoint(punkt(1))
             polygon_RB_Innen_2.AddPoint(punkt(3))
-            PsiTherm.CreateHeatBoundary(BoundaryType.BTConstantTempreture, polygon_RB_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiTherm.CreateHeatBoundary(BoundaryType.inside, polygon_RB_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' Balkondecke   punkte 150, 153, 103
             Dim polygon_RB_Innen_3 As New Poly2
@@ -256,7 +254,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polygon_RB_Innen_3.AddPoint(punkt(103))
             ' The slab ceiling reuses the Innen_2 settings, so it gets the same colour, text,
             ' temperatures and resistances as the left interior edge.
-            PsiTherm.CreateHeatBoundary(BoundaryType.BTConstantTempreture, polygon_RB_Innen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiTherm.CreateHeatBoundary(BoundaryType.inside, polygon_RB_Innen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 
             'U-Wert Schnitte einfügen

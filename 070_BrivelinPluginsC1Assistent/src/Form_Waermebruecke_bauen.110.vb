@@ -132,24 +132,24 @@ Partial Public Class Form_Waermebruecke_bauen
             RB_1.AddPoint(Punkt(31))
             ' RB_1 and RB_2 meet at Punkt(31), so the outside boundary runs unbroken from the wall
             ' face onto the roof top.
-            Detail.CreateHeatBoundary(BoundaryType.btAirInAir, RB_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.outside, RB_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim RB_2 As New Poly2
             RB_2.AddPoint(Punkt(31))
             RB_2.AddPoint(Punkt(73))
-            Detail.CreateHeatBoundary(BoundaryType.btAirInAir, RB_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.outside, RB_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             Dim RB_3 As New Poly2
             RB_3.AddPoint(Punkt(0))
             RB_3.AddPoint(Punkt(1))
             ' RB_3 and RB_4 both start at Punkt(0), the inner corner, and together cover both
             ' inner faces.
-            Detail.CreateHeatBoundary(BoundaryType.btWallAir, RB_3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.inside, RB_3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             Dim RB_4 As New Poly2
             RB_4.AddPoint(Punkt(0))
             RB_4.AddPoint(Punkt(5))
-            Detail.CreateHeatBoundary(BoundaryType.btWallAir, RB_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.inside, RB_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 
             ' The section lengths come from Wirkungslaenge, which is filled from the

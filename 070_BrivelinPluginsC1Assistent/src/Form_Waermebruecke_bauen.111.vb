@@ -138,25 +138,25 @@ Partial Public Class Form_Waermebruecke_bauen
             polyRB1.AddPoint(Punkt(31))
             polyRB1.AddPoint(Punkt(30))
             polyRB1.AddPoint(Punkt(92))
-            pco.CreateHeatBoundary(BoundaryType.User, polyRB1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            pco.CreateHeatBoundary(BoundaryType.outside, polyRB1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim polyRB2 As New Poly2
             polyRB2.AddPoint(Punkt(92))
             polyRB2.AddPoint(Punkt(93))
             polyRB2.AddPoint(Punkt(72))
             polyRB2.AddPoint(Punkt(73))
-            pco.CreateHeatBoundary(BoundaryType.User, polyRB2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            pco.CreateHeatBoundary(BoundaryType.outside, polyRB2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             Dim polyRB3 As New Poly2
             ' Both interior boundaries start at Punkt(0).
             polyRB3.AddPoint(Punkt(0))
             polyRB3.AddPoint(Punkt(1))
-            pco.CreateHeatBoundary(BoundaryType.UserInterior, polyRB3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            pco.CreateHeatBoundary(BoundaryType.inside, polyRB3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             Dim polyRB4 As New Poly2
             polyRB4.AddPoint(Punkt(0))
             polyRB4.AddPoint(Punkt(5))
-            pco.CreateHeatBoundary(BoundaryType.UserInterior, polyRB4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            pco.CreateHeatBoundary(BoundaryType.inside, polyRB4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' U-Wert-Track
             Dim P1U1 As Vector2 = Punkt(200)

@@ -205,7 +205,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' The first outer boundary ends at Punkt(92) and the second starts there, so the two
             ' custom boundaries meet without a gap.
             Rand_Aussen_1_has.AddPoint(Punkt(92))
-            PsiDetail1.CreateHeatBoundary(BoundaryType.Custom, Rand_Aussen_1_has, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            PsiDetail1.CreateHeatBoundary(BoundaryType.outside, Rand_Aussen_1_has, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim Rand_Aussen_2_has As Poly2
             Rand_Aussen_2_has = New Poly2
@@ -213,7 +213,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Rand_Aussen_2_has.AddPoint(Punkt(93))
             Rand_Aussen_2_has.AddPoint(Punkt(72))
             Rand_Aussen_2_has.AddPoint(Punkt(73))
-            PsiDetail1.CreateHeatBoundary(BoundaryType.Custom, Rand_Aussen_2_has, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            PsiDetail1.CreateHeatBoundary(BoundaryType.outside, Rand_Aussen_2_has, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             Dim Rand_Innen_1_has As Poly2
             Rand_Innen_1_has = New Poly2
@@ -221,13 +221,13 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Punkt(5).
             Rand_Innen_1_has.AddPoint(Punkt(0))
             Rand_Innen_1_has.AddPoint(Punkt(1))
-            PsiDetail1.CreateHeatBoundary(BoundaryType.Standard, Rand_Innen_1_has, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            PsiDetail1.CreateHeatBoundary(BoundaryType.inside, Rand_Innen_1_has, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             Dim Rand_Innen_2_has As Poly2
             Rand_Innen_2_has = New Poly2
             Rand_Innen_2_has.AddPoint(Punkt(0))
             Rand_Innen_2_has.AddPoint(Punkt(5))
-            PsiDetail1.CreateHeatBoundary(BoundaryType.Standard, Rand_Innen_2_has, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiDetail1.CreateHeatBoundary(BoundaryType.inside, Rand_Innen_2_has, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 
             'U-Wert-Ebenen bemaßen (Die Länge ist hier begrenzt, falls vorhanden)

@@ -162,7 +162,7 @@ Partial Class Form_Waermebruecke_bauen
             ' the top of the model down to y = -L.
             Poly.AddPoint(Punkt(32)) ' X y
             Poly.AddPoint(Punkt(31)) ' X y
-            Detail.CreateHeatBoundary(PsiTherm.BoundaryType.eBoundary_SpecifiedTemperature, Poly, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Detail.CreateHeatBoundary(PsiTherm.BoundaryType.outside, Poly, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             ' -- Rand aussen 2
             Dim Poly2 As New Geo2D.Poly2
@@ -172,21 +172,20 @@ Partial Class Form_Waermebruecke_bauen
             Poly2.AddPoint(Punkt(31)) ' X y
             Poly2.AddPoint(Punkt(72)) ' X y
             Poly2.AddPoint(Punkt(73)) ' X y
-            Detail.CreateHeatBoundary(PsiTherm.BoundaryType.eBoundary_SpecifiedTemperature, Poly2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            Detail.CreateHeatBoundary(PsiTherm.BoundaryType.outside, Poly2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             ' -- Rand innen 1
             Dim Poly_Innen1 As New Geo2D.Poly2
-            ' Both edges meeting at Punkt(0) are given the adiabatic type, so no heat crosses
-            ' these cut lines.
+            ' Both edges meeting at Punkt(0) are inside boundaries.
             Poly_Innen1.AddPoint(Punkt(0)) ' X y
             Poly_Innen1.AddPoint(Punkt(1)) ' X y
-            Detail.CreateHeatBoundary(PsiTherm.BoundaryType.eBoundary_AdiabaticNormal, Poly_Innen1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            Detail.CreateHeatBoundary(PsiTherm.BoundaryType.inside, Poly_Innen1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             ' -- Rand innen 2
             Dim Poly_Innen2 As New Geo2D.Poly2
             Poly_Innen2.AddPoint(Punkt(0)) ' X y
             Poly_Innen2.AddPoint(Punkt(5)) ' X y
-            Detail.CreateHeatBoundary(PsiTherm.BoundaryType.eBoundary_AdiabaticNormal, Poly_Innen2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(PsiTherm.BoundaryType.inside, Poly_Innen2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' --------------------------------------------------------------------------------------------------
             ' -- U-Wert-Querschnitt-Definition

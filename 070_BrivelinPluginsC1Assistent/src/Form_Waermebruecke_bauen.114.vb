@@ -184,7 +184,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
             ' The first outside boundary runs 32, 31, 20, 92 and the second starts at Punkt(92),
             ' so both outside boundaries meet at that point.
-            PsiView.CreateHeatBoundary(BoundaryType.AmbientHeat, poly2b, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            PsiView.CreateHeatBoundary(BoundaryType.outside, poly2b, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             'Außentemp. 2
             Dim poly2c As Poly2
@@ -193,7 +193,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly2c.AddPoint(Punkt(72))
             poly2c.AddPoint(Punkt(73))
 
-            PsiView.CreateHeatBoundary(BoundaryType.AmbientHeat, poly2c, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            PsiView.CreateHeatBoundary(BoundaryType.outside, poly2c, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
 
             'Innentemp. 1 Wand oben
@@ -206,7 +206,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
             ' Both interior boundaries start at Punkt(0): this one runs to Punkt(1), the next one
             ' to Punkt(5).
-            PsiView.CreateHeatBoundary(BoundaryType.InteriorHeat, poly2a, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            PsiView.CreateHeatBoundary(BoundaryType.inside, poly2a, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
 
             Dim poly2d As Poly2
@@ -217,7 +217,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly2d.AddPoint(Punkt(5))
 
 
-            PsiView.CreateHeatBoundary(BoundaryType.InteriorHeat, poly2d, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiView.CreateHeatBoundary(BoundaryType.inside, poly2d, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 
             Dim u_Section_Punkt1 As Vector2

@@ -142,19 +142,19 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly_WWB_Aussen.AddPoint(Punkt(61))
             Poly_WWB_Aussen.AddPoint(Punkt(62))
             Poly_WWB_Aussen.AddPoint(Punkt(82))
-            PTDetail.CreateHeatBoundary(BoundaryType.InsulationSurface, Poly_WWB_Aussen, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            PTDetail.CreateHeatBoundary(BoundaryType.outside, Poly_WWB_Aussen, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             'wwb_innen_1_24_25
             Dim Poli_WWB_Innen_1 As New Poly2
             Poli_WWB_Innen_1.AddPoint(Punkt(24))
             Poli_WWB_Innen_1.AddPoint(Punkt(25))
-            PTDetail.CreateHeatBoundary(BoundaryType.Heated, Poli_WWB_Innen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            PTDetail.CreateHeatBoundary(BoundaryType.inside, Poli_WWB_Innen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             'WWB_Innen_2_1_3
             Dim Poli_WWB_Innen_2 As New Poly2
             Poli_WWB_Innen_2.AddPoint(Punkt(1))
             Poli_WWB_Innen_2.AddPoint(Punkt(3))
-            PTDetail.CreateHeatBoundary(BoundaryType.Heated, Poli_WWB_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PTDetail.CreateHeatBoundary(BoundaryType.inside, Poli_WWB_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'WWB_Innen_2_
             Dim Poli_WWB_Innen_3 As New Poly2
@@ -164,7 +164,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poli_WWB_Innen_3.AddPoint(Punkt(81))
             ' This boundary reuses all of the Innen_2 settings, so both heated edges share colour,
             ' text and values.
-            PTDetail.CreateHeatBoundary(BoundaryType.Heated, Poli_WWB_Innen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PTDetail.CreateHeatBoundary(BoundaryType.inside, Poli_WWB_Innen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 
             'U-Werte Ermittlung

@@ -121,7 +121,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polyline_B_1_1.AddPoint(Punkt(67))
 
 
-            DetailView.CreateHeatBoundary(BoundaryType.Climatic, polyline_B_1_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            DetailView.CreateHeatBoundary(BoundaryType.outside, polyline_B_1_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             'Innen 1
             Dim polyline_B_2_1 As New Geo2D.Poly2
@@ -129,7 +129,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polyline_B_2_1.AddPoint(Punkt(24))
             polyline_B_2_1.AddPoint(Punkt(25))
 
-            DetailView.CreateHeatBoundary(BoundaryType.Boundary, polyline_B_2_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            DetailView.CreateHeatBoundary(BoundaryType.inside, polyline_B_2_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             'Innen 2 links
             Dim polyline_B_2_2 As New Geo2D.Poly2
@@ -137,14 +137,14 @@ Partial Public Class Form_Waermebruecke_bauen
             polyline_B_2_2.AddPoint(Punkt(1))
             polyline_B_2_2.AddPoint(Punkt(3))
 
-            DetailView.CreateHeatBoundary(BoundaryType.Boundary, polyline_B_2_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            DetailView.CreateHeatBoundary(BoundaryType.inside, polyline_B_2_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Innen 2 Rechts
             Dim polyline_B_2_3 As New Geo2D.Poly2
             polyline_B_2_3.AddPoint(Punkt(1))
             polyline_B_2_3.AddPoint(Punkt(37))
 
-            DetailView.CreateHeatBoundary(BoundaryType.Boundary, polyline_B_2_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            DetailView.CreateHeatBoundary(BoundaryType.inside, polyline_B_2_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' U-Wert Abschnitt 
             Dim V2Z1, V2Z2 As Vector2

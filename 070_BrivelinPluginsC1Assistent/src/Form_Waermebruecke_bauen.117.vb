@@ -154,19 +154,19 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyRBAussen_1.AddPoint(Punkt(71))
             PolyRBAussen_1.AddPoint(Punkt(70))
             PolyRBAussen_1.AddPoint(Punkt(67))
-            psiDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.tbtAussen, PolyRBAussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            psiDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.outside, PolyRBAussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             ' Polygon fuer den Waermefluss-Rand
             Dim PolyRBInnen_1 As New CyMath.Geo2D.Poly2
             PolyRBInnen_1.AddPoint(Punkt(24))
             PolyRBInnen_1.AddPoint(Punkt(25))
-            psiDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.tbtRichtungsunabhaengig, PolyRBInnen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            psiDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, PolyRBInnen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             ' Polygon fuer den Waermefluss-Rand
             Dim PolyRBInnen_2 As New CyMath.Geo2D.Poly2
             PolyRBInnen_2.AddPoint(Punkt(1))
             PolyRBInnen_2.AddPoint(Punkt(3))
-            psiDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.tbtRichtungsunabhaengig, PolyRBInnen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, PolyRBInnen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Neu 15.06.2012
             ' Polygon fuer den Waermefluss-Rand
@@ -175,7 +175,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' changing those values changes both edges.
             PolyRBInnen_3.AddPoint(Punkt(1))
             PolyRBInnen_3.AddPoint(Punkt(37))
-            psiDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.tbtRichtungsunabhaengig, PolyRBInnen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, PolyRBInnen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' Berechnungsart festlegen
             ' 0= kurz mit Uebergangswiderstaenden

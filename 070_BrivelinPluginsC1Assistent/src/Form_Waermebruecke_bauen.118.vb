@@ -134,24 +134,24 @@ Partial Public Class Form_Waermebruecke_bauen
             Contour_RB_Innen_1.AddPoint(Punkt(31))
             Contour_RB_Innen_1.AddPoint(Punkt(30))
             Contour_RB_Innen_1.AddPoint(Punkt(92))
-            psiElement.CreateHeatBoundary(BoundaryType.btConvectionVariable, Contour_RB_Innen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            psiElement.CreateHeatBoundary(BoundaryType.outside, Contour_RB_Innen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
             'AussenBereich rechts
             Dim Contour_RB_Innen_2 As New Poly2
             Contour_RB_Innen_2.AddPoint(Punkt(92))
             Contour_RB_Innen_2.AddPoint(Punkt(93))
             Contour_RB_Innen_2.AddPoint(Punkt(72))
             Contour_RB_Innen_2.AddPoint(Punkt(73))
-            psiElement.CreateHeatBoundary(BoundaryType.btConvectionVariable, Contour_RB_Innen_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            psiElement.CreateHeatBoundary(BoundaryType.outside, Contour_RB_Innen_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
             'Innenbereich_oben
             Dim Contour_RB_Innen_3 As New Poly2
             Contour_RB_Innen_3.AddPoint(Punkt(0))
             Contour_RB_Innen_3.AddPoint(Punkt(1))
-            psiElement.CreateHeatBoundary(BoundaryType.btConvectionConstant, Contour_RB_Innen_3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            psiElement.CreateHeatBoundary(BoundaryType.inside, Contour_RB_Innen_3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
             'Innenbereich_links
             Dim Contour_RB_Innen_4 As New Poly2
             Contour_RB_Innen_4.AddPoint(Punkt(0))
             Contour_RB_Innen_4.AddPoint(Punkt(5))
-            psiElement.CreateHeatBoundary(BoundaryType.btConvectionConstant, Contour_RB_Innen_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiElement.CreateHeatBoundary(BoundaryType.inside, Contour_RB_Innen_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             'U-WERT-bereiche
             Dim U_1_start, U_1_ende As Vector2
             U_1_start = Punkt(200)

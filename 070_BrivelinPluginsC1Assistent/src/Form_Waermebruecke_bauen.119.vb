@@ -100,21 +100,21 @@ Partial Public Class Form_Waermebruecke_bauen
             R13.AddPoint(Punkt(31))
             R13.AddPoint(Punkt(30))
             R13.AddPoint(Punkt(92))
-            View_Psi.CreateHeatBoundary(PsiTherm.BoundaryType.Adiabatic, R13, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            View_Psi.CreateHeatBoundary(PsiTherm.BoundaryType.outside, R13, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
             Dim R14 As New Poly2
             R14.AddPoint(Punkt(92))
             R14.AddPoint(Punkt(93))
             R14.AddPoint(Punkt(72))
             R14.AddPoint(Punkt(73))
-            View_Psi.CreateHeatBoundary(PsiTherm.BoundaryType.Adiabatic, R14, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            View_Psi.CreateHeatBoundary(PsiTherm.BoundaryType.outside, R14, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
             Dim R10 As New Poly2
             R10.AddPoint(Punkt(0))
             R10.AddPoint(Punkt(1))
-            View_Psi.CreateHeatBoundary(PsiTherm.BoundaryType.MeanRadiantTemperature, R10, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            View_Psi.CreateHeatBoundary(PsiTherm.BoundaryType.inside, R10, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
             Dim R11 As New Poly2
             R11.AddPoint(Punkt(0))
             R11.AddPoint(Punkt(5))
-            View_Psi.CreateHeatBoundary(PsiTherm.BoundaryType.MeanRadiantTemperature, R11, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            View_Psi.CreateHeatBoundary(PsiTherm.BoundaryType.inside, R11, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             View_Psi.CreateUValueSection(Punkt(200), Punkt(201), "U1", Wirkungslaenge(1), 1)
             View_Psi.CreateUValueSection(Punkt(202), Punkt(203), "U2", Wirkungslaenge(2), 1)
@@ -434,14 +434,14 @@ Partial Public Class Form_Waermebruecke_bauen
             R13.AddPoint(Punkt(42))
             ' The boundary runs along the top of the wall to point 6, then along the top edge of
             ' the window to the end of the strip.
-            View_Psi.CreateHeatBoundary(PsiTherm.BoundaryType.Adiabatic, R13, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            View_Psi.CreateHeatBoundary(PsiTherm.BoundaryType.outside, R13, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
             Dim R10 As New Poly2
             R10.AddPoint(Punkt(33))
             R10.AddPoint(Punkt(32))
             R10.AddPoint(Punkt(31))
             R10.AddPoint(Punkt(43))
             ' The boundary runs along the bottom of layer 4 and up to the underside of the window.
-            View_Psi.CreateHeatBoundary(PsiTherm.BoundaryType.MeanRadiantTemperature, R10, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            View_Psi.CreateHeatBoundary(PsiTherm.BoundaryType.inside, R10, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             View_Psi.CreateUValueSection(Punkt(200), Punkt(201), "U1", Wirkungslaenge(1), 1)
             View_Psi.CreateUValueSection(Punkt(202), Punkt(203), "U2", Wirkungslaenge(2), 1)

@@ -384,7 +384,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Abmessung_poly_innen.AddPoint(Punkt(101))
             Abmessung_poly_innen.AddPoint(Punkt(102))
 
-            detail.CreateHeatBoundary(BoundaryType.Internal, Abmessung_poly_innen, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            detail.CreateHeatBoundary(BoundaryType.inside, Abmessung_poly_innen, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             '**********************************
             ' U-Wert-Rechtecke

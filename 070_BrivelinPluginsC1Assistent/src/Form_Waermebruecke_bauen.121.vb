@@ -264,21 +264,21 @@ Partial Public Class Form_Waermebruecke_bauen
             End With
             ' The exterior boundary follows the chamfer at the corner and then the outer wall face
             ' up to the top edge.
-            detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Adiabatic_Exterior, Poly2_Boundary_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.outside, Poly2_Boundary_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim Poly2_Boundary_2 As New CyMath.Geo2D.Poly2
             With Poly2_Boundary_2
                 .AddPoint(Punkt(38))
                 .AddPoint(Punkt(1))
             End With
-            detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Adiabatic_Interior, Poly2_Boundary_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, Poly2_Boundary_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Poly2_Boundary_3 As New CyMath.Geo2D.Poly2
             With Poly2_Boundary_3
                 .AddPoint(Punkt(1))
                 .AddPoint(Punkt(3))
             End With
-            detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Adiabatic_Interior, Poly2_Boundary_3, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+            detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, Poly2_Boundary_3, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
             Dim Poly2_Boundary_4 As New CyMath.Geo2D.Poly2
             With Poly2_Boundary_4

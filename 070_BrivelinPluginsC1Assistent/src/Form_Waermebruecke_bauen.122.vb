@@ -309,7 +309,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' The outdoor boundary runs bottom to top along the outer face at x = -(d5+d6+d7+d8).
             a15.AddPoint(Punkt(182)) ' Aussenluft
             a15.AddPoint(Punkt(52))
-            detailElement.CreateHeatBoundary(BoundaryType.tmpClimate, a15, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            detailElement.CreateHeatBoundary(BoundaryType.outside, a15, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim a16 As New Poly2
             ' Indoor boundaries run along the upper wall face down to Punkt(1), the floor top from
@@ -317,19 +317,19 @@ Partial Public Class Form_Waermebruecke_bauen
             ' and Punkt(150). The wall face beside the slab carries no boundary.
             a16.AddPoint(Punkt(23))
             a16.AddPoint(Punkt(1))
-            detailElement.CreateHeatBoundary(BoundaryType.tmpInternal, a16, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            detailElement.CreateHeatBoundary(BoundaryType.inside, a16, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             Dim a17 As New Poly2
             a17.AddPoint(Punkt(1))
             a17.AddPoint(Punkt(3))
-            detailElement.CreateHeatBoundary(BoundaryType.tmpInternal, a17, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            detailElement.CreateHeatBoundary(BoundaryType.inside, a17, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             Dim a18 As New Poly2
             a18.AddPoint(Punkt(103))
             a18.AddPoint(Punkt(150))
-            detailElement.CreateHeatBoundary(BoundaryType.tmpInternal, a18, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            detailElement.CreateHeatBoundary(BoundaryType.inside, a18, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             Dim a19 As New Poly2
             a19.AddPoint(Punkt(150))
             a19.AddPoint(Punkt(153))
-            detailElement.CreateHeatBoundary(BoundaryType.tmpInternal, a19, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            detailElement.CreateHeatBoundary(BoundaryType.inside, a19, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'U-Bereiche
             Dim b1 As Vector2 = Punkt(200)

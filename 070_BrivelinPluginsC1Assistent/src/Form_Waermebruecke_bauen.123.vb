@@ -318,7 +318,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' x. It goes from the lowest point of the detail up to the top edge.
             aussen_1.AddPoint(Punkt(182))
             aussen_1.AddPoint(Punkt(52))
-            view_psitherm.CreateHeatBoundary(PsiTherm.BoundaryType.Aussen1, aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            view_psitherm.CreateHeatBoundary(PsiTherm.BoundaryType.outside, aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
             'Randbedingung 2 (Innen)
             Dim innen_1 As New Poly2()
             ' All four inner boundary segments use the same RB_Innen_2 values. They cover the wall
@@ -326,22 +326,22 @@ Partial Public Class Form_Waermebruecke_bauen
             ' 154.
             innen_1.AddPoint(Punkt(23))
             innen_1.AddPoint(Punkt(1))
-            view_psitherm.CreateHeatBoundary(PsiTherm.BoundaryType.Innen2, innen_1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            view_psitherm.CreateHeatBoundary(PsiTherm.BoundaryType.inside, innen_1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             'Randbedingung 2.1 (Innen)
             Dim innen_2 As New Poly2()                                          'a03
             innen_2.AddPoint(Punkt(1))                                                 'a03
             innen_2.AddPoint(Punkt(3))
-            view_psitherm.CreateHeatBoundary(PsiTherm.BoundaryType.Innen2, innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            view_psitherm.CreateHeatBoundary(PsiTherm.BoundaryType.inside, innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             'Randbedingung 2.2 (Innen)
             Dim innen_3 As New Poly2()                                          'a03
             innen_3.AddPoint(Punkt(153))                                                 'a03
             innen_3.AddPoint(Punkt(154))
-            view_psitherm.CreateHeatBoundary(PsiTherm.BoundaryType.Innen2, innen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            view_psitherm.CreateHeatBoundary(PsiTherm.BoundaryType.inside, innen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim innen_4 As New Poly2()                                          'a03
             innen_4.AddPoint(Punkt(154))                                                 'a03
             innen_4.AddPoint(Punkt(155))
-            view_psitherm.CreateHeatBoundary(PsiTherm.BoundaryType.Innen2, innen_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            view_psitherm.CreateHeatBoundary(PsiTherm.BoundaryType.inside, innen_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             'U-Wert-Schnitt
             view_psitherm.CreateUValueSection(Punkt(200), Punkt(201), "U1", Wirkungslaenge(1), 1)
 

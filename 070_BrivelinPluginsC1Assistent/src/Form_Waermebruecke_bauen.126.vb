@@ -144,13 +144,13 @@ Partial Public Class Form_Waermebruecke_bauen
             Grenze_4.AddPoint(punkt(31))
             ' Grenze_4 and Grenze_5 share punkt(31), so the two outer boundaries form one
             ' continuous edge.
-            PsiThermView.CreateHeatBoundary(BoundaryType.Cooling, Grenze_4,
+            PsiThermView.CreateHeatBoundary(BoundaryType.outside, Grenze_4,
                                             RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim Grenze_5 As New Poly2
             Grenze_5.AddPoint(punkt(31))
             Grenze_5.AddPoint(punkt(73))
-            PsiThermView.CreateHeatBoundary(BoundaryType.Cooling, Grenze_5,
+            PsiThermView.CreateHeatBoundary(BoundaryType.outside, Grenze_5,
                                             RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             Dim Grenze_1 As New Poly2
@@ -158,13 +158,13 @@ Partial Public Class Form_Waermebruecke_bauen
             Grenze_1.AddPoint(punkt(161))
             ' Grenze_1 and Grenze_2 both start at punkt(160), so the two inner boundaries meet
             ' there.
-            PsiThermView.CreateHeatBoundary(BoundaryType.Heating, Grenze_1,
+            PsiThermView.CreateHeatBoundary(BoundaryType.inside, Grenze_1,
                                             RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             Dim Grenze_2 As New Poly2
             Grenze_2.AddPoint(punkt(160))
             Grenze_2.AddPoint(punkt(5))
-            PsiThermView.CreateHeatBoundary(BoundaryType.Heating, Grenze_2,
+            PsiThermView.CreateHeatBoundary(BoundaryType.inside, Grenze_2,
                                             RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' U2 reads Wirkungslaenge(2), so the dimension step must size that array to at least
@@ -541,18 +541,18 @@ Partial Public Class Form_Waermebruecke_bauen
             Grenze_2.AddPoint(punkt(46))
             Grenze_2.AddPoint(punkt(45))
             Grenze_2.AddPoint(punkt(44))
-            ' Cooling marks the outer surface, which is the top of the roof covering running over
+            ' The outside boundary is the outer surface, which is the top of the roof covering running over
             ' both halves.
-            PsiThermView.CreateHeatBoundary(BoundaryType.Cooling, Grenze_2,
+            PsiThermView.CreateHeatBoundary(BoundaryType.outside, Grenze_2,
                                             RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             Dim Grenze_1 As New Poly2
             Grenze_1.AddPoint(punkt(5))
             Grenze_1.AddPoint(punkt(0))
             Grenze_1.AddPoint(punkt(1))
-            ' Heating marks the inner surface, which is the line punkt(5)-punkt(0)-punkt(1) on the
+            ' The inside boundary is the inner surface, which is the line punkt(5)-punkt(0)-punkt(1) on the
             ' side where the Text_Beheizt label sits, 0.7 below punkt(0).
-            PsiThermView.CreateHeatBoundary(BoundaryType.Heating, Grenze_1,
+            PsiThermView.CreateHeatBoundary(BoundaryType.inside, Grenze_1,
                                             RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             ' Wirkungslaenge(1) is the sum of the legs punkt(46)-punkt(45) and

@@ -285,7 +285,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Kante_7_8.AddPoint(Punkt(101))
             Kante_7_8.AddPoint(Punkt(102))
 
-            PsiThermView.CreateHeatBoundary(BoundaryType.Adiabatic, _
+            PsiThermView.CreateHeatBoundary(BoundaryType.outside, _
                                             Kante_7_8, _
                                             RB_Aussen_1_Farbe, _
                                             RB_Aussen_1_Text, _
@@ -304,7 +304,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Kante_1_2.AddPoint(Punkt(2))
             Kante_1_2.AddPoint(Punkt(41))
 
-            PsiThermView.CreateHeatBoundary(BoundaryType.Exterior, _
+            PsiThermView.CreateHeatBoundary(BoundaryType.inside, _
                                             Kante_1_2, _
                                             RB_Innen_2_Farbe, _
                                             RB_Innen_2_Text, _
@@ -322,7 +322,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Kante_15_16.AddPoint(Punkt(10))
             Kante_15_16.AddPoint(Punkt(17))
 
-            PsiThermView.CreateHeatBoundary(BoundaryType.Exterior, _
+            PsiThermView.CreateHeatBoundary(BoundaryType.inside, _
                                             Kante_15_16, _
                                             RB_Innen_2_Farbe, _
                                             RB_Innen_2_Text, _

@@ -112,14 +112,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich9.AddPoint(Punkt(1))
             Bereich9.AddPoint(Punkt(2))
             Bereich9.AddPoint(Punkt(41))
-            psiDetail.CreateHeatBoundary(BoundaryType.InnerPart1DGlazing, Bereich9, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiDetail.CreateHeatBoundary(BoundaryType.inside, Bereich9, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             Dim Bereich10 As New CyMath.Geo2D.Poly2
             Bereich10.AddPoint(Punkt(51))
             Bereich10.AddPoint(Punkt(12))
             Bereich10.AddPoint(Punkt(11))
             Bereich10.AddPoint(Punkt(10))
             Bereich10.AddPoint(Punkt(17))
-            psiDetail.CreateHeatBoundary(BoundaryType.InnerPart1DGlazing, Bereich10, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiDetail.CreateHeatBoundary(BoundaryType.inside, Bereich10, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             psiDetail.CreateUValueSection(Punkt(200), Punkt(201), "U1", Wirkungslaenge(1), 1.0)
 
@@ -460,13 +460,13 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich13.AddPoint(Punkt(10))
             Bereich13.AddPoint(Punkt(50))
 
-            psiDetail.CreateHeatBoundary(BoundaryType.InnerPart1DGlazing, Bereich13, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiDetail.CreateHeatBoundary(BoundaryType.inside, Bereich13, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             Dim Bereich14 As New CyMath.Geo2D.Poly2
             Bereich14.AddPoint(Punkt(91))
             Bereich14.AddPoint(Punkt(20))
             Bereich14.AddPoint(Punkt(25))
 
-            psiDetail.CreateHeatBoundary(BoundaryType.InnerPart1DGlazing, Bereich14, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiDetail.CreateHeatBoundary(BoundaryType.inside, Bereich14, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             psiDetail.CreateUValueSection(Punkt(200), Punkt(201), "U1", Wirkungslaenge(1), 1.0)
 

@@ -340,7 +340,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Kanten_Randbedingung.AddPoint(Punkt(101))
             Kanten_Randbedingung.AddPoint(Punkt(102))
 
-            PsiThermView.CreateHeatBoundary(BoundaryType.eTypeTemperature, Kanten_Randbedingung, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            PsiThermView.CreateHeatBoundary(BoundaryType.outside, Kanten_Randbedingung, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             'Der Innenrandbedingung bis zum Abschluss einfügen
             Kanten_Randbedingung = New Geo2D.Poly2
@@ -352,14 +352,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Kanten_Randbedingung.AddPoint(Punkt(10))
             Kanten_Randbedingung.AddPoint(Punkt(50))
 
-            PsiThermView.CreateHeatBoundary(BoundaryType.eTypeBoundary, Kanten_Randbedingung, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiThermView.CreateHeatBoundary(BoundaryType.inside, Kanten_Randbedingung, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Kanten_Randbedingung = New Geo2D.Poly2
             Kanten_Randbedingung.AddPoint(Punkt(91))
             Kanten_Randbedingung.AddPoint(Punkt(20))
             Kanten_Randbedingung.AddPoint(Punkt(25))
 
-            PsiThermView.CreateHeatBoundary(BoundaryType.eTypeBoundary, Kanten_Randbedingung, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiThermView.CreateHeatBoundary(BoundaryType.inside, Kanten_Randbedingung, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             '#################################################
             'Die Wirkunglänge, die mit den beiden Rechenräumen zusammenhängen, wird eingegeben

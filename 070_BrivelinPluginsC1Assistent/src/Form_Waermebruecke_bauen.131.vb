@@ -408,7 +408,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Ausenluft1.AddPoint(Punkt(30))
             Ausenluft1.AddPoint(Punkt(92))
 
-            iDetail.CreateHeatBoundary(BoundaryType.ExternalAir, Ausenluft1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            iDetail.CreateHeatBoundary(BoundaryType.outside, Ausenluft1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             'Außenluft rechts
 
@@ -419,7 +419,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Ausenluft2.AddPoint(Punkt(72))
             Ausenluft2.AddPoint(Punkt(73))
 
-            iDetail.CreateHeatBoundary(BoundaryType.ExternalAir, Ausenluft2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            iDetail.CreateHeatBoundary(BoundaryType.outside, Ausenluft2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             'Innenluft oben
 
@@ -430,7 +430,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Innenluft.AddPoint(Punkt(0))
             Innenluft.AddPoint(Punkt(1))
 
-            iDetail.CreateHeatBoundary(BoundaryType.Interior, Innenluft, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            iDetail.CreateHeatBoundary(BoundaryType.inside, Innenluft, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
 
             'Innenluft unten innen
@@ -440,7 +440,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Innenluft1.AddPoint(Punkt(0))
             Innenluft1.AddPoint(Punkt(5))
 
-            iDetail.CreateHeatBoundary(BoundaryType.Interior, Innenluft1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            iDetail.CreateHeatBoundary(BoundaryType.inside, Innenluft1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'U-Wert links
 

@@ -178,7 +178,7 @@ Partial Public Class Form_Waermebruecke_bauen
                     Konturpunkt = New Torvolio.CyMath.Geo2D.Poly2
                     Konturpunkt.AddPoint(Punkt(4))
                     Konturpunkt.AddPoint(Punkt(21))
-                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.eAdiabat, Konturpunkt, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.outside, Konturpunkt, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
                     Konturpunkt = New Torvolio.CyMath.Geo2D.Poly2
                     Konturpunkt.AddPoint(Punkt(21))
@@ -188,12 +188,12 @@ Partial Public Class Form_Waermebruecke_bauen
                     Konturpunkt = New Torvolio.CyMath.Geo2D.Poly2
                     Konturpunkt.AddPoint(Punkt(1))
                     Konturpunkt.AddPoint(Punkt(26))
-                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.eTemperatureFixed, Konturpunkt, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.inside, Konturpunkt, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
                     Konturpunkt = New Torvolio.CyMath.Geo2D.Poly2
                     Konturpunkt.AddPoint(Punkt(26))
                     Konturpunkt.AddPoint(Punkt(31))
-                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.eTemperatureFixed, Konturpunkt, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.inside, Konturpunkt, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
                     ' The terrain edge follows the polyline 11-15-18-19, so the point order must
                     ' trace the ground contour without jumping.
@@ -216,20 +216,20 @@ Partial Public Class Form_Waermebruecke_bauen
                     Konturpunkt.AddPoint(Punkt(4))
                     Konturpunkt.AddPoint(Punkt(21))
                     Konturpunkt.AddPoint(Punkt(20))
-                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.eAdiabat, Konturpunkt, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.outside, Konturpunkt, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
                     Konturpunkt = New Torvolio.CyMath.Geo2D.Poly2
                     Konturpunkt.AddPoint(Punkt(1))
                     Konturpunkt.AddPoint(Punkt(26))
-                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.eTemperatureFixed, Konturpunkt, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.inside, Konturpunkt, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
                     Konturpunkt = New Torvolio.CyMath.Geo2D.Poly2
                     Konturpunkt.AddPoint(Punkt(26))
                     Konturpunkt.AddPoint(Punkt(31))
-                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.eTemperatureFixed, Konturpunkt, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.inside, Konturpunkt, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
                     ' In variant 2 the terrain boundary shrinks to the single edge
-                    ' Punkt(24)-Punkt(25), and the adiabatic edge above takes in Punkt(20).
+                    ' Punkt(24)-Punkt(25), and the outside edge above takes in Punkt(20).
                     Konturpunkt = New Torvolio.CyMath.Geo2D.Poly2
                     Konturpunkt.AddPoint(Punkt(24))
                     Konturpunkt.AddPoint(Punkt(25))

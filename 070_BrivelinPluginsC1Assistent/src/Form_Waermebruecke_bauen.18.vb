@@ -172,13 +172,13 @@ Partial Public Class Form_Waermebruecke_bauen
             RLG_Senkrecht.AddPoint(Punkt(25))
             ' The indoor boundary is split at Punkt 25 into two edges with separate settings,
             ' RB_Innen_2 for the vertical edge and RB_Innen_3 for the edge from 25 to 29.
-            PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Indoor, RLG_Senkrecht, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, RLG_Senkrecht, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Raumluftgrenze: Untere Kante Wärmedämmung
             Dim RLG_Waagerecht As New CyMath.Geo2D.Poly2
             RLG_Waagerecht.AddPoint(Punkt(25))
             RLG_Waagerecht.AddPoint(Punkt(29))
-            PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Indoor, RLG_Waagerecht, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+            PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, RLG_Waagerecht, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
             If Auswahl = 0 Then
 
@@ -192,7 +192,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Aussen_1.AddPoint(Punkt(20))
                 ' For Auswahl 0 the outdoor edge runs on past Punkt 12 through 11 to 20. For
                 ' Auswahl 2 it stops at 13, where the two-point ground edge 23 to 24 takes over.
-                PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Outdoor, Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+                PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.outside, Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
                 'Raumluftgrenze: Erdreich
                 Dim Erdreich_1 As New CyMath.Geo2D.Poly2
@@ -220,7 +220,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Aussen_1.AddPoint(Punkt(06))
                 Aussen_1.AddPoint(Punkt(12))
                 Aussen_1.AddPoint(Punkt(13))
-                PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Outdoor, Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+                PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.outside, Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
                 'Raumluftgrenze: Erdreich
                 Dim Erdreich_1 As New CyMath.Geo2D.Poly2

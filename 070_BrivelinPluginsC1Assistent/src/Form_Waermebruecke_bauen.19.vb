@@ -220,17 +220,17 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly12.AddPoint(Punkt(21))
             Poly12.AddPoint(Punkt(12))
             Poly12.AddPoint(Punkt(17))
-            PsiView.CreateHeatBoundary(Psi.BoundaryType.Aussen, Poly12, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            PsiView.CreateHeatBoundary(Psi.BoundaryType.outside, Poly12, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
             ' The inside boundary is split into the wall face and the floor top. Each part gets
             ' its own set of RB_Innen values.
             Dim Poly13 As New CyMath.Geo2D.Poly2
             Poly13.AddPoint(Punkt(1))
             Poly13.AddPoint(Punkt(24))
-            PsiView.CreateHeatBoundary(Psi.BoundaryType.Innen, Poly13, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiView.CreateHeatBoundary(Psi.BoundaryType.inside, Poly13, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             Dim Poly14 As New CyMath.Geo2D.Poly2
             Poly14.AddPoint(Punkt(24))
             Poly14.AddPoint(Punkt(29))
-            PsiView.CreateHeatBoundary(Psi.BoundaryType.Innen, Poly14, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+            PsiView.CreateHeatBoundary(Psi.BoundaryType.inside, Poly14, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
             ' The unheated side has two parts, the bottom of layer 6 and the side of material 7.
             Dim Poly15 As New CyMath.Geo2D.Poly2
             Poly15.AddPoint(Punkt(19))

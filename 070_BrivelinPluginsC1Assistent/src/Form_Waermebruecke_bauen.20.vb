@@ -236,20 +236,20 @@ Partial Public Class Form_Waermebruecke_bauen
             poly.AddPoint(Punkt(21))
             poly.AddPoint(Punkt(12))
             poly.AddPoint(Punkt(17))
-            psi.CreateHeatBoundary(PsiTherm.BoundaryType.Surface, poly, Me.RB_Aussen_1_Farbe, Me.RB_Aussen_1_Text, Me.RB_Aussen_1_Psi_Temp, Me.RB_Aussen_1_Psi_Rs, Me.RB_Aussen_1_f_Temp, Me.RB_Aussen_1_f_Rs)
+            psi.CreateHeatBoundary(PsiTherm.BoundaryType.outside, poly, Me.RB_Aussen_1_Farbe, Me.RB_Aussen_1_Text, Me.RB_Aussen_1_Psi_Temp, Me.RB_Aussen_1_Psi_Rs, Me.RB_Aussen_1_f_Temp, Me.RB_Aussen_1_f_Rs)
 
-            ' This adiabatic segment runs down the inner wall face from the top to the floor
+            ' This inside segment runs down the inner wall face from the top to the floor
             ' surface.
             poly = New Poly2
             poly.AddPoint(Punkt(1))
             poly.AddPoint(Punkt(24))
-            psi.CreateHeatBoundary(PsiTherm.BoundaryType.Adiabatic, poly, Me.RB_Innen_2_Farbe, Me.RB_Innen_2_Text, Me.RB_Innen_2_Psi_Temp, Me.RB_Innen_2_Psi_Rs, Me.RB_Innen_2_f_Temp, Me.RB_Innen_2_f_Rs)
+            psi.CreateHeatBoundary(PsiTherm.BoundaryType.inside, poly, Me.RB_Innen_2_Farbe, Me.RB_Innen_2_Text, Me.RB_Innen_2_Psi_Temp, Me.RB_Innen_2_Psi_Rs, Me.RB_Innen_2_f_Temp, Me.RB_Innen_2_f_Rs)
 
-            ' This adiabatic segment runs along the floor top from the wall to x = h.
+            ' This inside segment runs along the floor top from the wall to x = h.
             poly = New Poly2
             poly.AddPoint(Punkt(24))
             poly.AddPoint(Punkt(29))
-            psi.CreateHeatBoundary(PsiTherm.BoundaryType.Adiabatic, poly, Me.RB_Innen_3_Farbe, Me.RB_Innen_3_Text, Me.RB_Innen_3_Psi_Temp, Me.RB_Innen_3_Psi_Rs, Me.RB_Innen_3_f_Temp, Me.RB_Innen_3_f_Rs)
+            psi.CreateHeatBoundary(PsiTherm.BoundaryType.inside, poly, Me.RB_Innen_3_Farbe, Me.RB_Innen_3_Text, Me.RB_Innen_3_Psi_Temp, Me.RB_Innen_3_Psi_Rs, Me.RB_Innen_3_f_Temp, Me.RB_Innen_3_f_Rs)
 
             ' These two convection segments cover the underside of layer 7 and the vertical face
             ' of material 8 below it.

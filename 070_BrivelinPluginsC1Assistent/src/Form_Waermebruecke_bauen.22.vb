@@ -170,7 +170,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Aussen_1.AddPoint(Punkt(13))
         Aussen_1.AddPoint(Punkt(17))
 
-        PsiDetail.CreateHeatBoundary(BoundaryType.Exterior, Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+        PsiDetail.CreateHeatBoundary(BoundaryType.outside, Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
         Dim Innen_2_1 As New Poly2()
         ' The interior boundary is passed as four separate two-point pieces with the same colour,
@@ -178,25 +178,25 @@ Partial Public Class Form_Waermebruecke_bauen
         Innen_2_1.AddPoint(Punkt(1))
         Innen_2_1.AddPoint(Punkt(24))
 
-        PsiDetail.CreateHeatBoundary(BoundaryType.Interior, Innen_2_1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        PsiDetail.CreateHeatBoundary(BoundaryType.inside, Innen_2_1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         Dim Innen_2_2 As New Poly2()
         Innen_2_2.AddPoint(Punkt(24))
         Innen_2_2.AddPoint(Punkt(29))
 
-        PsiDetail.CreateHeatBoundary(BoundaryType.Interior, Innen_2_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        PsiDetail.CreateHeatBoundary(BoundaryType.inside, Innen_2_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         Dim Innen_2_3 As New Poly2()
         Innen_2_3.AddPoint(Punkt(20))
         Innen_2_3.AddPoint(Punkt(35))
 
-        PsiDetail.CreateHeatBoundary(BoundaryType.Interior, Innen_2_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        PsiDetail.CreateHeatBoundary(BoundaryType.inside, Innen_2_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         Dim Innen_2_4 As New Poly2()
         Innen_2_4.AddPoint(Punkt(35))
         Innen_2_4.AddPoint(Punkt(36))
 
-        PsiDetail.CreateHeatBoundary(BoundaryType.Interior, Innen_2_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        PsiDetail.CreateHeatBoundary(BoundaryType.inside, Innen_2_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
         '********************Raumluefte****************************
 
         '**********************U-Wert-Pfeile*********************************************

@@ -129,20 +129,20 @@ Partial Public Class Form_Waermebruecke_bauen
         poly2_13.AddPoint(Punkt(13))
         poly2_13.AddPoint(Punkt(11))
         poly2_13.AddPoint(Punkt(8))
-        PsiDetailElement.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Outdoor, poly2_13,
+        PsiDetailElement.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.outside, poly2_13,
                                        RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs,
                                        RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
         Dim poly2_11 As New Geo2D.Poly2
         poly2_11.AddPoint(Punkt(18))
         poly2_11.AddPoint(Punkt(24))
-        PsiDetailElement.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Indoor, poly2_11,
+        PsiDetailElement.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, poly2_11,
                                         RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs,
                                         RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         Dim poly2_12 As New Geo2D.Poly2
         poly2_12.AddPoint(Punkt(24))
         poly2_12.AddPoint(Punkt(29))
-        PsiDetailElement.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Indoor, poly2_12,
+        PsiDetailElement.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, poly2_12,
                                         RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs,
                                         RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 

@@ -158,21 +158,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon.AddPoint(Punkt(13))
             Polygon.AddPoint(Punkt(11))
             Polygon.AddPoint(Punkt(8))
-            NewView.CreateHeatBoundary(BoundaryType.Rs_K, Polygon, RB_Aussen_1_Farbe, RB_Aussen_1_Text, _
+            NewView.CreateHeatBoundary(BoundaryType.outside, Polygon, RB_Aussen_1_Farbe, RB_Aussen_1_Text, _
                                        RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Polygon = New Poly2
 
             Polygon.AddPoint(Punkt(18))
             Polygon.AddPoint(Punkt(24))
-            NewView.CreateHeatBoundary(BoundaryType.Line, Polygon, RB_Innen_2_Farbe, RB_Innen_2_Text, _
+            NewView.CreateHeatBoundary(BoundaryType.inside, Polygon, RB_Innen_2_Farbe, RB_Innen_2_Text, _
                                        RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Polygon = New Poly2
 
             Polygon.AddPoint(Punkt(24))
             Polygon.AddPoint(Punkt(29))
-            NewView.CreateHeatBoundary(BoundaryType.Line, Polygon, RB_Innen_3_Farbe, RB_Innen_3_Text, _
+            NewView.CreateHeatBoundary(BoundaryType.inside, Polygon, RB_Innen_3_Farbe, RB_Innen_3_Text, _
                                        RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
             Polygon = New Poly2

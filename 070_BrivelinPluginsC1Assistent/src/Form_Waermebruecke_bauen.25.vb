@@ -125,7 +125,7 @@ Partial Public Class Form_Waermebruecke_bauen
             b0.AddPoint(Punkt(13))
             b0.AddPoint(Punkt(11))
             b0.AddPoint(Punkt(8))
-            bau.CreateHeatBoundary(BoundaryType.AirConductive, b0, RB_Aussen_1_Farbe, RB_Aussen_1_Text, _
+            bau.CreateHeatBoundary(BoundaryType.outside, b0, RB_Aussen_1_Farbe, RB_Aussen_1_Text, _
                 RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
 
@@ -133,28 +133,28 @@ Partial Public Class Form_Waermebruecke_bauen
 
             b1.AddPoint(Punkt(18))
             b1.AddPoint(Punkt(24))
-            bau.CreateHeatBoundary(BoundaryType.Insulated, b1, RB_Innen_2_Farbe, RB_Innen_2_Text, _
+            bau.CreateHeatBoundary(BoundaryType.inside, b1, RB_Innen_2_Farbe, RB_Innen_2_Text, _
                 RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim b2 As New Torvolio.CyMath.Geo2D.Poly2
 
             b2.AddPoint(Punkt(24))
             b2.AddPoint(Punkt(29))
-            bau.CreateHeatBoundary(BoundaryType.Insulated, b2, RB_Innen_2_Farbe, RB_Innen_2_Text, _
+            bau.CreateHeatBoundary(BoundaryType.inside, b2, RB_Innen_2_Farbe, RB_Innen_2_Text, _
                 RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim b3 As New Torvolio.CyMath.Geo2D.Poly2
 
             b3.AddPoint(Punkt(1))
             b3.AddPoint(Punkt(22))
-            bau.CreateHeatBoundary(BoundaryType.Insulated, b3, RB_Innen_2_Farbe, RB_Innen_2_Text, _
+            bau.CreateHeatBoundary(BoundaryType.inside, b3, RB_Innen_2_Farbe, RB_Innen_2_Text, _
                 RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim b4 As New Torvolio.CyMath.Geo2D.Poly2
 
             b4.AddPoint(Punkt(1))
             b4.AddPoint(Punkt(5))
-            bau.CreateHeatBoundary(BoundaryType.Insulated, b4, RB_Innen_2_Farbe, RB_Innen_2_Text, _
+            bau.CreateHeatBoundary(BoundaryType.inside, b4, RB_Innen_2_Farbe, RB_Innen_2_Text, _
                 RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Ubauteile
@@ -434,7 +434,7 @@ Partial Public Class Form_Waermebruecke_bauen
             b0.AddPoint(Punkt(10))
             b0.AddPoint(Punkt(8))
             b0.AddPoint(Punkt(4))
-            bau.CreateHeatBoundary(BoundaryType.AirConductive, b0, RB_Aussen_1_Farbe, RB_Aussen_1_Text, _
+            bau.CreateHeatBoundary(BoundaryType.outside, b0, RB_Aussen_1_Farbe, RB_Aussen_1_Text, _
                 RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim b1 As New Torvolio.CyMath.Geo2D.Poly2
@@ -448,7 +448,7 @@ Partial Public Class Form_Waermebruecke_bauen
             b1.AddPoint(Punkt(5))
             b1.AddPoint(Punkt(1))
 
-            bau.CreateHeatBoundary(BoundaryType.Insulated, b1, RB_Innen_2_Farbe, RB_Innen_2_Text, _
+            bau.CreateHeatBoundary(BoundaryType.inside, b1, RB_Innen_2_Farbe, RB_Innen_2_Text, _
                 RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Ubauteile

@@ -220,7 +220,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_Geometry_RB_11.AddPoint(Punkt(10))
             Polygon_Geometry_RB_11.AddPoint(Punkt(8))
             Polygon_Geometry_RB_11.AddPoint(Punkt(4))
-            Dim Waermeuebergang As BoundaryType = PsiTherm.BoundaryType.e6_Outer_Ground_Surface
+            Dim Waermeuebergang As BoundaryType = PsiTherm.BoundaryType.outside
             PSI_detail.CreateHeatBoundary(Waermeuebergang, Polygon_Geometry_RB_11, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim Polygon_Geometry_RB_21 As New Geo2D.Poly2
@@ -230,7 +230,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_Geometry_RB_21.AddPoint(Punkt(14))
             Polygon_Geometry_RB_21.AddPoint(Punkt(5))
             Polygon_Geometry_RB_21.AddPoint(Punkt(1))
-            Dim Waermeuebergang21 As BoundaryType = PsiTherm.BoundaryType.e0_Interior_Surface_Of_Outer_Walls
+            Dim Waermeuebergang21 As BoundaryType = PsiTherm.BoundaryType.inside
             PSI_detail.CreateHeatBoundary(Waermeuebergang21, Polygon_Geometry_RB_21, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 

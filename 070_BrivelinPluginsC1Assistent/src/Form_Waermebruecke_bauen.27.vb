@@ -90,7 +90,7 @@ Partial Public Class Form_Waermebruecke_bauen
             dieFlaeche.AddPoint(Punkt(27))
             dieFlaeche.AddPoint(Punkt(8))
             dieFlaeche.AddPoint(Punkt(4))
-            psiView.CreateHeatBoundary(BoundaryType.Type_6, dieFlaeche, RB_Aussen_1_Farbe, RB_Aussen_1_Text,
+            psiView.CreateHeatBoundary(BoundaryType.outside, dieFlaeche, RB_Aussen_1_Farbe, RB_Aussen_1_Text,
                      RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
             dieFlaeche = New Poly2
             dieFlaeche.AddPoint(Punkt(17))
@@ -99,7 +99,7 @@ Partial Public Class Form_Waermebruecke_bauen
             dieFlaeche.AddPoint(Punkt(14))
             dieFlaeche.AddPoint(Punkt(5))
             dieFlaeche.AddPoint(Punkt(1))
-            psiView.CreateHeatBoundary(BoundaryType.Type_1, dieFlaeche, RB_Innen_2_Farbe, RB_Innen_2_Text,
+            psiView.CreateHeatBoundary(BoundaryType.inside, dieFlaeche, RB_Innen_2_Farbe, RB_Innen_2_Text,
                     RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             psiView.CreateUValueSection(Punkt(21), Punkt(22), "U1", Wirkungslaenge(1), 1)
             psiView.CreateUValueSection(Punkt(19), Punkt(20), "U2", Wirkungslaenge(2), 1)
@@ -326,7 +326,7 @@ Partial Public Class Form_Waermebruecke_bauen
             dieFlaeche.AddPoint(Punkt(20))
             dieFlaeche.AddPoint(Punkt(22))
             dieFlaeche.AddPoint(Punkt(21))
-            psiView.CreateHeatBoundary(BoundaryType.Type_6, dieFlaeche, RB_Aussen_1_Farbe, RB_Aussen_1_Text,
+            psiView.CreateHeatBoundary(BoundaryType.outside, dieFlaeche, RB_Aussen_1_Farbe, RB_Aussen_1_Text,
                                RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
             ' --------------------------------------------------------------------------------------------
             dieFlaeche = New Poly2
@@ -336,7 +336,7 @@ Partial Public Class Form_Waermebruecke_bauen
             dieFlaeche.AddPoint(Punkt(3))
             dieFlaeche.AddPoint(Punkt(26))
             dieFlaeche.AddPoint(Punkt(24))
-            psiView.CreateHeatBoundary(BoundaryType.Type_1, dieFlaeche, RB_Innen_2_Farbe, RB_Innen_2_Text,
+            psiView.CreateHeatBoundary(BoundaryType.inside, dieFlaeche, RB_Innen_2_Farbe, RB_Innen_2_Text,
                                RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             psiView.CreateUValueSection(Punkt(96), Punkt(97), "U1", Wirkungslaenge(1), 1)
             psiView.CreateUValueSection(Punkt(98), Punkt(99), "U2", Wirkungslaenge(2), 1)

@@ -241,9 +241,9 @@ Partial Public Class Form_Waermebruecke_bauen
             poly1.AddPoint(Punkt(30))
             poly1.AddPoint(Punkt(31))
             poly1.AddPoint(Punkt(32))
-            ' The temperature boundary follows the left outline from the top of the wall down the
+            ' The outside boundary follows the left outline from the top of the wall down the
             ' outer faces of the window.
-            R.CreateHeatBoundary(BoundaryType.Temperature, poly1, Me.RB_Aussen_1_Farbe, Me.RB_Aussen_1_Text, Me.RB_Aussen_1_Psi_Temp, Me.RB_Aussen_1_Psi_Rs, Me.RB_Aussen_1_f_Temp, Me.RB_Aussen_1_f_Rs)
+            R.CreateHeatBoundary(BoundaryType.outside, poly1, Me.RB_Aussen_1_Farbe, Me.RB_Aussen_1_Text, Me.RB_Aussen_1_Psi_Temp, Me.RB_Aussen_1_Psi_Rs, Me.RB_Aussen_1_f_Temp, Me.RB_Aussen_1_f_Rs)
 
             'Randbedingung 2 erzeugen (unbeheizt)
             Dim poly2 As New Poly2
@@ -253,9 +253,9 @@ Partial Public Class Form_Waermebruecke_bauen
             poly2.AddPoint(Punkt(3))
             poly2.AddPoint(Punkt(27))
             poly2.AddPoint(Punkt(28))
-            ' The adiabatic outline traces the remaining outer faces, from point 6 across the top
+            ' The inside boundary traces the remaining outer faces, from point 6 across the top
             ' and down the right side to the bottom at point 28.
-            R.CreateHeatBoundary(BoundaryType.Adiabatic, poly2, Me.RB_Innen_2_Farbe, Me.RB_Innen_2_Text, Me.RB_Innen_2_Psi_Temp, Me.RB_Innen_2_Psi_Rs, Me.RB_Innen_2_f_Temp, Me.RB_Innen_2_f_Rs)
+            R.CreateHeatBoundary(BoundaryType.inside, poly2, Me.RB_Innen_2_Farbe, Me.RB_Innen_2_Text, Me.RB_Innen_2_Psi_Temp, Me.RB_Innen_2_Psi_Rs, Me.RB_Innen_2_f_Temp, Me.RB_Innen_2_f_Rs)
 
 
             '******************************************************************************************************************************************

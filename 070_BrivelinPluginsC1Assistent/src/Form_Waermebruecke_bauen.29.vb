@@ -171,7 +171,7 @@ Partial Public Class Form_Waermebruecke_bauen
       Polygon.AddPoint(Punkt(10))
       Polygon.AddPoint(Punkt(9))
       Polygon.AddPoint(Punkt(12))
-      PsiThermObject.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Heat_Insulation, Polygon, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+      PsiThermObject.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.outside, Polygon, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
       'Randbedingung innen
       Dim Polygon5 As New CyMath.Geo2D.Poly2
       ' The interior edge runs down the inner pillar face, along and under the slab to Punkt(3),
@@ -182,7 +182,7 @@ Partial Public Class Form_Waermebruecke_bauen
       Polygon5.AddPoint(Punkt(3))
       Polygon5.AddPoint(Punkt(30))
       Polygon5.AddPoint(Punkt(31))
-      PsiThermObject.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Temperature, Polygon5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+      PsiThermObject.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, Polygon5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
       Dim P1 As CyMath.Vector2 = Punkt(96)
       Dim P2 As CyMath.Vector2 = Punkt(97)
       ' Both sections get Pfeilerabstand as their length, taken from Wirkungslaenge.

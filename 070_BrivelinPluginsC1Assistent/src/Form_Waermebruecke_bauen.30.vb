@@ -86,14 +86,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Temp_Rahmen.AddPoint(Punkt(10))
             Temp_Rahmen.AddPoint(Punkt(8))
             Temp_Rahmen.AddPoint(Punkt(4))
-            Bauart.CreateHeatBoundary(BoundaryType.HTB_OUTSIDE, Temp_Rahmen, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Bauart.CreateHeatBoundary(BoundaryType.outside, Temp_Rahmen, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Temp_Rahmen = New Poly2
             Temp_Rahmen.AddPoint(Punkt(15))
             Temp_Rahmen.AddPoint(Punkt(9))
             Temp_Rahmen.AddPoint(Punkt(5))
             Temp_Rahmen.AddPoint(Punkt(1))
-            Bauart.CreateHeatBoundary(BoundaryType.HTB_INSIDE, Temp_Rahmen, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Bauart.CreateHeatBoundary(BoundaryType.inside, Temp_Rahmen, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Bauart.CreateUValueSection(Punkt(17), Punkt(18), "U1", Wirkungslaenge(1))
 
@@ -204,14 +204,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Temp_Rahmen.AddPoint(Punkt(20))
             Temp_Rahmen.AddPoint(Punkt(21))
             Temp_Rahmen.AddPoint(Punkt(22))
-            Bauart.CreateHeatBoundary(BoundaryType.HTB_OUTSIDE, Temp_Rahmen, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Bauart.CreateHeatBoundary(BoundaryType.outside, Temp_Rahmen, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Temp_Rahmen = New Poly2
             Temp_Rahmen.AddPoint(Punkt(25))
             Temp_Rahmen.AddPoint(Punkt(26))
             Temp_Rahmen.AddPoint(Punkt(27))
             Temp_Rahmen.AddPoint(Punkt(6))
-            Bauart.CreateHeatBoundary(BoundaryType.HTB_INSIDE, Temp_Rahmen, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Bauart.CreateHeatBoundary(BoundaryType.inside, Temp_Rahmen, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Bauart.CreateUValueSection(Punkt(96), Punkt(97), "U1", Wirkungslaenge(1))
 

@@ -227,7 +227,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Polygon_Aussenflaeche.AddPoint(Punkt(36))
         Polygon_Aussenflaeche.AddPoint(Punkt(7))
 
-        _ThermDetail.CreateHeatBoundary(BoundaryType.External, Polygon_Aussenflaeche, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+        _ThermDetail.CreateHeatBoundary(BoundaryType.outside, Polygon_Aussenflaeche, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
 
         ' The interior edge runs along the underside of layer 1, up to the origin, then along y =
@@ -238,7 +238,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Polygon_Innenflaeche.AddPoint(Punkt(4))
         Polygon_Innenflaeche.AddPoint(Punkt(6))
 
-        _ThermDetail.CreateHeatBoundary(BoundaryType.Internal, Polygon_Innenflaeche, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        _ThermDetail.CreateHeatBoundary(BoundaryType.inside, Polygon_Innenflaeche, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 
         _ThermDetail.CreateUValueSection(Punkt(96), Punkt(97), "U1", Wirkungslaenge(1), 1.0)

@@ -98,7 +98,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p2.AddPoint(Punkt(19))
             p2.AddPoint(Punkt(18))
             p2.AddPoint(Punkt(7))
-            pe.CreateHeatBoundary(BoundaryType.OutdoorClimate,
+            pe.CreateHeatBoundary(BoundaryType.outside,
                                 p2, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp,
                                 RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
@@ -108,7 +108,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p2.AddPoint(Punkt(22))
             p2.AddPoint(Punkt(23))
             p2.AddPoint(Punkt(6))
-            pe.CreateHeatBoundary(BoundaryType.InnerClimate,
+            pe.CreateHeatBoundary(BoundaryType.inside,
                                 p2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp,
                                 RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
@@ -393,7 +393,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p2.AddPoint(Punkt(29))
             p2.AddPoint(Punkt(28))
             p2.AddPoint(Punkt(7))
-            pe.CreateHeatBoundary(BoundaryType.OutdoorClimate,
+            pe.CreateHeatBoundary(BoundaryType.outside,
                                 p2, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp,
                                 RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
@@ -405,7 +405,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p2.AddPoint(Punkt(22))
             p2.AddPoint(Punkt(23))
             p2.AddPoint(Punkt(6))
-            pe.CreateHeatBoundary(BoundaryType.InnerClimate,
+            pe.CreateHeatBoundary(BoundaryType.inside,
                                 p2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp,
                                 RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 

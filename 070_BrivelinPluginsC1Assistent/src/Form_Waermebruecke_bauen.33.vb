@@ -234,7 +234,7 @@ Partial Public Class Form_Waermebruecke_bauen
         ' The boundary runs along the top of layer 5 and then along the rest of the slab top to x
         ' = Breite. Both lie on y = h_d + d5 and y = h_d.
         clusterBoundaryBottom.AddPoint(Punkt(7))
-        thermView.CreateHeatBoundary(PsiTherm.BoundaryType.Opaque, clusterBoundaryBottom, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+        thermView.CreateHeatBoundary(PsiTherm.BoundaryType.outside, clusterBoundaryBottom, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
         'Innentemperatur (auch *P31] bis [P36])
         Dim clusterBoundaryRight As New Poly2
@@ -244,7 +244,7 @@ Partial Public Class Form_Waermebruecke_bauen
         ' The boundary runs along the bottom of material 1, up its right edge to y = 0, and along
         ' the slab underside to x = Breite.
         clusterBoundaryRight.AddPoint(Punkt(6))
-        thermView.CreateHeatBoundary(PsiTherm.BoundaryType.Indoor, clusterBoundaryRight, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        thermView.CreateHeatBoundary(PsiTherm.BoundaryType.inside, clusterBoundaryRight, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         'U-Wert Flächen konstruieren - ULib - LSHB
 

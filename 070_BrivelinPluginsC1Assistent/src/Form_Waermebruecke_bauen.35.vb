@@ -147,15 +147,15 @@ Partial Public Class Form_Waermebruecke_bauen
             boundaryLine01.AddPoint(Punkt(18))
             boundaryLine01.AddPoint(Punkt(25))
             boundaryLine01.AddPoint(Punkt(31))
-            ' The outer edge is the only Temperature boundary. Both inner edges are Flux and share
+            ' The outer edge is the only outside boundary. Both inner edges are inside ones and share
             ' the RB_Innen_2 values, so changing those values changes both edges.
-            psiDetailElement.CreateHeatBoundary(BoundaryType.Temperature, boundaryLine01, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            psiDetailElement.CreateHeatBoundary(BoundaryType.outside, boundaryLine01, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim boundaryLine03 As Poly2 = New Poly2
             boundaryLine03.AddPoint(Punkt(1))
             boundaryLine03.AddPoint(Punkt(35))
             boundaryLine03.AddPoint(Punkt(40))
-            psiDetailElement.CreateHeatBoundary(BoundaryType.Flux, boundaryLine03, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiDetailElement.CreateHeatBoundary(BoundaryType.inside, boundaryLine03, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim boundaryLine04 As Poly2 = New Poly2
             boundaryLine04.AddPoint(Punkt(33))
@@ -163,7 +163,7 @@ Partial Public Class Form_Waermebruecke_bauen
             boundaryLine04.AddPoint(Punkt(24))
             boundaryLine04.AddPoint(Punkt(26))
             boundaryLine04.AddPoint(Punkt(32))
-            psiDetailElement.CreateHeatBoundary(BoundaryType.Flux, boundaryLine04, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiDetailElement.CreateHeatBoundary(BoundaryType.inside, boundaryLine04, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' Wirkungslaenge(1) and Wirkungslaenge(2) belong to U1 and U2. They must be filled
             ' with Punkt(41) to Punkt(44).

@@ -190,14 +190,14 @@ Partial Public Class Form_Waermebruecke_bauen
 
             ' Only this boundary uses the outer set of boundary values. Both interior boundaries
             ' below share RB_Innen_2.
-            psi_detail.CreateHeatBoundary(BoundaryType.ThermalDurchgang, polygon13, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            psi_detail.CreateHeatBoundary(BoundaryType.outside, polygon13, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim polygon14 As New Poly2()
             polygon14.AddPoint(Punkt(1))
             polygon14.AddPoint(Punkt(35))
             polygon14.AddPoint(Punkt(40))
 
-            psi_detail.CreateHeatBoundary(BoundaryType.Raumluft, polygon14, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psi_detail.CreateHeatBoundary(BoundaryType.inside, polygon14, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim polygon15 As New Poly2()
             polygon15.AddPoint(Punkt(33))
@@ -206,7 +206,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polygon15.AddPoint(Punkt(26))
             polygon15.AddPoint(Punkt(32))
 
-            psi_detail.CreateHeatBoundary(BoundaryType.Raumluft, polygon15, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psi_detail.CreateHeatBoundary(BoundaryType.inside, polygon15, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim P1 = Punkt(41)
             Dim P2 = Punkt(42)

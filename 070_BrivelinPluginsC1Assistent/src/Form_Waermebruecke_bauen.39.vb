@@ -230,7 +230,7 @@ RB_Innen_2_f_Rs)
             ' on the top, bottom or right edges.
             outside1.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(1), Y_Punkt(1)))
             outside1.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(1), Y_Punkt(8)))
-            view.CreateHeatBoundary(BoundaryType.Outside1, outside1, _
+            view.CreateHeatBoundary(BoundaryType.outside, outside1, _
 RB_Aussen_1_Farbe, _
 RB_Aussen_1_Text, _
 RB_Aussen_1_Psi_Temp, _

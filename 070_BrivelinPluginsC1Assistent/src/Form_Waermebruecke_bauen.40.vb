@@ -93,7 +93,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Polyline = New Poly2
         Polyline.AddPoint(Punkt(1))
         Polyline.AddPoint(Punkt(6))
-        psiDetailElement.CreateHeatBoundary(BoundaryType.Temperature, Polyline,
+        psiDetailElement.CreateHeatBoundary(BoundaryType.outside, Polyline,
                 RB_Aussen_1_Farbe, RB_Aussen_1_Text,
                 RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
@@ -101,14 +101,14 @@ Partial Public Class Form_Waermebruecke_bauen
         Polyline.AddPoint(Punkt(5))
         Polyline.AddPoint(Punkt(16))
         Polyline.AddPoint(Punkt(20))
-        psiDetailElement.CreateHeatBoundary(BoundaryType.Heat, Polyline,
+        psiDetailElement.CreateHeatBoundary(BoundaryType.inside, Polyline,
                 RB_Innen_2_Farbe, RB_Innen_2_Text,
                 RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
         Polyline = New Poly2
         Polyline.AddPoint(Punkt(14))
         Polyline.AddPoint(Punkt(24))
         Polyline.AddPoint(Punkt(10))
-        psiDetailElement.CreateHeatBoundary(BoundaryType.Heat, Polyline,
+        psiDetailElement.CreateHeatBoundary(BoundaryType.inside, Polyline,
                 RB_Innen_2_Farbe, RB_Innen_2_Text,
                 RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
@@ -346,7 +346,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Polyline = New Poly2
         Polyline.AddPoint(Punkt(1))
         Polyline.AddPoint(Punkt(6))
-        psiDetailElement.CreateHeatBoundary(BoundaryType.Temperature, Polyline,
+        psiDetailElement.CreateHeatBoundary(BoundaryType.outside, Polyline,
                 RB_Aussen_1_Farbe, RB_Aussen_1_Text,
                 RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
@@ -356,7 +356,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Polyline.AddPoint(Punkt(5))
         Polyline.AddPoint(Punkt(21))
         Polyline.AddPoint(Punkt(19))
-        psiDetailElement.CreateHeatBoundary(BoundaryType.Heat, Polyline,
+        psiDetailElement.CreateHeatBoundary(BoundaryType.inside, Polyline,
                 RB_Innen_2_Farbe, RB_Innen_2_Text,
                 RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
         ' Second indoor boundary runs along the slab underside to corner 22 and then down the
@@ -366,7 +366,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Polyline.AddPoint(Punkt(12))
         Polyline.AddPoint(Punkt(22))
         Polyline.AddPoint(Punkt(10))
-        psiDetailElement.CreateHeatBoundary(BoundaryType.Heat, Polyline,
+        psiDetailElement.CreateHeatBoundary(BoundaryType.inside, Polyline,
                 RB_Innen_2_Farbe, RB_Innen_2_Text,
                 RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 

@@ -401,7 +401,7 @@ Partial Public Class Form_Waermebruecke_bauen
 			RbPoly1.AddPoint(Punkt(15))
 			RbPoly1.AddPoint(Punkt(16))
 			' External boundary along the whole outer face of layer 3, from +Temp to -Temp.
-			aDetailView.CreateHeatBoundary(BoundaryType.ExternalHeat, RbPoly1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+			aDetailView.CreateHeatBoundary(BoundaryType.outside, RbPoly1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
 			' Rbedingung2 erstellen
 			Dim RbPoly2 As New Poly2()
@@ -410,7 +410,7 @@ Partial Public Class Form_Waermebruecke_bauen
 			RbPoly2.AddPoint(Punkt(2))
 			RbPoly2.AddPoint(Punkt(28))
 			RbPoly2.AddPoint(Punkt(27))
-			aDetailView.CreateHeatBoundary(BoundaryType.InternalTemperature, RbPoly2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+			aDetailView.CreateHeatBoundary(BoundaryType.inside, RbPoly2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 			' Rbedingung3 erstellen
 			Dim RbPoly3 As New Poly2()
@@ -420,7 +420,7 @@ Partial Public Class Form_Waermebruecke_bauen
 			RbPoly3.AddPoint(Punkt(62))
 			RbPoly3.AddPoint(Punkt(61))
 			RbPoly3.AddPoint(Punkt(58))
-			aDetailView.CreateHeatBoundary(BoundaryType.InternalTemperature, RbPoly3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+			aDetailView.CreateHeatBoundary(BoundaryType.inside, RbPoly3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 			' U - Wert erstellen
 			aDetailView.CreateUValueSection(Punkt(98), Punkt(99), "U1", Wirkungslaenge(1), 1.0)

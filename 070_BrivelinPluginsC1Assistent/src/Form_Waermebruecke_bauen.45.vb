@@ -343,7 +343,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Rand.AddPoint(Punkt(16))
 
             ' Randbedingung erzeugen
-            NeuerNode.CreateHeatBoundary(BoundaryType.Aussen, Rand, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            NeuerNode.CreateHeatBoundary(BoundaryType.outside, Rand, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             ' Sohlbauteilende innen
             Rand = New Poly2
@@ -355,7 +355,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Rand.AddPoint(Punkt(27))
 
             ' Randbedingung erzeugen
-            NeuerNode.CreateHeatBoundary(BoundaryType.Innen, Rand, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            NeuerNode.CreateHeatBoundary(BoundaryType.inside, Rand, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' Fensterbankbauteilende innen
             Rand = New Poly2
@@ -367,7 +367,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Rand.AddPoint(Punkt(66))
 
             ' Randbedingung erzeugen
-            NeuerNode.CreateHeatBoundary(BoundaryType.Innen, Rand, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            NeuerNode.CreateHeatBoundary(BoundaryType.inside, Rand, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             '*******************************************************************
             ' U-Wert Schnitt für 3D-Berechnung

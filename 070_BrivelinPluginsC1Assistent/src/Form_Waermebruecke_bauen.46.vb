@@ -290,7 +290,7 @@ Partial Public Class Form_Waermebruecke_bauen
             .AddPoint(Punkt(32))
             .AddPoint(Punkt(4))
         End With
-        PsiThermView.CreateHeatBoundary(BoundaryType.HeatSurface, poly, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+        PsiThermView.CreateHeatBoundary(BoundaryType.outside, poly, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
         ' Innere Randbedingungen                            (Begrenzung oder Loch)
         poly = New Poly2
@@ -300,7 +300,7 @@ Partial Public Class Form_Waermebruecke_bauen
             .AddPoint(Punkt(18))
             .AddPoint(Punkt(24))
         End With
-        PsiThermView.CreateHeatBoundary(BoundaryType.PsiTempAdapter, poly, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        PsiThermView.CreateHeatBoundary(BoundaryType.inside, poly, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         ' Innere Randbedingungen                            (Begrenzung oder Loch)
         poly = New Poly2
@@ -308,7 +308,7 @@ Partial Public Class Form_Waermebruecke_bauen
             .AddPoint(Punkt(24))
             .AddPoint(Punkt(29))
         End With
-        PsiThermView.CreateHeatBoundary(BoundaryType.PsiTempAdapter, poly, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        PsiThermView.CreateHeatBoundary(BoundaryType.inside, poly, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         ' Innere Randbedingungen                            (Begrenzung oder Loch)
         poly = New Poly2
@@ -316,7 +316,7 @@ Partial Public Class Form_Waermebruecke_bauen
             .AddPoint(Punkt(1))
             .AddPoint(Punkt(22))
         End With
-        PsiThermView.CreateHeatBoundary(BoundaryType.PsiTempAdapter, poly, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        PsiThermView.CreateHeatBoundary(BoundaryType.inside, poly, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         ' Innere Randbedingungen                            (Begrenzung oder Loch)
         poly = New Poly2
@@ -324,7 +324,7 @@ Partial Public Class Form_Waermebruecke_bauen
             .AddPoint(Punkt(1))
             .AddPoint(Punkt(5))
         End With
-        PsiThermView.CreateHeatBoundary(BoundaryType.PsiTempAdapter, poly, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        PsiThermView.CreateHeatBoundary(BoundaryType.inside, poly, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         ' U-Wert Messungen hinzufügen
         Dim U_Punkt1 As Vector2 = Punkt(40)

@@ -281,7 +281,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Call Punktfeld1.AddPoint(Punkt(8))
             Call Punktfeld1.AddPoint(Punkt(12))
             ' This boundary covers the outer wall face, from Punkt(8) to the corner Punkt(12).
-            Call Psi.CreateHeatBoundary(BoundaryType.Ground, Punktfeld1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Call Psi.CreateHeatBoundary(BoundaryType.outside, Punktfeld1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
             ' Erdreich
             Dim Punktfeld2 As New Poly2()
             Call Punktfeld2.AddPoint(Punkt(12))
@@ -302,12 +302,12 @@ Partial Public Class Form_Waermebruecke_bauen
             Call Punktfeld3.AddPoint(Punkt(1))
             ' Punktfeld3 covers the floor surface and Punktfeld4 the inner wall face; the two meet
             ' at the origin Punkt(1).
-            Call Psi.CreateHeatBoundary(BoundaryType.Temp, Punktfeld3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            Call Psi.CreateHeatBoundary(BoundaryType.inside, Punktfeld3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             Dim Punktfeld4 As New Poly2()
             Call Punktfeld4.AddPoint(Punkt(1))
             Call Punktfeld4.AddPoint(Punkt(5))
-            Call Psi.CreateHeatBoundary(BoundaryType.Temp, Punktfeld4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Call Psi.CreateHeatBoundary(BoundaryType.inside, Punktfeld4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Start As Vector2 = Punkt(42)
             Dim Ende As Vector2 = Punkt(43)

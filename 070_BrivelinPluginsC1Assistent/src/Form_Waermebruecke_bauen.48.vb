@@ -328,12 +328,12 @@ Partial Public Class Form_Waermebruecke_bauen
             Dim rb_linie_1 As New Geo2D.Poly2
             rb_linie_1.AddPoint(Punkt(8))
             rb_linie_1.AddPoint(Punkt(29))
-            NeuesDetail.CreateHeatBoundary(BoundaryType.AussenRaumtemperatur, rb_linie_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            NeuesDetail.CreateHeatBoundary(BoundaryType.outside, rb_linie_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim rb_linie_2 As New Geo2D.Poly2
             rb_linie_2.AddPoint(Punkt(29))
             rb_linie_2.AddPoint(Punkt(25))
-            NeuesDetail.CreateHeatBoundary(BoundaryType.AussenRaumtemperatur, rb_linie_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            NeuesDetail.CreateHeatBoundary(BoundaryType.outside, rb_linie_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             Dim rb_linie_3 As New Geo2D.Poly2
             rb_linie_3.AddPoint(Punkt(37))
@@ -341,19 +341,19 @@ Partial Public Class Form_Waermebruecke_bauen
             ' rb_linie_3 ends at Punkt(40), where rb_linie_4 starts, so the inner boundary runs
             ' without a gap.
             rb_linie_3.AddPoint(Punkt(40))
-            NeuesDetail.CreateHeatBoundary(BoundaryType.InnenRaumtemperatur, rb_linie_3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            NeuesDetail.CreateHeatBoundary(BoundaryType.inside, rb_linie_3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             Dim rb_linie_4 As New Geo2D.Poly2
             rb_linie_4.AddPoint(Punkt(40))
             rb_linie_4.AddPoint(Punkt(43))
-            NeuesDetail.CreateHeatBoundary(BoundaryType.InnenRaumtemperatur, rb_linie_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            NeuesDetail.CreateHeatBoundary(BoundaryType.inside, rb_linie_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim rb_linie_5 As New Geo2D.Poly2
             rb_linie_5.AddPoint(Punkt(11))
             rb_linie_5.AddPoint(Punkt(1))
             rb_linie_5.AddPoint(Punkt(5))
             ' This line reuses the Innen_2 values of rb_linie_4 rather than having its own set.
-            NeuesDetail.CreateHeatBoundary(BoundaryType.InnenRaumtemperatur, rb_linie_5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            NeuesDetail.CreateHeatBoundary(BoundaryType.inside, rb_linie_5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Uwert-Abschnitte
             Dim uVonPunkt_1 As Vector2 = Punkt(52)

@@ -255,7 +255,7 @@ Partial Public Class Form_Waermebruecke_bauen
             End With
             ' The boundary runs along the outer edge of Fläche_Aussen1 through 8, 32, 31, 34 and
             ' 33.
-            MyView.CreateHeatBoundary(BoundaryType.BC_DiffusionRs, Fläche_Rahmen_Innen_Rs, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            MyView.CreateHeatBoundary(BoundaryType.outside, Fläche_Rahmen_Innen_Rs, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
 
             Dim Fläche_Rahmen_Unbeheizt_1 As New Poly2 : With Fläche_Rahmen_Unbeheizt_1
@@ -273,13 +273,13 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(23)) '23
                 .AddPoint(Punkt(1)) '1
             End With
-            MyView.CreateHeatBoundary(BoundaryType.BC_Temperature, Seite_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            MyView.CreateHeatBoundary(BoundaryType.inside, Seite_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             Dim Seite_2 As New Poly2 : With Seite_2
                 .AddPoint(Punkt(1)) '1
                 .AddPoint(Punkt(5)) '5
             End With
-            MyView.CreateHeatBoundary(BoundaryType.BC_Temperature, Seite_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            MyView.CreateHeatBoundary(BoundaryType.inside, Seite_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' The wall section crosses the wall at half the model height. The ceiling section
             ' crosses the ceiling at half of i.

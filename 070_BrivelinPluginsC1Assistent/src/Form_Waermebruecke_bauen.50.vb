@@ -318,31 +318,31 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich_a1.AddPoint(Punkt(34))
             ' The outer boundary is split at Punkt(34) so each part carries its own settings; both
             ' parts share that endpoint.
-            Detail.CreateHeatBoundary(BoundaryType.RealBoundary, Bereich_a1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.outside, Bereich_a1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim Bereich_a2 As New Poly2()
             Bereich_a2.AddPoint(Punkt(34))
             Bereich_a2.AddPoint(Punkt(27))
-            Detail.CreateHeatBoundary(BoundaryType.RealBoundary, Bereich_a2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.outside, Bereich_a2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             'Erstelle innere Randbedingungen
             Dim Bereich_i1 As New Poly2()
             Bereich_i1.AddPoint(Punkt(41))
             Bereich_i1.AddPoint(Punkt(40))
             Bereich_i1.AddPoint(Punkt(45))
-            Detail.CreateHeatBoundary(BoundaryType.InsideBoundary, Bereich_i1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.inside, Bereich_i1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             Dim Bereich_i2 As New Poly2()
             Bereich_i2.AddPoint(Punkt(45))
             Bereich_i2.AddPoint(Punkt(47))
-            Detail.CreateHeatBoundary(BoundaryType.InsideBoundary, Bereich_i2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.inside, Bereich_i2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Bereich_i3 As New Poly2()
             Bereich_i3.AddPoint(Punkt(23))
             Bereich_i3.AddPoint(Punkt(1))
             Bereich_i3.AddPoint(Punkt(5))
             ' This third inner boundary reuses the settings of the second inner boundary.
-            Detail.CreateHeatBoundary(BoundaryType.InsideBoundary, Bereich_i3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.inside, Bereich_i3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Erzeuge U-Wert Schnitte
             Dim Bereich_u1_p1 As Vector2 = Punkt(50)

@@ -273,7 +273,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Aussenseite_Poly.AddPoint(Punkt(5))
             Aussenseite_Poly.AddPoint(Punkt(4))
             Aussenseite_Poly.AddPoint(Punkt(18))
-            Thermoview.CreateHeatBoundary(BoundaryType.Aussen_Rs025,
+            Thermoview.CreateHeatBoundary(BoundaryType.outside,
                                             Aussenseite_Poly,
                                             RB_Aussen_1_Farbe,
                                             RB_Aussen_1_Text,
@@ -291,7 +291,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Aussenseite_2_Poly.AddPoint(Punkt(24))
             Aussenseite_2_Poly.AddPoint(Punkt(25))
             Aussenseite_2_Poly.AddPoint(Punkt(26))
-            Thermoview.CreateHeatBoundary(BoundaryType.Aussen_Rs025,
+            Thermoview.CreateHeatBoundary(BoundaryType.outside,
                                                 Aussenseite_2_Poly,
                                                 RB_Aussen_1_Farbe,
                                                 RB_Aussen_1_Text,
@@ -302,10 +302,9 @@ Partial Public Class Form_Waermebruecke_bauen
 
             Dim Innenseite_Poly As New Poly2()
             ' The ceiling underside uses the Innen_1 conditions and the wall face uses Innen_2.
-            ' Both are fixed to the Rsi013 type.
             Innenseite_Poly.AddPoint(Punkt(12))
             Innenseite_Poly.AddPoint(Punkt(1))
-            Thermoview.CreateHeatBoundary(BoundaryType.Innen_Rsi013,
+            Thermoview.CreateHeatBoundary(BoundaryType.inside,
                                                 Innenseite_Poly,
                                                 RB_Innen_1_Farbe,
                                                 RB_Innen_1_Text,
@@ -317,7 +316,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Dim Innenseite2_Poly As New Poly2()
             Innenseite2_Poly.AddPoint(Punkt(1))
             Innenseite2_Poly.AddPoint(Punkt(6))
-            Thermoview.CreateHeatBoundary(BoundaryType.Innen_Rsi013,
+            Thermoview.CreateHeatBoundary(BoundaryType.inside,
                                                 Innenseite2_Poly,
                                                 RB_Innen_2_Farbe,
                                                 RB_Innen_2_Text,

@@ -307,7 +307,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Geometrie_Frei.AddPoint(Punkt(14))
             ' The outer face is split at Punkt(14) so that the face along the wall and the top
             ' face each get their own boundary set, 1 and 2.
-            pth_det.CreateHeatBoundary(PsiTherm.BoundaryType.Aussen_4, Geometrie_Frei, Me.RB_Aussen_1_Farbe,
+            pth_det.CreateHeatBoundary(PsiTherm.BoundaryType.outside, Geometrie_Frei, Me.RB_Aussen_1_Farbe,
                                           Me.RB_Aussen_1_Text, Me.RB_Aussen_1_Psi_Temp, Me.RB_Aussen_1_Psi_Rs,
                                           Me.RB_Aussen_1_f_Temp, Me.RB_Aussen_1_f_Rs)
             'Anbau
@@ -315,7 +315,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Geometrie_Frei2.AddPoint(Punkt(14))
             Geometrie_Frei2.AddPoint(Punkt(28))
 
-            pth_det.CreateHeatBoundary(PsiTherm.BoundaryType.Aussen_4, Geometrie_Frei2, Me.RB_Aussen_2_Farbe,
+            pth_det.CreateHeatBoundary(PsiTherm.BoundaryType.outside, Geometrie_Frei2, Me.RB_Aussen_2_Farbe,
                                           Me.RB_Aussen_2_Text, Me.RB_Aussen_2_Psi_Temp, Me.RB_Aussen_2_Psi_Rs,
                                           Me.RB_Aussen_2_f_Temp, Me.RB_Aussen_2_f_Rs)
 
@@ -325,14 +325,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Geometrie_kont.AddPoint(Punkt(25))
             ' The two inner boundaries meet at Punkt(22). One runs along y = 0 to the right, the
             ' other down along x = 0.
-            pth_det.CreateHeatBoundary(PsiTherm.BoundaryType.Innen, Geometrie_kont, Me.RB_Innen_1_Farbe,
+            pth_det.CreateHeatBoundary(PsiTherm.BoundaryType.inside, Geometrie_kont, Me.RB_Innen_1_Farbe,
                                            Me.RB_Innen_1_Text, Me.RB_Innen_1_Psi_Temp, Me.RB_Innen_1_Psi_Rs,
                                            Me.RB_Innen_1_f_Temp, Me.RB_Innen_1_f_Rs)
             'boden
             Dim Geometrie_kont2 As New Geo2D.Poly2
             Geometrie_kont2.AddPoint(Punkt(22))
             Geometrie_kont2.AddPoint(Punkt(1))
-            pth_det.CreateHeatBoundary(PsiTherm.BoundaryType.Innen, Geometrie_kont2, Me.RB_Innen_2_Farbe,
+            pth_det.CreateHeatBoundary(PsiTherm.BoundaryType.inside, Geometrie_kont2, Me.RB_Innen_2_Farbe,
                                            Me.RB_Innen_2_Text, Me.RB_Innen_2_Psi_Temp, Me.RB_Innen_2_Psi_Rs,
                                            Me.RB_Innen_2_f_Temp, Me.RB_Innen_2_f_Rs)
 

@@ -227,14 +227,14 @@ Partial Public Class Form_Waermebruecke_bauen
         Dim Polygon_Innenrand_2_1 As New Poly2
         Polygon_Innenrand_2_1.AddPoint(Punkt(1))
         Polygon_Innenrand_2_1.AddPoint(Punkt(22))
-        aDetail.CreateHeatBoundary(BoundaryType.HeatBoundary, Polygon_Innenrand_2_1, RB_Innen_2_Farbe, RB_Innen_2_Text, _
+        aDetail.CreateHeatBoundary(BoundaryType.inside, Polygon_Innenrand_2_1, RB_Innen_2_Farbe, RB_Innen_2_Text, _
                                    RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         'Innenrand Kante 1 raus nach Innenluft
         Dim Polygon_Innenrand_3_1 As New Poly2
         Polygon_Innenrand_3_1.AddPoint(Punkt(22))
         Polygon_Innenrand_3_1.AddPoint(Punkt(24))
-        aDetail.CreateHeatBoundary(BoundaryType.HeatBoundary, Polygon_Innenrand_3_1, RB_Innen_3_Farbe, RB_Innen_3_Text, _
+        aDetail.CreateHeatBoundary(BoundaryType.inside, Polygon_Innenrand_3_1, RB_Innen_3_Farbe, RB_Innen_3_Text, _
                                    RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
 
@@ -243,13 +243,13 @@ Partial Public Class Form_Waermebruecke_bauen
         Dim Polygon_Innenrand_2_2 As New Poly2
         Polygon_Innenrand_2_2.AddPoint(Punkt(4))
         Polygon_Innenrand_2_2.AddPoint(Punkt(17))
-        aDetail.CreateHeatBoundary(BoundaryType.HeatBoundary, Polygon_Innenrand_2_2, RB_Innen_2_Farbe, RB_Innen_2_Text, _
+        aDetail.CreateHeatBoundary(BoundaryType.inside, Polygon_Innenrand_2_2, RB_Innen_2_Farbe, RB_Innen_2_Text, _
                                    RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         Dim Polygon_Innenrand_3_2 As New Poly2
         Polygon_Innenrand_3_2.AddPoint(Punkt(17))
         Polygon_Innenrand_3_2.AddPoint(Punkt(18))
-        aDetail.CreateHeatBoundary(BoundaryType.HeatBoundary, Polygon_Innenrand_3_2, RB_Innen_3_Farbe, RB_Innen_3_Text, _
+        aDetail.CreateHeatBoundary(BoundaryType.inside, Polygon_Innenrand_3_2, RB_Innen_3_Farbe, RB_Innen_3_Text, _
                                    RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
         Select Case Index_Berechungsart

@@ -228,24 +228,24 @@ Partial Public Class Form_Waermebruecke_bauen
         Dim R_Boundary_10 As New CyMath.Geo2D.Poly2()
         R_Boundary_10.AddPoint(Punkt(1))
         R_Boundary_10.AddPoint(Punkt(22))
-        psiView.CreateHeatBoundary(PsiTherm.BoundaryType.Heat_Boundary, R_Boundary_10, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        psiView.CreateHeatBoundary(PsiTherm.BoundaryType.inside, R_Boundary_10, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         ' This run starts at the wall face and so also covers the top of the 0.02 edge strip.
         Dim R_Boundary_11 As New CyMath.Geo2D.Poly2()
         R_Boundary_11.AddPoint(Punkt(22))
         R_Boundary_11.AddPoint(Punkt(24))
-        psiView.CreateHeatBoundary(PsiTherm.BoundaryType.Heat_Boundary, R_Boundary_11, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+        psiView.CreateHeatBoundary(PsiTherm.BoundaryType.inside, R_Boundary_11, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
 
         Dim R_Boundary_12 As New CyMath.Geo2D.Poly2()
         R_Boundary_12.AddPoint(Punkt(4))
         R_Boundary_12.AddPoint(Punkt(17))
-        psiView.CreateHeatBoundary(PsiTherm.BoundaryType.Heat_Boundary, R_Boundary_12, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        psiView.CreateHeatBoundary(PsiTherm.BoundaryType.inside, R_Boundary_12, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         Dim R_Boundary_13 As New CyMath.Geo2D.Poly2()
         R_Boundary_13.AddPoint(Punkt(17))
         R_Boundary_13.AddPoint(Punkt(18))
-        psiView.CreateHeatBoundary(PsiTherm.BoundaryType.Heat_Boundary, R_Boundary_13, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+        psiView.CreateHeatBoundary(PsiTherm.BoundaryType.inside, R_Boundary_13, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
 
         ' Type 0 puts the outer boundary directly under layer 6 and adds a U-value section, and

@@ -262,23 +262,23 @@ Partial Public Class Form_Waermebruecke_bauen
       RB_Innen_2.AddPoint(Punkt(4))
       RB_Innen_2.AddPoint(Punkt(17))
 
-      psiDetail.CreateHeatBoundary(BoundaryType.BC_Interior, RB_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+      psiDetail.CreateHeatBoundary(BoundaryType.inside, RB_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
       Dim RB_Innen_3 As New Poly2
       RB_Innen_3.AddPoint(Punkt(17))
       RB_Innen_3.AddPoint(Punkt(18))
-      psiDetail.CreateHeatBoundary(BoundaryType.BC_Interior, RB_Innen_3, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+      psiDetail.CreateHeatBoundary(BoundaryType.inside, RB_Innen_3, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
 
       Dim RB_Innen_2a As New Poly2
       RB_Innen_2a.AddPoint(Punkt(1))
       RB_Innen_2a.AddPoint(Punkt(22))
-      psiDetail.CreateHeatBoundary(BoundaryType.BC_Interior, RB_Innen_2a, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+      psiDetail.CreateHeatBoundary(BoundaryType.inside, RB_Innen_2a, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
       Dim RB_Innen_3a As New Poly2
       RB_Innen_3a.AddPoint(Punkt(22))
       RB_Innen_3a.AddPoint(Punkt(24))
-      psiDetail.CreateHeatBoundary(BoundaryType.BC_Interior, RB_Innen_3a, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+      psiDetail.CreateHeatBoundary(BoundaryType.inside, RB_Innen_3a, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
       ' Unheated boundaries cover the slab underside and the lower wall faces. Set 3 is used for
       ' the horizontal edges and set 2 for the vertical ones.

@@ -246,7 +246,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Punkt(22).
             Poly.AddPoint(Punkt(4))
             Poly.AddPoint(Punkt(17))
-            ThermView.CreateHeatBoundary(BoundaryType.Heated, Poly,
+            ThermView.CreateHeatBoundary(BoundaryType.inside, Poly,
                                          RB_Innen_2_Farbe,
                                          RB_Innen_2_Text,
                                          RB_Innen_2_Psi_Temp,
@@ -257,7 +257,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly = New Poly2
             Poly.AddPoint(Punkt(17))
             Poly.AddPoint(Punkt(18))
-            ThermView.CreateHeatBoundary(BoundaryType.Heated, Poly,
+            ThermView.CreateHeatBoundary(BoundaryType.inside, Poly,
                                          RB_Innen_3_Farbe,
                                          RB_Innen_3_Text,
                                          RB_Innen_3_Psi_Temp,
@@ -269,7 +269,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly = New Poly2
             Poly.AddPoint(Punkt(1))
             Poly.AddPoint(Punkt(22))
-            ThermView.CreateHeatBoundary(BoundaryType.Heated, Poly,
+            ThermView.CreateHeatBoundary(BoundaryType.inside, Poly,
                                          RB_Innen_2_Farbe,
                                          RB_Innen_2_Text,
                                          RB_Innen_2_Psi_Temp,
@@ -280,7 +280,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly = New Poly2
             Poly.AddPoint(Punkt(22))
             Poly.AddPoint(Punkt(24))
-            ThermView.CreateHeatBoundary(BoundaryType.Heated, Poly,
+            ThermView.CreateHeatBoundary(BoundaryType.inside, Poly,
                                          RB_Innen_3_Farbe,
                                          RB_Innen_3_Text,
                                          RB_Innen_3_Psi_Temp,

@@ -133,7 +133,7 @@ Partial Public Class Form_Waermebruecke_bauen
             pPoly16.AddPoint(Punkt(82)) : pPoly16.AddPoint(Punkt(42))
             ' This is the only outer boundary: the outer wall face from the bottom of the lower
             ' wall (82) up to the top of the upper wall (42).
-            View_Psi_Therm.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.beLineSimple, pPoly16, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            View_Psi_Therm.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.outside, pPoly16, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             'Innenrand 2 ####################################################
             Dim pPoly17 As New CyMath.Geo2D.Poly2
@@ -141,19 +141,19 @@ Partial Public Class Form_Waermebruecke_bauen
             ' floor top (1 to 3), the ceiling underside (103 to 60) and the lower wall inner face
             ' (60 to 63). Moving points 1, 3, 23, 60, 63 or 103 moves these boundaries.
             pPoly17.AddPoint(Punkt(23)) : pPoly17.AddPoint(Punkt(1))
-            View_Psi_Therm.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.beLineIn, pPoly17, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            View_Psi_Therm.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, pPoly17, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim pPoly18 As New CyMath.Geo2D.Poly2
             pPoly18.AddPoint(Punkt(1)) : pPoly18.AddPoint(Punkt(3))
-            View_Psi_Therm.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.beLineIn, pPoly18, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            View_Psi_Therm.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, pPoly18, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim pPoly19 As New CyMath.Geo2D.Poly2
             pPoly19.AddPoint(Punkt(103)) : pPoly19.AddPoint(Punkt(60))
-            View_Psi_Therm.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.beLineIn, pPoly19, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            View_Psi_Therm.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, pPoly19, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim pPoly20 As New CyMath.Geo2D.Poly2
             pPoly20.AddPoint(Punkt(60)) : pPoly20.AddPoint(Punkt(63))
-            View_Psi_Therm.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.beLineIn, pPoly20, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            View_Psi_Therm.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, pPoly20, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             '############# Bezugslinien ########################################################################################
             Dim P1_Bezugslinie_U1 As CyMath.Vector2 = Punkt(200) : Dim P2_Bezugslinie_U1 As CyMath.Vector2 = Punkt(201)

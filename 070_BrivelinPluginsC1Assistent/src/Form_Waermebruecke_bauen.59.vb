@@ -161,7 +161,7 @@ Partial Public Class Form_Waermebruecke_bauen
 			Dim LE_aussen As New Geo2D.Poly2
 			LE_aussen.AddPoint(Punkt(82))
 			LE_aussen.AddPoint(Punkt(42))
-			newdetail.CreateHeatBoundary(BoundaryType.eBoundaryTypeAussen, LE_aussen, RB_Aussen_1_Farbe, RB_Aussen_1_Text,
+			newdetail.CreateHeatBoundary(BoundaryType.outside, LE_aussen, RB_Aussen_1_Farbe, RB_Aussen_1_Text,
 										 RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
 			' The heated boundary runs down the inner wall face to the origin, then along the top
@@ -169,13 +169,13 @@ Partial Public Class Form_Waermebruecke_bauen
 			Dim LE_beheizt1 As New Geo2D.Poly2
 			LE_beheizt1.AddPoint(Punkt(23))
 			LE_beheizt1.AddPoint(Punkt(1))
-			newdetail.CreateHeatBoundary(BoundaryType.eBoundaryTypeBeheizt, LE_beheizt1, RB_Innen_2_Farbe, RB_Innen_2_Text,
+			newdetail.CreateHeatBoundary(BoundaryType.inside, LE_beheizt1, RB_Innen_2_Farbe, RB_Innen_2_Text,
 										 RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 			Dim LE_beheizt2 As New Geo2D.Poly2
 			LE_beheizt2.AddPoint(Punkt(1))
 			LE_beheizt2.AddPoint(Punkt(3))
-			newdetail.CreateHeatBoundary(BoundaryType.eBoundaryTypeBeheizt, LE_beheizt2, RB_Innen_2_Farbe, RB_Innen_2_Text,
+			newdetail.CreateHeatBoundary(BoundaryType.inside, LE_beheizt2, RB_Innen_2_Farbe, RB_Innen_2_Text,
 										 RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 			' The slab underside and the inner face of the lower wall take different unheated

@@ -225,7 +225,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MyRandbedingungen_Aussen_1.AddPoint(Punkt(82))
             MyRandbedingungen_Aussen_1.AddPoint(Punkt(52))
 
-            neueWaermebrueckenView.CreateHeatBoundary(BoundaryType.Außen, MyRandbedingungen_Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            neueWaermebrueckenView.CreateHeatBoundary(BoundaryType.outside, MyRandbedingungen_Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             ' Randbedingungen Innen_2 
             Dim MyRandbedingungen_Innen_2 As New Poly2
@@ -235,7 +235,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MyRandbedingungen_Innen_2.AddPoint(Punkt(23))
             MyRandbedingungen_Innen_2.AddPoint(Punkt(1))
 
-            neueWaermebrueckenView.CreateHeatBoundary(BoundaryType.Innen, MyRandbedingungen_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            neueWaermebrueckenView.CreateHeatBoundary(BoundaryType.inside, MyRandbedingungen_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' Randbedingungen Innen_3 
             Dim MyRandbedingungen_Innen_3 As New Poly2
@@ -243,7 +243,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MyRandbedingungen_Innen_3.AddPoint(Punkt(1))
             MyRandbedingungen_Innen_3.AddPoint(Punkt(3))
 
-            neueWaermebrueckenView.CreateHeatBoundary(BoundaryType.Innen, MyRandbedingungen_Innen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            neueWaermebrueckenView.CreateHeatBoundary(BoundaryType.inside, MyRandbedingungen_Innen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' Randbedingungen Innen_4 
             Dim MyRandbedingungen_Innen_4 As New Poly2
@@ -251,7 +251,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MyRandbedingungen_Innen_4.AddPoint(Punkt(103))
             MyRandbedingungen_Innen_4.AddPoint(Punkt(60))
 
-            neueWaermebrueckenView.CreateHeatBoundary(BoundaryType.Innen, MyRandbedingungen_Innen_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            neueWaermebrueckenView.CreateHeatBoundary(BoundaryType.inside, MyRandbedingungen_Innen_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' Randbedingungen Innen_5 
             Dim MyRandbedingungen_Innen_5 As New Poly2
@@ -259,7 +259,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MyRandbedingungen_Innen_5.AddPoint(Punkt(60))
             MyRandbedingungen_Innen_5.AddPoint(Punkt(63))
 
-            neueWaermebrueckenView.CreateHeatBoundary(BoundaryType.Innen, MyRandbedingungen_Innen_5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            neueWaermebrueckenView.CreateHeatBoundary(BoundaryType.inside, MyRandbedingungen_Innen_5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' k-Werte
             neueWaermebrueckenView.CreateUValueSection(Punkt(200), Punkt(201), "U1", Wirkungslaenge(1), 1)   ' Betondecke

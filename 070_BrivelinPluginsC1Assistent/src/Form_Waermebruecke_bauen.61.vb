@@ -211,7 +211,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' bottom of the lower part to the top.
             Randbed_11.AddPoint(Punkt(82))
             Randbed_11.AddPoint(Punkt(52))
-            aDetail.CreateHeatBoundary(BoundaryType.btOutside1, Randbed_11, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            aDetail.CreateHeatBoundary(BoundaryType.outside, Randbed_11, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             'Innen 2 (beheizt)
             Dim Randbed_2 As New Geo2D.Poly2
@@ -219,12 +219,12 @@ Partial Public Class Form_Waermebruecke_bauen
             ' forming one continuous inside edge.
             Randbed_2.AddPoint(Punkt(23))
             Randbed_2.AddPoint(Punkt(1))
-            aDetail.CreateHeatBoundary(BoundaryType.btInside, Randbed_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            aDetail.CreateHeatBoundary(BoundaryType.inside, Randbed_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Randbed_3 As New Geo2D.Poly2
             Randbed_3.AddPoint(Punkt(1))
             Randbed_3.AddPoint(Punkt(3))
-            aDetail.CreateHeatBoundary(BoundaryType.btInside, Randbed_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            aDetail.CreateHeatBoundary(BoundaryType.inside, Randbed_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Unbeheizt 1 (Keller ungedämmt)
             Dim Randbed_2_1 As New Geo2D.Poly2

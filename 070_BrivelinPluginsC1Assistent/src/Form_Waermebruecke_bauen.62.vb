@@ -207,7 +207,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PO.AddPoint(Me.Punkt(82))
             PO.AddPoint(Me.Punkt(52))
             ' Randbedingung zu Detail hinzufügen
-            Call Detail.CreateHeatBoundary(BoundaryType.HeatBoundary_Rs, PO, Me.RB_Aussen_1_Farbe, Me.RB_Aussen_1_Text, Me.RB_Aussen_1_Psi_Temp, Me.RB_Aussen_1_Psi_Rs, Me.RB_Aussen_1_f_Temp, Me.RB_Aussen_1_f_Rs)
+            Call Detail.CreateHeatBoundary(BoundaryType.outside, PO, Me.RB_Aussen_1_Farbe, Me.RB_Aussen_1_Text, Me.RB_Aussen_1_Psi_Temp, Me.RB_Aussen_1_Psi_Rs, Me.RB_Aussen_1_f_Temp, Me.RB_Aussen_1_f_Rs)
 
             Dim PP1 As New Poly2
             ' The inner boundary is split into three segments joined at Punkt(1) and Punkt(64),
@@ -215,19 +215,19 @@ Partial Public Class Form_Waermebruecke_bauen
             PP1.AddPoint(Me.Punkt(23))
             PP1.AddPoint(Me.Punkt(1))
             ' Randbedingung zu Detail hinzufügen
-            Call Detail.CreateHeatBoundary(BoundaryType.HeatBoundary_None, PP1, Me.RB_Innen_2_Farbe, Me.RB_Innen_2_Text, Me.RB_Innen_2_Psi_Temp, Me.RB_Innen_2_Psi_Rs, Me.RB_Innen_2_f_Temp, Me.RB_Innen_2_f_Rs)
+            Call Detail.CreateHeatBoundary(BoundaryType.inside, PP1, Me.RB_Innen_2_Farbe, Me.RB_Innen_2_Text, Me.RB_Innen_2_Psi_Temp, Me.RB_Innen_2_Psi_Rs, Me.RB_Innen_2_f_Temp, Me.RB_Innen_2_f_Rs)
 
             Dim PP2 As New Poly2
             PP2.AddPoint(Me.Punkt(1))
             PP2.AddPoint(Me.Punkt(64))
             ' Randbedingung zu Detail hinzufügen
-            Call Detail.CreateHeatBoundary(BoundaryType.HeatBoundary_None, PP2, Me.RB_Innen_2_Farbe, Me.RB_Innen_2_Text, Me.RB_Innen_2_Psi_Temp, Me.RB_Innen_2_Psi_Rs, Me.RB_Innen_2_f_Temp, Me.RB_Innen_2_f_Rs)
+            Call Detail.CreateHeatBoundary(BoundaryType.inside, PP2, Me.RB_Innen_2_Farbe, Me.RB_Innen_2_Text, Me.RB_Innen_2_Psi_Temp, Me.RB_Innen_2_Psi_Rs, Me.RB_Innen_2_f_Temp, Me.RB_Innen_2_f_Rs)
 
             Dim PP3 As New Poly2
             PP3.AddPoint(Me.Punkt(64))
             PP3.AddPoint(Me.Punkt(63))
             ' Randbedingung zu Detail hinzufügen
-            Call Detail.CreateHeatBoundary(BoundaryType.HeatBoundary_None, PP3, Me.RB_Innen_2_Farbe, Me.RB_Innen_2_Text, Me.RB_Innen_2_Psi_Temp, Me.RB_Innen_2_Psi_Rs, Me.RB_Innen_2_f_Temp, Me.RB_Innen_2_f_Rs)
+            Call Detail.CreateHeatBoundary(BoundaryType.inside, PP3, Me.RB_Innen_2_Farbe, Me.RB_Innen_2_Text, Me.RB_Innen_2_Psi_Temp, Me.RB_Innen_2_Psi_Rs, Me.RB_Innen_2_f_Temp, Me.RB_Innen_2_f_Rs)
 
 #End Region ' Randbedingungendefinition
 

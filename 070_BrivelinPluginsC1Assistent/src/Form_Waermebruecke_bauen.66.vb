@@ -222,7 +222,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' corners of Fl_Mauerwerk, and 84 and 85 are corners of Fl_Dach_Decke, so the boundary
             ' runs along edges of those areas. Moving one of these points moves both the area and
             ' the boundary.
-            PsiThermObject.CreateHeatBoundary(BoundaryType.Aussen, RB_Aussen, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            PsiThermObject.CreateHeatBoundary(BoundaryType.outside, RB_Aussen, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim RB_Innen As New Poly2
             RB_Innen.AddPoint(Punkt(23))
@@ -230,17 +230,17 @@ Partial Public Class Form_Waermebruecke_bauen
             ' The four interior boundaries share every parameter and meet end to end. RB_Innen and
             ' RB_Innen_Estrich meet at Punkt(1); RB_Innen_Sturz and RB_Innen_Laibung meet at
             ' Punkt(60).
-            PsiThermObject.CreateHeatBoundary(BoundaryType.Innen, RB_Innen, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiThermObject.CreateHeatBoundary(BoundaryType.inside, RB_Innen, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim RB_Innen_Estrich As New Poly2
             RB_Innen_Estrich.AddPoint(Punkt(1))
             RB_Innen_Estrich.AddPoint(Punkt(3))
-            PsiThermObject.CreateHeatBoundary(BoundaryType.Innen, RB_Innen_Estrich, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiThermObject.CreateHeatBoundary(BoundaryType.inside, RB_Innen_Estrich, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim RB_Innen_Sturz As New Poly2
             RB_Innen_Sturz.AddPoint(Punkt(103))
             RB_Innen_Sturz.AddPoint(Punkt(60))
-            PsiThermObject.CreateHeatBoundary(BoundaryType.Innen, RB_Innen_Sturz, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiThermObject.CreateHeatBoundary(BoundaryType.inside, RB_Innen_Sturz, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim RB_Innen_Laibung As New Poly2
             RB_Innen_Laibung.AddPoint(Punkt(60))
@@ -251,7 +251,7 @@ Partial Public Class Form_Waermebruecke_bauen
             RB_Innen_Laibung.AddPoint(Punkt(63))
             ' The reveal boundary runs over points of two areas: 60, 59 and 58 from OG_Oben, and
             ' 65, 64 and 63 from OG_Unten.
-            PsiThermObject.CreateHeatBoundary(BoundaryType.Innen, RB_Innen_Laibung, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiThermObject.CreateHeatBoundary(BoundaryType.inside, RB_Innen_Laibung, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' ########## Wirkungslinie definieren ##########
             ' U für links erzeugen

@@ -212,18 +212,18 @@ Partial Public Class Form_Waermebruecke_bauen
             p.AddPoint(Punkt(85))
             p.AddPoint(Punkt(84))
             p.AddPoint(Punkt(42))
-            psiObj.CreateHeatBoundary(BoundaryType.Beheizt, p, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            psiObj.CreateHeatBoundary(BoundaryType.outside, p, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             ' The inner climate is given as two separate segments that meet at Punkt(1), not as
             ' one polyline through 23, 1 and 3.
             p = New Poly2()
             p.AddPoint(Punkt(23))
             p.AddPoint(Punkt(1))
-            psiObj.CreateHeatBoundary(BoundaryType.Innenklima, p, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiObj.CreateHeatBoundary(BoundaryType.inside, p, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             p = New Poly2()
             p.AddPoint(Punkt(1))
             p.AddPoint(Punkt(3))
-            psiObj.CreateHeatBoundary(BoundaryType.Innenklima, p, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiObj.CreateHeatBoundary(BoundaryType.inside, p, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             p = New Poly2()
             p.AddPoint(Punkt(103))

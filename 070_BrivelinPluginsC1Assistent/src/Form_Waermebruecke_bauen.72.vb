@@ -233,19 +233,19 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly112.AddPoint(Punkt(52))
             ' The outer boundary is an open polyline along the exposed faces, and its point order
             ' sets the path the condition follows.
-            Call ThermHeatDetail.CreateHeatBoundary(BoundaryType.Aussen, Poly112, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Call ThermHeatDetail.CreateHeatBoundary(BoundaryType.outside, Poly112, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim Poly113 As New Poly2
             Poly113.AddPoint(Punkt(23))
             Poly113.AddPoint(Punkt(1))
             ' The inner boundary is split at Punkt(1) into two segments, one per leg of the
             ' corner, both with the same condition set.
-            Call ThermHeatDetail.CreateHeatBoundary(BoundaryType.Innen, Poly113, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Call ThermHeatDetail.CreateHeatBoundary(BoundaryType.inside, Poly113, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Poly114 As New Poly2
             Poly114.AddPoint(Punkt(1))
             Poly114.AddPoint(Punkt(3))
-            Call ThermHeatDetail.CreateHeatBoundary(BoundaryType.Innen, Poly114, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Call ThermHeatDetail.CreateHeatBoundary(BoundaryType.inside, Poly114, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Poly115 As New Poly2
             Poly115.AddPoint(Punkt(103))

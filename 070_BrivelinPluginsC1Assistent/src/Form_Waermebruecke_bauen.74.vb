@@ -379,20 +379,20 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_B_10.AddPoint(Punkt(42))
             ' The six RB values of each boundary are passed in the same order: colour, text, Psi
             ' temperature, Psi Rs, f temperature, f Rs.
-            Detail.CreateHeatBoundary(CyPsiTherm.BoundaryType.AirTemperature, Polygon_B_10, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Detail.CreateHeatBoundary(CyPsiTherm.BoundaryType.outside, Polygon_B_10, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
             ' Randbedingung innen definieren
             Dim Polygon_B_20 As New CyMath.Geo2D.Poly2
             ' This runs down the inner wall face x = 0, from the top of the wall to the floor
             ' corner.
             Polygon_B_20.AddPoint(Punkt(23))
             Polygon_B_20.AddPoint(Punkt(1))
-            Detail.CreateHeatBoundary(CyPsiTherm.BoundaryType.ConstantHeatFlux, Polygon_B_20, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(CyPsiTherm.BoundaryType.inside, Polygon_B_20, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             ' Randbedingung Beheizt definieren
             Dim Polygon_B_30 As New CyMath.Geo2D.Poly2
             ' This runs along the floor surface y = 0, from the inner corner to the right edge.
             Polygon_B_30.AddPoint(Punkt(1))
             Polygon_B_30.AddPoint(Punkt(3))
-            Detail.CreateHeatBoundary(CyPsiTherm.BoundaryType.ConstantHeatFlux, Polygon_B_30, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+            Detail.CreateHeatBoundary(CyPsiTherm.BoundaryType.inside, Polygon_B_30, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
             ' Randbedingung Erdreich definieren
             Dim Polygon_B_40 As New CyMath.Geo2D.Poly2
             ' The path runs along the lower edge at depth 0.8 to x = 0, then up to the underside

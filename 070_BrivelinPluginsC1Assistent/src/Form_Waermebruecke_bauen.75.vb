@@ -144,13 +144,13 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly2RB.AddPoint(Punkt(23))
             Poly2RB.AddPoint(Punkt(1))
 
-            PsiDetail.CreateHeatBoundary(BoundaryType.Closed, Poly2RB, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.inside, Poly2RB, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Poly3RB As New Poly2 ' Poly fuer RB_Innen_3_gruen
             Poly3RB.AddPoint(Punkt(1))
             Poly3RB.AddPoint(Punkt(3))
 
-            PsiDetail.CreateHeatBoundary(BoundaryType.Closed, Poly3RB, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.inside, Poly3RB, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
             Dim PolyErdreichRB As New Poly2 'Poly fuer RB_Erdreich_1
             PolyErdreichRB.AddPoint(Punkt(72))

@@ -211,7 +211,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Waermeuebergangspfad(0).AddPoint(Punkt(40))
             Waermeuebergangspfad(0).AddPoint(Punkt(45))
 
-            Detail.CreateHeatBoundary(BoundaryType.Rs, Waermeuebergangspfad(0), RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.outside, Waermeuebergangspfad(0), RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             'Innen rSi nach Situation
             Waermeuebergangspfad(1) = New CyMath.Geo2D.Poly2
@@ -220,14 +220,14 @@ Partial Public Class Form_Waermebruecke_bauen
             ' conditions meet at the origin.
             Waermeuebergangspfad(1).AddPoint(Punkt(1))
 
-            Detail.CreateHeatBoundary(BoundaryType.RsI, Waermeuebergangspfad(1), RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.inside, Waermeuebergangspfad(1), RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Innen rSi nach Situation
             Waermeuebergangspfad(2) = New CyMath.Geo2D.Poly2
             Waermeuebergangspfad(2).AddPoint(Punkt(1))
             Waermeuebergangspfad(2).AddPoint(Punkt(3))
 
-            Detail.CreateHeatBoundary(BoundaryType.RsI, Waermeuebergangspfad(2), RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.inside, Waermeuebergangspfad(2), RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
             'erdreich Boden
             Waermeuebergangspfad(3) = New CyMath.Geo2D.Poly2

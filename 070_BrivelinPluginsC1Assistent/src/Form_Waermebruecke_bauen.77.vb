@@ -193,7 +193,7 @@ Partial Public Class Form_Waermebruecke_bauen
             RB_Aussen_1.AddPoint(Punkt(53))
             RB_Aussen_1.AddPoint(Punkt(52))
             RB_Aussen_1.AddPoint(Punkt(42))
-            PsiDetail.CreateHeatBoundary(BoundaryType.OutdoorAir, RB_Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.outside, RB_Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             'Raumluft, Innnseite Decke
             Dim RB_Innen_2_1 As Poly2 = New Poly2
@@ -201,25 +201,25 @@ Partial Public Class Form_Waermebruecke_bauen
             ' with the same indoor values.
             RB_Innen_2_1.AddPoint(Punkt(23))
             RB_Innen_2_1.AddPoint(Punkt(1))
-            PsiDetail.CreateHeatBoundary(BoundaryType.IndoorAir, RB_Innen_2_1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.inside, RB_Innen_2_1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Raumluft, Innenseite Boden
             Dim RB_Innen_2_2 As Poly2 = New Poly2
             RB_Innen_2_2.AddPoint(Punkt(1))
             RB_Innen_2_2.AddPoint(Punkt(3))
-            PsiDetail.CreateHeatBoundary(BoundaryType.IndoorAir, RB_Innen_2_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.inside, RB_Innen_2_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim RB_Innen_2_3 As Poly2 = New Poly2
             RB_Innen_2_3.AddPoint(Punkt(103))
             RB_Innen_2_3.AddPoint(Punkt(60))
-            PsiDetail.CreateHeatBoundary(BoundaryType.IndoorAir, RB_Innen_2_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.inside, RB_Innen_2_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim RB_Innen_2_4 As Poly2 = New Poly2
             RB_Innen_2_4.AddPoint(Punkt(60))
             RB_Innen_2_4.AddPoint(Punkt(65))
             RB_Innen_2_4.AddPoint(Punkt(64))
             RB_Innen_2_4.AddPoint(Punkt(73))
-            PsiDetail.CreateHeatBoundary(BoundaryType.IndoorAir, RB_Innen_2_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.inside, RB_Innen_2_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             '--------------------------------------------------------------------
             '-Auswertebereiche

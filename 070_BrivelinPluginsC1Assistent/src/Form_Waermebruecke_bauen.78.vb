@@ -178,7 +178,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Aussen1.AddPoint(Punkt(43))
             Aussen1.AddPoint(Punkt(42))
             Aussen1.AddPoint(Punkt(41))
-            Detail.CreateHeatBoundary(BoundaryType.Aussen, Aussen1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, _
+            Detail.CreateHeatBoundary(BoundaryType.outside, Aussen1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, _
                     RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, _
                     RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
@@ -187,21 +187,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Dim Innen2 As New Poly2
             Innen2.AddPoint(Punkt(23))
             Innen2.AddPoint(Punkt(1))
-            Detail.CreateHeatBoundary(BoundaryType.Innen, Innen2, RB_Innen_2_Farbe, RB_Innen_2_Text, _
+            Detail.CreateHeatBoundary(BoundaryType.inside, Innen2, RB_Innen_2_Farbe, RB_Innen_2_Text, _
                     RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, _
                     RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Innen2_1 As New Poly2
             Innen2_1.AddPoint(Punkt(1))
             Innen2_1.AddPoint(Punkt(3))
-            Detail.CreateHeatBoundary(BoundaryType.Innen, Innen2_1, RB_Innen_2_Farbe, RB_Innen_2_Text, _
+            Detail.CreateHeatBoundary(BoundaryType.inside, Innen2_1, RB_Innen_2_Farbe, RB_Innen_2_Text, _
             RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, _
             RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Innen3 As New Poly2
             Innen3.AddPoint(Punkt(103))
             Innen3.AddPoint(Punkt(60))
-            Detail.CreateHeatBoundary(BoundaryType.Innen, Innen3, RB_Innen_2_Farbe, RB_Innen_2_Text, _
+            Detail.CreateHeatBoundary(BoundaryType.inside, Innen3, RB_Innen_2_Farbe, RB_Innen_2_Text, _
                 RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, _
                 RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
@@ -210,7 +210,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Innen3_2.AddPoint(Punkt(65))
             Innen3_2.AddPoint(Punkt(64))
             Innen3_2.AddPoint(Punkt(73))
-            Detail.CreateHeatBoundary(BoundaryType.Innen, Innen3_2, RB_Innen_2_Farbe, RB_Innen_2_Text, _
+            Detail.CreateHeatBoundary(BoundaryType.inside, Innen3_2, RB_Innen_2_Farbe, RB_Innen_2_Text, _
                     RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, _
                     RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 

@@ -226,38 +226,38 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Randbedingungen erzeugen
             ' --------------------------------------------------------------------------------
             Dim PolyRB1 As New Poly2
-            ' This is the only Type_Boundary edge, and it uses the RB_Aussen_1 values. All other
-            ' boundaries are Type_HeatFlow edges that reuse the RB_Innen_2 values.
+            ' This is the only outside edge, and it uses the RB_Aussen_1 values. All other
+            ' boundaries are inside edges that reuse the RB_Innen_2 values.
             PolyRB1.AddPoint(Punkt(72))
             PolyRB1.AddPoint(Punkt(53))
             PolyRB1.AddPoint(Punkt(52))
             PolyRB1.AddPoint(Punkt(42))
-            psiThermPsiDetail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.Type_Boundary, PolyRB1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            psiThermPsiDetail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.outside, PolyRB1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim PolyRB2 As New Poly2
             ' PolyRB2 and PolyRB3 meet at Punkt(1), so the heated boundary turns the corner
             ' without a gap.
             PolyRB2.AddPoint(Punkt(23))
             PolyRB2.AddPoint(Punkt(1))
-            psiThermPsiDetail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.Type_HeatFlow, PolyRB2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiThermPsiDetail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.inside, PolyRB2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim PolyRB3 As New Poly2
             PolyRB3.AddPoint(Punkt(1))
             PolyRB3.AddPoint(Punkt(3))
-            psiThermPsiDetail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.Type_HeatFlow, PolyRB3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiThermPsiDetail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.inside, PolyRB3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim PolyRB4 As New Poly2
             ' PolyRB4 and PolyRB5 share Punkt(60) in the same way for the room below the slab.
             PolyRB4.AddPoint(Punkt(103))
             PolyRB4.AddPoint(Punkt(60))
-            psiThermPsiDetail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.Type_HeatFlow, PolyRB4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiThermPsiDetail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.inside, PolyRB4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim PolyRB5 As New Poly2
             PolyRB5.AddPoint(Punkt(60))
             PolyRB5.AddPoint(Punkt(65))
             PolyRB5.AddPoint(Punkt(64))
             PolyRB5.AddPoint(Punkt(73))
-            psiThermPsiDetail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.Type_HeatFlow, PolyRB5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiThermPsiDetail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.inside, PolyRB5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' U1 uses Wirkungslaenge(1) and U2 uses Wirkungslaenge(2). Both are set by the
             ' dimension routine together with the points.

@@ -234,19 +234,19 @@ Partial Public Class Form_Waermebruecke_bauen
                         RB_1.AddPoint(Punkt(7))
                         RB_1.AddPoint(Punkt(9))
                         RB_1.AddPoint(Punkt(10))
-                        .CreateHeatBoundary(PsiTherm.BoundaryType.Aussen, RB_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+                        .CreateHeatBoundary(PsiTherm.BoundaryType.outside, RB_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
                         Dim RB_2 As Poly2 = New Poly2
                         RB_2.AddPoint(Punkt(1))
                         RB_2.AddPoint(Punkt(24))
                         ' The two room-side boundaries meet at point 24. Each reads its own set of
                         ' fields, so their values can differ.
-                        .CreateHeatBoundary(PsiTherm.BoundaryType.Raumtemperatur, RB_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+                        .CreateHeatBoundary(PsiTherm.BoundaryType.inside, RB_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
                         Dim RB_3 As Poly2 = New Poly2
                         RB_3.AddPoint(Punkt(24))
                         RB_3.AddPoint(Punkt(29))
-                        .CreateHeatBoundary(PsiTherm.BoundaryType.Raumtemperatur, RB_3, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+                        .CreateHeatBoundary(PsiTherm.BoundaryType.inside, RB_3, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
                         Dim RB_4 As Poly2 = New Poly2
                         RB_4.AddPoint(Punkt(10))
@@ -270,17 +270,17 @@ Partial Public Class Form_Waermebruecke_bauen
                         RB_1.AddPoint(Punkt(3))
                         RB_1.AddPoint(Punkt(6))
                         RB_1.AddPoint(Punkt(21))
-                        .CreateHeatBoundary(PsiTherm.BoundaryType.Aussen, RB_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+                        .CreateHeatBoundary(PsiTherm.BoundaryType.outside, RB_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
                         Dim RB_2 As Poly2 = New Poly2
                         RB_2.AddPoint(Punkt(1))
                         RB_2.AddPoint(Punkt(24))
-                        .CreateHeatBoundary(PsiTherm.BoundaryType.Raumtemperatur, RB_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+                        .CreateHeatBoundary(PsiTherm.BoundaryType.inside, RB_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
                         Dim RB_3 As Poly2 = New Poly2
                         RB_3.AddPoint(Punkt(24))
                         RB_3.AddPoint(Punkt(29))
-                        .CreateHeatBoundary(PsiTherm.BoundaryType.Raumtemperatur, RB_3, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+                        .CreateHeatBoundary(PsiTherm.BoundaryType.inside, RB_3, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
                         Dim RB_4 As Poly2 = New Poly2
                         RB_4.AddPoint(Punkt(22))

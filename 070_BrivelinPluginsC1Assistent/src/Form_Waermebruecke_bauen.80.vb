@@ -155,26 +155,26 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyRandbedingungen.AddPoint(Punkt(42))
             PolyRandbedingungen.AddPoint(Punkt(41))
 
-            PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Outer, PolyRandbedingungen, RB_Aussen_1_Farbe, RB_Aussen_1_Text, _
+            PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.outside, PolyRandbedingungen, RB_Aussen_1_Farbe, RB_Aussen_1_Text, _
             RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             ' innen
             Dim PolyRandbedingungen_2 As New CyMath.Geo2D.Poly2()
             PolyRandbedingungen_2.AddPoint(Punkt(23))
             PolyRandbedingungen_2.AddPoint(Punkt(1))
-            PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Inner, PolyRandbedingungen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, _
+            PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, PolyRandbedingungen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, _
             RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim PolyRandbedingungen_2_1 As New CyMath.Geo2D.Poly2()
             PolyRandbedingungen_2_1.AddPoint(Punkt(1))
             PolyRandbedingungen_2_1.AddPoint(Punkt(3))
-            PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Inner, PolyRandbedingungen_2_1, RB_Innen_2_Farbe, RB_Innen_2_Text, _
+            PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, PolyRandbedingungen_2_1, RB_Innen_2_Farbe, RB_Innen_2_Text, _
             RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim PolyRandbedingungen_2_3 As New CyMath.Geo2D.Poly2()
             PolyRandbedingungen_2_3.AddPoint(Punkt(103))
             PolyRandbedingungen_2_3.AddPoint(Punkt(60))
-            PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Inner, PolyRandbedingungen_2_3, RB_Innen_2_Farbe, RB_Innen_2_Text, _
+            PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, PolyRandbedingungen_2_3, RB_Innen_2_Farbe, RB_Innen_2_Text, _
             RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim PolyRandbedingungen_2_2 As New CyMath.Geo2D.Poly2()
@@ -182,7 +182,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyRandbedingungen_2_2.AddPoint(Punkt(65))
             PolyRandbedingungen_2_2.AddPoint(Punkt(64))
             PolyRandbedingungen_2_2.AddPoint(Punkt(73))
-            PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Inner, PolyRandbedingungen_2_2, RB_Innen_2_Farbe, RB_Innen_2_Text, _
+            PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, PolyRandbedingungen_2_2, RB_Innen_2_Farbe, RB_Innen_2_Text, _
             RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'U-Wert Abschnitte

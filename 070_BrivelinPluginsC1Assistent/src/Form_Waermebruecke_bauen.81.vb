@@ -207,31 +207,31 @@ Partial Public Class Form_Waermebruecke_bauen
             Grenze_1.AddPoint(Punkt(96))
             Grenze_1.AddPoint(Punkt(52))
             Grenze_1.AddPoint(Punkt(42))
-            psiDetailView.CreateHeatBoundary(BoundaryType.TemperatureCurve, Grenze_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            psiDetailView.CreateHeatBoundary(BoundaryType.outside, Grenze_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             ' The inside boundary is split into several segments. Each segment uses the same
             ' inside values as the others.
             Dim Grenze_2 As New Poly2
             Grenze_2.AddPoint(Punkt(23))
             Grenze_2.AddPoint(Punkt(1))
-            psiDetailView.CreateHeatBoundary(BoundaryType.Ti, Grenze_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiDetailView.CreateHeatBoundary(BoundaryType.inside, Grenze_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Grenze_3 As New Poly2
             Grenze_3.AddPoint(Punkt(1))
             Grenze_3.AddPoint(Punkt(3))
-            psiDetailView.CreateHeatBoundary(BoundaryType.Ti, Grenze_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiDetailView.CreateHeatBoundary(BoundaryType.inside, Grenze_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Grenze_4 As New Poly2
             Grenze_4.AddPoint(Punkt(103))
             Grenze_4.AddPoint(Punkt(60))
-            psiDetailView.CreateHeatBoundary(BoundaryType.Ti, Grenze_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiDetailView.CreateHeatBoundary(BoundaryType.inside, Grenze_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Grenze_5 As New Poly2
             Grenze_5.AddPoint(Punkt(60))
             Grenze_5.AddPoint(Punkt(65))
             Grenze_5.AddPoint(Punkt(64))
             Grenze_5.AddPoint(Punkt(73))
-            psiDetailView.CreateHeatBoundary(BoundaryType.Ti, Grenze_5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiDetailView.CreateHeatBoundary(BoundaryType.inside, Grenze_5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' Wirkungslaenge is read from index 1 and 2 only, one for each U-value section.
             psiDetailView.CreateUValueSection(Punkt(200), Punkt(201), "U1", Wirkungslaenge(1), 1)   'U-Wert

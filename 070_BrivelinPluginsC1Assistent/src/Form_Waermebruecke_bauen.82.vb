@@ -408,28 +408,28 @@ Partial Public Class Form_Waermebruecke_bauen
 
             ' Only this outer strip through 72, 96, 42 and 41 gets the exterior values. Every
             ' other boundary uses the interior values.
-            Neues_Detail.CreateHeatBoundary(BoundaryType.Limit_to_Adiabatic, p6, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Neues_Detail.CreateHeatBoundary(BoundaryType.outside, p6, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             'Wand links unten
             Dim p20 As New Poly2
             p20.AddPoint(Punkt(23))
             p20.AddPoint(Punkt(1))
 
-            Neues_Detail.CreateHeatBoundary(BoundaryType.Limit_to_Temperature, p20, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Neues_Detail.CreateHeatBoundary(BoundaryType.inside, p20, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Boden innen unten
             Dim p22 As New Poly2
             p22.AddPoint(Punkt(1))
             p22.AddPoint(Punkt(3))
 
-            Neues_Detail.CreateHeatBoundary(BoundaryType.Limit_to_Temperature, p22, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Neues_Detail.CreateHeatBoundary(BoundaryType.inside, p22, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Wand rechts oben
             Dim p24 As New Poly2
             p24.AddPoint(Punkt(103))
             p24.AddPoint(Punkt(60))
 
-            Neues_Detail.CreateHeatBoundary(BoundaryType.Limit_to_Temperature, p24, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Neues_Detail.CreateHeatBoundary(BoundaryType.inside, p24, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Wand links oben innen
             Dim p26 As New Poly2
@@ -438,7 +438,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p26.AddPoint(Punkt(64))
             p26.AddPoint(Punkt(73))
 
-            Neues_Detail.CreateHeatBoundary(BoundaryType.Limit_to_Temperature, p26, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Neues_Detail.CreateHeatBoundary(BoundaryType.inside, p26, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' U1 crosses all wall layers at half the plan length, from x 0 to the outer face. U2
             ' crosses the strip region between the x of Punkt 70 and 71, half the plan length

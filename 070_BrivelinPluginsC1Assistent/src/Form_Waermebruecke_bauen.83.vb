@@ -386,7 +386,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_Area.AddPoint(Punkt(34))
         ' The outer boundary runs along the open outer edge from Punkt(182) up to Punkt(34). The
         ' order of the points sets the path.
-        Heat_Detail.CreateHeatBoundary(BoundaryType.Abg_A, Poly_Area, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+        Heat_Detail.CreateHeatBoundary(BoundaryType.outside, Poly_Area, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
         'Isowände (gegen "I") als Innen-Randbedingung
         Poly_Area = New Poly2
@@ -394,22 +394,22 @@ Partial Public Class Form_Waermebruecke_bauen
         ' top edge, the left edge, the slab underside and the lower wall end.
         Poly_Area.AddPoint(Punkt(22))
         Poly_Area.AddPoint(Punkt(1))
-        Heat_Detail.CreateHeatBoundary(BoundaryType.Abg_I, Poly_Area, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        Heat_Detail.CreateHeatBoundary(BoundaryType.inside, Poly_Area, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         Poly_Area = New Poly2
         Poly_Area.AddPoint(Punkt(1))
         Poly_Area.AddPoint(Punkt(3))
-        Heat_Detail.CreateHeatBoundary(BoundaryType.Abg_I, Poly_Area, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        Heat_Detail.CreateHeatBoundary(BoundaryType.inside, Poly_Area, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         Poly_Area = New Poly2
         Poly_Area.AddPoint(Punkt(103))
         Poly_Area.AddPoint(Punkt(160))
-        Heat_Detail.CreateHeatBoundary(BoundaryType.Abg_I, Poly_Area, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        Heat_Detail.CreateHeatBoundary(BoundaryType.inside, Poly_Area, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         Poly_Area = New Poly2
         Poly_Area.AddPoint(Punkt(160))
         Poly_Area.AddPoint(Punkt(163))
-        Heat_Detail.CreateHeatBoundary(BoundaryType.Abg_I, Poly_Area, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        Heat_Detail.CreateHeatBoundary(BoundaryType.inside, Poly_Area, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 
         Dim ups0_1 As Vector2

@@ -239,24 +239,24 @@ Partial Public Class Form_Waermebruecke_bauen
             RB_1.AddPoint(Punkt(182)) : RB_1.AddPoint(Punkt(32)) : RB_1.AddPoint(Punkt(31)) : RB_1.AddPoint(Punkt(30)) : RB_1.AddPoint(Punkt(34))
             ' RB_1 is an open polyline along the outer edge, using the outer boundary settings.
             ' RB_2 to RB_5 all share the inner settings.
-            Detail.CreateHeatBoundary(BoundaryType.Drucklose_Schicht, RB_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.outside, RB_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim RB_2 As New Poly2
             RB_2.AddPoint(Punkt(22)) : RB_2.AddPoint(Punkt(1))
-            Detail.CreateHeatBoundary(BoundaryType.Konvektion, RB_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.inside, RB_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 
             Dim RB_3 As New Poly2
             RB_3.AddPoint(Punkt(1)) : RB_3.AddPoint(Punkt(3))
-            Detail.CreateHeatBoundary(BoundaryType.Konvektion, RB_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.inside, RB_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim RB_4 As New Poly2
             RB_4.AddPoint(Punkt(103)) : RB_4.AddPoint(Punkt(160))
-            Detail.CreateHeatBoundary(BoundaryType.Konvektion, RB_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.inside, RB_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim RB_5 As New Poly2
             RB_5.AddPoint(Punkt(160)) : RB_5.AddPoint(Punkt(163))
-            Detail.CreateHeatBoundary(BoundaryType.Konvektion, RB_5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.inside, RB_5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim U_1_von As Vector2 = Punkt(200), U_1_bis As Vector2 = Punkt(201)
             Detail.CreateUValueSection(U_1_von, U_1_bis, "U1", Wirkungslaenge(1), 1)

@@ -364,29 +364,29 @@ Partial Public Class Form_Waermebruecke_bauen
             Kante_aussen.AddPoint(Punkt(31))
             Kante_aussen.AddPoint(Punkt(30))
             Kante_aussen.AddPoint(Punkt(34))
-            Detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Rs, Kante_aussen, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.outside, Kante_aussen, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             ' The inside temperature condition is added as four separate two-point edges, all with
             ' the same RB_Innen_2 values.
             Dim Kante_innen1 As New CyMath.Geo2D.Poly2
             Kante_innen1.AddPoint(Punkt(22))
             Kante_innen1.AddPoint(Punkt(1))
-            Detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Temperature, Kante_innen1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, Kante_innen1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Kante_innen2 As New CyMath.Geo2D.Poly2
             Kante_innen2.AddPoint(Punkt(1))
             Kante_innen2.AddPoint(Punkt(3))
-            Detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Temperature, Kante_innen2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, Kante_innen2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Kante_innen3 As New CyMath.Geo2D.Poly2
             Kante_innen3.AddPoint(Punkt(103))
             Kante_innen3.AddPoint(Punkt(160))
-            Detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Temperature, Kante_innen3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, Kante_innen3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Kante_innen4 As New CyMath.Geo2D.Poly2
             Kante_innen4.AddPoint(Punkt(160))
             Kante_innen4.AddPoint(Punkt(163))
-            Detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Temperature, Kante_innen4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, Kante_innen4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' U-Wert Rahmen einfügen
             Detail.CreateUValueSection(Punkt(200), Punkt(201), "U1", Wirkungslaenge(1), 1)

@@ -363,28 +363,28 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_RB_Aussen_1.AddPoint(Punkt(31))
             poly_RB_Aussen_1.AddPoint(Punkt(30))
             poly_RB_Aussen_1.AddPoint(Punkt(34))
-            Detail.CreateHeatBoundary(BoundaryType.Konvektion_aussen_LW, poly_RB_Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.outside, poly_RB_Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim poly_RB_Innen_1 As CyMath.Geo2D.Poly2 = New CyMath.Geo2D.Poly2
             poly_RB_Innen_1.AddPoint(Punkt(22))
             poly_RB_Innen_1.AddPoint(Punkt(1))
             ' All four inner boundaries use the RB_Innen_2 values. Changing those fields changes
             ' every inner side at once.
-            Detail.CreateHeatBoundary(BoundaryType.Konvektion_Raum, poly_RB_Innen_1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.inside, poly_RB_Innen_1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim poly_RB_Innen_2 As CyMath.Geo2D.Poly2 = New CyMath.Geo2D.Poly2
             poly_RB_Innen_2.AddPoint(Punkt(1))
             poly_RB_Innen_2.AddPoint(Punkt(3))
-            Detail.CreateHeatBoundary(BoundaryType.Konvektion_Raum, poly_RB_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.inside, poly_RB_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             Dim poly_RB_Innen_3 As CyMath.Geo2D.Poly2 = New CyMath.Geo2D.Poly2
             poly_RB_Innen_3.AddPoint(Punkt(103))
             poly_RB_Innen_3.AddPoint(Punkt(160))
-            Detail.CreateHeatBoundary(BoundaryType.Konvektion_Raum, poly_RB_Innen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.inside, poly_RB_Innen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim poly_RB_Innen_4 As CyMath.Geo2D.Poly2 = New CyMath.Geo2D.Poly2
             poly_RB_Innen_4.AddPoint(Punkt(160))
             poly_RB_Innen_4.AddPoint(Punkt(163))
-            Detail.CreateHeatBoundary(BoundaryType.Konvektion_Raum, poly_RB_Innen_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.inside, poly_RB_Innen_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             '_U-WERT_______________________________________________________________________________________________________
 
             Detail.CreateUValueSection(Punkt(200), Punkt(201), "U1", Wirkungslaenge(1), 1.0)

@@ -254,24 +254,24 @@ Partial Public Class Form_Waermebruecke_bauen
             Dim Rand_2 As New Geo2D.Poly2
             Rand_2.AddPoint(Punkt(103))
             Rand_2.AddPoint(Punkt(101))
-            DetailView.CreateHeatBoundary(PsiTherm.BoundaryType.BDT_Indoor, Rand_2, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+            DetailView.CreateHeatBoundary(PsiTherm.BoundaryType.inside, Rand_2, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
             Dim Rand_3 As New Geo2D.Poly2
             Rand_3.AddPoint(Punkt(1))
             Rand_3.AddPoint(Punkt(3))
-            DetailView.CreateHeatBoundary(PsiTherm.BoundaryType.BDT_Indoor, Rand_3, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+            DetailView.CreateHeatBoundary(PsiTherm.BoundaryType.inside, Rand_3, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
             Dim Rand_4 As New Geo2D.Poly2
             Rand_4.AddPoint(Punkt(101))
             Rand_4.AddPoint(Punkt(62))
             ' Rand_4 and Rand_5 run up the two outer faces of the wall from floor level to height
             ' Laenge and use the RB_Innen_2 set, while the two floor tops use RB_Innen_3.
-            DetailView.CreateHeatBoundary(PsiTherm.BoundaryType.BDT_Indoor, Rand_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            DetailView.CreateHeatBoundary(PsiTherm.BoundaryType.inside, Rand_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Rand_5 As New Geo2D.Poly2
             Rand_5.AddPoint(Punkt(1))
             Rand_5.AddPoint(Punkt(23))
-            DetailView.CreateHeatBoundary(PsiTherm.BoundaryType.BDT_Indoor, Rand_5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            DetailView.CreateHeatBoundary(PsiTherm.BoundaryType.inside, Rand_5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Einfügen des U-Wert-Schnitts mit zugehöriger Wirkungslänge
             Dim Punkt_U1_unten As Vector2

@@ -164,8 +164,8 @@ Partial Public Class Form_Waermebruecke_bauen
             Dim Grenze_Aussen_2 As New CyMath.Geo2D.Poly2
             Grenze_Aussen_2.AddPoint(Punkt(73))
             Grenze_Aussen_2.AddPoint(Punkt(62))
-            ' Only the top edge is an Insulated boundary; every other edge here is Adiabatic.
-            CurrentPsiThermView.CreateHeatBoundary(BoundaryType.Insulated, Grenze_Aussen_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            ' Only the top edge is an outside boundary; every other edge here is an inside one.
+            CurrentPsiThermView.CreateHeatBoundary(BoundaryType.outside, Grenze_Aussen_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             'Rand rechts
             Dim Grenze_Innen_1 As New CyMath.Geo2D.Poly2
@@ -173,25 +173,25 @@ Partial Public Class Form_Waermebruecke_bauen
             Grenze_Innen_1.AddPoint(Punkt(35))
             ' The right and concrete edges share the RB_Innen_1 values, and the bottom and left
             ' edges share the RB_Innen_2 values. Changing one of these fields changes both edges.
-            CurrentPsiThermView.CreateHeatBoundary(BoundaryType.Adiabatic, Grenze_Innen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            CurrentPsiThermView.CreateHeatBoundary(BoundaryType.inside, Grenze_Innen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             'Rand Beton
             Dim Grenze_Innen_1b As New CyMath.Geo2D.Poly2
             Grenze_Innen_1b.AddPoint(Punkt(31))
             Grenze_Innen_1b.AddPoint(Punkt(30))
-            CurrentPsiThermView.CreateHeatBoundary(BoundaryType.Adiabatic, Grenze_Innen_1b, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            CurrentPsiThermView.CreateHeatBoundary(BoundaryType.inside, Grenze_Innen_1b, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             'Rand unten
             Dim Grenze_Innen_2 As New CyMath.Geo2D.Poly2
             Grenze_Innen_2.AddPoint(Punkt(35))
             Grenze_Innen_2.AddPoint(Punkt(22))
-            CurrentPsiThermView.CreateHeatBoundary(BoundaryType.Adiabatic, Grenze_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            CurrentPsiThermView.CreateHeatBoundary(BoundaryType.inside, Grenze_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Rand links
             Dim Grenze_Innen_2b As New CyMath.Geo2D.Poly2
             Grenze_Innen_2b.AddPoint(Punkt(4))
             Grenze_Innen_2b.AddPoint(Punkt(30))
-            CurrentPsiThermView.CreateHeatBoundary(BoundaryType.Adiabatic, Grenze_Innen_2b, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            CurrentPsiThermView.CreateHeatBoundary(BoundaryType.inside, Grenze_Innen_2b, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Uwert_Abschnitt
             Dim AbschnittA As Vector2

@@ -205,33 +205,33 @@ Partial Public Class Form_Waermebruecke_bauen
             ' 73 and 62 belong to the two outermost wall areas.
             Abschnitt.AddPoint(Punkt(73))
             Abschnitt.AddPoint(Punkt(62))
-            psi_detail_element.CreateHeatBoundary(BoundaryType.OutsideAir, Abschnitt, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            psi_detail_element.CreateHeatBoundary(BoundaryType.outside, Abschnitt, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             'RB Innen 1
             Abschnitt = New Poly2
             Abschnitt.AddPoint(Punkt(36))
             Abschnitt.AddPoint(Punkt(35))
-            psi_detail_element.CreateHeatBoundary(BoundaryType.InsideAir, Abschnitt, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            psi_detail_element.CreateHeatBoundary(BoundaryType.inside, Abschnitt, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             'RB Innen 1
             Abschnitt = New Poly2
             Abschnitt.AddPoint(Punkt(31))
             Abschnitt.AddPoint(Punkt(30))
-            psi_detail_element.CreateHeatBoundary(BoundaryType.InsideAir, Abschnitt, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            psi_detail_element.CreateHeatBoundary(BoundaryType.inside, Abschnitt, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             'RB Innen 2
             Abschnitt = New Poly2
-            ' Innen 1 and Innen 2 are both InsideAir, but each carries its own colour, text and
+            ' Innen 1 and Innen 2 are both inside boundaries, but each carries its own colour, text and
             ' values. Edges of the same room side can therefore get different conditions.
             Abschnitt.AddPoint(Punkt(35))
             Abschnitt.AddPoint(Punkt(22))
-            psi_detail_element.CreateHeatBoundary(BoundaryType.InsideAir, Abschnitt, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psi_detail_element.CreateHeatBoundary(BoundaryType.inside, Abschnitt, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'RB Innen 2
             Abschnitt = New Poly2
             Abschnitt.AddPoint(Punkt(4))
             Abschnitt.AddPoint(Punkt(30))
-            psi_detail_element.CreateHeatBoundary(BoundaryType.InsideAir, Abschnitt, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psi_detail_element.CreateHeatBoundary(BoundaryType.inside, Abschnitt, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 
             'EfU-Wert

@@ -197,22 +197,22 @@ Partial Public Class Form_Waermebruecke_bauen
             Boundary_2.AddPoint(Punkt(101))
             ' Boundaries 2 and 3 take the Innen_3 values, while boundaries 4 and 5 take the
             ' Innen_2 values, so swapping them changes the inside surface resistances.
-            PsiTherm_View.CreateHeatBoundary(PsiTherm.BoundaryType.Innen, Boundary_2, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+            PsiTherm_View.CreateHeatBoundary(PsiTherm.BoundaryType.inside, Boundary_2, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
             Dim Boundary_3 As New CyMath.Geo2D.Poly2
             Boundary_3.AddPoint(Punkt(1))
             Boundary_3.AddPoint(Punkt(3))
-            PsiTherm_View.CreateHeatBoundary(PsiTherm.BoundaryType.Innen, Boundary_3, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+            PsiTherm_View.CreateHeatBoundary(PsiTherm.BoundaryType.inside, Boundary_3, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
             Dim Boundary_4 As New CyMath.Geo2D.Poly2
             Boundary_4.AddPoint(Punkt(101))
             Boundary_4.AddPoint(Punkt(62))
-            PsiTherm_View.CreateHeatBoundary(PsiTherm.BoundaryType.Innen, Boundary_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiTherm_View.CreateHeatBoundary(PsiTherm.BoundaryType.inside, Boundary_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Boundary_5 As New CyMath.Geo2D.Poly2
             Boundary_5.AddPoint(Punkt(1))
             Boundary_5.AddPoint(Punkt(23))
-            PsiTherm_View.CreateHeatBoundary(PsiTherm.BoundaryType.Innen, Boundary_5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiTherm_View.CreateHeatBoundary(PsiTherm.BoundaryType.inside, Boundary_5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim U1_Section_1 As Vector2
             Dim U1_Section_2 As Vector2

@@ -210,7 +210,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly = New Poly2
             Poly.AddPoint(Punkt(130))
             Poly.AddPoint(Punkt(170))
-            PsiDetail.CreateHeatBoundary(BoundaryType.OutPsi, Poly, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.outside, Poly, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Poly = New Poly2
             ' Both outer boundaries start at Punkt(130), so the two outer conditions meet at that
@@ -221,7 +221,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly.AddPoint(Punkt(88))
             Poly.AddPoint(Punkt(82))
             Poly.AddPoint(Punkt(46))
-            PsiDetail.CreateHeatBoundary(BoundaryType.OutPsi, Poly, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.outside, Poly, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             Poly = New Poly2
             ' Both inner boundaries start at Punkt(1), which is also a corner of the insulation
@@ -229,12 +229,12 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly.AddPoint(Punkt(1))
             Poly.AddPoint(Punkt(58))
             Poly.AddPoint(Punkt(56))
-            PsiDetail.CreateHeatBoundary(BoundaryType.InPsi, Poly, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.inside, Poly, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             Poly = New Poly2
             Poly.AddPoint(Punkt(1))
             Poly.AddPoint(Punkt(3))
-            PsiDetail.CreateHeatBoundary(BoundaryType.InPsi, Poly, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.inside, Poly, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' This second inner line reuses the RB_Innen_2 parameter set, so changing those fields
             ' affects both lines.
@@ -242,7 +242,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly.AddPoint(Punkt(23))
             Poly.AddPoint(Punkt(152))
             Poly.AddPoint(Punkt(151))
-            PsiDetail.CreateHeatBoundary(BoundaryType.InPsi, Poly, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.inside, Poly, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim StartPunkt As Vector2 = Punkt(200)
             Dim EndPunkt As Vector2 = Punkt(201)

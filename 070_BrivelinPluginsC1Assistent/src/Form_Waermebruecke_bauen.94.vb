@@ -251,11 +251,11 @@ Partial Public Class Form_Waermebruecke_bauen
 
                 ' Aussen-1---------------------------------------------
                 Dim Grenze1 As New Geo2D.Poly2
-                ' Outer edges use Thermal1 and inner edges IsoThermal1. Both outer edges start at
+                ' Outer edges are outside and inner edges inside boundaries. Both outer edges start at
                 ' Punkt(130), and both inner edges start at Punkt(1).
                 Grenze1.AddPoint(Punkt(130))
                 Grenze1.AddPoint(Punkt(170))
-                DetailElement.CreateHeatBoundary(BoundaryType.Thermal1, Grenze1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+                DetailElement.CreateHeatBoundary(BoundaryType.outside, Grenze1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
                 ' Aussen-2
                 Dim Grenze2 As New Geo2D.Poly2
@@ -267,7 +267,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Grenze2.AddPoint(Punkt(88))
                 Grenze2.AddPoint(Punkt(82))
                 Grenze2.AddPoint(Punkt(46))
-                DetailElement.CreateHeatBoundary(BoundaryType.Thermal1, Grenze2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+                DetailElement.CreateHeatBoundary(BoundaryType.outside, Grenze2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
                 ' Innen-1 
                 Dim Grenze3 As New Geo2D.Poly2
@@ -276,13 +276,13 @@ Partial Public Class Form_Waermebruecke_bauen
                 Grenze3.AddPoint(Punkt(1))
                 Grenze3.AddPoint(Punkt(58))
                 Grenze3.AddPoint(Punkt(56))
-                DetailElement.CreateHeatBoundary(BoundaryType.IsoThermal1, Grenze3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+                DetailElement.CreateHeatBoundary(BoundaryType.inside, Grenze3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
                 ' Innen-2  
                 Dim Grenze4 As New Geo2D.Poly2
                 Grenze4.AddPoint(Punkt(1))
                 Grenze4.AddPoint(Punkt(3))
-                DetailElement.CreateHeatBoundary(BoundaryType.IsoThermal1, Grenze4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+                DetailElement.CreateHeatBoundary(BoundaryType.inside, Grenze4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
                 ' This lower inner edge has no own settings and reuses every Innen-2 value, so
                 ' changing Innen-2 changes both edges.
@@ -290,7 +290,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Grenze5.AddPoint(Punkt(23))
                 Grenze5.AddPoint(Punkt(152))
                 Grenze5.AddPoint(Punkt(151))
-                DetailElement.CreateHeatBoundary(BoundaryType.IsoThermal1, Grenze5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+                DetailElement.CreateHeatBoundary(BoundaryType.inside, Grenze5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
                 ' *** U-Wert Abschnitte ***
 

@@ -500,17 +500,17 @@ Partial Public Class Form_Waermebruecke_bauen
             Dim Beheizt As New Poly2()
             Beheizt.AddPoint(Punkt(51))
             Beheizt.AddPoint(Punkt(170))
-            Detail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.BeheizteWaermebrueckenpunkteBehandeln, Beheizt, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Detail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.outside, Beheizt, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim Beheizt2 As New Poly2()
             Beheizt2.AddPoint(Punkt(51))
             Beheizt2.AddPoint(Punkt(47))
-            Detail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.BeheizteWaermebrueckenpunkteBehandeln, Beheizt2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            Detail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.outside, Beheizt2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             Dim Temperaturverlauf_X As New Poly2()
             Temperaturverlauf_X.AddPoint(Punkt(58))
             Temperaturverlauf_X.AddPoint(Punkt(56))
-            Detail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.InnereTemperaturKonvErmittelnXWert, Temperaturverlauf_X, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            Detail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.inside, Temperaturverlauf_X, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             ' This is a polyline: up the y-axis from Punkt(58) to the origin, then along the top
             ' edge to Wellenhoehe.
@@ -518,7 +518,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Temperaturverlauf_X2.AddPoint(Punkt(58))
             Temperaturverlauf_X2.AddPoint(Punkt(1))
             Temperaturverlauf_X2.AddPoint(Punkt(3))
-            Detail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.InnereTemperaturKonvErmittelnXWert, Temperaturverlauf_X2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.inside, Temperaturverlauf_X2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' This boundary reuses the RB_Innen_2 settings, so it always carries the same colour,
             ' text and values as Temperaturverlauf_X2.
@@ -526,7 +526,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Temperaturverlauf_Kate.AddPoint(Punkt(23))
             Temperaturverlauf_Kate.AddPoint(Punkt(152))
             Temperaturverlauf_Kate.AddPoint(Punkt(151))
-            Detail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.InnereTemperaturKonvErmittelnXWert, Temperaturverlauf_Kate, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.inside, Temperaturverlauf_Kate, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 
             Dim U_Wert_section_1_von As Vector2 = Punkt(200)

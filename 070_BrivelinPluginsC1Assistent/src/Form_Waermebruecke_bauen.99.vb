@@ -274,7 +274,7 @@ Partial Public Class Form_Waermebruecke_bauen
         ' Both exterior boundary segments start at Punkt(51), so moving that point changes both at
         ' once.
         PsiThermView.CreateHeatBoundary( _
-            BoundaryType.Typ_Anschluss, _
+            BoundaryType.outside, _
             WT_W_Relief5, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
         'RB_Aussen_Teil_2
 
@@ -283,7 +283,7 @@ Partial Public Class Form_Waermebruecke_bauen
         RB_Alu_Fenster1.AddPoint(Punkt(51))
         RB_Alu_Fenster1.AddPoint(Punkt(47))
         PsiThermView.CreateHeatBoundary( _
-                BoundaryType.Typ_Anschluss, _
+                BoundaryType.outside, _
                 RB_Alu_Fenster1, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
         'RB innen
@@ -294,7 +294,7 @@ Partial Public Class Form_Waermebruecke_bauen
         RB_Innen_1.AddPoint(Punkt(58))
         RB_Innen_1.AddPoint(Punkt(56))
         PsiThermView.CreateHeatBoundary( _
-                BoundaryType.Typ_Boden, _
+                BoundaryType.inside, _
                 RB_Innen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
         'RB_Innen_1_Teil_2
         RB_Innen_2 = New Geo2D.Poly2()
@@ -302,7 +302,7 @@ Partial Public Class Form_Waermebruecke_bauen
         RB_Innen_2.AddPoint(Punkt(1))
         RB_Innen_2.AddPoint(Punkt(3))
         PsiThermView.CreateHeatBoundary( _
-                BoundaryType.Typ_Boden, _
+                BoundaryType.inside, _
                 RB_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
         Dim RB_Innen_3 As Geo2D.Poly2
 
@@ -312,7 +312,7 @@ Partial Public Class Form_Waermebruecke_bauen
         RB_Innen_3.AddPoint(Punkt(152))
         RB_Innen_3.AddPoint(Punkt(151))
         PsiThermView.CreateHeatBoundary( _
-                BoundaryType.Typ_Boden, _
+                BoundaryType.inside, _
                 RB_Innen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         Dim U1, U2 As Vector2

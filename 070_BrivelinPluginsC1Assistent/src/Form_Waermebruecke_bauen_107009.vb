@@ -141,22 +141,22 @@ Partial Public Class Form_Waermebruecke_bauen
             ' segments.
             RB_1.AddPoint(Punkt(42))
             RB_1.AddPoint(Punkt(123))
-            psiObj.CreateHeatBoundary(BoundaryType.Adiabatic, RB_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            psiObj.CreateHeatBoundary(BoundaryType.outside, RB_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
             ' Rb_2 Außen links Mitte/oben
             Dim RB_2 As New Poly2
             RB_2.AddPoint(Punkt(123))
             RB_2.AddPoint(Punkt(90))
-            psiObj.CreateHeatBoundary(BoundaryType.Adiabatic, RB_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            psiObj.CreateHeatBoundary(BoundaryType.outside, RB_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
             ' Rb_3 Innen links unten
             Dim RB_3 As New Poly2
             RB_3.AddPoint(Punkt(111))
             RB_3.AddPoint(Punkt(10))
-            psiObj.CreateHeatBoundary(BoundaryType.Inner, RB_3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            psiObj.CreateHeatBoundary(BoundaryType.inside, RB_3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
             ' Rb_4 Innen links Mitte/ oben
             Dim RB_4 As New Poly2
             RB_4.AddPoint(Punkt(10))
             RB_4.AddPoint(Punkt(11))
-            psiObj.CreateHeatBoundary(BoundaryType.Inner, RB_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiObj.CreateHeatBoundary(BoundaryType.inside, RB_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' U-Wert-Schnitte einfügen
             Dim P1 As Vector2

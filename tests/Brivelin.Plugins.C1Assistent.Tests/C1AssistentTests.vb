@@ -93,9 +93,17 @@ Public Class C1AssistentTests
         Return answered
     End Function
 
+    ''' <summary>A value of the detail's psi calculation results (L2D, psi).</summary>
+    Private Shared Function Result(detail As PsiDetailElement, name As String) As Double
+        Dim flags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public
+        Dim results = GetType(PsiDetailElement).GetProperty("ResultsPsiCalc", flags).GetValue(detail)
+        Return CDbl(results.GetType().GetProperty(name).GetValue(results))
+    End Function
+
     ''' <summary>Two basement templates build two different details with material areas of the database's materials: the
     ''' first in the new document's empty detail, the second in a new thermal bridge view that becomes the active one; each
-    ''' is calculated where it was built.</summary>
+    ''' is calculated where it was built, with its inside boundaries counted in L2D (the first template's were stored as
+    ''' free boundaries, and its L2D was 0).</summary>
     <Fact>
     Public Sub TwoTemplatesBuildAndCalculateTheirDetailsInNewViews()
         ProgramWindow.Run(
@@ -116,6 +124,7 @@ Public Class C1AssistentTests
                     Assert.Contains(areas, Function(a) a.SuperProps.Lambda = 2.3)
                     Assert.Contains(areas, Function(a) a.SuperProps.Lambda = 0.04)
                     Assert.True(detail.IsCalculated())
+                    Assert.True(Result(detail, "Value_L2D") > 0)
                     Dim area = String.Join(" ", areas.Select(Function(a) Math.Round(a.BoundPolys.Area, 4) & ":" & a.SuperProps.Lambda).OrderBy(Function(x) x))
                     If first Is Nothing Then
                         first = detail
@@ -137,11 +146,9 @@ Public Class C1AssistentTests
                 Assert.DoesNotContain(answered, Function(a) a.Contains("fehlgeschlagen"))
                 Dim detail = CType(PsiThermPlugIn.PsiThermObject.GetCurrentDetail(CyApp.ActiveView), PsiDetailElement)
                 Dim section = detail.Foil.BaseObjectList.Cast(Of Object)().OfType(Of UValueSectionElement)().Single()
-                Dim flags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public
-                Dim results = GetType(PsiDetailElement).GetProperty("ResultsPsiCalc", flags).GetValue(detail)
-                Dim l2d = CDbl(results.GetType().GetProperty("Value_L2D").GetValue(results))
+                Dim l2d = Result(detail, "Value_L2D")
                 Assert.True(l2d > 1)
-                Assert.Equal(l2d - section.UValProps.UValue * section.UValProps.UValueLenght, CDbl(results.GetType().GetProperty("Value_Psi").GetValue(results)), 4)
+                Assert.Equal(l2d - section.UValProps.UValue * section.UValProps.UValueLenght, Result(detail, "Value_Psi"), 4)
             End Sub)
     End Sub
 
