@@ -11,7 +11,7 @@ namespace Torvolio.ZenlaFen
 	/// Page of the about dialog that tells where help is found: the help menu, the plug-in manuals
 	/// and, when the version names one, the training videos.
 	/// </summary>
-	public class AboutSupportPage : CyDialogPage
+	public class AboutSupportPage : CyUserDialogPage
 	{
 		/// <param name="ownCaption">true: the page takes its caption from the resources (the
 		/// about dialog sets only its image)</param>

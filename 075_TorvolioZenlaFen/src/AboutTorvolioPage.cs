@@ -12,7 +12,7 @@ namespace Torvolio.ZenlaFen
 	/// First page of the about dialog: the product's logo, its caption and the program version.
 	/// The caller sets the page's caption and list image from the version resources.
 	/// </summary>
-	public class AboutTorvolioPage : CyDialogPage
+	public class AboutTorvolioPage : CyUserDialogPage
 	{
 		public AboutTorvolioPage()
 		{

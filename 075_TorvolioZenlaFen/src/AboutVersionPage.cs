@@ -11,7 +11,7 @@ namespace Torvolio.ZenlaFen
 	/// Page of the about dialog that lists the loaded program parts (the program, its libraries
 	/// and the plug-ins) with their versions.
 	/// </summary>
-	public class AboutVersionPage : CyDialogPage
+	public class AboutVersionPage : CyUserDialogPage
 	{
 		/// <param name="ownCaption">true: the page takes its caption from the resources (the
 		/// about dialog sets only its image)</param>
