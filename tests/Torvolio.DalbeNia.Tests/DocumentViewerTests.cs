@@ -15,21 +15,21 @@ namespace Torvolio.DalbeNia.Tests
 {
     public class DocumentViewerTests
     {
-        static IEnumerable<UltraTreeNode> Below(UltraTreeNode node) =>
+        internal static IEnumerable<UltraTreeNode> Below(UltraTreeNode node) =>
             node.Nodes.Cast<UltraTreeNode>().SelectMany(child => new[] { child }.Concat(Below(child)));
 
-        static UltraTree Tree(DocumentViewer viewer) =>
+        internal static UltraTree Tree(DocumentViewer viewer) =>
             (UltraTree)typeof(DocumentViewer).GetField("tree", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(viewer);
 
         /// <summary>A node of the document made active and the explorer's tool clicked: on its toolbar, else in the
         /// tree's context menu; the forms it opens are answered with OK.</summary>
-        static void Click(DocumentViewer viewer, Document doc, object tag, string key)
+        internal static void Click(DocumentViewer viewer, Document doc, object tag, string key)
         {
             Click(viewer, doc, tag, key, form => ProgramWindow.AllControls(form).OfType<System.Windows.Forms.Button>().FirstOrDefault(b => b.Text.Replace("&", "") == "OK"));
         }
 
         /// <summary>The same, the forms answered by <paramref name="answer"/>.</summary>
-        static void Click(DocumentViewer viewer, Document doc, object tag, string key, System.Func<System.Windows.Forms.Form, System.Windows.Forms.Button> answer)
+        internal static void Click(DocumentViewer viewer, Document doc, object tag, string key, System.Func<System.Windows.Forms.Form, System.Windows.Forms.Button> answer)
         {
             UltraTree tree = Tree(viewer);
             tree.ActiveNode = new[] { tree.Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc) }
