@@ -18,7 +18,6 @@ namespace Torvolio.ZenlaFen
 	{
 		private readonly Guid viewGuid;
 		private Document document;
-		private string viewName;
 		private readonly ICyPersistFormProps formProps;
 		private readonly Timer formTimer = new Timer();
 		private ViewMapHookDelegate viewMapHook;
@@ -100,10 +99,13 @@ namespace Torvolio.ZenlaFen
 			set { viewMap = (ViewMapGeo)value; }
 		}
 
+		/// <summary>
+		/// The view's name is its window title (the document name, the separator and the view's title).
+		/// </summary>
 		public string ViewName
 		{
-			get { return viewName; }
-			set { viewName = value; }
+			get { return Text; }
+			set { Text = value; }
 		}
 
 		/// <summary>

@@ -26,8 +26,7 @@ namespace Torvolio.DalbeNia.Tests
                 BBuilding building = AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single();
                 DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
                 UltraTree tree = Tree(viewer);
-                Assert.Equal(viewer.ClientSize.Height, tree.Bounds.Bottom + viewer.Controls.OfType<UltraToolbarsDockArea>().Where(a => a.Dock == DockStyle.Bottom).Sum(a => a.Height));
-                Assert.Equal(viewer.ClientSize.Width, tree.Bounds.Right + viewer.Controls.OfType<UltraToolbarsDockArea>().Where(a => a.Dock == DockStyle.Right).Sum(a => a.Width));
+                Assert.Equal(DockStyle.Fill, tree.Dock);
 
                 tree.ActiveNode = Below(tree.Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc)).First(n => n.Tag == building);
                 System.Windows.Forms.Application.DoEvents();
@@ -36,6 +35,38 @@ namespace Torvolio.DalbeNia.Tests
                 tree.ContextMenuStrip.Close();
                 Assert.Equal(new[] { "SetCurrent=Set current", "Delete=Delete", "Rename=Rename", "Properties=Properties",
                     "NewStoryAbove=New story above", "NewStoryBelow=New story below", "NewApartment=New apartment" }, captions);
+            });
+        }
+
+        /// <summary>The document renamed on its properties dialog (the explorer's Properties, OK): the explorer, the
+        /// document's view (its title and its node) and the window's title show the new name.</summary>
+        [Fact]
+        public void RenamingTheDocumentOnItsDialogRenamesItsViewsAndTheTitle()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                Document doc = Application.ActiveDocument;
+                string name = doc.DocumentName;
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                Click(viewer, doc, doc, "Properties", form =>
+                {
+                    Control field = ProgramWindow.AllControls(form).FirstOrDefault(c => c.Name == "txtName");
+                    if (field == null)
+                        return null;
+                    field.Text = "House";
+                    return ProgramWindow.Confirm(form);
+                });
+                Assert.Equal("House", doc.DocumentName);
+                UltraTreeNode docNode = Tree(viewer).Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc);
+                Assert.Equal("House", docNode.Text);
+                Assert.All(doc.Views.Cast<Form>(), view =>
+                {
+                    Assert.StartsWith("House" + Document.docNameViewNameSeperator, view.Text);
+                    Assert.StartsWith("House" + Document.docNameViewNameSeperator, Below(docNode).Single(n => n.Tag == view).Text);
+                });
+                Assert.StartsWith(Torvolio.PrilaZo.VersionResources.Caption + " - House", window.Text);
+                Assert.DoesNotContain(name, window.Text);
             });
         }
     }

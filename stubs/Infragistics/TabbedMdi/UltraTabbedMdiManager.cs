@@ -81,6 +81,9 @@ namespace Infragistics.Win.UltraWinTabbedMdi
                 foreach (Form child in mdiParent.MdiChildren)
                 {
                     if (!child.Visible) continue;
+                    // a tab shows the child's title as it changes
+                    child.TextChanged -= OnChildActivate;
+                    child.TextChanged += OnChildActivate;
                     var page = new TabPage(TabCaption(child.Text)) { Tag = child };
                     strip.TabPages.Add(page);
                     if (!ReferenceEquals(child, mdiParent.ActiveMdiChild)) continue;

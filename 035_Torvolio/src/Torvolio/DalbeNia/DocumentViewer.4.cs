@@ -688,6 +688,7 @@ namespace Torvolio.DalbeNia
 
 					view.ViewName = tempDoc.DocumentName + viewstring;					
 				}
+				RefreshDocumentNode(tempDoc);
 				
 				return;
 			}
