@@ -449,6 +449,18 @@ namespace Torvolio.CyCore
 			return this.BeginUpdate(objects);
 		}
 
+		/// <summary>
+		/// A foil that its document does not hold yet (a new foil on its dialog before it is inserted) records no
+		/// change: its insertion is the undo step that takes it out again.
+		/// </summary>
+		protected override void InitializeUpdateUndo()
+		{
+			if (this.Document.DocumentGroup.BaseObjectList.Contains(this))
+			{
+				base.InitializeUpdateUndo();
+			}
+		}
+
 		public virtual void FinalizeUpdate(BaseObjectCollList objects, FoilUpdateResult initializeResult)
 		{
 			foreach (IBaseObject item in objects)

@@ -2660,6 +2660,12 @@ namespace Torvolio.CyCore
 
 		public void Insert(BaseObject baseObject, BFoil foil, UndoMode undoMode)
 			{
+			// SelfUndo: the insertion is an undo step of its own
+			if (undoMode == UndoMode.SelfUndo)
+				{
+				this.Insert(baseObject, foil, string.Empty);
+				return;
+				}
 			this.Insert(baseObject, foil, undoMode, false);
 			}
 

@@ -69,5 +69,41 @@ namespace Torvolio.DalbeNia.Tests
                 Assert.DoesNotContain(name, window.Text);
             });
         }
+
+        /// <summary>A new foil named on its dialog (the explorer's New foil on a story, OK), after a new story: one Undo
+        /// takes the foil out and keeps the new story; a second Undo takes the story out.</summary>
+        [Fact]
+        public void OneUndoTakesANewFoilOut()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
+                Document doc = Application.ActiveDocument;
+                BBuilding building = AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single();
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                Click(viewer, doc, building, "NewStoryAbove");
+                BStory story = building.Stories.Cast<BStory>().Last();
+                BFoil first = story.Foils.BaseObjectList.Cast<BFoil>().Single();
+                Click(viewer, doc, story, "NewFoil", form =>
+                {
+                    Control field = ProgramWindow.AllControls(form).FirstOrDefault(c => c.Name == "edtName");
+                    if (field == null)
+                        return null;
+                    field.Text = "Walls";
+                    return ProgramWindow.Confirm(form);
+                });
+                BFoil added = story.Foils.BaseObjectList.Cast<BFoil>().Single(f => f != first);
+                Assert.Equal("Walls", added.Name);
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Null(doc.FindBaseObjectByGuid(added.ObjectGuid));
+                Assert.Equal(2, building.Stories.Count);
+                Assert.Same(first, building.Stories.Cast<BStory>().Last().Foils.BaseObjectList.Cast<BFoil>().Single());
+                window.InvokeToolClickEvent("Undo");
+                Assert.Equal(1, building.Stories.Count);
+            });
+        }
     }
 }
