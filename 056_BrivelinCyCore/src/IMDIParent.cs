@@ -100,6 +100,9 @@ namespace Torvolio.CyCore
 
 		void AddPlugInMenuEntry(PlugInMenuEntry menuEntry);
 
+		/// <summary>Adds an image to the plug-in menu entries' images; returns its index (an entry's ImageIndex).</summary>
+		int AddPlugInMenuImage(Image menuImage, Color transparentColor);
+
 		void PlugInMenubarAddMenu(Guid menuID, string menuText, Image menuImage, string ribbonTabKey = null, string ribbonGroupKey = null);
 
 		void PlugInMenubarAddMenuEntries(Guid menuID, ImageList entryImages, MenuEntryList menuEntryList);

@@ -9,7 +9,8 @@ namespace Torvolio.PlugIns.AshWeb.Tests
     public class AshWebTests
     {
         /// <summary>The plug-in the program loaded puts its Online menu in the window's plug-in menu bar and its account tab
-        /// in the ribbon; the registration library offers no service items, so the menu holds none.</summary>
+        /// in the ribbon; the menu lists the registration library's web links, and the plug-in's help entry (Training
+        /// videos) shows its image.</summary>
         [Fact]
         public void TheWindowShowsThePlugInsOnlineMenuAndAccountTab()
         {
@@ -18,7 +19,9 @@ namespace Torvolio.PlugIns.AshWeb.Tests
                 Assert.True(CyPlugInHost.PlugIns.Cast<PlugInData>().Single(d => d.PlugIn.GetType().FullName == typeof(AshWeb).FullName).Initialized);
                 UltraToolbarsManager toolbars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
                 PopupMenuTool online = toolbars.Toolbars["PlugInMenubar"].Tools.OfType<PopupMenuTool>().Single(t => t.SharedProps.Caption == "Online");
-                Assert.Empty(online.Tools);
+                Assert.Equal(new[] { "Homepage", "Products", "Support", "Newsletter", "Today's offers" },
+                    online.Tools.Cast<ToolBase>().Select(t => t.SharedProps.Caption));
+                Assert.Contains(toolbars.Tools.Cast<ToolBase>(), t => t.SharedProps.Caption == "Training videos" && t.SharedProps.AppearancesSmall.Appearance.Image != null);
                 Assert.Contains(toolbars.Ribbon.Tabs.Cast<RibbonTab>(), t => t.Caption == "My Account");
             });
         }

@@ -26,17 +26,10 @@ namespace Torvolio.CyCore.PlugIn
 		private static readonly List<PlugInData> plugIns = new List<PlugInData>();
 
 		private readonly List<string> loadErrors = new List<string>();
-		private readonly ImageList menuImages = new ImageList();
 
 		public event ApplicationClosingEventHandler ApplicationClosing;
 
 		public event MDIParentToolEventHandler MDIParentTool;
-
-		public CyPlugInHost()
-		{
-			this.menuImages.ColorDepth = ColorDepth.Depth32Bit;
-			this.menuImages.ImageSize = new Size(16, 16);
-		}
 
 		#region plug-ins
 
@@ -54,14 +47,6 @@ namespace Torvolio.CyCore.PlugIn
 		public IList<string> LoadErrors
 		{
 			get { return this.loadErrors.AsReadOnly(); }
-		}
-
-		/// <summary>
-		/// The images of the plug-in menu entries (<see cref="MenuAddImage"/>).
-		/// </summary>
-		public ImageList MenuImages
-		{
-			get { return this.menuImages; }
 		}
 
 		/// <summary>
@@ -353,13 +338,13 @@ namespace Torvolio.CyCore.PlugIn
 
 		public int MenuAddImage(Image image)
 		{
-			if (image == null)
+			if (image == null || Application.MDIParent == null)
 			{
 				return -1;
 			}
 
-			this.menuImages.Images.Add(image);
-			return this.menuImages.Images.Count - 1;
+			// the main window's menu images, which its plug-in menu entries show
+			return Application.MDIParent.AddPlugInMenuImage(image, Color.Transparent);
 		}
 
 		public void MenuAddEntry(object menuEntry)
