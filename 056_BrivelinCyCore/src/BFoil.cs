@@ -450,12 +450,12 @@ namespace Torvolio.CyCore
 		}
 
 		/// <summary>
-		/// A foil that its document does not hold yet (a new foil on its dialog before it is inserted) records no
-		/// change: its insertion is the undo step that takes it out again.
+		/// A foil that its document does not hold yet, neither in a foil nor in the document group (a new foil on its
+		/// dialog before it is inserted), records no change: its insertion is the undo step that takes it out again.
 		/// </summary>
 		protected override void InitializeUpdateUndo()
 		{
-			if (this.Document.DocumentGroup.BaseObjectList.Contains(this))
+			if (this.Foil != null || this.Document.DocumentGroup.BaseObjectList.Contains(this))
 			{
 				base.InitializeUpdateUndo();
 			}
