@@ -21,7 +21,9 @@ namespace Torvolio.PlugIns.AshWeb.Tests
                 PopupMenuTool online = toolbars.Toolbars["PlugInMenubar"].Tools.OfType<PopupMenuTool>().Single(t => t.SharedProps.Caption == "Online");
                 Assert.Equal(new[] { "Homepage", "Products", "Support", "Newsletter", "Today's offers" },
                     online.Tools.Cast<ToolBase>().Select(t => t.SharedProps.Caption));
-                Assert.Contains(toolbars.Tools.Cast<ToolBase>(), t => t.SharedProps.Caption == "Training videos" && t.SharedProps.AppearancesSmall.Appearance.Image != null);
+                ToolBase[] videos = toolbars.Tools.Cast<ToolBase>().Where(t => t.SharedProps.Caption == "Training videos").ToArray();
+                Assert.NotEmpty(videos);
+                Assert.All(videos, t => Assert.NotNull(t.SharedProps.AppearancesSmall.Appearance.Image));
                 Assert.Contains(toolbars.Ribbon.Tabs.Cast<RibbonTab>(), t => t.Caption == "My Account");
             });
         }
