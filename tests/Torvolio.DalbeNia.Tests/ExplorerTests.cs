@@ -1,0 +1,109 @@
+using System.Linq;
+using System.Windows.Forms;
+using Infragistics.Win.UltraWinToolbars;
+using Infragistics.Win.UltraWinTree;
+using Torvolio.CaltaRa;
+using Torvolio.CaltaRa.Model;
+using Torvolio.CyCore;
+using Torvolio.Tests;
+using Xunit;
+using static Torvolio.DalbeNia.Tests.DocumentViewerTests;
+using Application = Torvolio.CyCore.Application;
+
+namespace Torvolio.DalbeNia.Tests
+{
+    public class ExplorerTests
+    {
+        /// <summary>The explorer's tree fills its pane, and the context menu of a building names each entry by its
+        /// own job.</summary>
+        [Fact]
+        public void TheContextMenuOfABuildingNamesItsEntries()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                Document doc = Application.ActiveDocument;
+                BBuilding building = AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single();
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                UltraTree tree = Tree(viewer);
+                Assert.Equal(DockStyle.Fill, tree.Dock);
+
+                tree.ActiveNode = Below(tree.Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc)).First(n => n.Tag == building);
+                System.Windows.Forms.Application.DoEvents();
+                tree.ContextMenuStrip.Show(tree, System.Drawing.Point.Empty);
+                string[] captions = tree.ContextMenuStrip.Items.Cast<ToolStripItem>().Where(i => i.Tag is ToolBase).Select(i => ((ToolBase)i.Tag).Key + "=" + i.Text.Replace("&", "")).ToArray();
+                tree.ContextMenuStrip.Close();
+                Assert.Equal(new[] { "SetCurrent=Set current", "Delete=Delete", "Rename=Rename", "Properties=Properties",
+                    "NewStoryAbove=New story above", "NewStoryBelow=New story below", "NewApartment=New apartment" }, captions);
+            });
+        }
+
+        /// <summary>The document renamed on its properties dialog (the explorer's Properties, OK): the explorer, the
+        /// document's view (its title and its node) and the window's title show the new name.</summary>
+        [Fact]
+        public void RenamingTheDocumentOnItsDialogRenamesItsViewsAndTheTitle()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                Document doc = Application.ActiveDocument;
+                string name = doc.DocumentName;
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                Click(viewer, doc, doc, "Properties", form =>
+                {
+                    Control field = ProgramWindow.AllControls(form).FirstOrDefault(c => c.Name == "txtName");
+                    if (field == null)
+                        return null;
+                    field.Text = "House";
+                    return ProgramWindow.Confirm(form);
+                });
+                Assert.Equal("House", doc.DocumentName);
+                UltraTreeNode docNode = Tree(viewer).Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc);
+                Assert.Equal("House", docNode.Text);
+                Assert.All(doc.Views.Cast<Form>(), view =>
+                {
+                    Assert.StartsWith("House" + Document.docNameViewNameSeperator, view.Text);
+                    Assert.StartsWith("House" + Document.docNameViewNameSeperator, Below(docNode).Single(n => n.Tag == view).Text);
+                });
+                Assert.StartsWith(Torvolio.PrilaZo.VersionResources.Caption + " - House", window.Text);
+                Assert.DoesNotContain(name, window.Text);
+            });
+        }
+
+        /// <summary>A new foil named on its dialog (the explorer's New foil on a story, OK), after a new story: one Undo
+        /// takes the foil out and keeps the new story; a second Undo takes the story out.</summary>
+        [Fact]
+        public void OneUndoTakesANewFoilOut()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
+                Document doc = Application.ActiveDocument;
+                BBuilding building = AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single();
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                Click(viewer, doc, building, "NewStoryAbove");
+                BStory story = building.Stories.Cast<BStory>().Last();
+                BFoil first = story.Foils.BaseObjectList.Cast<BFoil>().Single();
+                Click(viewer, doc, story, "NewFoil", form =>
+                {
+                    Control field = ProgramWindow.AllControls(form).FirstOrDefault(c => c.Name == "edtName");
+                    if (field == null)
+                        return null;
+                    field.Text = "Walls";
+                    return ProgramWindow.Confirm(form);
+                });
+                BFoil added = story.Foils.BaseObjectList.Cast<BFoil>().Single(f => f != first);
+                Assert.Equal("Walls", added.Name);
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Null(doc.FindBaseObjectByGuid(added.ObjectGuid));
+                Assert.Equal(2, building.Stories.Count);
+                Assert.Same(first, building.Stories.Cast<BStory>().Last().Foils.BaseObjectList.Cast<BFoil>().Single());
+                window.InvokeToolClickEvent("Undo");
+                Assert.Equal(1, building.Stories.Count);
+            });
+        }
+    }
+}
