@@ -24,7 +24,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
 {
     /// <summary>Walls and a window of the constructional parts plug-in, drawn in the 2D view of a new document in
     /// the program's window.</summary>
-    public class ConstructionalPartsTests
+    public partial class ConstructionalPartsTests
     {
         static View2D NewDocument(MDIParent window)
         {

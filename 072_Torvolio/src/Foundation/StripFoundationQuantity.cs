@@ -120,7 +120,7 @@ namespace Foundation
 			// are skipped.
 			foreach (WallSide wallSide in foundation.WallSides)
 			{
-				if (wallSide.Location == WallFaceLocation.Outside || wallSide.Location == WallFaceLocation.Inside)
+				if (wallSide.Location == WallFaceLocation.Right || wallSide.Location == WallFaceLocation.Left)
 				{
 					if (wallSide.Segments.Count > 0)
 					{
@@ -182,7 +182,7 @@ namespace Foundation
 							}
 						}
 
-						string s = wallSide.Location == WallFaceLocation.Outside ? ResourceHelper.GetString("strSideRight")
+						string s = wallSide.Location == WallFaceLocation.Right ? ResourceHelper.GetString("strSideRight")
 							: ResourceHelper.GetString("strSideLeft");
 						AppendElementInfo("", s + " " + CreateUnitFromValue(wallSideWidth, UnitType.utLength, AddUnit));
 						// Openings are summed over all window and window-construction children of

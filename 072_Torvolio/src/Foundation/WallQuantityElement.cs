@@ -101,12 +101,11 @@ namespace Foundation
             AppendElementInfo(ResourceHelper.GetString("strIdentifier"), WallLabel);
             AppendElementInfo("", ResourceHelper.GetString("strAxisLength") + " " + CreateUnitFromValue(wall.Length, UnitType.Length, AddUnit));
             double fullWallArea = 0;
-            // Only outside faces and the last inside segment count toward the side area. All other
-            // inside faces are skipped.
+            // Only the long sides (right and left) count toward the side area; the end faces are skipped.
             foreach (WallSide wallSide in wall.WallSides)
             {
                 //Nur wenn es sich um Außenwände handelt, die inneren Flächen werden hier nicht berücksichtigt
-                if (!(wallSide.Location == WallFaceLocation.Outside || wallSide.Location == WallFaceLocation.InsideLastSegment))
+                if (!(wallSide.Location == WallFaceLocation.Right || wallSide.Location == WallFaceLocation.Left))
                     continue;   //innere Wände nicht berücksichtigen
                 if (wallSide.Segments.Count > 0)
                 {
@@ -180,7 +179,7 @@ namespace Foundation
                     }
 
                     //"Außen" oder "Innen" entsprechend eintragen
-                    var sideName = wallSide.Location == WallFaceLocation.Outside ? ResourceHelper.GetString("strSideRight") : ResourceHelper.GetString("strSideLeft");
+                    var sideName = wallSide.Location == WallFaceLocation.Right ? ResourceHelper.GetString("strSideRight") : ResourceHelper.GetString("strSideLeft");
                     AppendElementInfo("", sideName + " " + CreateUnitFromValue(length, UnitType.Length, AddUnit));
 
                     // Netto Wandfläche - Fensterfläche

@@ -20,9 +20,6 @@ namespace Torvolio.CaltaRa.Elements
         Top,
         Bottom,
         // The first commit's callers name these; each has its own value.
-        Inner, Outer,
-        // the same as the long sides: 072's wall and strip foundation quantities label Outside "Right side" and
-        // Inside / InsideLastSegment "Left side", and count only these as side areas (not the end faces)
-        Outside = Right, Inside = Left, InsideLastSegment = Left,
+        Inner, Outer, Outside, Inside, InsideLastSegment,
     }
 }

@@ -1,0 +1,50 @@
+using System.Collections.Generic;
+using System.Linq;
+using System.Windows.Forms;
+using Torvolio.CaltaRa.Elements;
+using Torvolio.CaltaRa.Model;
+using Torvolio.Tests;
+using Torvolio.ZenlaFen;
+using Xunit;
+using CyApp = Torvolio.CyCore.Application;
+
+namespace Torvolio.PlugIns.ConstructionalParts.Tests
+{
+    /// <summary>Rooms that walls drawn with the wall tool enclose in the plan of a new document.</summary>
+    public partial class ConstructionalPartsTests
+    {
+        /// <summary>Outer walls drawn with "Multi two points" through the given points.</summary>
+        static void Walls(MDIParent window, View2D view, params double[] xy)
+        {
+            ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+            for (int i = 0; i < xy.Length; i += 2)
+                ProgramWindow.Point(xy[i], xy[i + 1]);
+            ProgramWindow.Key(view, Keys.Escape);
+        }
+
+        /// <summary>Edit/Properties of a wall that bounds a room opens the wall's dialog; its list of wall faces names
+        /// the room's face with its side.</summary>
+        [Fact]
+        public void TheWallDialogOfARoomsWallListsTheRoomsFace()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                Walls(window, view, 0, 0, 5, 0, 5, 4, 0, 4, 0, 0);
+                BRoom room = Assert.Single(Inserted<BRoom>(view));
+                CyApp.ActiveDocument.SelectObject(Inserted<BaseWall>(view).First(), true);
+                List<string> faces = null;
+                List<string> answered = ProgramWindow.Answering(form =>
+                {
+                    CyGUI.Base.CyPageDialog dialog = (CyGUI.Base.CyPageDialog)form;
+                    dialog.PageContainer.SelectedPageNode = Nodes(dialog.PageContainer.PageNodes)
+                        .First(n => { dialog.PageContainer.SelectedPageNode = n; return ProgramWindow.AllControls(form).Any(c => c.Name == "cboWallFace"); });
+                    faces = ProgramWindow.AllControls(form).OfType<ComboBox>().Single(c => c.Name == "cboWallFace").Items.Cast<object>().Select(o => o.ToString()).ToList();
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                Assert.Single(answered);
+                Assert.Contains(faces, f => f.StartsWith(room.Props.ObjectName + " ("));
+            });
+        }
+    }
+}
