@@ -29,7 +29,7 @@ namespace Torvolio.PlugIns.Quantities.Tests
         public CyGUI.Base.UpdateDialogDataResult Update(bool toData) { return UpdateDialogData(toData); }
     }
 
-    public class QuantitiesTests
+    public partial class QuantitiesTests
     {
         /// <summary>The apartment's WoflV page shows the enclosed flag of new WoflV data, writes the user's
         /// change back (the data is then kept: no longer new) and refuses data of another kind.</summary>

@@ -2032,8 +2032,10 @@ namespace Torvolio.CaltaRa.Model
 		private Poly3ExList GetAreaPolygons (AreaType areaType)
 		{
 			// the room book's floor, DIN 277 net and WoFlV areas (021 RoomInfo's areaFloor, areaDin277, areaWoFlV); the
-			// quantity survey's net area is the floor area (072 RoomQuantityNode: "ceiling area = floor area")
-			areaType = areaType == AreaType.Floor || areaType == AreaType.Net ? AreaType.FloorArea : areaType == AreaType.Din277 ? AreaType.Din277NetAreaSum : areaType == AreaType.WoFlV ? AreaType.WoFlVArea : areaType;
+			// quantity survey's net area is the floor area (072 RoomQuantityNode: "ceiling area = floor area"); the quantities
+			// panel's ceiling and walls are the ceiling and wall faces of the room's volume solid
+			areaType = areaType == AreaType.Floor || areaType == AreaType.Net ? AreaType.FloorArea : areaType == AreaType.Din277 ? AreaType.Din277NetAreaSum : areaType == AreaType.WoFlV ? AreaType.WoFlVArea
+				: areaType == AreaType.Ceiling ? AreaType.VolumeSolidCeilingArea : areaType == AreaType.Walls ? AreaType.VolumeSolidWallArea : areaType;
 			// get environment
 			BEnvironment environ = AECManager.GetEnvironment (objectDocument);
 			if (environ == null)
