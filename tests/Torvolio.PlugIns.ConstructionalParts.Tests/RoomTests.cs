@@ -46,5 +46,25 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 Assert.Contains(faces, f => f.StartsWith(room.Props.ObjectName + " ("));
             });
         }
+
+        /// <summary>Two rooms of separate walls side by side (5 m x 4 m and 3 m x 3.5 m): each gets a ceiling of its own,
+        /// which cuts the room's height, as in a story of one room.</summary>
+        [Fact]
+        public void TwoRoomsOfSeparateWallsGetACeilingEach()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                Walls(window, view, 0, 0, 5, 0, 5, 4, 0, 4, 0, 0);
+                Walls(window, view, 6, 0, 9, 0, 9, 3.5, 6, 3.5, 6, 0);
+                List<BRoom> rooms = Inserted<BRoom>(view);
+                Assert.Equal(2, rooms.Count);
+                List<BaseCeiling> ceilings = Inserted<BaseCeiling>(view);
+                Assert.Equal(2, ceilings.Count);
+                double height = rooms[0].GetVolume() / rooms[0].Contour.Area;
+                Assert.True(height < rooms[0].Story.Height - 0.1, "the first room is " + height + " high");
+                Assert.Equal(height, rooms[1].GetVolume() / rooms[1].Contour.Area, 6);
+            });
+        }
     }
 }

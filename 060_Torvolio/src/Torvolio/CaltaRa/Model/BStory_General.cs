@@ -1488,33 +1488,43 @@ namespace Torvolio.CaltaRa.Model
                 return;
             }
 
-            BuildCeilingContour(segmentList);
-
-            // Fewer than three points cannot form a ceiling.
-            if (ceilingContour == null || ceilingContour.PointCount <= 2)
+            // One ceiling over each outline of the storey's walls (two buildings apart on the storey have two).
+            BaseObjectCollList automatic = AECManager.GetEnvironment(this.Document).GetObjects(ObjectSearchScope.GivenObject, this, typeof(BaseCeiling));
+            automatic = new BaseObjectCollList(automatic.Cast<BaseCeiling>().Where(c => c.Automatic).ToArray());
+            BaseObjectCollList handledWalls = new BaseObjectCollList();
+            for (Poly2 outline = GetOutlineContour(handledWalls); outline != null; outline = GetOutlineContour(handledWalls))
             {
-                if (ceiling != null)
+                BuildCeilingContour(outline);
+
+                // Fewer than three points cannot form a ceiling.
+                if (ceilingContour == null || ceilingContour.PointCount <= 2)
                 {
-                    Document.Remove(ceiling, Document.UndoMode.IgnoreUndo);
+                    continue;
                 }
 
-                return;
+                ceiling = automatic.Count > 0 ? (BaseCeiling)automatic[0] : null;
+                if (ceiling == null)
+                {
+                    CreateCeiling();
+                }
+                else
+                {
+                    automatic.Remove(ceiling);
+                    ceiling.Contour.CopyValuesFrom(this.ceilingContour);
+                    Vector3 trnsAfter = ceiling.Transformation.ExtractTranslate();
+                    trnsAfter.z = this.Level + ceiling.CeilingProps.Level;
+                    // Contour is stored relative to the ceiling's translation.
+                    ceiling.Contour.Translate(-trnsAfter.x, -trnsAfter.y);
+                    ceiling.Transformation.MoveTo(trnsAfter);
+                    ceiling.ConstructSolidGeometry();
+                    AECManager.ChangeElement(ceiling, reactive);
+                }
             }
 
-            if (ceiling == null)
+            // the ceilings of outlines that are gone
+            foreach (BaseCeiling gone in automatic)
             {
-                CreateCeiling();
-            }
-            else
-            {
-                ceiling.Contour.CopyValuesFrom(this.ceilingContour);
-                Vector3 trnsAfter = ceiling.Transformation.ExtractTranslate();
-                trnsAfter.z = this.Level + ceiling.CeilingProps.Level;
-                // Contour is stored relative to the ceiling's translation.
-                ceiling.Contour.Translate(-trnsAfter.x, -trnsAfter.y);
-                ceiling.Transformation.MoveTo(trnsAfter);
-                ceiling.ConstructSolidGeometry();
-                AECManager.ChangeElement(ceiling, reactive);
+                Document.Remove(gone, Document.UndoMode.IgnoreUndo);
             }
         }
 
@@ -2216,7 +2226,7 @@ namespace Torvolio.CaltaRa.Model
         /// Builds the ceiling outline from the outer outline joined with outside walls and wall
         /// quads, then offsets it by the walls.
         /// </summary>
-        private void BuildCeilingContour(WallSegmentList ignoreWalls)
+        private void BuildCeilingContour(Poly2 outlineContour)
         {
             if (ceilingContour != null)
             {
@@ -2225,7 +2235,6 @@ namespace Torvolio.CaltaRa.Model
 
             ceilingContour = null;
 
-            Poly2 outlineContour = GetOutlineContour();
             if (outlineContour == null || outlineContour.PointCount <= 2)
             {
                 return;
