@@ -314,23 +314,24 @@ internal static unsafe class Module1
     }
 
     /// <summary>
-    /// One face per polygon, one loop each, wound clockwise seen from outside with the normals
-    /// pointing into the solid (the kernel's face convention); texture coordinates are the
-    /// coordinates in the axis plane the face is most parallel to.
+    /// One face per face of the solid (its pieces joined where they make one outline), one loop
+    /// each, wound clockwise seen from outside with the normals pointing into the solid (the
+    /// kernel's face convention); texture coordinates are the coordinates in the axis plane the
+    /// face is most parallel to.
     /// </summary>
     internal static void GetGeometry(int* solid, ref Face[] faces)
     {
-        KernelSolid source = Get(solid);
-        faces = new Face[source.Polygons.Count];
+        List<KeyValuePair<KernelPolygon, List<KernelVertex>>> whole = Get(solid).Faces();
+        faces = new Face[whole.Count];
         for (int i = 0; i < faces.Length; i++)
         {
-            KernelPolygon polygon = source.Polygons[i];
-            int count = polygon.Vertices.Count;
+            KernelPolygon polygon = whole[i].Key;
+            int count = whole[i].Value.Count;
             Vertex[] vertices = new Vertex[count];
             double ax = Math.Abs(polygon.Plane.nx), ay = Math.Abs(polygon.Plane.ny), az = Math.Abs(polygon.Plane.nz);
             for (int k = 0; k < count; k++)
             {
-                KernelVertex vertex = polygon.Vertices[count - 1 - k];
+                KernelVertex vertex = whole[i].Value[count - 1 - k];
                 vertices[k].x = vertex.x / KernelScale;
                 vertices[k].y = vertex.y / KernelScale;
                 vertices[k].z = vertex.z / KernelScale;

@@ -3,6 +3,8 @@ using System.Linq;
 using System.Windows.Forms;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Model;
+using Torvolio.CyCore;
+using Torvolio.CyMath;
 using Torvolio.Tests;
 using Torvolio.ZenlaFen;
 using Xunit;
@@ -64,6 +66,30 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 double height = rooms[0].GetVolume() / rooms[0].Contour.Area;
                 Assert.True(height < rooms[0].Story.Height - 0.1, "the first room is " + height + " high");
                 Assert.Equal(height, rooms[1].GetVolume() / rooms[1].Contour.Area, 6);
+            });
+        }
+
+        /// <summary>A door placed "free" in the back wall of a room of four walls (9 m x 7 m): the room's floor takes in
+        /// the door's niche and keeps the whole room, its area that of the room's outline and the niche.</summary>
+        [Fact]
+        public void ADoorInARoomsWallKeepsTheRoomsFloor()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                Walls(window, view, 0, 0, 9, 0, 9, 7, 0, 7, 0, 0);
+                BRoom room = Assert.Single(Inserted<BRoom>(view));
+                Assert.Equal(room.Contour.Area, room.Floor.GetArea(), 6);
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(9, 7, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                ClickPlugInTool(window, view, "DoorToolDefault", "DoorHowFree");
+                Click(view, map.WCtoDC(new Vector3(4.5, 7, 0)));
+                ProgramWindow.Key(view, Keys.Escape);
+                Assert.Single(Inserted<BaseDoor>(view));
+                room = Assert.Single(Inserted<BRoom>(view));
+                Assert.True(room.Floor.Contour.Area > room.Contour.Area, "the floor takes in the door's niche");
+                Assert.Equal(room.Floor.Contour.Area, room.Floor.GetArea(), 6);
             });
         }
     }

@@ -2,6 +2,7 @@ namespace Torvolio.CyOpenSolid
 {
     using System;
     using System.Collections.Generic;
+    using System.Linq;
 
     /// <summary>
     /// The solid of the kernel: a closed set of planar convex polygons, each facing out of the
@@ -641,6 +642,118 @@ namespace Torvolio.CyOpenSolid
                 }
             }
             this.Polygons = result;
+        }
+
+        /// <summary>
+        /// The faces of the solid as they are handed back: the pieces of one face (same plane, same surface number)
+        /// joined into the face's one outline, as a face that a cut or a concave outline left in pieces is one face of
+        /// the solid; pieces that make no single outline (apart, or round a hole) stay as they are. Each face is a
+        /// piece of it (its plane and surface number) and its outline.
+        /// </summary>
+        public List<KeyValuePair<KernelPolygon, List<KernelVertex>>> Faces()
+        {
+            List<KeyValuePair<KernelPolygon, List<KernelVertex>>> faces = new List<KeyValuePair<KernelPolygon, List<KernelVertex>>>();
+            bool[] taken = new bool[this.Polygons.Count];
+            for (int i = 0; i < this.Polygons.Count; i++)
+            {
+                if (taken[i])
+                {
+                    continue;
+                }
+                KernelPolygon first = this.Polygons[i];
+                List<KernelPolygon> pieces = new List<KernelPolygon>() { first };
+                for (int j = i + 1; j < this.Polygons.Count; j++)
+                {
+                    if (!taken[j] && this.Polygons[j].SurfaceNb == first.SurfaceNb && this.Polygons[j].Plane.SameAs(first.Plane, 1E-09, KernelPlane.Epsilon))
+                    {
+                        pieces.Add(this.Polygons[j]);
+                        taken[j] = true;
+                    }
+                }
+                List<KernelVertex> outline = pieces.Count > 1 ? Outline(pieces) : null;
+                if (outline != null)
+                {
+                    faces.Add(new KeyValuePair<KernelPolygon, List<KernelVertex>>(first, outline));
+                    continue;
+                }
+                foreach (KernelPolygon piece in pieces)
+                {
+                    faces.Add(new KeyValuePair<KernelPolygon, List<KernelVertex>>(piece, piece.Vertices));
+                }
+            }
+            return faces;
+        }
+
+        /// <summary>
+        /// The one outline of pieces of a face: their edges, cut where a corner of another piece lies on them, without
+        /// the edges two pieces share (run both ways); null when these do not make one closed loop.
+        /// </summary>
+        private static List<KernelVertex> Outline(List<KernelPolygon> pieces)
+        {
+            List<KernelVertex> corners = new List<KernelVertex>();
+            foreach (KernelPolygon piece in pieces)
+            {
+                corners.AddRange(piece.Vertices);
+            }
+            List<KernelVertex[]> edges = new List<KernelVertex[]>();
+            foreach (KernelPolygon piece in pieces)
+            {
+                for (int k = 0; k < piece.Vertices.Count; k++)
+                {
+                    KernelVertex a = piece.Vertices[k];
+                    KernelVertex b = piece.Vertices[(k + 1) % piece.Vertices.Count];
+                    double dx = b.x - a.x, dy = b.y - a.y, dz = b.z - a.z;
+                    double length2 = dx * dx + dy * dy + dz * dz;
+                    SortedList<double, KernelVertex> on = new SortedList<double, KernelVertex>();
+                    foreach (KernelVertex c in corners)
+                    {
+                        double t = ((c.x - a.x) * dx + (c.y - a.y) * dy + (c.z - a.z) * dz) / length2;
+                        KernelVertex foot = new KernelVertex(a.x + t * dx, a.y + t * dy, a.z + t * dz);
+                        if (t > 0.0 && t < 1.0 && foot.SamePosition(c, KernelPlane.Epsilon) && !c.SamePosition(a, KernelPlane.Epsilon)
+                            && !c.SamePosition(b, KernelPlane.Epsilon) && !on.Values.Any(v => v.SamePosition(c, KernelPlane.Epsilon)))
+                        {
+                            on.Add(t, c);
+                        }
+                    }
+                    foreach (KernelVertex c in on.Values)
+                    {
+                        edges.Add(new KernelVertex[] { a, c });
+                        a = c;
+                    }
+                    edges.Add(new KernelVertex[] { a, b });
+                }
+            }
+            for (int i = 0; i < edges.Count; i++)
+            {
+                KernelVertex[] edge0 = edges[i];
+                int twin = edges.FindIndex(i + 1, e => e[0].SamePosition(edge0[1], KernelPlane.Epsilon) && e[1].SamePosition(edge0[0], KernelPlane.Epsilon));
+                if (twin >= 0)
+                {
+                    edges.RemoveAt(twin);
+                    edges.RemoveAt(i);
+                    i--;
+                }
+            }
+            if (edges.Count < 3)
+            {
+                return null;
+            }
+            List<KernelVertex> loop = new List<KernelVertex>();
+            KernelVertex[] edge = edges[0];
+            edges.RemoveAt(0);
+            loop.Add(edge[0]);
+            while (!edge[1].SamePosition(loop[0], KernelPlane.Epsilon))
+            {
+                int next = edges.FindIndex(e => e[0].SamePosition(edge[1], KernelPlane.Epsilon));
+                if (next < 0)
+                {
+                    return null;
+                }
+                edge = edges[next];
+                edges.RemoveAt(next);
+                loop.Add(edge[0]);
+            }
+            return edges.Count == 0 ? loop : null;
         }
 
         /// <summary>
