@@ -1,0 +1,96 @@
+using System.Collections.Generic;
+using System.Linq;
+using System.Windows.Forms;
+using Torvolio.CaltaRa.Elements;
+using Torvolio.CaltaRa.Model;
+using Torvolio.CyCore;
+using Torvolio.CyMath;
+using Torvolio.Tests;
+using Torvolio.ZenlaFen;
+using Xunit;
+using CyApp = Torvolio.CyCore.Application;
+
+namespace Torvolio.PlugIns.ConstructionalParts.Tests
+{
+    /// <summary>Rooms that walls drawn with the wall tool enclose in the plan of a new document.</summary>
+    public partial class ConstructionalPartsTests
+    {
+        /// <summary>Outer walls drawn with "Multi two points" through the given points.</summary>
+        static void Walls(MDIParent window, View2D view, params double[] xy)
+        {
+            ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+            for (int i = 0; i < xy.Length; i += 2)
+                ProgramWindow.Point(xy[i], xy[i + 1]);
+            ProgramWindow.Key(view, Keys.Escape);
+        }
+
+        /// <summary>Edit/Properties of a wall that bounds a room opens the wall's dialog; its list of wall faces names
+        /// the room's face with its side.</summary>
+        [Fact]
+        public void TheWallDialogOfARoomsWallListsTheRoomsFace()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                Walls(window, view, 0, 0, 5, 0, 5, 4, 0, 4, 0, 0);
+                BRoom room = Assert.Single(Inserted<BRoom>(view));
+                CyApp.ActiveDocument.SelectObject(Inserted<BaseWall>(view).First(), true);
+                List<string> faces = null;
+                List<string> answered = ProgramWindow.Answering(form =>
+                {
+                    CyGUI.Base.CyPageDialog dialog = (CyGUI.Base.CyPageDialog)form;
+                    dialog.PageContainer.SelectedPageNode = Nodes(dialog.PageContainer.PageNodes)
+                        .First(n => { dialog.PageContainer.SelectedPageNode = n; return ProgramWindow.AllControls(form).Any(c => c.Name == "cboWallFace"); });
+                    faces = ProgramWindow.AllControls(form).OfType<ComboBox>().Single(c => c.Name == "cboWallFace").Items.Cast<object>().Select(o => o.ToString()).ToList();
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                Assert.Single(answered);
+                Assert.Contains(faces, f => f.StartsWith(room.Props.ObjectName + " ("));
+            });
+        }
+
+        /// <summary>Two rooms of separate walls side by side (5 m x 4 m and 3 m x 3.5 m): each gets a ceiling of its own,
+        /// which cuts the room's height, as in a story of one room.</summary>
+        [Fact]
+        public void TwoRoomsOfSeparateWallsGetACeilingEach()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                Walls(window, view, 0, 0, 5, 0, 5, 4, 0, 4, 0, 0);
+                Walls(window, view, 6, 0, 9, 0, 9, 3.5, 6, 3.5, 6, 0);
+                List<BRoom> rooms = Inserted<BRoom>(view);
+                Assert.Equal(2, rooms.Count);
+                List<BaseCeiling> ceilings = Inserted<BaseCeiling>(view);
+                Assert.Equal(2, ceilings.Count);
+                double height = rooms[0].GetVolume() / rooms[0].Contour.Area;
+                Assert.True(height < rooms[0].Story.Height - 0.1, "the first room is " + height + " high");
+                Assert.Equal(height, rooms[1].GetVolume() / rooms[1].Contour.Area, 6);
+            });
+        }
+
+        /// <summary>A door placed "free" in the back wall of a room of four walls (9 m x 7 m): the room's floor takes in
+        /// the door's niche and keeps the whole room, its area that of the room's outline and the niche.</summary>
+        [Fact]
+        public void ADoorInARoomsWallKeepsTheRoomsFloor()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                Walls(window, view, 0, 0, 9, 0, 9, 7, 0, 7, 0, 0);
+                BRoom room = Assert.Single(Inserted<BRoom>(view));
+                Assert.Equal(room.Contour.Area, room.Floor.GetArea(), 6);
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(9, 7, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                ClickPlugInTool(window, view, "DoorToolDefault", "DoorHowFree");
+                Click(view, map.WCtoDC(new Vector3(4.5, 7, 0)));
+                ProgramWindow.Key(view, Keys.Escape);
+                Assert.Single(Inserted<BaseDoor>(view));
+                room = Assert.Single(Inserted<BRoom>(view));
+                Assert.True(room.Floor.Contour.Area > room.Contour.Area, "the floor takes in the door's niche");
+                Assert.Equal(room.Floor.Contour.Area, room.Floor.GetArea(), 6);
+            });
+        }
+    }
+}
