@@ -1,6 +1,8 @@
 using System;
+using System.Collections.Generic;
 using System.Linq;
 using System.Reflection;
+using System.Windows.Forms;
 using FenviVan.MelvaTix.Elements.Roof;
 using ProjectWizard;
 using Torvolio.CaltaRa;
@@ -9,10 +11,14 @@ using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Settings;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.Tests;
 using Xunit;
+using Application = Torvolio.CyCore.Application;
 
 namespace Torvolio.PlugIns.StartWizard.Tests
 {
@@ -53,6 +59,63 @@ namespace Torvolio.PlugIns.StartWizard.Tests
                 BaseObjectCollList roofs = environment.GetObjects(ObjectSearchScope.GivenObject, building.Stories[0], typeof(BaseRoofShape), true);
                 BaseRoofShape roofShape = Assert.IsAssignableFrom<BaseRoofShape>(Assert.Single(roofs));
                 Assert.Equal(4, roofShape.FindChildren(typeof(BaseRoofSection), false).Count);
+            });
+        }
+
+        /// <summary>
+        /// "Don't show again" ticked in the start dialog (Start > Select project) is what the settings read at the
+        /// next start.
+        /// </summary>
+        [Fact]
+        public void TheStartDialogsDontShowAgainIsReadAtTheNextStart()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering(form =>
+                {
+                    ProgramWindow.AllControls(form).OfType<CheckBox>().Single(c => c.Name == "chkHideDialog").Checked = true;
+                    return form.CancelButton as Button;
+                }, () => window.InvokeToolClickEvent(ResourceHelper.GetGuid("PlugInMenuSelectProjects").ToString()));
+
+                AppSettings next = new AppSettings();
+                next.ReadDefaults_1();
+                Assert.False(next.Message.MessageStates[StartWizard.ShowWizardMessageId]);
+            });
+        }
+
+        /// <summary>
+        /// Start > New project without a 3D view: the steps are numbered 2 to 4 of 4, the floor plan step with its
+        /// default values reports no error, the roof step previews the roof, and after Finish a
+        /// click places the plan: four walls in the first story and the hipped roof on the story the roof step adds.
+        /// </summary>
+        [Fact]
+        public void TheProjectWizardsFinishPlacesWallsAndRoofOfThePlan()
+        {
+            ProgramWindow.Run(window =>
+            {
+                List<string> pages = new List<string>();
+                int roofPreview = 0;
+                ProgramWindow.Answering(form =>
+                {
+                    CyWizard wizard = form as CyWizard;
+                    if (wizard == null)
+                        return ProgramWindow.Confirm(form);
+                    CyWizardPage page = ProgramWindow.AllControls(wizard).OfType<CyWizardPage>().Single();
+                    List<Control> controls = ProgramWindow.AllControls(page).ToList();
+                    controls.OfType<CheckBox>().Where(c => c.Name == "chk3DView").ToList().ForEach(c => c.Checked = false);
+                    pages.Add(page.Text + string.Concat(controls.OfType<Label>().Where(l => l.Name.StartsWith("lblError")).Select(l => l.Text)));
+                    if (page is NewRoofPage)
+                        roofPreview = ((NewRoofPage)page).Preview.CurrentObject.ChildCount;
+                    return wizard.btnNext;
+                }, () => window.InvokeToolClickEvent(ResourceHelper.GetGuid("PlugInMenuLoadProject").ToString()));
+
+                Assert.Equal(new[] { "Project", "Step 2 of 4: Project settings", "Step 3 of 4: Floor plan", "Step 4 of 4: Roof" }, pages);
+                Assert.Equal(1, roofPreview);
+                Assert.Equal(Tool.Result.Finish, ProgramWindow.Point(0, 0));
+                BEnvironment environment = AECManager.GetEnvironment(Application.ActiveDocument);
+                BBuilding building = environment.CurrentBuilding;
+                Assert.Equal(4, environment.GetObjects(ObjectSearchScope.GivenObject, building.Stories[0], typeof(BaseWall)).Count);
+                Assert.Single(environment.GetObjects(ObjectSearchScope.GivenObject, building.Stories[1], typeof(BaseRoofShape), true));
             });
         }
     }

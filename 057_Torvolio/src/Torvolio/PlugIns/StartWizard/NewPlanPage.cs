@@ -173,8 +173,8 @@ namespace Torvolio.PlugIns.StartWizard
         protected override void OnInitDialogPage(object sender, CyInitDialogEventArgs e)
         {
             // Set dialog caption
-            this.Text = string.Format(ResourceHelper.GetString("strTitlePages"), Data.DialogDataObjects.IndexOf(Data) + 1,
-                Data.DialogDataObjects.Count) + this.Text;
+            this.Text = string.Format(ResourceHelper.GetString("strTitlePages"), ParentWizard.WizardPages.IndexOf(this) + 1,
+                ParentWizard.WizardPages.Count) + this.Text;
         }
 
         #endregion

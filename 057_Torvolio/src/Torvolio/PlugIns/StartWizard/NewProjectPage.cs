@@ -140,10 +140,10 @@ namespace Torvolio.PlugIns.StartWizard
         /// <param name="e">Additional data for the event carried by an instance of the CyInitDialogEventArgs class.</param>    
         protected override void OnInitDialogPage(object sender, CyInitDialogEventArgs e)
         {
-            // The title prefix is built from this data object's position. For example, the third
-            // of five objects gives the arguments 3 and 5.
+            // The title prefix is built from this page's position among the wizard's pages (the
+            // story data has no page of its own). For example, the second of four pages gives 2 and 4.
             base.Text = String.Format(ResourceHelper.GetString("strTitlePages"),
-                base.Data.DialogDataObjects.IndexOf(base.Data) + 1, base.Data.DialogDataObjects.Count) + base.Text;
+                ParentWizard.WizardPages.IndexOf(this) + 1, ParentWizard.WizardPages.Count) + base.Text;
 
             // While this flag is set, UpdateDialogData returns Unrecognized. The control changes
             // below fire OnWizardPageChanged and must not write half-filled controls back to the
@@ -234,12 +234,12 @@ namespace Torvolio.PlugIns.StartWizard
 
             // it can happen that the inserted title is inserted twice
             var title = String.Format(ResourceHelper.GetString("strTitlePages"),
-                base.Data.DialogDataObjects.IndexOf(base.Data) + 1, base.Data.DialogDataObjects.Count);
+                ParentWizard.WizardPages.IndexOf(this) + 1, ParentWizard.WizardPages.Count);
             // OnInitDialogPage already adds the page prefix, so it is added only when missing.
             if (!Text.Contains(title))
             {
                 base.Text = String.Format(ResourceHelper.GetString("strTitlePages"),
-                    base.Data.DialogDataObjects.IndexOf(base.Data) + 1, base.Data.DialogDataObjects.Count) + base.Text;
+                    ParentWizard.WizardPages.IndexOf(this) + 1, ParentWizard.WizardPages.Count) + base.Text;
             }
         }
 

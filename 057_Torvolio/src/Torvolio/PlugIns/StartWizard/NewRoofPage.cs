@@ -179,8 +179,8 @@ namespace Torvolio.PlugIns.StartWizard
             CyInitDialogEventArgs e)
         {
             Text = string.Format(ResourceHelper.GetString("strTitlePages"), 
-                Data.DialogDataObjects.IndexOf(Data)+1,
-                Data.DialogDataObjects.Count) + 
+                ParentWizard.WizardPages.IndexOf(this) + 1,
+                ParentWizard.WizardPages.Count) + 
                 Text;
 
             cboAlignment.Items.Clear();
@@ -1029,13 +1029,13 @@ namespace Torvolio.PlugIns.StartWizard
                         // cladding otherwise.
                         if (roofData.AttikaRoof)
                         {
-                            loStyleProps.Materials[1] = (IAECMaterial) AECManager.MaterialDatabase.FindMaterial(
-                                AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatCeilingCommon"));
+                            loStyleProps.Materials[1] = (IAECMaterial) AECManager.MaterialDatabase.CreateMaterial(
+                                AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatCeilingCommon"), false, true);
                         }
                         else
                         {
-                            loStyleProps.Materials[1] = (IAECMaterial) AECManager.MaterialDatabase.FindMaterial(
-                                AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatRoofCladding"));
+                            loStyleProps.Materials[1] = (IAECMaterial) AECManager.MaterialDatabase.CreateMaterial(
+                                AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatRoofCladding"), false, true);
                         }
                         
                         BaseRoof loBaseRoof = new BaseRoof(loStyleProps, true);

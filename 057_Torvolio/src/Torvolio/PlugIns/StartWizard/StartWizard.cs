@@ -321,7 +321,7 @@ namespace Torvolio.PlugIns.StartWizard
                 // store new dialog settings
                 MessageSettings messageSettings = Application.Settings.Message;
 
-                string categoryName = messageSettings.GetCategoryName(CyConfigCategoryType.General);
+                string categoryName = messageSettings.GetCategoryName(CyConfigCategoryType.DefaultDialogData);
                 CyDialogDefaultsEventArgs e = new CyDialogDefaultsEventArgs();
                 e.ConfigCategory = GlobalConfig.Categories[categoryName, true];
                 messageSettings.WriteDefaults(e);
@@ -534,7 +534,7 @@ namespace Torvolio.PlugIns.StartWizard
 
                  // Update scale of view.
                 ViewMan2D viewMan2D = null;
-                BView2D activeView = Application.ActiveView.ViewMap.ViewFoil as BView2D;
+                BView2D activeView = Application.ActiveView?.ViewMap.ViewFoil as BView2D;
 
                 if (activeView != null)
                 {
@@ -996,15 +996,15 @@ namespace Torvolio.PlugIns.StartWizard
                 if (newRoofData.AttikaRoof)
                 {
                     roofShapeProps.Materials[1] =
-                        AECManager.MaterialDatabase.FindMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatCeilingCommon")).Clone() as AECMaterial;
+                        AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatCeilingCommon"), false, true);
 
-                    AECMaterial material = AECManager.MaterialDatabase.FindMaterial(
-                        AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatCeilingCommon")).Clone() as AECMaterial;
+                    AECMaterial material = AECManager.MaterialDatabase.CreateMaterial(
+                        AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatCeilingCommon"), false, true);
 
                     ((AECMaterial)roofShapeProps.Materials[1]).CopyValuesFrom(material);
 
                     roofShapeProps.Materials[11] =
-                        AECManager.MaterialDatabase.FindMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatCeilingCommon")).Clone() as AECMaterial;
+                        AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatCeilingCommon"), false, true);
 
                     roofShapeProps.CladdingProps.WithGuttering = false;
                     roofShapeProps.CladdingProps.WithRidgeTiles = false;

@@ -714,6 +714,10 @@ namespace Torvolio.CyGUI.Base
 		/// <param name="e">The event arguments.</param>
 		protected virtual void OnWizardClosing(object sender, System.ComponentModel.CancelEventArgs e)
 		{
+            // Mono closes a modal wizard as soon as the Finish button hands the form its DialogResult, before the
+            // button's Click handler has run: such a close is taken as Finish.
+            if(!this.userClosing && this.DialogResult == DialogResult.OK && this.LastPageActive)
+                OnBtnNextClick(this.btnNext, EventArgs.Empty);
             FormClosingEventArgs eCasted = e as FormClosingEventArgs;
 			// A close not started by a button here and not by the user, for example one requested
 			// by the system or the owner, is refused.

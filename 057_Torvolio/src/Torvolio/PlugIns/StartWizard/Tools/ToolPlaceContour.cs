@@ -80,11 +80,13 @@ namespace Torvolio.PlugIns.StartWizard.Tools
             cs.Lines3DClear();
 
             ISceneNode constructionNode = construction.GetVisualizationObject();
+            // The node of an element of one solid is that solid's own node, without children.
+            ISceneNode tintedNode = constructionNode.ChildCount > 0 ? constructionNode.GetChild(0) : constructionNode;
             // Child 0 gets a fresh material so the green half-transparent tint does not change a
             // shared material.
-            constructionNode.GetChild(0).Material = SceneManager.CreateBaseMaterial();
-            constructionNode.GetChild(0).Material.BaseColor = new Color4(System.Drawing.Color.Green);
-            constructionNode.GetChild(0).Material.Transparency = 0.5;
+            tintedNode.Material = SceneManager.CreateBaseMaterial();
+            tintedNode.Material.BaseColor = new Color4(System.Drawing.Color.Green);
+            tintedNode.Material.Transparency = 0.5;
 
             cs.Cursor3D = constructionNode;
             // Only the first solid's faces are drawn as preview lines.
