@@ -127,7 +127,7 @@ namespace Brivelin.UpdateTray.Tests
 
         /// <summary>The update folder offers an update of the installed program (version 1.0 in the machine's list of
         /// installed programs): at start the program shows it as a new update, and OK on it (offered checked) confirms
-        /// it for the download, which then fetches it.</summary>
+        /// it and starts its download, which fetches it; the tray lists it.</summary>
         [Fact]
         public void NewUpdateShownAtStartIsConfirmedAndDownloaded()
         {
@@ -162,11 +162,16 @@ namespace Brivelin.UpdateTray.Tests
 
                 Assert.Contains("Service pack 98", Assert.Single(shown));
                 UpdateInfo update = UpdateManager.UpdateInformation.Categories.Single().Infos.Single();
-                Assert.Equal(UpdateStatusType.Confirmed, update.Status.UpdateStatus);
-                UpdateManager.DownloadConfirmedComponents();
                 for (int i = 0; i < 100 && !File.Exists(update.GetLocalPath()); i++)
                     Thread.Sleep(100);
                 Assert.Equal("Setup.exe", File.ReadAllText(update.GetLocalPath()));
+                TrayIcon tray = new TrayIcon();
+                try
+                {
+                    tray.Show();
+                    Assert.Contains("Service pack 98", Assert.Single(UpdateStatus(tray)));
+                }
+                finally { Member<NotifyIcon>(tray, "notifyIcon").Visible = false; tray.Dispose(); }
             }
             finally
             {

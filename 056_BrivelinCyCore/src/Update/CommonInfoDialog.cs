@@ -189,9 +189,10 @@ namespace Torvolio.CyCore.Update
 				{
 					updateTimer.Stop();
 					SetRequestedStatusForSelectedItems();
-					// Saves the DownloadRequested flags just set, so the background download logic
-					// can see them.
+					// Saves the DownloadRequested flags just set and starts the download of the
+					// confirmed components.
 					UpdateManager.WriteUpdateStatus();
+					UpdateManager.DownloadConfirmedComponents();
 				}
 			}
 
