@@ -31,9 +31,14 @@ namespace System.Management
                 properties.Add(new PropertyData(value.Key, value.Value));
         }
 
-        public IEnumerator GetEnumerator()
+        public List<PropertyData>.Enumerator GetEnumerator()
         {
             return properties.GetEnumerator();
+        }
+
+        IEnumerator IEnumerable.GetEnumerator()
+        {
+            return GetEnumerator();
         }
     }
 

@@ -14,9 +14,14 @@ namespace System.Management
             this.objects = objects;
         }
 
-        public IEnumerator GetEnumerator()
+        public List<ManagementObject>.Enumerator GetEnumerator()
         {
             return objects.GetEnumerator();
+        }
+
+        IEnumerator IEnumerable.GetEnumerator()
+        {
+            return GetEnumerator();
         }
     }
 }

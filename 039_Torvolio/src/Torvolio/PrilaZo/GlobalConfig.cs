@@ -1,3 +1,4 @@
+extern alias Wmi;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -170,7 +171,7 @@ namespace Torvolio.PrilaZo
                 try
                 {
                     // Detect Nvidia
-                    var searcher = new ManagementObjectSearcher("SELECT * FROM Win32_VideoController");
+                    var searcher = new Wmi::System.Management.ManagementObjectSearcher("SELECT * FROM Win32_VideoController");
                     foreach (var videoChip in searcher.Get())
                     {
                         foreach (var prop in videoChip.Properties)
