@@ -160,8 +160,8 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
 
         /// <summary>A polygon closed by a click on its first point, and Enter pressed after it (no new polygon begun):
         /// one closed polygon, no empty one. Its properties dialog comes up without an error (the fill page's size was
-        /// missing, and the dialog's layout threw), gets a hatch chosen in the fill dialog of its filling preview, and
-        /// the polygon is filled with it; Undo gives back the polygon without its fill.</summary>
+        /// missing, and the dialog's layout threw), shows its fill page laid out within it, gets a hatch chosen in the
+        /// fill dialog of its filling preview, and the polygon is filled with it; Undo gives back the polygon without its fill.</summary>
         [Fact]
         public void AClosedPolygonGetsAHatchInItsPropertiesDialog()
         {
@@ -182,9 +182,15 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                 // (the window's error handler writes what the window throws to the program's log)
                 string log = Torvolio.PrilaZo.LogFileWriter.GetLogFileName();
                 int logged = System.IO.File.Exists(log) ? System.IO.File.ReadAllText(log).Length : 0;
+                List<Control> overlapping = null;
                 ProgramWindow.Answering(form =>
                 {
                     List<Control> controls = ProgramWindow.AllControls(form).ToList();
+                    // the fill page lies within the dialog, its controls side by side within their groups
+                    Control page = controls.FirstOrDefault(c => c is Torvolio.PlugIns.Graphics2D.Filled2DPropertyPage);
+                    if (page != null && overlapping == null)
+                        overlapping = ProgramWindow.AllControls(page).Where(c => c.Parent is GroupBox).Prepend(page).Where(c => !c.Parent.ClientRectangle.Contains(c.Bounds)
+                            || (c != page && c.Parent.Controls.Cast<Control>().Any(o => o != c && o.Bounds.IntersectsWith(c.Bounds)))).ToList();
                     Infragistics.Win.UltraWinEditors.UltraOptionSet style = controls.OfType<Infragistics.Win.UltraWinEditors.UltraOptionSet>().FirstOrDefault();
                     if (style != null)
                     {
@@ -202,6 +208,7 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                     }
                     return System.Windows.Forms.Application.OpenForms.Cast<Form>().Count(f => f.Modal && f.Visible) == 1 ? ProgramWindow.Confirm(form) : null;
                 }, () => window.InvokeToolClickEvent("EditProperties"));
+                Assert.Empty(overlapping);
                 Assert.DoesNotContain("OnThreadException", System.IO.File.Exists(log) ? System.IO.File.ReadAllText(log).Substring(logged) : "");
                 Assert.Equal(Torvolio.CyGUI.Drawing.FillStyle.Hatch, poly.Props2D.FillProps.FillStyle);
                 // (Undo puts back a copy of the polygon as it was)
