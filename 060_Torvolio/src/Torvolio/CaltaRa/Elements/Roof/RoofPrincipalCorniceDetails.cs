@@ -667,9 +667,10 @@ namespace Torvolio.CaltaRa.Elements.Roof
 
                 // The eaves board is published here so the verge pass can saw against it, and its
                 // partner board travels in Tag; vertBoard may be null when the overhang leaves no
-                // room for it.
+                // room for it, and both are null for a type without boards (the default, nothing).
                 edge.Info.NcComponent = hortBoard;
-                hortBoard.Tag = vertBoard;
+                if (hortBoard != null)
+                    hortBoard.Tag = vertBoard;
                 return true;
             }
             catch (Exception e)
