@@ -2763,11 +2763,13 @@ namespace Torvolio.CySolid
 		/// </summary>
 		private static bool MergeNextPrimitives(SolidCollList list)
 		{
-			SolidCollList solidCollList = null;
 			SolidCollList solidCollList2 = null;
-			SolidCollList solidCollList3 = null;
 			foreach (Solid item in list)
 			{
+				// The neighbours are collected anew for each solid: those of an earlier one may hold this solid
+				// itself, whose union with itself is no merge.
+				SolidCollList solidCollList = null;
+				SolidCollList solidCollList3 = null;
 				FaceData data = item.tag as FaceData;
 				if (data == null || (data.GeometryType != SolidGeometryType.TriangularPrism && data.GeometryType != SolidGeometryType.RectangularPrism))
 				{
