@@ -155,16 +155,16 @@ namespace Torvolio.CyCore
 			rightHalf.Closed = true;
 			viewMan.InsertPoly2(this, Project(viewMan, rightHalf), lineProps, new FillProperties(FillStyle.Solid, Color.White), flags, this.DrawingPriority);
 
-			// the "N" stands beyond the tip, upright in the direction of north
+			// the "N" stands beyond the tip, upright in the direction of north, drawn in lines as the arrow's
+			// outline (the north arrow page's preview recolours the line of each of the arrow's objects)
 			double letterHeight = 0.3 * props.Size.y;
 			Vector2 letterPosition = tip.AddedToPoint(0.1 * props.Size.y, north);
-			double angle = Math.Atan2(east.y, east.x);
-			using (Font font = new Font(FontFamily.GenericSansSerif, 10.0f, FontStyle.Bold))
+			Vector2 bottomLeft = letterPosition.AddedToPoint(0.3 * letterHeight, east.Inverted());
+			Vector2 bottomRight = letterPosition.AddedToPoint(0.3 * letterHeight, east);
+			Vector2[] strokes = { bottomLeft, bottomLeft.AddedToPoint(letterHeight, north), bottomRight, bottomRight.AddedToPoint(letterHeight, north) };
+			for (int i = 1; i < strokes.Length; i++)
 			{
-				V2DText letter = new V2DText(new Vector2(viewMan.WCtoViewManC(new Vector3(letterPosition.x, letterPosition.y, 0.0))),
-					"N", font, letterHeight, 0.8 * letterHeight, true, angle, Color.Black, 1,
-					HAlignment.Center, VAlignment.Bottom, flags, this.DrawingPriority);
-				viewMan.InsertV2DObject(this, letter);
+				viewMan.InsertLineSegment(this, new Vector3(strokes[i - 1].x, strokes[i - 1].y, 0.0), new Vector3(strokes[i].x, strokes[i].y, 0.0), lineProps, flags, this.DrawingPriority);
 			}
 		}
 
