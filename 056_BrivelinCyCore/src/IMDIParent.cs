@@ -100,6 +100,9 @@ namespace Torvolio.CyCore
 
 		void AddPlugInMenuEntry(PlugInMenuEntry menuEntry);
 
+		/// <summary>Adds the image of a plug-in menu entry to the window's menu images; returns its index.</summary>
+		int AddPlugInMenuImage(Image menuImage, Color transparentColor);
+
 		void PlugInMenubarAddMenu(Guid menuID, string menuText, Image menuImage, string ribbonTabKey = null, string ribbonGroupKey = null);
 
 		void PlugInMenubarAddMenuEntries(Guid menuID, ImageList entryImages, MenuEntryList menuEntryList);

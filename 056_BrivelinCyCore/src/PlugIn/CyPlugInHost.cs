@@ -358,6 +358,11 @@ namespace Torvolio.CyCore.PlugIn
 				return -1;
 			}
 
+			// the window draws the plug-ins' menu entries with its own menu images
+			if (Application.MDIParent != null)
+			{
+				return Application.MDIParent.AddPlugInMenuImage(image, Color.Transparent);
+			}
 			this.menuImages.Images.Add(image);
 			return this.menuImages.Images.Count - 1;
 		}
