@@ -166,6 +166,24 @@ Public Class C1AssistentTests
             End Sub)
     End Sub
 
+    ''' <summary>The aircrete basement template (101 005) finds the aircrete materials it names in the material database,
+    ''' builds its walls and slab of them and is calculated (without these materials its walls and slab were left out, the
+    ''' net fell apart and the solver stopped on a singular system).</summary>
+    <Fact>
+    Public Sub TheAircreteBasementTemplateIsCalculated()
+        ProgramWindow.Run(
+            Sub(window)
+                Dim answered = BuildTemplate(window, Start(window), 1, "Button_Keller_YTONG")
+                Assert.DoesNotContain(answered, Function(a) a.Contains("#20914") OrElse a.Contains("fehlgeschlagen"))
+                Dim detail = CType(PsiThermPlugIn.PsiThermObject.GetCurrentDetail(CyApp.ActiveView), PsiDetailElement)
+                Dim areas = detail.Foil.BaseObjectList.Cast(Of Object)().OfType(Of SuperElementPoly)().ToList()
+                Assert.Contains(areas, Function(a) a.SuperProps.Lambda = 0.08)
+                Assert.Contains(areas, Function(a) a.SuperProps.Lambda = 0.14)
+                Assert.True(detail.IsCalculated())
+                Assert.True(Result(detail, "Value_L2D") > 0)
+            End Sub)
+    End Sub
+
     ''' <summary>The supplement 2 form lists the entries of its navigation data in each of its five trees, its construction
     ''' tabs captioned; selecting one (in another construction tab than the one shown first, clicked by its caption) shows its
     ''' details, OK opens its detail in the builder of its area; Cancel closes the form without opening one.</summary>
