@@ -153,14 +153,16 @@ namespace Brivelin.UpdateTray.Tests
                     {
                         List<Control> controls = All(box).ToList();
                         shown.Add(string.Join(", ", controls.OfType<ListBox>().SelectMany(l => l.Items.Cast<object>())));
-                        controls.OfType<Button>().First(b => b.Text.Replace("&", "") == "OK").PerformClick();
+                        // OK on the new update; when its download is done by then, the program offers to install it:
+                        // No to that.
+                        controls.OfType<Button>().First(b => b.Text.Replace("&", "") == "OK" || b.Text.Replace("&", "") == "No").PerformClick();
                     }
                 };
                 user.Start();
                 try { Torvolio.CyCore.Update.Updater.ShowUpdatesOnStartup(); }
                 finally { user.Stop(); user.Dispose(); }
 
-                Assert.Contains("Service pack 98", Assert.Single(shown));
+                Assert.Contains("Service pack 98", shown.First());
                 UpdateInfo update = UpdateManager.UpdateInformation.Categories.Single().Infos.Single();
                 for (int i = 0; i < 100 && !File.Exists(update.GetLocalPath()); i++)
                     Thread.Sleep(100);
