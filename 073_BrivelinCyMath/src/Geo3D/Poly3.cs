@@ -1671,6 +1671,16 @@ namespace Torvolio.CyMath.Geo3D
 			{
 				return false;
 			}
+			// Membership is checked in one direction only, so repeated points can make different
+			// point sets compare equal. It comes before the areas, which take a projection of each
+			// polygon into its plane: most polygons compared differ in their points.
+			foreach (Vector3 p3 in this.points)
+			{
+				if (!poly.IsPointOfPoly(p3, compareNearEqual))
+				{
+					return false;
+				}
+			}
 			// Areas are compared without their sign, so the same points with the opposite winding
 			// still count as equal.
 			double area = this.SignedArea;
@@ -1678,15 +1688,6 @@ namespace Torvolio.CyMath.Geo3D
 			if (!Util.NearEqual(Util.Abs(area), Util.Abs(areaOther)))
 			{
 				return false;
-			}
-			// Membership is checked in one direction only, so repeated points can make different
-			// point sets compare equal.
-			foreach (Vector3 p3 in this.points)
-			{
-				if (!poly.IsPointOfPoly(p3, compareNearEqual))
-				{
-					return false;
-				}
 			}
 			return true;
 		}
