@@ -2722,9 +2722,18 @@ namespace Torvolio.CySolid
 			// Clear only detaches the pieces, because they are now owned by the result list.
 			localSolidCollList7.Clear();
 			Solid.OptimizePrimitives(localSolidCollList, settings);
-			localSolidCollList.Translate(vector2);
-			localSolidCollList.Rotate(Vector3.zeroVector, Vector3.unitZ, num2);
-			localSolidCollList.Translate(vector);
+			// The pieces are moved back only where the solid was moved, and their face data, made where
+			// they lay, no longer fits them then.
+			if (data.OptimizeLocation || data.RecursionDepth == 2)
+			{
+				localSolidCollList.Translate(vector2);
+				localSolidCollList.Rotate(Vector3.zeroVector, Vector3.unitZ, num2);
+				localSolidCollList.Translate(vector);
+				foreach (Solid item6 in localSolidCollList)
+				{
+					item6.tag = null;
+				}
+			}
 			return localSolidCollList;
 		}
 
@@ -2740,8 +2749,12 @@ namespace Torvolio.CySolid
 			}
 			foreach (Solid item in list)
 			{
-				// The tag is overwritten with cached face data that the merge passes rely on.
-				item.tag = new FaceData(item);
+				// The tag is overwritten with cached face data that the merge passes rely on. Pieces that
+				// come back from a deeper level, where they were not moved, keep the face data made there.
+				if (!(item.tag is FaceData))
+				{
+					item.tag = new FaceData(item);
+				}
 			}
 			int num = 0;
 			bool flag;
@@ -2783,6 +2796,14 @@ namespace Torvolio.CySolid
 					}
 					FaceData otherData = item2.tag as FaceData;
 					if (otherData == null || data.GeometryType != otherData.GeometryType)
+					{
+						continue;
+					}
+					// A face that two prisms share lies in the bounds of both: a pair whose bounds lie apart by
+					// more than the point tolerance shares none, and its faces are not compared.
+					if (otherData.Bounds.min.x > data.Bounds.max.x + Util.Epsilon || otherData.Bounds.max.x < data.Bounds.min.x - Util.Epsilon
+						|| otherData.Bounds.min.y > data.Bounds.max.y + Util.Epsilon || otherData.Bounds.max.y < data.Bounds.min.y - Util.Epsilon
+						|| otherData.Bounds.min.z > data.Bounds.max.z + Util.Epsilon || otherData.Bounds.max.z < data.Bounds.min.z - Util.Epsilon)
 					{
 						continue;
 					}
@@ -3068,6 +3089,15 @@ namespace Torvolio.CySolid
 				double localV = solid.Volume();
 				for (int i = 0; i < list.Count; i++)
 				{
+					// Once a cut has taken a piece off, the rest no longer has the volume that the cuts are
+					// checked against, so no later plane can pass: the rest is handed over whole at once
+					// instead of being cut and put back for every plane left.
+					if (!Util.NearEqual(localV, solid.Volume()))
+					{
+						flag = false;
+						output.Add(solid);
+						break;
+					}
 					Plane localP = list[i];
 					Solid solidAbove = new Solid();
 					Solid solidBelow = new Solid();
