@@ -63,14 +63,16 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 			props.Data.fRs = kind == 0 ? 0.25 : rs;
 		}
 
-		/// <summary>The running tool's material: a material of the database.</summary>
-		static void UseMaterial(string name)
+		/// <summary>The running tool's material: a material of the database, with the given λ if one is given.</summary>
+		static void UseMaterial(string name, double lambda = 0)
 		{
 			Tool tool = CyApp.ActiveDocument.ToolStack.Peek();
 			SuperElementBaseProperties props = tool.Properties.Cast<object>().OfType<SuperElementBaseProperties>().Single();
 			AECMaterial material = AECManager.MaterialDatabase.FindMaterial(name);
 			Assert.NotNull(material);
 			((AECMaterial)props.Material).CopyValuesFrom(material);
+			if (lambda > 0)
+				((AECMaterial)props.Material).SetThermalConductivity(lambda);
 		}
 
 		/// <summary>A wall of 0.2 m reinforced concrete (rectangle tool) and 0.16 m insulation (polygon tool), 1 m
@@ -91,19 +93,24 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 			UseMaterial("Beiblatt 2 - Dämmung");
 			foreach (double[] p in new[] { new[] { 0.2, 0.0 }, new[] { 0.36, 0.0 }, new[] { 0.36, 1.0 }, new[] { 0.2, 1.0 }, new[] { 0.2, 0.0 } })
 				ProgramWindow.Point(p[0], p[1]);
+			BoundAndCalculate(window, 0.36);
+			return detail;
+		}
 
-			// The boundaries' defaults as a user sets them (DIN 4108 supplement 2: inside 20 °C, Rsi 0.13; outside -5 °C, Rse 0.04).
+		/// <summary>The 1 m high wall's inside surface at x = 0 and its outside surface at x = width get their boundaries
+		/// (DIN 4108 supplement 2, as a user sets their defaults: inside 20 °C, Rsi 0.13; outside -5 °C, Rse 0.04); the
+		/// detail is calculated.</summary>
+		static void BoundAndCalculate(MDIParent window, double width)
+		{
 			SetBoundaryDefaults(0, 20.0, 0.13);
 			SetBoundaryDefaults(1, -5.0, 0.04);
 			window.InvokeToolClickEvent(InsideBoundaryLine);
 			ProgramWindow.Point(0.0, 0.0);
 			ProgramWindow.Point(0.0, 1.0);
 			window.InvokeToolClickEvent(OutsideBoundaryLine);
-			ProgramWindow.Point(0.36, 0.0);
-			ProgramWindow.Point(0.36, 1.0);
-
+			ProgramWindow.Point(width, 0.0);
+			ProgramWindow.Point(width, 1.0);
 			ProgramWindow.Answering(OkButCalculation, () => window.InvokeToolClickEvent(MeshAndCalculate));
-			return detail;
 		}
 
 		/// <summary>A new detail's frame is drawn snappable: with the rectangular area tool running, the mouse two
@@ -184,15 +191,7 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 					foreach (double[] p in new[] { new[] { 0.2, y[0] }, new[] { 0.36, y[0] }, new[] { 0.36, y[1] }, new[] { 0.2, y[1] }, new[] { 0.2, y[0] } })
 						ProgramWindow.Point(p[0], p[1]);
 				}
-				SetBoundaryDefaults(0, 20.0, 0.13);
-				SetBoundaryDefaults(1, -5.0, 0.04);
-				window.InvokeToolClickEvent(InsideBoundaryLine);
-				ProgramWindow.Point(0.0, 0.0);
-				ProgramWindow.Point(0.0, 1.0);
-				window.InvokeToolClickEvent(OutsideBoundaryLine);
-				ProgramWindow.Point(0.36, 0.0);
-				ProgramWindow.Point(0.36, 1.0);
-				ProgramWindow.Answering(OkButCalculation, () => window.InvokeToolClickEvent(MeshAndCalculate));
+				BoundAndCalculate(window, 0.36);
 				window.InvokeToolClickEvent(UValueSection);
 				foreach (double[] p in new[] { new[] { -0.05, -0.05 }, new[] { 0.05, -0.05 }, new[] { 0.05, 1.05 }, new[] { -0.05, 1.05 }, new[] { 0.0, 0.25 }, new[] { -0.05, -0.05 } })
 					ProgramWindow.Point(p[0], p[1]);
@@ -204,6 +203,38 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 
 				double psi = GridCoupling(0.005, 0.36, 1.0, (x, y) => x < 0.2 || (y > 0.45 && y < 0.55) ? 2.3 : 0.04, 0.13, 0.04) - u * 1.0;
 				// the grid gives 0.570 (0.572 on a 0.25 cm grid), the program's mesh about 0.579
+				Assert.InRange(detail.ResultsPsiCalc.Value_Psi, psi - 0.015, psi + 0.015);
+			});
+		}
+
+		/// <summary>A mortar strip (λ 1.0, y 0.70 to 0.80) through the EPS (λ 0.035, 0.12 m) on 0.20 m concrete: the
+		/// outline's outside surface is split where the strip meets it, yet the U-value section picked on it at y 0.30 is
+		/// one section across the undisturbed wall standing for the surface's whole 1 m (it gave three: the strip's with
+		/// U 2.65 and psi 0.17), and psi is that of an independent grid (about 0.41).</summary>
+		[Fact]
+		public void AUValueSectionPickedOnASurfaceSplitByAStripStandsForTheWholeSurface()
+		{
+			ProgramWindow.Run(window =>
+			{
+				PsiDetailElement detail = NewDetail(window);
+				foreach (double[] r in new[] { new[] { 0.0, 0.0, 0.2, 1.0, 2.3 }, new[] { 0.2, 0.0, 0.32, 0.7, 0.035 }, new[] { 0.2, 0.7, 0.32, 0.8, 1.0 }, new[] { 0.2, 0.8, 0.32, 1.0, 0.035 } })
+				{
+					window.InvokeToolClickEvent(RectangularArea);
+					UseMaterial("Beiblatt 2 - Stahlbeton", r[4]);
+					ProgramWindow.Point(r[0], r[1]);
+					ProgramWindow.Point(r[2], r[3]);
+				}
+				BoundAndCalculate(window, 0.32);
+				window.InvokeToolClickEvent(UValueSection);
+				foreach (double[] p in new[] { new[] { 0.27, -0.05 }, new[] { 0.37, -0.05 }, new[] { 0.37, 1.05 }, new[] { 0.27, 1.05 }, new[] { 0.32, 0.30 }, new[] { 0.27, -0.05 } })
+					ProgramWindow.Point(p[0], p[1]);
+				double u = 1.0 / (0.13 + 0.2 / 2.3 + 0.12 / 0.035 + 0.04);
+				UValueSectionElement section = detail.Foil.BaseObjectList.Cast<object>().OfType<UValueSectionElement>().Single();
+				Assert.Equal(1.0, section.UValProps.UValueLenght, 6);
+				Assert.Equal(u, section.UValProps.UValue, 3);
+				ProgramWindow.Answering(OkButCalculation, () => window.InvokeToolClickEvent(MeshAndCalculate));
+
+				double psi = GridCoupling(0.005, 0.32, 1.0, (x, y) => x < 0.2 ? 2.3 : y > 0.7 && y < 0.8 ? 1.0 : 0.035, 0.13, 0.04) - u * 1.0;
 				Assert.InRange(detail.ResultsPsiCalc.Value_Psi, psi - 0.015, psi + 0.015);
 			});
 		}

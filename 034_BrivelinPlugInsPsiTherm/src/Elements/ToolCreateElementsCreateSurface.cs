@@ -37,9 +37,9 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 		}
 
 		/// <summary>
-		/// Gives each outline edge whose both ends the filter takes a free boundary, or with
-		/// withUValue a U-value section across the material standing for the edge's length,
-		/// cutting where one of the picked points lies on the edge.
+		/// Gives each surface (outline edges in one line) whose ends the filter takes a free boundary,
+		/// or with withUValue a U-value section across the material standing for the surface's length,
+		/// cutting where one of the picked points lies on the surface.
 		/// </summary>
 		internal static void CreateBoundaries(PsiDetailElement detail, Predicate<Vector2> inside, bool withUValue, Poly2 picked = null)
 		{
@@ -55,18 +55,28 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 				{
 					foreach (Poly2 contour in poly.Contours)
 					{
+						// The outline is split where a material meets it: the edges in one line, from a
+						// corner on, make one surface.
 						int count = contour.Points.Count;
-						for (int i = 0; i < count; i++)
+						int first = 0;
+						while (first < count - 1 && InLine(contour, first))
+							first++;
+						for (int k = 0; k < count; k++)
 						{
-							Vector2 p1 = contour.Points[i];
-							Vector2 p2 = contour.Points[(i + 1) % count];
+							Vector2 p1 = contour.Points[(first + k) % count];
+							Vector2 p2 = contour.Points[(first + k + 1) % count];
 							if (!inside(p1) || !inside(p2))
 								continue;
+							while (k + 1 < count && InLine(contour, (first + k + 1) % count) && inside(contour.Points[(first + k + 2) % count]))
+							{
+								k++;
+								p2 = contour.Points[(first + k + 1) % count];
+							}
 							if (withUValue)
 							{
 								// The section cuts across the material from where the user picked on the
-								// edge (without a pick between its ends: its middle) to the far surface (its
-								// layers give the U-value); it stands for the edge's length.
+								// surface (without a pick between its ends: its middle) to the far surface (its
+								// layers give the U-value); it stands for the surface's length.
 								Vector2 start = (p1 + p2) * 0.5;
 								if (picked != null)
 									foreach (Vector2 pick in picked.Points)
@@ -89,6 +99,14 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 			{
 				Logging.Log(null, ex.StackTrace, LoggingType.Error);
 			}
+		}
+
+		/// <summary>Whether the outline's point j lies on the line between its neighbours, apart from both.</summary>
+		private static bool InLine(Poly2 contour, int j)
+		{
+			int count = contour.Points.Count;
+			Vector2 p = contour.Points[j], a = contour.Points[(j + count - 1) % count], b = contour.Points[(j + 1) % count];
+			return Vector2.IsPointOnLine(p, a, b, 1e-6) && p.GetDistanceTo(a) > 1e-6 && p.GetDistanceTo(b) > 1e-6;
 		}
 
 		/// <summary>

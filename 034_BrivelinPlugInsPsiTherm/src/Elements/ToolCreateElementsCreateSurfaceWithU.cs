@@ -7,9 +7,9 @@ using Torvolio.CyMath.Geo2D;
 namespace Brivelin.PlugIns.PsiTherm.Elements
 {
 	/// <summary>
-	/// Puts U-value sections on the surfaces of a detail: each edge of the material outline inside
-	/// the picked polygon gets a U-value section across the material, standing for the edge's length;
-	/// it cuts at the polygon's point picked on the edge.
+	/// Puts U-value sections on the surfaces of a detail: each surface (the edges of the material outline
+	/// in one line) inside the picked polygon gets a U-value section across the material, standing for the
+	/// surface's length; it cuts at the polygon's point picked on the surface.
 	/// </summary>
 	public class ToolCreateElementsCreateSurfaceWithU : ToolPolygon
 	{
