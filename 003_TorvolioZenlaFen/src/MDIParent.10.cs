@@ -109,12 +109,12 @@ namespace Torvolio.ZenlaFen
                     rhinoPlugInDialog.ShowDialog(this);
                     break;
                 case "DocumentProperties":
-                    // The properties dialog appears only when the document is a CyDialogObject.
-                    // Otherwise nothing happens.
+                    // The properties dialog appears as the document explorer shows it: a new name
+                    // goes to the views and the explorer's node.
                     if (spView != null)
                     {
                         if (buttons == MouseButtons.Left)
-                            (spView.Document as CyDialogObject)?.ShowDialog(this);
+                            documentViewer.EditDocumentProperties(spView.Document);
                         else if (buttons == MouseButtons.Right)
                         {
                         }

@@ -70,7 +70,8 @@ namespace Torvolio.ZenlaFen.Tests
 
         /// <summary>File > Document Properties opens the document's page, showing the document's name; a name typed
         /// there renames the document with OK, and an empty one is taken as typed (the page checks none), the title
-        /// bar (program - document - [active view]) showing it.</summary>
+        /// bar (program - document - [active view]), the views ("name::2D view") and the explorer's node showing it, as
+        /// after the explorer's Properties.</summary>
         [Fact]
         public void DocumentPropertiesRenameTheDocument()
         {
@@ -92,6 +93,9 @@ namespace Torvolio.ZenlaFen.Tests
                     Assert.NotEqual(name, shown);
                     Assert.Equal(name, CyApp.ActiveDocument.DocumentName);
                     Assert.Contains(" - " + name + " - [", window.Text);
+                    Assert.All(CyApp.ActiveDocument.Views.Cast<Torvolio.CyCore.IView>(), v => Assert.StartsWith(name + "::", v.ViewName));
+                    DocumentViewer explorer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                    Assert.Equal(name, Node(explorer, typeof(Torvolio.CyCore.Document)).Text);
                 }
             });
         }

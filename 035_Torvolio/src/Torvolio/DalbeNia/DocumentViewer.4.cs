@@ -666,6 +666,19 @@ namespace Torvolio.DalbeNia
 			}
 		} 
 
+		/// <summary>
+		/// The document's properties dialog, as its node's Properties shows it: a new name goes to
+		/// the node and the views.
+		/// </summary>
+		public void EditDocumentProperties(Document doc)
+		{
+			UltraTreeNode node = FindDocumentNode(doc);
+			if (node != null)
+				EditNodeProperties(node);
+			else
+				doc.ShowDialog(CyCore.Application.MDIWindow);
+		}
+
 		private void EditNodeProperties(UltraTreeNode node)
 		{
 			if (node.Tag as Document != null)
