@@ -469,6 +469,7 @@ namespace Torvolio.PlugIns.StartWizard
 
             // show dialog
             CyWizard wizard = new CyWizard();
+            wizard.Text = ResourceHelper.GetString("strStartWizardMenuBarNewProject");
             // Unit flags and the second unit entry are saved before the dialog because the wizard
             // may change them live; a cancel restores them.
             UnitFlags unitBackup = Unit.Flags;
