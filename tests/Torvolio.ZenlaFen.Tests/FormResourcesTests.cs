@@ -95,7 +95,7 @@ namespace Torvolio.ZenlaFen.Tests
                     Assert.Contains(" - " + name + " - [", window.Text);
                     Assert.All(CyApp.ActiveDocument.Views.Cast<Torvolio.CyCore.IView>(), v => Assert.StartsWith(name + "::", v.ViewName));
                     DocumentViewer explorer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
-                    Assert.Equal(name, Node(explorer, typeof(Torvolio.CyCore.Document)).Text);
+                    Assert.Equal(name, explorer.Nodes().First(n => n.Tag == CyApp.ActiveDocument).Text);
                 }
             });
         }
