@@ -6,6 +6,7 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.PrilaZo;
 using Torvolio.CyCore.V2D;
+using Torvolio.CyVisu.Public;
 
 namespace Torvolio.CyCore
 {
@@ -185,6 +186,23 @@ namespace Torvolio.CyCore
 		public override void Insert3DRep(ViewMan3D viewMan)
 		{
 		}
+
+		/// <summary>
+		/// The arrow's scene node: it stands where the arrow stands (the start wizard turns the arrow about it).
+		/// </summary>
+		public override ISceneNode GetVisualizationObject()
+		{
+			if (this.visualizationObject == null)
+			{
+				this.visualizationObject = SceneManager.CreateGroupNode();
+				this.visualizationObject.Tag = this;
+			}
+			this.visualizationObject.TransformControl.SetTransform(this.transformation);
+			return this.visualizationObject;
+		}
+
+		[NonSerialized]
+		private ISceneNode visualizationObject;
 
 		#endregion
 

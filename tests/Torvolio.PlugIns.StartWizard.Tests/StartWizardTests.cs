@@ -13,6 +13,7 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Settings;
 using Torvolio.CyCore.Tools;
+using Torvolio.CyCore.V2D;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
@@ -84,15 +85,20 @@ namespace Torvolio.PlugIns.StartWizard.Tests
         }
 
         /// <summary>
-        /// Start > New project without a 3D view: the steps are numbered 2 to 4 of 4, the floor plan step with its
-        /// default values reports no error, the roof step previews the roof, and after Finish a
-        /// click places the plan: four walls in the first story and the hipped roof on the story the roof step adds.
+        /// Start > New project without a 3D view and without an open document: the steps are numbered 2 to 4 of 4,
+        /// the floor plan step with its default values reports no error, the roof step previews the roof, and after
+        /// Finish a click places the plan: four walls in the first story, drawn in the project's plan as the wall
+        /// tool's are, and the hipped roof on the story the roof step adds, which has its room. The north arrow is
+        /// turned and back in the plan. (The project opened in a thermal bridge detail view, which shows none of
+        /// the building; the attic got no floor for its room and the arrow was taken out of the plan and lost.)
         /// </summary>
         [Fact]
         public void TheProjectWizardsFinishPlacesWallsAndRoofOfThePlan()
         {
             ProgramWindow.Run(window =>
             {
+                while (Application.ActiveDocument != null)
+                    ProgramWindow.Answering("No", () => window.InvokeToolClickEvent("Close"));
                 List<string> pages = new List<string>();
                 int roofPreview = 0;
                 ProgramWindow.Answering(form =>
@@ -114,8 +120,15 @@ namespace Torvolio.PlugIns.StartWizard.Tests
                 Assert.Equal(Tool.Result.Finish, ProgramWindow.Point(0, 0));
                 BEnvironment environment = AECManager.GetEnvironment(Application.ActiveDocument);
                 BBuilding building = environment.CurrentBuilding;
-                Assert.Equal(4, environment.GetObjects(ObjectSearchScope.GivenObject, building.Stories[0], typeof(BaseWall)).Count);
+                BaseObjectCollList walls = environment.GetObjects(ObjectSearchScope.GivenObject, building.Stories[0], typeof(BaseWall));
+                Assert.Equal(4, walls.Count);
                 Assert.Single(environment.GetObjects(ObjectSearchScope.GivenObject, building.Stories[1], typeof(BaseRoofShape), true));
+                Assert.Single(building.Stories[1].Rooms);
+                ViewMan2D plan = (ViewMan2D)Application.ActiveView.ViewMap.ViewMan;
+                foreach (BaseWall wall in walls)
+                    Assert.Contains(plan.ObjectV2DDictionary[wall]?.Cast<V2DObject>() ?? Enumerable.Empty<V2DObject>(), l => l is V2DLine && l.Visible);
+                BNorthArrow arrow = BNorthArrow.FindNorthArrow(Application.ActiveDocument);
+                Assert.True(plan.ObjectV2DDictionary.ContainsKey(arrow));
             });
         }
     }

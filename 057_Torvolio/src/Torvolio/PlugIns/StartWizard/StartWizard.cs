@@ -424,7 +424,9 @@ namespace Torvolio.PlugIns.StartWizard
             hadActiveDocument = Application.ActiveDocument != null;
             if (!hadActiveDocument)
             {
-                Application.DocManager.NewDocument();
+                // The new project opens in a plan view (no start category's view: a thermal bridge
+                // detail shows none of the building that the wizard places).
+                Application.DocManager.NewDocument(false, null);
             }
 
             ProjectWizardData projectWizardData = new ProjectWizardData();

@@ -1152,6 +1152,7 @@ namespace Torvolio.CaltaRa.Model
                                 BRoom roomClone = new BRoom(Document, newStory, sourceRoom.Contour, null);
                                 roomClone.Props.ObjectName = sourceRoom.Props.ObjectName;
                                 roomClone.Foil = newFoil;
+                                roomClone.CreateFloor(newFoil, false, null);
                                 roomClone.Floor.AdoptPropertiesFrom(sourceRoom.Floor);
                                 roomClone.Floor.Thickness = (newStory.Props.FloorHeightPreset);
                                 newFoil.AddBaseObject(roomClone.Floor);
