@@ -9,6 +9,7 @@ using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Graphics2D;
 using Torvolio.CyCore.Text;
 using Torvolio.CyCore.Tools;
+using Torvolio.CyCore.V2D;
 using Torvolio.CyMath;
 using Torvolio.Tests;
 using Torvolio.ZenlaFen;
@@ -161,7 +162,8 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
         /// <summary>A polygon closed by a click on its first point, and Enter pressed after it (no new polygon begun):
         /// one closed polygon, no empty one. Its properties dialog comes up without an error (the fill page's size was
         /// missing, and the dialog's layout threw), shows its fill page laid out within it, gets a hatch chosen in the
-        /// fill dialog of its filling preview, and the polygon is filled with it; Undo gives back the polygon without its fill.</summary>
+        /// fill dialog of its filling preview, and the polygon is filled with it, also in the open plan view (it kept drawing the
+        /// fill the polygon had before); Undo gives back the polygon without its fill.</summary>
         [Fact]
         public void AClosedPolygonGetsAHatchInItsPropertiesDialog()
         {
@@ -211,6 +213,9 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                 Assert.Empty(overlapping);
                 Assert.DoesNotContain("OnThreadException", System.IO.File.Exists(log) ? System.IO.File.ReadAllText(log).Substring(logged) : "");
                 Assert.Equal(Torvolio.CyGUI.Drawing.FillStyle.Hatch, poly.Props2D.FillProps.FillStyle);
+                // the open plan view draws it hatched too
+                V2DPolygon drawn = ((ViewMan2D)view.ViewMap.ViewMan).ObjectV2DDictionary[poly].OfType<V2DPolygon>().Single();
+                Assert.Equal(Torvolio.CyGUI.Drawing.FillStyle.Hatch, drawn.FillProps.FillStyle);
                 // (Undo puts back a copy of the polygon as it was)
                 window.InvokeToolClickEvent("Undo");
                 Assert.Equal(Torvolio.CyGUI.Drawing.FillStyle.Empty, Assert.Single(Drawn<BasePoly>(view)).Props2D.FillProps.FillStyle);

@@ -147,8 +147,8 @@ namespace Torvolio.CyCore.Graphics2D
 			if (target != null && target != this)
 			{
 				target.filled2DType = this.filled2DType;
-				target.lineProps = new LineProperties(this.lineProps);
-				target.fillProps = new FillProperties(this.fillProps);
+				this.lineProps.CopyValuesTo(target.lineProps);
+				this.fillProps.CopyValuesTo(target.fillProps);
 				target.width = this.width;
 				target.height = this.height;
 				target.angle = this.angle;
