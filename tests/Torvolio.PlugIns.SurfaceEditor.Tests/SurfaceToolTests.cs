@@ -92,8 +92,7 @@ namespace Torvolio.PlugIns.SurfaceEditor.Tests
                 var answered = ProgramWindow.Answering("OK", () => Pick(plan, 0, 0));
 
                 Assert.Single(answered);
-                // the points are the pixels of the picks in the plan view
-                Assert.InRange(Assert.Single(SurfaceAreas(plan.Document)), 11.95, 12.05);
+                Assert.Equal(12.0, Assert.Single(SurfaceAreas(plan.Document)), 6);
             });
         }
 
@@ -111,6 +110,24 @@ namespace Torvolio.PlugIns.SurfaceEditor.Tests
 
                 Assert.Single(answered);
                 Assert.Empty(SurfaceAreas(plan.Document));
+            });
+        }
+
+        /// <summary>Surface, rectangle, its points given through the tool's input as the numeric input gives them, with the
+        /// mouse away from the view: the plane's point, then the corners (20,0) and (24,3) make a surface of 12 m2 (all of
+        /// them were put at the cursor, and the surface had no area).</summary>
+        [Fact]
+        public void TheRectangleToolTakesThePointsGivenToIt()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D plan = StartTool(window, "SurfaceRectangleToolClick");
+                ProgramWindow.Point(20, 0);
+                ProgramWindow.Point(20, 0);
+                var answered = ProgramWindow.Answering("OK", () => ProgramWindow.Point(24, 3));
+
+                Assert.Single(answered);
+                Assert.Equal(12.0, Assert.Single(SurfaceAreas(plan.Document)), 6);
             });
         }
 

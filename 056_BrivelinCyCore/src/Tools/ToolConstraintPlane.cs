@@ -4,7 +4,7 @@ using Torvolio.CyMath;
 namespace Torvolio.CyCore.Tools
 {
 	/// <summary>
-	/// Keeps the tool's points in a plane: where the view ray through the cursor meets the plane,
+	/// Keeps the tool's points in a plane: where the view ray through the point meets the plane,
 	/// else (no view, ray parallel to the plane) the point's plumb foot on the plane.
 	/// </summary>
 	public class ToolConstraintPlane : ToolConstraint
@@ -32,7 +32,7 @@ namespace Torvolio.CyCore.Tools
 			IViewMapGeo viewMap = tool != null ? tool.CurrentViewMap as IViewMapGeo : null;
 			if (viewMap != null)
 			{
-				Ray ray = viewMap.GetViewRay(tool.CurrentPixPoint);
+				Ray ray = viewMap.GetViewRay(point);
 				if (ray != null)
 				{
 					IntersectionResult hit = this.plane.Intersection(ray);
