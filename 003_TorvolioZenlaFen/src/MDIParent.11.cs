@@ -249,7 +249,10 @@ namespace Torvolio.ZenlaFen
                                     SetCheckedTool(tool, documentToolbar, false);
                                     break;
                                 case "How":
-                                    SetCheckedTool(tool, owningToolbar, true);
+                                    // A How tool that is not shown (run by its key while another tool's
+                                    // How tools are shown) leaves the choice among the shown ones alone.
+                                    if (tool.InstanceProps.Visible == Infragistics.Win.DefaultableBoolean.True)
+                                        SetCheckedTool(tool, owningToolbar, true);
 
                                     // Tool keys are the GUID strings of their descriptors. If
                                     // several descriptors match, the last one wins.

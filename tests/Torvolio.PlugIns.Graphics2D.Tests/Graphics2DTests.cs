@@ -222,6 +222,29 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
             });
         }
 
+        /// <summary>The Line of the 2D graphics, then a single dimension placed from its button while the line's How tools
+        /// are shown, then Line again: the line tool starts (the dimension's button unchecked the line's How tools, and Line
+        /// started nothing, also when pressed again).</summary>
+        [Fact]
+        public void TheLineToolStartsAgainAfterASingleDimension()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocumentWithTool(window, "Line");
+                while (!CyApp.ActiveDocument.ToolStack.IsEmpty)
+                    ProgramWindow.Key(view, Keys.Escape);
+                window.InvokeToolClickEvent("SingleMeasurementHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(1, 0);
+                ProgramWindow.Point(0.5, 0.3);
+                ProgramWindow.Key(view, Keys.Escape);
+                Assert.Single(view.ActiveFoil.BaseObjectList.Cast<object>().OfType<Torvolio.CyCore.Measurement.BMeasure>());
+
+                StartTool(window, "Line");
+                Assert.IsType<LineTool>(CyApp.ActiveDocument.ToolStack.Peek());
+            });
+        }
+
         /// <summary>A circle by its centre and a point on it; with the three-point kind three points on one line give
         /// no circle (the tool takes the next three), three others the circle through them. The tool goes on after
         /// each circle.</summary>
