@@ -188,9 +188,9 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
 
                 window.InvokeToolClickEvent(SolarCategory);
                 window.InvokeToolClickEvent(AreaRectangle);
-                ClickAt(view, 1, 1);
-                ClickAt(view, 1, 1);
-                ClickAt(view, 11, 7);
+                ClickAt(view, 3, 3);
+                ClickAt(view, 3, 3);
+                ClickAt(view, 13, 9);
                 BaseSolarArea area = Assert.Single(doc.FindBaseObjectsByType<BaseSolarArea>(false, null));
                 Assert.InRange(area.Props.Contour.Contours[0].Area, 58.0, 62.0);
 
@@ -198,7 +198,7 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
                 ClickAt(view, 20, 20);
                 Assert.IsType<ToolChooseObject>(doc.ToolStack.Peek());
                 ClickAt(view, 6, area.Props.Contour.Contours[0].GetBBox().min.y);
-                List<string> dialogs = ProgramWindow.Answering(form => ProgramWindow.Confirm(form), () => ClickAt(view, 1.5, 1.5));
+                List<string> dialogs = ProgramWindow.Answering(form => ProgramWindow.Confirm(form), () => ClickAt(view, 3.5, 3.5));
                 Assert.Single(dialogs);
                 Assert.Null(doc.ToolStack.Peek());
 
@@ -234,13 +234,13 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
                     window.InvokeToolClickEvent("ZoomOut");
                 window.InvokeToolClickEvent(SolarCategory);
                 window.InvokeToolClickEvent(AreaRectangle);
-                ClickAt(view, 1, 1);
-                ClickAt(view, 1, 1);
-                ClickAt(view, 11, 7);
+                ClickAt(view, 3, 3);
+                ClickAt(view, 3, 3);
+                ClickAt(view, 13, 9);
                 BaseSolarArea area = Assert.Single(doc.FindBaseObjectsByType<BaseSolarArea>(false, null));
                 window.InvokeToolClickEvent(GridStandard);
                 ClickAt(view, 6, area.Props.Contour.Contours[0].GetBBox().min.y);
-                ProgramWindow.Answering(form => ProgramWindow.Confirm(form), () => ClickAt(view, 1.5, 1.5));
+                ProgramWindow.Answering(form => ProgramWindow.Confirm(form), () => ClickAt(view, 3.5, 3.5));
                 int modules = area.Props.Grid.ModuleCntCommon;
 
                 window.InvokeToolClickEvent(RemoveModule);
@@ -302,22 +302,22 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
                     window.InvokeToolClickEvent("ZoomOut");
                 window.InvokeToolClickEvent(SolarCategory);
                 window.InvokeToolClickEvent(AreaRectangle);
-                ClickAt(view, 1, 1);
-                ClickAt(view, 1, 1);
-                ClickAt(view, 11, 7);
+                ClickAt(view, 3, 3);
+                ClickAt(view, 3, 3);
+                ClickAt(view, 13, 9);
                 BaseSolarArea area = Assert.Single(doc.FindBaseObjectsByType<BaseSolarArea>(false, null));
                 double edge = area.Props.Contour.Contours[0].GetBBox().min.y;
                 window.InvokeToolClickEvent(GridStandard);
                 ClickAt(view, 6, edge);
-                ProgramWindow.Answering(form => ProgramWindow.Confirm(form), () => ClickAt(view, 1.5, 1.5));
+                ProgramWindow.Answering(form => ProgramWindow.Confirm(form), () => ClickAt(view, 3.5, 3.5));
                 double outline = area.Props.Contour.Contours[0].Area;
                 int modules = area.Props.Grid.ModuleCntCommon;
 
                 window.InvokeToolClickEvent(AreaHole);
                 window.InvokeToolClickEvent(AreaHoleRectangle);
                 ClickAt(view, 6, edge);
-                ClickAt(view, 4, 3);
-                ClickAt(view, 7, 5);
+                ClickAt(view, 5, 5);
+                ClickAt(view, 8, 7);
 
                 Assert.Equal(2, area.Props.Contour.Contours.Count);
                 Assert.Equal(outline, area.Props.Contour.Contours[0].Area, 6);
