@@ -398,7 +398,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
         /// <summary>The roof's wood dimensions (Edit/Properties on the selected roof): a ridge purlin 0.3 m high and hip
         /// rafters 0.2 m wide typed on the page are taken by OK into the roof's timber structure; Undo gives the ridge
         /// purlin and the hip rafters their cross sections back (the dialog works on a copy of the roof, so the roof's
-        /// sections keep their values until OK).</summary>
+        /// sections keep their values until OK), and the roof it puts back has its solids again.</summary>
         [Fact]
         public void WoodDimensionsTypedForTheRoofChangeItsTimbersAndUndoTakesThemBack()
         {
@@ -409,6 +409,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                     .CreateRoofStructureTree()).Create().Cast<TimberPart>(), p => p.NodeRef.Typ == typ && (typ != 10008 || p.NodeRef.Name == Torvolio.CaltaRa.ResourceHelper.GetString("strRidgePurlin")));
                 Assert.Equal(0.22, part(10008).Size.z, 6);
                 Assert.Equal(0.12, part(10019).Size.y, 6);
+                Vector3 min = (Vector3)roof.Solids.GetBounds().BoxMin.Clone(), max = (Vector3)roof.Solids.GetBounds().BoxMax.Clone();
                 CyApp.ActiveDocument.SelectObject(roof, true);
                 List<string> answered = ProgramWindow.Answering(form =>
                 {
@@ -426,6 +427,9 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                 window.InvokeToolClickEvent("Undo");
                 Assert.Equal(0.22, part(10008).Size.z, 6);
                 Assert.Equal(0.12, part(10019).Size.y, 6);
+                Torvolio.CyVisu.Public.IBounds undone = Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false)).Solids.GetBounds();
+                Assert.False(undone.Empty);
+                Assert.True(min.GetDistanceTo(undone.BoxMin) < 1e-6 && max.GetDistanceTo(undone.BoxMax) < 1e-6, undone.BoxMin + " " + undone.BoxMax);
             });
         }
 

@@ -2565,6 +2565,20 @@ namespace FenviVan.MelvaTix.Elements.Roof
             base.OnReconstructReferences();
         }
 
+        /// <summary>
+        /// Undo and Redo of a change put the roof the step kept in its place (after Undo the roof's copy, CloneUndo,
+        /// whose roof style is cleared and which has no solids): once the step's objects are all back, it is built as a
+        /// roof read from a file is.
+        /// </summary>
+        protected override void OnDocumentUndoRedo(Document sender, UndoRedoData undoRedoData)
+        {
+            base.OnDocumentUndoRedo(sender, undoRedoData);
+            if (undoRedoData.UndoRedoEntry.TheType == UndoManager.UndoType.Changed && undoRedoData.UndoRedoEntry.ClonedObjStack.Contains(this))
+            {
+                OnReconstructSolidGeometry();
+            }
+        }
+
 
         public override void OnReconstructDormerReferences()
         {
@@ -3011,7 +3025,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                             // GUID, before it is placed.
                             window.SetParentRoofCrease(crease.CreaseProperties.Data);
                             window.OnParentChanged();
-                            creaseData.PlaceRoofWindow(window);
+                            crease.CreaseProperties.Data.PlaceRoofWindow(window);
                         }
                     }
                 }
