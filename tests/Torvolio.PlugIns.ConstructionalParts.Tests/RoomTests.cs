@@ -92,5 +92,47 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 Assert.Equal(room.Floor.Contour.Area, room.Floor.GetArea(), 6);
             });
         }
+
+        /// <summary>A room of four walls (9 m x 7 m) and an inner wall drawn up to its front wall, which ends it at
+        /// the front wall's inner face: a height of 2.45 typed for the front wall in its dialog (OK), its Undo and its
+        /// Redo each leave the inner wall as long as it was (the front wall's change joins the walls again).</summary>
+        [Fact]
+        public void TheFrontWallsHeightChangedAndUndoneKeepsTheInnerWallsJoint()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                Walls(window, view, 0, 0, 9, 0, 9, 7, 0, 7, 0, 0);
+                ClickPlugInTool(window, view, "WallCarryingInner", "WallHow1");
+                ProgramWindow.Point(4, 4.2);
+                ProgramWindow.Point(4, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                System.Func<BaseWall> front = () => Inserted<BaseWall>(view).Single(w => w.CenterLine.p1.y == 0 && w.CenterLine.p2.y == 0);
+                System.Func<BaseWall> inner = () => Inserted<BaseWall>(view).Single(w => w.CenterLine.p1.x == 4);
+                double height = front().Height, length = inner().Length;
+                Assert.Equal(4.2 - front().Thickness / 2, length, 6);
+                CyApp.ActiveDocument.SelectObject(front(), true);
+                Assert.Single(ProgramWindow.Answering(form =>
+                {
+                    Control page = ProgramWindow.AllControls(form).FirstOrDefault(c => c.GetType().Name == "WallPropertiesPage");
+                    if (page == null)
+                        return null;
+                    ProgramWindow.AllControls(page).OfType<RadioButton>().Single(r => r.Name == "rbHeight").PerformClick();
+                    TextBox field = ProgramWindow.AllControls(ProgramWindow.AllControls(page).Single(c => c.Name == "edtHeight")).OfType<TextBox>().Single();
+                    Raise(field, "OnEnter");
+                    field.Text = 2.45.ToString(System.Globalization.CultureInfo.CurrentCulture);
+                    Raise(field, "OnLeave");
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties")));
+
+                foreach (string step in new[] { "OK", "Undo", "Redo" })
+                {
+                    if (step != "OK")
+                        window.InvokeToolClickEvent(step);
+                    Assert.Equal(step == "Undo" ? height : 2.45, front().Height, 6);
+                    Assert.Equal(length, inner().Length, 6);
+                }
+            });
+        }
     }
 }

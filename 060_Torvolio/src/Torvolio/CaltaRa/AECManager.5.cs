@@ -64,11 +64,9 @@ namespace Torvolio.CaltaRa
 				// The story's wall sides must be captured before Reset and the join calls, because
 				// those calls rebuild the sides that the rooms will be rebuilt from.
 				if (rebuildRooms) wallSides = story.DeleteWall(wall);
-				// Reset clears the old join state, so RemoveOneWallEx and AddOneWall start from
-				// the wall's plain geometry.
-				wall.Reset();
-				WallIntersector.RemoveOneWallEx(wall, foil, story, updateNeighbours, affected);
-				WallIntersector.AddOneWall(wall, foil, IntersectionMode.Always, false, true, affected, true);
+				// The wall and its neighbours go back to their plain geometry and every wall of the foil
+				// is joined again, so a neighbour's end in the wall (a T-joint) is cut anew.
+				WallIntersector.UpdateOneWall(wall, foil, story, updateNeighbours, affected);
 				RestoreClipSideSegments(wallSides, affected);
 				if (rebuildRooms)
 				{
