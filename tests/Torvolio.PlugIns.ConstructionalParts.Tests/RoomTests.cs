@@ -69,8 +69,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
-        /// <summary>A door placed "free" in the back wall of a room of four walls (9 m x 7 m): the room's floor takes in
-        /// the door's niche and keeps the whole room, its area that of the room's outline and the niche.</summary>
+        /// <summary>Two doors placed "free" in the back wall of a room of four walls (9 m x 7 m), one clicked in the room's
+        /// half of the wall, one in its outer half: the room's floor takes in each door's niche towards the room and keeps
+        /// the whole room, the room's floor area and its floor slab's area those of the room's outline and the niches.</summary>
         [Fact]
         public void ADoorInARoomsWallKeepsTheRoomsFloor()
         {
@@ -84,12 +85,16 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(9, 7, 0))); step++)
                     window.InvokeToolClickEvent("ZoomOut");
                 ClickPlugInTool(window, view, "DoorToolDefault", "DoorHowFree");
-                Click(view, map.WCtoDC(new Vector3(4.5, 7, 0)));
+                double quarter = Inserted<BaseWall>(view).First().Thickness / 4;
+                Click(view, map.WCtoDC(new Vector3(2.5, 7 - quarter, 0)));
+                Click(view, map.WCtoDC(new Vector3(6.5, 7 + quarter, 0)));
                 ProgramWindow.Key(view, Keys.Escape);
-                Assert.Single(Inserted<BaseDoor>(view));
+                List<BaseDoor> doors = Inserted<BaseDoor>(view);
+                Assert.Equal(2, doors.Count);
                 room = Assert.Single(Inserted<BRoom>(view));
-                Assert.True(room.Floor.Contour.Area > room.Contour.Area, "the floor takes in the door's niche");
-                Assert.Equal(room.Floor.Contour.Area, room.Floor.GetArea(), 6);
+                double area = room.Contour.Area + doors.Sum(d => d.Width * d.GetNicheDepth(d.RefNormalPointsInside));
+                Assert.Equal(area, room.GetArea(BRoom.AreaType.FloorArea), 6);
+                Assert.Equal(area, room.Floor.GetArea(), 6);
             });
         }
     }

@@ -936,8 +936,8 @@ namespace Torvolio.CaltaRa.Elements
 				{
 					clipPoly.Points.Add(new Vector2(Width, y));
 					clipPoly.Points.Add(new Vector2(-Width, y));
-					clipPoly.Points.Add(new Vector2(-Width, y + parentDepth));
-					clipPoly.Points.Add(new Vector2(Width, y + parentDepth));
+					clipPoly.Points.Add(new Vector2(-Width, y - parentDepth));
+					clipPoly.Points.Add(new Vector2(Width, y - parentDepth));
 				}
 			}
 			else
@@ -947,8 +947,8 @@ namespace Torvolio.CaltaRa.Elements
 				{
 					clipPoly.Points.Add(new Vector2(-Width, y));
 					clipPoly.Points.Add(new Vector2(Width, y));
-					clipPoly.Points.Add(new Vector2(Width, y - parentDepth));
-					clipPoly.Points.Add(new Vector2(-Width, y - parentDepth));
+					clipPoly.Points.Add(new Vector2(Width, y + parentDepth));
+					clipPoly.Points.Add(new Vector2(-Width, y + parentDepth));
 				}
 			}
 
