@@ -69,9 +69,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
-        /// <summary>Two doors placed "free" in the back wall of a room of four walls (9 m x 7 m), one clicked in the room's
-        /// half of the wall, one in its outer half: the room's floor takes in each door's niche towards the room and keeps
-        /// the whole room, the room's floor area and its floor slab's area those of the room's outline and the niches.</summary>
+        /// <summary>Three doors placed "free" in the back wall of a room of four walls (9 m x 7 m), the first clicked on the
+        /// wall's centre line, one in the room's half of the wall, one in its outer half: the room's floor takes in each
+        /// door's niche towards the room and keeps the whole room, the room's floor area and its floor slab's area those of
+        /// the room's outline and the niches.</summary>
         [Fact]
         public void ADoorInARoomsWallKeepsTheRoomsFloor()
         {
@@ -86,11 +87,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                     window.InvokeToolClickEvent("ZoomOut");
                 ClickPlugInTool(window, view, "DoorToolDefault", "DoorHowFree");
                 double quarter = Inserted<BaseWall>(view).First().Thickness / 4;
+                Click(view, map.WCtoDC(new Vector3(4.5, 7, 0)));
                 Click(view, map.WCtoDC(new Vector3(2.5, 7 - quarter, 0)));
                 Click(view, map.WCtoDC(new Vector3(6.5, 7 + quarter, 0)));
                 ProgramWindow.Key(view, Keys.Escape);
                 List<BaseDoor> doors = Inserted<BaseDoor>(view);
-                Assert.Equal(2, doors.Count);
+                Assert.Equal(3, doors.Count);
                 room = Assert.Single(Inserted<BRoom>(view));
                 double area = room.Contour.Area + doors.Sum(d => d.Width * d.GetNicheDepth(d.RefNormalPointsInside));
                 Assert.Equal(area, room.GetArea(BRoom.AreaType.FloorArea), 6);

@@ -582,9 +582,6 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 cursor.y = _tool.CurrentPoint.y;
             }
 
-            // A cursor exactly on the centre line gives no side, so the normal is left as it is.
-            if (cursor.OnLineSegment(centerLine.p1, centerLine.p2)) return false;
-
             WallSide preferredSide = null;
             bool hasInsideSegment = false;
             int sidesWithInsideSegments = 0;
@@ -621,7 +618,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
             if (preferredSide == null)
             {
                 // Without a side from the insertion direction, the cursor's side of the centre
-                // line decides.
+                // line decides; a cursor on the centre line takes the right side.
                 preferredSide = centerLine.OnLeftSide(cursor)
                     ? _insertionWall.WallSides[WallSideType.Left]
                     : _insertionWall.WallSides[WallSideType.Right];
