@@ -126,6 +126,30 @@ namespace Torvolio.CyRoof
         roof.Min = min;
         roof.Max = max;
       }
+      // Each edge is linked to the edge of another surface that runs back along it (ridge, hip,
+      // crease); of such a pair the edge found first is the active one.
+      List<CyRoofEdge> edges = new List<CyRoofEdge>();
+      foreach (Poly3 polygon in roof.GetRoofPolygons())
+      {
+        foreach (Vector3 point in polygon.Points)
+        {
+          edges.Add((CyRoofEdge)point);
+        }
+      }
+      foreach (CyRoofEdge edge in edges)
+      {
+        foreach (CyRoofEdge other in edges)
+        {
+          if (edge.Info.NeighbourEdge == null && other.Info.ParentSurface != edge.Info.ParentSurface && edge.GetDistanceTo(other.P2) < 0.001 && edge.P2.GetDistanceTo(other) < 0.001)
+          {
+            edge.Info.NeighbourEdge = other;
+            edge.Info.NeighbourSurface = other.Info.ParentSurface;
+            other.Info.NeighbourEdge = edge;
+            other.Info.NeighbourSurface = edge.Info.ParentSurface;
+            other.Info.IsActive = false;
+          }
+        }
+      }
     }
 
     void ReleaseRoof()

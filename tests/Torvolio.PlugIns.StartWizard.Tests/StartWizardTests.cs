@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
@@ -86,11 +87,13 @@ namespace Torvolio.PlugIns.StartWizard.Tests
 
         /// <summary>
         /// Start > New project without a 3D view and without an open document: the steps are numbered 2 to 4 of 4,
-        /// the floor plan step with its default values reports no error, the roof step previews the roof, and after
-        /// Finish a click places the plan: four walls in the first story, drawn in the project's plan as the wall
-        /// tool's are, and the hipped roof on the story the roof step adds, which has its room. The north arrow is
-        /// turned and back in the plan. (The project opened in a thermal bridge detail view, which shows none of
-        /// the building; the attic got no floor for its room and the arrow was taken out of the plan and lost.)
+        /// the floor plan step with its default values reports no error, the roof step previews the roof without an
+        /// error in the program's log, and after Finish a click places the plan: four walls in the first story, drawn
+        /// in the project's plan as the wall tool's are, and the hipped roof on the story the roof step adds, which has
+        /// its room. The north arrow is turned and back in the plan. (The project opened in a thermal bridge detail
+        /// view, which shows none of the building; the attic got no floor for its room and the arrow was taken out of
+        /// the plan and lost. The preview roof's edges had no link to the surfaces next to them, so its hip rafters
+        /// failed; built, a sawn hip rafter, a node of two materials, failed the preview.)
         /// </summary>
         [Fact]
         public void TheProjectWizardsFinishPlacesWallsAndRoofOfThePlan()
@@ -101,6 +104,8 @@ namespace Torvolio.PlugIns.StartWizard.Tests
                     ProgramWindow.Answering("No", () => window.InvokeToolClickEvent("Close"));
                 List<string> pages = new List<string>();
                 int roofPreview = 0;
+                string log = Torvolio.PrilaZo.LogFileWriter.GetLogFileName();
+                long logged = File.Exists(log) ? new FileInfo(log).Length : 0;
                 ProgramWindow.Answering(form =>
                 {
                     CyWizard wizard = form as CyWizard;
@@ -117,6 +122,7 @@ namespace Torvolio.PlugIns.StartWizard.Tests
 
                 Assert.Equal(new[] { "Project", "Step 2 of 4: Project settings", "Step 3 of 4: Floor plan", "Step 4 of 4: Roof" }, pages);
                 Assert.Equal(1, roofPreview);
+                Assert.DoesNotContain("Exception", File.ReadAllText(log).Substring((int)logged));
                 Assert.Equal(Tool.Result.Finish, ProgramWindow.Point(0, 0));
                 BEnvironment environment = AECManager.GetEnvironment(Application.ActiveDocument);
                 BBuilding building = environment.CurrentBuilding;

@@ -1070,8 +1070,9 @@ namespace Torvolio.PlugIns.StartWizard
                         {
                             ISceneNode loNode = loSceneNode.GetChild(loLoop);
                             // Transparent parts get a fresh opaque preview material. Opaque solids
-                            // that do not belong to a roof section are collected for removal.
-                            if (loNode.Material.HasTransparency)
+                            // that do not belong to a roof section are collected for removal; a solid
+                            // of several materials (a sawn timber) is a group without a material.
+                            if (loNode.Material != null && loNode.Material.HasTransparency)
                             {
                                 loNode.Material = Preview.CreateMaterial();
                             }
@@ -1081,7 +1082,8 @@ namespace Torvolio.PlugIns.StartWizard
                                 if (loObj != null && !(loObj.Tag is FenviVan.MelvaTix.IxreTia.Section))
                                     loRemoves.Add(loLoop);
                             }
-                            loNode.Material.DiffuseIntensity = 0.9;
+                            if (loNode.Material != null)
+                                loNode.Material.DiffuseIntensity = 0.9;
                         }
 
                         double tmp = lnOffsetZ;
