@@ -392,7 +392,7 @@ namespace Infragistics.Win.UltraWinDock
         private void ShowTabs(DockAreaPane area, List<DockableControlPane> shown, DockableControlPane selected)
         {
             TabControl tabs = area.area.tabs;
-            tabs.TabPages.Clear();
+            while (tabs.TabPages.Count > 0) tabs.TabPages[0].Dispose();
             tabs.ImageList = ImageList;
             foreach (DockableControlPane pane in shown)
             {

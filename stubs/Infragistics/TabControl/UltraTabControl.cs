@@ -152,7 +152,7 @@ namespace Infragistics.Win.UltraWinTabControl
             try
             {
                 UltraTab selected = SelectedTab;
-                header.TabPages.Clear();
+                while (header.TabPages.Count > 0) header.TabPages[0].Dispose();
                 foreach (UltraTab tab in Tabs)
                 {
                     if (!tab.Visible) continue;

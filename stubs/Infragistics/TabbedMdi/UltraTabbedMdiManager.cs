@@ -3,6 +3,7 @@
 using System;
 using System.ComponentModel;
 using System.Drawing;
+using System.Linq;
 using System.Windows.Forms;
 
 namespace Infragistics.Win.UltraWinTabbedMdi
@@ -77,15 +78,19 @@ namespace Infragistics.Win.UltraWinTabbedMdi
             syncing = true;
             try
             {
-                strip.TabPages.Clear();
-                foreach (Form child in mdiParent.MdiChildren)
+                // the tabs of children that are closed or hidden go (disposed, with their windows); the others stay
+                Form[] children = mdiParent.MdiChildren;
+                foreach (TabPage gone in strip.TabPages.Cast<TabPage>().Where(p => !(p.Tag is Form f) || !f.Visible || Array.IndexOf(children, f) < 0).ToList()) gone.Dispose();
+                foreach (Form child in children)
                 {
                     if (!child.Visible) continue;
                     // a tab shows the child's title as it changes
                     child.TextChanged -= OnChildActivate;
                     child.TextChanged += OnChildActivate;
-                    var page = new TabPage(TabCaption(child.Text)) { Tag = child };
-                    strip.TabPages.Add(page);
+                    string caption = TabCaption(child.Text);
+                    TabPage page = strip.TabPages.Cast<TabPage>().FirstOrDefault(p => p.Tag == child);
+                    if (page == null) strip.TabPages.Add(page = new TabPage(caption) { Tag = child });
+                    else if (page.Text != caption) page.Text = caption;
                     if (!ReferenceEquals(child, mdiParent.ActiveMdiChild)) continue;
                     strip.SelectedTab = page;
                     // Mono activates a child whose window is maximized: only the active child is, the others are maximized by Mono when activated

@@ -148,7 +148,7 @@ namespace Infragistics.Win.UltraWinToolbars
         /// <summary>Drops an item that no longer shows its tool (its strip or menu was rebuilt).</summary>
         internal static void Forget(ToolStripItem item)
         {
-            if (item is ToolStripDropDownItem dropDownItem)
+            if (item is ToolStripDropDownItem dropDownItem && dropDownItem.HasDropDownItems)
                 foreach (ToolStripItem child in dropDownItem.DropDownItems) Forget(child);
             if (item.Tag is ToolBase tool) tool.items.Remove(item);
         }
