@@ -125,8 +125,9 @@ namespace Torvolio.CyCore.Tools
 			Tool next = this.Peek();
 			if (next != null)
 			{
-				// An object chosen by a nested tool goes to the tool below it.
-				if (Kind(result) == Tool.Result.Object)
+				// An object chosen by a nested tool goes to the tool below it, as does a nested selection tool
+				// that ends done holding itself as its pick (the roof, plane and beam selection tools).
+				if (Kind(result) == Tool.Result.Object || (Kind(result) == Tool.Result.Done && tool.ResultingObject == tool))
 				{
 					next.ResultingObject = tool.ResultingObject;
 				}
@@ -244,14 +245,15 @@ namespace Torvolio.CyCore.Tools
 
 		/// <summary>
 		/// Takes the tool off the stack when its answer to a point ends it. A Done ends the tool only
-		/// when the tool's own MouseDownResult says that its points are complete: a tool that answers
-		/// Done to each point and has started its input anew (the 2D circle, arc and ellipse tools
-		/// after each shape) goes on.
+		/// when the tool's own MouseDownResult says that its points are complete, or when a selection tool
+		/// holds itself as its pick (the roof, plane and beam selection tools): a tool that answers Done to each
+		/// point and has started its input anew (the 2D circle, arc and ellipse tools after each shape)
+		/// goes on.
 		/// </summary>
 		public Tool.Result HandlePoint(Tool tool, Tool.Result result)
 		{
 			this.waiting = null;
-			if (Kind(result) == Tool.Result.Done && tool != null && Kind(tool.MouseDownResult()) == Tool.Result.GoOn)
+			if (Kind(result) == Tool.Result.Done && tool != null && tool.ResultingObject != tool && Kind(tool.MouseDownResult()) == Tool.Result.GoOn)
 			{
 				return result;
 			}

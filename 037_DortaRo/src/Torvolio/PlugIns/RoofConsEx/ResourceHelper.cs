@@ -46,7 +46,7 @@ namespace Torvolio.PlugIns.RoofConsEx
             // Reads the image by manifest name "Images." + name in the namespace of ResourceHelper,
             // not through imagesResources, and stretches it to a size by size square whatever its
             // aspect ratio.
-            return new Bitmap(new Bitmap(typeof(ResourceHelper), "Images." + name), size, size);
+            return new Bitmap(new Bitmap(typeof(RoofConsEx), "Images." + name), size, size);
         }
     }
 }

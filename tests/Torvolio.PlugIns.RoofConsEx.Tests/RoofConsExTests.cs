@@ -1,0 +1,206 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
+using FenviVan.MelvaTix.Elements.Roof;
+using Torvolio.CaltaRa.Elements.Roof;
+using Torvolio.CyCore;
+using Torvolio.CyCore.PlugIn;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyMath;
+using Torvolio.CyPlugIn;
+using Torvolio.Tests;
+using Xunit;
+using CyApp = Torvolio.CyCore.Application;
+
+namespace Torvolio.PlugIns.RoofConsEx.Tests
+{
+    public class RoofConsExTests
+    {
+        /// <summary>A new document with a plan view and a hipped roof over an 11 m x 7.5 m plan drawn with the roof
+        /// construction's rectangle tool, its dialog confirmed; the plan is zoomed out until the roof is in view.</summary>
+        static BaseRoofShape DrawRoof(Torvolio.ZenlaFen.MDIParent window)
+        {
+            ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+            window.InvokeToolClickEvent("New2DView");
+            IPlugIn plugIn = CyPlugInHost.PlugIns.Cast<PlugInData>().Select(d => d.PlugIn).Single(p => p is Torvolio.PlugIns.RoofConstruction.RoofConstruction);
+            plugIn.GetType().GetMethod("OnHowRoofRect", BindingFlags.NonPublic | BindingFlags.Static)
+                .Invoke(null, new object[] { CyApp.ActiveView, Guid.Empty });
+            Assert.Equal(Tool.Result.GoOn, ProgramWindow.Point(0, 0));
+            ProgramWindow.Answering(form => ProgramWindow.Confirm(form), () => Assert.Equal(Tool.Result.Finished, ProgramWindow.Point(11, 7.5)));
+            var view = (Torvolio.ZenlaFen.View2D)CyApp.ActiveView;
+            var map = (ViewMap2D)view.ViewMap;
+            ProgramWindow.Key(view, Keys.Escape);
+            for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(11, 7.5, 0))); step++)
+                window.InvokeToolClickEvent("ZoomOut");
+            return Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false).Cast<BaseRoofShape>());
+        }
+
+        /// <summary>The plug-in's entry under its key in the resources (a group first, then its tool), clicked in
+        /// the window.</summary>
+        static void Entry(Torvolio.ZenlaFen.MDIParent window, string group, string tool)
+        {
+            window.InvokeToolClickEvent(ResourceHelper.GetGuid(group).ToString());
+            window.InvokeToolClickEvent(ResourceHelper.GetGuid(tool).ToString());
+        }
+
+        /// <summary>A user's click at a point of the plan (the mouse moved there first).</summary>
+        static void ClickAt(double x, double y)
+        {
+            var view = (Torvolio.ZenlaFen.View2D)CyApp.ActiveView;
+            System.Drawing.Point at = ((ViewMap2D)view.ViewMap).WCtoDC(new Vector3(x, y, 0));
+            ProgramWindow.Mouse(view, "MouseMove", at.X, at.Y, MouseButtons.None);
+            ProgramWindow.Click(view, at.X, at.Y);
+        }
+
+        /// <summary>Roof hole, rectangle: a click on the roof's front surface in the plan picks it, two more clicks
+        /// give the corners of the hole, which the roof's front crease then holds: 1 m x 1 m in the plan.</summary>
+        [Fact]
+        public void ARoofHoleRectangleIsCutIntoThePickedSurface()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseRoofShape roof = DrawRoof(window);
+                Entry(window, "InsertRoofHole", "howRoofHoleRect");
+                ClickAt(5.5, 1.5);
+                ClickAt(5, 1);
+                ClickAt(6, 2);
+                RoofOpening hole = Assert.Single(roof.FindChildren(typeof(RoofOpening), true).Cast<RoofOpening>());
+                BaseRoofCrease front = (BaseRoofCrease)roof.FindChildren(typeof(BaseRoofCrease), true)[0];
+                Assert.Same(front, hole.Parent);
+                List<Vector3> contour = ((RoofOpeningProperties)hole.Properties[0]).ConturPolygon.Points.Cast<Vector3>().ToList();
+                Assert.Equal(1.0, contour.Max(p => p.x) - contour.Min(p => p.x), 1);
+                Assert.Equal(1.0, contour.Max(p => p.y) - contour.Min(p => p.y), 1);
+            });
+        }
+
+        /// <summary>Roof hole, polygon: the picked front surface gets a hole of the three points clicked on it,
+        /// closed by Return.</summary>
+        [Fact]
+        public void ARoofHolePolygonIsCutIntoThePickedSurface()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseRoofShape roof = DrawRoof(window);
+                Entry(window, "InsertRoofHole", "howRoofHolePoly");
+                ClickAt(5.5, 1.5);
+                ClickAt(5, 1);
+                ClickAt(6, 1);
+                ClickAt(5.5, 2);
+                ProgramWindow.Key((Control)CyApp.ActiveView, Keys.Return);
+                RoofOpening hole = Assert.Single(roof.FindChildren(typeof(RoofOpening), true).Cast<RoofOpening>());
+                Assert.Equal(3, ((RoofOpeningProperties)hole.Properties[0]).ConturPolygon.Points.Count);
+            });
+        }
+
+        /// <summary>Roof verges: a click picks the front surface, the next clicks give the verge's edge and its
+        /// overhang; the verge is placed.</summary>
+        [Fact]
+        public void AVergeIsPlacedOnThePickedSurface()
+        {
+            ProgramWindow.Run(window =>
+            {
+                DrawRoof(window);
+                Entry(window, "InsertRoofVerges", "howRoofVerges");
+                ClickAt(5.5, 1.5);
+                ClickAt(3, 1);
+                ClickAt(8, 1);
+                ClickAt(8, 0.5);
+                ClickAt(8, -1);
+                Assert.NotEmpty(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofDragg>(false));
+            });
+        }
+
+        /// <summary>Battens of a single surface: a click on the front surface opens the battens dialog.</summary>
+        [Fact]
+        public void BattensOpenTheirDialogForThePickedSurface()
+        {
+            ProgramWindow.Run(window =>
+            {
+                DrawRoof(window);
+                Entry(window, "InsertBattens", "BattensSingleSurfaces");
+                Form shown = null;
+                ProgramWindow.Answering(form => { shown = form; return ProgramWindow.Confirm(form); }, () => ClickAt(5.5, 1.5));
+                Assert.IsType<Torvolio.PlugIns.RoofConsEx.RoofProfile.RoofBattensForm>(shown);
+            });
+        }
+
+        /// <summary>Hall purlins of all surfaces: a click on the roof opens the hall purlins dialog.</summary>
+        [Fact]
+        public void HallPurlinsOpenTheirDialogForThePickedRoof()
+        {
+            ProgramWindow.Run(window =>
+            {
+                DrawRoof(window);
+                Entry(window, "InsertHallPur", "HallPurAllSurfaces");
+                Form shown = null;
+                ProgramWindow.Answering(form => { shown = form; return ProgramWindow.Confirm(form); }, () => ClickAt(5.5, 1.5));
+                Assert.IsType<Torvolio.PlugIns.RoofConsEx.RoofProfile.HallPurlinsForm>(shown);
+            });
+        }
+
+        /// <summary>A second roof over the plan from (8, 3) to (15, 10), overlapping the first.</summary>
+        static void DrawSecondRoof(Torvolio.ZenlaFen.MDIParent window)
+        {
+            IPlugIn plugIn = CyPlugInHost.PlugIns.Cast<PlugInData>().Select(d => d.PlugIn).Single(p => p is Torvolio.PlugIns.RoofConstruction.RoofConstruction);
+            plugIn.GetType().GetMethod("OnHowRoofRect", BindingFlags.NonPublic | BindingFlags.Static).Invoke(null, new object[] { CyApp.ActiveView, Guid.Empty });
+            ProgramWindow.Point(8, 3);
+            ProgramWindow.Answering(form => ProgramWindow.Confirm(form), () => ProgramWindow.Point(15, 10));
+            var view = (Torvolio.ZenlaFen.View2D)CyApp.ActiveView;
+            ProgramWindow.Key(view, Keys.Escape);
+            for (int step = 0; step < 20 && !view.ClientRectangle.Contains(((ViewMap2D)view.ViewMap).WCtoDC(new Vector3(15, 10, 0))); step++)
+                window.InvokeToolClickEvent("ZoomOut");
+        }
+
+        /// <summary>Merge roofs: a click on each of two overlapping roofs in the plan merges them into one roof group,
+        /// which holds both.</summary>
+        [Fact]
+        public void TwoRoofsPickedInThePlanAreMerged()
+        {
+            ProgramWindow.Run(window =>
+            {
+                DrawRoof(window);
+                DrawSecondRoof(window);
+                Entry(window, "InsertConflateRoofs", "howConflateRoofs");
+                ClickAt(5.5, 1.0);
+                ClickAt(13, 9.5);
+                BaseRoofMergeGroup group = Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofMergeGroup>(false).Cast<BaseRoofMergeGroup>());
+                Assert.Equal(2, group.Children.OfType<BaseRoofShape>().Count());
+            });
+        }
+
+        /// <summary>Round roof: the centre and a point of the circle (radius 5 m) clicked in the plan, the dialog
+        /// confirmed, a roof is inserted.</summary>
+        [Fact]
+        public void ARoundRoofIsInsertedFromItsCentreAndRadius()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                Entry(window, "InsertRoofCircFloor", "howRoofCircFloor");
+                ProgramWindow.Point(0, 0);
+                Assert.Single(ProgramWindow.Answering(form => ProgramWindow.Confirm(form), () => ProgramWindow.Point(5, 0)));
+                Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false));
+            });
+        }
+
+        /// <summary>Merge roofs in different foils: its selection takes the roofs of all foils; a click on each of
+        /// the two roofs (here both in the story's foil) merges them into one roof group.</summary>
+        [Fact]
+        public void TwoRoofsPickedAcrossTheFoilsAreMerged()
+        {
+            ProgramWindow.Run(window =>
+            {
+                DrawRoof(window);
+                DrawSecondRoof(window);
+                Entry(window, "InsertConflateRoofsInDifferentFoils", "howConflateRoofsInDifferentFoils");
+                ClickAt(5.5, 1.0);
+                ClickAt(13, 9.5);
+                BaseRoofMergeGroup group = Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofMergeGroup>(false).Cast<BaseRoofMergeGroup>());
+                Assert.Equal(2, group.Children.OfType<BaseRoofShape>().Count());
+            });
+        }
+    }
+}
