@@ -8,6 +8,7 @@ using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CyCore;
 using Torvolio.CyCore.PlugIn;
 using Torvolio.CyCore.Tools;
+using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.CyPlugIn;
 using Torvolio.Tests;
@@ -200,6 +201,59 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
                 ClickAt(13, 9.5);
                 BaseRoofMergeGroup group = Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofMergeGroup>(false).Cast<BaseRoofMergeGroup>());
                 Assert.Equal(2, group.Children.OfType<BaseRoofShape>().Count());
+            });
+        }
+
+        /// <summary>The bar elements the document holds.</summary>
+        static List<global::DortaRo.Elements.BarElements.BarBaseElement> Bars()
+        {
+            return CyApp.ActiveDocument.FindBaseObjectsByType<global::DortaRo.Elements.BarElements.BarBaseElement>(false)
+                .Cast<global::DortaRo.Elements.BarElements.BarBaseElement>().ToList();
+        }
+
+        /// <summary>Bar element from two points: two clicks in the plan open the bar's dialog with its pages; OK
+        /// puts the bar into the document.</summary>
+        [Fact]
+        public void ABarElementFromTwoPointsIsInsertedAfterItsDialog()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                Entry(window, "InsertBarElements", "howBarEle2P");
+                ClickAt(0, 0);
+                CyPageDialog dialog = null;
+                ProgramWindow.Answering(form => { dialog = (CyPageDialog)form; return ProgramWindow.Confirm(form); }, () => ClickAt(4, 0));
+                Assert.Contains(dialog.PageContainer.PageNodes.Cast<CyPageNode>(), n => n.DialogPage is global::DortaRo.Elements.Pages.BarEleBasePage);
+                Assert.Single(Bars());
+            });
+        }
+
+        /// <summary>Bar element in a plane from two points: the front surface picked, two clicks on it and the bar's
+        /// dialog confirmed put the bar into the document.</summary>
+        [Fact]
+        public void ABarElementOnAPickedSurfaceIsInserted()
+        {
+            ProgramWindow.Run(window =>
+            {
+                DrawRoof(window);
+                Entry(window, "InsertBarElements", "howBarElePlane2P");
+                ProgramWindow.Answering(form => ProgramWindow.Confirm(form), () => { ClickAt(5.5, 1.5); ClickAt(5, 1); ClickAt(6, 2); });
+                Assert.Single(Bars());
+            });
+        }
+
+        /// <summary>Plumb rafter: the front surface picked, two clicks on it and the dialog confirmed put the rafter
+        /// (a bar element) into the document.</summary>
+        [Fact]
+        public void APlumbRafterOnAPickedSurfaceIsInserted()
+        {
+            ProgramWindow.Run(window =>
+            {
+                DrawRoof(window);
+                Entry(window, "InsertBarElements", "howRafterPlumb");
+                ProgramWindow.Answering(form => ProgramWindow.Confirm(form), () => { ClickAt(5.5, 1.5); ClickAt(5, 0); ClickAt(5, 3); });
+                Assert.Single(Bars());
             });
         }
     }

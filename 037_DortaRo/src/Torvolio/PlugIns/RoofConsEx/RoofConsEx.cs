@@ -8,6 +8,9 @@ using Torvolio.CyCore.Tools;
 using Torvolio.CyPlugIn;
 using DortaRo.Common.Tools.Roof;
 using DortaRo.Elements.BarElements;
+using DortaRo.Elements.BarTools;
+using DortaRo.Elements.Pages;
+using Torvolio.CyGUI.Base;
 using DortaRo.Tools.BarElements;
 using RoofBarTools;
 using Torvolio.PlugIns.RoofConsEx.Tools;
@@ -69,6 +72,7 @@ namespace Torvolio.PlugIns.RoofConsEx
 			ToolsData roundRoof = RoofConsEx.AddTool(toolsData.CategoryTools, "InsertRoofCircFloor", "strHowRoofCircFloor", null);
 			RoofConsEx.AddTool(roundRoof.SubOrHowTools, "howRoofCircFloor", "strHowRoofCircFloor", RoofConsEx.OnRoofCircFloor);
 			plugInHost.CategoryAddTools(toolsData, ApplicationRibbonTabs.Building, BuildingRibbonGroups.Roof.ToString());
+			BaseProperties.AddingDialogPages += RoofConsEx.Properties_AddingDialogPages;
 		}
 
 		public void Dispose()
@@ -290,6 +294,31 @@ namespace Torvolio.PlugIns.RoofConsEx
 			{
 				RoofConsEx.Push(view, new ToolRoofCircFloor(view.Document, view.ActiveFoil, ResourceHelper.GetString("strRoofShapeUndoText"), null, Tool.ExclusiveMode.Nonexclusive, ToolPolygon.PolyType.open), null);
 			}
+		}
+
+		/// <summary>
+		/// The pages of a bar element's dialog: its position while a bar tool places it, and the bar itself.
+		/// </summary>
+		private static void Properties_AddingDialogPages(object sender, AddDialogPagesEventArgs a)
+		{
+			BarBaseProperties barBaseProperties = sender as BarBaseProperties;
+			if (barBaseProperties == null || a == null)
+			{
+				return;
+			}
+			CyPageNodeCollection pageNodes = (a.ParentPageNode != null) ? a.ParentPageNode.PageNodes : a.PageContainer.PageNodes;
+			BarBaseElement barBaseElement = ((CyDialogData)barBaseProperties).Parent as BarBaseElement;
+			if (barBaseElement != null && barBaseElement.universalTool3D is BarToolBase)
+			{
+				BarElePositionPage barElePositionPage = new BarElePositionPage();
+				barElePositionPage.SetDataReference(barBaseProperties);
+				barElePositionPage.Text = ResourceHelper.GetString("strDialogBarPosition");
+				pageNodes.Add(barElePositionPage);
+			}
+			BarEleBasePage barEleBasePage = new BarEleBasePage();
+			barEleBasePage.SetDataReference(barBaseProperties);
+			barEleBasePage.Text = ResourceHelper.GetString("strDialogBarElement");
+			pageNodes.Add(barEleBasePage);
 		}
 
 		private static readonly ImageList ilst = new ImageList();
