@@ -113,7 +113,8 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
         }
 
         /// <summary>A line drawn, selected by a click and its properties dialog opened with Edit/Properties: its page
-        /// shows the line, and the colour and pen width chosen there reach the line; Undo takes the change back, the next
+        /// shows the line, and the colour and pen width chosen there reach the line, also in the open plan view (it kept drawing
+        /// the line as it was before); Undo takes the change back, the next
         /// Undo the line, and Redo brings the line back.</summary>
         [Fact]
         public void ALinesColourAndWidthAreChangedInItsPropertiesDialog()
@@ -147,6 +148,10 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                 }, () => window.InvokeToolClickEvent("EditProperties"));
                 Assert.Equal(Color.Red.ToArgb(), line.LineProps.LineProps.LineColor.ToArgb());
                 Assert.Equal(0.5f, line.LineProps.LineProps.Width);
+                // the open plan view draws it so too
+                V2DLine drawn = ((ViewMan2D)view.ViewMap.ViewMan).ObjectV2DDictionary[line].OfType<V2DLine>().Single();
+                Assert.Equal(Color.Red.ToArgb(), drawn.LineProps.LineColor.ToArgb());
+                Assert.Equal(0.5f, drawn.LineProps.Width);
 
                 window.InvokeToolClickEvent("Undo");
                 Assert.Equal(before.ToArgb(), Assert.Single(Drawn<BaseLine>(view)).LineProps.LineProps.LineColor.ToArgb());

@@ -251,7 +251,7 @@ namespace Torvolio.CyCore.Graphics2D
 			Line2DProperties target = destination as Line2DProperties;
 			if (target != null && target != this)
 			{
-				target.lineProps = new LineProperties(this.lineProps);
+				this.lineProps.CopyValuesTo(target.lineProps);
 				target.length = this.length;
 				target.deviationHeight = this.deviationHeight;
 				this.CopyArrowAndSymbol(this, target);
