@@ -93,10 +93,14 @@ namespace Torvolio.PlugIns.StartWizard.Tests
         /// its room. The north arrow is turned and back in the plan. (The project opened in a thermal bridge detail
         /// view, which shows none of the building; the attic got no floor for its room and the arrow was taken out of
         /// the plan and lost. The preview roof's edges had no link to the surfaces next to them, so its hip rafters
-        /// failed; built, a sawn hip rafter, a node of two materials, failed the preview.)
+        /// failed; built, a sawn hip rafter, a node of two materials, failed the preview.) A gable roof chosen on the
+        /// roof step is placed with two gable ends and two pitched sides, each with its crease (its pitched sides got
+        /// no crease, so its preview failed and no roof was placed).
         /// </summary>
-        [Fact]
-        public void TheProjectWizardsFinishPlacesWallsAndRoofOfThePlan()
+        [Theory]
+        [InlineData("optHippedRoof", 0)]
+        [InlineData("optGableEnd", 2)]
+        public void TheProjectWizardsFinishPlacesWallsAndRoofOfThePlan(string roofType, int gableEnds)
         {
             ProgramWindow.Run(window =>
             {
@@ -116,6 +120,8 @@ namespace Torvolio.PlugIns.StartWizard.Tests
                     controls.OfType<CheckBox>().Where(c => c.Name == "chk3DView").ToList().ForEach(c => c.Checked = false);
                     pages.Add(page.Text + string.Concat(controls.OfType<Label>().Where(l => l.Name.StartsWith("lblError")).Select(l => l.Text)));
                     if (page is NewRoofPage)
+                        controls.OfType<RadioButton>().Single(c => c.Name == roofType).Checked = true;
+                    if (page is NewRoofPage)
                         roofPreview = ((NewRoofPage)page).Preview.CurrentObject.ChildCount;
                     return wizard.btnNext;
                 }, () => window.InvokeToolClickEvent(ResourceHelper.GetGuid("PlugInMenuLoadProject").ToString()));
@@ -128,7 +134,11 @@ namespace Torvolio.PlugIns.StartWizard.Tests
                 BBuilding building = environment.CurrentBuilding;
                 BaseObjectCollList walls = environment.GetObjects(ObjectSearchScope.GivenObject, building.Stories[0], typeof(BaseWall));
                 Assert.Equal(4, walls.Count);
-                Assert.Single(environment.GetObjects(ObjectSearchScope.GivenObject, building.Stories[1], typeof(BaseRoofShape), true));
+                BaseRoofShape roof = (BaseRoofShape)Assert.Single(environment.GetObjects(ObjectSearchScope.GivenObject, building.Stories[1], typeof(BaseRoofShape), true));
+                List<RoofSection> sections = roof.FindChildren(typeof(BaseRoofSection), false).Cast<BaseRoofSection>().Select(s => (RoofSection)s.SectionProperties.Data).ToList();
+                Assert.Equal(4, sections.Count);
+                Assert.All(sections, s => Assert.Single(s.RoofCreases));
+                Assert.Equal(gableEnds, sections.Count(s => s.Type == RoofSectionType.GableEnd));
                 Assert.Single(building.Stories[1].Rooms);
                 ViewMan2D plan = (ViewMan2D)Application.ActiveView.ViewMap.ViewMan;
                 foreach (BaseWall wall in walls)

@@ -327,6 +327,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 					case RoofSectionType.Roof:
 					case RoofSectionType.Quad:
 					case RoofSectionType.Quad2:
+					case RoofSectionType.AsymmetricalDoublePitch:
 						rc = this.NewCrease();
 						rc.Height = 0.5;
 						rc.Pitch = 45d / 180 * Math.PI;
@@ -368,6 +369,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 					case RoofSectionType.GableEnd:
 					case RoofSectionType.Gable:
 					case RoofSectionType.Triangle:
+					case RoofSectionType.Symmetrical:
 						rc = this.NewCrease();
 						rc.Height = 0.0;
 						rc.Pitch = 90d / 180 * Math.PI;
