@@ -17,6 +17,7 @@ namespace Infragistics.Win.UltraWinToolbars
         internal object owner;
         internal List<ToolStripItem> items = new List<ToolStripItem>();
         private Control control;
+        private static readonly Font MeasureFont = SystemFonts.MessageBoxFont;
 
         protected ToolBase(string key)
         {
@@ -128,7 +129,11 @@ namespace Infragistics.Win.UltraWinToolbars
                 item.DoubleClick += (s, e) => manager?.OnToolDoubleClick(this);
             }
             items.Add(item);
+            // an item outside a strip measures itself in a new system font at each change; one font serves until it is placed
+            bool lend = !(item is ToolStripControlHost);
+            if (lend) item.Font = MeasureFont;
             ApplyState(item);
+            if (lend) item.Font = null;
             return item;
         }
 
