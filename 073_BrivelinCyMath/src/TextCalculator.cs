@@ -6,7 +6,8 @@ namespace Torvolio.CyMath
   /// <summary>
   /// Evaluates an arithmetic expression typed into a value field, e.g. "1/2 * 4" or
   /// "-(2,5 + 1) * 3": numbers in the current culture's decimal notation, + - * /, signs and
-  /// parentheses, blanks ignored, * and / bind before + and -.
+  /// parentheses, blanks ignored, * and / bind before + and -, which bind before the comparisons
+  /// == and != (1 when true, else 0, as the NC parameters use them, e.g. "(&RL==0)").
   /// </summary>
   public static class TextCalculator
   {
@@ -34,7 +35,8 @@ namespace Torvolio.CyMath
     #region Parser
 
     /// <summary>
-    /// Recursive descent over the text: expression = term {(+|-) term}, term = factor {(*|/) factor},
+    /// Recursive descent over the text: expression = term {(+|-) term} [(==|!=) expression],
+    /// term = factor {(*|/) factor},
     /// factor = (+|-) factor | number | "(" expression ")".
     /// </summary>
     class Parser
@@ -65,6 +67,13 @@ namespace Torvolio.CyMath
           if (!TryTerm(out right))
             return false;
           value = op == '+' ? value + right : value - right;
+        }
+        if (TryComparison(out op))
+        {
+          double right;
+          if (!TryExpression(out right))
+            return false;
+          value = (Math.Abs(value - right) < Util.Epsilon8) == (op == '=') ? 1.0 : 0.0;
         }
         return true;
       }
@@ -132,6 +141,16 @@ namespace Torvolio.CyMath
           return true;
         }
         return false;
+      }
+
+      bool TryComparison(out char op)
+      {
+        SkipBlanks();
+        op = pos + 1 < text.Length && text[pos + 1] == '=' ? text[pos] : '\0';
+        if (op != '=' && op != '!')
+          return false;
+        pos += 2;
+        return true;
       }
 
       void SkipBlanks()

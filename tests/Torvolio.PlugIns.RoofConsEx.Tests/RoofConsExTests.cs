@@ -10,6 +10,7 @@ using Torvolio.CyCore.PlugIn;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
+using Torvolio.CyNcStruct.PartsList;
 using Torvolio.CyPlugIn;
 using Torvolio.Tests;
 using Xunit;
@@ -36,6 +37,38 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
             for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(11, 7.5, 0))); step++)
                 window.InvokeToolClickEvent("ZoomOut");
             return Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false).Cast<BaseRoofShape>());
+        }
+
+        /// <summary>With the extension loaded, the roof tools make the extended roof: a hipped roof over 11 m x 7.5 m
+        /// drawn with "With rafter" and "With collar beams" ticked on its wood construction page gets common rafters
+        /// and collar beams in its timber list besides its four hip rafters (each longer than the roof's run).</summary>
+        [Fact]
+        public void ANewRoofGetsTheRaftersAndCollarBeamsOfItsWoodConstruction()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                IPlugIn plugIn = CyPlugInHost.PlugIns.Cast<PlugInData>().Select(d => d.PlugIn).Single(p => p is Torvolio.PlugIns.RoofConstruction.RoofConstruction);
+                plugIn.GetType().GetMethod("OnHowRoofRect", BindingFlags.NonPublic | BindingFlags.Static)
+                    .Invoke(null, new object[] { CyApp.ActiveView, Guid.Empty });
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Answering(form =>
+                {
+                    foreach (CheckBox tick in ProgramWindow.AllControls(form).OfType<CheckBox>().Where(c => c.Name == "chkWithRafter" || c.Name == "chkWithCollarBeams"))
+                        tick.Checked = true;
+                    return ProgramWindow.Confirm(form);
+                }, () => ProgramWindow.Point(11, 7.5));
+                BaseRoofShape roof = Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false).Cast<BaseRoofShape>());
+                var structure = roof.CreateRoofStructureTree();
+                structure.CreateSolids(null);
+                var parts = new TimberList(structure).Create().Cast<TimberPart>().ToList();
+                Assert.Contains(parts, p => p.NodeRef.Typ == Torvolio.CyNcStruct.NcNodeTypes.AxisTyp.Timber.eRAFTER);
+                Assert.Contains(parts, p => p.NodeRef.Typ == Torvolio.CyNcStruct.NcNodeTypes.AxisTyp.Timber.eCOLLARBEAM);
+                TimberPart hips = Assert.Single(parts, p => p.NodeRef.Typ == Torvolio.CyNcStruct.NcNodeTypes.AxisTyp.Timber.eHIPRAFTER);
+                Assert.Equal(4, hips.Cnt);
+                Assert.True(hips.Size.x > 3.75, hips.Size.ToString());
+            });
         }
 
         /// <summary>The plug-in's entry under its key in the resources (a group first, then its tool), clicked in

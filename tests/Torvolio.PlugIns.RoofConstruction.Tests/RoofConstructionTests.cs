@@ -86,7 +86,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                 Assert.NotNull(roof);
                 Assert.Equal(4, roof.RoofProps.RoofSections.Count);
 
-                var parts = new TimberList(roof.CreateRoofStructureTree()).Create().Cast<TimberPart>().ToList();
+                var parts = Timbers(roof);
                 var ridges = roof.Roof.GetRoofPolygons().Cast<CyRoofSurface>().SelectMany(f => f.GetEdges(true).Rays.Cast<RayXYZ>())
                     .Where(r => ((CyRoofEdge)r.Tag).Info.TypeID == CyRoofEdgeInfo.EDGE_Ridge).ToList();
                 Assert.NotEmpty(ridges);
@@ -97,6 +97,15 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
 
                 Assert.Same(roof, Assert.Single(SelectedByAClickOnTheRoof(window)));
             });
+        }
+
+        /// <summary>The roof's timber list, the solids of its timber structure built first as the timber report builds
+        /// them.</summary>
+        static List<TimberPart> Timbers(object roof)
+        {
+            var structure = ((BaseRoofShape)roof).CreateRoofStructureTree();
+            structure.CreateSolids(null);
+            return new TimberList(structure).Create().Cast<TimberPart>().ToList();
         }
 
         /// <summary>What a click in the middle of the drawn roof's plan selects in the active plan view (zoomed out
@@ -298,7 +307,8 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
 
                 // the beams' rows: position | count | width | thickness | length | ... | name
                 string[] lines = File.ReadAllLines(Path.Combine(folder, "timber.pdf"), Encoding.GetEncoding("ISO-8859-1"));
-                Assert.Matches(@"^\(\s*\d+ \| \d+ \| \d+ \| 4 \| .*\| Hip rafter\) Tj T\*$", Assert.Single(lines, l => l.Contains("| Hip rafter)")));
+                // the roof construction extension builds the roof: its timber list names the hip rafters angle rafters
+                Assert.Matches(@"^\(\s*\d+ \| \d+ \| \d+ \| 4 \| .*\| Angle rafter\) Tj T\*$", Assert.Single(lines, l => l.Contains("| Angle rafter)")));
                 Assert.Matches(@"^\(\s*\d+ \| \d+ \| \d+ \| 1 \| .*\| " + Torvolio.CaltaRa.ResourceHelper.GetString("strRidgePurlin") + @"\) Tj T\*$",
                     Assert.Single(lines, l => l.Contains(Torvolio.CaltaRa.ResourceHelper.GetString("strRidgePurlin"))));
             }
@@ -405,8 +415,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
             ProgramWindow.Run(window =>
             {
                 BaseRoofShape roof = DrawRoof(window, out int pages);
-                Func<int, TimberPart> part = typ => Assert.Single(new TimberList(Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false))
-                    .CreateRoofStructureTree()).Create().Cast<TimberPart>(), p => p.NodeRef.Typ == typ && (typ != 10008 || p.NodeRef.Name == Torvolio.CaltaRa.ResourceHelper.GetString("strRidgePurlin")));
+                Func<int, TimberPart> part = typ => Assert.Single(Timbers(Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false))), p => p.NodeRef.Typ == typ && (typ != 10008 || p.NodeRef.Name == Torvolio.CaltaRa.ResourceHelper.GetString("strRidgePurlin")));
                 Assert.Equal(0.22, part(10008).Size.z, 6);
                 Assert.Equal(0.12, part(10019).Size.y, 6);
                 Vector3 min = (Vector3)roof.Solids.GetBounds().BoxMin.Clone(), max = (Vector3)roof.Solids.GetBounds().BoxMax.Clone();
@@ -443,9 +452,10 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
             ProgramWindow.Run(window =>
             {
                 BaseRoofShape roof = DrawRoof(window, out int pages);
-                string common = Torvolio.CaltaRa.ResourceHelper.GetString("strCommonPurlin");
-                Func<List<string>> names = () => new TimberList(Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false))
-                    .CreateRoofStructureTree()).Create().Cast<TimberPart>().SelectMany(p => Enumerable.Repeat(p.NodeRef.Name, p.Cnt)).ToList();
+                // the roof construction extension builds the roof: its timber list names the common purlins centre purlins
+                string common = Torvolio.CaltaRa.ResourceHelper.GetString("strCentrePurlin");
+                Func<List<string>> names = () => Timbers(Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false)))
+                    .SelectMany(p => Enumerable.Repeat(p.NodeRef.Name, p.Cnt)).ToList();
                 Assert.Equal(4, names().Count(n => n == common));
                 string shownWidth = null;
                 CyApp.ActiveDocument.SelectObject(roof, true);

@@ -36,7 +36,8 @@ namespace FenviVan.MelvaTix.IxreTia
 
 		/// <summary>
 		/// Fits the rafters into every crease and keeps their axes as the crease's rafter axis field, which the
-		/// crease structure is then built from.
+		/// crease structure is then built from. A crease with no rafters yet (a new roof) first gets them laid
+		/// over its surfaces at the rafter distance.
 		/// </summary>
 		private void createCreaseRafters ()
 		{
@@ -44,6 +45,16 @@ namespace FenviVan.MelvaTix.IxreTia
 			{
 				BaseRoofCrease crease = (BaseRoofCrease)obj;
 				crease.CreateRafters ();
+				if (crease.rafterRays.Count == 0 && !crease.CreaseProperties.Data.IsVerge)
+				{
+					// with no rafter axes to fit a variable division to, the first rafters are laid at the rafter distance
+					int divideType = roof.RoofProps.DefaultRafterDivideType;
+					roof.RoofProps.DefaultRafterDivideType = (int)eDivideType.between_invariable;
+					foreach (Poly3 surface in crease.RoofSurfaces)
+						crateAutoBeams (new RayXYZArray (), crease, (CyRoofSurface)surface, (int)BaseBeamArea.InsertFlags.roof_auto_placed);
+					roof.RoofProps.DefaultRafterDivideType = divideType;
+					crease.CreateRafters ();
+				}
 				crease.CreaseProperties.Data.RafterAxisField = crease.rafterRays;
 			}
 		}
@@ -85,6 +96,7 @@ namespace FenviVan.MelvaTix.IxreTia
 						right = Util.Max(right, p.x + 0.5 * w);
 					}
 					dp = new BeamDivideProperties(eDivideType.between_invariable, typeof(BaseBeamArea), (int)BaseBeamArea.InsertFlags.insert_equal);
+					dp.AxisMeasure = crease.CreaseProperties.Data.Rafter.MaxDistance;
 				}
 
 				// The divider must be configured before the area is built from it. The left and
@@ -898,6 +910,9 @@ namespace FenviVan.MelvaTix.IxreTia
 
 				// End Construct
 				FixPartPurlins ();
+				// the purlins are placed on the purlin axes that FixPartPurlins gave each crease
+				foreach (BaseObject obj in creaseList)
+					((BaseRoofCrease) obj).CreatePurlins ();
 
 				// Tie pieces are inserted only in automatic mode. Free timber work is finished by
 				// the roof shape instead.

@@ -868,9 +868,9 @@ namespace Torvolio.CyNcStruct
 			vcut.crossZ = org.z - centre.z - 0.5 * height;
 			// New_V_Cut hands anR and piR to the left plane of the V body, anL and piL to its right.
 			vcut.piR = Math.Acos(Math.Max(-1.0, Math.Min(1.0, left.y))) * 180.0 / Math.PI;
-			vcut.anR = Math.Atan2(-left.x, left.z) * 180.0 / Math.PI;
+			vcut.anR = Math.Atan2(left.x, left.z) * 180.0 / Math.PI;
 			vcut.piL = Math.Acos(Math.Max(-1.0, Math.Min(1.0, -right.y))) * 180.0 / Math.PI;
-			vcut.anL = Math.Atan2(-right.x, right.z) * 180.0 / Math.PI;
+			vcut.anL = Math.Atan2(right.x, right.z) * 180.0 / Math.PI;
 			return vcut;
 		}
 

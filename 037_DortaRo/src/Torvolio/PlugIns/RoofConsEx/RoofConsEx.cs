@@ -5,6 +5,7 @@ using System.Windows.Forms;
 using Torvolio.CyCore;
 using Torvolio.CyCore.PlugIn;
 using Torvolio.CyCore.Tools;
+using FenviVan.MelvaTix;
 using Torvolio.CyPlugIn;
 using DortaRo.Common.Tools.Roof;
 using DortaRo.Elements.BarElements;
@@ -19,9 +20,11 @@ using Application = Torvolio.CyCore.Application;
 namespace Torvolio.PlugIns.RoofConsEx
 {
 	/// <summary>
-	/// The roof construction extension: its category holds the bar elements, battens, hall purlins, roof
-	/// merging, roof holes, verges and the round roof. Each entry starts its tool; a tool that works on a picked
-	/// roof surface or on picked roofs gets the selection tool above it, whose pick it receives.
+	/// The roof construction extension: it answers the roof tools' question whether it is loaded (they then
+	/// create the extended roof, which builds the rafters and collar beams of its wood construction), and its
+	/// category holds the bar elements, battens, hall purlins, roof merging, roof holes, verges and the round
+	/// roof. Each entry starts its tool; a tool that works on a picked roof surface or on picked roofs gets the
+	/// selection tool above it, whose pick it receives.
 	/// </summary>
 	public class RoofConsEx : IPlugIn
 	{
@@ -73,6 +76,7 @@ namespace Torvolio.PlugIns.RoofConsEx
 			RoofConsEx.AddTool(roundRoof.SubOrHowTools, "howRoofCircFloor", "strHowRoofCircFloor", RoofConsEx.OnRoofCircFloor);
 			plugInHost.CategoryAddTools(toolsData, ApplicationRibbonTabs.Building, BuildingRibbonGroups.Roof.ToString());
 			BaseProperties.AddingDialogPages += RoofConsEx.Properties_AddingDialogPages;
+			AECEvents.OnInsertObject += this.OnInsertObject;
 		}
 
 		public void Dispose()
@@ -293,6 +297,18 @@ namespace Torvolio.PlugIns.RoofConsEx
 			if (RoofConsEx.CanStart(view))
 			{
 				RoofConsEx.Push(view, new ToolRoofCircFloor(view.Document, view.ActiveFoil, ResourceHelper.GetString("strRoofShapeUndoText"), null, Tool.ExclusiveMode.Nonexclusive, ToolPolygon.PolyType.open), null);
+			}
+		}
+
+		/// <summary>
+		/// The roof tools ask by this sender whether the roof construction extension is loaded: the answer makes
+		/// them create the extended roof (BaseRoofShapeEx).
+		/// </summary>
+		private void OnInsertObject(object sender, AECEventArgs args)
+		{
+			if ((sender as string) == "CreateAndInsertRoof.CheckRoofConsExPlugin")
+			{
+				args.returnedData = this;
 			}
 		}
 
