@@ -88,8 +88,9 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
             ProgramWindow.Click(view, at.X, at.Y);
         }
 
-        /// <summary>Roof hole, rectangle: a click on the roof's front surface in the plan picks it, two more clicks
-        /// give the corners of the hole, which the roof's front crease then holds: 1 m x 1 m in the plan.</summary>
+        /// <summary>Roof hole, rectangle: a click on the roof's front surface in the plan picks it, the two corners
+        /// of the hole are typed (a click would snap to the rafters), and the roof's front crease then holds the hole:
+        /// 1 m x 1 m in the plan.</summary>
         [Fact]
         public void ARoofHoleRectangleIsCutIntoThePickedSurface()
         {
@@ -98,8 +99,8 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
                 BaseRoofShape roof = DrawRoof(window);
                 Entry(window, "InsertRoofHole", "howRoofHoleRect");
                 ClickAt(5.5, 1.5);
-                ClickAt(5, 1);
-                ClickAt(6, 2);
+                ProgramWindow.Point(5, 1);
+                ProgramWindow.Point(6, 2);
                 RoofOpening hole = Assert.Single(roof.FindChildren(typeof(RoofOpening), true).Cast<RoofOpening>());
                 BaseRoofCrease front = (BaseRoofCrease)roof.FindChildren(typeof(BaseRoofCrease), true)[0];
                 Assert.Same(front, hole.Parent);
