@@ -41,7 +41,9 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
 
         /// <summary>With the extension loaded, the roof tools make the extended roof: a hipped roof over 11 m x 7.5 m
         /// drawn with "With rafter" and "With collar beams" ticked on its wood construction page gets common rafters
-        /// and collar beams in its timber list besides its four hip rafters (each longer than the roof's run).</summary>
+        /// and collar beams in its timber list besides its four hip rafters (each longer than the roof's run); the common
+        /// rafters run up the slope from the eaves to the ridge (4.25 m in plan at 45°), the jack rafters beside the hips
+        /// are shorter.</summary>
         [Fact]
         public void ANewRoofGetsTheRaftersAndCollarBeamsOfItsWoodConstruction()
         {
@@ -63,7 +65,10 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
                 var structure = roof.CreateRoofStructureTree();
                 structure.CreateSolids(null);
                 var parts = new TimberList(structure).Create().Cast<TimberPart>().ToList();
-                Assert.Contains(parts, p => p.NodeRef.Typ == Torvolio.CyNcStruct.NcNodeTypes.AxisTyp.Timber.eRAFTER);
+                var rafters = parts.Where(p => p.NodeRef.Typ == Torvolio.CyNcStruct.NcNodeTypes.AxisTyp.Timber.eRAFTER).ToList();
+                TimberPart common = rafters.OrderByDescending(p => p.Cnt).First();
+                Assert.True(common.Size.x >= 4.25 / Math.Cos(Math.PI / 4), common.Size.ToString());
+                Assert.All(rafters, p => Assert.True(p.Size.x <= common.Size.x + 1e-6, p.NodeRef.Name + " " + p.Size));
                 Assert.Contains(parts, p => p.NodeRef.Typ == Torvolio.CyNcStruct.NcNodeTypes.AxisTyp.Timber.eCOLLARBEAM);
                 TimberPart hips = Assert.Single(parts, p => p.NodeRef.Typ == Torvolio.CyNcStruct.NcNodeTypes.AxisTyp.Timber.eHIPRAFTER);
                 Assert.Equal(4, hips.Cnt);

@@ -1771,14 +1771,15 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
         /// <summary>
         /// the roof surfaces in crease coordinates (x along the eaves, y up the slope), same order
-        /// as SurfacePolygons
+        /// as ParentSurfaces (world coordinates)
         /// </summary>
         internal Poly3List RoofSurfaces => this.transformedSurfaces;
 
         /// <summary>
-        /// the roof surfaces of the surface elements in world coordinates
+        /// the roof surfaces in crease coordinates, which the rafter axes are clipped by before they are taken
+        /// into the world
         /// </summary>
-        internal Poly3List SurfacePolygons => this.roofSurfaces;
+        internal Poly3List SurfacePolygons => this.transformedSurfaces;
 
         /// <summary>
         /// the bottom cladding surfaces of the crease (world coordinates), filled by the roof shape
