@@ -108,6 +108,17 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
             return new TimberList(structure).Create().Cast<TimberPart>().ToList();
         }
 
+        /// <summary>The roof's solids with those of its timbers (the extended roof's beams are elements of their own
+        /// under its creases).</summary>
+        static Torvolio.CySolid.Collections.SolidCollList Solids(BaseRoofShape roof)
+        {
+            var solids = new Torvolio.CySolid.Collections.SolidCollList();
+            foreach (BConstructionalElement element in new object[] { roof }.Concat(roof.FindChildren(null, true).Cast<object>()).OfType<BConstructionalElement>())
+                foreach (Torvolio.CySolid.Solid solid in element.Solids)
+                    solids.Add(solid);
+            return solids;
+        }
+
         /// <summary>What a click in the middle of the drawn roof's plan selects in the active plan view (zoomed out
         /// until the plan is in view).</summary>
         static IEnumerable<object> SelectedByAClickOnTheRoof(Torvolio.ZenlaFen.MDIParent window)
@@ -408,7 +419,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
         /// <summary>The roof's wood dimensions (Edit/Properties on the selected roof): a ridge purlin 0.3 m high and hip
         /// rafters 0.2 m wide typed on the page are taken by OK into the roof's timber structure; Undo gives the ridge
         /// purlin and the hip rafters their cross sections back (the dialog works on a copy of the roof, so the roof's
-        /// sections keep their values until OK), and the roof it puts back has its solids again.</summary>
+        /// sections keep their values until OK), and the roof it puts back has its solids again, its timbers' too.</summary>
         [Fact]
         public void WoodDimensionsTypedForTheRoofChangeItsTimbersAndUndoTakesThemBack()
         {
@@ -418,7 +429,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                 Func<int, TimberPart> part = typ => Assert.Single(Timbers(Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false))), p => p.NodeRef.Typ == typ && (typ != 10008 || p.NodeRef.Name == Torvolio.CaltaRa.ResourceHelper.GetString("strRidgePurlin")));
                 Assert.Equal(0.22, part(10008).Size.z, 6);
                 Assert.Equal(0.12, part(10019).Size.y, 6);
-                Vector3 min = (Vector3)roof.Solids.GetBounds().BoxMin.Clone(), max = (Vector3)roof.Solids.GetBounds().BoxMax.Clone();
+                Vector3 min = (Vector3)Solids(roof).GetBounds().BoxMin.Clone(), max = (Vector3)Solids(roof).GetBounds().BoxMax.Clone();
                 CyApp.ActiveDocument.SelectObject(roof, true);
                 List<string> answered = ProgramWindow.Answering(form =>
                 {
@@ -436,7 +447,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                 window.InvokeToolClickEvent("Undo");
                 Assert.Equal(0.22, part(10008).Size.z, 6);
                 Assert.Equal(0.12, part(10019).Size.y, 6);
-                Torvolio.CyVisu.Public.IBounds undone = Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false)).Solids.GetBounds();
+                Torvolio.CyVisu.Public.IBounds undone = Solids(Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false))).GetBounds();
                 Assert.False(undone.Empty);
                 Assert.True(min.GetDistanceTo(undone.BoxMin) < 1e-6 && max.GetDistanceTo(undone.BoxMax) < 1e-6, undone.BoxMin + " " + undone.BoxMax);
             });
