@@ -43,7 +43,8 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
         /// drawn with "With rafter" and "With collar beams" ticked on its wood construction page gets common rafters
         /// and collar beams in its timber list besides its four hip rafters (each longer than the roof's run); the common
         /// rafters run up the slope from the eaves to the ridge (4.25 m in plan at 45°), the jack rafters beside the hips
-        /// are shorter.</summary>
+        /// are shorter; the centre purlins lie under the rafters at their height above the floor (2.9 m), more than 2 m in
+        /// from the eaves, not over the inferior purlins.</summary>
         [Fact]
         public void ANewRoofGetsTheRaftersAndCollarBeamsOfItsWoodConstruction()
         {
@@ -73,6 +74,15 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
                 TimberPart hips = Assert.Single(parts, p => p.NodeRef.Typ == Torvolio.CyNcStruct.NcNodeTypes.AxisTyp.Timber.eHIPRAFTER);
                 Assert.Equal(4, hips.Cnt);
                 Assert.True(hips.Size.x > 3.75, hips.Size.ToString());
+                var centrePurlins = roof.FindChildren(null, true).OfType<FenviVan.MelvaTix.Elements.Beams.BeamPurlin>()
+                    .Where(p => p.Bough.Attributes.Find("Purlin").mVal == "TypPurlin").ToList();
+                Assert.NotEmpty(centrePurlins);
+                foreach (var purlin in centrePurlins)
+                {
+                    var axis = new Torvolio.CyNcStruct.Lib3D.NcPage(purlin.Bough, Torvolio.CyNcStruct.eRefPageTyp.Auto, true).GetRay(0, 0);
+                    Vector3 middle = axis.Org + 0.5 * axis.Dir;
+                    Assert.True(new[] { middle.x, 11 - middle.x, middle.y, 7.5 - middle.y }.Min() > 2.0, axis.Org + " " + axis.End);
+                }
             });
         }
 

@@ -1631,11 +1631,14 @@ namespace FenviVan.MelvaTix.IxreTia
 			try
 			{
 				double				heightAboutWall	=	GetHeightAboutWall();				
+				if(Math.Abs(Util.Tan(Pitch)) < 0.00001f)
+					return;
 				foreach(TemplatePurlin p in Purlins)
 				{
 					switch(p.LocationType)
 					{
 						case ePurlinLocationType.eOverPitch:
+						default:
 						{
 							double	b	=	(p.SuppHeight + p.Size.y+ GetVertWood(p.PlumbDis) - heightAboutWall)/Util.Tan(Pitch);
 							p.GroundDist	=	b;
