@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
+using FenviVan.MelvaTix.Elements.Beams;
 using FenviVan.MelvaTix.Elements.Roof;
 using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CyCore;
@@ -21,8 +22,9 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
     public class RoofConsExTests
     {
         /// <summary>A new document with a plan view and a hipped roof over an 11 m x 7.5 m plan drawn with the roof
-        /// construction's rectangle tool, its dialog confirmed; the plan is zoomed out until the roof is in view.</summary>
-        static BaseRoofShape DrawRoof(Torvolio.ZenlaFen.MDIParent window)
+        /// construction's rectangle tool, its dialog confirmed (with "With rafter" and "With collar beams" ticked on its
+        /// wood construction page if asked); the plan is zoomed out until the roof is in view.</summary>
+        static BaseRoofShape DrawRoof(Torvolio.ZenlaFen.MDIParent window, bool withTimbers = false)
         {
             ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
             window.InvokeToolClickEvent("New2DView");
@@ -30,7 +32,12 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
             plugIn.GetType().GetMethod("OnHowRoofRect", BindingFlags.NonPublic | BindingFlags.Static)
                 .Invoke(null, new object[] { CyApp.ActiveView, Guid.Empty });
             Assert.Equal(Tool.Result.GoOn, ProgramWindow.Point(0, 0));
-            ProgramWindow.Answering(form => ProgramWindow.Confirm(form), () => Assert.Equal(Tool.Result.Finished, ProgramWindow.Point(11, 7.5)));
+            ProgramWindow.Answering(form =>
+            {
+                foreach (CheckBox tick in ProgramWindow.AllControls(form).OfType<CheckBox>().Where(c => withTimbers && (c.Name == "chkWithRafter" || c.Name == "chkWithCollarBeams")))
+                    tick.Checked = true;
+                return ProgramWindow.Confirm(form);
+            }, () => Assert.Equal(Tool.Result.Finished, ProgramWindow.Point(11, 7.5)));
             var view = (Torvolio.ZenlaFen.View2D)CyApp.ActiveView;
             var map = (ViewMap2D)view.ViewMap;
             ProgramWindow.Key(view, Keys.Escape);
@@ -68,6 +75,25 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
                 TimberPart hips = Assert.Single(parts, p => p.NodeRef.Typ == Torvolio.CyNcStruct.NcNodeTypes.AxisTyp.Timber.eHIPRAFTER);
                 Assert.Equal(4, hips.Cnt);
                 Assert.True(hips.Size.x > 3.75, hips.Size.ToString());
+            });
+        }
+
+        /// <summary>A hipped roof drawn with "With rafter" and "With collar beams" ticked keeps its rafters and collar
+        /// beams when its properties (Edit/Properties on the selected roof) are confirmed unchanged: OK builds the roof
+        /// again with as many of each.</summary>
+        [Fact]
+        public void TheRoofsPropertiesConfirmedUnchangedKeepItsRaftersAndCollarBeams()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseRoofShape roof = DrawRoof(window, true);
+                Func<Type, int> count = typ => Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false).Cast<BaseRoofShape>()).FindChildren(typ, true).Count;
+                int rafters = count(typeof(BeamRafter)), collarBeams = count(typeof(BeamTiePiece));
+                Assert.True(rafters > 0 && collarBeams > 0, rafters + " " + collarBeams);
+                CyApp.ActiveDocument.SelectObject(roof, true);
+                Assert.Single(ProgramWindow.Answering(form => ProgramWindow.Confirm(form), () => window.InvokeToolClickEvent("EditProperties")));
+                Assert.Equal(rafters, count(typeof(BeamRafter)));
+                Assert.Equal(collarBeams, count(typeof(BeamTiePiece)));
             });
         }
 

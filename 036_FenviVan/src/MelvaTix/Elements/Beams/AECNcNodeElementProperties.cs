@@ -85,9 +85,9 @@ namespace FenviVan.MelvaTix.Elements.Beams
 		}
 
 		/// <summary>
-		/// With copyNodes set, the destination gets its own clone of the source node, so later
-		/// edits to one object do not reach the other; the box-creation event reports the source
-		/// node's box object.
+		/// With copyNodes set, the destination gets its own clone of the source node in a tree of its
+		/// own (so the clone keeps the node's placement), and later edits to one object do not reach
+		/// the other; the box-creation event reports the source node's box object.
 		/// </summary>
 		private static void InternalCopyDataFromSource(AECNcNodeElementProperties destination, AECNcNodeElementProperties source, bool copyNodes)
 		{
@@ -96,7 +96,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
 			// A null source node leaves the destination node unchanged instead of clearing it.
 			if (copyNodes && source.mNode != null)
 			{
-				destination.mNode = source.mNode.Clone(null) as NcNode;
+				destination.mNode = new NcTree().Root.InsertBough(source.mNode);
 				AECEvents.FireOnCreateBoxElement(destination, new AECEventArgs(source.mNode.SolidObject));
 			}
 		}
