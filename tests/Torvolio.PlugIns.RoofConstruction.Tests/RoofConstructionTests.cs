@@ -37,9 +37,9 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
         }
 
         /// <summary>A new document with a roof over a 10 m x 8 m plan, drawn with the plug-in's rectangle tool in
-        /// the 2D view, its roof dialog confirmed; returns the roof and the number of the plug-in's pages the
-        /// dialog showed.</summary>
-        static BaseRoofShape DrawRoof(Torvolio.ZenlaFen.MDIParent window, out int pages)
+        /// the 2D view, its roof dialog confirmed (after the given section types are chosen on its section pages);
+        /// returns the roof and the number of the plug-in's pages the dialog showed.</summary>
+        static BaseRoofShape DrawRoof(Torvolio.ZenlaFen.MDIParent window, out int pages, params RoofSectionType[] types)
         {
             ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
             // building elements are drawn in a plan view (the new document's own view is a thermal bridge detail)
@@ -60,6 +60,12 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                 ProgramWindow.Answering(form =>
                 {
                     shown = ProgramWindow.AllControls(form).Count(c => c.GetType().Assembly == typeof(RoofConstruction).Assembly);
+                    for (int i = 0; i < types.Length; i++)
+                        EditPage((CyPageDialog)form, i, page =>
+                        {
+                            RoofSectionTypeComboBox box = ProgramWindow.AllControls(page).OfType<RoofSectionTypeComboBox>().Single();
+                            box.SelectedIndex = box.FindIndex(types[i]);
+                        });
                     return ProgramWindow.Confirm(form);
                 }, () => Assert.Equal(Tool.Result.Finished, ProgramWindow.Point(10, 8)));
             }
@@ -352,13 +358,18 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
             CyApp.ActiveDocument.SelectObject(roof, true);
             List<string> answered = ProgramWindow.Answering(form =>
             {
-                CyPageDialog dialog = (CyPageDialog)form;
-                CyPageNode node = Nodes(dialog.PageContainer.PageNodes).Where(n => n.DialogPage is RoofSectionPage).ElementAt(section);
-                dialog.PageContainer.SelectedPageNode = node;
-                edit((RoofSectionPage)node.DialogPage);
+                EditPage((CyPageDialog)form, section, edit);
                 return ProgramWindow.Confirm(form);
             }, () => window.InvokeToolClickEvent("EditProperties"));
             Assert.Single(answered);
+        }
+
+        /// <summary>The page of the given section chosen in a roof dialog and answered by <paramref name="edit"/>.</summary>
+        static void EditPage(CyPageDialog dialog, int section, Action<RoofSectionPage> edit)
+        {
+            CyPageNode node = Nodes(dialog.PageContainer.PageNodes).Where(n => n.DialogPage is RoofSectionPage).ElementAt(section);
+            dialog.PageContainer.SelectedPageNode = node;
+            edit((RoofSectionPage)node.DialogPage);
         }
 
         static IEnumerable<CyPageNode> Nodes(CyPageNodeCollection nodes)
@@ -529,6 +540,28 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                 window.InvokeToolClickEvent("Undo");
                 Assert.Equal(1.0, Assert.Single(doc.FindBaseObjectsByType<BaseRoofWindow>(false, null).Cast<BaseRoofWindow>()).Width, 6);
                 Assert.Equal(before, hole().Max(p => p.x) - hole().Min(p => p.x), 6);
+            });
+        }
+
+        /// <summary>Section types chosen on the section pages of the new roof's dialog give the roof placed its shape: a
+        /// mono pitch front, the back its high side and the ends its gables make a mono pitch roof whose one surface, the
+        /// front's, lies at 45 degrees; four flat sides make a flat roof of one level surface.</summary>
+        [Fact]
+        public void AMonoPitchOrFlatRoofChosenInTheNewRoofsDialogIsPlaced()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseRoofShape roof = DrawRoof(window, out int pages, RoofSectionType.MonoPitch, RoofSectionType.GableShed,
+                    RoofSectionType.MonoPitchReverse, RoofSectionType.GableShed);
+                Assert.NotNull(roof);
+                List<List<CyRoofSurface>> surfaces = roof.FindChildren(typeof(BaseRoofSection), false).Cast<BaseRoofSection>().Select(Surfaces).ToList();
+                Assert.Equal(Math.PI / 4, Pitch(Assert.Single(surfaces[0])), 6);
+                Assert.All(surfaces.Skip(1), Assert.Empty);
+
+                roof = DrawRoof(window, out pages, RoofSectionType.Flat, RoofSectionType.Flat, RoofSectionType.Flat, RoofSectionType.Flat);
+                Assert.NotNull(roof);
+                CyRoofSurface flat = Assert.Single(roof.FindChildren(typeof(BaseRoofSection), false).Cast<BaseRoofSection>().SelectMany(Surfaces));
+                Assert.Equal(0.0, Pitch(flat), 6);
             });
         }
 

@@ -328,6 +328,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 					case RoofSectionType.Quad:
 					case RoofSectionType.Quad2:
 					case RoofSectionType.AsymmetricalDoublePitch:
+					case RoofSectionType.MonoPitch:
 						rc = this.NewCrease();
 						rc.Height = 0.5;
 						rc.Pitch = 45d / 180 * Math.PI;
@@ -370,10 +371,20 @@ namespace Torvolio.CaltaRa.Elements.Roof
 					case RoofSectionType.Gable:
 					case RoofSectionType.Triangle:
 					case RoofSectionType.Symmetrical:
+					case RoofSectionType.MonoPitchReverse:
+					case RoofSectionType.GableShed:
 						rc = this.NewCrease();
 						rc.Height = 0.0;
 						rc.Pitch = 90d / 180 * Math.PI;
 						rc.Overhang = 0.6;
+						this.roofCreases.Add(rc);
+						break;
+
+					case RoofSectionType.Flat:
+						rc = this.NewCrease();
+						rc.Height = 0.5;
+						rc.Pitch = 0.0;
+						rc.Overhang = 0.5;
 						this.roofCreases.Add(rc);
 						break;
 
