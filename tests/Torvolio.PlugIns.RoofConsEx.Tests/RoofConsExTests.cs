@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
+using FenviVan.MelvaTix.Elements.Beams;
 using FenviVan.MelvaTix.Elements.Roof;
 using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CyCore;
@@ -10,6 +11,7 @@ using Torvolio.CyCore.PlugIn;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
+using Torvolio.CyNcStruct.PartsList;
 using Torvolio.CyPlugIn;
 using Torvolio.Tests;
 using Xunit;
@@ -20,8 +22,9 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
     public class RoofConsExTests
     {
         /// <summary>A new document with a plan view and a hipped roof over an 11 m x 7.5 m plan drawn with the roof
-        /// construction's rectangle tool, its dialog confirmed; the plan is zoomed out until the roof is in view.</summary>
-        static BaseRoofShape DrawRoof(Torvolio.ZenlaFen.MDIParent window)
+        /// construction's rectangle tool, its dialog confirmed (with "With rafter" and "With collar beams" ticked on its
+        /// wood construction page if asked); the plan is zoomed out until the roof is in view.</summary>
+        static BaseRoofShape DrawRoof(Torvolio.ZenlaFen.MDIParent window, bool withTimbers = false)
         {
             ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
             window.InvokeToolClickEvent("New2DView");
@@ -29,13 +32,84 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
             plugIn.GetType().GetMethod("OnHowRoofRect", BindingFlags.NonPublic | BindingFlags.Static)
                 .Invoke(null, new object[] { CyApp.ActiveView, Guid.Empty });
             Assert.Equal(Tool.Result.GoOn, ProgramWindow.Point(0, 0));
-            ProgramWindow.Answering(form => ProgramWindow.Confirm(form), () => Assert.Equal(Tool.Result.Finished, ProgramWindow.Point(11, 7.5)));
+            ProgramWindow.Answering(form =>
+            {
+                foreach (CheckBox tick in ProgramWindow.AllControls(form).OfType<CheckBox>().Where(c => withTimbers && (c.Name == "chkWithRafter" || c.Name == "chkWithCollarBeams")))
+                    tick.Checked = true;
+                return ProgramWindow.Confirm(form);
+            }, () => Assert.Equal(Tool.Result.Finished, ProgramWindow.Point(11, 7.5)));
             var view = (Torvolio.ZenlaFen.View2D)CyApp.ActiveView;
             var map = (ViewMap2D)view.ViewMap;
             ProgramWindow.Key(view, Keys.Escape);
             for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(11, 7.5, 0))); step++)
                 window.InvokeToolClickEvent("ZoomOut");
             return Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false).Cast<BaseRoofShape>());
+        }
+
+        /// <summary>With the extension loaded, the roof tools make the extended roof: a hipped roof over 11 m x 7.5 m
+        /// drawn with "With rafter" and "With collar beams" ticked on its wood construction page gets common rafters
+        /// and collar beams in its timber list besides its four hip rafters (each longer than the roof's run); the common
+        /// rafters run up the slope from the eaves to the ridge (4.25 m in plan at 45°), the jack rafters beside the hips
+        /// are shorter; the centre purlins lie under the rafters at their height above the floor (2.9 m), more than 2 m in
+        /// from the eaves, not over the inferior purlins.</summary>
+        [Fact]
+        public void ANewRoofGetsTheRaftersAndCollarBeamsOfItsWoodConstruction()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                IPlugIn plugIn = CyPlugInHost.PlugIns.Cast<PlugInData>().Select(d => d.PlugIn).Single(p => p is Torvolio.PlugIns.RoofConstruction.RoofConstruction);
+                plugIn.GetType().GetMethod("OnHowRoofRect", BindingFlags.NonPublic | BindingFlags.Static)
+                    .Invoke(null, new object[] { CyApp.ActiveView, Guid.Empty });
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Answering(form =>
+                {
+                    foreach (CheckBox tick in ProgramWindow.AllControls(form).OfType<CheckBox>().Where(c => c.Name == "chkWithRafter" || c.Name == "chkWithCollarBeams"))
+                        tick.Checked = true;
+                    return ProgramWindow.Confirm(form);
+                }, () => ProgramWindow.Point(11, 7.5));
+                BaseRoofShape roof = Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false).Cast<BaseRoofShape>());
+                var structure = roof.CreateRoofStructureTree();
+                structure.CreateSolids(null);
+                var parts = new TimberList(structure).Create().Cast<TimberPart>().ToList();
+                var rafters = parts.Where(p => p.NodeRef.Typ == Torvolio.CyNcStruct.NcNodeTypes.AxisTyp.Timber.eRAFTER).ToList();
+                TimberPart common = rafters.OrderByDescending(p => p.Cnt).First();
+                Assert.True(common.Size.x >= 4.25 / Math.Cos(Math.PI / 4), common.Size.ToString());
+                Assert.All(rafters, p => Assert.True(p.Size.x <= common.Size.x + 1e-6, p.NodeRef.Name + " " + p.Size));
+                Assert.Contains(parts, p => p.NodeRef.Typ == Torvolio.CyNcStruct.NcNodeTypes.AxisTyp.Timber.eCOLLARBEAM);
+                TimberPart hips = Assert.Single(parts, p => p.NodeRef.Typ == Torvolio.CyNcStruct.NcNodeTypes.AxisTyp.Timber.eHIPRAFTER);
+                Assert.Equal(4, hips.Cnt);
+                Assert.True(hips.Size.x > 3.75, hips.Size.ToString());
+                var centrePurlins = roof.FindChildren(null, true).OfType<FenviVan.MelvaTix.Elements.Beams.BeamPurlin>()
+                    .Where(p => p.Bough.Attributes.Find("Purlin").mVal == "TypPurlin").ToList();
+                Assert.NotEmpty(centrePurlins);
+                foreach (var purlin in centrePurlins)
+                {
+                    var axis = new Torvolio.CyNcStruct.Lib3D.NcPage(purlin.Bough, Torvolio.CyNcStruct.eRefPageTyp.Auto, true).GetRay(0, 0);
+                    Vector3 middle = axis.Org + 0.5 * axis.Dir;
+                    Assert.True(new[] { middle.x, 11 - middle.x, middle.y, 7.5 - middle.y }.Min() > 2.0, axis.Org + " " + axis.End);
+                }
+            });
+        }
+
+        /// <summary>A hipped roof drawn with "With rafter" and "With collar beams" ticked keeps its rafters and collar
+        /// beams when its properties (Edit/Properties on the selected roof) are confirmed unchanged: OK builds the roof
+        /// again with as many of each.</summary>
+        [Fact]
+        public void TheRoofsPropertiesConfirmedUnchangedKeepItsRaftersAndCollarBeams()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseRoofShape roof = DrawRoof(window, true);
+                Func<Type, int> count = typ => Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false).Cast<BaseRoofShape>()).FindChildren(typ, true).Count;
+                int rafters = count(typeof(BeamRafter)), collarBeams = count(typeof(BeamTiePiece));
+                Assert.True(rafters > 0 && collarBeams > 0, rafters + " " + collarBeams);
+                CyApp.ActiveDocument.SelectObject(roof, true);
+                Assert.Single(ProgramWindow.Answering(form => ProgramWindow.Confirm(form), () => window.InvokeToolClickEvent("EditProperties")));
+                Assert.Equal(rafters, count(typeof(BeamRafter)));
+                Assert.Equal(collarBeams, count(typeof(BeamTiePiece)));
+            });
         }
 
         /// <summary>The plug-in's entry under its key in the resources (a group first, then its tool), clicked in
@@ -55,8 +129,9 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
             ProgramWindow.Click(view, at.X, at.Y);
         }
 
-        /// <summary>Roof hole, rectangle: a click on the roof's front surface in the plan picks it, two more clicks
-        /// give the corners of the hole, which the roof's front crease then holds: 1 m x 1 m in the plan.</summary>
+        /// <summary>Roof hole, rectangle: a click on the roof's front surface in the plan picks it, the two corners
+        /// of the hole are typed (a click would snap to the rafters), and the roof's front crease then holds the hole:
+        /// 1 m x 1 m in the plan.</summary>
         [Fact]
         public void ARoofHoleRectangleIsCutIntoThePickedSurface()
         {
@@ -65,8 +140,8 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
                 BaseRoofShape roof = DrawRoof(window);
                 Entry(window, "InsertRoofHole", "howRoofHoleRect");
                 ClickAt(5.5, 1.5);
-                ClickAt(5, 1);
-                ClickAt(6, 2);
+                ProgramWindow.Point(5, 1);
+                ProgramWindow.Point(6, 2);
                 RoofOpening hole = Assert.Single(roof.FindChildren(typeof(RoofOpening), true).Cast<RoofOpening>());
                 BaseRoofCrease front = (BaseRoofCrease)roof.FindChildren(typeof(BaseRoofCrease), true)[0];
                 Assert.Same(front, hole.Parent);

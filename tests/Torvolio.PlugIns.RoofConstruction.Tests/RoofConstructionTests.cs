@@ -37,9 +37,9 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
         }
 
         /// <summary>A new document with a roof over a 10 m x 8 m plan, drawn with the plug-in's rectangle tool in
-        /// the 2D view, its roof dialog confirmed; returns the roof and the number of the plug-in's pages the
-        /// dialog showed.</summary>
-        static BaseRoofShape DrawRoof(Torvolio.ZenlaFen.MDIParent window, out int pages)
+        /// the 2D view, its roof dialog confirmed (after the given section types are chosen on its section pages);
+        /// returns the roof and the number of the plug-in's pages the dialog showed.</summary>
+        static BaseRoofShape DrawRoof(Torvolio.ZenlaFen.MDIParent window, out int pages, params RoofSectionType[] types)
         {
             ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
             // building elements are drawn in a plan view (the new document's own view is a thermal bridge detail)
@@ -60,6 +60,12 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                 ProgramWindow.Answering(form =>
                 {
                     shown = ProgramWindow.AllControls(form).Count(c => c.GetType().Assembly == typeof(RoofConstruction).Assembly);
+                    for (int i = 0; i < types.Length; i++)
+                        EditPage((CyPageDialog)form, i, page =>
+                        {
+                            RoofSectionTypeComboBox box = ProgramWindow.AllControls(page).OfType<RoofSectionTypeComboBox>().Single();
+                            box.SelectedIndex = box.FindIndex(types[i]);
+                        });
                     return ProgramWindow.Confirm(form);
                 }, () => Assert.Equal(Tool.Result.Finished, ProgramWindow.Point(10, 8)));
             }
@@ -86,7 +92,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                 Assert.NotNull(roof);
                 Assert.Equal(4, roof.RoofProps.RoofSections.Count);
 
-                var parts = new TimberList(roof.CreateRoofStructureTree()).Create().Cast<TimberPart>().ToList();
+                var parts = Timbers(roof);
                 var ridges = roof.Roof.GetRoofPolygons().Cast<CyRoofSurface>().SelectMany(f => f.GetEdges(true).Rays.Cast<RayXYZ>())
                     .Where(r => ((CyRoofEdge)r.Tag).Info.TypeID == CyRoofEdgeInfo.EDGE_Ridge).ToList();
                 Assert.NotEmpty(ridges);
@@ -97,6 +103,26 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
 
                 Assert.Same(roof, Assert.Single(SelectedByAClickOnTheRoof(window)));
             });
+        }
+
+        /// <summary>The roof's timber list, the solids of its timber structure built first as the timber report builds
+        /// them.</summary>
+        static List<TimberPart> Timbers(object roof)
+        {
+            var structure = ((BaseRoofShape)roof).CreateRoofStructureTree();
+            structure.CreateSolids(null);
+            return new TimberList(structure).Create().Cast<TimberPart>().ToList();
+        }
+
+        /// <summary>The roof's solids with those of its timbers (the extended roof's beams are elements of their own
+        /// under its creases).</summary>
+        static Torvolio.CySolid.Collections.SolidCollList Solids(BaseRoofShape roof)
+        {
+            var solids = new Torvolio.CySolid.Collections.SolidCollList();
+            foreach (BConstructionalElement element in new object[] { roof }.Concat(roof.FindChildren(null, true).Cast<object>()).OfType<BConstructionalElement>())
+                foreach (Torvolio.CySolid.Solid solid in element.Solids)
+                    solids.Add(solid);
+            return solids;
         }
 
         /// <summary>What a click in the middle of the drawn roof's plan selects in the active plan view (zoomed out
@@ -298,7 +324,8 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
 
                 // the beams' rows: position | count | width | thickness | length | ... | name
                 string[] lines = File.ReadAllLines(Path.Combine(folder, "timber.pdf"), Encoding.GetEncoding("ISO-8859-1"));
-                Assert.Matches(@"^\(\s*\d+ \| \d+ \| \d+ \| 4 \| .*\| Hip rafter\) Tj T\*$", Assert.Single(lines, l => l.Contains("| Hip rafter)")));
+                // the roof construction extension builds the roof: its timber list names the hip rafters angle rafters
+                Assert.Matches(@"^\(\s*\d+ \| \d+ \| \d+ \| 4 \| .*\| Angle rafter\) Tj T\*$", Assert.Single(lines, l => l.Contains("| Angle rafter)")));
                 Assert.Matches(@"^\(\s*\d+ \| \d+ \| \d+ \| 1 \| .*\| " + Torvolio.CaltaRa.ResourceHelper.GetString("strRidgePurlin") + @"\) Tj T\*$",
                     Assert.Single(lines, l => l.Contains(Torvolio.CaltaRa.ResourceHelper.GetString("strRidgePurlin"))));
             }
@@ -331,13 +358,18 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
             CyApp.ActiveDocument.SelectObject(roof, true);
             List<string> answered = ProgramWindow.Answering(form =>
             {
-                CyPageDialog dialog = (CyPageDialog)form;
-                CyPageNode node = Nodes(dialog.PageContainer.PageNodes).Where(n => n.DialogPage is RoofSectionPage).ElementAt(section);
-                dialog.PageContainer.SelectedPageNode = node;
-                edit((RoofSectionPage)node.DialogPage);
+                EditPage((CyPageDialog)form, section, edit);
                 return ProgramWindow.Confirm(form);
             }, () => window.InvokeToolClickEvent("EditProperties"));
             Assert.Single(answered);
+        }
+
+        /// <summary>The page of the given section chosen in a roof dialog and answered by <paramref name="edit"/>.</summary>
+        static void EditPage(CyPageDialog dialog, int section, Action<RoofSectionPage> edit)
+        {
+            CyPageNode node = Nodes(dialog.PageContainer.PageNodes).Where(n => n.DialogPage is RoofSectionPage).ElementAt(section);
+            dialog.PageContainer.SelectedPageNode = node;
+            edit((RoofSectionPage)node.DialogPage);
         }
 
         static IEnumerable<CyPageNode> Nodes(CyPageNodeCollection nodes)
@@ -398,18 +430,17 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
         /// <summary>The roof's wood dimensions (Edit/Properties on the selected roof): a ridge purlin 0.3 m high and hip
         /// rafters 0.2 m wide typed on the page are taken by OK into the roof's timber structure; Undo gives the ridge
         /// purlin and the hip rafters their cross sections back (the dialog works on a copy of the roof, so the roof's
-        /// sections keep their values until OK), and the roof it puts back has its solids again.</summary>
+        /// sections keep their values until OK), and the roof it puts back has its solids again, its timbers' too.</summary>
         [Fact]
         public void WoodDimensionsTypedForTheRoofChangeItsTimbersAndUndoTakesThemBack()
         {
             ProgramWindow.Run(window =>
             {
                 BaseRoofShape roof = DrawRoof(window, out int pages);
-                Func<int, TimberPart> part = typ => Assert.Single(new TimberList(Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false))
-                    .CreateRoofStructureTree()).Create().Cast<TimberPart>(), p => p.NodeRef.Typ == typ && (typ != 10008 || p.NodeRef.Name == Torvolio.CaltaRa.ResourceHelper.GetString("strRidgePurlin")));
+                Func<int, TimberPart> part = typ => Assert.Single(Timbers(Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false))), p => p.NodeRef.Typ == typ && (typ != 10008 || p.NodeRef.Name == Torvolio.CaltaRa.ResourceHelper.GetString("strRidgePurlin")));
                 Assert.Equal(0.22, part(10008).Size.z, 6);
                 Assert.Equal(0.12, part(10019).Size.y, 6);
-                Vector3 min = (Vector3)roof.Solids.GetBounds().BoxMin.Clone(), max = (Vector3)roof.Solids.GetBounds().BoxMax.Clone();
+                Vector3 min = (Vector3)Solids(roof).GetBounds().BoxMin.Clone(), max = (Vector3)Solids(roof).GetBounds().BoxMax.Clone();
                 CyApp.ActiveDocument.SelectObject(roof, true);
                 List<string> answered = ProgramWindow.Answering(form =>
                 {
@@ -427,7 +458,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                 window.InvokeToolClickEvent("Undo");
                 Assert.Equal(0.22, part(10008).Size.z, 6);
                 Assert.Equal(0.12, part(10019).Size.y, 6);
-                Torvolio.CyVisu.Public.IBounds undone = Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false)).Solids.GetBounds();
+                Torvolio.CyVisu.Public.IBounds undone = Solids(Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false))).GetBounds();
                 Assert.False(undone.Empty);
                 Assert.True(min.GetDistanceTo(undone.BoxMin) < 1e-6 && max.GetDistanceTo(undone.BoxMax) < 1e-6, undone.BoxMin + " " + undone.BoxMax);
             });
@@ -443,9 +474,10 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
             ProgramWindow.Run(window =>
             {
                 BaseRoofShape roof = DrawRoof(window, out int pages);
-                string common = Torvolio.CaltaRa.ResourceHelper.GetString("strCommonPurlin");
-                Func<List<string>> names = () => new TimberList(Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false))
-                    .CreateRoofStructureTree()).Create().Cast<TimberPart>().SelectMany(p => Enumerable.Repeat(p.NodeRef.Name, p.Cnt)).ToList();
+                // the roof construction extension builds the roof: its timber list names the common purlins centre purlins
+                string common = Torvolio.CaltaRa.ResourceHelper.GetString("strCentrePurlin");
+                Func<List<string>> names = () => Timbers(Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false)))
+                    .SelectMany(p => Enumerable.Repeat(p.NodeRef.Name, p.Cnt)).ToList();
                 Assert.Equal(4, names().Count(n => n == common));
                 string shownWidth = null;
                 CyApp.ActiveDocument.SelectObject(roof, true);
@@ -508,6 +540,28 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                 window.InvokeToolClickEvent("Undo");
                 Assert.Equal(1.0, Assert.Single(doc.FindBaseObjectsByType<BaseRoofWindow>(false, null).Cast<BaseRoofWindow>()).Width, 6);
                 Assert.Equal(before, hole().Max(p => p.x) - hole().Min(p => p.x), 6);
+            });
+        }
+
+        /// <summary>Section types chosen on the section pages of the new roof's dialog give the roof placed its shape: a
+        /// mono pitch front, the back its high side and the ends its gables make a mono pitch roof whose one surface, the
+        /// front's, lies at 45 degrees; four flat sides make a flat roof of one level surface.</summary>
+        [Fact]
+        public void AMonoPitchOrFlatRoofChosenInTheNewRoofsDialogIsPlaced()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseRoofShape roof = DrawRoof(window, out int pages, RoofSectionType.MonoPitch, RoofSectionType.GableShed,
+                    RoofSectionType.MonoPitchReverse, RoofSectionType.GableShed);
+                Assert.NotNull(roof);
+                List<List<CyRoofSurface>> surfaces = roof.FindChildren(typeof(BaseRoofSection), false).Cast<BaseRoofSection>().Select(Surfaces).ToList();
+                Assert.Equal(Math.PI / 4, Pitch(Assert.Single(surfaces[0])), 6);
+                Assert.All(surfaces.Skip(1), Assert.Empty);
+
+                roof = DrawRoof(window, out pages, RoofSectionType.Flat, RoofSectionType.Flat, RoofSectionType.Flat, RoofSectionType.Flat);
+                Assert.NotNull(roof);
+                CyRoofSurface flat = Assert.Single(roof.FindChildren(typeof(BaseRoofSection), false).Cast<BaseRoofSection>().SelectMany(Surfaces));
+                Assert.Equal(0.0, Pitch(flat), 6);
             });
         }
 
