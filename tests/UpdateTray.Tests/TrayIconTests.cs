@@ -177,6 +177,16 @@ namespace Brivelin.UpdateTray.Tests
             }
             finally
             {
+                // the program started its update tray for the download; it must not outlive the test run (Mono names the
+                // process after itself, so the program's own search by name does not find it)
+                string trayExe = Path.Combine(Application.StartupPath, "UpdateTray.exe");
+                foreach (System.Diagnostics.Process process in System.Diagnostics.Process.GetProcesses())
+                    try
+                    {
+                        if (File.ReadAllText("/proc/" + process.Id + "/cmdline").Split('\0').Contains(trayExe))
+                            process.Kill();
+                    }
+                    catch (Exception) { }
                 Microsoft.Win32.Registry.CurrentUser.DeleteSubKey(installed, false);
                 foreach (string state in new[] { "latest.info", "status.xml", "Setup.exe" })
                     File.Delete(Path.Combine(GlobalConfig.UpdatePath, state));
