@@ -94,6 +94,9 @@ namespace Torvolio.Tests
             MDIParent main = window;
             if (main != null && !main.IsDisposed && ui.IsAlive)
             {
+                // libgdiplus may free a font twice when the finalizer thread frees fonts while the window's thread closes
+                // its forms and frees theirs: the fonts left to the finalizer are freed first, while the window's thread waits
+                main.Invoke((MethodInvoker)delegate { GC.Collect(); GC.WaitForPendingFinalizers(); });
                 main.BeginInvoke((MethodInvoker)System.Windows.Forms.Application.ExitThread);
                 ui.Join(10000);
             }
