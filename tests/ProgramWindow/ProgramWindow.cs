@@ -96,7 +96,7 @@ namespace Torvolio.Tests
             {
                 // libgdiplus may free a font twice when the finalizer thread frees fonts while the window's thread closes
                 // its forms and frees theirs: the fonts left to the finalizer are freed first, while the window's thread waits
-                main.Invoke((MethodInvoker)delegate { GC.Collect(); GC.WaitForPendingFinalizers(); });
+                main.BeginInvoke((MethodInvoker)delegate { GC.Collect(); GC.WaitForPendingFinalizers(); }).AsyncWaitHandle.WaitOne(10000);
                 main.BeginInvoke((MethodInvoker)System.Windows.Forms.Application.ExitThread);
                 ui.Join(10000);
             }
