@@ -17,7 +17,7 @@ namespace Infragistics.Win.UltraWinToolbars
         internal object owner;
         internal List<ToolStripItem> items = new List<ToolStripItem>();
         private Control control;
-        internal static readonly Font ItemFont = SystemFonts.MessageBoxFont;
+        private static readonly Font MeasureFont = SystemFonts.MessageBoxFont;
 
         protected ToolBase(string key)
         {
@@ -129,10 +129,11 @@ namespace Infragistics.Win.UltraWinToolbars
                 item.DoubleClick += (s, e) => manager?.OnToolDoubleClick(this);
             }
             items.Add(item);
-            // an item outside a strip measures itself in a new system font at each change; it keeps one shared font, the
-            // system font a strip gives its items
-            if (!(item is ToolStripControlHost)) item.Font = ItemFont;
+            // an item outside a strip measures itself in a new system font at each change; one font serves until it is placed
+            bool lend = !(item is ToolStripControlHost);
+            if (lend) item.Font = MeasureFont;
             ApplyState(item);
+            if (lend) item.Font = null;
             return item;
         }
 

@@ -207,7 +207,6 @@ namespace Infragistics.Win.UltraWinToolbars
                 item = split;
             }
             else item = new ToolStripDropDownButton();
-            item.Font = ItemFont;
             Fill(item.DropDownItems);
             item.DropDownOpening += (s, e) => Fill(item.DropDownItems);
             return item;

@@ -41,7 +41,7 @@ namespace Infragistics.Win.UltraWinToolbars
 
         public string Text { get { return text; } set { text = value ?? ""; if (strip != null) strip.Text = text; } }
         public bool Visible { get { return visible; } set { if (visible != value) { visible = value; Changed(ToolbarChangeType.VisibilityChanged); } } }
-        public DockedPosition DockedPosition { get { return dockedPosition; } set { if (dockedPosition != value) { dockedPosition = value; strip = null; Changed(ToolbarChangeType.ToolbarDocked); } } }
+        public DockedPosition DockedPosition { get { return dockedPosition; } set { if (dockedPosition != value) { dockedPosition = value; Changed(ToolbarChangeType.ToolbarDocked); } } }
         public int DockedRow { get; set; }
         public int DockedColumn { get; set; }
         public Point FloatingLocation { get; set; }

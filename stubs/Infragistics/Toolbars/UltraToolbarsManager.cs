@@ -63,7 +63,7 @@ namespace Infragistics.Win.UltraWinToolbars
         public bool LockToolbars
         {
             get { return lockToolbars; }
-            set { if (lockToolbars != value) { lockToolbars = value; DropStrips(); OnToolbarsChanged(); } }
+            set { if (lockToolbars != value) { lockToolbars = value; OnToolbarsChanged(); } }
         }
 
         private bool lockToolbars;
@@ -91,7 +91,6 @@ namespace Infragistics.Win.UltraWinToolbars
                 if (container is Form oldForm) oldForm.KeyDown -= Container_KeyDown;
                 if (container != null) container.HandleCreated -= Container_HandleCreated;
                 container = value;
-                DropStrips();
                 if (container is Form form) { form.KeyPreview = true; form.KeyDown += Container_KeyDown; }
                 if (container != null) container.HandleCreated += Container_HandleCreated;
                 OnToolbarsChanged();
@@ -167,15 +166,7 @@ namespace Infragistics.Win.UltraWinToolbars
         internal void OnToolsChanged(object owner)
         {
             if (owner is PopupMenuTool) return;
-            if (owner is UltraToolbar toolbar) toolbar.strip = null;
-            else if (owner == this) DropStrips();
             OnToolbarsChanged();
-        }
-
-        /// <summary>Has every toolbar build its strip anew at the next layout.</summary>
-        private void DropStrips()
-        {
-            foreach (UltraToolbar toolbar in Toolbars) toolbar.strip = null;
         }
 
         /// <summary>Rebuilds the shown toolbars once the current batch of changes is done.</summary>
@@ -193,8 +184,7 @@ namespace Infragistics.Win.UltraWinToolbars
             if (initCount == 0 && updateCount == 0) LayoutToolbars();
         }
 
-        /// <summary>Puts one strip per visible toolbar (and the ribbon) into the dock area of its position; a toolbar whose
-        /// tools, position and lock are unchanged keeps its strip.</summary>
+        /// <summary>Puts one strip per visible toolbar (and the ribbon) into the dock area of its position.</summary>
         private void LayoutToolbars()
         {
             layoutPending = false;
@@ -202,8 +192,6 @@ namespace Infragistics.Win.UltraWinToolbars
             container.SuspendLayout();
             try
             {
-                foreach (UltraToolbar toolbar in Toolbars)
-                    if (!toolbar.Visible || (hideToolbars && !toolbar.IsMainMenuBar)) toolbar.strip = null;
                 foreach (UltraToolbarsDockArea area in dockAreas.ToArray()) area.ClearStrips();
                 var rows = new List<UltraToolbar>(Toolbars.All);
                 rows.Sort((a, b) => a.DockedRow != b.DockedRow ? a.DockedRow.CompareTo(b.DockedRow) : a.DockedColumn.CompareTo(b.DockedColumn));
@@ -211,15 +199,11 @@ namespace Infragistics.Win.UltraWinToolbars
                     GetDockArea(DockedPosition.Top).AddStrip(Ribbon.BuildStrip(), 0);
                 foreach (UltraToolbar toolbar in rows)
                 {
-                    if (!toolbar.Visible || (hideToolbars && !toolbar.IsMainMenuBar)) continue;
+                    if (!toolbar.Visible || (hideToolbars && !toolbar.IsMainMenuBar)) { toolbar.strip = null; continue; }
                     DockedPosition position = toolbar.DockedPosition == DockedPosition.Floating ? DockedPosition.Top : toolbar.DockedPosition;
-                    ToolStrip strip = toolbar.strip;
-                    if (strip == null || strip.IsDisposed)
-                    {
-                        strip = toolbar.BuildStrip();
-                        strip.MouseUp += Strip_MouseUp;
-                        if (position == DockedPosition.Left || position == DockedPosition.Right) strip.LayoutStyle = ToolStripLayoutStyle.VerticalStackWithOverflow;
-                    }
+                    ToolStrip strip = toolbar.BuildStrip();
+                    strip.MouseUp += Strip_MouseUp;
+                    if (position == DockedPosition.Left || position == DockedPosition.Right) strip.LayoutStyle = ToolStripLayoutStyle.VerticalStackWithOverflow;
                     GetDockArea(position).AddStrip(strip, toolbar.DockedRow);
                     if (toolbar.IsMainMenuBar && container is Form form && strip is MenuStrip menuStrip) form.MainMenuStrip = menuStrip;
                 }
@@ -355,9 +339,8 @@ namespace Infragistics.Win.UltraWinToolbars
             }
         }
 
-        /// <summary>Removes the shown strips and disposes those their toolbar no longer keeps; controls hosted by container
-        /// tools are kept alive for the next strips, the controls of the strips' own items (combo and text boxes) are
-        /// disposed with them.</summary>
+        /// <summary>Removes the shown strips; controls hosted by container tools are kept alive for the next strips, the
+        /// controls of the strips' own items (combo and text boxes) are disposed with them.</summary>
         internal void ClearStrips()
         {
             var old = new List<ToolStrip>();
@@ -365,7 +348,6 @@ namespace Infragistics.Win.UltraWinToolbars
             Controls.Clear();
             foreach (ToolStrip strip in old)
             {
-                if (strip.Tag is UltraToolbar toolbar && ReferenceEquals(toolbar.strip, strip)) continue;
                 var hosts = new List<ToolStripItem>();
                 foreach (ToolStripItem item in strip.Items)
                 {
