@@ -46,6 +46,9 @@ namespace Torvolio.Tests
             {
                 try { job(main); }
                 catch (Exception e) { failure = e; }
+                // What the job left to the finalizer is freed while this thread waits (see .ci/run's MONO_GC_PARAMS)
+                GC.Collect();
+                GC.WaitForPendingFinalizers();
             });
             if (!done.AsyncWaitHandle.WaitOne(minutes * 60000))
                 throw new TimeoutException("the job did not end in the window");
@@ -94,8 +97,7 @@ namespace Torvolio.Tests
             MDIParent main = window;
             if (main != null && !main.IsDisposed && ui.IsAlive)
             {
-                // libgdiplus may free a font twice when the finalizer thread frees fonts while the window's thread closes
-                // its forms and frees theirs: the fonts left to the finalizer are freed first, while the window's thread waits
+                // What was left to the finalizer is freed while the window's thread waits, before it closes its forms (see Run)
                 main.BeginInvoke((MethodInvoker)delegate { GC.Collect(); GC.WaitForPendingFinalizers(); }).AsyncWaitHandle.WaitOne(10000);
                 main.BeginInvoke((MethodInvoker)System.Windows.Forms.Application.ExitThread);
                 ui.Join(10000);
