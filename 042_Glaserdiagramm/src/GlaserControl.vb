@@ -596,13 +596,13 @@ Partial Public Class GlaserControl
         ' missing temp folder or an image that is Nothing is swallowed without any message.
         Try
             'Temperaturgrafik
-            Grafik_Temp.Image.Save(Bauteil.DatenPfad & "\temp\Temperatur.jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+            Grafik_Temp.Image.Save(IO.Path.Combine(Bauteil.DatenPfad, "temp", "Temperatur.jpg"), System.Drawing.Imaging.ImageFormat.Jpeg)
 
             'Tauperiodengrafik
-            Grafik_Tau.Image.Save(Bauteil.DatenPfad & "\temp\Tauperiode.jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+            Grafik_Tau.Image.Save(IO.Path.Combine(Bauteil.DatenPfad, "temp", "Tauperiode.jpg"), System.Drawing.Imaging.ImageFormat.Jpeg)
 
             'Verdunstungsperiodengrafik
-            Grafik_Dunst.Image.Save(Bauteil.DatenPfad & "\temp\Verdunstungsperiode.jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+            Grafik_Dunst.Image.Save(IO.Path.Combine(Bauteil.DatenPfad, "temp", "Verdunstungsperiode.jpg"), System.Drawing.Imaging.ImageFormat.Jpeg)
 
         Catch ex As Exception
 
@@ -616,13 +616,13 @@ Partial Public Class GlaserControl
         ' name.
         Try
             'Temperaturgrafik
-            Grafik_Temp.Image.Save(Bauteil.DatenPfad & "\temp\Temperatur_" & CStr(Zusatz) & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+            Grafik_Temp.Image.Save(IO.Path.Combine(Bauteil.DatenPfad, "temp", "Temperatur_" & CStr(Zusatz) & ".jpg"), System.Drawing.Imaging.ImageFormat.Jpeg)
 
             'Tauperiodengrafik
-            Grafik_Tau.Image.Save(Bauteil.DatenPfad & "\temp\Tauperiode_" & CStr(Zusatz) & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+            Grafik_Tau.Image.Save(IO.Path.Combine(Bauteil.DatenPfad, "temp", "Tauperiode_" & CStr(Zusatz) & ".jpg"), System.Drawing.Imaging.ImageFormat.Jpeg)
 
             'Verdunstungsperiodengrafik
-            Grafik_Dunst.Image.Save(Bauteil.DatenPfad & "\temp\Verdunstungsperiode_" & CStr(Zusatz) & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+            Grafik_Dunst.Image.Save(IO.Path.Combine(Bauteil.DatenPfad, "temp", "Verdunstungsperiode_" & CStr(Zusatz) & ".jpg"), System.Drawing.Imaging.ImageFormat.Jpeg)
 
         Catch ex As Exception
 
