@@ -73,4 +73,16 @@ Public Class GlaserTests
         Assert.Equal(pascal, NewControl().Wert_DampfDruck(temp), 1)
     End Sub
 
+    ' The three diagrams are saved in the temp folder below the data folder.
+    <Fact>
+    Public Sub TheDiagramsAreSavedInTheDataFoldersTempFolder()
+        Dim g = NewControl()
+        Directory.CreateDirectory(Path.Combine(g.DatenPfad, "temp"))
+        g.Add(1, "Beton", 2400, 0.2, 2.1, 70, 150, 101)
+        g.Aktualisieren()
+        g.Picture()
+        Assert.Equal({"Tauperiode.jpg", "Temperatur.jpg", "Verdunstungsperiode.jpg"},
+                     Directory.GetFiles(Path.Combine(g.DatenPfad, "temp")).Select(AddressOf Path.GetFileName).OrderBy(Function(f) f).ToArray())
+    End Sub
+
 End Class
