@@ -70,6 +70,10 @@ namespace Torvolio.Tests
                         {
                             try { window = Start(); }
                             catch (Exception e) { startFailure = e; }
+                            // What the start left to the finalizer (its forms' Graphics) is freed while this thread
+                            // waits, not beside the first job's paints (see Run)
+                            GC.Collect();
+                            GC.WaitForPendingFinalizers();
                             ready.Set();
                             if (window != null)
                                 System.Windows.Forms.Application.Run(window);
