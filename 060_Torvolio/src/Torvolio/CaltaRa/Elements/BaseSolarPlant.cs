@@ -1185,6 +1185,8 @@ namespace Torvolio.CaltaRa.Elements
 			}
 			ConstructClamps(plantProps, panelProps);
 			GC.Collect();
+			// the finalizers run while this thread waits: under Mono they free X surfaces that this thread's paints share
+			GC.WaitForPendingFinalizers();
 		}
 
 		private bool IsSubTypeVisible(int subType)
