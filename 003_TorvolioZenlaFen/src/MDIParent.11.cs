@@ -250,8 +250,10 @@ namespace Torvolio.ZenlaFen
                                     break;
                                 case "How":
                                     // A How tool that is not shown (run by its key while another tool's
-                                    // How tools are shown) leaves the choice among the shown ones alone.
-                                    if (tool.InstanceProps.Visible == Infragistics.Win.DefaultableBoolean.True)
+                                    // How tools are shown), or a plain button that is no choice (the
+                                    // selection's move, rotate, mirror and copy), leaves the choice among the
+                                    // shown ones alone.
+                                    if (tool is StateButtonTool && tool.InstanceProps.Visible == Infragistics.Win.DefaultableBoolean.True)
                                         SetCheckedTool(tool, owningToolbar, true);
 
                                     // Tool keys are the GUID strings of their descriptors. If

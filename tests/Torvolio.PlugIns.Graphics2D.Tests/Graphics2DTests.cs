@@ -250,6 +250,30 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
             });
         }
 
+        /// <summary>A line drawn and selected, then moved by two points from the button that the selection shows beside the
+        /// line's How tools, then Line again: the line tool starts (the move's plain button unchecked the line's How tools).</summary>
+        [Fact]
+        public void TheLineToolStartsAgainAfterAMoveByTwoPoints()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocumentWithTool(window, "Line");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(1, 0);
+                while (!CyApp.ActiveDocument.ToolStack.IsEmpty)
+                    ProgramWindow.Key(view, Keys.Escape);
+                BaseLine line = Assert.Single(Drawn<BaseLine>(view));
+                CyApp.ActiveDocument.SelectObjects(new SelectionList { new Selection(line, 0.0) }, true);
+                window.InvokeToolClickEvent("MoveSelectionPoint");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(0, 1);
+                AssertNear(new Vector3(0, 1, 0), line.StartPoint);
+
+                StartTool(window, "Line");
+                Assert.IsType<LineTool>(CyApp.ActiveDocument.ToolStack.Peek());
+            });
+        }
+
         /// <summary>A circle by its centre and a point on it; with the three-point kind three points on one line give
         /// no circle (the tool takes the next three), three others the circle through them. The tool goes on after
         /// each circle.</summary>
