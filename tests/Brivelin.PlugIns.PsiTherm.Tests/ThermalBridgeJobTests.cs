@@ -13,6 +13,8 @@ using Brivelin.PlugIns.PsiTherm.Elements.SuperElements;
 using Brivelin.PlugIns.PsiTherm.Elements.Tools;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Materials;
+using Torvolio.CyCore;
+using Torvolio.CyCore.V2D;
 using Torvolio.CyCore.Tools;
 using Torvolio.Tests;
 using Torvolio.ZenlaFen;
@@ -35,6 +37,7 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 		const string MeshAndCalculate = "a2d9c9ef-38a4-4af2-8be1-8de6abac9724";
 		const string UValueSection = "d0e49760-dce1-11d5-98e9-00104b7a562d";
 		const string PrintBox = "491b8241-573f-4834-8e56-355704e0a491";
+		const string ShowTemperatureColours = "a27f119d-70ac-4c08-9aad-bf14f26ed8e9";
 
 		/// <summary>A new thermal bridge detail (File/New), its category's tools shown.</summary>
 		internal static PsiDetailElement NewDetail(MDIParent window)
@@ -163,6 +166,23 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 				Assert.True(detail.IsCalculated());
 				double l2d = 1.0 / (0.13 + 0.2 / 2.3 + 0.16 / 0.04 + 0.04);
 				Assert.Equal(l2d, detail.ResultsPsiCalc.Value_L2D, 2);
+			});
+		}
+
+		/// <summary>The view draws each material area of the calculated wall and, once the user shows the temperature
+		/// colours, the colour field of the results.</summary>
+		[Fact]
+		public void TheViewDrawsTheAreasAndTheChosenResults()
+		{
+			ProgramWindow.Run(window =>
+			{
+				PsiDetailElement detail = CalculatedWall(window);
+				ViewMan2D view = (ViewMan2D)CyApp.ActiveView.ViewMap.ViewMan;
+				var objects = detail.Foil.BaseObjectList.Cast<BaseObject>().ToList();
+				foreach (BaseObject area in objects.Where(o => o is ISuperElement))
+					Assert.Contains(view.ObjectV2DDictionary[area].Cast<V2DObject>(), drawn => drawn.Visible);
+				window.InvokeToolClickEvent(ShowTemperatureColours);
+				Assert.Contains(view.ObjectV2DDictionary[objects.OfType<PsiColorElement>().Single()].Cast<V2DObject>(), drawn => drawn.Visible);
 			});
 		}
 

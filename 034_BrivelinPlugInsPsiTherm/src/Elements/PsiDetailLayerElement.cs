@@ -153,7 +153,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
                 propsPsi.fillColorTrans = 1.0;
                 propsPsi.drawIsotherms = !drawFillColor;
 
-                V2DPsiTherm psiElement = new V2DPsiTherm(plot, propsPsi, V2DObjectBehaviorFlags.Snapable);
+                V2DPsiTherm psiElement = new V2DPsiTherm(plot, propsPsi, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Snapable);
                 viewMan.InsertV2DObject(this, psiElement);
             }
         }

@@ -219,7 +219,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
                         propsPsi.fillColorTrans = 1.0;
                         propsPsi.drawIsotherms = false;
 
-                        V2DPsiTherm psiElement = new V2DPsiTherm(femPlot, propsPsi, V2DObjectBehaviorFlags.Snapable);
+                        V2DPsiTherm psiElement = new V2DPsiTherm(femPlot, propsPsi, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Snapable);
                         viewMan.InsertV2DObject(this, psiElement);
                     }
                 }
