@@ -9,6 +9,9 @@ using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.Serialization;
+using Torvolio.CyCore.V2D;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
 using Torvolio.CyGUI;
 using Torvolio.PrilaZo.IO;
 using Torvolio.CyGUI.Controls;
@@ -521,6 +524,31 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
                 Assert.Same(story, stair.ParentStory);
                 Assert.Same(label, stair.FindStairText());
                 Assert.Equal(first, label.TextProps.Text);
+            });
+        }
+
+        /// <summary>A straight stair (0,0)-(3.5,0) under a ceiling: the plan view draws its walking line and the edges of
+        /// its 15 steps across its width as visible lines. (The stair's plan drawing marks its lines visible under a name
+        /// that the view did not read, so the plan showed nothing of the stair.)</summary>
+        [Fact]
+        public void ThePlanViewDrawsTheStairsWalkingLineAndSteps()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                doc.ToolStack.Push(new CeilingToolRectangle(doc, CyApp.ActiveView.ActiveFoil, "Ceiling", null, Tool.ExclusiveMode.Exclusive), true);
+                ProgramWindow.Point(-1, -2);
+                ProgramWindow.Point(6, 3);
+                doc.ToolStack.Pop(Tool.Result.Exit);
+                DrawStair(window, "StairConObjectHow1", 0, 0, 3.5, 0);
+                doc.ToolStack.AbortAllTools();
+                BaseStair stair = Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false));
+
+                List<Line2> drawn = ((ViewMan2D)CyApp.ActiveView.ViewMap.ViewMan).ObjectV2DDictionary[stair].Cast<V2DObject>()
+                    .OfType<V2DLine>().Where(l => l.Visible).Select(l => l.Line).ToList();
+                Assert.Contains(drawn, l => l.p1.GetDistanceTo(new Vector2(0, 0)) < 1e-6 && l.p2.GetDistanceTo(new Vector2(3.5, 0)) < 1e-6);
+                for (int step = 1; step < 15; step++)
+                    Assert.Contains(drawn, l => Math.Abs(l.p1.x - step * 0.25) < 1e-6 && Math.Abs(l.p2.x - step * 0.25) < 1e-6 && Math.Abs(l.p2.y - l.p1.y) > 0.9);
             });
         }
 

@@ -505,14 +505,14 @@ namespace Torvolio.CyCore.V2D
 			// Each flag property reads and writes a single bit of behaviorFlags and leaves the
 			// other bits as they are. Displayable, VisibleInLinework and VisisbleInFill are the names under which the
 			// roof's and the supports' plan drawings and the floor slabs set it, ObofResponsibleForDrawing the one of
-			// the walls' plan drawing.
-			get { return (behaviorFlags & (V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Displayable | V2DObjectBehaviorFlags.VisibleInLinework | V2DObjectBehaviorFlags.VisisbleInFill | V2DObjectBehaviorFlags.ObofResponsibleForDrawing)) != 0; }
+			// the walls' plan drawing, VisibleChangable the one of the stairs' and ceiling holes' plan drawings.
+			get { return (behaviorFlags & (V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Displayable | V2DObjectBehaviorFlags.VisibleInLinework | V2DObjectBehaviorFlags.VisisbleInFill | V2DObjectBehaviorFlags.ObofResponsibleForDrawing | V2DObjectBehaviorFlags.VisibleChangable)) != 0; }
 			set 
 			{
 				if (value)
 					behaviorFlags |= V2DObjectBehaviorFlags.Visible;
 				else
-					behaviorFlags &= ~(V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Displayable | V2DObjectBehaviorFlags.VisibleInLinework | V2DObjectBehaviorFlags.VisisbleInFill | V2DObjectBehaviorFlags.ObofResponsibleForDrawing);
+					behaviorFlags &= ~(V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Displayable | V2DObjectBehaviorFlags.VisibleInLinework | V2DObjectBehaviorFlags.VisisbleInFill | V2DObjectBehaviorFlags.ObofResponsibleForDrawing | V2DObjectBehaviorFlags.VisibleChangable);
 			}
 		}						
 
