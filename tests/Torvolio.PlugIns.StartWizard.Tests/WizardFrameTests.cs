@@ -1,0 +1,61 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Windows.Forms;
+using Torvolio.CyGUI.Base;
+using Torvolio.Tests;
+using Xunit;
+
+namespace Torvolio.PlugIns.StartWizard.Tests
+{
+    public class WizardFrameTests
+    {
+        /// <summary>
+        /// Start > New project: on each step the wizard's frame shows the step's title in its header, the step's
+        /// page under it and Back, Next (Finish on the last step) and Cancel with their texts in its footer, each
+        /// inside the window and none over another. (The frame's resources were empty: header, page, divider and
+        /// footer all lay at the window's corner, 200 x 100, one over the other, and Back and Cancel had no text.)
+        /// </summary>
+        [Fact]
+        public void EachStepShowsItsTitlePageAndButtons()
+        {
+            ProgramWindow.Run(window =>
+            {
+                List<string> steps = new List<string>();
+                List<string> misplaced = new List<string>();
+                ProgramWindow.Answering(form =>
+                {
+                    CyWizard wizard = form as CyWizard;
+                    if (wizard == null)
+                        return ProgramWindow.Confirm(form);
+                    Func<string, Control> frame = name => wizard.Controls.Find(name, true).First();
+                    Control header = frame("panelHeader"), page = frame("panelPage"), footer = frame("panelFooter");
+                    Label title = (Label)frame("lblText");
+                    Button[] buttons = { wizard.btnBack, wizard.btnNext, wizard.btnCancel };
+                    // from the top: header, page, divider and footer, each the window's width, the footer at its bottom
+                    Control[] parts = { header, page, frame("grpDivider"), footer };
+                    int top = 0;
+                    foreach (Control part in parts)
+                    {
+                        if (part.Top != top || part.Left != 0 || part.Width != wizard.ClientSize.Width || part.Height < 2)
+                            misplaced.Add(part.Name + part.Bounds);
+                        top = part.Bottom;
+                    }
+                    if (top != wizard.ClientSize.Height || page.Controls.Count != 1 || page.Controls[0].Size != page.ClientSize)
+                        misplaced.Add("page" + page.Bounds + " in " + wizard.ClientSize);
+                    if (!header.ClientRectangle.Contains(title.Bounds) || title.Width < 300)
+                        misplaced.Add(title.Name + title.Bounds);
+                    foreach (Button button in buttons)
+                        if (!footer.ClientRectangle.Contains(button.Bounds) || buttons.Any(b => b != button && b.Bounds.IntersectsWith(button.Bounds)))
+                            misplaced.Add(button.Name + button.Bounds);
+                    steps.Add(title.Text + ": " + string.Join(" ", buttons.Select(b => b.Text)));
+                    return wizard.btnNext.Text == "Finish" ? wizard.btnCancel : wizard.btnNext;
+                }, () => window.InvokeToolClickEvent(ResourceHelper.GetGuid("PlugInMenuLoadProject").ToString()));
+
+                Assert.Equal(new[] { "Project: < Back Next > Cancel", "Step 2 of 4: Project settings: < Back Next > Cancel",
+                    "Step 3 of 4: Floor plan: < Back Next > Cancel", "Step 4 of 4: Roof: < Back Finish Cancel" }, steps);
+                Assert.Empty(misplaced);
+            });
+        }
+    }
+}
