@@ -159,5 +159,28 @@ namespace Torvolio.PlugIns.PowerPlan.Tests
                 Assert.All(story.Rooms.Cast<BRoom>(), room => Assert.Equal(3, symbols.Count(s => s.ReferencedGuids.Contains(room.ObjectGuid))));
             });
         }
+
+        /// <summary>The wizard opened on the two rooms lies on the screen: its title, its page's building tree, equipment
+        /// and preview, and its Back, Finish and Cancel buttons with their texts. (Its page was 1134 pixels high, so on
+        /// a 1024 pixel screen the wizard's header and buttons lay off the screen.)</summary>
+        [Fact]
+        public void TheWizardLiesOnTheScreen()
+        {
+            ProgramWindow.Run(window =>
+            {
+                DrawTwoRooms(window);
+                System.Windows.Forms.Application.DoEvents();
+                List<string> shown = new List<string>();
+                ProgramWindow.Answering(form =>
+                {
+                    CyWizard wizard = (CyWizard)form;
+                    Control[] parts = { wizard.Controls.Find("lblText", true).Single(), wizard.Controls.Find("grpBuildingTree", true).Single(),
+                        wizard.Controls.Find("groupBox1", true).Single(), wizard.btnBack, wizard.btnNext, wizard.btnCancel };
+                    shown.AddRange(parts.Where(p => Screen.PrimaryScreen.Bounds.Contains(p.RectangleToScreen(p.ClientRectangle))).Select(p => p.Text));
+                    return wizard.btnCancel;
+                }, () => window.InvokeToolClickEvent(EquipTool(window).Key));
+                Assert.Equal(new[] { "Electrical installation wizard", "Building tree", "", "< Back", "Finish", "Cancel" }, shown);
+            });
+        }
     }
 }
