@@ -112,6 +112,75 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
             });
         }
 
+        /// <summary>The page of the given kind of a roof dialog, chosen in its tree.</summary>
+        static T Page<T>(CyPageDialog dialog) where T : Control
+        {
+            var nodes = new List<CyPageNode>(dialog.PageContainer.PageNodes.Cast<CyPageNode>());
+            for (int i = 0; i < nodes.Count; i++)
+                nodes.AddRange(nodes[i].PageNodes.Cast<CyPageNode>());
+            CyPageNode node = nodes.First(n => n.DialogPage is T);
+            dialog.PageContainer.SelectedPageNode = node;
+            return (T)(Control)node.DialogPage;
+        }
+
+        /// <summary>The text box of a numeric field of a page: <paramref name="typed"/> is typed into it as a user
+        /// types (the field entered and left); returns the text it showed before.</summary>
+        static string Field(Control page, string field, string typed = null)
+        {
+            TextBox box = ProgramWindow.AllControls(ProgramWindow.AllControls(page).First(c => c.Name == field)).OfType<TextBox>().Single();
+            string shown = box.Text;
+            foreach (string focus in typed == null ? new string[0] : new[] { "OnEnter", "OnLeave" })
+            {
+                if (focus == "OnLeave")
+                    box.Text = typed;
+                typeof(Control).GetMethod(focus, BindingFlags.Instance | BindingFlags.NonPublic).Invoke(box, new object[] { EventArgs.Empty });
+            }
+            return shown;
+        }
+
+        /// <summary>The cross section (width, height) of the roof's collar beams in its timber list.</summary>
+        static Vector2 CollarBeams()
+        {
+            BaseRoofShape roof = Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false).Cast<BaseRoofShape>());
+            var structure = roof.CreateRoofStructureTree();
+            structure.CreateSolids(null);
+            var parts = new TimberList(structure).Create().Cast<TimberPart>().Where(p => p.NodeRef.Typ == Torvolio.CyNcStruct.NcNodeTypes.AxisTyp.Timber.eCOLLARBEAM).ToList();
+            Assert.NotEmpty(parts);
+            return new Vector2(parts[0].Size.y, parts[0].Size.z);
+        }
+
+        /// <summary>The roof's properties (Edit/Properties on the selected roof): rafters 0.10 x 0.20 and collar beams
+        /// 0.06 x 0.18 typed on the wood dimensions page (a wrong collar beam width typed first); OK gives the collar
+        /// beams the section typed for them, not the rafters'; Undo gives them their section back.</summary>
+        [Fact]
+        public void CollarBeamSizesTypedInTheRoofsPropertiesAreTakenAndUndoTakesThemBack()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseRoofShape roof = DrawRoof(window, true);
+                CyApp.ActiveDocument.SelectObject(roof, true);
+                Vector2 before = CollarBeams();
+                Assert.Single(ProgramWindow.Answering(form =>
+                {
+                    var page = Page<Torvolio.PlugIns.RoofConstruction.WoodDimensionsPage>((CyPageDialog)form);
+                    Field(page, "numRafterWidth", "0.1");
+                    Field(page, "numRafterHeight", "0.2");
+                    Field(page, "numCollarBeamWidth", "0.6");
+                    Field(page, "numCollarBeamWidth", "0.06");
+                    Field(page, "numCollarBeamHeight", "0.18");
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties")));
+                Vector2 typed = CollarBeams();
+                Assert.Equal(0.06, typed.x, 6);
+                Assert.Equal(0.18, typed.y, 6);
+
+                window.InvokeToolClickEvent("Undo");
+                Vector2 undone = CollarBeams();
+                Assert.Equal(before.x, undone.x, 6);
+                Assert.Equal(before.y, undone.y, 6);
+            });
+        }
+
         /// <summary>The plug-in's entry under its key in the resources (a group first, then its tool), clicked in
         /// the window.</summary>
         static void Entry(Torvolio.ZenlaFen.MDIParent window, string group, string tool)
