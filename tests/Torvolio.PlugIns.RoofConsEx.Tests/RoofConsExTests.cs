@@ -181,6 +181,37 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
             });
         }
 
+        /// <summary>The new roof's dialog shows the section's pitch in degrees (45) and takes a pitch typed in degrees
+        /// (a wrong one typed first): the roof over 9.6 m x 6.4 m gets a front surface at 35 degrees.</summary>
+        [Fact]
+        public void APitchTypedInDegreesInTheNewRoofsDialogIsTaken()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                IPlugIn plugIn = CyPlugInHost.PlugIns.Cast<PlugInData>().Select(d => d.PlugIn).Single(p => p is Torvolio.PlugIns.RoofConstruction.RoofConstruction);
+                plugIn.GetType().GetMethod("OnHowRoofRect", BindingFlags.NonPublic | BindingFlags.Static)
+                    .Invoke(null, new object[] { CyApp.ActiveView, Guid.Empty });
+                ProgramWindow.Point(0, 0);
+                string shown = null;
+                ProgramWindow.Answering(form =>
+                {
+                    var page = Page<Torvolio.PlugIns.RoofConstruction.RoofSectionPage>((CyPageDialog)form);
+                    shown = Field(page, "numPitch", "53");
+                    Field(page, "numPitch", "35");
+                    return ProgramWindow.Confirm(form);
+                }, () => ProgramWindow.Point(9.6, 6.4));
+                Assert.Equal(45, double.Parse(shown, System.Globalization.CultureInfo.CurrentCulture), 6);
+                BaseRoofShape roof = Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false).Cast<BaseRoofShape>());
+                BaseRoofSection front = roof.FindChildren(typeof(BaseRoofSection), false).Cast<BaseRoofSection>().First();
+                Torvolio.CyRoof.CyRoofSurface surface = front.FindChildren(typeof(BaseRoofSurface), true).Cast<BaseRoofSurface>().Select(f => f.RoofSurface).First(f => f != null);
+                Vector3 a = surface.Points[0], b = surface.Points[1], c = surface.Points[surface.Points.Count - 1];
+                Vector3 normal = (b - a).CrossProduct(c - a);
+                Assert.Equal(35.0, Math.Acos(Math.Abs(normal.z) / normal.Length) * 180 / Math.PI, 3);
+            });
+        }
+
         /// <summary>The plug-in's entry under its key in the resources (a group first, then its tool), clicked in
         /// the window.</summary>
         static void Entry(Torvolio.ZenlaFen.MDIParent window, string group, string tool)

@@ -409,7 +409,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                 Assert.Equal(Math.PI / 4, Pitch(Assert.Single(Surfaces(front()))), 6);
                 EditSection(window, roof, 0, page =>
                 {
-                    Type(page, "numPitch", Math.PI / 6);
+                    Type(page, "numPitch", 30);
                     Type(page, "numProjection", 0.8);
                 });
 

@@ -240,7 +240,7 @@ namespace Torvolio.CyCore.Cursors
             // Get presentational value of angle, according to unit selected.
             Unit unit = Application.Settings.Unit.Units[(int)UnitType.Angle];
             // Without an angle unit, the raw radian value is shown with a degree sign.
-            double value = (unit == null ? angle : unit.GetPresentationValue(Util.RadiansToDegrees(angle)));
+            double value = (unit == null ? angle : unit.GetPresentationValue(angle));
 
             string text = string.Format("{0:F1} {1}", value, "°");
 			

@@ -356,8 +356,13 @@ namespace Torvolio.PrilaZo {
 						}
 					}
 				}
-				// After reading, the presented description is always reset to the default.
+				// After reading, the presented description is the default, or the one the unit's
+				// PresentationID names (e.g. degrees for angles the model holds in radians).
 				presentationDescriptionID = defaultDescriptionID;
+				opt = unitCategory.Options["PresentationID"];
+				if (opt != null && opt.Value != null) {
+					this.SetPresentationDescription((byte)opt.Value);
+				}
 			}
 		}
 
