@@ -112,6 +112,106 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
             });
         }
 
+        /// <summary>The page of the given kind of a roof dialog, chosen in its tree.</summary>
+        static T Page<T>(CyPageDialog dialog) where T : Control
+        {
+            var nodes = new List<CyPageNode>(dialog.PageContainer.PageNodes.Cast<CyPageNode>());
+            for (int i = 0; i < nodes.Count; i++)
+                nodes.AddRange(nodes[i].PageNodes.Cast<CyPageNode>());
+            CyPageNode node = nodes.First(n => n.DialogPage is T);
+            dialog.PageContainer.SelectedPageNode = node;
+            return (T)(Control)node.DialogPage;
+        }
+
+        /// <summary>The text box of a numeric field of a page: <paramref name="typed"/> is typed into it as a user
+        /// types (the field entered and left); returns the text it showed before.</summary>
+        static string Field(Control page, string field, string typed = null)
+        {
+            TextBox box = ProgramWindow.AllControls(ProgramWindow.AllControls(page).First(c => c.Name == field)).OfType<TextBox>().Single();
+            string shown = box.Text;
+            foreach (string focus in typed == null ? new string[0] : new[] { "OnEnter", "OnLeave" })
+            {
+                if (focus == "OnLeave")
+                    box.Text = typed;
+                typeof(Control).GetMethod(focus, BindingFlags.Instance | BindingFlags.NonPublic).Invoke(box, new object[] { EventArgs.Empty });
+            }
+            return shown;
+        }
+
+        /// <summary>The cross section (width, height) of the roof's collar beams in its timber list.</summary>
+        static Vector2 CollarBeams()
+        {
+            BaseRoofShape roof = Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false).Cast<BaseRoofShape>());
+            var structure = roof.CreateRoofStructureTree();
+            structure.CreateSolids(null);
+            var parts = new TimberList(structure).Create().Cast<TimberPart>().Where(p => p.NodeRef.Typ == Torvolio.CyNcStruct.NcNodeTypes.AxisTyp.Timber.eCOLLARBEAM).ToList();
+            Assert.NotEmpty(parts);
+            return new Vector2(parts[0].Size.y, parts[0].Size.z);
+        }
+
+        /// <summary>The roof's properties (Edit/Properties on the selected roof): rafters 0.10 x 0.20 and collar beams
+        /// 0.06 x 0.18 typed on the wood dimensions page (a wrong collar beam width typed first); OK gives the collar
+        /// beams the section typed for them, not the rafters'; Undo gives them their section back.</summary>
+        [Fact]
+        public void CollarBeamSizesTypedInTheRoofsPropertiesAreTakenAndUndoTakesThemBack()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseRoofShape roof = DrawRoof(window, true);
+                CyApp.ActiveDocument.SelectObject(roof, true);
+                Vector2 before = CollarBeams();
+                Assert.Single(ProgramWindow.Answering(form =>
+                {
+                    var page = Page<Torvolio.PlugIns.RoofConstruction.WoodDimensionsPage>((CyPageDialog)form);
+                    Field(page, "numRafterWidth", "0.1");
+                    Field(page, "numRafterHeight", "0.2");
+                    Field(page, "numCollarBeamWidth", "0.6");
+                    Field(page, "numCollarBeamWidth", "0.06");
+                    Field(page, "numCollarBeamHeight", "0.18");
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties")));
+                Vector2 typed = CollarBeams();
+                Assert.Equal(0.06, typed.x, 6);
+                Assert.Equal(0.18, typed.y, 6);
+
+                window.InvokeToolClickEvent("Undo");
+                Vector2 undone = CollarBeams();
+                Assert.Equal(before.x, undone.x, 6);
+                Assert.Equal(before.y, undone.y, 6);
+            });
+        }
+
+        /// <summary>The new roof's dialog shows the section's pitch in degrees (45) and takes a pitch typed in degrees
+        /// (a wrong one typed first): the roof over 9.6 m x 6.4 m gets a front surface at 35 degrees.</summary>
+        [Fact]
+        public void APitchTypedInDegreesInTheNewRoofsDialogIsTaken()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                IPlugIn plugIn = CyPlugInHost.PlugIns.Cast<PlugInData>().Select(d => d.PlugIn).Single(p => p is Torvolio.PlugIns.RoofConstruction.RoofConstruction);
+                plugIn.GetType().GetMethod("OnHowRoofRect", BindingFlags.NonPublic | BindingFlags.Static)
+                    .Invoke(null, new object[] { CyApp.ActiveView, Guid.Empty });
+                ProgramWindow.Point(0, 0);
+                string shown = null;
+                ProgramWindow.Answering(form =>
+                {
+                    var page = Page<Torvolio.PlugIns.RoofConstruction.RoofSectionPage>((CyPageDialog)form);
+                    shown = Field(page, "numPitch", "53");
+                    Field(page, "numPitch", "35");
+                    return ProgramWindow.Confirm(form);
+                }, () => ProgramWindow.Point(9.6, 6.4));
+                Assert.Equal(45, double.Parse(shown, System.Globalization.CultureInfo.CurrentCulture), 6);
+                BaseRoofShape roof = Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false).Cast<BaseRoofShape>());
+                BaseRoofSection front = roof.FindChildren(typeof(BaseRoofSection), false).Cast<BaseRoofSection>().First();
+                Torvolio.CyRoof.CyRoofSurface surface = front.FindChildren(typeof(BaseRoofSurface), true).Cast<BaseRoofSurface>().Select(f => f.RoofSurface).First(f => f != null);
+                Vector3 a = surface.Points[0], b = surface.Points[1], c = surface.Points[surface.Points.Count - 1];
+                Vector3 normal = (b - a).CrossProduct(c - a);
+                Assert.Equal(35.0, Math.Acos(Math.Abs(normal.z) / normal.Length) * 180 / Math.PI, 3);
+            });
+        }
+
         /// <summary>The plug-in's entry under its key in the resources (a group first, then its tool), clicked in
         /// the window.</summary>
         static void Entry(Torvolio.ZenlaFen.MDIParent window, string group, string tool)
