@@ -1,4 +1,5 @@
 using System;
+using System.Drawing;
 using System.IO;
 using System.Linq;
 using System.Reflection;
@@ -41,6 +42,22 @@ namespace Torvolio.CyCatalog.Tests
                     Assert.Equal(Path.Combine(Root, shipped[0], "Basics"), Path.GetFullPath(list.CurrentPath));
                     Assert.Contains(shipped[1], Files(list));
                 }
+            });
+        }
+
+        /// <summary>The catalog tab's list fills the catalog beside its toolbars; the producer and address views
+        /// stay hidden behind it.</summary>
+        [Fact]
+        public void TheCatalogListFillsItsPlace()
+        {
+            ProgramWindow.Run(window =>
+            {
+                CatalogListView list = ShowCategory(window, "Objects");
+                Catalog catalog = ProgramWindow.AllControls(window).OfType<Catalog>().Single();
+                UltraToolbarsDockArea[] areas = catalog.Controls.OfType<UltraToolbarsDockArea>().ToArray();
+                Func<DockStyle, Rectangle> area = dock => areas.Single(a => a.Dock == dock).Bounds;
+                Assert.Equal(Rectangle.FromLTRB(area(DockStyle.Left).Right, area(DockStyle.Top).Bottom, area(DockStyle.Right).Left, area(DockStyle.Bottom).Top), list.Bounds);
+                Assert.Equal(new Control[] { list }, catalog.Controls.Cast<Control>().Where(c => c.Visible && !(c is UltraToolbarsDockArea)));
             });
         }
 
