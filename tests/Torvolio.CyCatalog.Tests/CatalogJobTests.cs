@@ -61,6 +61,29 @@ namespace Torvolio.CyCatalog.Tests
             });
         }
 
+        /// <summary>The materials and textures tabs list their shipped folders' material and texture; dropped on a plan
+        /// neither is placed (a material or texture replaces the one of a construction element under the cursor,
+        /// and a plan shows no materials).</summary>
+        [Fact]
+        public void MaterialsAndTexturesAreListedInTheirTabsAndNotPlacedOnAPlan()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewPlan(window);
+                int objects = view.ActiveFoil.BaseObjectList.Count;
+                foreach (var shipped in new[] { new[] { "Materials", "BrickRed.mat" }, new[] { "Textures", "Bricks.jpg" } })
+                {
+                    CatalogListView list = ShowCategory(window, shipped[0]);
+                    list.CurrentPath = Path.Combine(Root, shipped[0], "Basics");
+                    Assert.Equal(shipped[1], Assert.Single(Files(list)));
+
+                    Assert.Equal(DragDropEffects.Copy, Drop(view, Path.Combine(list.CurrentPath, shipped[1])));
+                    Assert.True(view.Document.ToolStack.IsEmpty);
+                    Assert.Equal(objects, view.ActiveFoil.BaseObjectList.Count);
+                }
+            });
+        }
+
         /// <summary>Objects selected on a plan are saved as a symbol into the 2D graphics folder; the catalog lists
         /// the symbol, and dropped from there on the plan it is placed at the point clicked.</summary>
         [Fact]
