@@ -141,6 +141,9 @@ namespace DevComponents.DotNetBar
             button.Text = item.Text;
             button.Name = item.Name;
             button.Dock = DockStyle.Top;
+            // As tall for the bar's font as a default button is for the default font (23 px for 13 px): Mono draws no
+            // caption with less room around it.
+            button.Height = Math.Max(button.Height, Font.Height + 10);
             button.Enabled = item.Enabled;
             button.Visible = item.Visible;
             ButtonItem buttonItem = item as ButtonItem;

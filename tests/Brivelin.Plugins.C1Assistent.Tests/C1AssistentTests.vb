@@ -244,4 +244,31 @@ Public Class C1AssistentTests
                 Assert.DoesNotContain(System.Windows.Forms.Application.OpenForms.Cast(Of Form)(), Function(f) f.Name = "Form_Beiblatt2")
             End Sub)
     End Sub
+
+    ''' <summary>The supplement 2 form's side bar (its font Arial 10), as it opens and with its last group opened by a click
+    ''' on its header, shows each group's and item's caption on a button tall enough for its font: the button leaves around
+    ''' the caption the room that a default button leaves around the default font (23 - 13 px), in which Mono draws the
+    ''' caption (23 px with a 10 pt font drew none).</summary>
+    <Fact>
+    Public Sub Supplement2SideBarShowsItsCaptionsOnButtonsTallEnoughForTheirFont()
+        ProgramWindow.Run(
+            Sub(window)
+                Dim toolbars = Start(window)
+                Dim buttons As New List(Of String)
+                ProgramWindow.Answering(
+                    Function(f As Form) As Button
+                        If f.Name <> "Form_Beiblatt2" Then Return Ok(f)
+                        If buttons.Count = 0 Then
+                            For Each click In {False, True}
+                                If click Then CType(Find(f, "SideBarGruppeGewerbe"), Button).PerformClick()
+                                buttons.AddRange(Find(f, "SideBar1").Controls.OfType(Of Button)().Select(Function(b) b.Text & ": " & b.Height & " - " & b.Font.Height & " px, " & (b.Height - b.Font.Height >= 10)))
+                            Next
+                        End If
+                        Return CType(Find(f, "Button_Abbrechen"), Button)
+                    End Function,
+                    Sub() window.InvokeToolClickEvent(Tool(toolbars, "DIN 4108 - Beiblatt 2")))
+                Assert.Equal(11 + 7, buttons.Count)
+                Assert.All(buttons, Sub(b) Assert.Matches("^[^:]+: \d+ - \d+ px, True$", b))
+            End Sub)
+    End Sub
 End Class
