@@ -1,4 +1,5 @@
 using System;
+using System.Drawing;
 using System.IO;
 using System.Linq;
 using System.Reflection;
@@ -40,6 +41,45 @@ namespace Torvolio.CyCatalog.Tests
                     typeof(Control).GetMethod("OnDoubleClick", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(list, new object[] { EventArgs.Empty });
                     Assert.Equal(Path.Combine(Root, shipped[0], "Basics"), Path.GetFullPath(list.CurrentPath));
                     Assert.Contains(shipped[1], Files(list));
+                }
+            });
+        }
+
+        /// <summary>The catalog tab's list fills the catalog beside its toolbars; the producer and address views
+        /// stay hidden behind it.</summary>
+        [Fact]
+        public void TheCatalogListFillsItsPlace()
+        {
+            ProgramWindow.Run(window =>
+            {
+                CatalogListView list = ShowCategory(window, "Objects");
+                Catalog catalog = ProgramWindow.AllControls(window).OfType<Catalog>().Single();
+                UltraToolbarsDockArea[] areas = catalog.Controls.OfType<UltraToolbarsDockArea>().ToArray();
+                Func<DockStyle, Rectangle> area = dock => areas.Single(a => a.Dock == dock).Bounds;
+                Assert.Equal(Rectangle.FromLTRB(area(DockStyle.Left).Right, area(DockStyle.Top).Bottom, area(DockStyle.Right).Left, area(DockStyle.Bottom).Top), list.Bounds);
+                Assert.Equal(new Control[] { list }, catalog.Controls.Cast<Control>().Where(c => c.Visible && !(c is UltraToolbarsDockArea)));
+            });
+        }
+
+        /// <summary>The materials and textures tabs list their shipped folders' material and texture; dropped on a plan
+        /// neither is placed (a material or texture replaces the one of a construction element under the cursor,
+        /// and a plan shows no materials).</summary>
+        [Fact]
+        public void MaterialsAndTexturesAreListedInTheirTabsAndNotPlacedOnAPlan()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewPlan(window);
+                int objects = view.ActiveFoil.BaseObjectList.Count;
+                foreach (var shipped in new[] { new[] { "Materials", "BrickRed.mat" }, new[] { "Textures", "Bricks.jpg" } })
+                {
+                    CatalogListView list = ShowCategory(window, shipped[0]);
+                    list.CurrentPath = Path.Combine(Root, shipped[0], "Basics");
+                    Assert.Equal(shipped[1], Assert.Single(Files(list)));
+
+                    Assert.Equal(DragDropEffects.Copy, Drop(view, Path.Combine(list.CurrentPath, shipped[1])));
+                    Assert.True(view.Document.ToolStack.IsEmpty);
+                    Assert.Equal(objects, view.ActiveFoil.BaseObjectList.Count);
                 }
             });
         }
