@@ -331,5 +331,120 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
                 Assert.Single(Bars());
             });
         }
+
+        /// <summary>A value typed into a numeric field of a dialog as a user types it (the field entered and left).</summary>
+        static void Type(Control form, string field, double value)
+        {
+            TextBox box = ProgramWindow.AllControls(ProgramWindow.AllControls(form).First(c => c.Name == field)).OfType<TextBox>().Single();
+            foreach (string focus in new[] { "OnEnter", "OnLeave" })
+            {
+                if (focus == "OnLeave")
+                    box.Text = value.ToString(System.Globalization.CultureInfo.CurrentCulture);
+                typeof(Control).GetMethod(focus, BindingFlags.Instance | BindingFlags.NonPublic, null, new[] { typeof(EventArgs) }, null)
+                    .Invoke(box, new object[] { EventArgs.Empty });
+            }
+        }
+
+        /// <summary>Battens of a single surface: the front surface picked, "With battens" ticked and a batten distance of
+        /// 0.33 m typed, OK puts the battens on the front surface, their laths 0.33 m apart; Undo takes them away and keeps
+        /// the roof.</summary>
+        [Fact]
+        public void BattensTypedForThePickedSurfaceArePlacedAndUndoTakesThemAway()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseRoofShape roof = DrawRoof(window);
+                Entry(window, "InsertBattens", "BattensSingleSurfaces");
+                ProgramWindow.Answering(form =>
+                {
+                    ProgramWindow.AllControls(form).OfType<CheckBox>().Single(c => c.Name == "chkWithBattens").Checked = true;
+                    Type(form, "numLathDistance", 0.33);
+                    return ProgramWindow.Confirm(form);
+                }, () => ClickAt(5.5, 1.5));
+                BeamBattens battens = Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BeamBattens>(false).Cast<BeamBattens>());
+                Assert.Same(roof.FindChildren(typeof(BaseRoofCrease), true)[0], battens.Parent);
+                List<double> laths = battens.Solids.Cast<Torvolio.CySolid.Solid>().Select(l => ((Torvolio.CyNcStruct.Lib3D.RayXYZ)l.Tag).Org.y).OrderBy(y => y).ToList();
+                Assert.True(laths.Count > 10, laths.Count.ToString());
+                Assert.All(laths.Skip(3).Zip(laths.Skip(2), (upper, lower) => upper - lower).Take(laths.Count - 5), gap => Assert.Equal(0.33, gap, 2));
+                window.InvokeToolClickEvent("Undo");
+                Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false));
+                Assert.Empty(CyApp.ActiveDocument.FindBaseObjectsByType<BeamBattens>(false));
+            });
+        }
+
+        /// <summary>Hall purlins of all surfaces: the roof picked and "With hall purlins" ticked, OK puts the hall purlins
+        /// of every surface of the roof into the document; Undo takes them away and keeps the roof.</summary>
+        [Fact]
+        public void HallPurlinsOfAllSurfacesArePlacedAndUndoTakesThemAway()
+        {
+            ProgramWindow.Run(window =>
+            {
+                DrawRoof(window);
+                Entry(window, "InsertHallPur", "HallPurAllSurfaces");
+                ProgramWindow.Answering(form =>
+                {
+                    ProgramWindow.AllControls(form).OfType<CheckBox>().Single(c => c.Name == "ckWithHallPurlins").Checked = true;
+                    return ProgramWindow.Confirm(form);
+                }, () => ClickAt(5.5, 1.5));
+                Assert.Equal(4, CyApp.ActiveDocument.FindBaseObjectsByType<BeamCouplingPurlinArea>(false).Count);
+                window.InvokeToolClickEvent("Undo");
+                Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false));
+                Assert.Empty(CyApp.ActiveDocument.FindBaseObjectsByType<BeamCouplingPurlinArea>(false));
+            });
+        }
+
+        /// <summary>The front surface's plane in the world (its surface raised to the roof's level); a bar on it lies within
+        /// its height (0.2 m) of the plane.</summary>
+        static Plane FrontPlane(BaseRoofShape roof)
+        {
+            var front = (BaseRoofCrease)roof.FindChildren(typeof(BaseRoofCrease), true)[0];
+            var surface = new Torvolio.CyMath.Geo3D.Poly3(((BaseRoofSurface)front.FindChildren(typeof(BaseRoofSurface), false)[0]).RoofSurface);
+            surface.Translate(0, 0, roof.GetLevelZ());
+            return surface.GetPolygonPlane();
+        }
+
+        /// <summary>The edge of the single bar element along its length (its first page's first ray).</summary>
+        static Torvolio.CyNcStruct.Lib3D.RayXYZ BarEdge()
+        {
+            return new Torvolio.CyNcStruct.Lib3D.NcPage(Assert.Single(Bars()).Bough, Torvolio.CyNcStruct.eRefPageTyp.Auto, true).GetRay(0, 0);
+        }
+
+        /// <summary>Bar element in a plane from two points: the front surface (45 degrees) picked, the clicks at (3, 1) and
+        /// (8, 1.5) give a bar on that surface from the first click to the second.</summary>
+        [Fact]
+        public void ABarElementInAPlaneLiesOnThePickedSurface()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseRoofShape roof = DrawRoof(window);
+                Entry(window, "InsertBarElements", "howBarElePlane2P");
+                ProgramWindow.Answering(form => ProgramWindow.Confirm(form), () => { ClickAt(5.5, 1.5); ClickAt(3, 1); ClickAt(8, 1.5); });
+                var edge = BarEdge();
+                Plane plane = FrontPlane(roof);
+                foreach (Vector3 end in new[] { edge.Org, edge.End })
+                    Assert.True(plane.Project(end).GetDistanceTo(end) < 0.25, end + " " + plane.Project(end));
+                Assert.Equal(3, edge.Org.x, 0);
+                Assert.Equal(8, edge.End.x, 0);
+            });
+        }
+
+        /// <summary>Plumb rafter: the front surface picked, a click at (2, 0) puts a rafter on the surface that runs straight up
+        /// its slope from the eaves (below y 0, the roof's overhang) to the hip (near y 2).</summary>
+        [Fact]
+        public void APlumbRafterRunsUpThePickedSurfaceFromTheEavesToTheHip()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseRoofShape roof = DrawRoof(window);
+                Entry(window, "InsertBarElements", "howRafterPlumb");
+                ProgramWindow.Answering(form => ProgramWindow.Confirm(form), () => { ClickAt(5.5, 1.5); ClickAt(2, 0); ClickAt(2, 3); });
+                var edge = BarEdge();
+                Plane plane = FrontPlane(roof);
+                foreach (Vector3 end in new[] { edge.Org, edge.End })
+                    Assert.True(plane.Project(end).GetDistanceTo(end) < 0.25, end + " " + plane.Project(end));
+                Assert.Equal(edge.Org.x, edge.End.x, 6);
+                Assert.True(Math.Min(edge.Org.y, edge.End.y) < 0 && Math.Max(edge.Org.y, edge.End.y) > 1.5, edge.Org + " " + edge.End);
+            });
+        }
     }
 }

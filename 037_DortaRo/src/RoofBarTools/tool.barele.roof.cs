@@ -187,7 +187,7 @@ namespace RoofBarTools
                     this.ReferenceplaneMatrix = Torvolio.CyMath.Matrix34.Invert(this.ReferenceplaneMatrixInvers);
 
                     // The plane origin comes from the surface, not from a user point.
-                    explizitOrigin = false;
+                    explizitOrigin = true;
                     return true;
                 }
 

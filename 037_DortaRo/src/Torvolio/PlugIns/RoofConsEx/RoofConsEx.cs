@@ -183,7 +183,9 @@ namespace Torvolio.PlugIns.RoofConsEx
 			if (RoofConsEx.CanStart(view))
 			{
 				string text = ResourceHelper.GetString("howBarElePlane2P");
-				Tool tool = new ToolInsertBarOnPlane(view.Document, view.ActiveFoil, text, null, Tool.ExclusiveMode.Nonexclusive, RoofConsEx.BarProperties());
+				ToolInsertBarOnPlane tool = new ToolInsertBarOnPlane(view.Document, view.ActiveFoil, text, null, Tool.ExclusiveMode.Nonexclusive, RoofConsEx.BarProperties());
+				// the roof surfaces whose plane its first click takes, made before the tool starts
+				tool.CreateRoofSufaceBuffer(true);
 				RoofConsEx.Push(view, tool, RoofConsEx.SelectSurface(view, tool, text, ToolSelectRoofSurfaces.SINGLE_SURFACE));
 			}
 		}

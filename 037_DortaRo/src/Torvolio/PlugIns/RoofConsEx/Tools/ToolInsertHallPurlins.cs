@@ -76,6 +76,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools {
                   roof.ShapeProps.TheRoofBuffer = (roof as AECElement).
                     CloneWithChildren(null, true, null, true) as BaseRoofShape;
                 }
+                roof.AddUndoEntry(Document.UndoMode.KeepUndo, Torvolio.CyCore.UndoRedo.UndoManager.UndoType.TreeMutation);
               }
 
               // If the roof is not a BaseRoofShape, roof is null here and the exception is
@@ -97,6 +98,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools {
                 // The buffer is dropped for a whole-roof edit, and the dialog gets section -1 with
                 // crease 0, which selects the default section.
                 rootRoof.ShapeProps.TheRoofBuffer = null;
+                rootRoof.AddUndoEntry(Document.UndoMode.KeepUndo, Torvolio.CyCore.UndoRedo.UndoManager.UndoType.TreeMutation);
                 if (HallPurlinsForm.CallHallPurlinDialog(rootRoof.ShapeProps, -1, 0)) {
                   Crease cre = rootRoof.ShapeProps.DefaultSection.RoofCreases[0] as Crease;
                   foreach (IBaseObject tempObj in (roofX as AECElement).FindChildren(typeof(BaseRoofCrease), true)) {
@@ -120,8 +122,8 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools {
       catch { }
     }
     /// <summary>
-    /// Rebuilds the roof tree with views disabled, without adding undo entries, and re-enables the
-    /// views only if this call disabled them.
+    /// Rebuilds the roof tree with views disabled (the roof's undo entry is added before its dialog),
+    /// and re-enables the views only if this call disabled them.
     /// </summary>
     private void UpdateRoof(AECRoofElement roof) {
       bool viewMansEnabled = false;

@@ -68,6 +68,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools {
                   roof.ShapeProps.TheRoofBuffer = (roof as AECElement).
                     CloneWithChildren(null, true, null, true) as BaseRoofShape;
                 }
+                roof.AddUndoEntry(Document.UndoMode.KeepUndo, Torvolio.CyCore.UndoRedo.UndoManager.UndoType.TreeMutation);
                 if (RoofBattensForm.EditRoofBattens(surface, roof.ShapeProps, indexSection, indexCrease)) {
                   Crease cre = (roof.ShapeProps.RoofSections[indexSection].RoofCreases[indexCrease]) as Crease;
                   crease.CreaseProperties.Data.Battens.CopyValues(cre.Battens);
@@ -84,6 +85,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools {
                     CloneWithChildren(null, true, null, true) as BaseRoofShape;
                 }
                 DormerShapeProperties props = dormer.DormerProperties as DormerShapeProperties;
+                roof.AddUndoEntry(Document.UndoMode.KeepUndo, Torvolio.CyCore.UndoRedo.UndoManager.UndoType.TreeMutation);
                 if (RoofBattensForm.EditRoofBattens(surface, props, indexSection, indexCrease)) {
                   Crease cre = (props.RoofSections[indexSection].RoofCreases[indexCrease]) as Crease;
                   crease.CreaseProperties.Data.Battens.CopyValues(cre.Battens);
@@ -104,6 +106,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools {
 
               if (rootRoof != null) {
                 rootRoof.ShapeProps.TheRoofBuffer = null;
+                rootRoof.AddUndoEntry(Document.UndoMode.KeepUndo, Torvolio.CyCore.UndoRedo.UndoManager.UndoType.TreeMutation);
                 if (RoofBattensForm.EditRoofBattens(surf, rootRoof.ShapeProps, -1, 0)) {
                   Crease cre = rootRoof.ShapeProps.DefaultSection.RoofCreases[0] as Crease;
                   foreach (IBaseObject tempObj in (rootRoof as AECElement).FindChildren(typeof(BaseRoofCrease), true)) {
@@ -128,8 +131,8 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools {
       catch { }
     }
     /// <summary>
-    /// Same rebuild as ToolInsertHallPurlins.UpdateRoof: views are disabled during the update, and
-    /// no undo entries are added.
+    /// Same rebuild as ToolInsertHallPurlins.UpdateRoof: views are disabled during the update; the
+    /// roof's undo entry is added before its dialog.
     /// </summary>
     private void UpdateRoof(AECRoofElement roof) {
       bool viewMansEnabled = false;
