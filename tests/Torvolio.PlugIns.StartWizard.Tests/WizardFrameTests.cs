@@ -15,6 +15,8 @@ namespace Torvolio.PlugIns.StartWizard.Tests
         /// page under it and Back, Next (Finish on the last step) and Cancel with their texts in its footer, each
         /// inside the window and none over another. (The frame's resources were empty: header, page, divider and
         /// footer all lay at the window's corner, 200 x 100, one over the other, and Back and Cancel had no text.)
+        /// On steps 2 to 4 each control of the page lies inside its group and the page, and no field over another.
+        /// (The pages' resources held only texts: their groups, fields and labels all lay at the page's corner.)
         /// </summary>
         [Fact]
         public void EachStepShowsItsTitlePageAndButtons()
@@ -49,6 +51,8 @@ namespace Torvolio.PlugIns.StartWizard.Tests
                         if (!footer.ClientRectangle.Contains(button.Bounds) || buttons.Any(b => b != button && b.Bounds.IntersectsWith(button.Bounds)))
                             misplaced.Add(button.Name + button.Bounds);
                     steps.Add(title.Text + ": " + string.Join(" ", buttons.Select(b => b.Text)));
+                    if (steps.Count > 1)
+                        Misplaced(page.Controls[0], misplaced);
                     return wizard.btnNext.Text == "Finish" ? wizard.btnCancel : wizard.btnNext;
                 }, () => window.InvokeToolClickEvent(ResourceHelper.GetGuid("PlugInMenuLoadProject").ToString()));
 
@@ -56,6 +60,21 @@ namespace Torvolio.PlugIns.StartWizard.Tests
                     "Step 3 of 4: Floor plan: < Back Next > Cancel", "Step 4 of 4: Roof: < Back Finish Cancel" }, steps);
                 Assert.Empty(misplaced);
             });
+        }
+
+        /// <summary>Adds the visible controls below a parent that lie outside it, are smaller than 8 pixels or lie
+        /// over another visible control of their group; the groups and panels are looked into.</summary>
+        private static void Misplaced(Control parent, List<string> misplaced)
+        {
+            List<Control> shown = parent.Controls.Cast<Control>().Where(c => c.Visible).ToList();
+            foreach (Control control in shown)
+            {
+                if (!parent.ClientRectangle.Contains(control.Bounds) || control.Width < 8 || control.Height < 8
+                    || shown.Any(c => c != control && c.Bounds.IntersectsWith(control.Bounds)))
+                    misplaced.Add(parent.Name + "." + control.Name + control.Bounds);
+                if (control is GroupBox || control.GetType() == typeof(Panel))
+                    Misplaced(control, misplaced);
+            }
         }
     }
 }

@@ -140,6 +140,8 @@ namespace Infragistics.Win.UltraWinEditors
                     };
                     radio.CheckedChanged += (s, e) => { if (!building && radio.Checked && !ReadOnly) CheckedIndex = index; else if (ReadOnly) ShowChecked(); };
                     Controls.Add(radio);
+                    // Mono leaves an AutoSize radio added here at its default 104 x 24, over the next item
+                    radio.Size = radio.PreferredSize;
                     if (spacingHorizontal > 0 && spacingVertical == 0) x += radio.PreferredSize.Width + spacingHorizontal;
                     else y += radio.PreferredSize.Height + spacingVertical;
                 }
