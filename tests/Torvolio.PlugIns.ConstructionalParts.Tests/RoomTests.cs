@@ -100,9 +100,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
-        /// <summary>A room of four walls (9 m x 7 m) and an inner wall drawn up to its front wall, which ends it at
-        /// the front wall's inner face: a height of 2.45 typed for the front wall in its dialog (OK), its Undo and its
-        /// Redo each leave the inner wall as long as it was (the front wall's change joins the walls again).</summary>
+        /// <summary>A room of four walls (9 m x 7 m), an inner wall drawn up to its front wall, which ends it at the
+        /// front wall's inner face, and one drawn from its back wall: a height of 2.45 typed for the front wall in its
+        /// dialog (OK), its Undo and its Redo each leave both inner walls as long as they were and the room's area as
+        /// it was (the front wall's change joins all walls again, the back wall's joint too).</summary>
         [Fact]
         public void TheFrontWallsHeightChangedAndUndoneKeepsTheInnerWallsJoint()
         {
@@ -114,10 +115,16 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 ProgramWindow.Point(4, 4.2);
                 ProgramWindow.Point(4, 0);
                 ProgramWindow.Key(view, Keys.Escape);
+                ClickPlugInTool(window, view, "WallCarryingInner", "WallHow1");
+                ProgramWindow.Point(6, 7);
+                ProgramWindow.Point(6, 3);
+                ProgramWindow.Key(view, Keys.Escape);
                 System.Func<BaseWall> front = () => Inserted<BaseWall>(view).Single(w => w.CenterLine.p1.y == 0 && w.CenterLine.p2.y == 0);
                 System.Func<BaseWall> inner = () => Inserted<BaseWall>(view).Single(w => w.CenterLine.p1.x == 4);
-                double height = front().Height, length = inner().Length;
+                System.Func<BaseWall> fromBack = () => Inserted<BaseWall>(view).Single(w => w.CenterLine.p1.x == 6);
+                double height = front().Height, length = inner().Length, area = Assert.Single(Inserted<BRoom>(view)).Contour.Area;
                 Assert.Equal(4.2 - front().Thickness / 2, length, 6);
+                Assert.Equal(4 - front().Thickness / 2, fromBack().Length, 6);
                 CyApp.ActiveDocument.SelectObject(front(), true);
                 Assert.Single(ProgramWindow.Answering(form =>
                 {
@@ -138,6 +145,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                         window.InvokeToolClickEvent(step);
                     Assert.Equal(step == "Undo" ? height : 2.45, front().Height, 6);
                     Assert.Equal(length, inner().Length, 6);
+                    Assert.Equal(4 - front().Thickness / 2, fromBack().Length, 6);
+                    Assert.Equal(area, Assert.Single(Inserted<BRoom>(view)).Contour.Area, 6);
                 }
             });
         }

@@ -193,17 +193,19 @@ namespace Torvolio.CaltaRa.Elements.Wall
 			Vector2 endPoint = begin ? centerLine.p1 : centerLine.p2;
 			Vector2 inward = begin ? centerLine.p2.SubtractNormalized(centerLine.p1) : centerLine.p1.SubtractNormalized(centerLine.p2);
 			// The facing side of wall2 is the long side whose crossing with wall1's centre line
-			// lies furthest towards wall1's body.
+			// lies furthest towards wall1's body. Where that side is already opened for wall1 (the
+			// joint is made), no segment of it is crossed and nothing is cut again.
 			WallSegment facing = null;
 			double best = double.MinValue;
 			for (int side = 0; side < 4; side += 2)
 			{
-				WallSegment candidate = GetInIntersectWall_Segment(wall2, side, centerLine);
-				if (candidate == null)
+				WallSegmentList sideSegments = wall2.WallSides[side].Segments;
+				if (sideSegments.Count == 0)
 				{
 					continue;
 				}
-				Intersection2.LineIntersectionResult hit = Intersection2.IntersectionTwoLines(candidate, centerLine);
+				WallSegment candidate = GetInIntersectWall_Segment(wall2, side, centerLine);
+				Intersection2.LineIntersectionResult hit = Intersection2.IntersectionTwoLines(sideSegments[0].p1, sideSegments[sideSegments.Count - 1].p2, centerLine.p1, centerLine.p2);
 				if (hit.IntersectionPoint == null)
 				{
 					continue;
