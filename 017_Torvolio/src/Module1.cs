@@ -314,53 +314,57 @@ internal static unsafe class Module1
     }
 
     /// <summary>
-    /// One face per face of the solid (its pieces joined where they make one outline), one loop
-    /// each, wound clockwise seen from outside with the normals pointing into the solid (the
-    /// kernel's face convention); texture coordinates are the coordinates in the axis plane the
-    /// face is most parallel to.
+    /// One face per face of the solid (its pieces joined where they make one outline), its outline
+    /// the first loop and its holes the others, wound clockwise seen from outside with the normals
+    /// pointing into the solid (the kernel's face convention); texture coordinates are the
+    /// coordinates in the axis plane the face is most parallel to.
     /// </summary>
     internal static void GetGeometry(int* solid, ref Face[] faces)
     {
-        List<KeyValuePair<KernelPolygon, List<KernelVertex>>> whole = Get(solid).Faces();
+        List<KeyValuePair<KernelPolygon, List<List<KernelVertex>>>> whole = Get(solid).Faces();
         faces = new Face[whole.Count];
         for (int i = 0; i < faces.Length; i++)
         {
             KernelPolygon polygon = whole[i].Key;
-            int count = whole[i].Value.Count;
-            Vertex[] vertices = new Vertex[count];
-            double ax = Math.Abs(polygon.Plane.nx), ay = Math.Abs(polygon.Plane.ny), az = Math.Abs(polygon.Plane.nz);
-            for (int k = 0; k < count; k++)
+            faces[i].loops = new Loop[whole[i].Value.Count];
+            for (int l = 0; l < faces[i].loops.Length; l++)
             {
-                KernelVertex vertex = whole[i].Value[count - 1 - k];
-                vertices[k].x = vertex.x / KernelScale;
-                vertices[k].y = vertex.y / KernelScale;
-                vertices[k].z = vertex.z / KernelScale;
-                vertices[k].nx = -vertex.nx;
-                vertices[k].ny = -vertex.ny;
-                vertices[k].nz = -vertex.nz;
-                if (vertex.u != 0.0 || vertex.v != 0.0)
+                List<KernelVertex> loop = whole[i].Value[l];
+                int count = loop.Count;
+                Vertex[] vertices = new Vertex[count];
+                double ax = Math.Abs(polygon.Plane.nx), ay = Math.Abs(polygon.Plane.ny), az = Math.Abs(polygon.Plane.nz);
+                for (int k = 0; k < count; k++)
                 {
-                    vertices[k].u = vertex.u;
-                    vertices[k].v = vertex.v;
+                    KernelVertex vertex = loop[count - 1 - k];
+                    vertices[k].x = vertex.x / KernelScale;
+                    vertices[k].y = vertex.y / KernelScale;
+                    vertices[k].z = vertex.z / KernelScale;
+                    vertices[k].nx = -vertex.nx;
+                    vertices[k].ny = -vertex.ny;
+                    vertices[k].nz = -vertex.nz;
+                    if (vertex.u != 0.0 || vertex.v != 0.0)
+                    {
+                        vertices[k].u = vertex.u;
+                        vertices[k].v = vertex.v;
+                    }
+                    else if (az >= ax && az >= ay)
+                    {
+                        vertices[k].u = vertices[k].x;
+                        vertices[k].v = vertices[k].y;
+                    }
+                    else if (ay >= ax)
+                    {
+                        vertices[k].u = vertices[k].x;
+                        vertices[k].v = vertices[k].z;
+                    }
+                    else
+                    {
+                        vertices[k].u = vertices[k].y;
+                        vertices[k].v = vertices[k].z;
+                    }
                 }
-                else if (az >= ax && az >= ay)
-                {
-                    vertices[k].u = vertices[k].x;
-                    vertices[k].v = vertices[k].y;
-                }
-                else if (ay >= ax)
-                {
-                    vertices[k].u = vertices[k].x;
-                    vertices[k].v = vertices[k].z;
-                }
-                else
-                {
-                    vertices[k].u = vertices[k].y;
-                    vertices[k].v = vertices[k].z;
-                }
+                faces[i].loops[l].vertices = vertices;
             }
-            faces[i].loops = new Loop[1];
-            faces[i].loops[0].vertices = vertices;
             faces[i].SurfaceNb = polygon.SurfaceNb;
         }
     }

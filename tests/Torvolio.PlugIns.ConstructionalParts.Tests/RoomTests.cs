@@ -150,5 +150,26 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 }
             });
         }
+
+        /// <summary>A room of four walls (9 m x 7 m) with a free-standing inner wall in it: the floor slab's area is the
+        /// room's floor area, round the wall's footprint.</summary>
+        [Fact]
+        public void AFreeStandingInnerWallKeepsTheFloorSlabsArea()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                Walls(window, view, 0, 0, 9, 0, 9, 7, 0, 7, 0, 0);
+                ClickPlugInTool(window, view, "WallCarryingInner", "WallHow1");
+                ProgramWindow.Point(3, 3);
+                ProgramWindow.Point(6, 3);
+                ProgramWindow.Key(view, Keys.Escape);
+                BRoom room = Assert.Single(Inserted<BRoom>(view));
+                BaseWall inner = Inserted<BaseWall>(view).Single(w => w.CenterLine.p1.y == 3);
+                double area = room.Contour.Area - inner.Length * inner.Thickness;
+                Assert.Equal(area, room.GetArea(BRoom.AreaType.FloorArea), 6);
+                Assert.Equal(area, room.Floor.GetArea(), 6);
+            });
+        }
     }
 }

@@ -646,13 +646,13 @@ namespace Torvolio.CyOpenSolid
 
         /// <summary>
         /// The faces of the solid as they are handed back: the pieces of one face (same plane, same surface number)
-        /// joined into the face's one outline, as a face that a cut or a concave outline left in pieces is one face of
-        /// the solid; pieces that make no single outline (apart, or round a hole) stay as they are. Each face is a
-        /// piece of it (its plane and surface number) and its outline.
+        /// joined into the face's one outline and the outlines of its holes, as a face that a cut or a concave outline
+        /// left in pieces is one face of the solid; pieces that make no single outline (apart) stay as they are. Each
+        /// face is a piece of it (its plane and surface number) and its loops, the outline first.
         /// </summary>
-        public List<KeyValuePair<KernelPolygon, List<KernelVertex>>> Faces()
+        public List<KeyValuePair<KernelPolygon, List<List<KernelVertex>>>> Faces()
         {
-            List<KeyValuePair<KernelPolygon, List<KernelVertex>>> faces = new List<KeyValuePair<KernelPolygon, List<KernelVertex>>>();
+            List<KeyValuePair<KernelPolygon, List<List<KernelVertex>>>> faces = new List<KeyValuePair<KernelPolygon, List<List<KernelVertex>>>>();
             bool[] taken = new bool[this.Polygons.Count];
             for (int i = 0; i < this.Polygons.Count; i++)
             {
@@ -670,25 +670,26 @@ namespace Torvolio.CyOpenSolid
                         taken[j] = true;
                     }
                 }
-                List<KernelVertex> outline = pieces.Count > 1 ? Outline(pieces) : null;
+                List<List<KernelVertex>> outline = pieces.Count > 1 ? Outline(pieces) : null;
                 if (outline != null)
                 {
-                    faces.Add(new KeyValuePair<KernelPolygon, List<KernelVertex>>(first, outline));
+                    faces.Add(new KeyValuePair<KernelPolygon, List<List<KernelVertex>>>(first, outline));
                     continue;
                 }
                 foreach (KernelPolygon piece in pieces)
                 {
-                    faces.Add(new KeyValuePair<KernelPolygon, List<KernelVertex>>(piece, piece.Vertices));
+                    faces.Add(new KeyValuePair<KernelPolygon, List<List<KernelVertex>>>(piece, new List<List<KernelVertex>> { piece.Vertices }));
                 }
             }
             return faces;
         }
 
         /// <summary>
-        /// The one outline of pieces of a face: their edges, cut where a corner of another piece lies on them, without
-        /// the edges two pieces share (run both ways); null when these do not make one closed loop.
+        /// The one outline of pieces of a face and the outlines of its holes: their edges, cut where a corner of another
+        /// piece lies on them, without the edges two pieces share (run both ways); the outline turns as the pieces do,
+        /// a hole the other way. Null when these do not make closed loops with one outline.
         /// </summary>
-        private static List<KernelVertex> Outline(List<KernelPolygon> pieces)
+        private static List<List<KernelVertex>> Outline(List<KernelPolygon> pieces)
         {
             List<KernelVertex> corners = new List<KernelVertex>();
             foreach (KernelPolygon piece in pieces)
@@ -738,22 +739,63 @@ namespace Torvolio.CyOpenSolid
             {
                 return null;
             }
-            List<KernelVertex> loop = new List<KernelVertex>();
-            KernelVertex[] edge = edges[0];
-            edges.RemoveAt(0);
-            loop.Add(edge[0]);
-            while (!edge[1].SamePosition(loop[0], KernelPlane.Epsilon))
+            List<List<KernelVertex>> loops = new List<List<KernelVertex>>();
+            double turn = Turn(pieces[0].Vertices, pieces[0].Plane);
+            int outlines = 0;
+            while (edges.Count > 0)
             {
-                int next = edges.FindIndex(e => e[0].SamePosition(edge[1], KernelPlane.Epsilon));
-                if (next < 0)
-                {
-                    return null;
-                }
-                edge = edges[next];
-                edges.RemoveAt(next);
+                List<KernelVertex> loop = new List<KernelVertex>();
+                KernelVertex[] edge = edges[0];
+                edges.RemoveAt(0);
                 loop.Add(edge[0]);
+                while (!edge[1].SamePosition(loop[0], KernelPlane.Epsilon))
+                {
+                    int next = edges.FindIndex(e => e[0].SamePosition(edge[1], KernelPlane.Epsilon));
+                    if (next < 0)
+                    {
+                        return null;
+                    }
+                    edge = edges[next];
+                    edges.RemoveAt(next);
+                    loop.Add(edge[0]);
+                }
+                // A corner where the loop runs straight on (a corner of a piece on another's edge) is dropped.
+                for (int k = loop.Count - 1; k >= 0 && loop.Count > 3; k--)
+                {
+                    KernelVertex a = loop[(k + loop.Count - 1) % loop.Count], c = loop[k], b = loop[(k + 1) % loop.Count];
+                    double dx = b.x - a.x, dy = b.y - a.y, dz = b.z - a.z;
+                    double t = ((c.x - a.x) * dx + (c.y - a.y) * dy + (c.z - a.z) * dz) / (dx * dx + dy * dy + dz * dz);
+                    if (t > 0.0 && t < 1.0 && c.SamePosition(new KernelVertex(a.x + t * dx, a.y + t * dy, a.z + t * dz), KernelPlane.Epsilon))
+                    {
+                        loop.RemoveAt(k);
+                    }
+                }
+                if (Turn(loop, pieces[0].Plane) * turn > 0.0)
+                {
+                    outlines++;
+                    loops.Insert(0, loop);
+                }
+                else
+                {
+                    loops.Add(loop);
+                }
             }
-            return edges.Count == 0 ? loop : null;
+            return outlines == 1 ? loops : null;
+        }
+
+        /// <summary>
+        /// Twice the area of a loop seen along the normal of plane, positive where it turns anticlockwise about it.
+        /// </summary>
+        private static double Turn(List<KernelVertex> loop, KernelPlane plane)
+        {
+            double sum = 0.0;
+            for (int k = 0; k < loop.Count; k++)
+            {
+                KernelVertex a = loop[k];
+                KernelVertex b = loop[(k + 1) % loop.Count];
+                sum += plane.nx * (a.y * b.z - a.z * b.y) + plane.ny * (a.z * b.x - a.x * b.z) + plane.nz * (a.x * b.y - a.y * b.x);
+            }
+            return sum;
         }
 
         /// <summary>
