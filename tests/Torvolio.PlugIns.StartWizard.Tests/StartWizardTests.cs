@@ -87,9 +87,10 @@ namespace Torvolio.PlugIns.StartWizard.Tests
 
         /// <summary>
         /// Start > New project without a 3D view and without an open document: the steps are numbered 2 to 4 of 4,
-        /// the floor plan step with its default values reports no error, the roof step previews the roof without an
-        /// error in the program's log, and after Finish a click places the plan: four walls in the first story, drawn
-        /// in the project's plan as the wall tool's are, and the hipped roof on the story the roof step adds, which has
+        /// the floor plan step with its default values reports no error, the roof step previews the roof on the plan's
+        /// walls (the ground, three faces along each wall and the roof) without an error in the program's log, and
+        /// after Finish a click places the plan: four walls in the first story, drawn in the project's plan as the wall
+        /// tool's are, and the hipped roof on the story the roof step adds, which has
         /// its room. The north arrow is turned and back in the plan. (The project opened in a thermal bridge detail
         /// view, which shows none of the building; the attic got no floor for its room and the arrow was taken out of
         /// the plan and lost. The preview roof's edges had no link to the surfaces next to them, so its hip rafters
@@ -127,7 +128,7 @@ namespace Torvolio.PlugIns.StartWizard.Tests
                 }, () => window.InvokeToolClickEvent(ResourceHelper.GetGuid("PlugInMenuLoadProject").ToString()));
 
                 Assert.Equal(new[] { "Project", "Step 2 of 4: Project settings", "Step 3 of 4: Floor plan", "Step 4 of 4: Roof" }, pages);
-                Assert.Equal(1, roofPreview);
+                Assert.Equal(1 + 3 * 4 + 1, roofPreview);
                 Assert.DoesNotContain("Exception", File.ReadAllText(log).Substring((int)logged));
                 Assert.Equal(Tool.Result.Finish, ProgramWindow.Point(0, 0));
                 BEnvironment environment = AECManager.GetEnvironment(Application.ActiveDocument);

@@ -969,7 +969,8 @@ namespace Torvolio.CyNcStruct
 				case eAxisPosture.eTopMiddle: case eAxisPosture.eZHorizEdge: fz = -1; break;
 				case eAxisPosture.eTopRight: fy = 1; fz = -1; break;
 				case eAxisPosture.eBottomLeft: fy = -1; fz = 1; break;
-				case eAxisPosture.eBottomMiddle: fz = 1; break;
+				// Center: the roof preview's wall beam (CreateDiffHelpSolids) gets its height from its axis up to above the roof.
+				case eAxisPosture.eBottomMiddle: case eAxisPosture.Center: fz = 1; break;
 				case eAxisPosture.eBottomRight: fy = 1; fz = 1; break;
 				case eAxisPosture.eLeftMiddle: fy = -1; break;
 				case eAxisPosture.eRightMiddle: fy = 1; break;
