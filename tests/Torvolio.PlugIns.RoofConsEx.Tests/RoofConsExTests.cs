@@ -113,7 +113,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
         }
 
         /// <summary>The page of the given kind of a roof dialog, chosen in its tree.</summary>
-        static T Page<T>(CyPageDialog dialog) where T : Control
+        internal static T Page<T>(CyPageDialog dialog) where T : Control
         {
             var nodes = new List<CyPageNode>(dialog.PageContainer.PageNodes.Cast<CyPageNode>());
             for (int i = 0; i < nodes.Count; i++)

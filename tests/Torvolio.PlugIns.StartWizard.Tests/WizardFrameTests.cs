@@ -52,7 +52,7 @@ namespace Torvolio.PlugIns.StartWizard.Tests
                             misplaced.Add(button.Name + button.Bounds);
                     steps.Add(title.Text + ": " + string.Join(" ", buttons.Select(b => b.Text)));
                     if (steps.Count > 1)
-                        Misplaced(page.Controls[0], misplaced);
+                        ProgramWindow.Misplaced(page.Controls[0], misplaced);
                     return wizard.btnNext.Text == "Finish" ? wizard.btnCancel : wizard.btnNext;
                 }, () => window.InvokeToolClickEvent(ResourceHelper.GetGuid("PlugInMenuLoadProject").ToString()));
 
@@ -60,21 +60,6 @@ namespace Torvolio.PlugIns.StartWizard.Tests
                     "Step 3 of 4: Floor plan: < Back Next > Cancel", "Step 4 of 4: Roof: < Back Finish Cancel" }, steps);
                 Assert.Empty(misplaced);
             });
-        }
-
-        /// <summary>Adds the visible controls below a parent that lie outside it, are smaller than 8 pixels or lie
-        /// over another visible control of their group; the groups and panels are looked into.</summary>
-        private static void Misplaced(Control parent, List<string> misplaced)
-        {
-            List<Control> shown = parent.Controls.Cast<Control>().Where(c => c.Visible).ToList();
-            foreach (Control control in shown)
-            {
-                if (!parent.ClientRectangle.Contains(control.Bounds) || control.Width < 8 || control.Height < 8
-                    || shown.Any(c => c != control && c.Bounds.IntersectsWith(control.Bounds)))
-                    misplaced.Add(parent.Name + "." + control.Name + control.Bounds);
-                if (control is GroupBox || control.GetType() == typeof(Panel))
-                    Misplaced(control, misplaced);
-            }
         }
     }
 }
