@@ -183,6 +183,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             this.numProjection.Name = "numProjection";
             this.numProjection.Value = 1;
             this.numProjection.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numProjection.ValueChanged += new System.EventHandler(this.numProjection_ValueChanged);
             // 
             // numHeight
             // 
@@ -207,6 +208,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             this.numPitch.RoundValue = false;
             this.numPitch.Value = 1;
             this.numPitch.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Pitch;
+            this.numPitch.ValueChanged += new System.EventHandler(this.OnDialogPageChanged);
             // 
             // lblHeight
             // 

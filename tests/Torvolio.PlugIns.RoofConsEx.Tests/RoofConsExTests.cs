@@ -182,7 +182,9 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
         }
 
         /// <summary>The new roof's dialog shows the section's pitch in degrees (45) and takes a pitch typed in degrees
-        /// (a wrong one typed first): the roof over 9.6 m x 6.4 m gets a front surface at 35 degrees.</summary>
+        /// (a wrong one typed first), also when the user goes to the wood dimensions page and back before OK (the
+        /// section page fills its fields again from the roof's values when it is shown): the roof over 9.6 m x 6.4 m
+        /// gets a front surface at 35 degrees.</summary>
         [Fact]
         public void APitchTypedInDegreesInTheNewRoofsDialogIsTaken()
         {
@@ -200,6 +202,8 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
                     var page = Page<Torvolio.PlugIns.RoofConstruction.RoofSectionPage>((CyPageDialog)form);
                     shown = Field(page, "numPitch", "53");
                     Field(page, "numPitch", "35");
+                    Page<Torvolio.PlugIns.RoofConstruction.WoodDimensionsPage>((CyPageDialog)form);
+                    Page<Torvolio.PlugIns.RoofConstruction.RoofSectionPage>((CyPageDialog)form);
                     return ProgramWindow.Confirm(form);
                 }, () => ProgramWindow.Point(9.6, 6.4));
                 Assert.Equal(45, double.Parse(shown, System.Globalization.CultureInfo.CurrentCulture), 6);
