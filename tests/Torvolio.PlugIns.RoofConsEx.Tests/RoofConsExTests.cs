@@ -292,7 +292,9 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
             });
         }
 
-        /// <summary>Battens of a single surface: a click on the front surface opens the battens dialog.</summary>
+        /// <summary>Battens of a single surface: a click on the front surface opens the battens dialog, its preview and
+        /// its tabs beside the OK/Cancel bar, the selected tab's page under the tab strip. (Its resources put them under
+        /// a full-height empty strip, and pages of no tab lay over the tab strip.)</summary>
         [Fact]
         public void BattensOpenTheirDialogForThePickedSurface()
         {
@@ -301,12 +303,21 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
                 DrawRoof(window);
                 Entry(window, "InsertBattens", "BattensSingleSurfaces");
                 Form shown = null;
-                ProgramWindow.Answering(form => { shown = form; return ProgramWindow.Confirm(form); }, () => ClickAt(5.5, 1.5));
+                List<string> misplaced = new List<string>();
+                ProgramWindow.Answering(form =>
+                {
+                    shown = form;
+                    ProgramWindow.Misplaced(form, misplaced);
+                    ProgramWindow.Misplaced(form.Controls.Find("tabCommon", true)[0], misplaced);
+                    return ProgramWindow.Confirm(form);
+                }, () => ClickAt(5.5, 1.5));
                 Assert.IsType<Torvolio.PlugIns.RoofConsEx.RoofProfile.RoofBattensForm>(shown);
+                Assert.Empty(misplaced);
             });
         }
 
-        /// <summary>Hall purlins of all surfaces: a click on the roof opens the hall purlins dialog.</summary>
+        /// <summary>Hall purlins of all surfaces: a click on the roof opens the hall purlins dialog, laid out as the
+        /// battens dialog.</summary>
         [Fact]
         public void HallPurlinsOpenTheirDialogForThePickedRoof()
         {
@@ -315,8 +326,16 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
                 DrawRoof(window);
                 Entry(window, "InsertHallPur", "HallPurAllSurfaces");
                 Form shown = null;
-                ProgramWindow.Answering(form => { shown = form; return ProgramWindow.Confirm(form); }, () => ClickAt(5.5, 1.5));
+                List<string> misplaced = new List<string>();
+                ProgramWindow.Answering(form =>
+                {
+                    shown = form;
+                    ProgramWindow.Misplaced(form, misplaced);
+                    ProgramWindow.Misplaced(form.Controls.Find("tabCommon", true)[0], misplaced);
+                    return ProgramWindow.Confirm(form);
+                }, () => ClickAt(5.5, 1.5));
                 Assert.IsType<Torvolio.PlugIns.RoofConsEx.RoofProfile.HallPurlinsForm>(shown);
+                Assert.Empty(misplaced);
             });
         }
 

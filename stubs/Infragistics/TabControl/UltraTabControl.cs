@@ -2,6 +2,7 @@
 // TabControl strip shows the tab captions and the selected tab's page fills the rest.
 using System;
 using System.ComponentModel;
+using System.Linq;
 using System.Windows.Forms;
 using Infragistics.Shared;
 
@@ -140,6 +141,10 @@ namespace Infragistics.Win.UltraWinTabControl
             return null;
         }
 
+        /// <summary>Lays out the tab strip and the pages once shown: a designer's ResumeLayout(false) leaves them at
+        /// their default place and size.</summary>
+        protected override void OnCreateControl() { base.OnCreateControl(); PerformLayout(); }
+
         public void BeginInit() { initCount++; }
         public void EndInit() { if (initCount > 0) initCount--; RefreshTabs(); }
 
@@ -168,6 +173,8 @@ namespace Infragistics.Win.UltraWinTabControl
                     tab.TabPage.Enabled = tab.Enabled;
                 }
                 if (sharedPage != null) sharedPage.Visible = false;
+                foreach (Control page in Controls)
+                    if (page is UltraTabPageControl && !Tabs.Cast<UltraTab>().Any(tab => tab.TabPage == page)) page.Visible = false;
                 header.SendToBack();
             }
             finally { ResumeLayout(true); refreshing = false; }
