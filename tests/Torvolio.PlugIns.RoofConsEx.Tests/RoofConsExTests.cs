@@ -113,7 +113,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
         }
 
         /// <summary>The page of the given kind of a roof dialog, chosen in its tree.</summary>
-        static T Page<T>(CyPageDialog dialog) where T : Control
+        internal static T Page<T>(CyPageDialog dialog) where T : Control
         {
             var nodes = new List<CyPageNode>(dialog.PageContainer.PageNodes.Cast<CyPageNode>());
             for (int i = 0; i < nodes.Count; i++)
@@ -182,7 +182,9 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
         }
 
         /// <summary>The new roof's dialog shows the section's pitch in degrees (45) and takes a pitch typed in degrees
-        /// (a wrong one typed first): the roof over 9.6 m x 6.4 m gets a front surface at 35 degrees.</summary>
+        /// (a wrong one typed first), also when the user goes to the wood dimensions page and back before OK (the
+        /// section page fills its fields again from the roof's values when it is shown): the roof over 9.6 m x 6.4 m
+        /// gets a front surface at 35 degrees.</summary>
         [Fact]
         public void APitchTypedInDegreesInTheNewRoofsDialogIsTaken()
         {
@@ -200,6 +202,8 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
                     var page = Page<Torvolio.PlugIns.RoofConstruction.RoofSectionPage>((CyPageDialog)form);
                     shown = Field(page, "numPitch", "53");
                     Field(page, "numPitch", "35");
+                    Page<Torvolio.PlugIns.RoofConstruction.WoodDimensionsPage>((CyPageDialog)form);
+                    Page<Torvolio.PlugIns.RoofConstruction.RoofSectionPage>((CyPageDialog)form);
                     return ProgramWindow.Confirm(form);
                 }, () => ProgramWindow.Point(9.6, 6.4));
                 Assert.Equal(45, double.Parse(shown, System.Globalization.CultureInfo.CurrentCulture), 6);
@@ -288,7 +292,9 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
             });
         }
 
-        /// <summary>Battens of a single surface: a click on the front surface opens the battens dialog.</summary>
+        /// <summary>Battens of a single surface: a click on the front surface opens the battens dialog, its preview and
+        /// its tabs beside the OK/Cancel bar, the selected tab's page under the tab strip. (Its resources put them under
+        /// a full-height empty strip, and pages of no tab lay over the tab strip.)</summary>
         [Fact]
         public void BattensOpenTheirDialogForThePickedSurface()
         {
@@ -297,12 +303,21 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
                 DrawRoof(window);
                 Entry(window, "InsertBattens", "BattensSingleSurfaces");
                 Form shown = null;
-                ProgramWindow.Answering(form => { shown = form; return ProgramWindow.Confirm(form); }, () => ClickAt(5.5, 1.5));
+                List<string> misplaced = new List<string>();
+                ProgramWindow.Answering(form =>
+                {
+                    shown = form;
+                    ProgramWindow.Misplaced(form, misplaced);
+                    ProgramWindow.Misplaced(form.Controls.Find("tabCommon", true)[0], misplaced);
+                    return ProgramWindow.Confirm(form);
+                }, () => ClickAt(5.5, 1.5));
                 Assert.IsType<Torvolio.PlugIns.RoofConsEx.RoofProfile.RoofBattensForm>(shown);
+                Assert.Empty(misplaced);
             });
         }
 
-        /// <summary>Hall purlins of all surfaces: a click on the roof opens the hall purlins dialog.</summary>
+        /// <summary>Hall purlins of all surfaces: a click on the roof opens the hall purlins dialog, laid out as the
+        /// battens dialog.</summary>
         [Fact]
         public void HallPurlinsOpenTheirDialogForThePickedRoof()
         {
@@ -311,8 +326,16 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
                 DrawRoof(window);
                 Entry(window, "InsertHallPur", "HallPurAllSurfaces");
                 Form shown = null;
-                ProgramWindow.Answering(form => { shown = form; return ProgramWindow.Confirm(form); }, () => ClickAt(5.5, 1.5));
+                List<string> misplaced = new List<string>();
+                ProgramWindow.Answering(form =>
+                {
+                    shown = form;
+                    ProgramWindow.Misplaced(form, misplaced);
+                    ProgramWindow.Misplaced(form.Controls.Find("tabCommon", true)[0], misplaced);
+                    return ProgramWindow.Confirm(form);
+                }, () => ClickAt(5.5, 1.5));
                 Assert.IsType<Torvolio.PlugIns.RoofConsEx.RoofProfile.HallPurlinsForm>(shown);
+                Assert.Empty(misplaced);
             });
         }
 
