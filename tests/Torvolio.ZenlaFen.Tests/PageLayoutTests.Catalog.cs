@@ -1,0 +1,12 @@
+using System;
+using System.Windows.Forms;
+
+namespace Torvolio.ZenlaFen.Tests
+{
+    public partial class PageLayoutTests
+    {
+        static readonly Func<Control>[] Catalog =
+        {
+        };
+    }
+}
