@@ -569,5 +569,26 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
                 Assert.True(Math.Min(edge.Org.y, edge.End.y) < 0 && Math.Max(edge.Org.y, edge.End.y) > 1.5, edge.Org + " " + edge.End);
             });
         }
+
+        /// <summary>Bar element in a plane from two points, placed at its bottom (as the tool starts) with no height above
+        /// the reference plane: the bar lies on the picked front surface, its solid from the plane up to its height along
+        /// the plane's normal. (It lay half its height above the plane: the tool raises its axis by its height, the
+        /// bar's solid was centred on the axis.)</summary>
+        [Fact]
+        public void ABarElementPlacedAtItsBottomLiesOnThePickedSurface()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseRoofShape roof = DrawRoof(window);
+                Entry(window, "InsertBarElements", "howBarElePlane2P");
+                ProgramWindow.Answering(form => ProgramWindow.Confirm(form), () => { ClickAt(5.5, 1.5); ClickAt(3, 1); ClickAt(8, 1.5); });
+                var bar = Assert.Single(Bars());
+                Plane plane = FrontPlane(roof);
+                List<double> above = bar.Solids.Cast<Torvolio.CySolid.Solid>().SelectMany(s => s.FacesPolys().Cast<Torvolio.CyMath.Geo3D.Poly3Ex>())
+                    .SelectMany(f => f.Contours.Cast<Torvolio.CyMath.Geo3D.Poly3>()).SelectMany(p => p.Points.Cast<Vector3>()).Select(plane.GetDistance).ToList();
+                Assert.Equal(0, above.Min(), 6);
+                Assert.Equal(bar.BarProperties.Height, above.Max(), 6);
+            });
+        }
     }
 }

@@ -966,7 +966,8 @@ namespace Torvolio.CyNcStruct
 			{
 				case eAxisPosture.eTopLeft: fy = -1; fz = -1; break;
 				// VERTICAL_SIDE (eZHorizEdge): the roof structure raises that rafter's axis so "the top of the cross-section reaches the roof plane".
-				case eAxisPosture.eTopMiddle: case eAxisPosture.eZHorizEdge: fz = -1; break;
+				// Horizontale: the bar tools draw the bar below its axis and raise the axis by the height for a bar placed at its bottom.
+				case eAxisPosture.eTopMiddle: case eAxisPosture.eZHorizEdge: case eAxisPosture.Horizontale: fz = -1; break;
 				case eAxisPosture.eTopRight: fy = 1; fz = -1; break;
 				case eAxisPosture.eBottomLeft: fy = -1; fz = 1; break;
 				// Center: the roof preview's wall beam (CreateDiffHelpSolids) gets its height from its axis up to above the roof.
