@@ -590,5 +590,33 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
                 Assert.Equal(bar.BarProperties.Height, above.Max(), 6);
             });
         }
+
+        /// <summary>Hall purlins of a single surface: the front surface picked, "With hall purlins" ticked, OK: the roof holds
+        /// the hall purlins its area lays, each with its solid, they are drawn in the plan and the roof's timber list
+        /// has them. (The area was left without purlins.)</summary>
+        [Fact]
+        public void HallPurlinsOfThePickedSurfaceAreInTheRoofItsPlanAndItsTimberList()
+        {
+            ProgramWindow.Run(window =>
+            {
+                DrawRoof(window);
+                Entry(window, "InsertHallPur", "HallPurSingleSurfaces");
+                ProgramWindow.Answering(form =>
+                {
+                    ProgramWindow.AllControls(form).OfType<CheckBox>().Single(c => c.Name == "ckWithHallPurlins").Checked = true;
+                    return ProgramWindow.Confirm(form);
+                }, () => ClickAt(5.5, 1.5));
+                BaseRoofShape roof = Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false).Cast<BaseRoofShape>());
+                BeamCouplingPurlinArea area = Assert.Single(roof.FindChildren(typeof(BeamCouplingPurlinArea), true).Cast<BeamCouplingPurlinArea>());
+                List<BeamCouplingPurlin> purlins = area.Children.OfType<BeamCouplingPurlin>().ToList();
+                Assert.Equal(area.GetBeams().Count, purlins.Count);
+                Assert.All(purlins, p => Assert.NotEmpty(p.Solids));
+                var drawn = ((ViewMan2D)CyApp.ActiveView.ViewMap.ViewMan).ObjectV2DDictionary;
+                Assert.All(purlins, p => Assert.True(drawn.ContainsKey(p)));
+                var structure = roof.CreateRoofStructureTree();
+                structure.CreateSolids(null);
+                Assert.Equal(purlins.Count, new TimberList(structure).Create().Cast<TimberPart>().Where(p => p.NodeRef.Name == purlins[0].Bough.Name).Sum(p => p.Cnt));
+            });
+        }
     }
 }

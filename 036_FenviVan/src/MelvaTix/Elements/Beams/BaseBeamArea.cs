@@ -388,7 +388,12 @@ namespace FenviVan.MelvaTix.Elements.Beams
           Matrix34 beamPos = Matrix34.FromTwoPoints(axis.p1, axis.p2) * areamatrix;
           BaseNcBeam beam = null;
 
-          if (isRoofCreaseVar)
+          // A hall purlin area lays hall purlins, which the roof structure takes as its children.
+          if (this is BeamCouplingPurlinArea)
+          {
+            beam = new BeamCouplingPurlin(Document, beamPos, axis.Length, currBeamProps);
+          }
+          else if (isRoofCreaseVar)
           {
             if (roofCrease == null)
             {
