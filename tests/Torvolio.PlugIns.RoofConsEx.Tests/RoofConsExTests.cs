@@ -618,5 +618,33 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
                 Assert.Equal(purlins.Count, new TimberList(structure).Create().Cast<TimberPart>().Where(p => p.NodeRef.Name == purlins[0].Bough.Name).Sum(p => p.Cnt));
             });
         }
+
+        /// <summary>Battens of the front surface, then battens of all surfaces, then Undo: the front surface's battens are as
+        /// before, their laths clipped to the roof. (The copy that Undo brought back had no laths.)</summary>
+        [Fact]
+        public void UndoOfBattensOfAllSurfacesGivesTheFrontSurfacesBattensBack()
+        {
+            ProgramWindow.Run(window =>
+            {
+                DrawRoof(window);
+                Action<string> battens = how =>
+                {
+                    Entry(window, "InsertBattens", how);
+                    ProgramWindow.Answering(form =>
+                    {
+                        ProgramWindow.AllControls(form).OfType<CheckBox>().Single(c => c.Name == "chkWithBattens").Checked = true;
+                        return ProgramWindow.Confirm(form);
+                    }, () => ClickAt(5.5, 1.5));
+                };
+                Func<List<string>> laths = () => Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BeamBattens>(false).Cast<BeamBattens>()).Solids
+                    .Cast<Torvolio.CySolid.Solid>().Select(l => ((Torvolio.CyNcStruct.Lib3D.RayXYZ)l.Tag).Org + " " + ((Torvolio.CyNcStruct.Lib3D.RayXYZ)l.Tag).End).ToList();
+                battens("BattensSingleSurfaces");
+                List<string> before = laths();
+                battens("BattensAllSurfaces");
+                Assert.True(CyApp.ActiveDocument.FindBaseObjectsByType<BeamBattens>(false).Count > 1);
+                window.InvokeToolClickEvent("Undo");
+                Assert.Equal(before, laths());
+            });
+        }
     }
 }

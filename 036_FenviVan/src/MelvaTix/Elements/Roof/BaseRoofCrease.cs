@@ -67,6 +67,9 @@ namespace FenviVan.MelvaTix.Elements.Roof
 		/// <param name="src"></param>
 		public BaseRoofCrease(BaseRoofCrease src) : base(src)
 		{
+			// the copy (the one Undo brings back) keeps the surfaces its battens are clipped by
+			this.transformedSurfaces = src.transformedSurfaces;
+			this.roofSurfaces = src.roofSurfaces;
 		}
 		
 		/// <summary>

@@ -2568,7 +2568,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
         /// <summary>
         /// Undo and Redo of a change put the roof the step kept in its place (after Undo the roof's copy, CloneUndo,
         /// whose roof style is cleared and which has no solids): once the step's objects are all back, it is built as a
-        /// roof read from a file is, its beams (the timbers of the extended roof, copied without solids) too.
+        /// roof read from a file is, its beams (the timbers of the extended roof) and battens, copied without solids, too.
         /// </summary>
         protected override void OnDocumentUndoRedo(Document sender, UndoRedoData undoRedoData)
         {
@@ -2577,7 +2577,10 @@ namespace FenviVan.MelvaTix.Elements.Roof
             {
                 OnReconstructSolidGeometry();
                 foreach (IBaseObject child in FindChildren(null, true))
+                {
                     (child as AECNcNodeElement)?.OnReconstructSolidGeometry();
+                    (child as BeamBattens)?.ConstructSolidGeometry();
+                }
             }
         }
 
