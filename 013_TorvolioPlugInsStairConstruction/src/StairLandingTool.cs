@@ -97,9 +97,9 @@ namespace Torvolio.PlugIns.StairConstruction
         {
 			Result result = base.Finish(aborted);
 
-			// When not aborted, returns Finished whatever the base result was; the points are
-			// cleared on both paths.
-			if (!aborted)
+			// From two points or more (as Enter), returns Finished whatever the base result was;
+			// the points are cleared on both paths.
+			if (!aborted && Poly.Points.Count >= 2)
 			{
 				CreateElement();
 

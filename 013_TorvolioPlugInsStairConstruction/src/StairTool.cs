@@ -140,10 +140,10 @@ namespace Torvolio.PlugIns.StairConstruction
         public override Result Finish(bool aborted)
         {
             Tool.Result result = base.Finish(aborted);
-            if (!aborted)
+            if (!aborted && this.Poly.Points.Count >= 2)
             {
-                // Every non-aborted finish creates a stair; the picked points are cleared
-                // afterwards so the next stair starts empty.
+                // A finish (a double click) creates a stair from two points or more, as Enter
+                // does; the picked points are cleared afterwards so the next stair starts empty.
                 CreateStair();
                 this.Poly.Points.Clear();
                 return Result.FINISH;

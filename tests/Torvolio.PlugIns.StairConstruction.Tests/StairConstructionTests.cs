@@ -552,6 +552,41 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
             });
         }
 
+        /// <summary>Stair by two points clicked in the plan, the second one double-clicked (press, release, press, double
+        /// click, release): one stair of the two points; then the stair with landings, one point double-clicked: no stair,
+        /// as Enter makes none. (The double click made a second stair of the one point it took, with its dialog.)</summary>
+        [Fact]
+        public void ADoubleClickEndsAStairAsEnterDoes()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                View2D view = (View2D)CyApp.ActiveView;
+                Action<string, double[]> draw = (howTool, xy) =>
+                {
+                    window.InvokeToolClickEvent(ResourceHelper.GetGuid("StairConstruction").ToString());
+                    window.InvokeToolClickEvent(ResourceHelper.GetGuid("StairConObject").ToString());
+                    window.InvokeToolClickEvent(ResourceHelper.GetGuid(howTool).ToString());
+                    System.Drawing.Point at = default(System.Drawing.Point);
+                    for (int i = 0; i < xy.Length; i += 2)
+                    {
+                        at = ((ViewMap2D)view.ViewMap).WCtoDC(new Vector3(xy[i], xy[i + 1], 0));
+                        ProgramWindow.Mouse(view, "MouseMove", at.X, at.Y, MouseButtons.None);
+                        ProgramWindow.Click(view, at.X, at.Y);
+                    }
+                    ProgramWindow.Mouse(view, "MouseDown", at.X, at.Y);
+                    typeof(Control).GetMethod("OnDoubleClick", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).Invoke(view, new object[] { EventArgs.Empty });
+                    ProgramWindow.Mouse(view, "MouseUp", at.X, at.Y);
+                };
+                Assert.Single(ProgramWindow.Answering("OK", () => draw("StairConObjectHow1", new[] { 0, 0, 3.5, 0 })));
+                BaseStair stair = Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false));
+                Assert.Equal(2, PropsOf(stair).InputPolygon.PointCount);
+
+                Assert.Empty(ProgramWindow.Answering("OK", () => draw("StairConObjectHow3", new[] { 0, 3.0 })));
+                Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false));
+            });
+        }
+
         /// <summary>A field of a dialog page entered or left, as the window system raises it.</summary>
         static void Focus(Control control, string what) =>
             typeof(Control).GetMethod(what, System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic, null, new[] { typeof(EventArgs) }, null)
