@@ -592,7 +592,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
         }
 
         /// <summary>Hall purlins of a single surface: the front surface picked, "With hall purlins" ticked, OK: the roof holds
-        /// the hall purlins its area lays, each with its solid, they are drawn in the plan and the roof's timber list
+        /// the hall purlins its area lays, each with its solid along the eaves (across the rafters), they are drawn in the plan and the roof's timber list
         /// has them. (The area was left without purlins.)</summary>
         [Fact]
         public void HallPurlinsOfThePickedSurfaceAreInTheRoofItsPlanAndItsTimberList()
@@ -610,7 +610,12 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
                 BeamCouplingPurlinArea area = Assert.Single(roof.FindChildren(typeof(BeamCouplingPurlinArea), true).Cast<BeamCouplingPurlinArea>());
                 List<BeamCouplingPurlin> purlins = area.Children.OfType<BeamCouplingPurlin>().ToList();
                 Assert.Equal(area.GetBeams().Count, purlins.Count);
-                Assert.All(purlins, p => Assert.NotEmpty(p.Solids));
+                foreach (BeamCouplingPurlin purlin in purlins)
+                {
+                    List<Vector3> points = purlin.Solids.Cast<Torvolio.CySolid.Solid>().SelectMany(s => s.FacesPolys().Cast<Torvolio.CyMath.Geo3D.Poly3Ex>())
+                        .SelectMany(f => f.Contours.Cast<Torvolio.CyMath.Geo3D.Poly3>()).SelectMany(q => q.Points.Cast<Vector3>()).ToList();
+                    Assert.True(points.Max(q => q.x) - points.Min(q => q.x) > 3 * (points.Max(q => q.y) - points.Min(q => q.y)), "a hall purlin runs along the eaves");
+                }
                 var drawn = ((ViewMan2D)CyApp.ActiveView.ViewMap.ViewMan).ObjectV2DDictionary;
                 Assert.All(purlins, p => Assert.True(drawn.ContainsKey(p)));
                 var structure = roof.CreateRoofStructureTree();

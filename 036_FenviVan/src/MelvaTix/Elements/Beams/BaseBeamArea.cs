@@ -613,6 +613,12 @@ namespace FenviVan.MelvaTix.Elements.Beams
           // outline.
           z1 = 0;
           Matrix34 mat = divideCrease.GetGlobalMatrix();
+          // Hall purlins run across the rafters: their area frame is the crease frame turned about Z, as the roof
+          // structure makes it.
+          if (this is BeamCouplingPurlinArea)
+          {
+            mat = Matrix34.RotationZ(0.0, -1.0) * mat;
+          }
 
           BaseObjectCollList surfaceList = divideCrease.FindRoofSurfaces(false);
 
@@ -654,8 +660,8 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
           }
 
-          // The area matrix follows the crease on every rebuild, which overwrites any matrix set
-          // at construction.
+          // The area matrix follows the crease (turned for hall purlins) on every rebuild, which
+          // overwrites any matrix set at construction.
           Transformation.Matrix = new Matrix4(mat);
         }
 
