@@ -7,6 +7,12 @@ namespace Torvolio.ZenlaFen.Tests
     {
         static readonly Func<Control>[] Building =
         {
+            () => Create("Torvolio.PlugIns.StairConstruction.BaseStairPropertiesPage"),
+            () => Create("Torvolio.PlugIns.StairConstruction.StairAperturePage"),
+            () => Create("Torvolio.PlugIns.StairConstruction.StairLandingPage"),
+            () => Create("Torvolio.PlugIns.StairConstruction.StairStructurePage", false),
+            () => Create("Torvolio.PlugIns.StairConstruction.StairHandrailPage", true),
+            () => Create("Torvolio.PlugIns.ConstructionalParts.Wall.WallPropertiesPage"),
         };
     }
 }
