@@ -313,6 +313,31 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
             });
         }
 
+        /// <summary>Edit/Properties of a drawn stair: the dialog is as large as its largest page, and the Stair page
+        /// shows each of its groups and fields, none cut off at the dialog's edge. (Under Mono the dialog kept its
+        /// first size, 552 x 328: it sized its page container and read that size back after the dialog's layout had
+        /// given the container its old size again.)</summary>
+        [Fact]
+        public void TheStairDialogShowsTheWholeStairPage()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                DrawStair(window, "StairConObjectHow1", 0, 0, 3.5, 0);
+                doc.ToolStack.AbortAllTools();
+                doc.SelectObject(Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false)), true);
+                List<string> cut = new List<string>();
+                ProgramWindow.Answering(form =>
+                {
+                    Control page = ProgramWindow.AllControls(form).OfType<BaseStairPropertiesPage>().Single();
+                    System.Drawing.Rectangle shown = page.Parent.RectangleToScreen(page.Parent.ClientRectangle);
+                    cut.AddRange(page.Controls.Cast<Control>().Where(c => c.Visible && !shown.Contains(page.RectangleToScreen(c.Bounds))).Select(c => c.Name));
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                Assert.Empty(cut);
+            });
+        }
+
         /// <summary>A stair under a ceiling whose opening is switched off on its Aperture page (the check box clicked,
         /// OK): no ceiling hole is left, the ceiling is whole again; Undo gives the stair its opening back in the
         /// ceiling.</summary>

@@ -1493,9 +1493,13 @@ namespace Torvolio.CyGUI.Base {
 		internal void PageControl_AdjustLayout() {
 			CyDialogPageContainer container = this.PageContainer;
 			if(container == null) return;
+			// The container fills the dialog: under Mono the dialog's layout would give it its old size back
+			// before it is read.
+			this.SuspendLayout();
 			container.PageControl_AdjustLayout();
 			Size size = container.Size;
 			this.ClientSize = new Size(size.Width + this.ControlBarWidth, Math.Max(size.Height, this.minimumDialogHeight));
+			this.ResumeLayout();
 		}
 
 		protected override void CyBaseDialog_Load(object sender, EventArgs e) {
