@@ -13,6 +13,16 @@ namespace Torvolio.ZenlaFen.Tests
             () => Create("Torvolio.PlugIns.StairConstruction.StairStructurePage", false),
             () => Create("Torvolio.PlugIns.StairConstruction.StairHandrailPage", true),
             () => Create("Torvolio.PlugIns.ConstructionalParts.Wall.WallPropertiesPage"),
+            () => Create("Torvolio.PlugIns.ConstructionalParts.OpeningConstruction.ConstructionControl"),
+            () => Create("Torvolio.PlugIns.ConstructionalParts.OpeningConstruction.WindowConstructionPropertiesPage", false),
+            () => Create("Torvolio.PlugIns.ConstructionalParts.Openings.DoorRepTopViewPage", false),
+            () => Create("Torvolio.PlugIns.ConstructionalParts.Openings.OpeningMeasurePropertiesControl"),
+            () => Create("Torvolio.PlugIns.ConstructionalParts.Openings.AdditionalOpeningElementsPage", false),
+            () => Create("Torvolio.PlugIns.ConstructionalParts.Openings.OpeningObjectPage", false),
+            () => Create("Torvolio.PlugIns.ConstructionalParts.Railings.RailingDistanceOptionsControl", new object[] { null }),
+            () => Create("Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard.TransferWallLayoutDialog"),
+            () => Create("Torvolio.PlugIns.ConstructionalParts.Chimney.ChimneyPropertiesPage", false),
+            () => Create("Brivelin.PlugIns.SurfaceEditor.SurfacePropertiesPage", false),
         };
     }
 }
