@@ -38,6 +38,31 @@ namespace Torvolio.DalbeNia.Tests
             });
         }
 
+        /// <summary>After File > New and a plan view the story's foil shows checked and enabled (the story counted
+        /// as shown when one of its foils was left out); its box unticked leaves it out of the view, ticked takes it back.</summary>
+        [Fact]
+        public void AFoilsBoxLeavesItOutOfTheViewAndTakesItBack()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
+                Document doc = Application.ActiveDocument;
+                BFoil foil = Application.ActiveFoil;
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                System.Func<UltraTreeNode> node = () => Below(Tree(viewer).Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc)).Single(n => n.Tag == foil);
+                Assert.True(node().Enabled && node().Parent.Enabled);
+                Assert.Equal(CheckState.Checked, node().CheckedState);
+                var excluded = Application.ActiveViewMap.ViewMan.ViewVisibilities.ExcludedFoils;
+                node().CheckedState = CheckState.Unchecked;
+                Assert.True(excluded.Contains(foil));
+                node().CheckedState = CheckState.Checked;
+                Assert.False(excluded.Contains(foil));
+                Assert.Equal(CheckState.Checked, node().CheckedState);
+            });
+        }
+
         /// <summary>The document renamed on its properties dialog (the explorer's Properties, OK): the explorer, the
         /// document's view (its title and its node) and the window's title show the new name.</summary>
         [Fact]

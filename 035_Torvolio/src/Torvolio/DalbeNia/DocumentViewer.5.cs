@@ -210,10 +210,10 @@ namespace Torvolio.DalbeNia {
 		}
 
 		/// <summary>
-		/// True when at least one of the story's layers is in the view's ExcludedFoils.
+		/// True when at least one of the story's layers is shown in the view (not in its ExcludedFoils).
 		/// </summary>
 		bool StoryHasViewFoil(ViewMan man, BStory story) {
-			return story.Foils.BaseObjectList.OfType<BFoil>().Any(item => man.ViewVisibilities.ExcludedFoils.Contains(item));
+			return story.Foils.BaseObjectList.OfType<BFoil>().Any(item => !man.ViewVisibilities.ExcludedFoils.Contains(item));
 		}
 
 		bool BuildingHasViewStory(ViewMan man, BBuilding building) {
