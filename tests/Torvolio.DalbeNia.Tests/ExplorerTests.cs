@@ -63,6 +63,33 @@ namespace Torvolio.DalbeNia.Tests
             });
         }
 
+        /// <summary>"Foil visibility" ticked on a foil's dialog and OK: opened again, the dialog shows it ticked, and
+        /// OK keeps it (the page read back every value but this one, so OK cleared it).</summary>
+        [Fact]
+        public void TheFoilDialogShowsTheFoilVisibilitySet()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                Document doc = Application.ActiveDocument;
+                BFoilAEC foil = (BFoilAEC)AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().Single().CurrentFoil;
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                bool? shown = null;
+                for (int time = 0; time < 2; time++)
+                    Click(viewer, doc, foil, "Properties", form =>
+                    {
+                        CheckBox box = ProgramWindow.AllControls(form).OfType<CheckBox>().FirstOrDefault(c => c.Name == "chkFoilVisibility");
+                        if (box == null)
+                            return null;
+                        shown = box.Checked;
+                        box.Checked = true;
+                        return ProgramWindow.Confirm(form);
+                    });
+                Assert.True(shown);
+                Assert.True(foil.Props.OnlyInOneFoilVisible);
+            });
+        }
+
         /// <summary>The document renamed on its properties dialog (the explorer's Properties, OK): the explorer, the
         /// document's view (its title and its node) and the window's title show the new name.</summary>
         [Fact]

@@ -211,6 +211,7 @@ namespace Torvolio.CaltaRa
 				this.numLevel.Value				= foilProperties.Level;
 				this.chkNoQuantitites.Checked	= foilProperties.IgnoreQuantities;
 				this.cbIgnoreOtherFoils.Checked	= foilProperties.IgnoreOtherFoils;
+				this.chkFoilVisibility.Checked	= foilProperties.OnlyInOneFoilVisible;
 			}
 			updatingDialogData = false;	
 			return result;
