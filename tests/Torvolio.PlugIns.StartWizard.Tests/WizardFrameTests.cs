@@ -61,5 +61,33 @@ namespace Torvolio.PlugIns.StartWizard.Tests
                 Assert.Empty(misplaced);
             });
         }
+
+        /// <summary>The rectangle picked on step 2: the floor plan step shows only the lengths 1 and 2, as its
+        /// picture, and takes them (it hid lengths 3 and 4 for a room type of another name that nothing wrote).</summary>
+        [Fact]
+        public void TheRectangleAsksForTwoLengths()
+        {
+            ProgramWindow.Run(window =>
+            {
+                string[] shown = null;
+                ProgramWindow.Answering(form =>
+                {
+                    CyWizard wizard = form as CyWizard;
+                    if (wizard == null)
+                        return ProgramWindow.Confirm(form);
+                    Func<string, Control> field = name => wizard.Controls.Find(name, true).FirstOrDefault();
+                    if (field("optsetRoomType") is Infragistics.Win.UltraWinEditors.UltraOptionSet types && types.Visible)
+                        types.CheckedIndex = 0;
+                    if (field("numL1") is Control first && first.Visible)
+                    {
+                        shown = new[] { "numL1", "numL2", "numL3", "numL4", "numL5" }.Where(n => field(n).Visible).ToArray();
+                        return wizard.btnCancel;
+                    }
+                    return wizard.btnNext;
+                }, () => window.InvokeToolClickEvent(ResourceHelper.GetGuid("PlugInMenuLoadProject").ToString()));
+
+                Assert.Equal(new[] { "numL1", "numL2" }, shown);
+            });
+        }
     }
 }

@@ -144,9 +144,9 @@ namespace Torvolio.PlugIns.StartWizard
             pagePlanInner = ResourceHelper.LoadBitmap("img" + Enum.GetName(typeof(RoomType), npd.RoomType) + "Inner");
             pagePlanOuter = ResourceHelper.LoadBitmap("img" + Enum.GetName(typeof(RoomType), npd.RoomType) + "Outer");
             // depending on roomtype show inputs or not
-            numL3.Visible = npd.RoomType != RoomType.Rectangular;
+            numL3.Visible = npd.RoomType != RoomType.Rectangle;
             lbl3.Visible = numL3.Visible;
-            numL4.Visible = npd.RoomType != RoomType.Rectangular;
+            numL4.Visible = npd.RoomType != RoomType.Rectangle;
             lbl4.Visible = numL4.Visible;
             // Only U-shaped and porched rooms use a fifth wall length; rectangular rooms use just
             // the first two.
@@ -233,7 +233,7 @@ namespace Torvolio.PlugIns.StartWizard
             NewPlanData npd = Data as NewPlanData;
             // Rectangular rooms skip validation and leave the labels untouched, so text from a
             // previous shape could remain and still block finishing.
-            if (npd == null || npd.RoomType == RoomType.Rectangular)
+            if (npd == null || npd.RoomType == RoomType.Rectangle)
                 return;
 
             List<int> wrongWalls = npd.GetInvalidDimensionIndexes();

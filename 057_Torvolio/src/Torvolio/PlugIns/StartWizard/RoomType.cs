@@ -36,7 +36,7 @@ namespace Torvolio.PlugIns.StartWizard
         Free,
 
         /// <summary>
-        /// Named by the plan page (NewPlanPage), which hides inputs three and four for it
+        /// The rectangle's other name; the plan page (NewPlanPage) reads Rectangle, which the project page writes
         /// </summary>
         Rectangular
     }
