@@ -182,5 +182,38 @@ namespace Torvolio.PlugIns.PowerPlan.Tests
                 Assert.Equal(new[] { "Electrical installation wizard", "Building tree", "", "< Back", "Finish", "Cancel" }, shown);
             });
         }
+
+        /// <summary>Tools > Plug-ins > Power Plan on the equipped rooms, the report dialog OK'd: the file dialog asks
+        /// where, and the report is written there with each room's equipment (the writer never asked for the file,
+        /// so it wrote nothing and said nothing).</summary>
+        [Fact]
+        public void ThePowerPlanReportIsWrittenWhereTheUserSays()
+        {
+            string folder = System.IO.Path.Combine(System.IO.Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+            System.IO.Directory.CreateDirectory(folder);
+            try
+            {
+                ProgramWindow.Run(window =>
+                {
+                    DrawTwoRooms(window);
+                    System.Windows.Forms.Application.DoEvents();
+                    EquipAllRooms(window, EquipTool(window));
+                    PopupMenuTool plugIns = (PopupMenuTool)((PopupMenuTool)EquipTool(window).ToolbarsManager.Tools["ToolsMenu"]).Tools["PlugIns"];
+                    ToolBase report = plugIns.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Power Plan");
+                    ProgramWindow.Answering(form =>
+                    {
+                        foreach (CheckBox launch in ProgramWindow.AllControls(form).OfType<CheckBox>().Where(c => c.Name == "chk_LaunchApp"))
+                            launch.Checked = false;
+                        return ProgramWindow.Confirm(form, folder, "power.pdf");
+                    }, () => window.InvokeToolClickEvent(report.Key));
+                });
+                string written = System.IO.File.ReadAllText(System.IO.Path.Combine(folder, "power.pdf"));
+                Assert.Contains("Lamp", written);
+            }
+            finally
+            {
+                System.IO.Directory.Delete(folder, true);
+            }
+        }
     }
 }

@@ -60,6 +60,8 @@ namespace Torvolio.PlugIns.PowerPlan.Export
                 return ExportError.NoData;
             }
             genericExportList = buildings;
+            if (!GetExportFile())
+                return ExportError.ExportFileNotSet;
             return base.Write(exportMode);
         }
 
