@@ -125,7 +125,7 @@ namespace Torvolio.CyCatalog.Tests
         }
 
         /// <summary>The shipped object group, listed in its tab and dropped on a plan, places its lines where the
-        /// user clicks.</summary>
+        /// user clicks, each placement a copy of its own.</summary>
         [Fact]
         public void AnObjectGroupIsPlacedByDrop()
         {
@@ -141,6 +141,10 @@ namespace Torvolio.CyCatalog.Tests
                 BaseLine[] placed = view.ActiveFoil.BaseObjectList.Cast<object>().OfType<BaseLine>().ToArray();
                 Assert.Equal(5, placed.Length);
                 Assert.Contains(placed, line => line.StartPoint == new CyMath.Vector3(19.5, 9.5, 0));
+                // placed again: Undo takes back the last placement (both carried the file's object identities)
+                ProgramWindow.Point(30, 10);
+                window.InvokeToolClickEvent("Undo");
+                Assert.Equal(placed.Select(line => line.StartPoint), view.ActiveFoil.BaseObjectList.Cast<object>().OfType<BaseLine>().Select(line => line.StartPoint));
             });
         }
 

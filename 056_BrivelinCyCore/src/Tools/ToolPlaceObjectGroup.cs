@@ -117,6 +117,8 @@ namespace Torvolio.CyCore.Tools
 			{
 				if (((BaseObject)member).Dissolve)
 				{
+					// an object of its own: the file's objects carry the identities they were saved with
+					((BaseObject)member).UpdateObjectGuid();
 					members.Add(member);
 				}
 			}
