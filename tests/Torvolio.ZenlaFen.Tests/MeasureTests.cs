@@ -58,6 +58,41 @@ namespace Torvolio.ZenlaFen.Tests
             });
         }
 
+        /// <summary>Measure angle: the status bar asks for each point; with the vertex at the origin and the reference
+        /// line along x, the mouse moved to (0, 2) draws the legs and, between their ends, the angle in degrees (the
+        /// cursor was made with no tool, and with one it drew its arrowheads while its XOR drawing held the device
+        /// context, so the text was never drawn).</summary>
+        [Fact]
+        public void MeasureAngleShowsTheAngleAtTheCursor()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewPlan(window);
+                window.InvokeToolClickEvent("AngleMeasurementHow1");
+                Assert.Equal("Measure angle: Pick a point.", CyApp.StatusbarText);
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(2, 0);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                Point cursor = map.WCtoDC(new Vector3(0, 2, 0)), reference = map.WCtoDC(new Vector3(2, 0, 0));
+                ProgramWindow.Mouse(view, "MouseMove", cursor.X, cursor.Y, MouseButtons.None);
+                ProgramWindow.Wait(200);
+                Assert.Equal("Measure angle: Pick a point on the line whose angle is measured.", CyApp.StatusbarText);
+                // the text starts midway between the legs' ends
+                Rectangle text = view.RectangleToScreen(new Rectangle((cursor.X + reference.X) / 2, (cursor.Y + reference.Y) / 2, 40, 16));
+                using (Bitmap shot = new Bitmap(text.Width, text.Height))
+                {
+                    using (Graphics screen = Graphics.FromImage(shot))
+                        screen.CopyFromScreen(text.Location, Point.Empty, text.Size);
+                    int dark = 0;
+                    for (int x = 0; x < shot.Width; x++)
+                        for (int y = 0; y < shot.Height; y++)
+                            if (shot.GetPixel(x, y).GetBrightness() < 0.3f)
+                                dark++;
+                    Assert.True(dark > 20, dark + " dark pixels where the angle's text is drawn");
+                }
+            });
+        }
+
         /// <summary>File/New with a plan view of its own.</summary>
         static View2D NewPlan(MDIParent window)
         {

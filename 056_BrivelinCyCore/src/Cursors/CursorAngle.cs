@@ -170,6 +170,8 @@ namespace Torvolio.CyCore.Cursors
                 Point leftPointDC = viewMap2D.ViewManCtoDC(leftPointV);
                 Point rightPointDC = viewMap2D.ViewManCtoDC(rightPointV);
                 Point[] points = { arrowP2DC, leftPointDC, rightPointDC };
+                // the XOR drawing gives the device context back: GDI+ draws the arrowheads and the text
+                gdiDraw.Dispose();
                 graphics.FillPolygon(Brushes.Blue, points);
 
                 o = viewMap2D.DCtoViewManC(new Point(0, 0));

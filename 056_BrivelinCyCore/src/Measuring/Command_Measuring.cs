@@ -127,6 +127,8 @@ namespace Torvolio.CyCore.Measuring {
     public class MeasuringToolAngle : ToolAngle, IRefPointTool {
         public MeasuringToolAngle(Document doc, BFoil foil)
             : base(doc, foil, ResourceHelper.GetString("strMeasuring"), new CursorAngle(null), 3) {
+            // the cursor is made before the tool: it draws for this tool
+            this.cursor.Tool = this;
             // Angle picks are unrestricted 3D points.
             this.restrictToWorkingPlane = false;
             Application.DocManager.DocumentWriting += new DocumentCancelEventHandler(DocManager_DocumentWriting);
