@@ -172,7 +172,8 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
         /// <summary>On a flat roof in the plan view: the solar category's area drop-down, its rectangle entry (the
         /// plane first, then two corners clicked) places a solar area of about 10 m x 6 m; the module grid
         /// drop-down's single row entry (a click beside the area chooses nothing, a click on its edge chooses it, the
-        /// area's dialog is confirmed, a click sets the grid's origin) lays modules on it; the evaluation tool shows
+        /// area's dialog is confirmed with a module slope and distance typed, which the area takes, a click sets the
+        /// grid's origin) lays modules on it; the evaluation tool shows
         /// their number, their peak power and the energy a year the code computes.</summary>
         [Fact]
         public void FlatRoofAreaGetsAModuleGridAndItsYieldIsShown()
@@ -198,9 +199,25 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
                 ClickAt(view, 20, 20);
                 Assert.IsType<ToolChooseObject>(doc.ToolStack.Peek());
                 ClickAt(view, 6, area.Props.Contour.Contours[0].GetBBox().min.y);
-                List<string> dialogs = ProgramWindow.Answering(form => ProgramWindow.Confirm(form), () => ClickAt(view, 3.5, 3.5));
+                // the module slope and distance typed on the area's dialog reach the area
+                List<string> dialogs = ProgramWindow.Answering(form =>
+                {
+                    foreach (var typed in new[] { Tuple.Create("numModuleSlope", "15"), Tuple.Create("numDistanceBetween", "0.08") })
+                    {
+                        TextBoxBase box = ProgramWindow.AllControls(ProgramWindow.AllControls(form).OfType<Torvolio.CyGUI.Controls.NumericEditor>()
+                            .Single(c => c.Name == typed.Item1)).OfType<TextBoxBase>().First();
+                        box.Focus();
+                        box.Text = typed.Item2;
+                    }
+                    Button ok = ProgramWindow.Confirm(form);
+                    ok.Focus();
+                    return ok;
+                }, () => ClickAt(view, 3.5, 3.5));
                 Assert.Single(dialogs);
                 Assert.Null(doc.ToolStack.Peek());
+                GenericFlatProperties grid = (GenericFlatProperties)area.Properties.GetTypedObject(typeof(GenericFlatProperties));
+                Assert.Equal(15, grid.ModuleSlope, 6);
+                Assert.Equal(0.08, grid.ModuleDistance, 6);
 
                 int count = area.Props.Grid.ModuleCntCommon;
                 Assert.True(count > 0);

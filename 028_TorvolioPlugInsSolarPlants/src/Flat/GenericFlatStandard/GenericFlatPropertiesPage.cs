@@ -756,6 +756,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 			resources.ApplyResources(this.numPeakPower, "numPeakPower");
 			this.numPeakPower.MaxValue = 10000D;
 			this.numPeakPower.Name = "numPeakPower";
+			this.numPeakPower.ValueChanged += new System.EventHandler(this.SomePPValueChanged);
 			this.numPeakPower.ValueType = (Torvolio.CyGUI.Controls.NumericValueType)13;
 			// 
 			// lblDepth
@@ -769,6 +770,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 			this.numDepth.LabelWidth = 40;
 			resources.ApplyResources(this.numDepth, "edtDepth");
 			this.numDepth.Name = "edtDepth";
+			this.numDepth.ValueChanged += new System.EventHandler(this.SomePPValueChanged);
 			this.numDepth.ValueType = (Torvolio.CyGUI.Controls.NumericValueType)1;
 			// 
 			// numHeight
@@ -777,6 +779,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 			this.numHeight.LabelWidth = 40;
 			resources.ApplyResources(this.numHeight, "edtHeight");
 			this.numHeight.Name = "edtHeight";
+			this.numHeight.ValueChanged += new System.EventHandler(this.SomePPValueChanged);
 			this.numHeight.ValueType = (Torvolio.CyGUI.Controls.NumericValueType)1;
 			// 
 			// numWidth
@@ -785,6 +788,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 			this.numWidth.LabelWidth = 40;
 			resources.ApplyResources(this.numWidth, "edtWidth");
 			this.numWidth.Name = "edtWidth";
+			this.numWidth.ValueChanged += new System.EventHandler(this.SomePPValueChanged);
 			this.numWidth.ValueType = (Torvolio.CyGUI.Controls.NumericValueType)1;
 			// 
 			// lblHeight
@@ -832,6 +836,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 			this.numDistanceBetween.LabelWidth = 24;
 			resources.ApplyResources(this.numDistanceBetween, "numDistanceBetween");
 			this.numDistanceBetween.Name = "numDistanceBetween";
+			this.numDistanceBetween.ValueChanged += new System.EventHandler(this.SomePPValueChanged);
 			this.numDistanceBetween.ValueType = (Torvolio.CyGUI.Controls.NumericValueType)1;
 			// 
 			// lbDistanceBetween
@@ -975,6 +980,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 			// 
 			resources.ApplyResources(this.cbShaddowDistAuto, "cbShaddowDistAuto");
 			this.cbShaddowDistAuto.Name = "cbShaddowDistAuto";
+			this.cbShaddowDistAuto.CheckedChanged += new System.EventHandler(this.SomePPValueChanged);
 			this.cbShaddowDistAuto.UseVisualStyleBackColor = true;
 			// 
 			// numProjHeight
@@ -1038,6 +1044,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 			// 
 			resources.ApplyResources(this.textBox1, "edtSolarPlantName");
 			this.textBox1.Name = "edtSolarPlantName";
+			this.textBox1.TextChanged += new System.EventHandler(this.SomePPValueChanged);
 			// 
 			// label4
 			// 
@@ -1050,6 +1057,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 			this.numModuleSlope.LabelWidth = 24;
 			resources.ApplyResources(this.numModuleSlope, "numModuleSlope");
 			this.numModuleSlope.Name = "numModuleSlope";
+			this.numModuleSlope.ValueChanged += new System.EventHandler(this.SomePPValueChanged);
 			this.numModuleSlope.ValueType = (Torvolio.CyGUI.Controls.NumericValueType)2;
 			// 
 			// lblModuleSlope
