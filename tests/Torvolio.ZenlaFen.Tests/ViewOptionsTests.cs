@@ -54,5 +54,48 @@ namespace Torvolio.ZenlaFen.Tests
                 Assert.True(paints > 0);
             });
         }
+
+        /// <summary>Right-click in the plan > Visibility: the dialog shows the kinds of objects and the foils, all
+        /// ticked; a kind and a foil unticked and OK are left out of the view, ticked again and OK are shown again
+        /// (the dialog had no page: "The object has no pages to show.").</summary>
+        [Fact]
+        public void TheVisibilityDialogLeavesOutAKindAndAFoilAndShowsThemAgain()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
+                View2D view = (View2D)window.ActiveMdiChild;
+                Visibility visibility = view.ViewMap.ViewMan.ViewVisibilities;
+                System.Type kind = null;
+                BFoil foil = null;
+                foreach (bool shown in new[] { false, true })
+                {
+                    System.Windows.Forms.ContextMenu menu = new System.Windows.Forms.ContextMenu();
+                    ((ViewMapGeo)view.ViewMap).OnMouseUp(view, new System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Right, 1, 10, 10, 0), menu);
+                    System.Collections.Generic.List<string> answered = ProgramWindow.Answering(form =>
+                    {
+                        var trees = ProgramWindow.AllControls(form).OfType<System.Windows.Forms.TreeView>().ToList();
+                        if (trees.Count < 2)
+                            return ProgramWindow.Confirm(form);
+                        var all = trees.SelectMany(t => t.Nodes.Cast<System.Windows.Forms.TreeNode>().SelectMany(Below)).ToList();
+                        var kindNode = all.First(n => n.Tag is System.Type && (kind == null || n.Tag == kind));
+                        var foilNode = all.First(n => n.Tag is BFoil);
+                        Assert.Equal(!shown, kindNode.Checked && foilNode.Checked);
+                        kind = (System.Type)kindNode.Tag;
+                        foil = (BFoil)foilNode.Tag;
+                        kindNode.Checked = foilNode.Checked = shown;
+                        return ProgramWindow.Confirm(form);
+                    }, () => menu.MenuItems.Cast<System.Windows.Forms.MenuItem>().Single(m => m.Text == "Visibility").PerformClick());
+                    Assert.Single(answered);
+                    Assert.Equal(!shown, visibility.ExcludedBaseObjectTypes.Contains(kind));
+                    Assert.Equal(!shown, visibility.ExcludedFoils.Contains(foil));
+                }
+            });
+        }
+
+        static System.Collections.Generic.IEnumerable<System.Windows.Forms.TreeNode> Below(System.Windows.Forms.TreeNode node) =>
+            new[] { node }.Concat(node.Nodes.Cast<System.Windows.Forms.TreeNode>().SelectMany(Below));
     }
 }

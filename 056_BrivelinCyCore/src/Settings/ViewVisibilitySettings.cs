@@ -17,7 +17,7 @@ namespace Torvolio.CyCore.Settings
 		/// The kinds of objects the view leaves out.
 		/// </summary>
 		[Serializable]
-		public class CategoriesData : BaseProperties
+		public class CategoriesData : BaseProperties, ICyDialogPageProvider
 		{
 			private readonly TypeList excludedTypes = new TypeList();
 
@@ -57,6 +57,21 @@ namespace Torvolio.CyCore.Settings
 			public override object Clone()
 			{
 				return new CategoriesData(this);
+			}
+
+			/// <summary>
+			/// The visibility page: the kinds of objects and the foils (<see cref="FoilsData"/>) the view shows.
+			/// </summary>
+			public bool AddDialogPages(CyDialogPageArgs args)
+			{
+				ViewVisibilityPage page = new ViewVisibilityPage();
+				page.SetDataReference(this);
+				page.Text = ResourceHelper.GetString("strViewVisibilityPage");
+				if (args.ParentPageNode != null)
+					args.ParentPageNode.PageNodes.Add(page);
+				else
+					args.PageContainer.PageNodes.Add(page);
+				return true;
 			}
 
 			public override void GetObjectData(SerializationInfo info, StreamingContext context)
