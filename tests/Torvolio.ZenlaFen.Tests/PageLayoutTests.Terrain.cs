@@ -7,6 +7,21 @@ namespace Torvolio.ZenlaFen.Tests
     {
         static readonly Func<Control>[] Terrain =
         {
+            // 068: the solids' pages (SolidConstruction: the page of a node of the solid's tree)
+            () => Create("Torvolio.PlugIns.SolidConstruction.Solids.SolidConstructionPropertiesPage"),
+            () => Create("Torvolio.PlugIns.SolidConstruction.Solids.SolidSubtractionPropertiesPage"),
+            () => Create("Torvolio.PlugIns.SolidConstruction.Solids.BooleanOperationPropertiesPage"),
+            () => Create("Torvolio.PlugIns.SolidConstruction.Solids.SolidBoxPropertiesPage"),
+            () => Create("Torvolio.PlugIns.SolidConstruction.Solids.SolidConePropertiesPage"),
+            () => Create("Torvolio.PlugIns.SolidConstruction.Solids.SolidCylinderPropertiesPage"),
+            () => Create("Torvolio.PlugIns.SolidConstruction.Solids.SolidSpherePropertiesPage"),
+            () => Create("Torvolio.PlugIns.SolidConstruction.Solids.SolidTorusPropertiesPage"),
+            () => Create("Torvolio.PlugIns.SolidConstruction.Solids.SolidWedgePropertiesPage"),
+            () => Create("Torvolio.PlugIns.SolidConstruction.Solids.SolidPyramidPropertiesPage"),
+            () => Create("Torvolio.PlugIns.SolidConstruction.Solids.ExtrusionPropertiesPage"),
+            () => Create("Torvolio.PlugIns.SolidConstruction.Solids.RotationPropertiesPage"),
+            () => Create("Torvolio.PlugIns.SolidConstruction.Solids.SweepPropertiesPage"),
+            () => Create("Torvolio.PlugIns.SolidConstruction.Solids.SolidPlanePropertiesPage"),
         };
     }
 }
