@@ -237,6 +237,31 @@ namespace Torvolio.PlugIns.Terrain.Tests
             });
         }
 
+        /// <summary>A north arrow placed with its button, selected and Edit/Properties: the user chooses a free direction
+        /// ("Direction from list"), types 90 into the rotation field and confirms with OK: the arrow turns 90°. (The field
+        /// had no value type: it took the 90 as radians and turned the arrow 5156.62°.)</summary>
+        [Fact]
+        public void NinetyTypedInTheNorthArrowsRotationTurnsIt90Degrees()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                window.InvokeToolClickEvent("New2DView");
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("NorthArrow").ToString()));
+                BNorthArrow arrow = doc.FindBaseObjectsByType<BNorthArrow>(false).Single();
+                doc.SelectObject(arrow, true);
+                ProgramWindow.Answering(dialog =>
+                {
+                    ProgramWindow.AllControls(dialog).OfType<RadioButton>().Single(r => r.Name == "radNothFixedList").PerformClick();
+                    Control rotation = ProgramWindow.AllControls(dialog).Single(c => c.Name == "numRotation");
+                    ProgramWindow.AllControls(rotation).OfType<TextBoxBase>().First().Text = "90";
+                    return ProgramWindow.Confirm(dialog);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+
+                Assert.Equal(90, Util.RadiansToDegrees(((NorthArrowProperties)arrow.Properties.GetTypedObject(typeof(NorthArrowProperties))).Rotation), 6);
+            });
+        }
+
         /// <summary>An estate drawn with the estate rectangle button from (0, 0) to (20, 15), selected and Edit/Properties:
         /// its dialog opens with its border page and shows the estate's area of 300 m² and its perimeter of 70 m.</summary>
         [Fact]

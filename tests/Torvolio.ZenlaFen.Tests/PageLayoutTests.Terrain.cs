@@ -7,6 +7,8 @@ namespace Torvolio.ZenlaFen.Tests
     {
         static readonly Func<Control>[] Terrain =
         {
+            // 050: the terrain's pages (Terrain: the page of a terrain element's properties)
+            () => Create("Torvolio.PlugIns.Terrain.NorthArrow.NorthArrowPropertiesPage"),
             // 068: the solids' pages (SolidConstruction: the page of a node of the solid's tree)
             () => Create("Torvolio.PlugIns.SolidConstruction.Solids.SolidConstructionPropertiesPage"),
             () => Create("Torvolio.PlugIns.SolidConstruction.Solids.SolidSubtractionPropertiesPage"),

@@ -24,8 +24,8 @@ namespace Torvolio.PlugIns.Terrain.NorthArrow
 	partial class NorthArrowPropertiesPage
 	{
 		/// <summary>
-		/// Creates the page's controls: the tab pages in their tab controls, every other control in
-		/// one flow panel (texts and size from the page's resources), and wires their events.
+		/// Creates the page's controls: each in its group (texts, places and sizes from the page's
+		/// resources), and wires their events.
 		/// </summary>
 		private void InitializeComponent()
 		{
@@ -66,7 +66,6 @@ namespace Torvolio.PlugIns.Terrain.NorthArrow
 			this.grpNorth = new GroupBox();
 			this.lblPercent = new Label();
 			this.checkProportional = new CheckBox();
-			System.Windows.Forms.FlowLayoutPanel flowPanel = new System.Windows.Forms.FlowLayoutPanel();
 			this.SuspendLayout();
 			this.groupRotation.Name = "groupRotation";
 			resources.ApplyResources(this.groupRotation, "groupRotation");
@@ -80,12 +79,21 @@ namespace Torvolio.PlugIns.Terrain.NorthArrow
 			resources.ApplyResources(this.lbRotation, "lbRotation");
 			this.lbRotation.AutoSize = true;
 			this.numX.Name = "numX";
+			resources.ApplyResources(this.numX, "numX");
+			this.numX.ValueType = NumericValueType.Length;
 			this.numY.Name = "numY";
+			resources.ApplyResources(this.numY, "numY");
+			this.numY.ValueType = NumericValueType.Length;
 			this.groupSize.Name = "groupSize";
 			resources.ApplyResources(this.groupSize, "groupSize");
 			this.numZScale.Name = "numZScale";
+			resources.ApplyResources(this.numZScale, "numZScale");
 			this.numHeight.Name = "numHeight";
+			resources.ApplyResources(this.numHeight, "numHeight");
+			this.numHeight.ValueType = NumericValueType.Length;
 			this.numWidth.Name = "numWidth";
+			resources.ApplyResources(this.numWidth, "numWidth");
+			this.numWidth.ValueType = NumericValueType.Length;
 			this.label21.Name = "label21";
 			resources.ApplyResources(this.label21, "label21");
 			this.label21.AutoSize = true;
@@ -96,9 +104,12 @@ namespace Torvolio.PlugIns.Terrain.NorthArrow
 			resources.ApplyResources(this.label24, "label24");
 			this.label24.AutoSize = true;
 			this.torvolio.Name = "torvolio";
+			resources.ApplyResources(this.torvolio, "torvolio");
 			this.groupPosBoxStep.Name = "groupPosBoxStep";
 			resources.ApplyResources(this.groupPosBoxStep, "groupPosBoxStep");
 			this.numMoveStepSize.Name = "numMoveStepSize";
+			resources.ApplyResources(this.numMoveStepSize, "numMoveStepSize");
+			this.numMoveStepSize.ValueType = NumericValueType.Length;
 			this.label1.Name = "label1";
 			resources.ApplyResources(this.label1, "label1");
 			this.label1.AutoSize = true;
@@ -111,7 +122,10 @@ namespace Torvolio.PlugIns.Terrain.NorthArrow
 			this.btnUp.Name = "btnUp";
 			resources.ApplyResources(this.btnUp, "btnUp");
 			this.numRotation.Name = "numRotation";
+			resources.ApplyResources(this.numRotation, "numRotation");
+			this.numRotation.ValueType = NumericValueType.Angle;
 			this.cboRot.Name = "cboRot";
+			resources.ApplyResources(this.cboRot, "cboRot");
 			this.radNorthFixed.Name = "radNorthFixed";
 			resources.ApplyResources(this.radNorthFixed, "radNorthFixed");
 			this.radNorthFixed.AutoSize = true;
@@ -119,6 +133,7 @@ namespace Torvolio.PlugIns.Terrain.NorthArrow
 			resources.ApplyResources(this.radNothFixedList, "radNothFixedList");
 			this.radNothFixedList.AutoSize = true;
 			this.pnlNorthFixed.Name = "pnlNorthFixed";
+			resources.ApplyResources(this.pnlNorthFixed, "pnlNorthFixed");
 			this.btnLeft90.Name = "btnLeft90";
 			resources.ApplyResources(this.btnLeft90, "btnLeft90");
 			this.btnRight45.Name = "btnRight45";
@@ -142,45 +157,42 @@ namespace Torvolio.PlugIns.Terrain.NorthArrow
 			this.checkProportional.Name = "checkProportional";
 			resources.ApplyResources(this.checkProportional, "checkProportional");
 			this.checkProportional.AutoSize = true;
-			flowPanel.Dock = System.Windows.Forms.DockStyle.Fill;
-			flowPanel.AutoScroll = true;
-			flowPanel.Controls.Add(this.groupRotation);
-			flowPanel.Controls.Add(this.lbX);
-			flowPanel.Controls.Add(this.lbY);
-			flowPanel.Controls.Add(this.lbRotation);
-			flowPanel.Controls.Add(this.numX);
-			flowPanel.Controls.Add(this.numY);
-			flowPanel.Controls.Add(this.groupSize);
-			flowPanel.Controls.Add(this.numZScale);
-			flowPanel.Controls.Add(this.numHeight);
-			flowPanel.Controls.Add(this.numWidth);
-			flowPanel.Controls.Add(this.label21);
-			flowPanel.Controls.Add(this.label23);
-			flowPanel.Controls.Add(this.label24);
-			flowPanel.Controls.Add(this.torvolio);
-			flowPanel.Controls.Add(this.groupPosBoxStep);
-			flowPanel.Controls.Add(this.numMoveStepSize);
-			flowPanel.Controls.Add(this.label1);
-			flowPanel.Controls.Add(this.btnDown);
-			flowPanel.Controls.Add(this.btnRight);
-			flowPanel.Controls.Add(this.btnLeft);
-			flowPanel.Controls.Add(this.btnUp);
-			flowPanel.Controls.Add(this.numRotation);
-			flowPanel.Controls.Add(this.cboRot);
-			flowPanel.Controls.Add(this.radNorthFixed);
-			flowPanel.Controls.Add(this.radNothFixedList);
-			flowPanel.Controls.Add(this.pnlNorthFixed);
-			flowPanel.Controls.Add(this.btnLeft90);
-			flowPanel.Controls.Add(this.btnRight45);
-			flowPanel.Controls.Add(this.btnLeft30);
-			flowPanel.Controls.Add(this.btnRight30);
-			flowPanel.Controls.Add(this.btnRight90);
-			flowPanel.Controls.Add(this.btnLeft45);
-			flowPanel.Controls.Add(this.lblNorth);
-			flowPanel.Controls.Add(this.grpNorth);
-			flowPanel.Controls.Add(this.lblPercent);
-			flowPanel.Controls.Add(this.checkProportional);
-			this.Controls.Add(flowPanel);
+			this.groupRotation.Controls.Add(this.lbX);
+			this.groupRotation.Controls.Add(this.numX);
+			this.groupRotation.Controls.Add(this.lbY);
+			this.groupRotation.Controls.Add(this.numY);
+			this.groupRotation.Controls.Add(this.lbRotation);
+			this.groupRotation.Controls.Add(this.numRotation);
+			this.groupSize.Controls.Add(this.label21);
+			this.groupSize.Controls.Add(this.numWidth);
+			this.groupSize.Controls.Add(this.label23);
+			this.groupSize.Controls.Add(this.numHeight);
+			this.groupSize.Controls.Add(this.label24);
+			this.groupSize.Controls.Add(this.numZScale);
+			this.groupSize.Controls.Add(this.lblPercent);
+			this.groupSize.Controls.Add(this.checkProportional);
+			this.groupPosBoxStep.Controls.Add(this.label1);
+			this.groupPosBoxStep.Controls.Add(this.numMoveStepSize);
+			this.groupPosBoxStep.Controls.Add(this.btnUp);
+			this.groupPosBoxStep.Controls.Add(this.btnDown);
+			this.groupPosBoxStep.Controls.Add(this.btnLeft);
+			this.groupPosBoxStep.Controls.Add(this.btnRight);
+			this.grpNorth.Controls.Add(this.radNorthFixed);
+			this.grpNorth.Controls.Add(this.cboRot);
+			this.grpNorth.Controls.Add(this.radNothFixedList);
+			this.grpNorth.Controls.Add(this.pnlNorthFixed);
+			this.pnlNorthFixed.Controls.Add(this.btnLeft90);
+			this.pnlNorthFixed.Controls.Add(this.btnLeft45);
+			this.pnlNorthFixed.Controls.Add(this.btnLeft30);
+			this.pnlNorthFixed.Controls.Add(this.btnRight30);
+			this.pnlNorthFixed.Controls.Add(this.btnRight45);
+			this.pnlNorthFixed.Controls.Add(this.btnRight90);
+			this.Controls.Add(this.groupRotation);
+			this.Controls.Add(this.groupSize);
+			this.Controls.Add(this.groupPosBoxStep);
+			this.Controls.Add(this.grpNorth);
+			this.Controls.Add(this.lblNorth);
+			this.Controls.Add(this.torvolio);
 			resources.ApplyResources(this, "$this");
 			this.WireEvents();
 			this.ResumeLayout(false);
