@@ -13,8 +13,8 @@ namespace Torvolio.Plugins.Terrain
 	partial class EstatePropertiesPage
 	{
 		/// <summary>
-		/// Creates the page's controls: the tab pages in their tab controls, every other control in
-		/// one flow panel (texts and size from the page's resources), and wires their events.
+		/// Creates the page's controls: each in its group (texts, places and sizes from the page's
+		/// resources), and wires their events.
 		/// </summary>
 		private void InitializeComponent()
 		{
@@ -40,11 +40,11 @@ namespace Torvolio.Plugins.Terrain
 			this.numericEditorPerimeter = new NumericEditor();
 			this.labelSegmentLength = new Label();
 			this.numericEditorSegmentLength = new NumericEditor();
-			System.Windows.Forms.FlowLayoutPanel flowPanel = new System.Windows.Forms.FlowLayoutPanel();
 			this.SuspendLayout();
 			this.groupBoxDisplay.Name = "groupBoxDisplay";
 			resources.ApplyResources(this.groupBoxDisplay, "groupBoxDisplay");
 			this.fillPropertiesPreview.Name = "fillPropertiesPreview";
+			resources.ApplyResources(this.fillPropertiesPreview, "fillPropertiesPreview");
 			this.labelFill.Name = "labelFill";
 			resources.ApplyResources(this.labelFill, "labelFill");
 			this.labelFill.AutoSize = true;
@@ -52,14 +52,18 @@ namespace Torvolio.Plugins.Terrain
 			resources.ApplyResources(this.labelLine, "labelLine");
 			this.labelLine.AutoSize = true;
 			this.linePropertiesPreview.Name = "linePropertiesPreview";
+			resources.ApplyResources(this.linePropertiesPreview, "linePropertiesPreview");
 			this.labelMaterialTop.Name = "labelMaterialTop";
 			resources.ApplyResources(this.labelMaterialTop, "labelMaterialTop");
 			this.labelMaterialTop.AutoSize = true;
 			this.textureTransformSelectorTop.Name = "textureTransformSelectorTop";
+			resources.ApplyResources(this.textureTransformSelectorTop, "textureTransformSelectorTop");
 			this.materialSelectorTop.Name = "materialSelectorTop";
+			resources.ApplyResources(this.materialSelectorTop, "materialSelectorTop");
 			this.groupBoxGeneral.Name = "groupBoxGeneral";
 			resources.ApplyResources(this.groupBoxGeneral, "groupBoxGeneral");
 			this.textBoxName.Name = "textBoxName";
+			resources.ApplyResources(this.textBoxName, "textBoxName");
 			this.labelName.Name = "labelName";
 			resources.ApplyResources(this.labelName, "labelName");
 			this.labelName.AutoSize = true;
@@ -67,45 +71,47 @@ namespace Torvolio.Plugins.Terrain
 			resources.ApplyResources(this.labelArea, "labelArea");
 			this.labelArea.AutoSize = true;
 			this.numericEditorArea.Name = "numericEditorArea";
+			resources.ApplyResources(this.numericEditorArea, "numericEditorArea");
 			this.numericEditorArea.MaxValue = 500000000D;
 			this.numericEditorArea.ValueType = NumericValueType.Area;
 			this.labelMaterialGround.Name = "labelMaterialGround";
 			resources.ApplyResources(this.labelMaterialGround, "labelMaterialGround");
 			this.labelMaterialGround.AutoSize = true;
 			this.textureTransformSelectorGround.Name = "textureTransformSelectorGround";
+			resources.ApplyResources(this.textureTransformSelectorGround, "textureTransformSelectorGround");
 			this.materialSelectorGround.Name = "materialSelectorGround";
+			resources.ApplyResources(this.materialSelectorGround, "materialSelectorGround");
 			this.labelPerimeter.Name = "labelPerimeter";
 			resources.ApplyResources(this.labelPerimeter, "labelPerimeter");
 			this.labelPerimeter.AutoSize = true;
 			this.numericEditorPerimeter.Name = "numericEditorPerimeter";
+			resources.ApplyResources(this.numericEditorPerimeter, "numericEditorPerimeter");
 			this.numericEditorPerimeter.MaxValue = 500000000D;
 			this.labelSegmentLength.Name = "labelSegmentLength";
 			resources.ApplyResources(this.labelSegmentLength, "labelSegmentLength");
 			this.labelSegmentLength.AutoSize = true;
 			this.numericEditorSegmentLength.Name = "numericEditorSegmentLength";
-			flowPanel.Dock = System.Windows.Forms.DockStyle.Fill;
-			flowPanel.AutoScroll = true;
-			flowPanel.Controls.Add(this.groupBoxDisplay);
-			flowPanel.Controls.Add(this.fillPropertiesPreview);
-			flowPanel.Controls.Add(this.labelFill);
-			flowPanel.Controls.Add(this.labelLine);
-			flowPanel.Controls.Add(this.linePropertiesPreview);
-			flowPanel.Controls.Add(this.labelMaterialTop);
-			flowPanel.Controls.Add(this.textureTransformSelectorTop);
-			flowPanel.Controls.Add(this.materialSelectorTop);
-			flowPanel.Controls.Add(this.groupBoxGeneral);
-			flowPanel.Controls.Add(this.textBoxName);
-			flowPanel.Controls.Add(this.labelName);
-			flowPanel.Controls.Add(this.labelArea);
-			flowPanel.Controls.Add(this.numericEditorArea);
-			flowPanel.Controls.Add(this.labelMaterialGround);
-			flowPanel.Controls.Add(this.textureTransformSelectorGround);
-			flowPanel.Controls.Add(this.materialSelectorGround);
-			flowPanel.Controls.Add(this.labelPerimeter);
-			flowPanel.Controls.Add(this.numericEditorPerimeter);
-			flowPanel.Controls.Add(this.labelSegmentLength);
-			flowPanel.Controls.Add(this.numericEditorSegmentLength);
-			this.Controls.Add(flowPanel);
+			resources.ApplyResources(this.numericEditorSegmentLength, "numericEditorSegmentLength");
+			this.groupBoxGeneral.Controls.Add(this.labelName);
+			this.groupBoxGeneral.Controls.Add(this.textBoxName);
+			this.groupBoxGeneral.Controls.Add(this.labelArea);
+			this.groupBoxGeneral.Controls.Add(this.numericEditorArea);
+			this.groupBoxGeneral.Controls.Add(this.labelPerimeter);
+			this.groupBoxGeneral.Controls.Add(this.numericEditorPerimeter);
+			this.groupBoxGeneral.Controls.Add(this.labelSegmentLength);
+			this.groupBoxGeneral.Controls.Add(this.numericEditorSegmentLength);
+			this.groupBoxGeneral.Controls.Add(this.labelMaterialGround);
+			this.groupBoxGeneral.Controls.Add(this.materialSelectorGround);
+			this.groupBoxGeneral.Controls.Add(this.textureTransformSelectorGround);
+			this.groupBoxDisplay.Controls.Add(this.labelLine);
+			this.groupBoxDisplay.Controls.Add(this.linePropertiesPreview);
+			this.groupBoxDisplay.Controls.Add(this.labelFill);
+			this.groupBoxDisplay.Controls.Add(this.fillPropertiesPreview);
+			this.groupBoxDisplay.Controls.Add(this.labelMaterialTop);
+			this.groupBoxDisplay.Controls.Add(this.materialSelectorTop);
+			this.groupBoxDisplay.Controls.Add(this.textureTransformSelectorTop);
+			this.Controls.Add(this.groupBoxGeneral);
+			this.Controls.Add(this.groupBoxDisplay);
 			resources.ApplyResources(this, "$this");
 			this.ResumeLayout(false);
 		}

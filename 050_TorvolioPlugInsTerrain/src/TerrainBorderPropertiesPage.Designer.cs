@@ -23,8 +23,8 @@ namespace Torvolio.PlugIns.Terrain
 	partial class TerrainBorderPropertiesPage
 	{
 		/// <summary>
-		/// Creates the page's controls: the tab pages in their tab controls, every other control in
-		/// one flow panel (texts and size from the page's resources), and wires their events.
+		/// Creates the page's controls: each in its group (texts, places and sizes from the page's
+		/// resources), and wires their events.
 		/// </summary>
 		private void InitializeComponent()
 		{
@@ -55,10 +55,11 @@ namespace Torvolio.PlugIns.Terrain
 			this.ae = new Label();
 			this.af = new CheckBox();
 			this.ag = new Panel();
-			System.Windows.Forms.FlowLayoutPanel flowPanel = new System.Windows.Forms.FlowLayoutPanel();
 			this.SuspendLayout();
 			this.d.Name = "d";
+			resources.ApplyResources(this.d, "d");
 			this.f.Name = "f";
+			resources.ApplyResources(this.f, "f");
 			this.g.Name = "g";
 			resources.ApplyResources(this.g, "g");
 			this.h.Name = "h";
@@ -85,14 +86,17 @@ namespace Torvolio.PlugIns.Terrain
 			this.q.Name = "q";
 			resources.ApplyResources(this.q, "q");
 			this.r.Name = "r";
+			resources.ApplyResources(this.r, "r");
 			this.s.Name = "s";
 			resources.ApplyResources(this.s, "s");
 			this.s.AutoSize = true;
 			this.t.Name = "t";
+			resources.ApplyResources(this.t, "t");
 			this.u.Name = "u";
 			resources.ApplyResources(this.u, "u");
 			this.u.AutoSize = true;
 			this.v.Name = "v";
+			resources.ApplyResources(this.v, "v");
 			this.w.Name = "w";
 			resources.ApplyResources(this.w, "w");
 			this.w.AutoSize = true;
@@ -100,8 +104,11 @@ namespace Torvolio.PlugIns.Terrain
 			resources.ApplyResources(this.aa, "aa");
 			this.aa.AutoSize = true;
 			this.ab.Name = "ab";
+			resources.ApplyResources(this.ab, "ab");
 			this.ac.Name = "ac";
+			resources.ApplyResources(this.ac, "ac");
 			this.ad.Name = "ad";
+			resources.ApplyResources(this.ad, "ad");
 			this.ae.Name = "ae";
 			resources.ApplyResources(this.ae, "ae");
 			this.ae.AutoSize = true;
@@ -109,40 +116,38 @@ namespace Torvolio.PlugIns.Terrain
 			resources.ApplyResources(this.af, "af");
 			this.af.AutoSize = true;
 			this.ag.Name = "ag";
+			resources.ApplyResources(this.ag, "ag");
 			this.v.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList;
 			this.v.Items.AddRange(new object[] { "Rectangle", "Circle", "Profile", "3D object" });
 			// the page selects the border's profile type by its value: the types after the four above (the border's
 			// Normal, the Complex one) are listed by their names, in their order
 			this.v.Items.AddRange(Enum.GetNames(typeof(ProfileType)).Skip(this.v.Items.Count).ToArray<object>());
-			flowPanel.Dock = System.Windows.Forms.DockStyle.Fill;
-			flowPanel.AutoScroll = true;
-			flowPanel.Controls.Add(this.d);
-			flowPanel.Controls.Add(this.f);
-			flowPanel.Controls.Add(this.g);
-			flowPanel.Controls.Add(this.h);
-			flowPanel.Controls.Add(this.i);
-			flowPanel.Controls.Add(this.j);
-			flowPanel.Controls.Add(this.k);
-			flowPanel.Controls.Add(this.l);
-			flowPanel.Controls.Add(this.m);
-			flowPanel.Controls.Add(this.n);
-			flowPanel.Controls.Add(this.o);
-			flowPanel.Controls.Add(this.p);
-			flowPanel.Controls.Add(this.q);
-			flowPanel.Controls.Add(this.r);
-			flowPanel.Controls.Add(this.s);
-			flowPanel.Controls.Add(this.t);
-			flowPanel.Controls.Add(this.u);
-			flowPanel.Controls.Add(this.v);
-			flowPanel.Controls.Add(this.w);
-			flowPanel.Controls.Add(this.aa);
-			flowPanel.Controls.Add(this.ab);
-			flowPanel.Controls.Add(this.ac);
-			flowPanel.Controls.Add(this.ad);
-			flowPanel.Controls.Add(this.ae);
-			flowPanel.Controls.Add(this.af);
-			flowPanel.Controls.Add(this.ag);
-			this.Controls.Add(flowPanel);
+			this.g.Controls.Add(this.h);
+			this.g.Controls.Add(this.d);
+			this.g.Controls.Add(this.i);
+			this.g.Controls.Add(this.f);
+			this.j.Controls.Add(this.s);
+			this.j.Controls.Add(this.t);
+			this.j.Controls.Add(this.r);
+			this.j.Controls.Add(this.k);
+			this.j.Controls.Add(this.l);
+			this.j.Controls.Add(this.m);
+			this.j.Controls.Add(this.n);
+			this.j.Controls.Add(this.o);
+			this.j.Controls.Add(this.p);
+			this.j.Controls.Add(this.q);
+			this.ag.Controls.Add(this.u);
+			this.ag.Controls.Add(this.v);
+			this.ag.Controls.Add(this.g);
+			this.ag.Controls.Add(this.w);
+			this.ag.Controls.Add(this.ab);
+			this.ag.Controls.Add(this.aa);
+			this.ag.Controls.Add(this.ac);
+			this.ag.Controls.Add(this.ae);
+			this.ag.Controls.Add(this.ad);
+			this.ag.Controls.Add(this.j);
+			this.Controls.Add(this.af);
+			this.Controls.Add(this.ag);
 			resources.ApplyResources(this, "$this");
 			this.WireEvents();
 			this.ResumeLayout(false);

@@ -9,6 +9,9 @@ namespace Torvolio.ZenlaFen.Tests
         {
             // 050: the terrain's pages (Terrain: the page of a terrain element's properties)
             () => Create("Torvolio.PlugIns.Terrain.NorthArrow.NorthArrowPropertiesPage"),
+            () => Create("Torvolio.Plugins.Terrain.EstatePropertiesPage"),
+            () => Create("Torvolio.PlugIns.Terrain.TerrainBorderPropertiesPage"),
+            () => Create("Torvolio.Plugins.Terrain.TerrainElementWaterPropertiesPage"),
             // 068: the solids' pages (SolidConstruction: the page of a node of the solid's tree)
             () => Create("Torvolio.PlugIns.SolidConstruction.Solids.SolidConstructionPropertiesPage"),
             () => Create("Torvolio.PlugIns.SolidConstruction.Solids.SolidSubtractionPropertiesPage"),
