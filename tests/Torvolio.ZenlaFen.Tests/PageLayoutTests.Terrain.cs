@@ -7,6 +7,10 @@ namespace Torvolio.ZenlaFen.Tests
     {
         static readonly Func<Control>[] Terrain =
         {
+            // 028: the solar plants' pages and the area tools' distance options
+            () => Create("Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard.GenericFlatPropertiesPage"),
+            () => Create("Torvolio.PlugIns.SolarPlants.Plants.SolarPanelPropertiesPage"),
+            () => Create("Torvolio.PlugIns.SolarPlants.Flat.Tools.DistanceOptionsControl", (object)null),
             // 050: the terrain's pages (Terrain: the page of a terrain element's properties)
             () => Create("Torvolio.PlugIns.Terrain.NorthArrow.NorthArrowPropertiesPage"),
             () => Create("Torvolio.Plugins.Terrain.EstatePropertiesPage"),
