@@ -1674,7 +1674,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
         }
 
         /// <summary>A ceiling drawn with its rectangle tool gets a hole from the ceiling hole tool ("free") at a click
-        /// on it in the plan: the hole is one of the ceiling's openings and cuts the ceiling's solid.</summary>
+        /// on it in the plan: the hole is one of the ceiling's openings and cuts the ceiling's solid, and the ceiling's area
+        /// is its top face's, round the hole.</summary>
         [Fact]
         public void AHolePlacedInACeilingCutsIt()
         {
@@ -1688,12 +1689,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 BaseCeiling ceiling = Assert.Single(Inserted<BaseCeiling>(view));
                 double volume = ceiling.GetVolume();
                 Assert.Equal(30 * ceiling.Thickness, volume, 6);
+                Assert.Equal(30, ceiling.GetArea(), 6);
 
                 ClickPlugInTool(window, view, "HoleCeilingTool", "HoleHowFree");
                 Click(view, ((ViewMapGeo)view.ViewMap).WCtoDC(new Vector3(2, 2, 0)));
                 BaseHole hole = Assert.Single(Inserted<BaseHole>(view));
                 Assert.Contains(hole, ceiling.Openings.Cast<object>());
                 Assert.True(ceiling.GetVolume() < volume - 1e-6);
+                Assert.Equal(ceiling.GetVolume() / ceiling.Thickness, ceiling.GetArea(), 6);
             });
         }
 

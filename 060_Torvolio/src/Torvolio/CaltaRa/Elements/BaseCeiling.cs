@@ -662,11 +662,12 @@ namespace Torvolio.CaltaRa.Elements
         {
             int ret = base.AddChildElement(childElement, undoRedo);
             // Only a successfully added opening (non-negative index) is cut out at once. The scene
-            // node is dropped so it is recreated with the hole.
+            // node and the faces the area reads are dropped so they are made again with the hole.
             if (ret >= 0 && childElement is BaseOpening)
             {
                 CutOutOpening(childElement as BaseOpening);
                 DisposeVisualizationObject(false);
+                solidFacePolys.Clear();
             }
             return ret;
         }
