@@ -125,19 +125,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 double height = front().Height, length = inner().Length, area = Assert.Single(Inserted<BRoom>(view)).Contour.Area;
                 Assert.Equal(4.2 - front().Thickness / 2, length, 6);
                 Assert.Equal(4 - front().Thickness / 2, fromBack().Length, 6);
-                CyApp.ActiveDocument.SelectObject(front(), true);
-                Assert.Single(ProgramWindow.Answering(form =>
-                {
-                    Control page = ProgramWindow.AllControls(form).FirstOrDefault(c => c.GetType().Name == "WallPropertiesPage");
-                    if (page == null)
-                        return null;
-                    ProgramWindow.AllControls(page).OfType<RadioButton>().Single(r => r.Name == "rbHeight").PerformClick();
-                    TextBox field = ProgramWindow.AllControls(ProgramWindow.AllControls(page).Single(c => c.Name == "edtHeight")).OfType<TextBox>().Single();
-                    Raise(field, "OnEnter");
-                    field.Text = 2.45.ToString(System.Globalization.CultureInfo.CurrentCulture);
-                    Raise(field, "OnLeave");
-                    return ProgramWindow.Confirm(form);
-                }, () => window.InvokeToolClickEvent("EditProperties")));
+                TypeHeight(window, front(), 2.45);
 
                 foreach (string step in new[] { "OK", "Undo", "Redo" })
                 {
@@ -147,6 +135,60 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                     Assert.Equal(length, inner().Length, 6);
                     Assert.Equal(4 - front().Thickness / 2, fromBack().Length, 6);
                     Assert.Equal(area, Assert.Single(Inserted<BRoom>(view)).Contour.Area, 6);
+                }
+            });
+        }
+
+        /// <summary>A height typed for a wall in its dialog (Edit/Properties, OK).</summary>
+        static void TypeHeight(MDIParent window, BaseWall wall, double height)
+        {
+            CyApp.ActiveDocument.SelectObject(wall, true);
+            Assert.Single(ProgramWindow.Answering(form =>
+            {
+                Control page = ProgramWindow.AllControls(form).FirstOrDefault(c => c.GetType().Name == "WallPropertiesPage");
+                if (page == null)
+                    return null;
+                ProgramWindow.AllControls(page).OfType<RadioButton>().Single(r => r.Name == "rbHeight").PerformClick();
+                TextBox field = ProgramWindow.AllControls(ProgramWindow.AllControls(page).Single(c => c.Name == "edtHeight")).OfType<TextBox>().Single();
+                Raise(field, "OnEnter");
+                field.Text = height.ToString(System.Globalization.CultureInfo.CurrentCulture);
+                Raise(field, "OnLeave");
+                return ProgramWindow.Confirm(form);
+            }, () => window.InvokeToolClickEvent("EditProperties")));
+        }
+
+        /// <summary>A room of outer walls (7.5 m x 5.5 m), a partition from its front to its back wall at x = 3 and an
+        /// inner wall from the partition to the right wall at y = 2.5 (T joints at both ends of each): the front wall's
+        /// height 2.5, the back wall's 3.1 and the partition's 3, each with OK, Undo and Redo, leave every wall as long
+        /// as it was and both rooms as they were.</summary>
+        [Fact]
+        public void HeightsOfWallsJoinedAtBothEndsChangedAndUndoneKeepTheWallsAndRooms()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                Walls(window, view, 0, 0, 7.5, 0, 7.5, 5.5, 0, 5.5, 0, 0);
+                foreach (double[] line in new[] { new double[] { 3, 0, 3, 5.5 }, new double[] { 3, 2.5, 7.5, 2.5 } })
+                {
+                    ClickPlugInTool(window, view, "WallCarryingInner", "WallHow1");
+                    ProgramWindow.Point(line[0], line[1]);
+                    ProgramWindow.Point(line[2], line[3]);
+                    ProgramWindow.Key(view, Keys.Escape);
+                }
+                System.Func<string> state = () => string.Join("; ", Inserted<BaseWall>(view).Select(w => w.CenterLine.p1 + "-" + w.CenterLine.p2 + ": " + w.Length.ToString("0.0000"))
+                    .OrderBy(t => t).Concat(Inserted<BRoom>(view).Select(r => r.Contour.Area.ToString("0.0000")).OrderBy(t => t)));
+                string drawn = state();
+                foreach (double[] change in new[] { new double[] { 0, 2.5 }, new double[] { 5.5, 3.1 }, new double[] { 3, 3 } })
+                {
+                    BaseWall wall = Inserted<BaseWall>(view).Single(w => change[0] == 3 ? w.CenterLine.p1.x == 3 && w.CenterLine.p2.x == 3
+                        : w.CenterLine.p1.y == change[0] && w.CenterLine.p2.y == change[0]);
+                    TypeHeight(window, wall, change[1]);
+                    foreach (string step in new[] { "OK", "Undo", "Redo" })
+                    {
+                        if (step != "OK")
+                            window.InvokeToolClickEvent(step);
+                        Assert.Equal(step + " " + change[1] + ": " + drawn, step + " " + change[1] + ": " + state());
+                    }
                 }
             });
         }

@@ -998,12 +998,17 @@ namespace Torvolio.CaltaRa.Elements.Wall
 				BaseWall wall = b as BaseWall;
 				if(wall != null)
 				{
+                    if(!wall.HasFixedIntersection())
+                    {
+                        wall.Reset();
+                    }
                     rest.Add(wall);
 				}
 			}
 
-			// Every wall on the foil is rejoined, not only the neighbours, and the list includes
-			// the updated wall itself.
+			// Every wall on the foil (but one with a fixed join) is reset above and rejoined in the
+			// order of the foil, as the walls were joined when drawn, and the list includes the
+			// updated wall itself.
 			foreach(IBaseObject b in rest)
 			{
                AddOneWall((BaseWall)b, foil, IntersectionMode.Always, true,
