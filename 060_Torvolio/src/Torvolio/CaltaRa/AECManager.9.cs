@@ -78,7 +78,10 @@ namespace Torvolio.CaltaRa
 
         public static readonly int wallDrawingPriority = 9;
         public static readonly int ceilingDrawingPriority = 11;
-        public static readonly int floorDrawingPriority = 9;
+        /// <summary>
+        /// Floors are drawn under the walls (8 with walls at 9), so a wall standing in a room is drawn over its floor.
+        /// </summary>
+        public static readonly int floorDrawingPriority = wallDrawingPriority - 1;
         /// <summary>
         /// Foundations get one priority below walls, which is 8 with walls at 9.
         /// </summary>
