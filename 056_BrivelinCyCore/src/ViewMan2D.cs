@@ -1419,6 +1419,10 @@ namespace Torvolio.CyCore
 						// Create poolygon with a distance to the line for hit testing
 						hitCheckPolygon = hitCheckPolygon.CreateBoundingPolygon(args.HitRadius);
 					}
+					// A closed outline is hit within the same distance of its border (the outline of a
+					// face round a hole is its box)
+					else if (args != null && hitCheckPolygon.IsPointOnBorder(pointViewManC, args.HitRadius))
+						return baseObject;
 
 					// Check is the cursor point is inside of this polygon
 					if (hitCheckPolygon.IsPointInside(pointViewManC, true, true))

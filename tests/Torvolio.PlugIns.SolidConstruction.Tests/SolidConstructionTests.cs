@@ -112,6 +112,65 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
             });
         }
 
+        /// <summary>A box of 3 x 2 x 1 with a box of 1 x 0.5 cut through its middle (both placed by the box tool at (2, 3)
+        /// and sized in their properties, the difference tool given a click on an edge of each): Separate and Dissolve
+        /// take the cut at a click on its front edge 0.2 m from the corner, two pixels off the edge as for a box without
+        /// a hole, and Undo takes it back.</summary>
+        [Fact]
+        public void SeparateAndDissolveTakeABoxWithAHoleThroughItAtItsEdge()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseSolidConstruction box = PlaceBox(window, out double volume, out double width);
+                TypeSize(window, box, 3, 2, 1);
+                Click(window, "Box");
+                ProgramWindow.Point(2, 3);
+                Application.ActiveDocument.ToolStack.AbortAllTools();
+                TypeSize(window, Application.ActiveFoil.BaseObjectList.OfType<BaseSolidConstruction>().Last(), 1, 0.5, 1);
+                View2D view = (View2D)window.ActiveMdiChild;
+                Application.ActiveDocument.SelectObjects(new SelectionList(), true);
+                Click(window, "Difference of solids");
+                ClickAt(view, new Vector3(1, 2, 0), System.Windows.Forms.MouseButtons.Left);
+                ClickAt(view, new Vector3(1.7, 2.75, 0), System.Windows.Forms.MouseButtons.Left);
+                BaseSolidConstruction cut = Application.ActiveFoil.BaseObjectList.OfType<BaseSolidConstruction>().Single();
+                Assert.Equal(5.5, cut.Solids[0].Volume(), 6);
+                // two pixels in front of its front edge, 0.2 m from the corner (within the hit radius of four pixels)
+                System.Drawing.Point at = ((ViewMapGeo)view.ViewMap).WCtoDC(new Vector3(0.7, 2, 0));
+                foreach (string tool in new[] { "strEditObjectsSeparate", "strEditObjectsDissolve" })
+                {
+                    Application.ActiveDocument.ToolStack.AbortAllTools();
+                    Click(window, ResourceHelper.GetString(tool));
+                    ProgramWindow.Mouse(view, "MouseMove", at.X, at.Y + 2, System.Windows.Forms.MouseButtons.None);
+                    ProgramWindow.Click(view, at.X, at.Y + 2);
+                    Assert.Equal(2, Application.ActiveFoil.BaseObjectList.OfType<BaseSolidConstruction>().Count());
+                    Application.ActiveDocument.ToolStack.AbortAllTools();
+                    window.InvokeToolClickEvent("Undo");
+                    window.InvokeToolClickEvent("Undo");
+                    Assert.Same(cut, Application.ActiveFoil.BaseObjectList.OfType<BaseSolidConstruction>().Single());
+                }
+            });
+        }
+
+        /// <summary>Width, depth and height typed on a box's page of its properties (Edit/Properties, OK).</summary>
+        static void TypeSize(MDIParent window, BaseSolidConstruction box, params double[] size)
+        {
+            Application.ActiveDocument.SelectObject(box, true);
+            Assert.Single(ProgramWindow.Answering(form =>
+            {
+                ((Torvolio.CyGUI.Base.CyPageDialog)form).PageContainer.SelectedPageNode = ((Torvolio.CyGUI.Base.CyPageDialog)form).PageContainer.PageNodes[0].PageNodes[0];
+                string[] names = { "numWidth", "numDepth", "numHeight" };
+                for (int i = 0; i < 3; i++)
+                {
+                    System.Windows.Forms.TextBox field = ProgramWindow.AllControls(ProgramWindow.AllControls(form)
+                        .Single(c => c.Name == names[i])).OfType<System.Windows.Forms.TextBox>().Single();
+                    Raise(field, "OnEnter");
+                    field.Text = size[i].ToString(System.Globalization.CultureInfo.CurrentCulture);
+                    Raise(field, "OnLeave");
+                }
+                return ProgramWindow.Confirm(form);
+            }, () => window.InvokeToolClickEvent("EditProperties")));
+        }
+
         /// <summary>A new document with a plan view holding one box placed by the box tool at (2, 3).</summary>
         static BaseSolidConstruction PlaceBox(MDIParent window, out double volume, out double width)
         {
