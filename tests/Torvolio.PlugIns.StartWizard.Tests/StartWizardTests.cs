@@ -86,6 +86,28 @@ namespace Torvolio.PlugIns.StartWizard.Tests
         }
 
         /// <summary>
+        /// The start dialog, opened as Start > Select project opens it: its picture, last projects, "New project",
+        /// "Training videos", "Do not show at start" and "Close" lie inside it, none over another (all stood at its
+        /// corner, the buttons under the last projects' panel and the picture).
+        /// </summary>
+        [Fact]
+        public void TheStartDialogsButtonsCanBeSeenAndClicked()
+        {
+            ProgramWindow.Run(window =>
+            {
+                List<string> misplaced = new List<string>();
+                List<string> shown = ProgramWindow.Answering(form =>
+                {
+                    ProgramWindow.Misplaced(form, misplaced);
+                    return form.CancelButton as Button;
+                }, () => window.InvokeToolClickEvent(ResourceHelper.GetGuid("PlugInMenuSelectProjects").ToString()));
+
+                Assert.StartsWith("Start:", Assert.Single(shown));
+                Assert.True(misplaced.Count == 0, string.Join("\n", misplaced));
+            });
+        }
+
+        /// <summary>
         /// Start > New project without a 3D view and without an open document: the steps are numbered 2 to 4 of 4,
         /// the floor plan step with its default values reports no error, the roof step previews the roof on the plan's
         /// walls (the ground, three faces along each wall and the roof) without an error in the program's log, and
