@@ -88,5 +88,24 @@ namespace Torvolio.ZenlaFen.Tests
                 Assert.Equal("LineTool", CyApp.ActiveDocument.ToolStack.Peek().GetType().Name);
             });
         }
+
+        /// <summary>Each toolbar of the window is seen: it lies inside its dock area and over no other toolbar (a
+        /// toolbar second in its row, or wider than the window, stood at the area's corner under the menu bar).</summary>
+        [Fact]
+        public void EachToolbarLiesInItsDockAreaOverNoOther()
+        {
+            ProgramWindow.Run(window =>
+            {
+                System.Windows.Forms.Application.DoEvents();
+                List<string> misplaced = new List<string>();
+                foreach (UltraToolbarsDockArea area in window.Controls.OfType<UltraToolbarsDockArea>())
+                {
+                    List<ToolStrip> strips = area.Controls.OfType<ToolStrip>().Where(s => s.Visible).ToList();
+                    misplaced.AddRange(strips.Where(s => !area.ClientRectangle.Contains(s.Bounds)
+                        || strips.Any(o => o != s && o.Bounds.IntersectsWith(s.Bounds))).Select(s => area.Dock + " " + s.Text + s.Bounds));
+                }
+                Assert.True(misplaced.Count == 0, string.Join("\n", misplaced));
+            });
+        }
     }
 }

@@ -4,6 +4,7 @@ using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
+using System.Linq;
 using System.Windows.Forms;
 
 namespace Infragistics.Win.UltraWinToolbars
@@ -308,8 +309,11 @@ namespace Infragistics.Win.UltraWinToolbars
     {
         private UltraToolbarsManager manager;
         private DockedPosition dockedPosition = DockedPosition.Top;
+        private readonly List<KeyValuePair<ToolStrip, int>> rows = new List<KeyValuePair<ToolStrip, int>>();
 
-        public UltraToolbarsDockArea() { Dock = DockStyle.Top; }
+        // The area is as high (wide) as OnLayout makes it: sized to its preferred size, Mono's panel flowed the strips
+        // in lines of their whole length.
+        public UltraToolbarsDockArea() { Dock = DockStyle.Top; AutoSize = false; }
 
         public DockedPosition DockedPosition
         {
@@ -368,7 +372,36 @@ namespace Infragistics.Win.UltraWinToolbars
 
         internal void AddStrip(ToolStrip strip, int row)
         {
-            Join(strip, Math.Max(0, Math.Min(row, Rows.Length)));
+            rows.Add(new KeyValuePair<ToolStrip, int>(strip, row));
+            Controls.Add(strip);
+        }
+
+        /// <summary>Places the strips row by row (their toolbars' DockedRow, in the order added), side by side in their
+        /// row, each as long as it needs: a stretched strip takes the room its row leaves, the strips of a row longer
+        /// than the area share its length (their items overflow). Mono's ToolStripPanel ignores the row of Join and
+        /// leaves a strip second in its row, or longer than the panel, at (0,0).</summary>
+        protected override void OnLayout(LayoutEventArgs e)
+        {
+            bool vertical = Orientation == Orientation.Vertical;
+            int length = vertical ? Height : Width, depth = 0;
+            rows.RemoveAll(r => r.Key.Parent != this);
+            foreach (var row in rows.GroupBy(r => r.Value, r => r.Key))
+            {
+                List<ToolStrip> strips = row.ToList();
+                List<Size> sizes = strips.Select(s => s.GetPreferredSize(Size.Empty)).ToList();
+                int total = sizes.Sum(size => vertical ? size.Height : size.Width), at = 0, thickness = 0;
+                for (int i = 0; i < strips.Count; i++)
+                {
+                    // (a horizontal strip keeps its height: Mono's preferred height of a menu strip is 4 px more than its height)
+                    int along = vertical ? sizes[i].Height : sizes[i].Width, across = vertical ? sizes[i].Width : strips[i].Height;
+                    along = total > length ? along * length / total : strips[i].Stretch ? along + length - total : along;
+                    strips[i].Bounds = vertical ? new Rectangle(depth, at, across, along) : new Rectangle(at, depth, along, across);
+                    at += along;
+                    thickness = Math.Max(thickness, across);
+                }
+                depth += thickness;
+            }
+            if (vertical) Width = depth; else Height = depth;
         }
 
         protected override void Dispose(bool disposing)
