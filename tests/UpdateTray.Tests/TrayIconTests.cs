@@ -126,8 +126,8 @@ namespace Brivelin.UpdateTray.Tests
         }
 
         /// <summary>The update folder offers an update of the installed program (version 1.0 in the machine's list of
-        /// installed programs): at start the program shows it as a new update, and OK on it (offered checked) confirms
-        /// it and starts its download, which fetches it; the tray lists it.</summary>
+        /// installed programs): at start the program shows it as a new update, with OK seen (a click at its centre hits
+        /// it), and OK on it (offered checked) confirms it and starts its download, which fetches it; the tray lists it.</summary>
         [Fact]
         public void NewUpdateShownAtStartIsConfirmedAndDownloaded()
         {
@@ -145,7 +145,7 @@ namespace Brivelin.UpdateTray.Tests
                 UpdateManager.CheckForUpdates(false);
                 Assert.True(UpdateManager.NewUpdatesAvailable);
 
-                List<string> shown = new List<string>();
+                List<string> shown = new List<string>(), hits = new List<string>();
                 System.Windows.Forms.Timer user = new System.Windows.Forms.Timer { Interval = 100 };
                 user.Tick += (s, e) =>
                 {
@@ -153,6 +153,12 @@ namespace Brivelin.UpdateTray.Tests
                     {
                         List<Control> controls = All(box).ToList();
                         shown.Add(string.Join(", ", controls.OfType<ListBox>().SelectMany(l => l.Items.Cast<object>())));
+                        // what a click at the centre of OK hits (the description and the list lay over the button bar)
+                        Button ok = controls.OfType<Button>().FirstOrDefault(b => b.Text.Replace("&", "") == "OK");
+                        Control hit = box;
+                        for (Control child; ok != null && (child = hit.GetChildAtPoint(hit.PointToClient(ok.PointToScreen(new System.Drawing.Point(ok.Width / 2, ok.Height / 2))))) != null; )
+                            hit = child;
+                        hits.Add(hit.Name);
                         // OK on the new update; when its download is done by then, the program offers to install it:
                         // No to that.
                         controls.OfType<Button>().First(b => b.Text.Replace("&", "") == "OK" || b.Text.Replace("&", "") == "No").PerformClick();
@@ -163,6 +169,7 @@ namespace Brivelin.UpdateTray.Tests
                 finally { user.Stop(); user.Dispose(); }
 
                 Assert.Contains("Service pack 98", shown.First());
+                Assert.Equal("btnOk", hits.First());
                 UpdateInfo update = UpdateManager.UpdateInformation.Categories.Single().Infos.Single();
                 for (int i = 0; i < 100 && !File.Exists(update.GetLocalPath()); i++)
                     Thread.Sleep(100);
