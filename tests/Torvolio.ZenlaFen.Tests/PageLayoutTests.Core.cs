@@ -1,4 +1,7 @@
 using System;
+using System.Collections.Generic;
+using System.Drawing;
+using System.Linq;
 using System.Windows.Forms;
 
 namespace Torvolio.ZenlaFen.Tests
@@ -7,6 +10,23 @@ namespace Torvolio.ZenlaFen.Tests
     {
         static readonly Func<Control>[] Core =
         {
+            () => Create("Torvolio.PlugIns.StartWizard.StartWizardDialog", new Dictionary<Image, string>()),
+            () => new Torvolio.CyCore.Views.ChooseViewsPage(),
+            () => new Torvolio.CyCatalog.Addresses.AddressSearchForm(new Torvolio.CyCatalog.Addresses.AddressDataFilter()),
+            () => Create("Torvolio.PlugIns.Converter.ReplacementDialog", ConverterReplacementHandler()),
+            () => Create("Torvolio.PlugIns.Converter.FilterDialog"),
+            () => Create("Torvolio.PlugIns.Converter.FilterEditRuleDialog"),
+            () => Create("Torvolio.PlugIns.Converter.SceneGraphTree"),
+            () => Create("Torvolio.PlugIns.Converter.ConvertTexToMatSettingsPage"),
+            () => Create("Torvolio.PlugIns.Converter.ConvertTexToObjSettingsPage"),
+            () => Create("Torvolio.PlugIns.Converter.ObjectConvertPage"),
         };
+
+        /// <summary>The converter's handler of replacement symbols, as its Create tool makes it.</summary>
+        static object ConverterReplacementHandler()
+        {
+            Type handler = AppDomain.CurrentDomain.GetAssemblies().Select(a => a.GetType("Torvolio.PlugIns.Converter.ReplacementHandler")).First(t => t != null);
+            return Activator.CreateInstance(handler, Enum.Parse(handler.GetNestedType("WorkingMode"), "Create"));
+        }
     }
 }
