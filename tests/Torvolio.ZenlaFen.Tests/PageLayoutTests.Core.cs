@@ -2,7 +2,9 @@ using System;
 using System.Collections.Generic;
 using System.Drawing;
 using System.Linq;
+using System.Reflection;
 using System.Windows.Forms;
+using Torvolio.CyCore.PlugIn;
 
 namespace Torvolio.ZenlaFen.Tests
 {
@@ -20,7 +22,19 @@ namespace Torvolio.ZenlaFen.Tests
             () => Create("Torvolio.PlugIns.Converter.ConvertTexToMatSettingsPage"),
             () => Create("Torvolio.PlugIns.Converter.ConvertTexToObjSettingsPage"),
             () => Create("Torvolio.PlugIns.Converter.ObjectConvertPage"),
+            () => Create("Torvolio.PlugIns.Converter.ConvControl", ConverterPlugIn()),
         };
+
+        /// <summary>The converter plug-in object that the host created, its settings registered as its start-up
+        /// registers them behind its host check (which refuses this application).</summary>
+        static object ConverterPlugIn()
+        {
+            object plugIn = CyPlugInHost.PlugIns.Cast<PlugInData>().Select(d => d.PlugIn).First(p => p.GetType().FullName == "Torvolio.PlugIns.Converter.Converter");
+            FieldInfo settings = plugIn.GetType().GetField("_settings", BindingFlags.NonPublic | BindingFlags.Static);
+            if (settings.GetValue(null) == null)
+                settings.SetValue(null, Torvolio.CyCore.Application.PlugInHost.RegisterConfigCategory(plugIn));
+            return plugIn;
+        }
 
         /// <summary>The converter's handler of replacement symbols, as its Create tool makes it.</summary>
         static object ConverterReplacementHandler()
