@@ -1,5 +1,6 @@
 using System;
 using System.Windows.Forms;
+using Torvolio.PrilaZo.IO;
 
 namespace Torvolio.ZenlaFen.Tests
 {
@@ -7,6 +8,23 @@ namespace Torvolio.ZenlaFen.Tests
     {
         static readonly Func<Control>[] Gui =
         {
+            () => new Torvolio.CyGUI.CyOpenFileDialog(CyFileType.TORVOLIODocument, IOManager.IORegistry[CyFileType.TORVOLIODocument].Loaders),
+            () => new Torvolio.CyGUI.CySaveFileDialog(CyFileType.TORVOLIODocument, IOManager.IORegistry[CyFileType.TORVOLIODocument].Writers, (string)null),
+            () => new Torvolio.CyGUI.CyProgressDialog { Text = "Update", ShowBothBars = false },
+            () => new Torvolio.CyGUI.Drawing.FillPropertiesPage(),
+            () => new Torvolio.CyGUI.Drawing.LinePropertiesDialog(),
+            () => new Torvolio.CyGUI.Drawing.SegmentDialog(),
+            () => new Torvolio.CyGUI.Controls.BoundsEditor(),
+            () => new Torvolio.CyGUI.Controls.TransformEditor(),
+            () => new Torvolio.CyGUI.Controls.TextDataControl(),
+            () => new Torvolio.CyGUI.Controls.ProductDetailsControl(),
+            () => Create("Torvolio.PlugIns.Graphics2D.Point2DPropertyPage"),
+            () => Create("Torvolio.PlugIns.Graphics2D.Line2DPropertyPage"),
+            () => Create("Torvolio.PlugIns.Graphics2D.Image2DPropertyPage"),
+            () => Create("Torvolio.PlugIns.Graphics2D.SymbolPropertiesPage"),
+            () => Create("Torvolio.PlugIns.Graphics2D.Arrows.ArrowPropertiesPage"),
+            () => Create("Torvolio.PlugIns.Graphics2D.BaseRectRoundedPropertiesPage"),
+            () => Create("Torvolio.PlugIns.Graphics2D.Editing.ToolCopyParallelOptionsControl"),
         };
     }
 }

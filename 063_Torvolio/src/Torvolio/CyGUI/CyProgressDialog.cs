@@ -33,7 +33,7 @@ namespace Torvolio.CyGUI
 		bool m_TwoText;
 
 		/// <summary>
-		/// Form height as designed, with all controls visible; the basis for every height in
+		/// Client height as designed, with all controls visible; the basis for every height in
 		/// HideControls.
 		/// </summary>
 		int m_UnthreadedHeight;
@@ -222,14 +222,14 @@ namespace Torvolio.CyGUI
 			if (m_TwoBars)
 			{
 				if (m_IsThreaded)
-					Height = m_UnthreadedHeight;
-				else Height = m_UnthreadedHeight - m_CancelHeight;
+					ClientSize = new System.Drawing.Size(ClientSize.Width, m_UnthreadedHeight);
+				else ClientSize = new System.Drawing.Size(ClientSize.Width, m_UnthreadedHeight - m_CancelHeight);
 			}
 			else
 			{
 				if (m_IsThreaded)
-					Height = m_UnthreadedHeight - m_BoxHeight;
-				else Height = m_UnthreadedHeight - m_BoxHeight - m_CancelHeight;
+					ClientSize = new System.Drawing.Size(ClientSize.Width, m_UnthreadedHeight - m_BoxHeight);
+				else ClientSize = new System.Drawing.Size(ClientSize.Width, m_UnthreadedHeight - m_BoxHeight - m_CancelHeight);
 			}
 		}
 
@@ -238,7 +238,7 @@ namespace Torvolio.CyGUI
 		/// </summary>
 		void CalcHeights()
 		{
-			m_UnthreadedHeight = Height;
+			m_UnthreadedHeight = ClientSize.Height;
 			// Vertical space taken by the sub bar: the distance between the two bars' bottoms.
 			m_BoxHeight = pbSubProgress.Bottom - pbOverallProgress.Bottom;
 			m_CancelHeight = btnAbort.Bottom - pbSubProgress.Bottom;
