@@ -31,6 +31,9 @@ namespace Torvolio.ZenlaFen.Tests
             () => Create("Torvolio.PlugIns.SolidConstruction.Solids.RotationPropertiesPage"),
             () => Create("Torvolio.PlugIns.SolidConstruction.Solids.SweepPropertiesPage"),
             () => Create("Torvolio.PlugIns.SolidConstruction.Solids.SolidPlanePropertiesPage"),
+            // 050: the fence's and the outer wall's pages
+            () => Create("Torvolio.PlugIns.Terrain.PathConstruction.BaseFencePropertiesPage"),
+            () => Create("Torvolio.PlugIns.Terrain.PathConstruction.OuterWallPropertiesPage"),
         };
     }
 }
