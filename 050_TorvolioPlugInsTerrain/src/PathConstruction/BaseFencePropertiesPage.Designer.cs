@@ -715,9 +715,6 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 			this.tabFenceType.TabPages.Add(this.pageH);
 			this.tabFenceType.TabPages.Add(this.pageSolid);
 			this.Controls.Add(this.segmentTabs);
-			this.Controls.Add(this.grpDisplaySettings);
-			this.grpDisplaySettings.Controls.Add(this.pvwRender);
-			this.grpDisplaySettings.Controls.Add(this.chkWithPreview);
 			this.pageAllSegments.Controls.Add(this.grpLengths);
 			this.grpLengths.Controls.Add(this.optWithSegments);
 			this.grpLengths.Controls.Add(this.optWithoutSegments);
@@ -871,6 +868,9 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 			this.pageFrameProfiles.Controls.Add(this.grpFrameProfile);
 			this.grpFrameProfile.Controls.Add(this.ctlVFrameProfile);
 			this.grpFrameProfile.Controls.Add(this.ctlHFrameProfile);
+			this.pageFast.Controls.Add(this.grpDisplaySettings);
+			this.grpDisplaySettings.Controls.Add(this.pvwRender);
+			this.grpDisplaySettings.Controls.Add(this.chkWithPreview);
 			this.pageFast.Controls.Add(this.grpTypes);
 			this.grpTypes.Controls.Add(this.pbxType1);
 			this.grpTypes.Controls.Add(this.pbxType2);
