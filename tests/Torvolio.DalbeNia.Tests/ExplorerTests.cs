@@ -38,6 +38,31 @@ namespace Torvolio.DalbeNia.Tests
             });
         }
 
+        /// <summary>A story's properties dialog (the explorer's Properties) grows to hold its page: the sketch's last
+        /// label, at the page's bottom, lies inside the dialog.</summary>
+        [Fact]
+        public void TheStorysPropertiesDialogHoldsItsPage()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                Document doc = Application.ActiveDocument;
+                BStory story = AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().Single();
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                System.Drawing.Rectangle label = System.Drawing.Rectangle.Empty, dialog = System.Drawing.Rectangle.Empty;
+                Click(viewer, doc, story, "Properties", form =>
+                {
+                    Control sketch = ProgramWindow.AllControls(form).FirstOrDefault(c => c.Name == "lblSketchStoryHeight");
+                    if (sketch == null)
+                        return null;
+                    label = form.RectangleToClient(sketch.Parent.RectangleToScreen(sketch.Bounds));
+                    dialog = form.ClientRectangle;
+                    return ProgramWindow.Confirm(form);
+                });
+                Assert.True(dialog.Contains(label), label + " in " + dialog);
+            });
+        }
+
         /// <summary>The document renamed on its properties dialog (the explorer's Properties, OK): the explorer, the
         /// document's view (its title and its node) and the window's title show the new name.</summary>
         [Fact]

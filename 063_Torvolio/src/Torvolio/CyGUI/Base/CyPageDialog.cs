@@ -1493,9 +1493,12 @@ namespace Torvolio.CyGUI.Base {
 		internal void PageControl_AdjustLayout() {
 			CyDialogPageContainer container = this.PageContainer;
 			if(container == null) return;
+			// The container fills the dialog: with the dialog's layout running, its new size is docked back at once.
+			this.SuspendLayout();
 			container.PageControl_AdjustLayout();
 			Size size = container.Size;
 			this.ClientSize = new Size(size.Width + this.ControlBarWidth, Math.Max(size.Height, this.minimumDialogHeight));
+			this.ResumeLayout();
 		}
 
 		protected override void CyBaseDialog_Load(object sender, EventArgs e) {
