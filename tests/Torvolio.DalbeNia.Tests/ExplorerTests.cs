@@ -38,8 +38,8 @@ namespace Torvolio.DalbeNia.Tests
             });
         }
 
-        /// <summary>A story's properties dialog (the explorer's Properties) grows to hold its page: the sketch's last
-        /// label, at the page's bottom, lies inside the dialog.</summary>
+        /// <summary>A story's properties dialog (the explorer's Properties) grows to hold its page: the page's groups,
+        /// with their fields at the right, and its sketch at the bottom lie inside the dialog.</summary>
         [Fact]
         public void TheStorysPropertiesDialogHoldsItsPage()
         {
@@ -49,17 +49,18 @@ namespace Torvolio.DalbeNia.Tests
                 Document doc = Application.ActiveDocument;
                 BStory story = AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().Single();
                 DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
-                System.Drawing.Rectangle label = System.Drawing.Rectangle.Empty, dialog = System.Drawing.Rectangle.Empty;
+                System.Drawing.Rectangle[] parts = null;
+                System.Drawing.Rectangle dialog = System.Drawing.Rectangle.Empty;
                 Click(viewer, doc, story, "Properties", form =>
                 {
-                    Control sketch = ProgramWindow.AllControls(form).FirstOrDefault(c => c.Name == "lblSketchStoryHeight");
-                    if (sketch == null)
+                    Control shown = ProgramWindow.AllControls(form).FirstOrDefault(c => c is StoryPropertiesPage);
+                    if (shown == null)
                         return null;
-                    label = form.RectangleToClient(sketch.Parent.RectangleToScreen(sketch.Bounds));
+                    parts = shown.Controls.Cast<Control>().Select(c => form.RectangleToClient(shown.RectangleToScreen(c.Bounds))).ToArray();
                     dialog = form.ClientRectangle;
                     return ProgramWindow.Confirm(form);
                 });
-                Assert.True(dialog.Contains(label), label + " in " + dialog);
+                Assert.All(parts, part => Assert.True(dialog.Contains(part), part + " in " + dialog));
             });
         }
 

@@ -308,6 +308,8 @@ protected Control GetBoundaryControl(CyDialogPage page, bool front)
 					width = cSz.Width;
 					height = cSz.Height;
 				}
+				// A page built already was scaled with its dialog to the dialog's font (wider under Mono's fonts).
+				width = Math.Max(width, n.DialogPage.Width);
 			}
 			else
 			{
