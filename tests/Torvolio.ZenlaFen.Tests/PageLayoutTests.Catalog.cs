@@ -32,12 +32,14 @@ namespace Torvolio.ZenlaFen.Tests
             () => new Torvolio.CyCatalog.ChunkData.InfoChunkPage(),
             () => new SnapEditDialog(Shipped("Objects", "Box.cyg")),
             () => new EditFolderDialog { Folder = Path.GetDirectoryName(Shipped("Objects", "Box.cyg")) },
-            // the pages of a story's, a room area's and an internal cladding's properties, the project's addresses
-            // and the explorer's copy of a foil (the room area's page builds its controls when the dialog shows it)
+            // the pages of a story's, a room area's and an internal cladding's properties, the project's addresses,
+            // a view's building elements and the explorer's copy of a foil (the room area's page builds its controls
+            // when the dialog shows it)
             () => new Torvolio.CaltaRa.Model.StoryPropertiesPage(),
             () => new Torvolio.CaltaRa.Model.RoomAreaPropertiesPage(false),
             () => new Torvolio.CaltaRa.Elements.InternalCladding.InternalCladdingPropertiesPage(),
             () => new Torvolio.CaltaRa.ProjectAdressDataPage(),
+            () => new Torvolio.CaltaRa.ViewAECPropertiesPage(),
             () => new Torvolio.DalbeNia.FoilTransfer.FoilTransferSettingsPage(),
         };
 
