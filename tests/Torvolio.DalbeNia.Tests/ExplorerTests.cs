@@ -38,32 +38,6 @@ namespace Torvolio.DalbeNia.Tests
             });
         }
 
-        /// <summary>A story's properties dialog (the explorer's Properties) grows to hold its page: the page's groups,
-        /// with their fields at the right, and its sketch at the bottom lie inside the dialog.</summary>
-        [Fact]
-        public void TheStorysPropertiesDialogHoldsItsPage()
-        {
-            ProgramWindow.Run(window =>
-            {
-                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
-                Document doc = Application.ActiveDocument;
-                BStory story = AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().Single();
-                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
-                System.Drawing.Rectangle[] parts = null;
-                System.Drawing.Rectangle dialog = System.Drawing.Rectangle.Empty;
-                Click(viewer, doc, story, "Properties", form =>
-                {
-                    Control shown = ProgramWindow.AllControls(form).FirstOrDefault(c => c is StoryPropertiesPage);
-                    if (shown == null)
-                        return null;
-                    parts = shown.Controls.Cast<Control>().Select(c => form.RectangleToClient(shown.RectangleToScreen(c.Bounds))).ToArray();
-                    dialog = form.ClientRectangle;
-                    return ProgramWindow.Confirm(form);
-                });
-                Assert.All(parts, part => Assert.True(dialog.Contains(part), part + " in " + dialog));
-            });
-        }
-
         /// <summary>The document renamed on its properties dialog (the explorer's Properties, OK): the explorer, the
         /// document's view (its title and its node) and the window's title show the new name.</summary>
         [Fact]
@@ -129,6 +103,32 @@ namespace Torvolio.DalbeNia.Tests
                 Assert.Same(first, building.Stories.Cast<BStory>().Last().Foils.BaseObjectList.Cast<BFoil>().Single());
                 window.InvokeToolClickEvent("Undo");
                 Assert.Equal(1, building.Stories.Count);
+            });
+        }
+
+        /// <summary>A story's properties dialog (the explorer's Properties) grows to hold its page: the page's groups,
+        /// with their fields at the right, and its sketch at the bottom lie inside the dialog.</summary>
+        [Fact]
+        public void TheStorysPropertiesDialogHoldsItsPage()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                Document doc = Application.ActiveDocument;
+                BStory story = AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().Single();
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                System.Drawing.Rectangle[] parts = null;
+                System.Drawing.Rectangle dialog = System.Drawing.Rectangle.Empty;
+                Click(viewer, doc, story, "Properties", form =>
+                {
+                    Control shown = ProgramWindow.AllControls(form).FirstOrDefault(c => c is StoryPropertiesPage);
+                    if (shown == null)
+                        return null;
+                    parts = shown.Controls.Cast<Control>().Select(c => form.RectangleToClient(shown.RectangleToScreen(c.Bounds))).ToArray();
+                    dialog = form.ClientRectangle;
+                    return ProgramWindow.Confirm(form);
+                });
+                Assert.All(parts, part => Assert.True(dialog.Contains(part), part + " in " + dialog));
             });
         }
     }

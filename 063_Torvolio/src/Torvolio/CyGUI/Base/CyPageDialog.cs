@@ -1493,7 +1493,8 @@ namespace Torvolio.CyGUI.Base {
 		internal void PageControl_AdjustLayout() {
 			CyDialogPageContainer container = this.PageContainer;
 			if(container == null) return;
-			// The container fills the dialog: with the dialog's layout running, its new size is docked back at once.
+			// The container fills the dialog: under Mono the dialog's layout would give it its old size back
+			// before it is read.
 			this.SuspendLayout();
 			container.PageControl_AdjustLayout();
 			Size size = container.Size;
