@@ -157,5 +157,31 @@ namespace Torvolio.DalbeNia.Tests
                 Assert.Equal(1, building.Stories.Count);
             });
         }
+
+        /// <summary>A story's properties dialog (the explorer's Properties) grows to hold its page: the page's groups,
+        /// with their fields at the right, and its sketch at the bottom lie inside the dialog.</summary>
+        [Fact]
+        public void TheStorysPropertiesDialogHoldsItsPage()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                Document doc = Application.ActiveDocument;
+                BStory story = AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().Single();
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                System.Drawing.Rectangle[] parts = null;
+                System.Drawing.Rectangle dialog = System.Drawing.Rectangle.Empty;
+                Click(viewer, doc, story, "Properties", form =>
+                {
+                    Control shown = ProgramWindow.AllControls(form).FirstOrDefault(c => c is StoryPropertiesPage);
+                    if (shown == null)
+                        return null;
+                    parts = shown.Controls.Cast<Control>().Select(c => form.RectangleToClient(shown.RectangleToScreen(c.Bounds))).ToArray();
+                    dialog = form.ClientRectangle;
+                    return ProgramWindow.Confirm(form);
+                });
+                Assert.All(parts, part => Assert.True(dialog.Contains(part), part + " in " + dialog));
+            });
+        }
     }
 }
