@@ -7,6 +7,8 @@ namespace Torvolio.ZenlaFen.Tests
     {
         static readonly Func<Control>[] Core =
         {
+            () => Create("Torvolio.CaltaRa.ViewAECPropertiesPage"),
+            () => Create("Torvolio.CaltaRa.Elements.Openings.OpeningElementChunkPage", new object[] { null }),
         };
     }
 }

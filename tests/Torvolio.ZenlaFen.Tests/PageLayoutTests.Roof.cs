@@ -7,6 +7,7 @@ namespace Torvolio.ZenlaFen.Tests
     {
         static readonly Func<Control>[] Roof =
         {
+            () => Create("DortaRo.Elements.Pages.BarEleBasePage"),
         };
     }
 }

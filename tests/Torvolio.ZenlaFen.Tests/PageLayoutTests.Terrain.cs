@@ -7,6 +7,7 @@ namespace Torvolio.ZenlaFen.Tests
     {
         static readonly Func<Control>[] Terrain =
         {
+            () => Create("Torvolio.Plugins.Terrain.BaseTerrainPropertiesPage"),
         };
     }
 }

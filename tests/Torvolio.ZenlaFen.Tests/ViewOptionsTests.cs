@@ -95,6 +95,31 @@ namespace Torvolio.ZenlaFen.Tests
             });
         }
 
+        /// <summary>Right-click in the plan > Properties: the view's dialog, as large as its largest page (the view's
+        /// roof and stair representation), lies on the screen with its OK button (its page stood 1920 pixels
+        /// high: the dialog ran off the screen).</summary>
+        [Fact]
+        public void TheViewsPropertiesDialogLiesOnTheScreen()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
+                View2D view = (View2D)window.ActiveMdiChild;
+                System.Windows.Forms.ContextMenu menu = new System.Windows.Forms.ContextMenu();
+                ((ViewMapGeo)view.ViewMap).OnMouseUp(view, new System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Right, 1, 10, 10, 0), menu);
+                System.Drawing.Rectangle bounds = System.Drawing.Rectangle.Empty;
+                ProgramWindow.Answering(form =>
+                {
+                    Assert.Single(ProgramWindow.AllControls(form).OfType<Torvolio.CaltaRa.ViewAECPropertiesPage>());
+                    bounds = form.Bounds;
+                    return ProgramWindow.Confirm(form);
+                }, () => menu.MenuItems.Cast<System.Windows.Forms.MenuItem>().Single(m => m.Text == "Properties").PerformClick());
+                Assert.True(System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Contains(bounds), bounds.ToString());
+            });
+        }
+
         static System.Collections.Generic.IEnumerable<System.Windows.Forms.TreeNode> Below(System.Windows.Forms.TreeNode node) =>
             new[] { node }.Concat(node.Nodes.Cast<System.Windows.Forms.TreeNode>().SelectMany(Below));
     }
