@@ -9,6 +9,7 @@ namespace Torvolio.ZenlaFen.Tests
         {
             () => Create("Torvolio.CaltaRa.ViewAECPropertiesPage"),
             () => Create("Torvolio.CaltaRa.Elements.Openings.OpeningElementChunkPage", new object[] { null }),
+            () => Create("Torvolio.CaltaRa.FoilFillPropertiesDialog"),
         };
     }
 }
