@@ -8,6 +8,7 @@ namespace Torvolio.ZenlaFen.Tests
         static readonly Func<Control>[] Roof =
         {
             () => Create("DortaRo.Elements.Pages.BarEleBasePage"),
+            () => Create("Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard.EditLayoutRepDialog"),
         };
     }
 }
