@@ -23,6 +23,8 @@ namespace Torvolio.ZenlaFen.Tests
             () => Create("Torvolio.PlugIns.Converter.ConvertTexToObjSettingsPage"),
             () => Create("Torvolio.PlugIns.Converter.ObjectConvertPage"),
             () => Create("Torvolio.PlugIns.Converter.ConvControl", ConverterPlugIn()),
+            () => Create("Torvolio.CaltaRa.Elements.Openings.OpeningElementChunkPage", new object[] { null }),
+            () => Create("Torvolio.CaltaRa.FoilFillPropertiesDialog"),
         };
 
         /// <summary>The converter plug-in object that the host created, its settings registered as its start-up

@@ -26,6 +26,8 @@ namespace Torvolio.ZenlaFen.Tests
             () => Create("Torvolio.PlugIns.RoofConstruction.Openings.RoofWindowRepTopViewPage"),
             () => Create("Torvolio.PlugIns.RoofConstruction.RoofPanels.SolarPanelRepTopViewPage"),
             () => Create("Torvolio.PlugIns.RoofConstruction.RoofPanels.PanelMatrixOptionsControl", new object[] { null }),
+            () => Create("DortaRo.Elements.Pages.BarEleBasePage"),
+            () => Create("Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard.EditLayoutRepDialog"),
         };
 
         /// <summary>A page made to be initialized when its dialog shows it, initialized as the dialog does.</summary>

@@ -34,6 +34,7 @@ namespace Torvolio.ZenlaFen.Tests
             // 050: the fence's and the outer wall's pages
             () => Create("Torvolio.PlugIns.Terrain.PathConstruction.BaseFencePropertiesPage"),
             () => Create("Torvolio.PlugIns.Terrain.PathConstruction.OuterWallPropertiesPage"),
+            () => Create("Torvolio.Plugins.Terrain.BaseTerrainPropertiesPage"),
         };
     }
 }
