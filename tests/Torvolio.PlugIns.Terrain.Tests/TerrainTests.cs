@@ -420,6 +420,40 @@ namespace Torvolio.PlugIns.Terrain.Tests
             });
         }
 
+        /// <summary>A fence drawn with the fence polygon button, selected and Edit/Properties: each part of its page lies
+        /// in the part of the page that the dialog shows, and the dialog on the screen. (The dialog was as high as its
+        /// page and the page's header, but a page stands one pixel below the header: the fence's tabs lost their bottom
+        /// edge.)</summary>
+        [Fact]
+        public void TheFencesDialogShowsTheWholeFencePage()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("FencePolyHorizontal").ToString());
+                ProgramWindow.Answering(dialog => ProgramWindow.Confirm(dialog), () =>
+                {
+                    ProgramWindow.Point(10, 10);
+                    ProgramWindow.Point(30, 10);
+                    ProgramWindow.Mouse((Control)CyApp.ActiveView, "MouseMove", 200, 200, MouseButtons.None);
+                    ProgramWindow.Key((Control)CyApp.ActiveView, Keys.Enter);
+                });
+                doc.ToolStack.AbortAllTools();
+                doc.SelectObject(doc.FindBaseObjectsByType<BaseFence>(true).Single(), true);
+                var cut = new System.Collections.Generic.List<string>();
+                ProgramWindow.Answering(form =>
+                {
+                    Control page = ProgramWindow.AllControls(form).OfType<Torvolio.PlugIns.Terrain.PathConstruction.BaseFencePropertiesPage>().Single();
+                    System.Drawing.Rectangle shown = page.Parent.RectangleToScreen(page.Parent.ClientRectangle);
+                    cut.AddRange(page.Controls.Cast<Control>().Where(c => c.Visible && !shown.Contains(page.RectangleToScreen(c.Bounds))).Select(c => c.Name + c.Bounds));
+                    if (!Screen.FromControl(form).Bounds.Contains(form.Bounds))
+                        cut.Add(form.Text + form.Bounds);
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                Assert.Empty(cut);
+            });
+        }
+
         /// <summary>The fence button that offers a plane: the plane chooser on top of the fence tool takes a click in
         /// the plan, and the fence tool goes on under it; three points clicked, Enter pressed and its dialog confirmed
         /// with OK: the fence stands in the model along the two edges.</summary>

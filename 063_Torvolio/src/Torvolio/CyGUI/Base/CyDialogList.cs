@@ -402,7 +402,8 @@ namespace Torvolio.CyGUI.Base {
 			Size size = base.GetMaxPageExtent();
 			size.Width += this.listBar.Width;
 			size.Width += this.splitter.Width;
-			size.Height += this.pageTitleLabel.Height;
+			// Pages stand one pixel below the header (ResizePage).
+			size.Height += this.pageTitleLabel.Bottom + 1;
 			base.Size = size;
 		}
 

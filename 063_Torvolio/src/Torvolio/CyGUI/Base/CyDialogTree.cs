@@ -170,7 +170,8 @@ namespace Torvolio.CyGUI.Base
 			Size size = base.GetMaxPageExtent();
 			size.Width += this.tree.Width;
 			size.Width += this.splitter.Width;
-			size.Height += this.pageTitleLabel.Height;
+			// Pages stand one pixel below the header (ResizePage).
+			size.Height += this.pageTitleLabel.Bottom + 1;
 			base.Size = size;
 		}
 
