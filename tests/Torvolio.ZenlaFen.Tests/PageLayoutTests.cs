@@ -29,7 +29,7 @@ namespace Torvolio.ZenlaFen.Tests
 
         /// <summary>A page or dialog of a loaded part (a plug-in's too), made with the constructor that takes
         /// these arguments.</summary>
-        static Control Create(string typeName, params object[] args)
+        internal static Control Create(string typeName, params object[] args)
         {
             Type type = AppDomain.CurrentDomain.GetAssemblies().Select(a => a.GetType(typeName)).FirstOrDefault(t => t != null);
             Assert.True(type != null, typeName + " is not loaded");
