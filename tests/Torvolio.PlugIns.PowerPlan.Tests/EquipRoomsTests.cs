@@ -179,7 +179,7 @@ namespace Torvolio.PlugIns.PowerPlan.Tests
                     shown.AddRange(parts.Where(p => Screen.PrimaryScreen.Bounds.Contains(p.RectangleToScreen(p.ClientRectangle))).Select(p => p.Text));
                     return wizard.btnCancel;
                 }, () => window.InvokeToolClickEvent(EquipTool(window).Key));
-                Assert.Equal(new[] { "Electrical installation wizard", "Building tree", "", "< Back", "Finish", "Cancel" }, shown);
+                Assert.Equal(new[] { "Electrical installation wizard", "Building tree", "Room equipment", "< Back", "Finish", "Cancel" }, shown);
             });
         }
 

@@ -180,8 +180,7 @@ namespace Torvolio.PlugIns.ItemList2D.Export
             valueListItem11,
             valueListItem12,
             valueListItem13,
-            valueListItem14,
-            valueListItem15});
+            valueListItem14});
             this.rbAlleKomponent.Name = "rbAlleKomponent";
             this.rbAlleKomponent.ReadOnly = true;
             this.rbAlleKomponent.TabStop = false;
