@@ -1,6 +1,7 @@
 using System;
 using System.IO;
 using System.Linq;
+using System.Reflection;
 using System.Windows.Forms;
 using Torvolio.CyCatalog;
 using Torvolio.CyGUI.Base;
@@ -92,6 +93,27 @@ namespace Torvolio.ZenlaFen.Tests
                 using (Form dialog = new Torvolio.CyGUI.CyOpenFileDialog(CyFileType.TORVOLIODocument, loaders))
                     Assert.Equal("All Supported Files (" + patterns + ")|" + patterns,
                         ProgramWindow.AllControls(dialog).OfType<ComboBox>().Single(c => c.Name == "cboFilter").Items[0].ToString());
+            });
+        }
+
+        /// <summary>The transform editor, as a solid's page drops it down from its transform button, shows its X, Y and
+        /// Z labels: Mono gave the drop-down its 11 pt menu font, 18 pixels high, and drew the 17-pixel labels empty.</summary>
+        [Fact]
+        public void TheTransformEditorsDropDownShowsItsLabels()
+        {
+            ProgramWindow.Run(window =>
+            {
+                using (Form page = new Form { ShowInTaskbar = false })
+                {
+                    TransformSelector selector = new TransformSelector();
+                    page.Controls.Add(selector);
+                    page.Show();
+                    typeof(DropDownSplitButton).GetMethod("ShowDropDown", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(selector, null);
+                    System.Windows.Forms.Application.DoEvents();
+                    Assert.All(ProgramWindow.AllControls(selector.ControlContainer.Control).OfType<Label>().Where(l => l.Visible),
+                        l => Assert.True(l.Font.Height <= l.Height, l.Name + " '" + l.Text + "': " + l.Font.Height + " px font in " + l.Height + " px"));
+                    selector.ControlContainer.Close();
+                }
             });
         }
     }

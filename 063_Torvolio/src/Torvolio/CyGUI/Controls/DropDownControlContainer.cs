@@ -20,6 +20,9 @@ namespace Torvolio.CyGUI.Controls
 			AutoSize = false;
 			Padding = Padding.Empty;
 			Margin = Padding.Empty;
+			// Mono gives a drop-down the menu font (11 pt), too tall for the hosted editors' 17-pixel labels, which it
+			// then draws empty: the control is shown in its own font, the font of the dialogs it is laid out for.
+			Font = control.Font;
 			host = new ToolStripControlHost(control);
 			// Mono's host disposes its control from its finalizer too, on the finalizer thread, where the control's
 			// images may be finalized already: the host is disposed with the drop-down's items, as on Windows.
