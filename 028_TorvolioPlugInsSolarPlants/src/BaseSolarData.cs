@@ -179,12 +179,12 @@ namespace Torvolio.PlugIns.SolarPlants
                         }
 
                         // IndexOf relies on PlantSection equality, so an element whose properties
-                        // match an existing section only increments that section's module count,
+                        // match an existing section adds its modules to that section's count,
                         // and a new section is added only for an unseen combination.
                         int index = props.PlantSections.IndexOf(ps);
                         if (index >= 0)
                         {
-                            props.PlantSections[index].NumberOfModules++;
+                            props.PlantSections[index].NumberOfModules += ps.NumberOfModules;
                         }
                         else
                         {

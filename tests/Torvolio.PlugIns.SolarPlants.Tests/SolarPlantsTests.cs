@@ -77,6 +77,38 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
             });
         }
 
+        /// <summary>A plant of modules on each of the hipped roof's four surfaces ("On roof", a click on each): the east and
+        /// west hips have the same slope, module and azimuth, so the evaluation takes them as one section; it shows the
+        /// modules of all four plants and their peak power (the second of the two plants added 1 module, not its own).</summary>
+        [Fact]
+        public void EvaluationCountsTheModulesOfEachPlant()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocumentWithRoof(window);
+                View2D view = (View2D)window.ActiveMdiChild;
+                window.InvokeToolClickEvent(OnRoof);
+                window.InvokeToolClickEvent(OnRoofHow);
+                foreach (double[] p in new[] { new[] { 5, 1.5 }, new[] { 5, 6.5 }, new[] { 1, 4.0 }, new[] { 9, 4.0 } })
+                    ClickAt(view, p[0], p[1]);
+                doc.ToolStack.AbortAllTools();
+                List<BaseSolarPlant> plants = doc.FindBaseObjectsByType<BaseSolarPlant>(false, null).Cast<BaseSolarPlant>().ToList();
+                Assert.Equal(4, plants.Count);
+                Assert.All(plants, p => Assert.True(p.PlantProps.GetNumberOfModules() > 1));
+                int count = plants.Sum(p => p.PlantProps.GetNumberOfModules());
+
+                string modules = null, peak = null;
+                ProgramWindow.Answering(form =>
+                {
+                    modules = Shown(form, "numNumberOfModules");
+                    peak = Shown(form, "numSumPeakPower");
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent(Evaluation));
+                Assert.Equal(count.ToString(), modules);
+                Assert.Equal((count * 300.0).ToString("0.00"), peak);
+            });
+        }
+
         /// <summary>Modules on a roof surface (the "On roof" entry); the roof plant hole drop-down's rectangle entry (the
         /// plant chosen by a click on it, then two corners): a click beside the roof chooses nothing and the chooser goes
         /// on; the corners (4, 1) and (6, 2.5) cut a hole into the plant, and the grid loses the modules the hole covers,
