@@ -59,9 +59,11 @@ namespace Torvolio.ZenlaFen.Tests
         }
 
         /// <summary>Measure angle: the status bar asks for each point; with the vertex at the origin and the reference
-        /// line along x, the mouse moved to (0, 2) draws the legs and, between their ends, the angle in degrees (the
-        /// cursor was made with no tool, and with one it drew its arrowheads while its XOR drawing held the device
-        /// context, so the text was never drawn).</summary>
+        /// line along x, the mouse moved to (0, 2), a quarter turn counter-clockwise, and to (0, -2), a quarter turn
+        /// clockwise, draws the legs and, between their ends, 90 degrees, the angle the measure places (the cursor was made
+        /// with no tool, and with one it drew its arrowheads while its XOR drawing held the device context, so the text
+        /// was never drawn; then it read the counter-clockwise turn as 270 degrees, turning the legs' angles on the screen,
+        /// whose y runs down).</summary>
         [Fact]
         public void MeasureAngleShowsTheAngleAtTheCursor()
         {
@@ -73,24 +75,41 @@ namespace Torvolio.ZenlaFen.Tests
                 ProgramWindow.Point(0, 0);
                 ProgramWindow.Point(2, 0);
                 ViewMap2D map = (ViewMap2D)view.ViewMap;
-                Point cursor = map.WCtoDC(new Vector3(0, 2, 0)), reference = map.WCtoDC(new Vector3(2, 0, 0));
-                ProgramWindow.Mouse(view, "MouseMove", cursor.X, cursor.Y, MouseButtons.None);
-                ProgramWindow.Wait(200);
-                Assert.Equal("Measure angle: Pick a point on the line whose angle is measured.", CyApp.StatusbarText);
-                // the text starts midway between the legs' ends
-                Rectangle text = view.RectangleToScreen(new Rectangle((cursor.X + reference.X) / 2, (cursor.Y + reference.Y) / 2, 40, 16));
-                using (Bitmap shot = new Bitmap(text.Width, text.Height))
+                Point reference = map.WCtoDC(new Vector3(2, 0, 0));
+                foreach (double y in new[] { 2.0, -2.0 })
                 {
-                    using (Graphics screen = Graphics.FromImage(shot))
-                        screen.CopyFromScreen(text.Location, Point.Empty, text.Size);
-                    int dark = 0;
-                    for (int x = 0; x < shot.Width; x++)
-                        for (int y = 0; y < shot.Height; y++)
-                            if (shot.GetPixel(x, y).GetBrightness() < 0.3f)
-                                dark++;
-                    Assert.True(dark > 20, dark + " dark pixels where the angle's text is drawn");
+                    Point cursor = map.WCtoDC(new Vector3(0, y, 0));
+                    ProgramWindow.Mouse(view, "MouseMove", cursor.X, cursor.Y, MouseButtons.None);
+                    ProgramWindow.Wait(200);
+                    Assert.Equal("Measure angle: Pick a point on the line whose angle is measured.", CyApp.StatusbarText);
+                    // the text starts midway between the legs' ends (to a pixel): the angle drawn there
+                    Rectangle text = view.RectangleToScreen(new Rectangle((cursor.X + reference.X) / 2 - 1, (cursor.Y + reference.Y) / 2 - 1, 62, 22));
+                    using (Bitmap shot = new Bitmap(text.Width, text.Height))
+                    {
+                        using (Graphics screen = Graphics.FromImage(shot))
+                            screen.CopyFromScreen(text.Location, Point.Empty, text.Size);
+                        int unlike = new[] { 0, 1, 2 }.SelectMany(x => new[] { 0, 1, 2 }.Select(dy => Unlike(shot, "90.0 \u00B0", x, dy))).Min();
+                        Assert.True(unlike < 30, unlike + " pixels unlike 90.0 degrees where the angle's text is drawn");
+                    }
                 }
             });
+        }
+
+        /// <summary>The pixels dark in the shot or in the text drawn at (x, y) in the angle cursor's font, not in both.</summary>
+        static int Unlike(Bitmap shot, string text, int x, int y)
+        {
+            using (Bitmap drawn = new Bitmap(shot.Width, shot.Height))
+            using (Graphics graphics = Graphics.FromImage(drawn))
+            using (Font font = new Font("Arial", 12))
+            {
+                graphics.Clear(Color.White);
+                graphics.DrawString(text, font, Brushes.Black, x, y, StringFormat.GenericTypographic);
+                int unlike = 0;
+                for (int i = 0; i < shot.Width; i++)
+                    for (int j = 0; j < shot.Height; j++)
+                        unlike += (shot.GetPixel(i, j).GetBrightness() < 0.3f) != (drawn.GetPixel(i, j).GetBrightness() < 0.3f) ? 1 : 0;
+                return unlike;
+            }
         }
 
         /// <summary>File/New with a plan view of its own.</summary>

@@ -231,12 +231,12 @@ namespace Torvolio.CyCore.Cursors
 		}
 		protected void DrawAngleText(Graphics graphics, Line2 line, Line2 line2)
 		{
-			// Finding the angle this way accounts for mirrored view.
-			double angle = line.Angle - line2.Angle; 
-			// Wraps the difference into 0 to 2π. For example 0.5 minus 1.0 gives -0.5, which
-			// becomes about 5.78 radians.
-			if (angle < 0.0)
-				angle += 2* Math.PI;
+			// The angle between the legs, 0 to π, as the measure places it (whichever way the
+			// legs turn on the screen). For example 0.5 minus 1.0 gives 0.5, and 0.5 minus 6.0
+			// gives about 0.78 radians.
+			double angle = Math.Abs(line.Angle - line2.Angle); 
+			if (angle > Math.PI)
+				angle = 2* Math.PI - angle;
 			Vector2 mid = line.p2.MidPoint(line2.p2);
 
             // Get presentational value of angle, according to unit selected.
