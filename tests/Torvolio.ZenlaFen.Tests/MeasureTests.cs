@@ -3,6 +3,8 @@ using System.Linq;
 using System.Windows.Forms;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Measurement;
+using Torvolio.CyCore.Measuring;
+using Torvolio.CyCore.V2D;
 using Torvolio.CyMath;
 using Torvolio.Tests;
 using Xunit;
@@ -92,6 +94,34 @@ namespace Torvolio.ZenlaFen.Tests
                         Assert.True(unlike < 30, unlike + " pixels unlike 90.0 degrees where the angle's text is drawn");
                     }
                 }
+            });
+        }
+
+        /// <summary>Measure distance and Measure angle in a plan (Window > New 2D view): the plan draws each measure
+        /// with its value, 5.000 m between (0, 0) and (3, 4), its text some pixels high on the screen, and 60 degrees at
+        /// the origin between (2, 0) and (1, 1.732). It drew neither: the measures belong to the view they were made in,
+        /// and were drawn only in views whose new objects are view specific, which the plan's are not; and the length's
+        /// text took its size on paper for its size in the model, a fraction of a pixel in the plan.</summary>
+        [Fact]
+        public void AMeasureMadeInThePlanIsDrawnThere()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewPlan(window);
+                ViewMan2D plan = (ViewMan2D)view.ViewMap.ViewMan;
+                System.Func<V2DText[]> texts = () => view.ViewMap.ViewFoil.BaseObjectList.Cast<object>().OfType<BMeasuring>()
+                    .SelectMany(measure => plan.ObjectV2DDictionary[measure]?.Cast<object>().OfType<V2DText>() ?? new V2DText[0]).ToArray();
+                window.InvokeToolClickEvent("SingleMeasurementHow4");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(3, 4);
+                V2DText length = Assert.Single(texts(), text => text.Text == "5.000 m");
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                Assert.InRange(map.WCtoDC(new Vector3()).Y - map.WCtoDC(new Vector3(0, length.WorldHeight, 0)).Y, 5, 50);
+                ProgramWindow.Key(view, Keys.Escape);
+                window.InvokeToolClickEvent("AngleMeasurementHow1");
+                foreach (Vector3 point in new[] { new Vector3(0, 0, 0), new Vector3(2, 0, 0), new Vector3(1, 1.732, 0) })
+                    ProgramWindow.Point(point.x, point.y);
+                Assert.Equal(new[] { "60.0\u00B0" }, texts().Select(text => text.Text));
             });
         }
 

@@ -87,9 +87,9 @@ namespace Torvolio.CyCore.Measuring
 
 		public override void Insert2DRep(ViewMan2D viewMan)
 		{
-			// Drawn only where the view's preference matches this object's view-specific flag.
-			if ((viewMan.PrefersViewSpecific && !IsViewSpecific) ||
-				(!viewMan.PrefersViewSpecific && IsViewSpecific))
+			// A view-specific measuring is drawn in the view it was made in (its view foil shows in no
+			// other), the plan too; a general one only where the view's new objects are general.
+			if (viewMan.PrefersViewSpecific && !IsViewSpecific)
 				return;
 
 			if (this.poly != null)
@@ -179,7 +179,7 @@ namespace Torvolio.CyCore.Measuring
 				textPos1 = textPos1.AddedToPoint(s * width1, e.Perpendiculared());
 				Vector3 vpoint = viewMan.ViewManCtoWC(new Vector3(textPos1));
 				viewMan.InsertText(this, vpoint, textProps1.Text, textProps1.Font,
-					width1, height1, textProps1.Angle, textProps1.Color, textProps1.LineCount,
+					s * width1, s * height1, textProps1.Angle, textProps1.Color, textProps1.LineCount,
 					V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable);
 			}
 
@@ -205,7 +205,7 @@ namespace Torvolio.CyCore.Measuring
 				textPos1 = textPos1.AddedToPoint(s * width1 / 2, e.PerpendicularedRight());
 				Vector3 vpoint = viewMan.ViewManCtoWC(new Vector3(textPos1));
 				viewMan.InsertText(this, vpoint, textProps1.Text, textProps1.Font,
-					width1, height1, textProps1.Angle, textProps1.Color, textProps1.LineCount,
+					s * width1, s * height1, textProps1.Angle, textProps1.Color, textProps1.LineCount,
 					V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable);
 			}
 		} // Insert2DRep
