@@ -255,6 +255,19 @@ namespace Torvolio.CyCore
 			base.OnAppliedData(eventArgs);
 		}
 
+		/// <summary>
+		/// The views draw the arrow as its dialog left it (its direction, place and size).
+		/// </summary>
+		public override void FinalizeUpdate(bool initializeResult)
+		{
+			if (this.Document != null)
+			{
+				this.Document.ViewManRemove(this);
+				this.Document.ViewManInsert(this);
+			}
+			base.FinalizeUpdate(initializeResult);
+		}
+
 		#endregion
 
 		public override object Clone()

@@ -1,3 +1,4 @@
+using System;
 using System.Linq;
 using System.Windows.Forms;
 using Torvolio.CaltaRa;
@@ -234,6 +235,28 @@ namespace Torvolio.PlugIns.Terrain.Tests
 
                 BNorthArrow arrow = doc.FindBaseObjectsByType<BNorthArrow>(false).Single();
                 Assert.Equal(90, Util.RadiansToDegrees(((NorthArrowProperties)arrow.Properties.GetTypedObject(typeof(NorthArrowProperties))).Rotation), 6);
+            });
+        }
+
+        /// <summary>The north arrow button in a plan view, the direction of 90° chosen in its dialog and OK: the open plan
+        /// draws the arrow turned, the strokes of its "N" across the plan's y axis. (It kept drawing it pointing north.)</summary>
+        [Fact]
+        public void TheOpenPlanDrawsTheNorthArrowTurnedByItsDialog()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                window.InvokeToolClickEvent("New2DView");
+                ProgramWindow.Answering(dialog =>
+                {
+                    ProgramWindow.AllControls(dialog).OfType<ComboBox>().Single(c => c.Name == "cboRot").SelectedIndex = 90 / 5;
+                    return ProgramWindow.Confirm(dialog);
+                }, () => window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("NorthArrow").ToString()));
+
+                BNorthArrow arrow = doc.FindBaseObjectsByType<BNorthArrow>(false).Single();
+                var strokes = ((ViewMan2D)CyApp.ActiveView.ViewMap.ViewMan).ObjectV2DDictionary[arrow].OfType<CyCore.V2D.V2DLine>().Select(l => l.Line).ToList();
+                Assert.Equal(3, strokes.Count);
+                Assert.All(strokes, l => Assert.True(Math.Abs(l.p2.x - l.p1.x) > Math.Abs(l.p2.y - l.p1.y), l.p1 + " " + l.p2));
             });
         }
 
