@@ -288,6 +288,36 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
             });
         }
 
+        /// <summary>The roof's properties (Edit/Properties on the selected roof) cancelled, then the gable dormer placed by a
+        /// click on the roof's front surface and its dialog confirmed: the dormer goes into the roof section under the click.
+        /// (After the Cancel the dialog's OK inserted nothing and said nothing.)</summary>
+        [Fact]
+        public void ADormerIsPlacedOnARoofWhosePropertiesWereCancelled()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseRoofShape roof = DrawRoof(window, out int pages);
+                Document doc = CyApp.ActiveDocument;
+                var view = (Torvolio.ZenlaFen.View2D)CyApp.ActiveView;
+                var map = (Torvolio.CyCore.ViewMap2D)view.ViewMap;
+                ProgramWindow.Key(view, Keys.Escape);
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(10, 8, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                doc.SelectObject(roof, true);
+                Assert.Single(ProgramWindow.Answering("Cancel", () => window.InvokeToolClickEvent("EditProperties")));
+                window.InvokeToolClickEvent("2ebceb20-911f-47da-9609-7f086902417a");
+                window.InvokeToolClickEvent("36ae329d-a416-4464-9ea2-f6d5412a7838");
+                System.Drawing.Point at = map.WCtoDC(new Vector3(5, 1.5, 0));
+                Assert.Single(ProgramWindow.Answering(form => ProgramWindow.Confirm(form), () =>
+                {
+                    ProgramWindow.Mouse(view, "MouseMove", at.X, at.Y, MouseButtons.None);
+                    ProgramWindow.Click(view, at.X, at.Y);
+                }));
+                BaseDormer dormer = Assert.Single(doc.FindBaseObjectsByType<BaseDormer>(false, null));
+                Assert.Same(roof, ((BaseRoofSection)dormer.Parent).FindParent(typeof(BaseRoofShape)));
+            });
+        }
+
         /// <summary>The pages of a dialog's page tree, depth first.</summary>
         static IEnumerable<CyUserDialogPage> Pages(CyPageNodeCollection nodes)
         {

@@ -1717,10 +1717,11 @@ namespace FenviVan.MelvaTix.Elements.Roof
             // returned.
             if (BatiUtils.AskForChangeExistPosNumbers(this.Document))
             {
-                // The dialog edits a full clone in the buffer, so cancelling leaves this roof
-                // untouched.
+                // The dialog edits a full clone in the buffer; cancelling drops the buffer, so this
+                // roof stays as it was and no later rebuild takes the buffer for it.
                 ShapeProps.TheRoofBuffer = CloneWithChildren(null, true, null, true) as BaseRoofShape;
                 ShapeProps.isInteractiveDialog = true;
+                args.PageDialog.FinishedDialog += new CyFinishDialogEventHandler(PageDialog_FinishedDialog);
                 // the dialog's copy of the properties takes its sections from the buffer; the roof itself keeps its own
                 ShapeProps.InternRoofBuffer = true;
                 IList pageData = base.PreparePageDialog(args);
@@ -1730,6 +1731,15 @@ namespace FenviVan.MelvaTix.Elements.Roof
             else
             {
                 return null;
+            }
+        }
+
+        private void PageDialog_FinishedDialog(object sender, CyFinishDialogEventArgs e)
+        {
+            if (e.Result != DialogResult.OK)
+            {
+                ShapeProps.TheRoofBuffer = null;
+                ShapeProps.isInteractiveDialog = false;
             }
         }
 
