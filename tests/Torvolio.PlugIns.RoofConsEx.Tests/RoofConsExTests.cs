@@ -516,6 +516,34 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
             });
         }
 
+        /// <summary>Hall purlins of all surfaces of a hipped roof drawn with its rafters, then Undo: the plan draws each of the
+        /// roof's rafters and purlins that the model holds, as before. (It drew only the roof's outline.)</summary>
+        [Fact]
+        public void ThePlanDrawsTheRoofsTimbersAfterUndoOfHallPurlinsOfAllSurfaces()
+        {
+            ProgramWindow.Run(window =>
+            {
+                DrawRoof(window, true);
+                Func<List<string>> drawn = () =>
+                {
+                    var plan = ((ViewMan2D)CyApp.ActiveView.ViewMap.ViewMan).ObjectV2DDictionary;
+                    BaseRoofShape roof = Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false).Cast<BaseRoofShape>());
+                    return roof.FindChildren(null, true).OfType<BaseObject>().Where(b => b is BeamRafter || b is BeamPurlin)
+                        .Select(b => b.GetType().Name + (plan[b] != null && plan[b].Cast<Torvolio.CyCore.V2D.V2DObject>().Any(v => v.Visible))).ToList();
+                };
+                List<string> before = drawn();
+                Assert.Contains("BeamRafterTrue", before);
+                Entry(window, "InsertHallPur", "HallPurAllSurfaces");
+                ProgramWindow.Answering(form =>
+                {
+                    ProgramWindow.AllControls(form).OfType<CheckBox>().Single(c => c.Name == "ckWithHallPurlins").Checked = true;
+                    return ProgramWindow.Confirm(form);
+                }, () => ClickAt(5.5, 1.5));
+                window.InvokeToolClickEvent("Undo");
+                Assert.Equal(before, drawn());
+            });
+        }
+
         /// <summary>The front surface's plane in the world (its surface raised to the roof's level); a bar on it lies within
         /// its height (0.2 m) of the plane.</summary>
         static Plane FrontPlane(BaseRoofShape roof)
