@@ -1717,10 +1717,11 @@ namespace FenviVan.MelvaTix.Elements.Roof
             // returned.
             if (BatiUtils.AskForChangeExistPosNumbers(this.Document))
             {
-                // The dialog edits a full clone in the buffer, so cancelling leaves this roof
-                // untouched.
+                // The dialog edits a full clone in the buffer; cancelling drops the buffer, so this
+                // roof stays as it was and no later rebuild takes the buffer for it.
                 ShapeProps.TheRoofBuffer = CloneWithChildren(null, true, null, true) as BaseRoofShape;
                 ShapeProps.isInteractiveDialog = true;
+                args.PageDialog.FinishedDialog += new CyFinishDialogEventHandler(PageDialog_FinishedDialog);
                 // the dialog's copy of the properties takes its sections from the buffer; the roof itself keeps its own
                 ShapeProps.InternRoofBuffer = true;
                 IList pageData = base.PreparePageDialog(args);
@@ -1730,6 +1731,15 @@ namespace FenviVan.MelvaTix.Elements.Roof
             else
             {
                 return null;
+            }
+        }
+
+        private void PageDialog_FinishedDialog(object sender, CyFinishDialogEventArgs e)
+        {
+            if (e.Result != DialogResult.OK)
+            {
+                ShapeProps.TheRoofBuffer = null;
+                ShapeProps.isInteractiveDialog = false;
             }
         }
 
@@ -2568,7 +2578,8 @@ namespace FenviVan.MelvaTix.Elements.Roof
         /// <summary>
         /// Undo and Redo of a change put the roof the step kept in its place (after Undo the roof's copy, CloneUndo,
         /// whose roof style is cleared and which has no solids): once the step's objects are all back, it is built as a
-        /// roof read from a file is, its beams (the timbers of the extended roof) and battens, copied without solids, too.
+        /// roof read from a file is, its beams (the timbers of the extended roof) and battens, copied without solids, too;
+        /// they went into the views without solids, so the views take the built tree again.
         /// </summary>
         protected override void OnDocumentUndoRedo(Document sender, UndoRedoData undoRedoData)
         {
@@ -2581,6 +2592,8 @@ namespace FenviVan.MelvaTix.Elements.Roof
                     (child as AECNcNodeElement)?.OnReconstructSolidGeometry();
                     (child as BeamBattens)?.ConstructSolidGeometry();
                 }
+                RemoveFromViewMans(Document.UndoMode.None);
+                InsertToViewMans();
             }
         }
 
