@@ -284,7 +284,7 @@ namespace Torvolio.Tests
         }
 
         /// <summary>Adds the visible controls below a parent that lie outside it, are smaller than 8 pixels or lie
-        /// over another visible control of their group; the groups and panels are looked into.</summary>
+        /// over another visible control of their group; the groups, panels and option sets are looked into.</summary>
         public static void Misplaced(Control parent, List<string> misplaced)
         {
             List<Control> shown = parent.Controls.Cast<Control>().Where(c => c.Visible).ToList();
@@ -293,7 +293,7 @@ namespace Torvolio.Tests
                 if (!parent.ClientRectangle.Contains(control.Bounds) || control.Width < 8 || control.Height < 8
                     || shown.Any(c => c != control && c.Bounds.IntersectsWith(control.Bounds)))
                     misplaced.Add(parent.Name + "." + control.Name + control.Bounds);
-                if (control is GroupBox || control.GetType() == typeof(Panel))
+                if (control is GroupBox || control.GetType() == typeof(Panel) || control is Infragistics.Win.UltraWinEditors.UltraOptionSet)
                     Misplaced(control, misplaced);
             }
         }

@@ -20,6 +20,8 @@ namespace Torvolio.ZenlaFen.Tests
             () => Create("Torvolio.PlugIns.ConstructionalParts.Openings.OpeningMeasurePropertiesControl"),
             () => Create("Torvolio.PlugIns.ConstructionalParts.Openings.AdditionalOpeningElementsPage", false),
             () => Create("Torvolio.PlugIns.ConstructionalParts.Openings.OpeningObjectPage", false),
+            () => Create("Torvolio.PlugIns.ConstructionalParts.Openings.DoorPropertiesPage"),
+            () => Create("Torvolio.PlugIns.ConstructionalParts.Openings.OpeningPropertiesPage", false),
             () => Create("Torvolio.PlugIns.ConstructionalParts.Railings.RailingDistanceOptionsControl", new object[] { null }),
             () => Create("Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard.TransferWallLayoutDialog"),
             () => Create("Torvolio.PlugIns.ConstructionalParts.Chimney.ChimneyPropertiesPage", false),

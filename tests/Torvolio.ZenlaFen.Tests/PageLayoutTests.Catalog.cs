@@ -29,6 +29,7 @@ namespace Torvolio.ZenlaFen.Tests
             () => new ChunkEditDialog(Shipped("Objects", "Box.cyg")),
             () => new ChunkEditDialogGroups(Shipped("ObjectGroups", "Square.cyo")),
             () => new SymbolChunkEditDialog(Shipped("Graphics2D", "Square.cys")),
+            () => new LogicalSymbolNameDialog(),
             () => new Torvolio.CyCatalog.ChunkData.InfoChunkPage(),
             () => new SnapEditDialog(Shipped("Objects", "Box.cyg")),
             () => new EditFolderDialog { Folder = Path.GetDirectoryName(Shipped("Objects", "Box.cyg")) },

@@ -25,6 +25,9 @@ namespace Torvolio.ZenlaFen.Tests
             () => Create("Torvolio.PlugIns.Graphics2D.Arrows.ArrowPropertiesPage"),
             () => Create("Torvolio.PlugIns.Graphics2D.BaseRectRoundedPropertiesPage"),
             () => Create("Torvolio.PlugIns.Graphics2D.Editing.ToolCopyParallelOptionsControl"),
+            // the coordinate dialog (K, Absolute, in a drawing tool) and the parallel line and polygon tools' options
+            () => new Torvolio.CyGUI.EditPointDialog(new Torvolio.CyMath.Vector3()),
+            () => Create("Torvolio.PlugIns.Graphics2D.DistanceOptionsControl", new object[] { null }),
         };
     }
 }

@@ -8,6 +8,8 @@ namespace Torvolio.ZenlaFen.Tests
         static readonly Tuple<Func<Control>, string[]>[] Building =
         {
             Page(() => Create("Torvolio.PlugIns.Terrain.PathConstruction.OuterWallPropertiesPage")),
+            Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Openings.DoorPropertiesPage")),
+            Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Openings.OpeningPropertiesPage", false)),
         };
     }
 }
