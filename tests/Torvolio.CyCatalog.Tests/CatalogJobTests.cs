@@ -274,6 +274,34 @@ namespace Torvolio.CyCatalog.Tests
             }
         }
 
+        /// <summary>The shipped texture, double-clicked in the textures tab, opens its info page with its name, size and
+        /// file; its context menu's Assign image size asks to assign the texture's size.</summary>
+        [Fact]
+        public void ATexturesInfoPageOpensAndItsImageSizeIsOffered()
+        {
+            ProgramWindow.Run(window =>
+            {
+                CatalogListView list = ShowCategory(window, "Textures");
+                list.CurrentPath = Path.Combine(Root, "Textures", "Basics");
+                CatalogListViewItem bricks = list.Items.Cast<CatalogListViewItem>().Single(item => !item.IsDirUp && Path.GetFileName(item.FileName) == "Bricks.jpg");
+                bricks.Selected = true;
+                Control[] page = null;
+                ProgramWindow.Answering(form =>
+                {
+                    page = ProgramWindow.AllControls(form).ToArray();
+                    return (Button)form.CancelButton;
+                }, () => typeof(Control).GetMethod("OnDoubleClick", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(list, new object[] { EventArgs.Empty }));
+                Assert.NotNull(page);
+                Assert.Equal(bricks.FileName, page.Single(c => c.Name == "lblPathValue").Text);
+                Assert.Equal("Bricks", page.Single(c => c.Name == "txtName").Text);
+                Assert.Equal(1.0, ((NumericEditor)page.Single(c => c.Name == "numWidth")).Value);
+
+                // the user thinks better of it: Cancel leaves the folder's image data as it is
+                Assert.Equal(new[] { "Assign image size: Assign the image size 1 x 1 to the texture?" },
+                    ProgramWindow.Answering("Cancel", ContextMenuItem(window, "Assign image size").PerformClick));
+            });
+        }
+
         /// <summary>The catalog root: the test folder (App.config), to which the shipped folders are copied.</summary>
         static string Root
         {
@@ -304,6 +332,14 @@ namespace Torvolio.CyCatalog.Tests
             Assert.StartsWith(folder, Path.GetFullPath(list.CurrentPath));
             list.CurrentPath = folder;
             return list;
+        }
+
+        /// <summary>The item of the catalog's context menu (for the selected item) as it pops up.</summary>
+        static MenuItem ContextMenuItem(MDIParent window, string text)
+        {
+            ContextMenu menu = ProgramWindow.AllControls(window).OfType<Catalog>().Single().ContextMenu;
+            typeof(ContextMenu).GetMethod("OnPopup", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(menu, new object[] { EventArgs.Empty });
+            return menu.MenuItems.Cast<MenuItem>().Single(item => item.Text == text);
         }
 
         /// <summary>Clicks the button of a catalog toolbar tool.</summary>

@@ -2280,7 +2280,7 @@ namespace Torvolio.CyVisu.Public
 					// Registering loaders/writers for material files
 					IOManager.IORegistry[CyFileType.Material].Loaders.Add(new BaseMaterialLoader());
 					IOManager.IORegistry[CyFileType.Material].Writers.Add(new BaseMaterialWriter());
-					// the catalog lists its materials and textures by the loaders of cyMaterial and cyTexture
+					// the catalog lists its materials by the loaders of cyMaterial (its textures by those of cyTexture, Texture's other name)
 					IOManager.IORegistry[CyFileType.cyMaterial].Loaders.Add(new BaseMaterialLoader());
 					
 					// Registering factories to create texture implementations
@@ -2289,7 +2289,6 @@ namespace Torvolio.CyVisu.Public
 					// Registering loaders/writers for texture files
 					IOManager.IORegistry[CyFileType.Texture].Loaders.Add(new GdiTextureLoader());
 					IOManager.IORegistry[CyFileType.Texture].Writers.Add(new GdiTextureWriter());
-					IOManager.IORegistry[CyFileType.cyTexture].Loaders.Add(new GdiTextureLoader());
 				
 					// Register factories to create scene node implementations
 					ms_sceneNodeFactories.Add(new LightNodeFactory());

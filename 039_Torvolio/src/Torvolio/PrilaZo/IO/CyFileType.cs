@@ -153,7 +153,9 @@ namespace Torvolio.PrilaZo.IO {
         // on the left where its version 019_TorvolioCyCatalog/src/Brivelin/CyCatalog/Catalog.cs (786-800, 2005-2020,
         // 2061-2075) names them by those on the right.
         cyObject = DwgDxfFile,
-        cyTexture = RGBTexture,
+        // The catalog's textures are the files of Texture (CyTextureFile): its register holds the texture loader and the
+        // catalog's texture folders, and IOManager.GetTypeOfFile names a texture file by it.
+        cyTexture = Texture,
         cyMaterial = MaterialText,
         cySymbol = MacroHandledFile,
         cyUnknown = Other,
