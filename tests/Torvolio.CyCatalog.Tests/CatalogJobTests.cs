@@ -302,6 +302,38 @@ namespace Torvolio.CyCatalog.Tests
             });
         }
 
+        /// <summary>The snap dialog of the shipped box (the objects tab's context menu) lists its corners once each;
+        /// OK without a change writes them so: opened again it lists the same points.</summary>
+        [Fact]
+        public void TheSnapDialogsOkKeepsTheObjectsSnapPoints()
+        {
+            string box = Path.Combine(Root, "Objects", "Basics", "Snapped" + Guid.NewGuid().ToString("N") + ".cyg");
+            File.Copy(Path.Combine(Root, "Objects", "Basics", "Box.cyg"), box);
+            try
+            {
+                ProgramWindow.Run(window =>
+                {
+                    CatalogListView list = ShowCategory(window, "Objects");
+                    list.CurrentPath = Path.GetDirectoryName(box);
+                    list.Items.Cast<CatalogListViewItem>().Single(item => !item.IsDirUp && Path.GetFullPath(item.FileName) == box).Selected = true;
+                    var shown = new System.Collections.Generic.List<string[]>();
+                    for (int time = 0; time < 2; time++)
+                        ProgramWindow.Answering(form =>
+                        {
+                            shown.Add(ProgramWindow.AllControls(form).OfType<ListBox>().Single().Items.Cast<string>().ToArray());
+                            return ProgramWindow.Confirm(form);
+                        }, ContextMenuItem(window, "Edit snap points...").PerformClick);
+                    // the box's 8 corners, each once, and after the OK the same
+                    Assert.Equal(new[] { 8, 8 }, shown.Select(points => points.Length));
+                    Assert.Equal(shown[0].Distinct(), shown[1]);
+                });
+            }
+            finally
+            {
+                File.Delete(box);
+            }
+        }
+
         /// <summary>The catalog root: the test folder (App.config), to which the shipped folders are copied.</summary>
         static string Root
         {

@@ -547,7 +547,10 @@ namespace Torvolio.CyVisu.Files
                     if(data.SnapPoints != null)
                     {
                         // Snap point slots line up with the objects and lights decoded before the
-                        // snap chunk. Every slot whose GUID matches adds its points.
+                        // snap chunk. Every slot whose GUID matches adds its points. They are all the
+                        // object's points: they replace those a parametric object made when its
+                        // material was set above (a box's corners, written with it).
+                        s.SnapPoints.Clear();
                         for(int j = 0; j < data.objectCount + data.lightCount; j++)
                         {
                             if((data.SnapPointObjects[j] == data.objects[i].objID) && (data.SnapPoints[j] != null))
