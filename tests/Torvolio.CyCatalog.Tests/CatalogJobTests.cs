@@ -334,6 +334,27 @@ namespace Torvolio.CyCatalog.Tests
             }
         }
 
+        /// <summary>The producer search (the database view's search dialog) finds the shipped producer by a part of
+        /// its name.</summary>
+        [Fact]
+        public void TheProducerSearchFindsTheShippedProducer()
+        {
+            ProgramWindow.Run(window =>
+            {
+                window.ShowCatalogPage();
+                Catalog catalog = ProgramWindow.AllControls(window).OfType<Catalog>().Single();
+                Click(catalog, "ShowProducer");
+                Click(catalog, "btnSearchProducer");
+                Form search = window.OwnedForms.Single(form => form.GetType().Name == "ProducerSearchForm");
+                ProgramWindow.AllControls(search).Single(c => c.Name == "edtSearchFor").Text = "Example";
+                ProgramWindow.AllControls(search).OfType<Button>().Single(button => button.Name == "btnStartSearch").PerformClick();
+                TreeView producers = ProgramWindow.AllControls(catalog).OfType<Torvolio.CyGUI.Controls.CatalogTreeView.CatalogTreeView>().Single(tree => tree.Visible);
+                Assert.Equal(new[] { "ExampleProducer" }, producers.Nodes.Cast<TreeNode>().Select(node => node.Text));
+                search.Close();
+                Click(catalog, "Catalog");
+            });
+        }
+
         /// <summary>The catalog root: the test folder (App.config), to which the shipped folders are copied.</summary>
         static string Root
         {
