@@ -274,6 +274,87 @@ namespace Torvolio.CyCatalog.Tests
             }
         }
 
+        /// <summary>The shipped texture, double-clicked in the textures tab, opens its info page with its name, size and
+        /// file; its context menu's Assign image size asks to assign the texture's size.</summary>
+        [Fact]
+        public void ATexturesInfoPageOpensAndItsImageSizeIsOffered()
+        {
+            ProgramWindow.Run(window =>
+            {
+                CatalogListView list = ShowCategory(window, "Textures");
+                list.CurrentPath = Path.Combine(Root, "Textures", "Basics");
+                CatalogListViewItem bricks = list.Items.Cast<CatalogListViewItem>().Single(item => !item.IsDirUp && Path.GetFileName(item.FileName) == "Bricks.jpg");
+                bricks.Selected = true;
+                Control[] page = null;
+                ProgramWindow.Answering(form =>
+                {
+                    page = ProgramWindow.AllControls(form).ToArray();
+                    return (Button)form.CancelButton;
+                }, () => typeof(Control).GetMethod("OnDoubleClick", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(list, new object[] { EventArgs.Empty }));
+                Assert.NotNull(page);
+                Assert.Equal(bricks.FileName, page.Single(c => c.Name == "lblPathValue").Text);
+                Assert.Equal("Bricks", page.Single(c => c.Name == "txtName").Text);
+                Assert.Equal(1.0, ((NumericEditor)page.Single(c => c.Name == "numWidth")).Value);
+
+                // the user thinks better of it: Cancel leaves the folder's image data as it is
+                Assert.Equal(new[] { "Assign image size: Assign the image size 1 x 1 to the texture?" },
+                    ProgramWindow.Answering("Cancel", ContextMenuItem(window, "Assign image size").PerformClick));
+            });
+        }
+
+        /// <summary>The snap dialog of the shipped box (the objects tab's context menu) lists its corners once each;
+        /// OK without a change writes them so: opened again it lists the same points.</summary>
+        [Fact]
+        public void TheSnapDialogsOkKeepsTheObjectsSnapPoints()
+        {
+            string box = Path.Combine(Root, "Objects", "Basics", "Snapped" + Guid.NewGuid().ToString("N") + ".cyg");
+            File.Copy(Path.Combine(Root, "Objects", "Basics", "Box.cyg"), box);
+            try
+            {
+                ProgramWindow.Run(window =>
+                {
+                    CatalogListView list = ShowCategory(window, "Objects");
+                    list.CurrentPath = Path.GetDirectoryName(box);
+                    list.Items.Cast<CatalogListViewItem>().Single(item => !item.IsDirUp && Path.GetFullPath(item.FileName) == box).Selected = true;
+                    var shown = new System.Collections.Generic.List<string[]>();
+                    for (int time = 0; time < 2; time++)
+                        ProgramWindow.Answering(form =>
+                        {
+                            shown.Add(ProgramWindow.AllControls(form).OfType<ListBox>().Single().Items.Cast<string>().ToArray());
+                            return ProgramWindow.Confirm(form);
+                        }, ContextMenuItem(window, "Edit snap points...").PerformClick);
+                    // the box's 8 corners, each once, and after the OK the same
+                    Assert.Equal(new[] { 8, 8 }, shown.Select(points => points.Length));
+                    Assert.Equal(shown[0].Distinct(), shown[1]);
+                });
+            }
+            finally
+            {
+                File.Delete(box);
+            }
+        }
+
+        /// <summary>The producer search (the database view's search dialog) finds the shipped producer by a part of
+        /// its name.</summary>
+        [Fact]
+        public void TheProducerSearchFindsTheShippedProducer()
+        {
+            ProgramWindow.Run(window =>
+            {
+                window.ShowCatalogPage();
+                Catalog catalog = ProgramWindow.AllControls(window).OfType<Catalog>().Single();
+                Click(catalog, "ShowProducer");
+                Click(catalog, "btnSearchProducer");
+                Form search = window.OwnedForms.Single(form => form.GetType().Name == "ProducerSearchForm");
+                ProgramWindow.AllControls(search).Single(c => c.Name == "edtSearchFor").Text = "Example";
+                ProgramWindow.AllControls(search).OfType<Button>().Single(button => button.Name == "btnStartSearch").PerformClick();
+                TreeView producers = ProgramWindow.AllControls(catalog).OfType<Torvolio.CyGUI.Controls.CatalogTreeView.CatalogTreeView>().Single(tree => tree.Visible);
+                Assert.Equal(new[] { "ExampleProducer" }, producers.Nodes.Cast<TreeNode>().Select(node => node.Text));
+                search.Close();
+                Click(catalog, "Catalog");
+            });
+        }
+
         /// <summary>The catalog root: the test folder (App.config), to which the shipped folders are copied.</summary>
         static string Root
         {
@@ -304,6 +385,14 @@ namespace Torvolio.CyCatalog.Tests
             Assert.StartsWith(folder, Path.GetFullPath(list.CurrentPath));
             list.CurrentPath = folder;
             return list;
+        }
+
+        /// <summary>The item of the catalog's context menu (for the selected item) as it pops up.</summary>
+        static MenuItem ContextMenuItem(MDIParent window, string text)
+        {
+            ContextMenu menu = ProgramWindow.AllControls(window).OfType<Catalog>().Single().ContextMenu;
+            typeof(ContextMenu).GetMethod("OnPopup", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(menu, new object[] { EventArgs.Empty });
+            return menu.MenuItems.Cast<MenuItem>().Single(item => item.Text == text);
         }
 
         /// <summary>Clicks the button of a catalog toolbar tool.</summary>
