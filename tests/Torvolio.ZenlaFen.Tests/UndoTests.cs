@@ -1,3 +1,4 @@
+using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
@@ -174,6 +175,52 @@ namespace Torvolio.ZenlaFen.Tests
                     Assert.Equal(2.85, Walls(view).Single().Props.Height, 6);
                     Assert.Equal(2.85, double.Parse(shown.Split(' ')[0], System.Globalization.CultureInfo.CurrentCulture), 6);
                 }
+            });
+        }
+
+        /// <summary>Three lines drawn: a click on the Standard toolbar's Undo button undoes the last line (it opened
+        /// an empty drop-down); its arrow shows the list of actions, and a click on the second undoes the two left.</summary>
+        [Fact]
+        public void AClickOnTheUndoButtonUndoesTheLastLine()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                System.Windows.Forms.Application.DoEvents();
+                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "2D Graphics").Key);
+                window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Line").Key);
+                View2D view = (View2D)window.ActiveMdiChild;
+                IList<IBaseObject> drawn = view.ActiveFoil.BaseObjectList.Cast<IBaseObject>().ToList();
+                for (int i = 0; i < 3; i++)
+                {
+                    ProgramWindow.Point(0, i);
+                    ProgramWindow.Point(1, i);
+                }
+                ProgramWindow.Key(view, Keys.Escape);
+                Func<int> lines = () => view.ActiveFoil.BaseObjectList.Cast<IBaseObject>().Count(o => !drawn.Contains(o));
+                Assert.Equal(3, lines());
+
+                ToolStripItem undo = ProgramWindow.AllControls(window).OfType<ToolStrip>().SelectMany(s => s.Items.Cast<ToolStripItem>())
+                    .Single(i => i.Tag is ToolBase t && t.Key == "Undo" && i.Available);
+                // the Standard toolbar is wider than its place: Undo stands behind its overflow button
+                if (undo.IsOnOverflow)
+                    undo.Owner.OverflowButton.ShowDropDown();
+                int y = undo.Bounds.Top + undo.Height / 2;
+                ProgramWindow.Mouse(undo.GetCurrentParent(), "MouseMove", undo.Bounds.Left + 4, y, MouseButtons.None);
+                ProgramWindow.Click(undo.GetCurrentParent(), undo.Bounds.Left + 4, y);
+                Assert.Equal(2, lines());
+
+                if (undo.IsOnOverflow)
+                    undo.Owner.OverflowButton.ShowDropDown();
+                ProgramWindow.Mouse(undo.GetCurrentParent(), "MouseMove", undo.Bounds.Right - 3, y, MouseButtons.None);
+                ProgramWindow.Click(undo.GetCurrentParent(), undo.Bounds.Right - 3, y);
+                ListBox list = ProgramWindow.AllControls(((ToolStripDropDownItem)undo).DropDown).OfType<ListBox>().Single();
+                Assert.True(list.Visible && list.Items.Count >= 2);
+                System.Drawing.Rectangle second = list.GetItemRectangle(1);
+                ProgramWindow.Mouse(list, "MouseMove", second.X + 5, second.Y + 2, MouseButtons.None);
+                ProgramWindow.Mouse(list, "MouseDown", second.X + 5, second.Y + 2);
+                Assert.Equal(0, lines());
             });
         }
 

@@ -394,7 +394,16 @@ namespace Infragistics.Win.UltraWinToolbars
 
         protected override ToolStripItem CreateItemCore(bool inMenu)
         {
-            ToolStripDropDownItem item = inMenu ? (ToolStripDropDownItem)new ToolStripMenuItem() : new ToolStripDropDownButton();
+            ToolStripDropDownItem item;
+            if (inMenu) item = new ToolStripMenuItem();
+            else if (DropDownArrowStyle == DropDownArrowStyle.Segmented)
+            {
+                // the button's part acts as a click on the tool, its arrow opens the control
+                var split = new ToolStripSplitButton();
+                split.ButtonClick += (s, e) => RaiseToolClick();
+                item = split;
+            }
+            else item = new ToolStripDropDownButton();
             var dropDown = new ToolStripDropDown();
             dropDown.Items.Add(new ToolStripLabel());
             item.DropDown = dropDown;
@@ -402,12 +411,16 @@ namespace Infragistics.Win.UltraWinToolbars
             {
                 Control hosted = Control;
                 if (hosted == null) return;
+                // kept on the tool: once in a popup the control is no longer found among the form's controls
+                Control = hosted;
                 if (hosted.Parent != null && !(hosted.Parent is ToolStrip)) hosted.Parent.Controls.Remove(hosted);
+                hosted.Visible = true;
                 dropDown.Items.Clear();
                 dropDown.Items.Add(new ToolStripControlHost(hosted) { AutoSize = false, Size = hosted.Size });
-                openDropDown = dropDown;
+                // kept on the root tool, whose ClosePopup the program calls
+                ((PopupControlContainerTool)Root).openDropDown = dropDown;
             };
-            dropDown.Closed += (s, e) => openDropDown = null;
+            dropDown.Closed += (s, e) => ((PopupControlContainerTool)Root).openDropDown = null;
             return item;
         }
     }
