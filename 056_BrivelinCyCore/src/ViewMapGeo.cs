@@ -1773,6 +1773,8 @@ namespace Torvolio.CyCore
         {
             ViewVisibilitySettings dlg = new ViewVisibilitySettings(this.ViewMan);
             DialogResult res = dlg.ShowDialog(Application.MDIWindow);
+            if (res == DialogResult.OK)
+                VisibleFoilsChanged?.Invoke(this, EventArgs.Empty);
         }
 
         /// <summary>

@@ -63,6 +63,39 @@ namespace Torvolio.DalbeNia.Tests
             });
         }
 
+        /// <summary>Right-click in the plan > Visibility, the story's foil cleared, OK: the plan leaves it out and its box
+        /// in the explorer is clear; ticked again, OK: shown and ticked (the box showed what the view showed before).</summary>
+        [Fact]
+        public void AFoilsBoxShowsWhatTheVisibilityDialogLeftInTheView()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
+                Document doc = Application.ActiveDocument;
+                BFoil foil = Application.ActiveFoil;
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                var excluded = Application.ActiveViewMap.ViewMan.ViewVisibilities.ExcludedFoils;
+                foreach (bool shown in new[] { false, true })
+                {
+                    ContextMenu menu = new ContextMenu();
+                    ((ViewMapGeo)Application.ActiveViewMap).OnMouseUp(window.ActiveMdiChild, new MouseEventArgs(MouseButtons.Right, 1, 10, 10, 0), menu);
+                    ProgramWindow.Answering(form =>
+                    {
+                        TreeNode box = ProgramWindow.AllControls(form).OfType<TreeView>().SelectMany(t => t.Nodes.Cast<TreeNode>()).FirstOrDefault(n => n.Tag == foil);
+                        if (box == null)
+                            return null;
+                        box.Checked = shown;
+                        return ProgramWindow.Confirm(form);
+                    }, () => menu.MenuItems.Cast<MenuItem>().Single(m => m.Text == "Visibility").PerformClick());
+                    Assert.Equal(!shown, excluded.Contains(foil));
+                    Assert.Equal(shown ? CheckState.Checked : CheckState.Unchecked,
+                        Below(Tree(viewer).Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc)).Single(n => n.Tag == foil).CheckedState);
+                }
+            });
+        }
+
         /// <summary>"Foil visibility" ticked on a foil's dialog and OK: opened again, the dialog shows it ticked, and
         /// OK keeps it (the page read back every value but this one, so OK cleared it).</summary>
         [Fact]
