@@ -62,6 +62,71 @@ namespace Torvolio.PlugIns.StartWizard.Tests
             });
         }
 
+        /// <summary>An L-shaped room whose fourth length (12) is longer than its first (10): the floor plan step shows
+        /// the red message and Finish on the roof step is refused; Back then goes back to the floor plan step, and one
+        /// Cancel closes the wizard. (The refused Finish disposed the roof step's preview, so Back failed on it, and
+        /// the next Cancel was taken as Finish and refused.)</summary>
+        [Fact]
+        public void BackAfterARefusedFinishGoesBack()
+        {
+            ProgramWindow.Run(window =>
+            {
+                List<string> steps = new List<string>();
+                string error = null;
+                bool busy = false;
+                ProgramWindow.Answering(form =>
+                {
+                    CyWizard wizard = form as CyWizard;
+                    if (wizard == null)
+                        return ProgramWindow.Confirm(form);
+                    // the roof step's preview lets the window run while it is built: the wizard is answered once per click
+                    if (busy)
+                        return null;
+                    Func<string, Control> field = name => wizard.Controls.Find(name, true).FirstOrDefault();
+                    string step = field("lblText").Text;
+                    steps.Add(step);
+                    if (field("optsetRoomType") is Infragistics.Win.UltraWinEditors.UltraOptionSet types && types.Visible)
+                        types.CheckedIndex = 1; // L-shaped, left
+                    if (field("numL1") is Control first && first.Visible && error == null)
+                    {
+                        Type(first, "10");
+                        Type(field("numL4"), "12");
+                        error = field("lblErrorInput").Text;
+                    }
+                    Button click = wizard.btnNext;
+                    if (steps.Count(s => s == step) > 1)
+                        click = wizard.btnNext.Text == "Finish" ? wizard.btnBack : wizard.btnCancel;
+                    // a wizard that refuses every Cancel is put away
+                    if (steps.Count > 8)
+                    {
+                        wizard.Hide();
+                        return null;
+                    }
+                    busy = true;
+                    wizard.BeginInvoke((MethodInvoker)delegate
+                    {
+                        try { click.PerformClick(); }
+                        finally { busy = false; }
+                    });
+                    return null;
+                }, () => window.InvokeToolClickEvent(ResourceHelper.GetGuid("PlugInMenuLoadProject").ToString()));
+
+                Assert.NotEmpty(error);
+                Assert.Equal(new[] { "Project", "Step 2 of 4: Project settings", "Step 3 of 4: Floor plan", "Step 4 of 4: Roof",
+                    "Step 4 of 4: Roof", "Step 3 of 4: Floor plan" }, steps);
+            });
+        }
+
+        /// <summary>Text typed into a numeric field as a user types it: the field entered, the text put in, left.</summary>
+        static void Type(Control field, string text)
+        {
+            TextBox box = ProgramWindow.AllControls(field).OfType<TextBox>().Single();
+            System.Reflection.BindingFlags flags = System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic;
+            typeof(Control).GetMethod("OnEnter", flags).Invoke(box, new object[] { EventArgs.Empty });
+            box.Text = text;
+            typeof(Control).GetMethod("OnLeave", flags).Invoke(box, new object[] { EventArgs.Empty });
+        }
+
         /// <summary>The rectangle picked on step 2: the floor plan step shows only the lengths 1 and 2, as its
         /// picture, and takes them (it hid lengths 3 and 4 for a room type of another name that nothing wrote).</summary>
         [Fact]

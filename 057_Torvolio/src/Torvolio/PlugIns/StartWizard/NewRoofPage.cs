@@ -621,8 +621,9 @@ namespace Torvolio.PlugIns.StartWizard
         private void OnFinishNCP(object sender, CyFinishDialogEventArgs e)
         {
             // Without story data there is nothing to add an attic story to, so the ridge height is
-            // not stored either.
-            if (loNewStoryData == null)
+            // not stored either. A finish refused by an earlier page (the plan's lengths) keeps the
+            // wizard open: the page stays as it is, with its preview.
+            if (loNewStoryData == null || e.Cancel)
                 return;
             NewRoofData newData =
                 (NewRoofData) Data;

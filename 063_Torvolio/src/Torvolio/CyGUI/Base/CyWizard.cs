@@ -714,10 +714,12 @@ namespace Torvolio.CyGUI.Base
 		/// <param name="e">The event arguments.</param>
 		protected virtual void OnWizardClosing(object sender, System.ComponentModel.CancelEventArgs e)
 		{
-            // Mono closes a modal wizard as soon as the Finish button hands the form its DialogResult, before the
-            // button's Click handler has run: such a close is taken as Finish.
+            // Mono closes a modal wizard as soon as the Finish or Cancel button hands the form its DialogResult, before
+            // the button's Click handler has run: such a close is taken as Finish, or as Cancel.
             if(!this.userClosing && this.DialogResult == DialogResult.OK && this.LastPageActive)
                 OnBtnNextClick(this.btnNext, EventArgs.Empty);
+            else if(this.DialogResult == DialogResult.Cancel)
+                OnBtnCancelClick(this.btnCancel, EventArgs.Empty);
             FormClosingEventArgs eCasted = e as FormClosingEventArgs;
 			// A close not started by a button here and not by the user, for example one requested
 			// by the system or the owner, is refused.
