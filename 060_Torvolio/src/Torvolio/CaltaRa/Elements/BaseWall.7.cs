@@ -277,6 +277,9 @@ namespace Torvolio.CaltaRa.Elements
 			BuildTopViewEdges();
 			BuildTopViewEdgesIntersected();
 			BuildWallSides();
+			// The section through the wall crosses it at the middle of its centre line, from its
+			// left face to its right face.
+			wallSectionLine = new Line3(centerLine.CreateParallel(-0.5 * Thickness).CreateCollinearPointEx(0.5), centerLine.CreateParallel(0.5 * Thickness).CreateCollinearPointEx(0.5));
 			ConstructAnchorPoints();
 			CalculateMeasurementLines();
 			if (buildSolids)
