@@ -73,5 +73,65 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 Assert.Equal(wall.Thickness, inner.Thickness, 6);
             });
         }
+
+        /// <summary>The wall's Edit 2D representation: its dialog's preview draws the wall's layer; a click on the layer's
+        /// row opens its fill, where Hatch and the seventh hatch style are chosen; OK in both gives the wall that fill and
+        /// its plan draws it. (The wall kept its fill: its material took no values from an equal material; the preview's
+        /// lines were not drawn.)</summary>
+        [Fact]
+        public void EditTwoDRepresentationGivesTheWallAndItsPlanTheChosenFill()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = ConstructionalPartsTests.NewDocument(window);
+                BaseWall inner;
+                BaseWall wall = TwoWalls(window, view, out inner);
+                int drawn = -1;
+                bool clicked = false;
+                System.Drawing.Drawing2D.HatchStyle chosen = 0;
+                List<string> answered = ProgramWindow.Answering(form =>
+                {
+                    List<Control> controls = ProgramWindow.AllControls(form).ToList();
+                    if (form is Torvolio.CyGUI.Base.CyPageDialog)
+                    {
+                        controls.OfType<Infragistics.Win.UltraWinEditors.UltraOptionSet>().Single(c => c.Name == "optFillStyle").Value = (int)FillStyle.Hatch;
+                        Torvolio.CyGUI.Controls.HatchStyleComboBox hatches = controls.OfType<Torvolio.CyGUI.Controls.HatchStyleComboBox>().Single();
+                        hatches.SelectedIndex = 6;
+                        chosen = hatches.SelectedHatchStyle;
+                        return ProgramWindow.Confirm(form);
+                    }
+                    Wall.WallLayoutWizard.EditLayoutRepDialog dialog = (Wall.WallLayoutWizard.EditLayoutRepDialog)form;
+                    if (!clicked)
+                    {
+                        // the preview as the screen shows it once the dialog is up: the dark pixels of the layer's lines
+                        ProgramWindow.Wait(300);
+                        Control preview = controls.OfType<Torvolio.CaltaRa.Controls.Layer.LayoutPreview>().Single();
+                        preview.Refresh();
+                        Rectangle screen = preview.RectangleToScreen(preview.ClientRectangle);
+                        using (Bitmap shot = new Bitmap(screen.Width, screen.Height))
+                        {
+                            using (Graphics graphics = Graphics.FromImage(shot))
+                                graphics.CopyFromScreen(screen.Location, Point.Empty, screen.Size);
+                            drawn = Enumerable.Range(0, shot.Width * shot.Height).Count(i => shot.GetPixel(i % shot.Width, i / shot.Width).GetBrightness() < 0.5f);
+                        }
+                        DataGridView layers = controls.OfType<DataGridView>().Single();
+                        Rectangle cell = layers.GetCellDisplayRectangle(0, 0, false);
+                        clicked = true;
+                        form.BeginInvoke((MethodInvoker)(() => ProgramWindow.Click(layers, cell.X + cell.Width / 2, cell.Y + cell.Height / 2)));
+                        return null;
+                    }
+                    // OK once the chosen fill is back in the dialog's layout
+                    return dialog.LayoutProps.Materials[0].FillStyle.FillStyle == FillStyle.Hatch ? ProgramWindow.Confirm(form) : null;
+                }, Entry(view, "Edit2 d rep").PerformClick);
+                Assert.Equal(2, answered.Count);
+                Assert.True(drawn > 100, drawn + " dark pixels in the preview");
+
+                FillProperties fill = wall.LayoutProps.Materials[0].FillStyle;
+                Assert.Equal(FillStyle.Hatch, fill.FillStyle);
+                Assert.Equal(chosen, fill.HatchStyle);
+                Assert.Contains(((ViewMan2D)view.ViewMap.ViewMan).ObjectV2DDictionary[wall].Cast<V2DObject>(),
+                    o => o.Visible && o.FillProps != null && o.FillProps.FillStyle == FillStyle.Hatch && o.FillProps.HatchStyle == chosen);
+            });
+        }
     }
 }

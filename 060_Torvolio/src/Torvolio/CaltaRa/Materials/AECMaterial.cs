@@ -311,7 +311,7 @@ namespace Torvolio.CaltaRa.Materials
 				throw new BaseArgumentNullException("sourceMaterial");
 
 			// Ignore assignment to oneself
-			if(sourceMaterial == this)
+			if(Object.ReferenceEquals(sourceMaterial, this))
 				return;
 
 			this.materialFlags = sourceMaterial.materialFlags;
@@ -343,7 +343,7 @@ namespace Torvolio.CaltaRa.Materials
 				throw new BaseArgumentNullException("destinationMaterial");
 
 			// Ignore copy to oneself
-			if(destinationMaterial == this)
+			if(Object.ReferenceEquals(destinationMaterial, this))
 				return;
 
 			destinationMaterial.CopyValuesFrom(this);
