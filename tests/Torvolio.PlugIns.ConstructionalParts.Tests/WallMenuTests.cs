@@ -65,7 +65,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 Assert.True(section.P1.GetDistanceTo(new Vector3(3, half, 0)) < 1e-6, "section from " + section.P1);
                 Assert.True(section.P2.GetDistanceTo(new Vector3(3, -half, 0)) < 1e-6, "section to " + section.P2);
 
-                Entry(view, "Change wall dir").PerformClick();
+                Entry(view, "Change wall direction").PerformClick();
                 Assert.True(wall.CenterLine.p1.GetDistanceTo(new Vector3(6, 0, 0)) < 1e-6, "wall from " + wall.CenterLine.p1);
                 Assert.True(wall.CenterLine.p2.GetDistanceTo(new Vector3(0, 0, 0)) < 1e-6, "wall to " + wall.CenterLine.p2);
 
@@ -122,7 +122,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                     }
                     // OK once the chosen fill is back in the dialog's layout
                     return dialog.LayoutProps.Materials[0].FillStyle.FillStyle == FillStyle.Hatch ? ProgramWindow.Confirm(form) : null;
-                }, Entry(view, "Edit2 d rep").PerformClick);
+                }, Entry(view, "Edit 2D representation").PerformClick);
                 Assert.Equal(2, answered.Count);
                 Assert.True(drawn > 100, drawn + " dark pixels in the preview");
 
