@@ -98,6 +98,26 @@ namespace Torvolio.ZenlaFen.Tests
             });
         }
 
+        /// <summary>Six walls drawn round an L, 10 by 10 on their centre lines with a leg 4 and an arm 5 wide: the room
+        /// has the inside outline's area and, as a rectangular room, that area times its clear height of 2.6 (the
+        /// story's 2.8 less floor slab and ceiling) as its volume. (The room's solid turned its faces by the outline's
+        /// centre, which lies beyond the inner corner's face: that face stood inward and the volume came out short.)</summary>
+        [Fact]
+        public void AnLShapedRoomsVolumeIsItsAreaTimesItsClearHeight()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = UndoTests.StartWallTool(window);
+                foreach (double[] corner in new[] { new[] { 0.0, 0 }, new[] { 10.0, 0 }, new[] { 10.0, 4 }, new[] { 5.0, 4 }, new[] { 5.0, 10 }, new[] { 0.0, 10 }, new[] { 0.0, 0 } })
+                    ProgramWindow.Point(corner[0], corner[1]);
+                ProgramWindow.Key(view, Keys.Escape);
+                BRoom room = Assert.Single(AECManager.GetStoryFromFoil(CyApp.ActiveDocument, view.ActiveFoil).Rooms.Cast<BRoom>());
+                double area = 9.635 * 3.635 + 4.635 * 6;
+                Assert.Equal(area, room.GetArea(), 6);
+                Assert.Equal(area * 2.6, room.GetVolume(), 6);
+            });
+        }
+
         /// <summary>The objects of a kind on all layers of the story.</summary>
         static List<T> RoomObjects<T>(BStory story)
         {

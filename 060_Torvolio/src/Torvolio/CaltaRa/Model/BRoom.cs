@@ -974,7 +974,7 @@ namespace Torvolio.CaltaRa.Model
 			}
 			// The room is extruded from Level up by the story height, or by 10 when there is no
 			// story or its height is not positive.
-			volumeSolid.PolyBox (new Poly3 (contourPoly, z), new Poly3 (contourPoly, z + roomHeight), Solid.PolyBoxAutoFaceOrientation.CenterOnly, 0, 0, 0);
+			volumeSolid.PolyBox (new Poly3 (contourPoly, z), new Poly3 (contourPoly, z + roomHeight), Solid.PolyBoxAutoFaceOrientation.CenterAndBottomPolyWinding, 0, 0, 0);
 		}
 
 		/// <summary>
