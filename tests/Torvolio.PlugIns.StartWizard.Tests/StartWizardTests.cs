@@ -65,6 +65,45 @@ namespace Torvolio.PlugIns.StartWizard.Tests
         }
 
         /// <summary>
+        /// Start > New project with the L-shape (left) of lengths 10, 4, 5 and 6 and walls 0.3 thick under the roof
+        /// step's hipped roof: the ground floor's room and its floor slab have the inside outline's area, 9.4 x 3.4 +
+        /// 5.4 x 5. (The roof's planes held over the whole outline: those of the inner corner's walls reached on under
+        /// the other wing, down through the ground floor, and cut its room and slab.)
+        /// </summary>
+        [Fact]
+        public void AnLShapedPlansRoomAndFloorSlabHaveTheInsideArea()
+        {
+            ProgramWindow.Run(window =>
+            {
+                while (Application.ActiveDocument != null)
+                    ProgramWindow.Answering("No", () => window.InvokeToolClickEvent("Close"));
+                ProgramWindow.Answering(form =>
+                {
+                    CyWizard wizard = form as CyWizard;
+                    if (wizard == null)
+                        return ProgramWindow.Confirm(form);
+                    Func<string, Control> field = name => wizard.Controls.Find(name, true).FirstOrDefault();
+                    ProgramWindow.AllControls(wizard).OfType<CheckBox>().Where(c => c.Name == "chk3DView").ToList().ForEach(c => c.Checked = false);
+                    if (field("optsetRoomType") is Infragistics.Win.UltraWinEditors.UltraOptionSet types && types.Visible)
+                        types.CheckedIndex = (int)RoomType.LShapedLeft;
+                    if (field("numL1") is Control first && first.Visible)
+                    {
+                        string[] names = { "numL1", "numL2", "numL3", "numL4", "numWallDepth" };
+                        double[] values = { 10, 4, 5, 6, 0.3 };
+                        for (int i = 0; i < names.Length; i++)
+                            ((Torvolio.CyGUI.Controls.NumericEditor)field(names[i])).Value = values[i];
+                    }
+                    return wizard.btnNext;
+                }, () => window.InvokeToolClickEvent(ResourceHelper.GetGuid("PlugInMenuLoadProject").ToString()));
+
+                Assert.Equal(Tool.Result.Finish, ProgramWindow.Point(0, 0));
+                BRoom room = (BRoom)Assert.Single(AECManager.GetEnvironment(Application.ActiveDocument).CurrentBuilding.Stories[0].Rooms);
+                Assert.Equal(9.4 * 3.4 + 5.4 * 5, room.GetArea(), 6);
+                Assert.Equal(9.4 * 3.4 + 5.4 * 5, room.Floor.GetArea(), 6);
+            });
+        }
+
+        /// <summary>
         /// "Don't show again" ticked in the start dialog (Start > Select project) is what the settings read at the
         /// next start.
         /// </summary>

@@ -1,5 +1,8 @@
 using System;
 using System.Collections.Generic;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyMath.Geo2D;
 
 namespace RoofCalc
 {
@@ -9,8 +12,10 @@ namespace RoofCalc
   /// its position (distance from the wall, height). The roof is the lower envelope of these
   /// planes over the outline formed by the eaves lines moved outward by the overhangs: each plane
   /// covers the part of the outline where it is the lowest one. Vertical planes (verges) bound the
-  /// outline but carry no surface. For a convex outline this is the hipped roof of the sections;
-  /// inner corners of concave outlines are not treated separately.
+  /// outline but carry no surface. For a convex outline this is the hipped roof of the sections.
+  /// Of a concave outline each plane holds only between the lines where its section's first plane
+  /// meets those of the sections before and after it (below them at an outer corner, a hip; above
+  /// them at an inner corner, a valley), so the planes of one wing do not reach under the next.
   /// </summary>
   public sealed class RoofNet
   {
@@ -41,6 +46,8 @@ namespace RoofCalc
       // the outline line: Nx*x + Ny*y = Offset
       public double Offset;
       public bool IsVerge;
+      // the plane nearest the wall
+      public Plane First;
     }
 
     private readonly List<Section> mSections = new List<Section>();
@@ -142,6 +149,7 @@ namespace RoofCalc
           {
             first = p.Distance;
             overhang = p.Overhang;
+            s.First = p;
             hasFirst = true;
           }
           p.Surfaces.Clear();
@@ -169,18 +177,20 @@ namespace RoofCalc
       }
       // outline edge k runs from corner k-1 to corner k and belongs to section k
       List<Plane> planes = new List<Plane>(Planes);
+      bool concave = false;
+      for (int i = 0; i < count; i++)
+      {
+        concave |= (mSections[i].Nx * mSections[(i + 1) % count].Ny - mSections[i].Ny * mSections[(i + 1) % count].Nx) * side < -1E-09;
+      }
       foreach (Plane p in planes)
       {
         if (p.Vertical)
         {
           continue;
         }
-        List<double[]> region = new List<double[]>();
-        for (int k = 0; k < count; k++)
-        {
-          double[] c = mOutline[(k + count - 1) % count];
-          region.Add(new double[] { c[0], c[1] });
-        }
+        List<double[]> region = concave ? Domain(p.Section, Corners(), side) : Corners();
+        // of a concave outline: the parts where another plane holds and is lower
+        Poly2List cuts = new Poly2List();
         foreach (Plane q in planes)
         {
           if (q == p || q.Vertical)
@@ -194,9 +204,19 @@ namespace RoofCalc
             // The same plane: the earlier one takes the part in common.
             if (c > Eps || (Math.Abs(c) <= Eps && ComesBefore(q, p)))
             {
+              if (concave)
+              {
+                cuts.Add(Poly(Domain(q.Section, Corners(), side)));
+                continue;
+              }
               region.Clear();
               break;
             }
+            continue;
+          }
+          if (concave)
+          {
+            cuts.Add(Poly(Clip(Domain(q.Section, Corners(), side), -a, -b, -c)));
             continue;
           }
           region = Clip(region, a, b, c);
@@ -205,28 +225,98 @@ namespace RoofCalc
             break;
           }
         }
-        region = CleanUp(region);
-        if (region.Count < 3 || Math.Abs(Area(region)) < 1E-09)
+        foreach (List<double[]> piece in concave ? Subtract(region, cuts) : new List<List<double[]>> { region })
+        {
+          region = CleanUp(piece);
+          if (region.Count < 3 || Math.Abs(Area(region)) < 1E-09)
+          {
+            continue;
+          }
+          if (Area(region) < 0.0)
+          {
+            region.Reverse();
+          }
+          List<double[]> surface = new List<double[]>();
+          List<int> types = new List<int>();
+          for (int i = 0; i < region.Count; i++)
+          {
+            double[] u = region[i];
+            double[] v = region[(i + 1) % region.Count];
+            surface.Add(new double[] { u[0], u[1], p.A * u[0] + p.B * u[1] + p.C });
+            types.Add(EdgeType(p, planes, u, v));
+          }
+          p.Surfaces.Add(surface);
+          p.EdgeTypes.Add(types);
+        }
+      }
+      return true;
+    }
+
+    /// <summary>
+    /// The outline's corners, edge k running from corner k-1 to corner k.
+    /// </summary>
+    private List<double[]> Corners()
+    {
+      List<double[]> corners = new List<double[]>();
+      for (int k = 0; k < mOutline.Count; k++)
+      {
+        double[] c = mOutline[(k + mOutline.Count - 1) % mOutline.Count];
+        corners.Add(new double[] { c[0], c[1] });
+      }
+      return corners;
+    }
+
+    /// <summary>
+    /// The part of the polygon where the planes of section k hold: inside its outline line and on
+    /// the section's side of the lines where its first plane meets the first planes of the sections
+    /// before and after it, below them at an outer corner, above them at an inner corner. A verge
+    /// (or a section without planes) there bounds nothing.
+    /// </summary>
+    private List<double[]> Domain(int k, List<double[]> polygon, double side)
+    {
+      int count = mSections.Count;
+      Plane s = mSections[k].First;
+      polygon = Clip(polygon, -mSections[k].Nx, -mSections[k].Ny, mSections[k].Offset);
+      foreach (int j in new int[] { (k + count - 1) % count, (k + 1) % count })
+      {
+        Plane n = mSections[j].First;
+        if (n == null || s.Vertical || n.Vertical)
         {
           continue;
         }
-        if (Area(region) < 0.0)
-        {
-          region.Reverse();
-        }
-        List<double[]> surface = new List<double[]>();
-        List<int> types = new List<int>();
-        for (int i = 0; i < region.Count; i++)
-        {
-          double[] u = region[i];
-          double[] v = region[(i + 1) % region.Count];
-          surface.Add(new double[] { u[0], u[1], p.A * u[0] + p.B * u[1] + p.C });
-          types.Add(EdgeType(p, planes, u, v));
-        }
-        p.Surfaces.Add(surface);
-        p.EdgeTypes.Add(types);
+        Section a = mSections[j == (k + 1) % count ? k : j], b = mSections[j == (k + 1) % count ? j : k];
+        double turn = (a.Nx * b.Ny - a.Ny * b.Nx) * side < -1E-09 ? -1.0 : 1.0;
+        polygon = Clip(polygon, turn * (s.A - n.A), turn * (s.B - n.B), turn * (s.C - n.C));
       }
-      return true;
+      return polygon;
+    }
+
+    private static Poly2 Poly(List<double[]> points)
+    {
+      Poly2 poly = new Poly2();
+      foreach (double[] p in points)
+      {
+        poly.Points.Add(new Vector2(p[0], p[1]));
+      }
+      return poly;
+    }
+
+    /// <summary>
+    /// The pieces of the region outside the cuts.
+    /// </summary>
+    private static List<List<double[]>> Subtract(List<double[]> region, Poly2List cuts)
+    {
+      List<List<double[]>> pieces = new List<List<double[]>>();
+      foreach (Poly2 piece in Poly2Clipper.Clip(Poly2Clipper.OperationType.Difference, new Poly2List { Poly(region) }, cuts))
+      {
+        List<double[]> points = new List<double[]>();
+        foreach (Vector2 v in piece.Points)
+        {
+          points.Add(new double[] { v.x, v.y });
+        }
+        pieces.Add(points);
+      }
+      return pieces;
     }
 
     private static bool ComesBefore(Plane a, Plane b)
