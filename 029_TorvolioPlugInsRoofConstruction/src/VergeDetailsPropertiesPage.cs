@@ -243,7 +243,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			this.numGutterOverhang.MinValue = -1000;
 			this.numGutterOverhang.Name = "numGutterOverhang";
 			this.numGutterOverhang.Value = 0.1;
-			this.numGutterOverhang.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Absolute;
+			this.numGutterOverhang.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			//
 			// optVisibleOverhang
 			//
@@ -273,7 +273,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			this.numDistanceRafterVergeLine.MinValue = -1000;
 			this.numDistanceRafterVergeLine.Name = "numDistanceRafterVergeLine";
 			this.numDistanceRafterVergeLine.Value = 0.1;
-			this.numDistanceRafterVergeLine.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Absolute;
+			this.numDistanceRafterVergeLine.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			//
 			// lblDistanceRafterVergeLine
 			//
@@ -294,7 +294,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			this.numDistanceRafterWall.MinValue = -1000;
 			this.numDistanceRafterWall.Name = "numDistanceRafterWall";
 			this.numDistanceRafterWall.Value = 0.1;
-			this.numDistanceRafterWall.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Absolute;
+			this.numDistanceRafterWall.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			//
 			// grpHeadTypes
 			//

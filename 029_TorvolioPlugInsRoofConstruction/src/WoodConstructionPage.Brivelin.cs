@@ -246,7 +246,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             this.numMaxRafterDistance.MinValue = -1000D;
             this.numMaxRafterDistance.Name = "numMaxRafterDistance";
             this.numMaxRafterDistance.Value = ((double)(2D));
-            this.numMaxRafterDistance.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Value;
+            this.numMaxRafterDistance.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numMaxRafterDistance.ValueChanged += new System.EventHandler(this.numMaxRafterDistance_ValueChanged);
             // 
             // lblMaxDistance
@@ -286,7 +286,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             this.numCollarBlocksHeight.MinValue = -1000D;
             this.numCollarBlocksHeight.Name = "numCollarHeight";
             this.numCollarBlocksHeight.Value = ((double)(2D));
-            this.numCollarBlocksHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Value;
+            this.numCollarBlocksHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numCollarBlocksHeight.ValueChanged += new System.EventHandler(this.UpdateDialogPage);
             // 
             // optLeft
@@ -356,7 +356,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             this.numCommonPurlinHeightBE.MinValue = -1000D;
             this.numCommonPurlinHeightBE.Name = "numCommonPurlinHeightBE";
             this.numCommonPurlinHeightBE.Value = ((double)(2D));
-            this.numCommonPurlinHeightBE.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Value;
+            this.numCommonPurlinHeightBE.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numCommonPurlinHeightBE.ValueChanged += new System.EventHandler(this.UpdateDialogPage);
             // 
             // chkFreeTimberCons

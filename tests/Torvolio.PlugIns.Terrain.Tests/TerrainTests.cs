@@ -238,10 +238,11 @@ namespace Torvolio.PlugIns.Terrain.Tests
         }
 
         /// <summary>A north arrow placed with its button, selected and Edit/Properties: the user chooses a free direction
-        /// ("Direction from list"), types 90 into the rotation field and confirms with OK: the arrow turns 90°. (The field
-        /// had no value type: it took the 90 as radians and turned the arrow 5156.62°.)</summary>
+        /// ("Direction from list"), types 90 into the rotation field and -2 into its Y and confirms with OK: the arrow turns
+        /// 90° and stands at y = -2, below the origin. (The rotation field had no value type: it took the 90 as radians and
+        /// turned the arrow 5156.62°; the position fields took only 0 to 100 and made the -2 a 0.)</summary>
         [Fact]
-        public void NinetyTypedInTheNorthArrowsRotationTurnsIt90Degrees()
+        public void NinetyAndMinusTwoTypedInTheNorthArrowsDialogTurnItAndPlaceItBelowTheOrigin()
         {
             ProgramWindow.Run(window =>
             {
@@ -255,10 +256,14 @@ namespace Torvolio.PlugIns.Terrain.Tests
                     ProgramWindow.AllControls(dialog).OfType<RadioButton>().Single(r => r.Name == "radNothFixedList").PerformClick();
                     Control rotation = ProgramWindow.AllControls(dialog).Single(c => c.Name == "numRotation");
                     ProgramWindow.AllControls(rotation).OfType<TextBoxBase>().First().Text = "90";
+                    Control y = ProgramWindow.AllControls(dialog).Single(c => c.Name == "numY");
+                    ProgramWindow.AllControls(y).OfType<TextBoxBase>().First().Text = "-2";
                     return ProgramWindow.Confirm(dialog);
                 }, () => window.InvokeToolClickEvent("EditProperties"));
 
-                Assert.Equal(90, Util.RadiansToDegrees(((NorthArrowProperties)arrow.Properties.GetTypedObject(typeof(NorthArrowProperties))).Rotation), 6);
+                NorthArrowProperties placed = (NorthArrowProperties)arrow.Properties.GetTypedObject(typeof(NorthArrowProperties));
+                Assert.Equal(90, Util.RadiansToDegrees(placed.Rotation), 6);
+                Assert.Equal(-2, placed.Position.y, 6);
             });
         }
 
@@ -420,18 +425,24 @@ namespace Torvolio.PlugIns.Terrain.Tests
             });
         }
 
-        /// <summary>A fence drawn with the fence polygon button, selected and Edit/Properties: each part of its page lies
-        /// in the part of the page that the dialog shows, and the dialog on the screen. (The dialog was as high as its
-        /// page and the page's header, but a page stands one pixel below the header: the fence's tabs lost their bottom
-        /// edge.)</summary>
+        /// <summary>A fence drawn with the fence polygon button, 1.75 typed as its height in its dialog, selected and
+        /// Edit/Properties: each part of its page lies in the part of the page that the dialog shows, and the dialog on the
+        /// screen; its height reads "1.750 m", and its pole's profile names its fields Height and Width. (The dialog was as
+        /// high as its page and the page's header, but a page stands one pixel below the header: the fence's tabs lost
+        /// their bottom edge. The fence's length fields had no value type: the height read "2", with no unit. The pole's
+        /// profile, in the YZ plane, named both fields Width.)</summary>
         [Fact]
-        public void TheFencesDialogShowsTheWholeFencePage()
+        public void TheFencesDialogShowsTheWholeFencePageAndItsHeightInMetres()
         {
             ProgramWindow.Run(window =>
             {
                 Document doc = NewDocument(window);
                 window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("FencePolyHorizontal").ToString());
-                ProgramWindow.Answering(dialog => ProgramWindow.Confirm(dialog), () =>
+                ProgramWindow.Answering(dialog =>
+                {
+                    ProgramWindow.AllControls(ProgramWindow.AllControls(dialog).Single(c => c.Name == "nedSegmentHeight")).OfType<TextBoxBase>().First().Text = "1.75";
+                    return ProgramWindow.Confirm(dialog);
+                }, () =>
                 {
                     ProgramWindow.Point(10, 10);
                     ProgramWindow.Point(30, 10);
@@ -441,6 +452,7 @@ namespace Torvolio.PlugIns.Terrain.Tests
                 doc.ToolStack.AbortAllTools();
                 doc.SelectObject(doc.FindBaseObjectsByType<BaseFence>(true).Single(), true);
                 var cut = new System.Collections.Generic.List<string>();
+                string shownHeight = null, poleLabels = null;
                 ProgramWindow.Answering(form =>
                 {
                     Control page = ProgramWindow.AllControls(form).OfType<Torvolio.PlugIns.Terrain.PathConstruction.BaseFencePropertiesPage>().Single();
@@ -448,9 +460,15 @@ namespace Torvolio.PlugIns.Terrain.Tests
                     cut.AddRange(page.Controls.Cast<Control>().Where(c => c.Visible && !shown.Contains(page.RectangleToScreen(c.Bounds))).Select(c => c.Name + c.Bounds));
                     if (!Screen.FromControl(form).Bounds.Contains(form.Bounds))
                         cut.Add(form.Text + form.Bounds);
+                    Control height = ProgramWindow.AllControls(page).Single(c => c.Name == "nedSegmentHeight");
+                    shownHeight = ProgramWindow.AllControls(height).OfType<TextBoxBase>().First().Text + " " + ProgramWindow.AllControls(height).Single(c => c.Name == "lblUnit").Text;
+                    Control pole = ProgramWindow.AllControls(page).Single(c => c.Name == "ctlPoleProfile");
+                    poleLabels = ProgramWindow.AllControls(pole).Single(c => c.Name == "lblHeight").Text + ", " + ProgramWindow.AllControls(pole).Single(c => c.Name == "lblWidth").Text;
                     return ProgramWindow.Confirm(form);
                 }, () => window.InvokeToolClickEvent("EditProperties"));
                 Assert.Empty(cut);
+                Assert.Equal("1.750 m", shownHeight);
+                Assert.Equal("Height, Width", poleLabels);
             });
         }
 

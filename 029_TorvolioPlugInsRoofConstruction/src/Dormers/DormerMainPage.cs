@@ -161,7 +161,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
             this.numWidth.MinValue = -1000D;
             this.numWidth.Name = "numWidth";
             this.numWidth.Value = 1D;
-            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.PositiveNumber;
+            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numWidth.Leave += new System.EventHandler(this.this_DialogPageChanged);
             // 
             // label1
@@ -178,7 +178,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
             this.numDisX.MinValue = -1000D;
             this.numDisX.Name = "numDisX";
             this.numDisX.Value = 1D;
-            this.numDisX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.PositiveNumber;
+            this.numDisX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numDisX.Leave += new System.EventHandler(this.this_DialogPageChanged);
             // 
             // numDisY
@@ -190,7 +190,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
             this.numDisY.MinValue = -1000D;
             this.numDisY.Name = "numDisY";
             this.numDisY.Value = 1D;
-            this.numDisY.ValueType = Torvolio.CyGUI.Controls.NumericValueType.PositiveNumber;
+            this.numDisY.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numDisY.Leave += new System.EventHandler(this.this_DialogPageChanged);
             // 
             // label2
@@ -212,7 +212,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
             this.numWidthTop.MinValue = -1000D;
             this.numWidthTop.Name = "numWidthTop";
             this.numWidthTop.Value = 1D;
-            this.numWidthTop.ValueType = Torvolio.CyGUI.Controls.NumericValueType.PositiveNumber;
+            this.numWidthTop.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numWidthTop.Leave += new System.EventHandler(this.this_DialogPageChanged);
             // 
             // grpCommon
@@ -264,7 +264,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
             this.numSideOverhang.MinValue = -1000D;
             this.numSideOverhang.Name = "numSideOverhang";
             this.numSideOverhang.Value = 1D;
-            this.numSideOverhang.ValueType = Torvolio.CyGUI.Controls.NumericValueType.PositiveNumber;
+            this.numSideOverhang.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numSideOverhang.ValueChanged += new System.EventHandler(this.this_DialogPageChanged);
             // 
             // chkWidthOnTop

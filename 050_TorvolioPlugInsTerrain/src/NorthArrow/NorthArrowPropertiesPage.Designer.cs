@@ -81,9 +81,13 @@ namespace Torvolio.PlugIns.Terrain.NorthArrow
 			this.numX.Name = "numX";
 			resources.ApplyResources(this.numX, "numX");
 			this.numX.ValueType = NumericValueType.Length;
+			this.numX.MinValue = -10000D;
+			this.numX.MaxValue = 10000D;
 			this.numY.Name = "numY";
 			resources.ApplyResources(this.numY, "numY");
 			this.numY.ValueType = NumericValueType.Length;
+			this.numY.MinValue = -10000D;
+			this.numY.MaxValue = 10000D;
 			this.groupSize.Name = "groupSize";
 			resources.ApplyResources(this.groupSize, "groupSize");
 			this.numZScale.Name = "numZScale";

@@ -269,7 +269,9 @@ namespace Torvolio.CaltaRa.Controls
 
                     this.lblHeight.Text = profileProvider.PlanePosition == AxisType.Z ?
                         Torvolio.CaltaRa.Resources.Strings.strThickness :
-                        Torvolio.CaltaRa.Resources.Strings.strWidth;  
+                        profileProvider.PlanePosition == AxisType.X ?
+                        Torvolio.CaltaRa.Resources.Strings.strWidth :
+                        Torvolio.CaltaRa.Resources.Strings.strHeight;  
                 }
                 else
                 {        
