@@ -49,8 +49,8 @@ namespace Torvolio.ZenlaFen.Tests
             Page(() => Create("Torvolio.PlugIns.SolarPlants.SolarResultPropertiesPage"), Parts),
             Page(() => Create("Torvolio.PlugIns.SolidConstruction.Solids.SweepPropertiesPage"), Parts),
             Page(() => Create("Torvolio.PlugIns.StartWizard.NewProjectPage"), Parts),
-            Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Openings.DoorPropertiesPage")),
-            Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Openings.OpeningPropertiesPage", false)),
+            Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Openings.DoorPropertiesPage"), WithTextures),
+            Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Openings.OpeningPropertiesPage", false), Parts),
         };
 
         /// <summary>A new roof's properties, with which the battens and hall purlins of all surfaces open their dialog.</summary>
