@@ -12,7 +12,7 @@ namespace Torvolio.ZenlaFen.Tests
         {
             "numDropDown", "lblUnit", "defaultGroup", "dropDownButton", "catalogFileSelector", "boundsSelector", "transformSelector",
             "profileFileSelector", "cfsObjFile", "cfsFinalFile", "materialSelector", "foundationMaterialSelector", "topMaterialSelector",
-            "cmbSegmentMaterial", "cmbSPosts", "selMatCladding",
+            "cmbSegmentMaterial", "cmbSPosts", "selMatCladding", "cmbVBars", "cfsSegmentCatalog", "cmbHandrailMaterial",
         };
 
         /// <summary>The parts, and the texture selectors' unnamed "..." buttons.</summary>
