@@ -42,6 +42,13 @@ namespace Torvolio.ZenlaFen.Tests
             () => new Torvolio.CaltaRa.ProjectAdressDataPage(),
             () => new Torvolio.CaltaRa.ViewAECPropertiesPage(),
             () => new Torvolio.DalbeNia.FoilTransfer.FoilTransferSettingsPage(),
+            // a story's insert and transfer choices, an opening's choice when its wall changed, a casement's
+            // filling and type (the construction page's drop-downs)
+            () => new Torvolio.CaltaRa.Model.InsertStoryDialog(true),
+            () => new Torvolio.CaltaRa.Model.StoryTransferPropertiesPage(),
+            () => new Torvolio.CaltaRa.Elements.Openings.RemoveOrMoveOpeningsDialog(),
+            () => new Torvolio.CaltaRa.Controls.OpeningConstruction.CasementFillingControl(),
+            () => new Torvolio.CaltaRa.Controls.OpeningConstruction.CasementTypeControl(),
         };
 
         /// <summary>A file of the shipped catalog.</summary>

@@ -35,6 +35,7 @@ namespace Torvolio.ZenlaFen.Tests
             () => Shown(Create("Torvolio.PlugIns.SolarPlants.SolarResultParameterPage", true)),
             () => Create("Torvolio.PlugIns.RoofConstruction.RoofPanels.PanelMatrixOptionsControl", new object[] { null }),
             () => Create("DortaRo.Elements.Pages.BarEleBasePage"),
+            () => Create("DortaRo.Elements.Pages.BarElePositionPage"),
             () => Create("Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard.EditLayoutRepDialog"),
         };
 

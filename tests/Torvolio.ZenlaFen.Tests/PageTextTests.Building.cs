@@ -51,6 +51,15 @@ namespace Torvolio.ZenlaFen.Tests
             Page(() => Create("Torvolio.PlugIns.StartWizard.NewProjectPage"), Parts),
             Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Openings.DoorPropertiesPage"), WithTextures),
             Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Openings.OpeningPropertiesPage", false), Parts),
+            Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Openings.WindowPropertiesPage", false), Parts),
+            Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Openings.DoorRepTopViewPage", false), Parts),
+            Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Openings.WindowRepTopViewPage", false), Parts),
+            Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Openings.SillPropertiesPage", false),
+                Parts.Concat(new[] { "aecMaterialSelectorInside", "aecMaterialSelectorOutside" }).ToArray()),
+            Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Openings.AdditionalOpeningElementsPage", false),
+                Parts.Concat(new[] { "aecMaterialSelector", "aecMaterialSelectorFold", "fileSelShutters", "fileSelFittings" }).ToArray()),
+            Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Openings.HolePropertiesPage"), Parts),
+            Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Wall.ToolNumericInputControl", new object[] { null }), Parts),
         };
 
         /// <summary>A new roof's properties, with which the battens and hall purlins of all surfaces open their dialog.</summary>

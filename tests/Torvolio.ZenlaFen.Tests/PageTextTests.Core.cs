@@ -57,10 +57,18 @@ namespace Torvolio.ZenlaFen.Tests
             Page(() => new Torvolio.CaltaRa.FoilFillPropertiesDialog()),
             Page(() => new Torvolio.CaltaRa.FoilSubShellPropertiesPage()),
             Page(() => new Torvolio.CaltaRa.ViewAECPropertiesPage()),
+            // a story's insert and transfer choices, an opening's choice when its wall changed, a casement's filling and
+            // type (the construction page's drop-downs)
+            Page(() => new Torvolio.CaltaRa.Model.InsertStoryDialog(true)),
+            Page(() => new Torvolio.CaltaRa.Model.StoryTransferPropertiesPage()),
+            Page(() => new Torvolio.CaltaRa.Elements.Openings.RemoveOrMoveOpeningsDialog()),
+            Page(() => new Torvolio.CaltaRa.Controls.OpeningConstruction.CasementFillingControl()),
+            Page(() => new Torvolio.CaltaRa.Controls.OpeningConstruction.CasementTypeControl()),
             // the plug-ins' pages and dialogs: a bar's page, the flat roof's warning, a grid's rotation, the converter's
             // settings and scene, the 2D line, symbol and arrow, the reports' pages, the equip rooms wizard, a wall's 2D
             // representation
             Page(() => Create("DortaRo.Elements.Pages.BarEleBasePage"), "textNote"),
+            Page(() => Create("DortaRo.Elements.Pages.BarElePositionPage")),
             Page(() => Create("FenviVan.MelvaTix.Elements.FlatRoof.FlatRoofWarning1055", "The roof's pitch is 6.0°.", "Flat roof"), "lbMessage"),
             Page(() => Create("GridTools.GridRotationDialog")),
             Page(() =>

@@ -10,7 +10,7 @@ namespace Torvolio.ZenlaFen.Tests
 {
     /// <summary>The dialogs and pages that the program opens, created as it creates them and shown: every visible
     /// label, group, button, option item, tab and column header says what it is. (Their resources gave many no
-    /// text, or only their own name spelt out: "Grp coordinates", "label1", "Ultra tab1", "ColumnHeader", "0".)</summary>
+    /// text, or only their own name spelt out: "Grp coordinates", "label1", "Ultra tab1", "ColumnHeader", "0", "Default Item".)</summary>
     public partial class PageTextTests
     {
         /// <summary>The core, catalog, 2D graphics, converter and settings dialogs and pages.</summary>
@@ -105,11 +105,12 @@ namespace Torvolio.ZenlaFen.Tests
         }
 
         /// <summary>A part that shows no text on any page: a dialog's button bar, a group drawn as a dividing line,
-        /// a numeric field's slider button, a text field's drop-down button, the parts of a property grid.</summary>
+        /// a numeric field's slider button, a text field's drop-down button, the parts of a property grid, a texture
+        /// selector's "..." button.</summary>
         static bool OwnPart(Control control)
         {
             for (Control parent = control.Parent; parent != null; parent = parent.Parent)
-                if (parent is PropertyGrid || parent is Infragistics.Win.UltraWinEditors.UltraTextEditor)
+                if (parent is PropertyGrid || parent is Infragistics.Win.UltraWinEditors.UltraTextEditor || parent is Torvolio.CyCore.Graphics3D.TextureTransformSelector)
                     return true;
             return control.Name == "defaultGroup" || control is GroupBox && control.Height < control.Font.Height
                 || control is Torvolio.CyGUI.Controls.NumericDropDown;
@@ -122,7 +123,7 @@ namespace Torvolio.ZenlaFen.Tests
             string letters = Regex.Replace(text ?? "", "[^A-Za-z0-9]", "").ToLowerInvariant();
             return (text ?? "").Trim().Length > 0 && !Regex.IsMatch(text.Trim(), "^[0-9]+$")
                 && letters != Regex.Replace(name ?? "", "[^A-Za-z0-9]", "").ToLowerInvariant()
-                && !Regex.IsMatch(letters, "^(label|ultralabel|ultratab|columnheader|groupbox|button|checkbox|radiobutton|tabpage)[0-9]*$");
+                && !Regex.IsMatch(letters, "^(label|ultralabel|ultratab|columnheader|groupbox|button|checkbox|radiobutton|tabpage|valuelistitem|defaultitem)[0-9]*$");
         }
     }
 }

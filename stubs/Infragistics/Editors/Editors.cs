@@ -87,7 +87,8 @@ namespace Infragistics.Win.UltraWinEditors
             get { return checkedIndex; }
             set
             {
-                if (value < -1 || value >= items.Count) value = -1;
+                // the designer sets it before it adds the items: kept until EndInit
+                if (initCount == 0 && (value < -1 || value >= items.Count)) value = -1;
                 if (checkedIndex == value) return;
                 checkedIndex = value;
                 ShowChecked();
@@ -114,7 +115,7 @@ namespace Infragistics.Win.UltraWinEditors
         public override string Text { get { return CheckedItem?.DisplayText ?? ""; } set { } }
 
         public void BeginInit() { initCount++; }
-        public void EndInit() { if (initCount > 0) initCount--; Rebuild(); }
+        public void EndInit() { if (initCount > 0) initCount--; if (initCount == 0 && (checkedIndex < -1 || checkedIndex >= items.Count)) checkedIndex = -1; Rebuild(); }
 
         private void Rebuild()
         {

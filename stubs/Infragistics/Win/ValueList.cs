@@ -20,7 +20,7 @@ namespace Infragistics.Win
         public string DisplayText
         {
             get { return displayText ?? (dataValue == null ? "" : dataValue.ToString()); }
-            set { displayText = value; }
+            set { displayText = value; List?.OnChanged(); }
         }
 
         public bool Enabled { get; set; } = true;
@@ -111,7 +111,7 @@ namespace Infragistics.Win
             OnChanged();
         }
 
-        private void OnChanged() { Changed?.Invoke(this, EventArgs.Empty); }
+        internal void OnChanged() { Changed?.Invoke(this, EventArgs.Empty); }
     }
 
     public class ValueList : KeyedSubObjectBase
