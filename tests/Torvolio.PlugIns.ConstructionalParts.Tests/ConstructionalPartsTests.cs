@@ -316,6 +316,45 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>"No sill" chosen on a window's sill page (Edit/Properties) and OK: the page draws its preview without
+        /// the sill and the window's outside sill is none.</summary>
+        [Fact]
+        public void NoSillChosenOnTheWindowsSillPageLeavesTheWindowWithoutItsOutsideSill()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseWall wall = Assert.Single(Inserted<BaseWall>(view));
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(6, 0, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                ClickPlugInTool(window, view, "WindowToolConstruction", "WindowHowConstructionFree");
+                Click(view, map.WCtoDC(new Vector3(3, 0, 0)));
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseOpening opening = Assert.Single(wall.Openings.Cast<BaseOpening>());
+                CyApp.ActiveDocument.SelectObject(opening, true);
+                Assert.Single(ProgramWindow.Answering(dialog =>
+                {
+                    // the user clicks the sill page in the dialog's list
+                    var list = ProgramWindow.AllControls(dialog).OfType<Torvolio.CyGUI.Base.CyDialogList>().Single();
+                    var nodes = (Torvolio.CyGUI.Base.CyPageNode[])list.GetType().GetMethod("GetOrderedPageNodes", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(list, null);
+                    list.SelectedPageNode = nodes.First(n => n.Text.Contains("Sill"));
+                    System.Windows.Forms.Application.DoEvents();
+                    Control page = ProgramWindow.AllControls(dialog).Single(c => c.GetType().Name == "SillPropertiesPage");
+                    var sillType = ProgramWindow.AllControls(page).OfType<Infragistics.Win.UltraWinEditors.UltraOptionSet>().Single(o => o.Name == "optSillType");
+                    sillType.CheckedIndex = 0;
+                    page.CreateGraphics().Dispose();
+                    return ProgramWindow.Confirm(dialog);
+                }, () => window.InvokeToolClickEvent("EditProperties")));
+                var sills = (CaltaRa.Elements.Openings.SillProperties)opening.GetType().GetProperty("SillProps").GetValue(opening);
+                Assert.Equal(CaltaRa.Elements.Openings.SillType.None, sills.Outside.Type);
+            });
+        }
+
         /// <summary>A wall of 6 with a window placed at its middle, whose width is typed as 1.5 into its dialog (OK), and
         /// Undo of that change; the wall's volume with the hole of width 1 comes back in cut.</summary>
         static BaseWall WindowWidenedAndUndone(MDIParent window, View2D view, out double cut)

@@ -11,7 +11,9 @@ namespace Torvolio.CaltaRa.Elements.Openings
 		// named by the ACP loader
 		Invisible,
 		PhysicalObjectOnly,
-		// The first commit's callers name these; each has its own value.
-		BoxWithPointedEnd, Nonexisting,
+		// The first commit's callers name this one; it has its own value.
+		BoxWithPointedEnd,
+		// The sill page writes "no sill" as None (its option index 0) and reads it under this name.
+		Nonexisting = None,
 	}
 }
