@@ -116,6 +116,30 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 			ProgramWindow.Answering(OkButCalculation, () => window.InvokeToolClickEvent(MeshAndCalculate));
 		}
 
+		/// <summary>A detail made by Tools > Plug-ins > Thermal bridges in an open detail's view (its question
+		/// answered No) is drawn into its own foil: the wall drawn there is its areas and gives the wall's L2D.</summary>
+		[Fact]
+		public void ADetailMadeFromAnOpenDetailDrawsIntoItsOwnFoil()
+		{
+			ProgramWindow.Run(window =>
+			{
+				PsiDetailElement first = NewDetail(window);
+				UltraToolbarsManager toolbars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+				PopupMenuTool plugIns = (PopupMenuTool)((PopupMenuTool)toolbars.Toolbars["MainMenubar"].Tools["ToolsMenu"]).Tools["PlugIns"];
+				ProgramWindow.Answering("No", () => window.InvokeToolClickEvent(plugIns.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Thermal bridges").Key));
+				PsiDetailElement detail = PsiDetailElement.Find(CyApp.ActiveView.ActiveFoil);
+				Assert.NotNull(detail);
+				Assert.NotSame(first, detail);
+				window.InvokeToolClickEvent(RectangularArea);
+				UseMaterial("Beiblatt 2 - Stahlbeton");
+				ProgramWindow.Point(0.0, 0.0);
+				ProgramWindow.Point(0.2, 1.0);
+				BoundAndCalculate(window, 0.2);
+				Assert.Single(detail.Foil.BaseObjectList.Cast<object>().OfType<SuperElementRect>());
+				Assert.Equal(1.0 / (0.13 + 0.2 / 2.3 + 0.04), detail.ResultsPsiCalc.Value_L2D, 2);
+			});
+		}
+
 		/// <summary>A new detail's frame is drawn snappable: with the rectangular area tool running, the mouse two
 		/// pixels off the frame's corner puts the tool's point on the corner.</summary>
 		[Fact]

@@ -495,7 +495,8 @@ namespace Torvolio.DalbeNia
                     Application.ActiveViewMap.ActiveFoil = activeFoil;
                 }
             }
-            if ( activeView != null )
+            // A view that draws on its own foil (a thermal bridge detail) keeps it.
+            if ( activeView != null && activeView.ActiveFoil != activeView.ViewMap.ViewFoil )
             {
                 BStory storyFromFoil = AECManager.GetStoryFromFoil( building.Document, activeView.ActiveFoil );
                 // If the active foil is on no story, or belongs to another building, the view
