@@ -217,6 +217,29 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
             });
         }
 
+        /// <summary>The roof category's solar panel, placed free by a click on the drawn roof's front surface, is drawn in the
+        /// plan where it lies: its outline's points are all near the click. (They were infinite or not numbers: the outline was
+        /// raised onto the XZ plane along X.)</summary>
+        [Fact]
+        public void ASolarPanelPlacedOnARoofIsDrawnInThePlanWhereItLies()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Assert.NotNull(DrawRoof(window, out int pages));
+                var view = (Torvolio.ZenlaFen.View2D)CyApp.ActiveView;
+                ProgramWindow.Key(view, Keys.Escape);
+                window.InvokeToolClickEvent("77cc6101-81ea-49b0-a9ef-51d99f7b2747");
+                window.InvokeToolClickEvent("7a702fc3-054f-470c-af35-6a7f49d212f2");
+                ProgramWindow.Point(5, 1.5);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseSolarPanel panel = Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseSolarPanel>(false, null).Cast<BaseSolarPanel>());
+                List<Vector2> points = ((Torvolio.CyCore.ViewMan2D)view.ViewMap.ViewMan).ObjectV2DDictionary[panel].Cast<Torvolio.CyCore.V2D.V2DObject>()
+                    .Select(v => v.GetLines()).Where(l => l != null).SelectMany(l => l.Cast<Torvolio.CyMath.Geo2D.Line2>()).SelectMany(l => new[] { l.p1, l.p2 }).ToList();
+                Assert.NotEmpty(points);
+                Assert.All(points, p => Assert.True(p.GetDistanceTo(new Vector2(5, 1.5)) < 2, p.ToString()));
+            });
+        }
+
         /// <summary>The constructional parts' chimney, placed free by its buttons in the middle of a drawn roof, is
         /// assigned to the roof and reaches up through it, and the roof's surfaces get its cut-out at once (not only
         /// after Undo and Redo); Undo takes the chimney and the cut-out back.</summary>

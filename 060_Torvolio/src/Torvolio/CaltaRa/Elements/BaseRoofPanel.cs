@@ -523,7 +523,7 @@ namespace Torvolio.CaltaRa.Elements
 			if (!Util.NearZero(refNormalRotation))
 				poly2.Rotate(refNormalRotation);
 			//
-			Poly3 poly3 = poly2.Raise(AxisType.X, Plane.planeXZ);
+			Poly3 poly3 = poly2.Raise(AxisType.Y, Plane.planeXZ);
 			poly3.Rotate(Vector3.zeroVector, Vector3.unitX, -(RefNormalRotationXY + Math.PI / 2));
 			return poly3;
 		}
