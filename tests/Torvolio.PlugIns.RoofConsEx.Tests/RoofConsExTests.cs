@@ -544,6 +544,50 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
             });
         }
 
+        /// <summary>Whether the active plan draws the object: it holds a visible line of it.</summary>
+        static bool Drawn(BaseObject element)
+        {
+            var plan = ((ViewMan2D)CyApp.ActiveView.ViewMap.ViewMan).ObjectV2DDictionary;
+            return plan.ContainsKey(element) && plan[element].Cast<Torvolio.CyCore.V2D.V2DObject>().Any(v => v.Visible);
+        }
+
+        /// <summary>Roof verges on the front surface, clicked as in <see cref="AVergeIsPlacedOnThePickedSurface"/>; returns the
+        /// verges the document holds.</summary>
+        static List<BaseObject> Verges(Torvolio.ZenlaFen.MDIParent window)
+        {
+            Entry(window, "InsertRoofVerges", "howRoofVerges");
+            foreach (double[] at in new[] { new[] { 5.5, 1.5 }, new[] { 3.0, 1 }, new[] { 8.0, 1 }, new[] { 8.0, 0.5 }, new[] { 8.0, -1 } })
+                ClickAt(at[0], at[1]);
+            return CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofDragg>(false).Cast<BaseObject>().ToList();
+        }
+
+        /// <summary>Battens of the front surface: "With battens" ticked in their dialog, OK.</summary>
+        static void Battens(Torvolio.ZenlaFen.MDIParent window)
+        {
+            Entry(window, "InsertBattens", "BattensSingleSurfaces");
+            ProgramWindow.Answering(form =>
+            {
+                ProgramWindow.AllControls(form).OfType<CheckBox>().Single(c => c.Name == "chkWithBattens").Checked = true;
+                return ProgramWindow.Confirm(form);
+            }, () => ClickAt(5.5, 1.5));
+        }
+
+        /// <summary>Battens of the front surface and a verge on it: the plan draws both from their OK on, as it draws the
+        /// roof's timbers. (Nothing of either was drawn.)</summary>
+        [Fact]
+        public void ThePlanDrawsBattensAndVerges()
+        {
+            ProgramWindow.Run(window =>
+            {
+                DrawRoof(window);
+                Battens(window);
+                Assert.True(Drawn(Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BeamBattens>(false).Cast<BeamBattens>())), "the battens");
+                List<BaseObject> verges = Verges(window);
+                Assert.NotEmpty(verges);
+                Assert.All(verges, v => Assert.True(Drawn(v), "a verge"));
+            });
+        }
+
         /// <summary>The front surface's plane in the world (its surface raised to the roof's level); a bar on it lies within
         /// its height (0.2 m) of the plane.</summary>
         static Plane FrontPlane(BaseRoofShape roof)

@@ -8,6 +8,8 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
     using Torvolio.CyCore;
     using Torvolio.CyGUI.Base;
+    using Torvolio.CyGUI.Drawing;
+    using Torvolio.CyCore.Hatchures;
     using Torvolio.CyMath;
     using Torvolio.PrilaZo;
     using Torvolio.CyVisu.Public;
@@ -245,7 +247,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             if (this.solids.Count < 1) return;
             if (this.solidFacePolys == null) return;
 
-            base.Insert2DRep(viewMan);
+            this.InsertSolid2DRep(viewMan, new LineProperties(), new HatchFillProperties());
         }
 
         public override void Insert3DRep(ViewMan3D viewMan)

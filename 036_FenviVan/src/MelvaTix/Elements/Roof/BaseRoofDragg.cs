@@ -245,7 +245,7 @@ namespace FenviVan.MelvaTix.Elements.Roof {
          }
 
          if ((object)viewMan != null && (object)viewMan is ViewManTopView) {
-            viewMan.InsertPoly3(this, this.outlinePoly, new LineProperties(), new HatchFillProperties(), V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Snappable);
+            viewMan.InsertPoly3(this, this.outlinePoly, new LineProperties(), new HatchFillProperties(), V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Snappable);
          }
       }
 
