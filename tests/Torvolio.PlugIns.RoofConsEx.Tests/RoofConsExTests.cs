@@ -572,6 +572,29 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
             }, () => ClickAt(5.5, 1.5));
         }
 
+        /// <summary>A roof hole cut into the front surface and a verge on it, then battens of the front surface, then Undo: the
+        /// plan draws the hole and the verge again. (The roof Undo put back built its battens, not its holes and verges, which
+        /// draw nothing without their solids.)</summary>
+        [Fact]
+        public void ThePlanDrawsTheRoofHoleAndVergeAfterUndoOfBattens()
+        {
+            ProgramWindow.Run(window =>
+            {
+                DrawRoof(window);
+                Entry(window, "InsertRoofHole", "howRoofHoleRect");
+                ClickAt(5.5, 1.5);
+                ProgramWindow.Point(5, 1);
+                ProgramWindow.Point(6, 2);
+                Func<RoofOpening> hole = () => Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<RoofOpening>(false).Cast<RoofOpening>());
+                Assert.True(Drawn(hole()), "the hole");
+                Assert.NotEmpty(Verges(window));
+                Battens(window);
+                window.InvokeToolClickEvent("Undo");
+                Assert.True(Drawn(hole()), "the hole after Undo");
+                Assert.All(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofDragg>(false).Cast<BaseObject>(), v => Assert.True(Drawn(v), "a verge after Undo"));
+            });
+        }
+
         /// <summary>Battens of the front surface and a verge on it: the plan draws both from their OK on, as it draws the
         /// roof's timbers. (Nothing of either was drawn.)</summary>
         [Fact]

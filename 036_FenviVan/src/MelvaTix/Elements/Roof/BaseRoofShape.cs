@@ -2578,8 +2578,8 @@ namespace FenviVan.MelvaTix.Elements.Roof
         /// <summary>
         /// Undo and Redo of a change put the roof the step kept in its place (after Undo the roof's copy, CloneUndo,
         /// whose roof style is cleared and which has no solids): once the step's objects are all back, it is built as a
-        /// roof read from a file is, its beams (the timbers of the extended roof) and battens, copied without solids, too;
-        /// they went into the views without solids, so the views take the built tree again.
+        /// roof read from a file is, its beams (the timbers of the extended roof), battens, holes and verges, copied without
+        /// solids, too; they went into the views without solids, so the views take the built tree again.
         /// </summary>
         protected override void OnDocumentUndoRedo(Document sender, UndoRedoData undoRedoData)
         {
@@ -2590,7 +2590,8 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 foreach (IBaseObject child in FindChildren(null, true))
                 {
                     (child as AECNcNodeElement)?.OnReconstructSolidGeometry();
-                    (child as BeamBattens)?.ConstructSolidGeometry();
+                    if (child is BeamBattens || child is RoofOpening || child is BaseRoofDragg)
+                        ((AECElement)child).ConstructSolidGeometry();
                 }
                 RemoveFromViewMans(Document.UndoMode.None);
                 InsertToViewMans();
