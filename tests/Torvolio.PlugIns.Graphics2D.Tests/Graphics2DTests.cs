@@ -227,6 +227,68 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
             });
         }
 
+        /// <summary>A closed polygon's properties dialog; its border line preview clicked opens the line properties dialog,
+        /// whose New line type makes a line "Dashes" of one segment (length 4, distance 2): the line is chosen, and the
+        /// edit button's text fits the button (it showed a whole sentence, cut to "Edit the chosen").</summary>
+        [Fact]
+        public void TheEditButtonOfANewLineTypeShowsATextThatFits()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocumentWithTool(window, "Polygon");
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("PolygonHow1").ToString());
+                foreach (Vector3 p in new[] { new Vector3(0, 0, 0), new Vector3(1, 0, 0), new Vector3(1, 1, 0), new Vector3(0, 0, 0) })
+                    ProgramWindow.Point(p.x, p.y);
+                ProgramWindow.Key(view, Keys.Enter);
+                CyApp.ActiveDocument.SelectObjects(new SelectionList { new Selection(Assert.Single(Drawn<BasePoly>(view)), 0.0) }, true);
+                int step = 0;
+                string chosen = null, shown = null;
+                int needed = 0, width = 0;
+                // each step answers its own dialog: a click that opens the next dialog is posted, a button returned confirms
+                Action<Form, Control> click = (form, control) => form.BeginInvoke((MethodInvoker)(() => typeof(Control).GetMethod("OnClick",
+                    System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).Invoke(control, new object[] { EventArgs.Empty })));
+                ProgramWindow.Answering(form =>
+                {
+                    List<Control> controls = ProgramWindow.AllControls(form).ToList();
+                    Func<string, Control> named = name => controls.Single(c => c.Name == name);
+                    Type line = typeof(Torvolio.CyGUI.Drawing.LinePropertiesDialog), type = typeof(Torvolio.CyGUI.Drawing.UserPenTypeDialog);
+                    Type[] dialogs = { typeof(Form), line, type, typeof(Torvolio.CyGUI.Drawing.SegmentDialog), type, line, typeof(Form) };
+                    bool properties = controls.OfType<Torvolio.CyGUI.Drawing.LinePropertiesPreview>().Any();
+                    // (and only once the dialog of the step before is closed: so many dialogs are open)
+                    int open = System.Windows.Forms.Application.OpenForms.Cast<Form>().Count(f => f.Modal && f.Visible);
+                    if (step >= dialogs.Length || !dialogs[step].IsInstanceOfType(form) || (dialogs[step] == typeof(Form)) != properties
+                        || open != new[] { 1, 2, 3, 4, 3, 2, 1 }[step])
+                        return null;
+                    if (step == 0)
+                        click(form, controls.OfType<Torvolio.CyGUI.Drawing.LinePropertiesPreview>().First(p => p.Visible));
+                    else if (step == 1)
+                        click(form, named("btnNewLineType"));
+                    else if (step == 2)
+                    {
+                        named("txtName").Text = "Dashes";
+                        click(form, named("btnNewSegment"));
+                    }
+                    else if (step == 3)
+                    {
+                        ((NumericUpDown)named("numLength")).Value = 4;
+                        ((NumericUpDown)named("numDistance")).Value = 2;
+                    }
+                    else if (step == 5)
+                    {
+                        Button edit = (Button)named("btnEditLine");
+                        chosen = named("lblLineNameValue").Text;
+                        shown = edit.Text;
+                        needed = TextRenderer.MeasureText(edit.Text, edit.Font).Width;
+                        width = edit.Width;
+                    }
+                    return step++ >= 3 ? ProgramWindow.Confirm(form) : null;
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                Assert.Equal(7, step);
+                Assert.Equal("Dashes", chosen);
+                Assert.True(needed < width, "'" + shown + "' needs " + needed + " px in " + width + " px");
+            });
+        }
+
         /// <summary>The Line of the 2D graphics, then a single dimension placed from its button while the line's How tools
         /// are shown, then Line again: the line tool starts (the dimension's button unchecked the line's How tools, and Line
         /// started nothing, also when pressed again).</summary>

@@ -33,6 +33,8 @@ namespace Torvolio.ZenlaFen.Tests
             Page(() => new Torvolio.CyGUI.Drawing.FillPropertiesPage(), "pickImage", "lblImagePath"),
             Page(() => new Torvolio.CyGUI.Drawing.LinePropertiesDialog(), "lblLineNameValue"),
             Page(() => new Torvolio.CyGUI.Drawing.SegmentDialog()),
+            // the line type dialog, as the line properties dialog's New line type opens it
+            Page(() => new Torvolio.CyGUI.Drawing.UserPenTypeDialog(-1, false)),
             Page(() => new Torvolio.CyGUI.Controls.BoundsEditor()),
             Page(() => new Torvolio.CyGUI.Controls.TransformEditor()),
             Page(() => new Torvolio.CyGUI.Controls.TextDataControl()),

@@ -51,7 +51,7 @@ namespace Torvolio.CyGUI.Resources {
         }
         
         /// <summary>
-        ///   Looks up a localized string similar to Edit the chosen pre-defined line type&apos;s properties..
+        ///   Looks up a localized string similar to Edit line.
         /// </summary>
         internal static string btnEditLineType {
             get {
@@ -60,7 +60,7 @@ namespace Torvolio.CyGUI.Resources {
         }
         
         /// <summary>
-        ///   Looks up a localized string similar to Edit the properties of the chosen pre-defined line type..
+        ///   Looks up a localized string similar to Edit pre-defined.
         /// </summary>
         internal static string btnEditPreDefindedLineType {
             get {
