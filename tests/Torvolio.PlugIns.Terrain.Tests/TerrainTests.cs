@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
 using Torvolio.CaltaRa;
@@ -238,6 +239,30 @@ namespace Torvolio.PlugIns.Terrain.Tests
             });
         }
 
+        /// <summary>The north arrow button in a plan view: in its dialog the option "Direction from list", chosen after the
+        /// other, turns on the list of directions and turns off the turn buttons. (The captions stood the wrong way round:
+        /// "Fixed direction" turned on the list, "Direction from list" the turn buttons.)</summary>
+        [Fact]
+        public void TheNorthArrowsOptionNamedForTheListTurnsTheListOn()
+        {
+            ProgramWindow.Run(window =>
+            {
+                NewDocument(window);
+                window.InvokeToolClickEvent("New2DView");
+                bool[] enabled = null;
+                ProgramWindow.Answering(dialog =>
+                {
+                    List<Control> controls = ProgramWindow.AllControls(dialog).ToList();
+                    // the other option first, then the one named for the list
+                    foreach (RadioButton option in controls.OfType<RadioButton>().OrderBy(r => r.Text == "Direction from list"))
+                        option.PerformClick();
+                    enabled = new[] { controls.Single(c => c.Name == "cboRot").Enabled, controls.Single(c => c.Name == "pnlNorthFixed").Enabled };
+                    return ProgramWindow.Confirm(dialog);
+                }, () => window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("NorthArrow").ToString()));
+                Assert.Equal(new[] { true, false }, enabled);
+            });
+        }
+
         /// <summary>The north arrow button in a plan view, the direction of 90° chosen in its dialog and OK: the open plan
         /// draws the arrow turned, the strokes of its "N" across the plan's y axis. (It kept drawing it pointing north.)</summary>
         [Fact]
@@ -261,7 +286,7 @@ namespace Torvolio.PlugIns.Terrain.Tests
         }
 
         /// <summary>A north arrow placed with its button, selected and Edit/Properties: the user chooses a free direction
-        /// ("Direction from list"), types 90 into the rotation field and -2 into its Y and confirms with OK: the arrow turns
+        /// ("Free direction"), types 90 into the rotation field and -2 into its Y and confirms with OK: the arrow turns
         /// 90° and stands at y = -2, below the origin. (The rotation field had no value type: it took the 90 as radians and
         /// turned the arrow 5156.62°; the position fields took only 0 to 100 and made the -2 a 0.)</summary>
         [Fact]
