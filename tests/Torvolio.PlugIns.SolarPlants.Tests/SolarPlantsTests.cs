@@ -201,6 +201,58 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
             });
         }
 
+        /// <summary>Modules on a roof; in the evaluation dialog the user ticks the results page's widget box: the widget's
+        /// heading names its value (it read "Text"); the box is unticked again. On the parameters page each rate and each
+        /// limit of the reimbursement table stands in order beside its label (the limits had none, the rates read Level1,
+        /// Level3, Level2), and each label of the yield and losses stands beside its field or is a note across its group
+        /// that does not read its own name ("Yield unit" and "Common losses description" stood beside nothing).</summary>
+        [Fact]
+        public void TheWidgetAndTheParametersPageNameEachValueBesideIt()
+        {
+            ProgramWindow.Run(window =>
+            {
+                NewDocumentWithRoof(window);
+                window.InvokeToolClickEvent(OnRoof);
+                window.InvokeToolClickEvent(OnRoofHow);
+                ProgramWindow.Point(5, 1.5);
+                string heading = null;
+                List<string> order = null, unlabelled = new List<string>();
+                ProgramWindow.Answering(form =>
+                {
+                    CheckBox widget = (CheckBox)ProgramWindow.AllControls(form).Single(c => c.Name == "chkShowSolarWidget");
+                    widget.Checked = true;
+                    heading = ProgramWindow.AllControls(System.Windows.Forms.Application.OpenForms.OfType<SolarWidget>().Single()).Single(c => c.Name == "lblText").Text;
+                    // (unticked again: the widget shown makes yield data in every new document)
+                    widget.Checked = false;
+                    CyDialogPageContainer pages = ProgramWindow.AllControls(form).OfType<CyDialogPageContainer>().Single();
+                    pages.SelectedPageNode = pages.PageNodes.Cast<CyPageNode>().Single(n => n.DialogPage is SolarResultParameterPage);
+                    Control table = ProgramWindow.AllControls(form).Single(c => c.Name == "paramsPanel").Controls[0];
+                    order = table.Controls.OfType<CyGUI.Controls.NumericEditor>().OrderBy(c => c.Top).Select(c => c.Name).ToList();
+                    foreach (Control group in new[] { table }.Concat(ProgramWindow.AllControls(form).Where(c => c.Name == "grpYield" || c.Name == "grpSystemLosses")))
+                        unlabelled.AddRange(Unlabelled(group));
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent(Evaluation));
+
+                Assert.Equal("Energy yield per year", heading);
+                Assert.Equal(Enumerable.Range(1, 4).SelectMany(i => new[] { "numLevel" + i, "numBoundary" + i }), order);
+                Assert.Empty(unlabelled);
+            });
+        }
+
+        /// <summary>The labels of a group that stand beside no field of their row and are no note across the group, or that
+        /// read their own name; and the fields that have no label beside them.</summary>
+        static IEnumerable<string> Unlabelled(Control group)
+        {
+            List<Control> shown = group.Controls.Cast<Control>().Where(c => c.Visible).ToList();
+            Func<Control, Control, bool> beside = (label, field) => label.Right <= field.Left && label.Top < field.Bottom && label.Bottom > field.Top;
+            foreach (Label label in shown.OfType<Label>())
+                if (!shown.Any(f => !(f is Label) && beside(label, f))
+                    && (label.Width < group.Width / 2 || label.Text.Replace(" ", "").ToLower() == label.Name.Substring(3).ToLower()))
+                    yield return label.Name + " '" + label.Text + "'";
+            foreach (Control field in shown.Where(c => !(c is Label) && !shown.OfType<Label>().Any(l => beside(l, c))))
+                yield return field.Name;
+        }
+
         /// <summary>On a flat roof in the plan view: the solar category's area drop-down, its rectangle entry (the
         /// plane first, then two corners clicked) places a solar area of about 10 m x 6 m; the module grid
         /// drop-down's single row entry (a click beside the area chooses nothing, a click on its edge chooses it, the

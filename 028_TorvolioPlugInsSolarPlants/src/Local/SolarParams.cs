@@ -32,6 +32,10 @@ namespace Torvolio.PlugIns.SolarPlants.Local
 		private Label lblLevel4;
 		private NumericEditor numBoundary4;
 		private NumericEditor numLevel4;
+		private Label lblBoundary1;
+		private Label lblBoundary2;
+		private Label lblBoundary3;
+		private Label lblBoundary4;
 
 		//Properties ---------------------------------------------
         /// <summary>
@@ -179,6 +183,10 @@ namespace Torvolio.PlugIns.SolarPlants.Local
 			this.lblLevel4 = new System.Windows.Forms.Label();
 			this.numBoundary4 = new Torvolio.CyGUI.Controls.NumericEditor();
 			this.numLevel4 = new Torvolio.CyGUI.Controls.NumericEditor();
+			this.lblBoundary1 = new System.Windows.Forms.Label();
+			this.lblBoundary2 = new System.Windows.Forms.Label();
+			this.lblBoundary3 = new System.Windows.Forms.Label();
+			this.lblBoundary4 = new System.Windows.Forms.Label();
 			((System.ComponentModel.ISupportInitialize)(this.numBoundary2)).BeginInit();
 			((System.ComponentModel.ISupportInitialize)(this.numBoundary1)).BeginInit();
 			((System.ComponentModel.ISupportInitialize)(this.numBoundary3)).BeginInit();
@@ -293,6 +301,26 @@ namespace Torvolio.PlugIns.SolarPlants.Local
 			this.numLevel4.ValueType = Torvolio.CyGUI.Controls.NumericValueType.CurrencyValue;
 			this.numLevel4.ValueChanged += new System.EventHandler(this.valueChanged);
 			// 
+			// lblBoundary1
+			// 
+			resources.ApplyResources(this.lblBoundary1, "lblBoundary1");
+			this.lblBoundary1.Name = "lblBoundary1";
+			// 
+			// lblBoundary2
+			// 
+			resources.ApplyResources(this.lblBoundary2, "lblBoundary2");
+			this.lblBoundary2.Name = "lblBoundary2";
+			// 
+			// lblBoundary3
+			// 
+			resources.ApplyResources(this.lblBoundary3, "lblBoundary3");
+			this.lblBoundary3.Name = "lblBoundary3";
+			// 
+			// lblBoundary4
+			// 
+			resources.ApplyResources(this.lblBoundary4, "lblBoundary4");
+			this.lblBoundary4.Name = "lblBoundary4";
+			// 
 			// SolarParams
 			// 
 			resources.ApplyResources(this, "$this");
@@ -309,6 +337,10 @@ namespace Torvolio.PlugIns.SolarPlants.Local
 			this.Controls.Add(this.lblLevel2);
 			this.Controls.Add(this.lblLevel3);
 			this.Controls.Add(this.lblLevel1);
+			this.Controls.Add(this.lblBoundary1);
+			this.Controls.Add(this.lblBoundary2);
+			this.Controls.Add(this.lblBoundary3);
+			this.Controls.Add(this.lblBoundary4);
 			this.Name = "SolarParams";
 			((System.ComponentModel.ISupportInitialize)(this.numBoundary2)).EndInit();
 			((System.ComponentModel.ISupportInitialize)(this.numBoundary1)).EndInit();
