@@ -200,10 +200,11 @@ namespace Torvolio.PlugIns.ConstructionalParts
           wall.Props.CenterLineAdjustmentType = adjustment;
           wall.LayoutProps.CopyValuesFrom(source.LayoutProps);
           // Uses 1 when there is no centre-line adjustment or the wall is not an outer wall;
-          // otherwise Outside gives 2 and any other adjustment gives 0.
+          // otherwise Inside gives 2 (the inner face stays) and any other adjustment gives 0 (the
+          // outer face stays).
           wall.Props.RelatedWallSide = adjustment == CenterlineAdjustmentType.None || !wall.IsOuterWall()
                                          ? 1
-                                         : adjustment == CenterlineAdjustmentType.Outside ? 2 : 0;
+                                         : adjustment == CenterlineAdjustmentType.Inside ? 2 : 0;
           wall.Thickness = source.Thickness;
 
           // The offset is copied before the adjustment vector is reset to zero below, so the

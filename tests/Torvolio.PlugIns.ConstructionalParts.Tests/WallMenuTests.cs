@@ -1,8 +1,10 @@
+using System;
 using System.Collections.Generic;
 using System.Drawing;
 using System.Linq;
 using System.Windows.Forms;
 using Torvolio.CaltaRa.Elements;
+using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CyCore;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyGUI.Drawing;
@@ -21,21 +23,66 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
         /// the outer wall is selected.</summary>
         static BaseWall TwoWalls(MDIParent window, View2D view, out BaseWall inner)
         {
-            ConstructionalPartsTests.ClickPlugInTool(window, view, "WallOuter", "WallHow1");
-            ProgramWindow.Point(0, 0);
-            ProgramWindow.Point(6, 0);
-            ProgramWindow.Key(view, Keys.Escape);
-            ProgramWindow.Key(view, Keys.Escape);
-            ConstructionalPartsTests.ClickPlugInTool(window, view, "WallCarryingInner", "WallHow1");
-            ProgramWindow.Point(0, 3);
-            ProgramWindow.Point(4, 3);
-            ProgramWindow.Key(view, Keys.Escape);
-            ProgramWindow.Key(view, Keys.Escape);
-            List<BaseWall> walls = ConstructionalPartsTests.Inserted<BaseWall>(view);
-            BaseWall outer = walls.Single(w => w.CenterLine.p1.y == 0);
-            inner = walls.Single(w => w != outer);
+            BaseWall outer = Draw(window, view, "WallOuter", 0, 0, 6, 0);
+            inner = Draw(window, view, "WallCarryingInner", 0, 3, 4, 3);
             CyApp.ActiveDocument.SelectObject(outer, true);
             return outer;
+        }
+
+        /// <summary>Walls of a kind drawn with the wall tool through the points (x, y, x, y...), then Escape; the last
+        /// wall drawn.</summary>
+        static BaseWall Draw(MDIParent window, View2D view, string what, params double[] points)
+        {
+            ConstructionalPartsTests.ClickPlugInTool(window, view, what, "WallHow1");
+            for (int i = 0; i < points.Length; i += 2)
+                ProgramWindow.Point(points[i], points[i + 1]);
+            ProgramWindow.Key(view, Keys.Escape);
+            ProgramWindow.Key(view, Keys.Escape);
+            return ConstructionalPartsTests.Inserted<BaseWall>(view).Last();
+        }
+
+        /// <summary>Change layout from the selected wall (its menu): the user's clicks in the dialog one after the
+        /// other, then OK.</summary>
+        static void ChangeLayout(View2D view, params Action<Form>[] clicks)
+        {
+            int done = 0;
+            Assert.Single(ProgramWindow.Answering(form =>
+            {
+                if (done == clicks.Length)
+                    return ProgramWindow.Confirm(form);
+                Action<Form> click = clicks[done++];
+                form.BeginInvoke((MethodInvoker)(() => click(form)));
+                return null;
+            }, Entry(view, "Change layout").PerformClick));
+        }
+
+        /// <summary>A click on the dialog's row of walls of a type, or (no type) on the header of its type column (the
+        /// button pressed, released and the click).</summary>
+        static Action<Form> Row(WallType? type)
+        {
+            return form =>
+            {
+                DataGridView walls = ProgramWindow.AllControls(form).OfType<DataGridView>().Single(g => g.Name == "dgvTargetWalls");
+                int row = type == null ? -1 : walls.Rows.Cast<DataGridViewRow>()
+                    .Single(r => (string)r.Cells[0].Value == BaseWallProperties.GetTypeDescription((int)type)).Index;
+                Rectangle cell = walls.GetCellDisplayRectangle(0, row, false);
+                ProgramWindow.Click(walls, cell.X + cell.Width / 2, cell.Y + cell.Height / 2);
+                ProgramWindow.Mouse(walls, "MouseClick", cell.X + cell.Width / 2, cell.Y + cell.Height / 2);
+            };
+        }
+
+        /// <summary>The dark pixels of a control as the screen shows it.</summary>
+        static int Dark(Control control)
+        {
+            ProgramWindow.Wait(300);
+            control.Refresh();
+            Rectangle screen = control.RectangleToScreen(control.ClientRectangle);
+            using (Bitmap shot = new Bitmap(screen.Width, screen.Height))
+            {
+                using (Graphics graphics = Graphics.FromImage(shot))
+                    graphics.CopyFromScreen(screen.Location, Point.Empty, screen.Size);
+                return Enumerable.Range(0, shot.Width * shot.Height).Count(i => shot.GetPixel(i % shot.Width, i / shot.Width).GetBrightness() < 0.5f);
+            }
         }
 
         /// <summary>The entry of the menu that a right click in the plan opens, as the view has it built.</summary>
@@ -74,10 +121,64 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
-        /// <summary>The wall's Edit 2D representation: its dialog's preview draws the wall's layer; a click on the layer's
-        /// row opens its fill, where Hatch and the seventh hatch style are chosen; OK in both gives the wall that fill and
-        /// its plan draws it. (The wall kept its fill: its material took no values from an equal material; the preview's
-        /// lines were not drawn.)</summary>
+        /// <summary>Change layout keeps the line that its choice names: the outer walls of a closed plan, given the
+        /// carrying inner wall's layout with "Inner", keep their inner faces, and a free-standing not carrying wall,
+        /// given it with "Axis" (the default), keeps its axis. (Axis moved the wall and Inner kept the outer face: the
+        /// dialog's values stood under names of their own, which the step that applies them did not read as theirs, and
+        /// that step took Inside for the outer face.)</summary>
+        [Fact]
+        public void ChangeLayoutKeepsTheAxisOrTheFaceItsChoiceNames()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = ConstructionalPartsTests.NewDocument(window);
+                BaseWall free = Draw(window, view, "WallNotCarryingInner", 0, -2, 4, -2);
+                BaseWall outer = Draw(window, view, "WallOuter", 0, 0, 6, 0, 6, 4, 0, 4, 0, 0);
+                outer = ConstructionalPartsTests.Inserted<BaseWall>(view).Single(w => w.CenterLine.p1.y == 0 && w.CenterLine.p2.y == 0);
+                double innerFace = outer.Thickness / 2;
+                BaseWall carrying = Draw(window, view, "WallCarryingInner", 1, 2, 5, 2);
+                CyApp.ActiveDocument.SelectObject(carrying, true);
+
+                ChangeLayout(view, Row(WallType.Outer), form => ProgramWindow.AllControls(form).OfType<RadioButton>().Single(o => o.Name == "optInner").PerformClick());
+                Assert.Equal(carrying.Thickness, outer.Thickness, 6);
+                Assert.Equal(innerFace, outer.CenterLine.p1.y + outer.Thickness / 2, 6);
+
+                ChangeLayout(view, Row(WallType.NotCarryingInner));
+                Assert.Equal(carrying.Thickness, free.Thickness, 6);
+                Assert.Equal(-2, free.CenterLine.p1.y, 6);
+            });
+        }
+
+        /// <summary>Change layout from the carrying inner wall, its dialog's walls sorted by their type (a click on the
+        /// column's header) and the not carrying row chosen: the not carrying wall takes the layout, the outer wall
+        /// keeps its own; the dialog's preview draws the layout passed on. (The chosen row's place was taken as the
+        /// type's place in the list of types, so the outer wall took it; the preview stayed white, drawing nothing.)</summary>
+        [Fact]
+        public void ChangeLayoutChangesTheWallsOfTheRowChosen()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = ConstructionalPartsTests.NewDocument(window);
+                BaseWall carrying;
+                BaseWall outer = TwoWalls(window, view, out carrying);
+                double thickness = outer.Thickness;
+                BaseWall notCarrying = Draw(window, view, "WallNotCarryingInner", 0, 2, 4, 2);
+                CyApp.ActiveDocument.SelectObject(carrying, true);
+                int drawn = -1;
+
+                ChangeLayout(view, form => drawn = Dark(ProgramWindow.AllControls(form).OfType<Torvolio.CaltaRa.Controls.Layer.LayoutPreview>().Single()),
+                    Row(null), Row(WallType.NotCarryingInner));
+                Assert.Equal(thickness, outer.Thickness, 6);
+                Assert.Equal(carrying.Thickness, notCarrying.Thickness, 6);
+                Assert.True(drawn > 100, drawn + " dark pixels in the preview");
+            });
+        }
+
+        /// <summary>The wall's Edit 2D representation: its dialog, titled as the entry, draws the wall's layer in its
+        /// preview; a click on the layer's row opens its fill, where Hatch and the seventh hatch style are chosen; OK in
+        /// both gives the wall that fill and its plan draws it. (The wall kept its fill: its material took no values from
+        /// an equal material; the preview's lines were not drawn; the dialog read "Edit layout rep" and its check box
+        /// "Transfer2D rep".)</summary>
         [Fact]
         public void EditTwoDRepresentationGivesTheWallAndItsPlanTheChosenFill()
         {
@@ -88,6 +189,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 BaseWall wall = TwoWalls(window, view, out inner);
                 int drawn = -1;
                 bool clicked = false;
+                string texts = null;
                 System.Drawing.Drawing2D.HatchStyle chosen = 0;
                 List<string> answered = ProgramWindow.Answering(form =>
                 {
@@ -103,17 +205,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                     Wall.WallLayoutWizard.EditLayoutRepDialog dialog = (Wall.WallLayoutWizard.EditLayoutRepDialog)form;
                     if (!clicked)
                     {
+                        texts = form.Text + " / " + controls.OfType<CheckBox>().Single(c => c.Name == "chkTransfer2DRep").Text;
                         // the preview as the screen shows it once the dialog is up: the dark pixels of the layer's lines
-                        ProgramWindow.Wait(300);
-                        Control preview = controls.OfType<Torvolio.CaltaRa.Controls.Layer.LayoutPreview>().Single();
-                        preview.Refresh();
-                        Rectangle screen = preview.RectangleToScreen(preview.ClientRectangle);
-                        using (Bitmap shot = new Bitmap(screen.Width, screen.Height))
-                        {
-                            using (Graphics graphics = Graphics.FromImage(shot))
-                                graphics.CopyFromScreen(screen.Location, Point.Empty, screen.Size);
-                            drawn = Enumerable.Range(0, shot.Width * shot.Height).Count(i => shot.GetPixel(i % shot.Width, i / shot.Width).GetBrightness() < 0.5f);
-                        }
+                        drawn = Dark(controls.OfType<Torvolio.CaltaRa.Controls.Layer.LayoutPreview>().Single());
                         DataGridView layers = controls.OfType<DataGridView>().Single();
                         Rectangle cell = layers.GetCellDisplayRectangle(0, 0, false);
                         clicked = true;
@@ -124,6 +218,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                     return dialog.LayoutProps.Materials[0].FillStyle.FillStyle == FillStyle.Hatch ? ProgramWindow.Confirm(form) : null;
                 }, Entry(view, "Edit 2D representation").PerformClick);
                 Assert.Equal(2, answered.Count);
+                Assert.Equal("Edit 2D representation / Transfer the 2D representation", texts);
                 Assert.True(drawn > 100, drawn + " dark pixels in the preview");
 
                 FillProperties fill = wall.LayoutProps.Materials[0].FillStyle;

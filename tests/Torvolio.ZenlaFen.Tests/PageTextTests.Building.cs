@@ -60,6 +60,7 @@ namespace Torvolio.ZenlaFen.Tests
                 Parts.Concat(new[] { "aecMaterialSelector", "aecMaterialSelectorFold", "fileSelShutters", "fileSelFittings" }).ToArray()),
             Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Openings.HolePropertiesPage"), Parts),
             Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Wall.ToolNumericInputControl", new object[] { null }), Parts),
+            Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard.TransferWallLayoutDialog"), Parts),
         };
 
         /// <summary>A new roof's properties, with which the battens and hall purlins of all surfaces open their dialog.</summary>

@@ -225,29 +225,27 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
                 for (int i = 0; i < editData.WallLayoutTypes.Count; i++)
                 {
                     WallLayoutType wallLayoutType = editData.WallLayoutTypes[i];
-                    // The type containing the source wall is not listed, so grid rows and
-                    // WallLayoutTypes indexes differ after that entry.
+                    // The type containing the source wall is not listed; each row keeps its type.
                     if (wallLayoutType.Walls.Contains(LayoutProps.Parent as BaseWall))
                     {
                         index = i;
                     }
                     else
                     {
-                        dgvTargetWalls.Rows.Add(new object[]
+                        int row = dgvTargetWalls.Rows.Add(new object[]
                         {
                             BaseWallProperties.GetTypeDescription((int)wallLayoutType.WallType),
                             wallLayoutType.Thickness,
                             wallLayoutType.LayoutProps.CreatePreviewImage(100, 100, true, 100, 100)
                         });
+                        dgvTargetWalls.Rows[row].Tag = wallLayoutType;
                     }
                 }
             }
 
             // Assumes at least one row and one layout type; an empty list throws here.
             dgvTargetWalls.Rows[0].Selected = true;
-            // Selects the first layout type, which is the source's own type when it sits at index
-            // 0, though row 0 shows a different one.
-            targetType = editData.WallLayoutTypes[0];
+            targetType = (WallLayoutType)dgvTargetWalls.Rows[0].Tag;
             SelectWallTypeRow(index);
         }
 
@@ -260,9 +258,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
         private void dgvTargetWalls_SelectionChanged(object sender, DataGridViewCellEventArgs e)
         {
             SelectWallTypeRow(e.RowIndex);
-            // Uses the grid row index directly into WallLayoutTypes, which is shifted by the
-            // skipped source type.
-            targetType = editData.WallLayoutTypes[e.RowIndex];
+            targetType = (WallLayoutType)dgvTargetWalls.Rows[e.RowIndex].Tag;
         }
 
         /// <summary>
@@ -558,7 +554,6 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
             this.layoutPreview.BackColor = System.Drawing.Color.White;
             this.layoutPreview.Cursor = System.Windows.Forms.Cursors.Hand;
             this.layoutPreview.DisablePainting = false;
-            this.layoutPreview.DrawGraphics = false;
             this.layoutPreview.HideLineWidth = false;
             this.layoutPreview.IgnoreRotation = false;
             resources.ApplyResources(this.layoutPreview, "layoutPreview");

@@ -147,8 +147,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
                     {
                         targetWall.AdjustmentType = optLayer.Checked ? CenterlineAdjustmentType.Adhere
                             : optAxis.Checked ? CenterlineAdjustmentType.Center
-                                : optInner.Checked ? CenterlineAdjustmentType.Outer
-                                : CenterlineAdjustmentType.Inner;
+                                : optInner.Checked ? CenterlineAdjustmentType.Inner
+                                : CenterlineAdjustmentType.Outer;
                     }
 
                     result = UpdateDialogDataResult.SuccessAndStop;
@@ -159,8 +159,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
                     {
                         optAxis.Checked = targetWall.AdjustmentType == CenterlineAdjustmentType.Center;
                         optLayer.Checked = targetWall.AdjustmentType == CenterlineAdjustmentType.Adhere;
-                        optInner.Checked = targetWall.AdjustmentType == CenterlineAdjustmentType.Outer;
-                        optOuter.Checked = targetWall.AdjustmentType == CenterlineAdjustmentType.Inner;
+                        optInner.Checked = targetWall.AdjustmentType == CenterlineAdjustmentType.Inner;
+                        optOuter.Checked = targetWall.AdjustmentType == CenterlineAdjustmentType.Outer;
                     }
 
                     result = UpdateDialogDataResult.Success;

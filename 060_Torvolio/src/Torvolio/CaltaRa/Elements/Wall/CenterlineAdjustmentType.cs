@@ -9,7 +9,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 		Outside,
 		Inside,
 		Layer,
-		// The first commit's callers name these; each has its own value.
-		Adhere, Center, Inner, None, Outer,
+		// The first commit's callers name these for the same lines.
+		Adhere = Layer, Center = Axis, Inner = Inside, None = Axis, Outer = Outside,
 	}
 }
