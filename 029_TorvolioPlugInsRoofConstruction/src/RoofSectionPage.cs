@@ -93,7 +93,10 @@ namespace Torvolio.PlugIns.RoofConstruction
         /// </summary>
         private void InitializeRoofSectionPage()
         {
+            // the section's title, which the resources' "Roof section" would replace
+            string title = Text;
             InitializeComponent();
+            Text = title;
             if (rst != null)
                 cboSectionType.InitializeContent(rst);
             else

@@ -318,6 +318,35 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
             });
         }
 
+        /// <summary>The roof's properties (Edit/Properties on the selected roof) list its sections as Roof section 1 to 4,
+        /// each with its Jamb sill and Inferior purlin page, and its wood construction and verge pages read Purlin height
+        /// and Always visible. (They read their resource names: "Roof section title", "Jamp sill" and "Jamp sill page",
+        /// "Jamp sill inf purlin", "Height be", "Allways visible".)</summary>
+        [Fact]
+        public void TheRoofsPropertiesNameItsSectionPagesAndFields()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseRoofShape roof = DrawRoof(window, out int pages);
+                CyApp.ActiveDocument.SelectObject(roof, true);
+                List<string> names = new List<string>(), fields = new List<string>();
+                Assert.Single(ProgramWindow.Answering(form =>
+                {
+                    CyPageDialog dialog = (CyPageDialog)form;
+                    foreach (CyPageNode node in Nodes(dialog.PageContainer.PageNodes))
+                    {
+                        dialog.PageContainer.SelectedPageNode = node;
+                        names.Add(node.Text + (node.DialogPage.Text == node.Text ? "" : " / " + node.DialogPage.Text));
+                        fields.AddRange(ProgramWindow.AllControls(node.DialogPage).Where(c => c.Name == "lblHeightBE" || c.Name == "optAllwaysVisible").Select(c => c.Text));
+                    }
+                    return ProgramWindow.AllControls(form).OfType<Button>().First(b => b.Text == "Cancel");
+                }, () => window.InvokeToolClickEvent("EditProperties")));
+                Assert.Equal(Enumerable.Range(1, 4).SelectMany(i => new[] { "Roof section " + i, "Jamb sill", "Inferior purlin" }),
+                    names.SkipWhile(n => !n.StartsWith("Roof section")));
+                Assert.Equal(new[] { "Purlin height", "Always visible" }, fields);
+            });
+        }
+
         /// <summary>The pages of a dialog's page tree, depth first.</summary>
         static IEnumerable<CyUserDialogPage> Pages(CyPageNodeCollection nodes)
         {

@@ -151,6 +151,37 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
             });
         }
 
+        /// <summary>The properties (Edit/Properties) of a box and of a subtraction placed in the plan: the box's material box
+        /// shows its material by name (it showed the type name of its items, which gave no text of their own), and the
+        /// top page's 2D group of each reads 2D view (it read "View2 d").</summary>
+        [Fact]
+        public void TheSolidsPagesShowTheMaterialsNameAndThe2DView()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseSolidConstruction box = PlaceBox(window, out double volume, out double width);
+                View2D view = (View2D)window.ActiveMdiChild;
+                Click(window, "Solid subtraction by rectangle");
+                ProgramWindow.Key(view, System.Windows.Forms.Keys.Escape);
+                ClickAt(view, new Vector3(6, 0, 0), System.Windows.Forms.MouseButtons.Left);
+                ClickAt(view, new Vector3(8, 2, 0), System.Windows.Forms.MouseButtons.Left);
+                Application.ActiveDocument.ToolStack.AbortAllTools();
+                System.Collections.Generic.List<string> shown = new System.Collections.Generic.List<string>();
+                foreach (BaseObject solid in new BaseObject[] { box, Application.ActiveFoil.BaseObjectList.OfType<BaseSolidSubtraction>().Single() })
+                {
+                    Application.ActiveDocument.SelectObject(solid, true);
+                    Assert.Single(ProgramWindow.Answering(form =>
+                    {
+                        ((Torvolio.CyGUI.Base.CyPageDialog)form).PageContainer.SelectedPageNode = ((Torvolio.CyGUI.Base.CyPageDialog)form).PageContainer.PageNodes[0];
+                        foreach (string name in new[] { "cboMaterial", "grpView2D" })
+                            shown.AddRange(ProgramWindow.AllControls(form).Where(c => c.Name == name).Select(c => c.Text));
+                        return ProgramWindow.Confirm(form);
+                    }, () => window.InvokeToolClickEvent("EditProperties")));
+                }
+                Assert.Equal(new[] { ((Torvolio.CaltaRa.Materials.IAECMaterial)box.SolidProps.Materials[0]).Name, "2D view", "2D view" }, shown);
+            });
+        }
+
         /// <summary>Width, depth and height typed on a box's page of its properties (Edit/Properties, OK).</summary>
         static void TypeSize(MDIParent window, BaseSolidConstruction box, params double[] size)
         {

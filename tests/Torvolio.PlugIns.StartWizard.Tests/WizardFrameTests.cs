@@ -128,7 +128,8 @@ namespace Torvolio.PlugIns.StartWizard.Tests
         }
 
         /// <summary>The rectangle picked on step 2: the floor plan step shows only the lengths 1 and 2, as its
-        /// picture, and takes them (it hid lengths 3 and 4 for a room type of another name that nothing wrote).</summary>
+        /// picture, and takes them in metres (it hid lengths 3 and 4 for a room type of another name that nothing wrote,
+        /// and showed the unit "-").</summary>
         [Fact]
         public void TheRectangleAsksForTwoLengths()
         {
@@ -145,13 +146,14 @@ namespace Torvolio.PlugIns.StartWizard.Tests
                         types.CheckedIndex = 0;
                     if (field("numL1") is Control first && first.Visible)
                     {
-                        shown = new[] { "numL1", "numL2", "numL3", "numL4", "numL5" }.Where(n => field(n).Visible).ToArray();
+                        shown = new[] { "numL1", "numL2", "numL3", "numL4", "numL5" }.Where(n => field(n).Visible)
+                            .Select(n => n + " " + field(n).Controls.Find("lblUnit", true).Single().Text).ToArray();
                         return wizard.btnCancel;
                     }
                     return wizard.btnNext;
                 }, () => window.InvokeToolClickEvent(ResourceHelper.GetGuid("PlugInMenuLoadProject").ToString()));
 
-                Assert.Equal(new[] { "numL1", "numL2" }, shown);
+                Assert.Equal(new[] { "numL1 m", "numL2 m" }, shown);
             });
         }
     }

@@ -9,8 +9,9 @@ using Xunit;
 namespace Torvolio.ZenlaFen.Tests
 {
     /// <summary>The dialogs and pages that the program opens, created as it creates them and shown: no visible
-    /// control stands outside its parent, is smaller than 8 pixels or lies over a sibling, on any tab. (Their
-    /// resources held only texts: every control stood at its parent's corner, one over the other.)</summary>
+    /// control stands outside its parent, is smaller than 8 pixels or lies over a sibling, and no label stands
+    /// beside nothing, on any tab. (Their resources held only texts: every control stood at its parent's corner,
+    /// one over the other; the sill page's labels stood rows below their fields.)</summary>
     public partial class PageLayoutTests
     {
         /// <summary>The core, catalog, 2D graphics, converter and settings dialogs and pages.</summary>
@@ -55,6 +56,7 @@ namespace Torvolio.ZenlaFen.Tests
                         form.Show();
                         System.Windows.Forms.Application.DoEvents();
                         ProgramWindow.Misplaced(page, found);
+                        Alone(page, found);
                         foreach (Control tabs in ProgramWindow.AllControls(page).Where(c => c.Visible).ToList())
                         {
                             if (tabs is TabControl tabControl)
@@ -62,12 +64,14 @@ namespace Torvolio.ZenlaFen.Tests
                                 {
                                     tabControl.SelectedTab = tab;
                                     ProgramWindow.Misplaced(tab, found);
+                                    Alone(tab, found);
                                 }
                             else if (tabs is Infragistics.Win.UltraWinTabControl.UltraTabControlBase ultraTabs)
                                 foreach (Infragistics.Win.UltraWinTabControl.UltraTab tab in ultraTabs.Tabs.Cast<Infragistics.Win.UltraWinTabControl.UltraTab>().Where(t => t.Visible).ToList())
                                 {
                                     ultraTabs.SelectedTab = tab;
                                     ProgramWindow.Misplaced(tab.TabPage, found);
+                                    Alone(tab.TabPage, found);
                                 }
                         }
                     }
@@ -80,6 +84,19 @@ namespace Torvolio.ZenlaFen.Tests
                 }
             });
             Assert.True(misplaced.Count == 0, string.Join("\n", misplaced));
+        }
+
+        /// <summary>Labels with a text that no other control of their group stands beside (none crosses their middle),
+        /// in a group where a control right of their end stands beside nothing too: a label a row away from its field.</summary>
+        static void Alone(Control parent, List<string> alone)
+        {
+            List<Control> shown = parent.Controls.Cast<Control>().Where(c => c.Visible).ToList();
+            Func<Control, bool> lone = control => !shown.Any(c => c != control && c.Top <= control.Top + control.Height / 2 && c.Bottom > control.Top + control.Height / 2);
+            foreach (Control control in shown)
+                if (control is Label && control.Text.Length > 0 && lone(control) && shown.Any(c => !(c is Label) && c.Left >= control.Right && lone(c)))
+                    alone.Add(parent.Name + "." + control.Name + control.Bounds + " beside nothing");
+                else if (control is GroupBox || control.GetType() == typeof(Panel))
+                    Alone(control, alone);
         }
     }
 }

@@ -60,6 +60,10 @@ namespace Torvolio.ZenlaFen.Tests
                 Parts.Concat(new[] { "aecMaterialSelector", "aecMaterialSelectorFold", "fileSelShutters", "fileSelFittings" }).ToArray()),
             Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Openings.HolePropertiesPage"), Parts),
             Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Wall.ToolNumericInputControl", new object[] { null }), Parts),
+            // the roof window's page, the solid construction's and the solid subtraction's pages
+            Page(() => Create("Torvolio.PlugIns.RoofConstruction.Openings.RoofWindowPropertiesPage"), Parts),
+            Page(() => Create("Torvolio.PlugIns.SolidConstruction.Solids.SolidConstructionPropertiesPage"), Parts.Concat(new[] { "aecMaterialSelector" }).ToArray()),
+            Page(() => Create("Torvolio.PlugIns.SolidConstruction.Solids.SolidSubtractionPropertiesPage"), Parts),
         };
 
         /// <summary>A new roof's properties, with which the battens and hall purlins of all surfaces open their dialog.</summary>

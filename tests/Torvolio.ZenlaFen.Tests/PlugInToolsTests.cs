@@ -30,6 +30,9 @@ namespace Torvolio.ZenlaFen.Tests
                 window.InvokeToolClickEvent("New2DView");
                 UltraToolbarsManager toolbars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
                 Assert.Equal("RoofToolRect", Start(window, toolbars, "Roof", "Insert roof shape"));
+                // the roof window and solar panel tools read their names ("Roof window tool name", "Solar panel tool name")
+                Assert.Equal("RoofWindowTool", Start(window, toolbars, "Roof", "Roof window"));
+                Assert.Equal("PanelMatrixTool", Start(window, toolbars, "Roof", "Solar panel"));
                 Assert.Equal("TerrainFormHillToolRect", Start(window, toolbars, "Terrain", "Hill"));
                 // the wall category tool itself starts its chosen kind of wall, drawn the way last chosen (here "Two
                 // points": a how tool of another tool, clicked before, leaves none of the wall's chosen)

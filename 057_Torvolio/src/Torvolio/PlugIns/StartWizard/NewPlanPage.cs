@@ -301,7 +301,7 @@ namespace Torvolio.PlugIns.StartWizard
             this.numL5.MinValue = 0.01D;
             this.numL5.Name = "numL5";
             this.numL5.Tag = "4";
-            this.numL5.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
+            this.numL5.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // numL4
             // 
@@ -311,7 +311,7 @@ namespace Torvolio.PlugIns.StartWizard
             this.numL4.MinValue = 0.01D;
             this.numL4.Name = "numL4";
             this.numL4.Tag = "3";
-            this.numL4.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
+            this.numL4.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // numL3
             // 
@@ -321,7 +321,7 @@ namespace Torvolio.PlugIns.StartWizard
             this.numL3.MinValue = 0.01D;
             this.numL3.Name = "numL3";
             this.numL3.Tag = "2";
-            this.numL3.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
+            this.numL3.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // numL2
             // 
@@ -331,7 +331,7 @@ namespace Torvolio.PlugIns.StartWizard
             this.numL2.MinValue = 0.01D;
             this.numL2.Name = "numL2";
             this.numL2.Tag = "1";
-            this.numL2.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
+            this.numL2.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // numL1
             // 
@@ -341,7 +341,7 @@ namespace Torvolio.PlugIns.StartWizard
             this.numL1.MinValue = 0.01D;
             this.numL1.Name = "numL1";
             this.numL1.Tag = "0";
-            this.numL1.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
+            this.numL1.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // lbl1
             // 
@@ -385,7 +385,7 @@ namespace Torvolio.PlugIns.StartWizard
             resources.ApplyResources(this.numWallDepth, "numWallDepth");
             this.numWallDepth.MinValue = 0.001D;
             this.numWallDepth.Name = "numWallDepth";
-            this.numWallDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
+            this.numWallDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // lblWallHeight
             // 
@@ -453,7 +453,7 @@ namespace Torvolio.PlugIns.StartWizard
             this.numWallHeight.MaxValue = 1000D;
             this.numWallHeight.MinValue = 0.001D;
             this.numWallHeight.Name = "numWallHeight";
-            this.numWallHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
+            this.numWallHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // lblErrorInput2
             // 

@@ -94,6 +94,14 @@ namespace Torvolio.CyGUI.Controls
 			}
 		}
 
+		/// <summary>
+		/// The text the box shows for the item (its Text, the material's name).
+		/// </summary>
+		public override string ToString()
+		{
+			return this.text;
+		}
+
 		#endregion
 
 		#region Properties
