@@ -40,7 +40,6 @@ namespace Torvolio.PlugIns.Graphics2D
       if (ToolStack.Kind(base.TransferPoint(point)) == Tool.Result.Done)
       {
         this.InsertParallelLine();
-        this.optionsControl = (ToolOptionsControl) null;
         // Resetting the count makes the next click start a new line while the tool stays active.
         this.count = 0;
       }

@@ -57,7 +57,6 @@ namespace Torvolio.PlugIns.Graphics2D
       if (ToolStack.Kind(result) == Tool.Result.Done)
       {
         this.InsertParallelPoly();
-        this.optionsControl = (ToolOptionsControl) null;
         // Points are cleared after inserting so the next click starts a fresh polyline rather than
         // extending the inserted one.
         this.Poly.Points.Clear();
@@ -72,7 +71,6 @@ namespace Torvolio.PlugIns.Graphics2D
       if (ToolStack.Kind(result) == Tool.Result.Done)
       {
         this.InsertParallelPoly();
-        this.optionsControl = (ToolOptionsControl) null;
         // Unlike the key and click paths, the points are not cleared here.
         result = Tool.Result.Continue;
       }
@@ -85,7 +83,6 @@ namespace Torvolio.PlugIns.Graphics2D
       if (ToolStack.Kind(result) == Tool.Result.Done)
       {
         this.InsertParallelPoly();
-        this.optionsControl = (ToolOptionsControl) null;
         this.Poly.Points.Clear();
         result = Tool.Result.Continue;
       }

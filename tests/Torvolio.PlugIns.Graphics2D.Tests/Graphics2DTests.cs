@@ -398,6 +398,46 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
             });
         }
 
+        /// <summary>The parallel line tool's options window closes with the tool (Escape), and the parallel polygon tool
+        /// started next shows its own: 0.5 typed there puts its polyline 0.5 beside its points, and its window closes with
+        /// it too. The tools dropped their options after each insert, so the window stayed open with the ended tool's
+        /// distance, which took the 0.5, and the polyline came out 0.25 off.</summary>
+        [Fact]
+        public void EachParallelToolsOptionsCloseWithItAndGiveItTheDistanceTyped()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocumentWithTool(window, "Line");
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                Func<Form> options = () => System.Windows.Forms.Application.OpenForms.Cast<Form>().SingleOrDefault(f => f is ToolOptionsWindow && f.Visible);
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("LineHow2").ToString());
+                ClickAt(view, map.WCtoDC(new Vector3(0, 0, 0)));
+                ClickAt(view, map.WCtoDC(new Vector3(1, 0, 0)));
+                Assert.Single(Drawn<BaseLine>(view));
+                Assert.NotNull(options());
+                ProgramWindow.Key(view, Keys.Escape);
+                Assert.Null(options());
+
+                StartTool(window, "Polygon");
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("PolygonHow3").ToString());
+                ClickAt(view, map.WCtoDC(new Vector3(0, 2, 0)));
+                TextBox distance = ProgramWindow.AllControls(options()).OfType<TextBox>().Single();
+                distance.Focus();
+                distance.Text = "0.5";
+                ProgramWindow.Key(distance, Keys.Tab);
+                ClickAt(view, map.WCtoDC(new Vector3(1, 2, 0)));
+                ClickAt(view, map.WCtoDC(new Vector3(1, 3, 0)));
+                ProgramWindow.Key(view, Keys.Enter);
+                BasePoly polyline = Assert.Single(Drawn<BasePoly>(view));
+                Assert.Equal(0.5, Math.Abs(polyline.Polygon.FirstPoint.y - 2), 2);
+                ProgramWindow.Key(view, Keys.Escape);
+                Assert.Null(options());
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("PolygonHow1").ToString());
+                StartTool(window, "Line");
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("LineHow1").ToString());
+            });
+        }
+
         /// <summary>The corner tool (trim of two lines) of the 2D graphics' editing tools, from the modification toolbar: the same
         /// line clicked as both lines changes nothing (it threw, building its preview from a corner that two such lines do
         /// not have), and a click ends the tool; a line and one that stops short of it are then brought to their corner.</summary>
