@@ -438,6 +438,49 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
             });
         }
 
+        /// <summary>Dialogs start in the field they name: the text tool's dialog takes a text typed at once, and K in the
+        /// line tool opens the coordinate dialog in X, its value selected: 2 typed at once, Tab, 3 typed, Tab reaches Z,
+        /// and OK starts the line at (2, 3). The field a dialog names to start in was never focused, so the text dialog
+        /// started on OK and the coordinate dialog in Z, and its fields' tab order ran Z, Y, X.</summary>
+        [Fact]
+        public void TheTextAndCoordinateDialogsStartInTheirFirstField()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Func<Form, TextBox> focused = form => ProgramWindow.AllControls(form).OfType<TextBox>().FirstOrDefault(t => t.Focused);
+                View2D view = NewDocumentWithTool(window, null);
+                window.InvokeToolClickEvent("TextHow1");
+                ProgramWindow.Answering(form =>
+                {
+                    if (focused(form) != null)
+                        focused(form).SelectedText = "Hall";
+                    return ProgramWindow.Confirm(form);
+                }, () => ProgramWindow.Point(0.1, 0.1));
+                ProgramWindow.Key(view, Keys.Escape);
+                Assert.Equal(new[] { "Hall" }, Drawn<BText>(view).Select(t => t.TextProps.Text));
+
+                StartTool(window, "Line");
+                List<string> fields = new List<string>();
+                ProgramWindow.Answering(form =>
+                {
+                    foreach (string typed in new[] { "2", "3", null })
+                    {
+                        TextBox field = focused(form);
+                        fields.Add(field?.Parent.Name);
+                        if (field == null || typed == null)
+                            break;
+                        field.SelectedText = typed;
+                        ProgramWindow.Key(field, Keys.Tab);
+                    }
+                    return ProgramWindow.Confirm(form);
+                }, () => ProgramWindow.Key(view, Keys.K));
+                Assert.Equal(new[] { "numX", "numY", "numZ" }, fields);
+                ProgramWindow.Point(4, 3);
+                BaseLine line = Assert.Single(Drawn<BaseLine>(view));
+                AssertNear(new Vector3(2, 3, 0), line.StartPoint);
+            });
+        }
+
         /// <summary>The corner tool (trim of two lines) of the 2D graphics' editing tools, from the modification toolbar: the same
         /// line clicked as both lines changes nothing (it threw, building its preview from a corner that two such lines do
         /// not have), and a click ends the tool; a line and one that stops short of it are then brought to their corner.</summary>

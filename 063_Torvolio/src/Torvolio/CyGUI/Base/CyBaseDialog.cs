@@ -318,6 +318,12 @@ namespace Torvolio.CyGUI.Base
 			}
 		}
 		//
+		protected override void OnShown(EventArgs e)
+		{
+			base.OnShown(e);
+			ActivateInitiallyFocusedControl();
+		}
+		//
 		private void CyBaseDialog_VisibleChanged(object c, EventArgs e)
 		{
 			//
