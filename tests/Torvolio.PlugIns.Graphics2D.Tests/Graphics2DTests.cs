@@ -460,6 +460,89 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
             });
         }
 
+        /// <summary>The parallel line tool's options window closes with the tool (Escape), and the parallel polygon tool
+        /// started next shows its own: 0.5 typed there puts its polyline 0.5 beside its points, and its window closes with
+        /// it too. The tools dropped their options after each insert, so the window stayed open with the ended tool's
+        /// distance, which took the 0.5, and the polyline came out 0.25 off.</summary>
+        [Fact]
+        public void EachParallelToolsOptionsCloseWithItAndGiveItTheDistanceTyped()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocumentWithTool(window, "Line");
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                Func<Form> options = () => System.Windows.Forms.Application.OpenForms.Cast<Form>().SingleOrDefault(f => f is ToolOptionsWindow && f.Visible);
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("LineHow2").ToString());
+                ClickAt(view, map.WCtoDC(new Vector3(0, 0, 0)));
+                ClickAt(view, map.WCtoDC(new Vector3(1, 0, 0)));
+                Assert.Single(Drawn<BaseLine>(view));
+                Assert.NotNull(options());
+                ProgramWindow.Key(view, Keys.Escape);
+                Assert.Null(options());
+
+                StartTool(window, "Polygon");
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("PolygonHow3").ToString());
+                ClickAt(view, map.WCtoDC(new Vector3(0, 2, 0)));
+                TextBox distance = ProgramWindow.AllControls(options()).OfType<TextBox>().Single();
+                distance.Focus();
+                distance.Text = "0.5";
+                ProgramWindow.Key(distance, Keys.Tab);
+                ClickAt(view, map.WCtoDC(new Vector3(1, 2, 0)));
+                ClickAt(view, map.WCtoDC(new Vector3(1, 3, 0)));
+                ProgramWindow.Key(view, Keys.Enter);
+                BasePoly polyline = Assert.Single(Drawn<BasePoly>(view));
+                Assert.Equal(0.5, Math.Abs(polyline.Polygon.FirstPoint.y - 2), 2);
+                ProgramWindow.Key(view, Keys.Escape);
+                Assert.Null(options());
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("PolygonHow1").ToString());
+                StartTool(window, "Line");
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("LineHow1").ToString());
+            });
+        }
+
+        /// <summary>Dialogs start in the field they name: the text tool's dialog takes a text typed at once, and K in the
+        /// line tool opens the coordinate dialog in X, its value selected: 2 typed at once, Tab, 3 typed, Tab reaches Z,
+        /// and OK starts the line at (2, 3). The field a dialog names to start in was never focused, so the text dialog
+        /// started on OK and the coordinate dialog in Z, and its fields' tab order ran Z, Y, X.</summary>
+        [Fact]
+        public void TheTextAndCoordinateDialogsStartInTheirFirstField()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Func<Form, TextBox> focused = form => ProgramWindow.AllControls(form).OfType<TextBox>().FirstOrDefault(t => t.Focused);
+                View2D view = NewDocumentWithTool(window, null);
+                window.InvokeToolClickEvent("TextHow1");
+                ProgramWindow.Answering(form =>
+                {
+                    if (focused(form) != null)
+                        focused(form).SelectedText = "Hall";
+                    return ProgramWindow.Confirm(form);
+                }, () => ProgramWindow.Point(0.1, 0.1));
+                ProgramWindow.Key(view, Keys.Escape);
+                Assert.Equal(new[] { "Hall" }, Drawn<BText>(view).Select(t => t.TextProps.Text));
+
+                StartTool(window, "Line");
+                List<string> fields = new List<string>();
+                ProgramWindow.Answering(form =>
+                {
+                    foreach (string typed in new[] { "2", "3", null })
+                    {
+                        TextBox field = focused(form);
+                        fields.Add(field?.Parent.Name);
+                        if (field == null || typed == null)
+                            break;
+                        field.SelectedText = typed;
+                        ProgramWindow.Key(field, Keys.Tab);
+                    }
+                    return ProgramWindow.Confirm(form);
+                }, () => ProgramWindow.Key(view, Keys.K));
+                Assert.Equal(new[] { "numX", "numY", "numZ" }, fields);
+                ProgramWindow.Point(4, 3);
+                BaseLine line = Assert.Single(Drawn<BaseLine>(view));
+                AssertNear(new Vector3(2, 3, 0), line.StartPoint);
+            });
+        }
+
         /// <summary>The corner tool (trim of two lines) of the 2D graphics' editing tools, from the modification toolbar: the same
         /// line clicked as both lines changes nothing (it threw, building its preview from a corner that two such lines do
         /// not have), and a click ends the tool; a line and one that stops short of it are then brought to their corner.</summary>
