@@ -198,12 +198,7 @@ namespace Torvolio.PlugIns.Terrain.Tests
             ProgramWindow.Run(window =>
             {
                 Document doc = NewDocument(window);
-                window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("TerrainElementPathToolPolygon").ToString());
-                ProgramWindow.Point(10, 10);
-                ProgramWindow.Point(30, 10);
-                ProgramWindow.Point(30, 20);
-                ProgramWindow.Mouse((Control)CyApp.ActiveView, "MouseMove", 200, 200, MouseButtons.None);
-                ProgramWindow.Key((Control)CyApp.ActiveView, Keys.Enter);
+                DrawPath(window, new Vector2(10, 10), new Vector2(30, 10), new Vector2(30, 20));
                 TerrainElementPath path = doc.FindBaseObjectsByType<TerrainElementPath>(false).Single();
                 Assert.Equal(1, path.Props.Width, 6);
                 doc.SelectObject(path, true);
@@ -215,6 +210,49 @@ namespace Torvolio.PlugIns.Terrain.Tests
                 }, () => window.InvokeToolClickEvent("EditProperties"));
 
                 Assert.Equal(30, area, 3);
+            });
+        }
+
+        /// <summary>A path drawn with the path polygon button: the points clicked, the mouse moved over the plan and
+        /// Enter pressed.</summary>
+        static void DrawPath(MDIParent window, params Vector2[] points)
+        {
+            window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("TerrainElementPathToolPolygon").ToString());
+            foreach (Vector2 point in points)
+                ProgramWindow.Point(point.x, point.y);
+            ProgramWindow.Mouse((Control)CyApp.ActiveView, "MouseMove", 200, 200, MouseButtons.None);
+            ProgramWindow.Key((Control)CyApp.ActiveView, Keys.Enter);
+        }
+
+        /// <summary>Two paths of 1 m width drawn with the path polygon button, along 20 m and 10 m (30 m²) and along 10 m
+        /// and 5 m (15 m²), then the terrain volume button: on its "Terrain elements" page the user clicks the terrain,
+        /// with every element below it checked, and the page's area is that of both paths, 45 m² (it showed the last
+        /// element's area only).</summary>
+        [Fact]
+        public void TheTerrainElementsPageAddsTheAreasOfItsElements()
+        {
+            ProgramWindow.Run(window =>
+            {
+                NewDocument(window);
+                DrawPath(window, new Vector2(10, 10), new Vector2(30, 10), new Vector2(30, 20));
+                DrawPath(window, new Vector2(40, 40), new Vector2(50, 40), new Vector2(50, 45));
+                double area = -1;
+                bool[] checkedElements = null;
+                ProgramWindow.Answering(dialog =>
+                {
+                    CyDialogPageContainer pages = ProgramWindow.AllControls(dialog).OfType<CyDialogPageContainer>().Single();
+                    pages.SelectedPageNode = pages.PageNodes.Cast<CyPageNode>().Single(node => node.DialogPage is TerrainElementsPropertiesPage);
+                    System.Windows.Forms.Application.DoEvents();
+                    TreeView tree = ProgramWindow.AllControls(pages.SelectedPageNode.DialogPage).OfType<TreeView>().Single();
+                    System.Drawing.Rectangle terrain = tree.Nodes[0].Bounds;
+                    ProgramWindow.Click(tree, terrain.X + terrain.Width / 2, terrain.Y + terrain.Height / 2);
+                    checkedElements = tree.Nodes[0].Nodes.Cast<TreeNode>().Select(node => node.Checked).ToArray();
+                    area = ProgramWindow.AllControls(tree.Parent).OfType<CyGUI.Controls.NumericEditor>().Single(n => n.Name == "numArea").Value;
+                    return ProgramWindow.Confirm(dialog);
+                }, () => window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("TerrainVolume").ToString()));
+
+                Assert.Equal(new[] { true, true }, checkedElements);
+                Assert.Equal(45, area, 3);
             });
         }
 

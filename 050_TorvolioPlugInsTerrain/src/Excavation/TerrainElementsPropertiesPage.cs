@@ -250,8 +250,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
         {
           numCurrentExcavation.Value += tag2.Volume;
           numCurrentVolume.Value += tag2.MainSolid.Volume();
-          // Area is assigned, not summed, so with several items the last one's area is shown.
-          numArea.Value = tag2.Area;
+          numArea.Value += tag2.Area;
           if (tag2.Node != null)
           {
             tag2.Node.Material.BaseColor = selectedExcavationColor;
