@@ -8,6 +8,7 @@ using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo;
 using Torvolio.Tests;
+using Torvolio.ZenlaFen;
 using Xunit;
 using CyApp = Torvolio.CyCore.Application;
 
@@ -23,48 +24,83 @@ namespace Torvolio.PlugIns.Quantities.Tests
         {
             ProgramWindow.Run(window =>
             {
-                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
-                window.InvokeToolClickEvent("New2DView");
-                System.Windows.Forms.Application.DoEvents();
-                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
-                window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Constructional parts").Key);
-                window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Wall tool").Key);
-                window.InvokeToolClickEvent(bars.Toolbars["How"].Tools.Cast<ToolBase>()
-                    .First(t => t.SharedProps.Caption == "Multi two points" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
-                foreach (var p in new[] { new Vector2(0, 0), new Vector2(5, 0), new Vector2(5, 4), new Vector2(0, 4), new Vector2(0, 0) })
-                    ProgramWindow.Point(p.x, p.y);
-                var view = (Torvolio.ZenlaFen.View2D)window.ActiveMdiChild;
-                ProgramWindow.Key(view, Keys.Escape);
-                BRoom room = CyApp.ActiveDocument.FindBaseObjectsByType<BRoom>(false).Single();
+                BRoom room = DrawRoom(window, new Vector2(0, 0), new Vector2(5, 0), new Vector2(5, 4), new Vector2(0, 4));
                 double height = room.GetVolume() / room.Contour.Area;
-
-                var defaults = new QuantitiesVisualizerProperties();
-                defaults.ReadDefaults(new CyDialogDefaultsEventArgs(defaults, false));
-                defaults.GetType().GetMethod("UpdateDissectionSettings", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(defaults, null);
-                typeof(Quantities).GetField("s_DefaultProps", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, defaults);
-                using (var host = new Form { Width = 400, Height = 600 })
-                {
-                    var viewer = new QuantitiesViewer { Dock = DockStyle.Fill };
-                    host.Controls.Add(viewer);
-                    host.Show();
-                    viewer.Document = CyApp.ActiveDocument;
-                    ProgramWindow.AllControls(viewer).OfType<AECModelTree>().Single().Nodes[0].Checked = true;
-                    foreach (TreeNode node in Flatten(ProgramWindow.AllControls(viewer).OfType<QuantitiesVisibilityTree>().Single().Nodes)
-                        .Where(n => n.Tag is Visibilities.RoomVisibility && ((QuantitiesVisibility)n.Tag).QuantitiesType == QuantitiesType.Area
-                            && new[] { BRoom.AreaType.Ceiling, BRoom.AreaType.Walls }.Contains((BRoom.AreaType)((QuantitiesVisibility)n.Tag).Params[0])))
-                        node.Checked = true;
-                    string details = null;
-                    ProgramWindow.Answering(form =>
-                    {
-                        details = ProgramWindow.AllControls(form).OfType<TextBox>().Single().Text;
-                        form.BeginInvoke((MethodInvoker)form.Close);
-                        return null;
-                    }, () => ProgramWindow.AllControls(viewer).OfType<Button>().Single(b => b.Name == "btnDetails").PerformClick());
-                    Unit area = (Unit)GlobalConfig.Units[(int)UnitType.Area].Clone();
-                    Assert.Contains("= " + area.FormatValue(room.Contour.Area, false), details);
-                    Assert.Contains("= " + area.FormatValue(room.Contour.Length * height, false), details);
-                }
+                string details = RoomDetails(QuantitiesType.Area, BRoom.AreaType.Ceiling, BRoom.AreaType.Walls);
+                Unit area = (Unit)GlobalConfig.Units[(int)UnitType.Area].Clone();
+                Assert.Contains("= " + area.FormatValue(room.Contour.Area, false), details);
+                Assert.Contains("= " + area.FormatValue(room.Contour.Length * height, false), details);
             });
+        }
+
+        /// <summary>A closed 5 m x 4 m room drawn with the wall tool and the quantities panel on it: the rooms' "Total" and
+        /// "Used space" areas, each checked alone, list the room with its area in Details (they listed its name
+        /// only).</summary>
+        [Fact]
+        public void DetailsListTheTotalAndUsedSpaceAreasOfARoom()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BRoom room = DrawRoom(window, new Vector2(0, 0), new Vector2(5, 0), new Vector2(5, 4), new Vector2(0, 4));
+                string area = "= " + ((Unit)GlobalConfig.Units[(int)UnitType.Area].Clone()).FormatValue(room.GetArea(), false);
+                Assert.Contains(area, RoomDetails(QuantitiesType.Area, BRoom.AreaType.Total));
+                Assert.Contains(area, RoomDetails(QuantitiesType.Area, BRoom.AreaType.UsedSpace));
+            });
+        }
+
+        /// <summary>A new document, its plan (Window/New 2D view) and the constructional parts' wall tool ("Multi two
+        /// points") clicked round the corners and back to the first; the room they close.</summary>
+        static BRoom DrawRoom(MDIParent window, params Vector2[] corners)
+        {
+            ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+            window.InvokeToolClickEvent("New2DView");
+            System.Windows.Forms.Application.DoEvents();
+            UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+            window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Constructional parts").Key);
+            window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Wall tool").Key);
+            window.InvokeToolClickEvent(bars.Toolbars["How"].Tools.Cast<ToolBase>()
+                .First(t => t.SharedProps.Caption == "Multi two points" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
+            foreach (Vector2 p in corners.Concat(new[] { corners[0] }))
+                ProgramWindow.Point(p.x, p.y);
+            ProgramWindow.Key((View2D)window.ActiveMdiChild, Keys.Escape);
+            return CyApp.ActiveDocument.FindBaseObjectsByType<BRoom>(false).Single();
+        }
+
+        /// <summary>The plug-in's start-up (behind its host check): its defaults read, the dissected volumes shown or not
+        /// as the user set them on the panel's page, and its dissection settings applied.</summary>
+        static void StartUp(bool showDissectedVolumes)
+        {
+            var defaults = new QuantitiesVisualizerProperties();
+            defaults.ReadDefaults(new CyDialogDefaultsEventArgs(defaults, false));
+            defaults.ShowDissectedVolumes = showDissectedVolumes;
+            defaults.GetType().GetMethod("UpdateDissectionSettings", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(defaults, null);
+            typeof(Quantities).GetField("s_DefaultProps", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, defaults);
+        }
+
+        /// <summary>The quantities panel (made as the plug-in's start-up makes it, behind its host check) on the active
+        /// document: the story and the rooms' rows of the given kinds checked, the text its Details button shows.</summary>
+        static string RoomDetails(QuantitiesType quantities, params object[] kinds)
+        {
+            StartUp(false);
+            using (var host = new Form { Width = 400, Height = 600 })
+            {
+                var viewer = new QuantitiesViewer { Dock = DockStyle.Fill };
+                host.Controls.Add(viewer);
+                host.Show();
+                viewer.Document = CyApp.ActiveDocument;
+                ProgramWindow.AllControls(viewer).OfType<AECModelTree>().Single().Nodes[0].Checked = true;
+                foreach (TreeNode node in Flatten(ProgramWindow.AllControls(viewer).OfType<QuantitiesVisibilityTree>().Single().Nodes)
+                    .Where(n => n.Tag is Visibilities.RoomVisibility))
+                    node.Checked = ((QuantitiesVisibility)node.Tag).QuantitiesType == quantities && kinds.Contains(((QuantitiesVisibility)node.Tag).Params[0]);
+                string details = null;
+                ProgramWindow.Answering(form =>
+                {
+                    details = ProgramWindow.AllControls(form).OfType<TextBox>().Single().Text;
+                    form.BeginInvoke((MethodInvoker)form.Close);
+                    return null;
+                }, () => ProgramWindow.AllControls(viewer).OfType<Button>().Single(b => b.Name == "btnDetails").PerformClick());
+                return details;
+            }
         }
     }
 }

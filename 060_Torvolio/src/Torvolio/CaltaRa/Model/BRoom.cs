@@ -1288,7 +1288,7 @@ namespace Torvolio.CaltaRa.Model
 			AreaResult ar;
 			// Only WoFlV applies the room's contribution factor, on top of the 0.5 and 1.0 factors
 			// tagged on the faces.
-			if (type == AreaType.WoFlVArea || type == AreaType.WoFlV)
+			if (type == AreaType.WoFlVArea || type == AreaType.WoFlV || type == AreaType.UsedSpace)
 			{
 				ar = new AreaResult (triangles, false, AreaProps.ContributionFactor);
 			}
@@ -2033,8 +2033,10 @@ namespace Torvolio.CaltaRa.Model
 		{
 			// the room book's floor, DIN 277 net and WoFlV areas (021 RoomInfo's areaFloor, areaDin277, areaWoFlV); the
 			// quantity survey's net area is the floor area (072 RoomQuantityNode: "ceiling area = floor area"); the quantities
-			// panel's ceiling and walls are the ceiling and wall faces of the room's volume solid
-			areaType = areaType == AreaType.Floor || areaType == AreaType.Net ? AreaType.FloorArea : areaType == AreaType.Din277 ? AreaType.Din277NetAreaSum : areaType == AreaType.WoFlV ? AreaType.WoFlVArea
+			// panel's ceiling and walls are the ceiling and wall faces of the room's volume solid, its total, used space, area
+			// without roofs and area between floors the DIN 277 net sum, the WoFlV area and the DIN 277 lower and upper areas
+			areaType = areaType == AreaType.Floor || areaType == AreaType.Net ? AreaType.FloorArea : areaType == AreaType.Din277 || areaType == AreaType.Total ? AreaType.Din277NetAreaSum
+				: areaType == AreaType.WoFlV || areaType == AreaType.UsedSpace ? AreaType.WoFlVArea : areaType == AreaType.WoRoofs ? AreaType.Din277NetAreaLower : areaType == AreaType.BetweenFloors ? AreaType.Din277NetAreaUpper
 				: areaType == AreaType.Ceiling ? AreaType.VolumeSolidCeilingArea : areaType == AreaType.Walls ? AreaType.VolumeSolidWallArea : areaType;
 			// get environment
 			BEnvironment environ = AECManager.GetEnvironment (objectDocument);
