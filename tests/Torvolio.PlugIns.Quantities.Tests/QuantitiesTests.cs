@@ -79,24 +79,11 @@ namespace Torvolio.PlugIns.Quantities.Tests
                 BStory story = AECManager.GetEnvironment(CyApp.ActiveDocument).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().First();
                 AddRoom(story, "Kitchen", 4, 5);
                 AddRoom(story, "Bath", 2, 3);
-
-                // The plug-in refuses this host (its application guid is another), so it puts no menu entry in
-                // the window: the room book is started from the plug-in object the host created.
-                IPlugIn plugIn = CyPlugInHost.PlugIns.Cast<PlugInData>().Select(d => d.PlugIn).Single(p => p is Quantities);
-                MethodInfo export = plugIn.GetType().GetMethod("ExportRoomBookDIN277", BindingFlags.NonPublic | BindingFlags.Static);
-                // The user leaves the file unopened after the export and saves it as roombook.pdf in the folder.
-                ProgramWindow.Answering(form =>
-                {
-                    foreach (CheckBox launch in ProgramWindow.AllControls(form).OfType<CheckBox>().Where(c => c.Name == "chk_LaunchApp"))
-                        launch.Checked = false;
-                    return ProgramWindow.Confirm(form, folder, "roombook.pdf");
-                },
-                    () => export.Invoke(null, new object[] { CyApp.ActiveView, string.Empty }));
+                ExportRoomBook(folder);
             });
             try
             {
-                // a PDF of text pages, its Latin-1 characters as their bytes
-                string text = File.ReadAllText(Path.Combine(folder, "roombook.pdf"), Encoding.GetEncoding("ISO-8859-1"));
+                string text = RoomBook(folder);
                 Assert.StartsWith("%PDF", text);
                 Assert.Contains("Area unit token: m\u00b2", text);
                 Assert.Contains("Volume unit token: m\u00b3", text);
@@ -245,6 +232,28 @@ namespace Torvolio.PlugIns.Quantities.Tests
                     Assert.DoesNotContain("= -", details);
                 }
             });
+        }
+
+        /// <summary>The DIN 277 room book of the active view's rooms exported as roombook.pdf into the folder: the
+        /// plug-in refuses this host (its application guid is another), so it puts no menu entry in the window and
+        /// the room book is started from the plug-in object the host created; the user leaves the file unopened.</summary>
+        static void ExportRoomBook(string folder)
+        {
+            IPlugIn plugIn = CyPlugInHost.PlugIns.Cast<PlugInData>().Select(d => d.PlugIn).Single(p => p is Quantities);
+            MethodInfo export = plugIn.GetType().GetMethod("ExportRoomBookDIN277", BindingFlags.NonPublic | BindingFlags.Static);
+            ProgramWindow.Answering(form =>
+            {
+                foreach (CheckBox launch in ProgramWindow.AllControls(form).OfType<CheckBox>().Where(c => c.Name == "chk_LaunchApp"))
+                    launch.Checked = false;
+                return ProgramWindow.Confirm(form, folder, "roombook.pdf");
+            },
+                () => export.Invoke(null, new object[] { CyApp.ActiveView, string.Empty }));
+        }
+
+        /// <summary>The room book's PDF, a PDF of text pages, its Latin-1 characters as their bytes.</summary>
+        static string RoomBook(string folder)
+        {
+            return File.ReadAllText(Path.Combine(folder, "roombook.pdf"), Encoding.GetEncoding("ISO-8859-1"));
         }
 
         static IEnumerable<TreeNode> Flatten(TreeNodeCollection nodes)

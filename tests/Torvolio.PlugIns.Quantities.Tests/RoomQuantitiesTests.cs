@@ -1,3 +1,6 @@
+using System;
+using System.Globalization;
+using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
@@ -46,6 +49,37 @@ namespace Torvolio.PlugIns.Quantities.Tests
                 Assert.Contains(area, RoomDetails(QuantitiesType.Area, BRoom.AreaType.Total));
                 Assert.Contains(area, RoomDetails(QuantitiesType.Area, BRoom.AreaType.UsedSpace));
             });
+        }
+
+        /// <summary>Six walls drawn round an L of 8 m x 7 m (legs 3 m and 4 m wide on their centre lines) and, with the
+        /// dissected volumes shown, the DIN 277 room book exported: the room's volume formula multiplies out to its
+        /// volume (it multiplied the long part's height by a piece of its side).</summary>
+        [Fact]
+        public void TheRoomBooksVolumeFormulaOfAnLShapedRoomGivesItsVolume()
+        {
+            string folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(folder);
+            string name = null;
+            double volume = 0;
+            ProgramWindow.Run(window =>
+            {
+                BRoom room = DrawRoom(window, new Vector2(0, 0), new Vector2(8, 0), new Vector2(8, 3), new Vector2(4, 3), new Vector2(4, 7), new Vector2(0, 7));
+                name = room.Props.ObjectName;
+                volume = room.GetVolume();
+                StartUp(true);
+                ExportRoomBook(folder);
+            });
+            try
+            {
+                string row = Assert.Single(RoomBook(folder).Split('\n'), l => l.Contains("| " + name + " |"));
+                string formula = row.Substring(row.LastIndexOf(" | ") + 3).Replace(") Tj T*", "").Trim();
+                double product = formula.Split('+').Sum(term => term.Split('*').Aggregate(1.0, (p, f) => p * double.Parse(f, CultureInfo.InvariantCulture)));
+                Assert.True(Math.Abs(volume - product) < 0.01, formula + " = " + product + ", not " + volume);
+            }
+            finally
+            {
+                Directory.Delete(folder, true);
+            }
         }
 
         /// <summary>A new document, its plan (Window/New 2D view) and the constructional parts' wall tool ("Multi two

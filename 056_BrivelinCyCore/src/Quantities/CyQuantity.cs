@@ -414,16 +414,17 @@ namespace Torvolio.CyCore.Quantities
                 {
                     #region Prism volume => A * h
 
-                    // Six faces: the first face is taken as one end, and the opposite end is
-                    // looked for by its reversed normal.
-                    Poly3Ex first  = polys[0];
+                    // Six faces: the first face of four points is taken as one end (a face of a
+                    // merged part may keep the seam's points), and the opposite end is looked for
+                    // by its reversed normal.
+                    Poly3Ex first  = polys.Find(p => p.Contours[0].PointCount == 4) ?? polys[0];
                     Poly3Ex second = null;
 
                     // get inverted normal of area
                     Vector3 invNormal = first.Contours[0].GetPolygonPlane().Normal.Inverted();
                     // search area with parallel normal
                     // in other words: search base area, given by the inverted normal of the first poly in polys
-                    for (Int32 j = 1; j < polys.Count; j++)
+                    for (Int32 j = 0; j < polys.Count; j++)
                     {
                         if (polys[j].GetPolygonPlane().Normal.NearEqual(invNormal))
                         {
