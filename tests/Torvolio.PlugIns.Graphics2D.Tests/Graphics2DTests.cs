@@ -418,8 +418,9 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
         }
 
         /// <summary>The parallel line and parallel polyline how tools draw beside the points clicked, at the tool's distance
-        /// (0.25): two points give a line, the points of a polyline and Enter a polyline, and the tools go on. Nothing was
-        /// drawn: they waited for their base tools to answer with a name those never send when the input is done.</summary>
+        /// (0.25): two points give a line, the points of a polyline and Enter a polyline whose ends stand square off its end
+        /// edges, and the tools go on. Nothing was drawn: they waited for their base tools to answer with a name those
+        /// never send when the input is done; the polyline was offset as closed, its ends cut by the closing edge.</summary>
         [Fact]
         public void ParallelLineAndPolylineAreDrawnBesideTheirPoints()
         {
@@ -452,6 +453,9 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                 ProgramWindow.Key(view, Keys.Enter);
                 BasePoly polyline = Assert.Single(Drawn<BasePoly>(view));
                 Assert.Equal(3, polyline.Polygon.PointCount);
+                // (its ends stand square off its end edges)
+                Assert.Equal(0.0, polyline.Polygon.FirstPoint.x, 2);
+                Assert.Equal(3.0, polyline.Polygon.LastPoint.y, 2);
                 Assert.IsType<PolyToolParallel>(CyApp.ActiveDocument.ToolStack.Peek());
                 // (the window's line and polygon tools start the how tool chosen last: the plain ones are chosen again)
                 window.InvokeToolClickEvent(ResourceHelper.GetGuid("PolygonHow1").ToString());

@@ -92,7 +92,7 @@ namespace Torvolio.CyCore.Tools
 				{
 					case PolyType.Polygon: case PolyType.Closed: case PolyType.Concave:
 					case PolyType.Contour: case PolyType.Endless: case PolyType.Poly: case PolyType.tClosedPolyline:
-					case PolyType.Rect: case PolyType.Filled: case PolyType.Regular:
+					case PolyType.Rect: case PolyType.Regular:
 					case PolyType.ClosedPoly:
 						return true;
 					default:
