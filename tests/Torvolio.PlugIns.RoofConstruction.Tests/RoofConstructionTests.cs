@@ -342,9 +342,10 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
         }
 
         /// <summary>The roof's properties (Edit/Properties on the selected roof) list its sections as Roof section 1 to 4,
-        /// each with its Jamb sill and Inferior purlin page, and its wood construction and verge pages read Purlin height
-        /// and Always visible. (They read their resource names: "Roof section title", "Jamp sill" and "Jamp sill page",
-        /// "Jamp sill inf purlin", "Height be", "Allways visible".)</summary>
+        /// each with its Jamb sill and Inferior purlin page, its wood construction page reads Manual, Free timber construction
+        /// and Purlin height, its verge page Always visible and its jamb sill page's jamb wall Distance. (They read their
+        /// resource names: "Roof section title", "Jamp sill" and "Jamp sill page", "Jamp sill inf purlin", "Box manuel",
+        /// "Free timber cons", "Height be", "Allways visible", "Jamp wall distance".)</summary>
         [Fact]
         public void TheRoofsPropertiesNameItsSectionPagesAndFields()
         {
@@ -353,6 +354,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                 BaseRoofShape roof = DrawRoof(window, out int pages);
                 CyApp.ActiveDocument.SelectObject(roof, true);
                 List<string> names = new List<string>(), fields = new List<string>();
+                string[] named = { "lblHeightBE", "boxManuel", "chkFreeTimberCons", "optAllwaysVisible", "lblJampWallDistance" };
                 Assert.Single(ProgramWindow.Answering(form =>
                 {
                     CyPageDialog dialog = (CyPageDialog)form;
@@ -360,13 +362,13 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                     {
                         dialog.PageContainer.SelectedPageNode = node;
                         names.Add(node.Text + (node.DialogPage.Text == node.Text ? "" : " / " + node.DialogPage.Text));
-                        fields.AddRange(ProgramWindow.AllControls(node.DialogPage).Where(c => c.Name == "lblHeightBE" || c.Name == "optAllwaysVisible").Select(c => c.Text));
+                        fields.AddRange(ProgramWindow.AllControls(node.DialogPage).Where(c => named.Contains(c.Name)).Select(c => c.Text));
                     }
                     return ProgramWindow.AllControls(form).OfType<Button>().First(b => b.Text == "Cancel");
                 }, () => window.InvokeToolClickEvent("EditProperties")));
                 Assert.Equal(Enumerable.Range(1, 4).SelectMany(i => new[] { "Roof section " + i, "Jamb sill", "Inferior purlin" }),
                     names.SkipWhile(n => !n.StartsWith("Roof section")));
-                Assert.Equal(new[] { "Purlin height", "Always visible" }, fields);
+                Assert.Equal(new[] { "Manual", "Free timber construction", "Purlin height", "Always visible", "Distance" }, fields.Distinct());
             });
         }
 
@@ -593,17 +595,12 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
         {
             ProgramWindow.Run(window =>
             {
-                Assert.NotNull(DrawRoof(window, out int pages));
+                BaseRoofWindow roofWindow = PlaceRoofWindow(window);
                 Document doc = CyApp.ActiveDocument;
-                window.InvokeToolClickEvent("099b6712-d9be-4395-b819-d6535407663d");
-                window.InvokeToolClickEvent("01637c14-2f42-46b2-862f-938380843f0c");
-                Assert.Equal(Tool.Result.Ok, ProgramWindow.Point(5, 1.5));
-                ProgramWindow.Key((Control)CyApp.ActiveView, Keys.Escape);
                 Func<List<Vector3>> hole = () => Assert.Single(Assert.Single(doc.FindBaseObjectsByType<BaseRoofShape>(false)).FindChildren(typeof(BaseRoofSurface), true)
                     .Cast<BaseRoofSurface>().Where(s => s.RoofSurface != null && s.RoofSurface.Holes != null).SelectMany(s => s.RoofSurface.Holes.Cast<Torvolio.CyMath.Geo3D.Poly3>()))
                     .Points.Cast<Vector3>().ToList();
                 double before = hole().Max(p => p.x) - hole().Min(p => p.x);
-                BaseRoofWindow roofWindow = Assert.Single(doc.FindBaseObjectsByType<BaseRoofWindow>(false, null).Cast<BaseRoofWindow>());
                 Assert.Equal(1.0, roofWindow.Width, 6);
 
                 doc.SelectObject(roofWindow, true);
@@ -622,6 +619,52 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                 window.InvokeToolClickEvent("Undo");
                 Assert.Equal(1.0, Assert.Single(doc.FindBaseObjectsByType<BaseRoofWindow>(false, null).Cast<BaseRoofWindow>()).Width, 6);
                 Assert.Equal(before, hole().Max(p => p.x) - hole().Min(p => p.x), 6);
+            });
+        }
+
+        /// <summary>A roof window placed by its buttons on the front surface of a drawn roof.</summary>
+        static BaseRoofWindow PlaceRoofWindow(Torvolio.ZenlaFen.MDIParent window)
+        {
+            Assert.NotNull(DrawRoof(window, out int pages));
+            window.InvokeToolClickEvent("099b6712-d9be-4395-b819-d6535407663d");
+            window.InvokeToolClickEvent("01637c14-2f42-46b2-862f-938380843f0c");
+            Assert.Equal(Tool.Result.Ok, ProgramWindow.Point(5, 1.5));
+            ProgramWindow.Key((Control)CyApp.ActiveView, Keys.Escape);
+            return Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofWindow>(false, null).Cast<BaseRoofWindow>());
+        }
+
+        /// <summary>A roof window's properties (Edit/Properties on the selected window), opened twice: Parapet height chosen
+        /// enables the parapet height field and OK holds the window at the height it shows; 0.5 m more typed there the
+        /// second time raises the window 0.5 m. The Top reveal side enables Always horizontal. (The field and the check box
+        /// stayed disabled: the page compared the choices with values of their own.)</summary>
+        [Fact]
+        public void ARoofWindowsParapetHeightChosenInItsDialogTakesTheHeightTypedThere()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseRoofWindow roofWindow = PlaceRoofWindow(window);
+                List<string> enabled = new List<string>();
+                double[] z = new double[2];
+                for (int pass = 0; pass < 2; pass++)
+                {
+                    CyApp.ActiveDocument.SelectObject(roofWindow, true);
+                    Assert.Single(ProgramWindow.Answering(form =>
+                    {
+                        CyPageDialog dialog = (CyPageDialog)form;
+                        CyPageNode node = Nodes(dialog.PageContainer.PageNodes).Single(n => n.DialogPage is Openings.RoofWindowPropertiesPage);
+                        dialog.PageContainer.SelectedPageNode = node;
+                        List<Control> controls = ProgramWindow.AllControls(node.DialogPage).ToList();
+                        controls.OfType<RadioButton>().Single(r => r.Text == "Parapet height").PerformClick();
+                        ((ComboBox)controls.Single(c => c.Name == "cboRevealSide")).SelectedItem = "Top";
+                        enabled.AddRange(controls.Where(c => c.Enabled && (c.Name == "edtParapetHeight" || c.Name == "chkAlwaysHorizontal")).Select(c => c.Name));
+                        Type(node.DialogPage, "edtParapetHeight", ((Torvolio.CyGUI.Controls.NumericEditor)controls.Single(c => c.Name == "edtParapetHeight")).Value + 0.5 * pass);
+                        return ProgramWindow.Confirm(form);
+                    }, () => window.InvokeToolClickEvent("EditProperties")));
+                    roofWindow = Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofWindow>(false, null).Cast<BaseRoofWindow>());
+                    z[pass] = roofWindow.Transformation.ExtractTranslate().z;
+                }
+                Assert.Equal(new[] { "chkAlwaysHorizontal", "edtParapetHeight", "chkAlwaysHorizontal", "edtParapetHeight" }, enabled);
+                Assert.Equal(z[0] + 0.5, z[1], 6);
             });
         }
 

@@ -152,8 +152,8 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
         }
 
         /// <summary>The properties (Edit/Properties) of a box and of a subtraction placed in the plan: the box's material box
-        /// shows its material by name (it showed the type name of its items, which gave no text of their own), and the
-        /// top page's 2D group of each reads 2D view (it read "View2 d").</summary>
+        /// shows its material by name (it showed the type name of its items, which gave no text of their own) and its button
+        /// reads Delete material (it read "Del material"), and the top page's 2D group of each reads 2D view (it read "View2 d").</summary>
         [Fact]
         public void TheSolidsPagesShowTheMaterialsNameAndThe2DView()
         {
@@ -173,12 +173,12 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
                     Assert.Single(ProgramWindow.Answering(form =>
                     {
                         ((Torvolio.CyGUI.Base.CyPageDialog)form).PageContainer.SelectedPageNode = ((Torvolio.CyGUI.Base.CyPageDialog)form).PageContainer.PageNodes[0];
-                        foreach (string name in new[] { "cboMaterial", "grpView2D" })
+                        foreach (string name in new[] { "cboMaterial", "btnDelMaterial", "grpView2D" })
                             shown.AddRange(ProgramWindow.AllControls(form).Where(c => c.Name == name).Select(c => c.Text));
                         return ProgramWindow.Confirm(form);
                     }, () => window.InvokeToolClickEvent("EditProperties")));
                 }
-                Assert.Equal(new[] { ((Torvolio.CaltaRa.Materials.IAECMaterial)box.SolidProps.Materials[0]).Name, "2D view", "2D view" }, shown);
+                Assert.Equal(new[] { ((Torvolio.CaltaRa.Materials.IAECMaterial)box.SolidProps.Materials[0]).Name, "Delete material", "2D view", "2D view" }, shown);
             });
         }
 

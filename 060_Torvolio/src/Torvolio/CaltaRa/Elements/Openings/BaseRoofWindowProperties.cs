@@ -30,8 +30,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
 			Variable = 0,
 			FixedParapet = 1,
 			FixedClearance = 2,
-			// The first commit's callers name these; each has its own value.
-			eClearance, eParapet,
+			eClearance = FixedClearance, eParapet = FixedParapet,
 		}
 		#region Enums for Reveals
 		/// <summary>
@@ -44,8 +43,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
 			Right = 1,
 			Top = 2,
 			Bottom = 3,
-			// The first commit's callers name these; each has its own value.
-			eBottom, eTop,
+			eBottom = Bottom, eTop = Top,
 		}
 		/// <summary>
 		/// Value of a RevealTypes entry: 0 gives a reveal square to the window, eRevealFree one
