@@ -373,6 +373,7 @@ namespace Torvolio.PlugIns.SolarPlants
             // numRegionalSolarYield
             // 
             numRegionalSolarYield.BackColor = Color.Transparent;
+            this.numRegionalSolarYield.LabelWidth = 56;
             resources.ApplyResources(this.numRegionalSolarYield, "numRegionalSolarYield");
             // Yield is entered in kWh per kWp. The high upper bound leaves the value effectively
             // unlimited.

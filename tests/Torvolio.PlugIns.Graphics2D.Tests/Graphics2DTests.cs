@@ -228,8 +228,9 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
         }
 
         /// <summary>A closed polygon's properties dialog; its border line preview clicked opens the line properties dialog,
-        /// whose New line type makes a line "Dashes" of one segment (length 4, distance 2): the line is chosen, and the
-        /// edit button's text fits the button (it showed a whole sentence, cut to "Edit the chosen").</summary>
+        /// whose New line type makes a line "Dashes" of one segment (length 4, distance 2): its row reads "Segment 1" and
+        /// fits its column (it read "Use Segments1", cut), the line is chosen, and the edit button's text fits the button
+        /// (it showed a whole sentence, cut to "Edit the chosen").</summary>
         [Fact]
         public void TheEditButtonOfANewLineTypeShowsATextThatFits()
         {
@@ -242,8 +243,14 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                 ProgramWindow.Key(view, Keys.Enter);
                 CyApp.ActiveDocument.SelectObjects(new SelectionList { new Selection(Assert.Single(Drawn<BasePoly>(view)), 0.0) }, true);
                 int step = 0;
-                string chosen = null, shown = null;
-                int needed = 0, width = 0;
+                string chosen = null, row = null;
+                List<string> cut = new List<string>();
+                Action<string, Font, int> fits = (text, font, width) =>
+                {
+                    int needed = TextRenderer.MeasureText(text, font).Width;
+                    if (needed >= width)
+                        cut.Add("'" + text + "' needs " + needed + " px in " + width + " px");
+                };
                 // each step answers its own dialog: a click that opens the next dialog is posted, a button returned confirms
                 Action<Form, Control> click = (form, control) => form.BeginInvoke((MethodInvoker)(() => typeof(Control).GetMethod("OnClick",
                     System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).Invoke(control, new object[] { EventArgs.Empty })));
@@ -273,19 +280,24 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                         ((NumericUpDown)named("numLength")).Value = 4;
                         ((NumericUpDown)named("numDistance")).Value = 2;
                     }
+                    else if (step == 4)
+                    {
+                        ListView segments = (ListView)named("listViewSegments");
+                        row = segments.Items[0].Text;
+                        fits(row, segments.Font, segments.Columns[0].Width);
+                    }
                     else if (step == 5)
                     {
                         Button edit = (Button)named("btnEditLine");
                         chosen = named("lblLineNameValue").Text;
-                        shown = edit.Text;
-                        needed = TextRenderer.MeasureText(edit.Text, edit.Font).Width;
-                        width = edit.Width;
+                        fits(edit.Text, edit.Font, edit.Width);
                     }
                     return step++ >= 3 ? ProgramWindow.Confirm(form) : null;
                 }, () => window.InvokeToolClickEvent("EditProperties"));
                 Assert.Equal(7, step);
                 Assert.Equal("Dashes", chosen);
-                Assert.True(needed < width, "'" + shown + "' needs " + needed + " px in " + width + " px");
+                Assert.Equal("Segment 1", row);
+                Assert.Empty(cut);
             });
         }
 

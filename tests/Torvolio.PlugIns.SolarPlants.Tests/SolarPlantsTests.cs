@@ -202,10 +202,13 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
         }
 
         /// <summary>Modules on a roof; in the evaluation dialog the user ticks the results page's widget box: the widget's
-        /// heading names its value (it read "Text"); the box is unticked again. On the parameters page each rate and each
+        /// heading names its value (it read "Text"); the box is unticked again; the self consumption's labels stand beside
+        /// their fields ("Actual price of power" stood below its field). On the parameters page each rate and each
         /// limit of the reimbursement table stands in order beside its label (the limits had none, the rates read Level1,
-        /// Level3, Level2), and each label of the yield and losses stands beside its field or is a note across its group
-        /// that does not read its own name ("Yield unit" and "Common losses description" stood beside nothing).</summary>
+        /// Level3, Level2) and Tab goes down them (it went from Limit 1 to Limit 3), each label of the yield and losses
+        /// stands beside its field or is a note across its group that does not read its own name ("Yield unit" and
+        /// "Common losses description" stood beside nothing), the map button's label says what it gives (it read "Solar
+        /// yield button") and no unit is cut ("kWh/kWp" showed "kWh/").</summary>
         [Fact]
         public void TheWidgetAndTheParametersPageNameEachValueBesideIt()
         {
@@ -215,8 +218,8 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
                 window.InvokeToolClickEvent(OnRoof);
                 window.InvokeToolClickEvent(OnRoofHow);
                 ProgramWindow.Point(5, 1.5);
-                string heading = null;
-                List<string> order = null, unlabelled = new List<string>();
+                string heading = null, mapLabel = null;
+                List<string> order = null, tabbed = new List<string>(), unlabelled = new List<string>();
                 ProgramWindow.Answering(form =>
                 {
                     CheckBox widget = (CheckBox)ProgramWindow.AllControls(form).Single(c => c.Name == "chkShowSolarWidget");
@@ -224,10 +227,24 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
                     heading = ProgramWindow.AllControls(System.Windows.Forms.Application.OpenForms.OfType<SolarWidget>().Single()).Single(c => c.Name == "lblText").Text;
                     // (unticked again: the widget shown makes yield data in every new document)
                     widget.Checked = false;
+                    unlabelled.AddRange(Unlabelled(ProgramWindow.AllControls(form).Single(c => c.Name == "grpSelfConsumption")));
                     CyDialogPageContainer pages = ProgramWindow.AllControls(form).OfType<CyDialogPageContainer>().Single();
                     pages.SelectedPageNode = pages.PageNodes.Cast<CyPageNode>().Single(n => n.DialogPage is SolarResultParameterPage);
                     Control table = ProgramWindow.AllControls(form).Single(c => c.Name == "paramsPanel").Controls[0];
                     order = table.Controls.OfType<CyGUI.Controls.NumericEditor>().OrderBy(c => c.Top).Select(c => c.Name).ToList();
+                    // Tab pressed in the first rate's field goes down the rows
+                    ProgramWindow.AllControls(table.Controls["numLevel1"]).OfType<TextBox>().Single().Select();
+                    for (Control focused = form; tabbed.Count < 8; focused = form)
+                    {
+                        while (focused is ContainerControl container && container.ActiveControl != null)
+                            focused = container.ActiveControl;
+                        tabbed.Add(focused.Parent.Name);
+                        ProgramWindow.Key(focused, Keys.Tab);
+                    }
+                    mapLabel = ProgramWindow.AllControls(form).Single(c => c.Name == "lblSolarYieldButton").Text;
+                    // the units shown beside the fields are not cut
+                    unlabelled.AddRange(ProgramWindow.AllControls(form).OfType<Label>().Where(l => l.Visible && l.Name == "lblUnit"
+                        && l.PreferredWidth > Math.Min(l.Width, l.Parent.Parent.Width - l.Parent.Left)).Select(l => l.Parent.Parent.Name + " '" + l.Text + "'"));
                     foreach (Control group in new[] { table }.Concat(ProgramWindow.AllControls(form).Where(c => c.Name == "grpYield" || c.Name == "grpSystemLosses")))
                         unlabelled.AddRange(Unlabelled(group));
                     return ProgramWindow.Confirm(form);
@@ -235,6 +252,8 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
 
                 Assert.Equal("Energy yield per year", heading);
                 Assert.Equal(Enumerable.Range(1, 4).SelectMany(i => new[] { "numLevel" + i, "numBoundary" + i }), order);
+                Assert.Equal(order, tabbed);
+                Assert.Equal("Yield from map", mapLabel);
                 Assert.Empty(unlabelled);
             });
         }

@@ -325,15 +325,15 @@ namespace Torvolio.PlugIns.SolarPlants.Local
 			// 
 			resources.ApplyResources(this, "$this");
 			this.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font;
+			this.Controls.Add(this.lblLevel4);
+			this.Controls.Add(this.numLevel1);
+			this.Controls.Add(this.numBoundary1);
+			this.Controls.Add(this.numLevel2);
+			this.Controls.Add(this.numBoundary2);
+			this.Controls.Add(this.numLevel3);
+			this.Controls.Add(this.numBoundary3);
 			this.Controls.Add(this.numLevel4);
 			this.Controls.Add(this.numBoundary4);
-			this.Controls.Add(this.lblLevel4);
-			this.Controls.Add(this.numLevel3);
-			this.Controls.Add(this.numLevel2);
-			this.Controls.Add(this.numLevel1);
-			this.Controls.Add(this.numBoundary2);
-			this.Controls.Add(this.numBoundary1);
-			this.Controls.Add(this.numBoundary3);
 			this.Controls.Add(this.lblLevel2);
 			this.Controls.Add(this.lblLevel3);
 			this.Controls.Add(this.lblLevel1);

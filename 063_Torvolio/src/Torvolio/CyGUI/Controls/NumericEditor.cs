@@ -326,7 +326,8 @@ namespace Torvolio.CyGUI.Controls
 				if (this.panel.Width != value)
 				{
 					// The panel width enters the text box width calculation in
-					// HandleVisualsOnSettingsChanged.
+					// HandleVisualsOnSettingsChanged. The panel keeps its right edge.
+					this.panel.Left -= value - this.panel.Width;
 					this.panel.Width = value;
 					if (!this.isInitializing)
 						this.HandleVisualsOnSettingsChanged();

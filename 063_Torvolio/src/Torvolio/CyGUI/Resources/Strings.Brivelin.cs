@@ -608,7 +608,7 @@ namespace Torvolio.CyGUI.Resources {
         }
         
         /// <summary>
-        ///   Looks up a localized string similar to Use Segments.
+        ///   Looks up a localized string similar to Segment .
         /// </summary>
         internal static string strSegment {
             get {
