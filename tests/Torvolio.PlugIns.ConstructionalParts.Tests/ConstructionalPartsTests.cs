@@ -269,8 +269,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
         }
 
         /// <summary>Edit/Properties of a window placed in a wall opens its dialog (its additional elements page shows the
-        /// window in a preview); a width of 1.5 typed into it and OK widen the window and its hole in the wall. Undo gives
-        /// the wall back the window as it was, with its hole of 1 x 1.</summary>
+        /// window in a preview, its construction page's button reads Delete material, not "Del material"); a width of 1.5
+        /// typed into it and OK widen the window and its hole in the wall. Undo gives the wall back the window as it was,
+        /// with its hole of 1 x 1.</summary>
         [Fact]
         public void AWidthTypedInTheWindowsDialogWidensItsHoleAndUndoTakesItBack()
         {
@@ -293,8 +294,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 double cut = wall.GetVolume();
 
                 CyApp.ActiveDocument.SelectObject(opening, true);
+                string delete = null;
                 List<string> answered = ProgramWindow.Answering(dialog =>
                 {
+                    delete = ProgramWindow.AllControls(dialog).Single(c => c.Name == "btnDelMaterial").Text;
                     // the user types the width into its box and clicks OK (the box loses the focus)
                     TextBoxBase width = ProgramWindow.AllControls(ProgramWindow.AllControls(dialog).OfType<NumericEditor>()
                         .Single(n => n.Name == "edtWidth")).OfType<TextBoxBase>().First();
@@ -305,6 +308,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                     return ok;
                 }, () => window.InvokeToolClickEvent("EditProperties"));
                 Assert.Single(answered);
+                Assert.Equal("Delete material", delete);
                 Assert.Equal(1.5, opening.Width, 6);
                 Assert.Equal(whole - 1.5 * opening.Height * wall.Thickness, wall.GetVolume(), 6);
 

@@ -61,6 +61,8 @@ namespace Torvolio.ZenlaFen.Tests
             Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Openings.HolePropertiesPage"), Parts),
             Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Wall.ToolNumericInputControl", new object[] { null }), Parts),
             Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard.TransferWallLayoutDialog"), Parts),
+            Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Chimney.ChimneyPropertiesPage", false),
+                WithTextures.Concat(new[] { "aecInnerMaterialSelector", "aecOuterMaterialSelector" }).ToArray()),
             // the roof window's page, the solid construction's and the solid subtraction's pages
             Page(() => Create("Torvolio.PlugIns.RoofConstruction.Openings.RoofWindowPropertiesPage"), Parts),
             Page(() => Create("Torvolio.PlugIns.SolidConstruction.Solids.SolidConstructionPropertiesPage"), Parts.Concat(new[] { "aecMaterialSelector" }).ToArray()),
