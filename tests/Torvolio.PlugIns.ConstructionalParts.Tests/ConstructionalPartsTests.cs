@@ -216,7 +216,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
-        /// <summary>A door placed "free" by a click on a wall cuts its hole through the wall, where it stands.</summary>
+        /// <summary>A door placed "free" by a click on a wall cuts its hole through the wall, where it stands. Its dialog
+        /// (Edit/Properties) lists its Top view and Section pages, the top view page's labels read Line properties and Fill
+        /// properties (they read "Door rep top view", "Door rep section", "Top view line props" and "Top view fill props").</summary>
         [Fact]
         public void ADoorPlacedInAWallCutsItsHole()
         {
@@ -238,7 +240,29 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 BaseDoor door = Assert.IsType<BaseDoor>(Assert.Single(wall.Openings.Cast<BaseOpening>()));
                 Assert.True(door.Width > 0 && door.Height > 0, "door " + door.Width + " x " + door.Height);
                 Assert.Equal(whole - door.Width * door.Height * wall.Thickness, wall.GetVolume(), 6);
+
+                CyApp.ActiveDocument.SelectObject(door, true);
+                List<string> texts = null;
+                Assert.Single(ProgramWindow.Answering(form =>
+                {
+                    texts = PageTexts(form);
+                    return ProgramWindow.AllControls(form).OfType<Button>().First(b => b.Text == "Cancel");
+                }, () => window.InvokeToolClickEvent("EditProperties")));
+                Assert.Equal(new[] { "Door properties", "Opening object", "Opening properties", "Top view", "Section", "Additional opening elements", "Line properties", "Fill properties" }, texts);
             });
+        }
+
+        /// <summary>The page titles of an opening's properties dialog, the labels of its top view page (with " cut" after
+        /// a text too wide for its label) and the tabs of its construction page.</summary>
+        static List<string> PageTexts(Form form)
+        {
+            CyGUI.Base.CyPageDialog dialog = (CyGUI.Base.CyPageDialog)form;
+            List<string> texts = Nodes(dialog.PageContainer.PageNodes).Select(n => n.Text).ToList();
+            dialog.PageContainer.SelectedPageNode = Nodes(dialog.PageContainer.PageNodes).Single(n => n.DialogPage.GetType().Name.EndsWith("RepTopViewPage"));
+            texts.AddRange(ProgramWindow.AllControls(form).OfType<Label>().Where(l => l.Name.StartsWith("lblTopView"))
+                .Select(l => l.Text + (TextRenderer.MeasureText(l.Text, l.Font).Width > l.Width ? " cut" : "")));
+            texts.AddRange(ProgramWindow.AllControls(form).OfType<TabPage>().Where(t => t.Parent.Parent is OpeningConstruction.ConstructionControl).Select(t => t.Text));
+            return texts;
         }
 
         /// <summary>The door tool places a door at each click on a wall and goes on until Escape, as the window tool does
@@ -269,7 +293,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
         }
 
         /// <summary>Edit/Properties of a window placed in a wall opens its dialog (its additional elements page shows the
-        /// window in a preview, its construction page's button reads Delete material, not "Del material"); a width of 1.5
+        /// window in a preview, its construction page's button reads Delete material, not "Del material", its tabs Casements
+        /// to Materials, not "Page casements" to "Page materials", its page list Top view and Section, not "Window rep top
+        /// view" and "Window rep section page", its top view labels Line properties and Fill properties); a width of 1.5
         /// typed into it and OK widen the window and its hole in the wall. Undo gives the wall back the window as it was,
         /// with its hole of 1 x 1.</summary>
         [Fact]
@@ -295,6 +321,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
 
                 CyApp.ActiveDocument.SelectObject(opening, true);
                 string delete = null;
+                List<string> texts = null;
                 List<string> answered = ProgramWindow.Answering(dialog =>
                 {
                     delete = ProgramWindow.AllControls(dialog).Single(c => c.Name == "btnDelMaterial").Text;
@@ -305,10 +332,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                     width.Text = "1.5";
                     Button ok = ProgramWindow.Confirm(dialog);
                     ok.Focus();
+                    texts = PageTexts(dialog);
                     return ok;
                 }, () => window.InvokeToolClickEvent("EditProperties"));
                 Assert.Single(answered);
                 Assert.Equal("Delete material", delete);
+                Assert.Equal(new[] { "Window construction properties", "Opening properties", "Top view", "Section", "Sill properties", "Additional opening elements",
+                    "Line properties", "Fill properties", "Casements", "Elements", "Parameters", "Profiles", "Materials" }, texts);
                 Assert.Equal(1.5, opening.Width, 6);
                 Assert.Equal(whole - 1.5 * opening.Height * wall.Thickness, wall.GetVolume(), 6);
 

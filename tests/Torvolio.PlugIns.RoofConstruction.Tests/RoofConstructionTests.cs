@@ -343,10 +343,11 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
 
         /// <summary>The roof's properties (Edit/Properties on the selected roof) list its sections as Roof section 1 to 4,
         /// each with its Jamb sill and Inferior purlin page, its wood construction page reads Manual, Free timber construction,
-        /// Fixed distance and Purlin height, its verge page Always visible and its jamb sill page's jamb wall
-        /// Distance, and each label of the jamb sill page shows its whole text. (They read their resource names: "Roof section
-        /// title", "Jamp sill" and "Jamp sill page", "Jamp sill inf purlin", "Box manuel", "Free timber cons", "With fix
-        /// rafter dist", "Height be", "Allways visible", "Jamp wall distance"; Lower edge and Upper edge showed Lower and Upper.)</summary>
+        /// Fixed distance (ticked, the distance label reads Rafter distance, whole) and Purlin height, its verge page Always
+        /// visible and its jamb sill page's jamb wall Distance, and each label of the jamb sill page shows its whole text. (They
+        /// read their resource names: "Roof section title", "Jamp sill" and "Jamp sill page", "Jamp sill inf purlin", "Box manuel",
+        /// "Free timber cons", "With fix rafter dist", "Height be", "Allways visible", "Jamp wall distance"; Lower edge and Upper
+        /// edge showed Lower and Upper, "Rafter fix distance" Rafter fix.)</summary>
         [Fact]
         public void TheRoofsPropertiesNameItsSectionPagesAndFields()
         {
@@ -355,7 +356,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                 BaseRoofShape roof = DrawRoof(window, out int pages);
                 CyApp.ActiveDocument.SelectObject(roof, true);
                 List<string> names = new List<string>(), fields = new List<string>(), cut = new List<string>();
-                string[] named = { "chkWithFixRafterDist", "lblHeightBE", "boxManuel", "chkFreeTimberCons", "optAllwaysVisible", "lblJampWallDistance" };
+                string[] named = { "chkWithFixRafterDist", "lblMaxDistance", "lblHeightBE", "boxManuel", "chkFreeTimberCons", "optAllwaysVisible", "lblJampWallDistance" };
                 Assert.Single(ProgramWindow.Answering(form =>
                 {
                     CyPageDialog dialog = (CyPageDialog)form;
@@ -363,15 +364,16 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                     {
                         dialog.PageContainer.SelectedPageNode = node;
                         names.Add(node.Text + (node.DialogPage.Text == node.Text ? "" : " / " + node.DialogPage.Text));
+                        if (node.DialogPage is WoodConstructionPage)
+                            ((CheckBox)ProgramWindow.AllControls(node.DialogPage).Single(c => c.Name == "chkWithFixRafterDist")).Checked = true;
                         fields.AddRange(ProgramWindow.AllControls(node.DialogPage).Where(c => named.Contains(c.Name)).Select(c => c.Text));
-                        if (node.DialogPage is JampSillPropertiesPage)
-                            cut.AddRange(ProgramWindow.AllControls(node.DialogPage).OfType<Label>().Where(l => TextRenderer.MeasureText(l.Text, l.Font).Width > l.Width).Select(l => l.Text));
+                        cut.AddRange(ProgramWindow.AllControls(node.DialogPage).OfType<Label>().Where(l => (node.DialogPage is JampSillPropertiesPage || l.Name == "lblMaxDistance") && TextRenderer.MeasureText(l.Text, l.Font).Width > l.Width).Select(l => l.Text));
                     }
                     return ProgramWindow.AllControls(form).OfType<Button>().First(b => b.Text == "Cancel");
                 }, () => window.InvokeToolClickEvent("EditProperties")));
                 Assert.Equal(Enumerable.Range(1, 4).SelectMany(i => new[] { "Roof section " + i, "Jamb sill", "Inferior purlin" }),
                     names.SkipWhile(n => !n.StartsWith("Roof section")));
-                Assert.Equal(new[] { "Manual", "Free timber construction", "Fixed distance", "Purlin height", "Always visible", "Distance" }, fields.Distinct());
+                Assert.Equal(new[] { "Manual", "Free timber construction", "Fixed distance", "Rafter distance", "Purlin height", "Always visible", "Distance" }, fields.Distinct());
                 Assert.Empty(cut);
             });
         }
@@ -641,7 +643,8 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
         /// enables the parapet height field and OK holds the window at the height it shows; 0.5 m more typed there the
         /// second time raises the window 0.5 m. The Top reveal side enables Always horizontal. (The field and the check box
         /// stayed disabled: the page compared the choices with values of their own.) Its page list reads Top view for the
-        /// top view page (it read "Roof window rep top view").</summary>
+        /// top view page (it read "Roof window rep top view"), whose labels read Line properties and Fill properties, whole
+        /// (they read "Top view line props", cut, and "Top view fill props").</summary>
         [Fact]
         public void ARoofWindowsParapetHeightChosenInItsDialogTakesTheHeightTypedThere()
         {
@@ -657,6 +660,9 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                     {
                         CyPageDialog dialog = (CyPageDialog)form;
                         titles.AddRange(Nodes(dialog.PageContainer.PageNodes).Select(n => n.Text));
+                        dialog.PageContainer.SelectedPageNode = Nodes(dialog.PageContainer.PageNodes).Single(n => n.DialogPage is Openings.RoofWindowRepTopViewPage);
+                        titles.AddRange(ProgramWindow.AllControls(dialog.PageContainer.SelectedPageNode.DialogPage).OfType<Label>()
+                            .Select(l => l.Text + (TextRenderer.MeasureText(l.Text, l.Font).Width > l.Width ? " cut" : "")));
                         CyPageNode node = Nodes(dialog.PageContainer.PageNodes).Single(n => n.DialogPage is Openings.RoofWindowPropertiesPage);
                         dialog.PageContainer.SelectedPageNode = node;
                         List<Control> controls = ProgramWindow.AllControls(node.DialogPage).ToList();
@@ -671,7 +677,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                 }
                 Assert.Equal(new[] { "chkAlwaysHorizontal", "edtParapetHeight", "chkAlwaysHorizontal", "edtParapetHeight" }, enabled);
                 Assert.Equal(z[0] + 0.5, z[1], 6);
-                Assert.Equal(new[] { "Roof window", "Opening properties", "Top view" }, titles.Distinct());
+                Assert.Equal(new[] { "Roof window", "Opening properties", "Top view", "Line properties", "Fill properties" }, titles.Distinct());
             });
         }
 
