@@ -218,7 +218,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
 
         /// <summary>A door placed "free" by a click on a wall cuts its hole through the wall, where it stands. Its dialog
         /// (Edit/Properties) lists its Top view and Section pages, the top view page's labels read Line properties and Fill
-        /// properties (they read "Door rep top view", "Door rep section", "Top view line props" and "Top view fill props").</summary>
+        /// properties (they read "Door rep top view", "Door rep section", "Top view line props" and "Top view fill props"), its
+        /// edge lines, tabs, predefined presentations and section page say what they are (not "Outer edge line props", "Page
+        /// side parts", "Predef default", "Open3D"), and its line distance is a length in m (it showed the unit "-").</summary>
         [Fact]
         public void ADoorPlacedInAWallCutsItsHole()
         {
@@ -248,20 +250,29 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                     texts = PageTexts(form);
                     return ProgramWindow.AllControls(form).OfType<Button>().First(b => b.Text == "Cancel");
                 }, () => window.InvokeToolClickEvent("EditProperties")));
-                Assert.Equal(new[] { "Door properties", "Opening object", "Opening properties", "Top view", "Section", "Additional opening elements", "Line properties", "Fill properties" }, texts);
+                Assert.Equal(new[] { "Door properties", "Opening object", "Opening properties", "Top view", "Section", "Additional opening elements",
+                    "Outer edge line", "Inner edge line", "Line properties", "Fill properties", "Line properties", "Open in 3D" }, texts.Take(12));
+                Assert.Equal(new[] { "Default", "Symbol", "Side parts", "0, 1, 2, 3", "Default, Sliding door, Folding door, None", "Line distance in m" }, texts.Skip(17));
             });
         }
 
-        /// <summary>The page titles of an opening's properties dialog, the labels of its top view page (with " cut" after
-        /// a text too wide for its label) and the tabs of its construction page.</summary>
+        /// <summary>The page titles of an opening's properties dialog, the labels of its top view and section pages and
+        /// of their measurement group (with " cut" after a text too wide for its control), the top view page's tabs,
+        /// lists and line distance unit, and the tabs of its construction page.</summary>
         static List<string> PageTexts(Form form)
         {
             CyGUI.Base.CyPageDialog dialog = (CyGUI.Base.CyPageDialog)form;
             List<string> texts = Nodes(dialog.PageContainer.PageNodes).Select(n => n.Text).ToList();
-            dialog.PageContainer.SelectedPageNode = Nodes(dialog.PageContainer.PageNodes).Single(n => n.DialogPage.GetType().Name.EndsWith("RepTopViewPage"));
-            texts.AddRange(ProgramWindow.AllControls(form).OfType<Label>().Where(l => l.Name.StartsWith("lblTopView"))
-                .Select(l => l.Text + (TextRenderer.MeasureText(l.Text, l.Font).Width > l.Width ? " cut" : "")));
-            texts.AddRange(ProgramWindow.AllControls(form).OfType<TabPage>().Where(t => t.Parent.Parent is OpeningConstruction.ConstructionControl).Select(t => t.Text));
+            foreach (string page in new[] { "RepSectionPage", "RepTopViewPage" })
+                dialog.PageContainer.SelectedPageNode = Nodes(dialog.PageContainer.PageNodes).Single(n => n.DialogPage.GetType().Name.EndsWith(page));
+            List<Control> all = ProgramWindow.AllControls(form).ToList();
+            texts.AddRange(new[] { "lblOuterEdgeLineProps", "lblInnerEdgeLineProps", "lblTopViewLineProps", "lblTopViewFillProps", "lblSectionLineProps", "chkOpen3D",
+                "grpTextProps", "grpLineProps", "chkRound05", "optIOutside", "lblLineRep" }.SelectMany(n => all.Where(c => c.Name == n))
+                .Select(c => c.Text + (TextRenderer.MeasureText(c.Text, c.Font).Width > c.Width ? " cut" : "")));
+            texts.AddRange(all.OfType<TabControl>().Where(t => t.Parent.GetType().Name.EndsWith("RepTopViewPage")).SelectMany(t => t.TabPages.Cast<TabPage>()).Select(t => t.Text));
+            texts.AddRange(all.OfType<ComboBox>().Where(c => c.Name == "cboPredefinedPresentation" || c.Name == "cboDecimalPlaces").Select(c => string.Join(", ", c.Items.Cast<object>())));
+            texts.AddRange(all.Where(c => c.Name == "numLineDistance").Select(n => "Line distance in " + n.Controls.Find("lblUnit", true).Single().Text));
+            texts.AddRange(all.OfType<TabPage>().Where(t => t.Parent.Parent is OpeningConstruction.ConstructionControl).Select(t => t.Text));
             return texts;
         }
 
@@ -295,7 +306,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
         /// <summary>Edit/Properties of a window placed in a wall opens its dialog (its additional elements page shows the
         /// window in a preview, its construction page's button reads Delete material, not "Del material", its tabs Casements
         /// to Materials, not "Page casements" to "Page materials", its page list Top view and Section, not "Window rep top
-        /// view" and "Window rep section page", its top view labels Line properties and Fill properties); a width of 1.5
+        /// view" and "Window rep section page", its top view labels Line properties and Fill properties, its tabs and measurement
+        /// group Default, Dimension text, Outside, not "Page default", "Text props", "I outside", and its decimal places 0 to 3,
+        /// as many as the dimension shows, not "Decimal places 1" to "Decimal places 4"); a width of 1.5
         /// typed into it and OK widen the window and its hole in the wall. Undo gives the wall back the window as it was,
         /// with its hole of 1 x 1.</summary>
         [Fact]
@@ -338,7 +351,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 Assert.Single(answered);
                 Assert.Equal("Delete material", delete);
                 Assert.Equal(new[] { "Window construction properties", "Opening properties", "Top view", "Section", "Sill properties", "Additional opening elements",
-                    "Line properties", "Fill properties", "Casements", "Elements", "Parameters", "Profiles", "Materials" }, texts);
+                    "Outer edge line", "Inner edge line", "Line properties", "Fill properties", "Section line", "Dimension text", "Dimension line",
+                    "Round last place to 0 or 5", "Outside", "Line position", "Default", "Symbol", "0, 1, 2, 3", "Line distance in m",
+                    "Casements", "Elements", "Parameters", "Profiles", "Materials" }, texts);
                 Assert.Equal(1.5, opening.Width, 6);
                 Assert.Equal(whole - 1.5 * opening.Height * wall.Thickness, wall.GetVolume(), 6);
 

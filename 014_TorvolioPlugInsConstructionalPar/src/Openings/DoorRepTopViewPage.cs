@@ -330,7 +330,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             resources.ApplyResources(this.numLineDistance, "numLineDistance");
             this.numLineDistance.MaxValue = 1.0;
             this.numLineDistance.Name = "numLineDistance";
-            this.numLineDistance.ValueType = NumericValueType.PositiveRealNumber;
+            this.numLineDistance.ValueType = NumericValueType.Length;
             this.tabPageSymbol.BackColor = Color.Transparent;
             this.tabPageSymbol.Controls.Add(this.grpOffset);
             this.tabPageSymbol.Controls.Add(this.grpScaling);
