@@ -219,7 +219,9 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
 
         /// <summary>The roof category's solar panel, placed free by a click on the drawn roof's front surface, is drawn in the
         /// plan where it lies: its outline's points are all near the click. (They were infinite or not numbers: the outline was
-        /// raised onto the XZ plane along X.)</summary>
+        /// raised onto the XZ plane along X.) Its dialog (Edit/Properties) lists its top view page as Top view, whose labels
+        /// read Line properties and Fill properties, whole (they read "Solar panel rep top view", "Top view line props", cut,
+        /// and "Top view fill props").</summary>
         [Fact]
         public void ASolarPanelPlacedOnARoofIsDrawnInThePlanWhereItLies()
         {
@@ -237,6 +239,18 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                     .Select(v => v.GetLines()).Where(l => l != null).SelectMany(l => l.Cast<Torvolio.CyMath.Geo2D.Line2>()).SelectMany(l => new[] { l.p1, l.p2 }).ToList();
                 Assert.NotEmpty(points);
                 Assert.All(points, p => Assert.True(p.GetDistanceTo(new Vector2(5, 1.5)) < 2, p.ToString()));
+
+                CyApp.ActiveDocument.SelectObject(panel, true);
+                List<string> texts = new List<string>();
+                Assert.Single(ProgramWindow.Answering(form =>
+                {
+                    CyDialogPageContainer pages = ((CyPageDialog)form).PageContainer;
+                    pages.SelectedPageNode = Nodes(pages.PageNodes).Single(n => n.DialogPage is RoofPanels.SolarPanelRepTopViewPage);
+                    texts.Add(pages.SelectedPageNode.Text);
+                    texts.AddRange(pages.SelectedPageNode.DialogPage.Controls.OfType<Label>().Select(l => TextRenderer.MeasureText(l.Text, l.Font).Width > l.Width ? l.Text + " cut" : l.Text));
+                    return ProgramWindow.AllControls(form).OfType<Button>().First(b => b.Text == "Cancel");
+                }, () => window.InvokeToolClickEvent("EditProperties")));
+                Assert.Equal(new[] { "Top view", "Line properties", "Fill properties" }, texts);
             });
         }
 

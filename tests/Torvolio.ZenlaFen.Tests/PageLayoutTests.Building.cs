@@ -25,6 +25,8 @@ namespace Torvolio.ZenlaFen.Tests
             () => Create("Torvolio.PlugIns.ConstructionalParts.Openings.WindowPropertiesPage", false),
             () => Create("Torvolio.PlugIns.ConstructionalParts.Openings.SillPropertiesPage", false),
             () => Create("Torvolio.PlugIns.ConstructionalParts.Openings.HolePropertiesPage"),
+            () => Create("Torvolio.PlugIns.ConstructionalParts.Openings.HoleRepTopViewPage"),
+            () => Create("Torvolio.PlugIns.ConstructionalParts.Openings.CutOutRepTopViewPage"),
             () => Create("Torvolio.PlugIns.ConstructionalParts.Wall.ToolNumericInputControl", new object[] { null }),
             () => Create("Torvolio.PlugIns.ConstructionalParts.Railings.RailingDistanceOptionsControl", new object[] { null }),
             () => Create("Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard.TransferWallLayoutDialog"),

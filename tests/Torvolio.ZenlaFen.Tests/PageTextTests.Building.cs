@@ -59,6 +59,8 @@ namespace Torvolio.ZenlaFen.Tests
             Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Openings.AdditionalOpeningElementsPage", false),
                 Parts.Concat(new[] { "aecMaterialSelector", "aecMaterialSelectorFold", "fileSelShutters", "fileSelFittings" }).ToArray()),
             Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Openings.HolePropertiesPage"), Parts),
+            Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Openings.HoleRepTopViewPage"), Parts),
+            Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Openings.CutOutRepTopViewPage"), Parts),
             Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Wall.ToolNumericInputControl", new object[] { null }), Parts),
             Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard.TransferWallLayoutDialog"), Parts),
             Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Chimney.ChimneyPropertiesPage", false),
