@@ -1561,9 +1561,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
 
         /// <summary>"Hole in a wall" placed "free" by a click on a wall cuts its hole through the wall where it stands
         /// (a click beside the wall places none and ends the tool). The hole's and a cut-out's dialogs (Edit/Properties)
-        /// list their top view page as Top view, its labels read Line properties, Fill properties and the edge lines, each
-        /// over its own preview (they read "Hole rep top view", "Cut out rep top view", "Top view line props", "Top view fill
-        /// props" and "... edge line props", and stood over another preview or over none).</summary>
+        /// list their pages as Hole or Cut-out properties and Top view, its labels read Line properties, Fill properties and
+        /// the edge lines, each over its own preview (they read "Hole rep top view", "Cut out properties page", "Cut out rep
+        /// top view", "Top view line props", "Top view fill props" and "... edge line props", and stood over another
+        /// preview or over none).</summary>
         [Fact]
         public void AHolePlacedInAWallCutsItWhereItStands()
         {
@@ -1587,18 +1588,18 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 Click(view, map.WCtoDC(new Vector3(3, 0, 0)));
                 BaseHole hole = Assert.IsType<BaseHole>(Assert.Single(wall.Openings.Cast<BaseOpening>()));
                 Assert.Equal(whole - hole.Width * hole.Height * wall.Thickness, wall.GetVolume(), 6);
-                Assert.Equal(new[] { "Top view", "Outer edge line", "Inner edge line", "Fill properties", "Line properties" }, TopViewTexts(window, hole));
+                Assert.Equal(new[] { "Hole properties, Opening properties, Top view", "Outer edge line", "Inner edge line", "Fill properties", "Line properties" }, TopViewTexts(window, hole));
 
                 ClickPlugInTool(window, view, "CutOutTool", "CutOutHowFree");
                 Click(view, map.WCtoDC(new Vector3(4.5, 0, 0)));
                 ProgramWindow.Key(view, Keys.Escape);
                 BaseCutOut cutOut = Assert.Single(wall.Openings.OfType<BaseCutOut>());
-                Assert.Equal(new[] { "Top view", "Edge line", "Fill properties", "Line properties" }, TopViewTexts(window, cutOut));
+                Assert.Equal(new[] { "Cut-out properties, Top view", "Edge line", "Fill properties", "Line properties" }, TopViewTexts(window, cutOut));
             });
         }
 
-        /// <summary>The title of the top view page of an opening's dialog (Edit/Properties, then Cancel) and its labels from
-        /// the top, with " cut" after a text too wide for its label and " by" the preview beside or under it if not its own.</summary>
+        /// <summary>The page titles of an opening's dialog (Edit/Properties, then Cancel) and its top view page's labels
+        /// from the top, with " cut" after a text too wide for its label and " by" the preview beside or under it if not its own.</summary>
         static List<string> TopViewTexts(MDIParent window, BaseOpening opening)
         {
             CyApp.ActiveDocument.SelectObject(opening, true);
@@ -1607,7 +1608,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             {
                 CyGUI.Base.CyDialogPageContainer pages = ((CyGUI.Base.CyPageDialog)form).PageContainer;
                 pages.SelectedPageNode = Nodes(pages.PageNodes).Single(n => n.DialogPage.GetType().Name.EndsWith("RepTopViewPage"));
-                texts.Add(pages.SelectedPageNode.Text);
+                texts.Add(string.Join(", ", Nodes(pages.PageNodes).Select(n => n.Text)));
                 List<Control> controls = pages.SelectedPageNode.DialogPage.Controls.Cast<Control>().ToList();
                 foreach (Label label in controls.OfType<Label>().OrderBy(l => l.Top))
                 {
