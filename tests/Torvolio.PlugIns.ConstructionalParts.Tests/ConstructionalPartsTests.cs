@@ -220,7 +220,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
         /// (Edit/Properties) lists its Top view and Section pages, the top view page's labels read Line properties and Fill
         /// properties (they read "Door rep top view", "Door rep section", "Top view line props" and "Top view fill props"), its
         /// edge lines, tabs, predefined presentations and section page say what they are (not "Outer edge line props", "Page
-        /// side parts", "Predef default", "Open3D"), and its line distance is a length in m (it showed the unit "-").</summary>
+        /// side parts", "Predef default", "Open3D"), its section page's group of the angle is titled Opening, and its line
+        /// distance, side part, offset and scale fields are lengths in m (they showed the unit "-").</summary>
         [Fact]
         public void ADoorPlacedInAWallCutsItsHole()
         {
@@ -251,14 +252,15 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                     return ProgramWindow.AllControls(form).OfType<Button>().First(b => b.Text == "Cancel");
                 }, () => window.InvokeToolClickEvent("EditProperties")));
                 Assert.Equal(new[] { "Door properties", "Opening object", "Opening properties", "Top view", "Section", "Additional opening elements",
-                    "Outer edge line", "Inner edge line", "Line properties", "Fill properties", "Line properties", "Open in 3D" }, texts.Take(12));
-                Assert.Equal(new[] { "Default", "Symbol", "Side parts", "0, 1, 2, 3", "Default, Sliding door, Folding door, None", "Line distance in m" }, texts.Skip(17));
+                    "Outer edge line", "Inner edge line", "Line properties", "Fill properties", "Line properties", "Open in 3D", "Opening" }, texts.Take(13));
+                Assert.Equal(new[] { "Line position", "Show measurement", "Line in opening direction", "Default", "Symbol", "Side parts", "0, 1, 2, 3",
+                    "Default, Sliding door, Folding door, None", "Lengths in m" }, texts.Skip(17));
             });
         }
 
         /// <summary>The page titles of an opening's properties dialog, the labels of its top view and section pages and
-        /// of their measurement group (with " cut" after a text too wide for its control), the top view page's tabs,
-        /// lists and line distance unit, and the tabs of its construction page.</summary>
+        /// of their measurement group (with " cut" after a text too wide for its control, beside the box of a check box or
+        /// option), the top view page's tabs, lists and the units of its lengths, and the tabs of its construction page.</summary>
         static List<string> PageTexts(Form form)
         {
             CyGUI.Base.CyPageDialog dialog = (CyGUI.Base.CyPageDialog)form;
@@ -266,12 +268,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             foreach (string page in new[] { "RepSectionPage", "RepTopViewPage" })
                 dialog.PageContainer.SelectedPageNode = Nodes(dialog.PageContainer.PageNodes).Single(n => n.DialogPage.GetType().Name.EndsWith(page));
             List<Control> all = ProgramWindow.AllControls(form).ToList();
-            texts.AddRange(new[] { "lblOuterEdgeLineProps", "lblInnerEdgeLineProps", "lblTopViewLineProps", "lblTopViewFillProps", "lblSectionLineProps", "chkOpen3D",
-                "grpTextProps", "grpLineProps", "chkRound05", "optIOutside", "lblLineRep" }.SelectMany(n => all.Where(c => c.Name == n))
-                .Select(c => c.Text + (TextRenderer.MeasureText(c.Text, c.Font).Width > c.Width ? " cut" : "")));
+            texts.AddRange(new[] { "lblOuterEdgeLineProps", "lblInnerEdgeLineProps", "lblTopViewLineProps", "lblTopViewFillProps", "lblSectionLineProps", "chkOpen3D", "groupBox1",
+                "grpTextProps", "grpLineProps", "chkRound05", "optIOutside", "lblLineRep", "chkShowMeasurement", "chkOpeningDir" }.SelectMany(n => all.Where(c => c.Name == n))
+                .Select(c => c.Text + (TextRenderer.MeasureText(c.Text, c.Font).Width + (c is CheckBox || c is RadioButton ? 16 : 0) > c.Width ? " cut" : "")));
             texts.AddRange(all.OfType<TabControl>().Where(t => t.Parent.GetType().Name.EndsWith("RepTopViewPage")).SelectMany(t => t.TabPages.Cast<TabPage>()).Select(t => t.Text));
             texts.AddRange(all.OfType<ComboBox>().Where(c => c.Name == "cboPredefinedPresentation" || c.Name == "cboDecimalPlaces").Select(c => string.Join(", ", c.Items.Cast<object>())));
-            texts.AddRange(all.Where(c => c.Name == "numLineDistance").Select(n => "Line distance in " + n.Controls.Find("lblUnit", true).Single().Text));
+            texts.Add("Lengths in " + string.Join(", ", all.Where(c => new[] { "numLineDistance", "numSidePartLineDistance", "numSidePartJambWidth", "numOffsetX", "numOffsetY",
+                "numScaleWidth", "numScaleDepth" }.Contains(c.Name)).Select(n => n.Controls.Find("lblUnit", true).Single().Text).Distinct()));
             texts.AddRange(all.OfType<TabPage>().Where(t => t.Parent.Parent is OpeningConstruction.ConstructionControl).Select(t => t.Text));
             return texts;
         }
@@ -308,7 +311,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
         /// to Materials, not "Page casements" to "Page materials", its page list Top view and Section, not "Window rep top
         /// view" and "Window rep section page", its top view labels Line properties and Fill properties, its tabs and measurement
         /// group Default, Dimension text, Outside, not "Page default", "Text props", "I outside", and its decimal places 0 to 3,
-        /// as many as the dimension shows, not "Decimal places 1" to "Decimal places 4"); a width of 1.5
+        /// as many as the dimension shows, not "Decimal places 1" to "Decimal places 4", Show measurement whole, not cut to
+        /// "Show", and Line in opening direction, not "Opening dir"); a width of 1.5
         /// typed into it and OK widen the window and its hole in the wall. Undo gives the wall back the window as it was,
         /// with its hole of 1 x 1.</summary>
         [Fact]
@@ -352,7 +356,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 Assert.Equal("Delete material", delete);
                 Assert.Equal(new[] { "Window construction properties", "Opening properties", "Top view", "Section", "Sill properties", "Additional opening elements",
                     "Outer edge line", "Inner edge line", "Line properties", "Fill properties", "Section line", "Dimension text", "Dimension line",
-                    "Round last place to 0 or 5", "Outside", "Line position", "Default", "Symbol", "0, 1, 2, 3", "Line distance in m",
+                    "Round last place to 0 or 5", "Outside", "Line position", "Show measurement", "Line in opening direction", "Default", "Symbol", "0, 1, 2, 3", "Lengths in m",
                     "Casements", "Elements", "Parameters", "Profiles", "Materials" }, texts);
                 Assert.Equal(1.5, opening.Width, 6);
                 Assert.Equal(whole - 1.5 * opening.Height * wall.Thickness, wall.GetVolume(), 6);
@@ -362,6 +366,32 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 Assert.Same(wall, back.Parent);
                 Assert.Equal(1.0, back.Width, 6);
                 Assert.Equal(cut, wall.GetVolume(), 6);
+            });
+        }
+
+        /// <summary>Outside chosen as the line position of a window's dimension (Edit/Properties, Top view: Show measurement
+        /// ticked, Use default text not) and OK: the window's dimension line stands Outside, the position its drawing reads
+        /// (the choice was stored under a value of its own, which the drawing took for none of its positions).</summary>
+        [Fact]
+        public void OutsideChosenAsAWindowsDimensionLinePositionIsTheOneItsDrawingReads()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                BaseOpening opening = RoomWithAWindow(window, view, out _);
+                CyApp.ActiveDocument.SelectObject(opening, true);
+                Assert.Single(ProgramWindow.Answering(form =>
+                {
+                    CyGUI.Base.CyPageDialog dialog = (CyGUI.Base.CyPageDialog)form;
+                    dialog.PageContainer.SelectedPageNode = Nodes(dialog.PageContainer.PageNodes).Single(n => n.DialogPage.GetType().Name == "WindowRepTopViewPage");
+                    List<Control> all = ProgramWindow.AllControls(form).ToList();
+                    ((CheckBox)all.Single(c => c.Name == "chkShowMeasurement")).Checked = true;
+                    ((CheckBox)all.Single(c => c.Name == "chkUseDefaultText")).Checked = false;
+                    ((RadioButton)all.Single(c => c.Name == "optIOutside")).PerformClick();
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties")));
+                var props = (CaltaRa.Elements.Openings.OpeningRepresentationProperties)opening.Properties.GetTypedObject(typeof(CaltaRa.Elements.Openings.OpeningRepresentationProperties), true);
+                Assert.Equal(CaltaRa.Elements.Openings.OpeningRepresentationProperties.MeasureLineRepresentation.Outside, props.MeasurelineRep);
             });
         }
 

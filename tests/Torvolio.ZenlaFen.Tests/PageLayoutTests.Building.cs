@@ -16,6 +16,7 @@ namespace Torvolio.ZenlaFen.Tests
             () => Create("Torvolio.PlugIns.ConstructionalParts.OpeningConstruction.ConstructionControl"),
             () => Create("Torvolio.PlugIns.ConstructionalParts.OpeningConstruction.WindowConstructionPropertiesPage", false),
             () => Create("Torvolio.PlugIns.ConstructionalParts.Openings.DoorRepTopViewPage", false),
+            () => Create("Torvolio.PlugIns.ConstructionalParts.Openings.DoorRepSectionPage"),
             () => Create("Torvolio.PlugIns.ConstructionalParts.Openings.WindowRepTopViewPage", false),
             () => Create("Torvolio.PlugIns.ConstructionalParts.Openings.OpeningMeasurePropertiesControl"),
             () => Create("Torvolio.PlugIns.ConstructionalParts.Openings.AdditionalOpeningElementsPage", false),

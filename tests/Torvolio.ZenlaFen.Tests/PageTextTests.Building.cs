@@ -53,6 +53,7 @@ namespace Torvolio.ZenlaFen.Tests
             Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Openings.OpeningPropertiesPage", false), Parts),
             Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Openings.WindowPropertiesPage", false), Parts),
             Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Openings.DoorRepTopViewPage", false), Parts),
+            Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Openings.DoorRepSectionPage"), Parts),
             Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Openings.WindowRepTopViewPage", false), Parts),
             Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Openings.SillPropertiesPage", false),
                 Parts.Concat(new[] { "aecMaterialSelectorInside", "aecMaterialSelectorOutside" }).ToArray()),

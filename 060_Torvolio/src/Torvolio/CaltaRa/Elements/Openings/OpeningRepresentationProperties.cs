@@ -1262,8 +1262,8 @@ namespace Torvolio.CaltaRa.Elements.Openings
             /// The measurement line is positioned inside the element.
             /// </summary>
             Inside = 2,
-            // The first commit's callers name these; each has its own value.
-            MeasureLineRepresentationHalfOverlappingOpening, MeasureLineRepresentationInsideOfOpening, MeasureLineRepresentationOutsideOfOpening,
+            // The first commit's callers name these; each stands for the position it names.
+            MeasureLineRepresentationHalfOverlappingOpening = Overlapping, MeasureLineRepresentationInsideOfOpening = Inside, MeasureLineRepresentationOutsideOfOpening = Outside,
         }
     }
 }
