@@ -214,6 +214,42 @@ namespace Torvolio.PlugIns.Terrain.Tests
             });
         }
 
+        /// <summary>A path drawn with the path polygon button along 12 m at its width of 1 m, a height of 0.06 typed in its
+        /// dialog and OK, then Edit/Undo: the path's centre line is the one drawn; Redo gives it the height again on that
+        /// centre line; Undo again and OK on its dialog keep it a path of 12 m² on that centre line. (Undo made the path's
+        /// widened outline its centre line, and the next OK built it as a band of 8 points of 18.75 m².)</summary>
+        [Fact]
+        public void UndoOfAPathsDialogGivesThePathItWas()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                DrawPath(window, new Vector2(10, 10), new Vector2(22, 10));
+                Func<TerrainElementPath> path = () => doc.FindBaseObjectsByType<TerrainElementPath>(false).Single();
+                Vector3[] drawn = path().Props.Poly.Points.ToArray();
+                Action<string> dialog = height =>
+                {
+                    doc.SelectObject(path(), true);
+                    ProgramWindow.Answering(form =>
+                    {
+                        Control edit = ProgramWindow.AllControls(form).Single(c => c.Name == "numHeight");
+                        ProgramWindow.AllControls(edit).OfType<TextBoxBase>().First().Text = height;
+                        return ProgramWindow.Confirm(form);
+                    }, () => window.InvokeToolClickEvent("EditProperties"));
+                };
+                dialog("0.06");
+                window.InvokeToolClickEvent("Undo");
+                Assert.Equal(drawn, path().Props.Poly.Points.ToArray());
+                window.InvokeToolClickEvent("Redo");
+                Assert.Equal(0.06, path().Props.Height, 6);
+                Assert.Equal(drawn, path().Props.Poly.Points.ToArray());
+                window.InvokeToolClickEvent("Undo");
+                dialog("0.08");
+                Assert.Equal(drawn, path().Props.Poly.Points.ToArray());
+                Assert.Equal(12, path().Area, 3);
+            });
+        }
+
         /// <summary>A path drawn with the path polygon button: the points clicked, the mouse moved over the plan and
         /// Enter pressed.</summary>
         static void DrawPath(MDIParent window, params Vector2[] points)

@@ -68,9 +68,6 @@ namespace Torvolio.CaltaRa.Elements.Terrain
             // The widened outline is copied so that the copy and the source never share one
             // polygon.
             this.polygon = new Poly3(source.polygon);
-            // After this assignment the properties' centre line and this element's outline are the
-            // same object.
-            this.Props.Poly = polygon;
             Props.Material.UpdateVisuMaterials(visualizationMaterials);
         }
 
