@@ -43,7 +43,7 @@ namespace Torvolio.PlugIns.Graphics2D
         // Resetting the count makes the next click start a new line while the tool stays active.
         this.count = 0;
       }
-      else if (this.count == 1)
+      else if (this.count == 1 && this.optionsControl == null)
         this.optionsControl = (ToolOptionsControl) new DistanceOptionsControl((Tool) this);
       // Continue is always returned, so this tool never ends itself through a click.
       return Tool.Result.Continue;

@@ -86,7 +86,7 @@ namespace Torvolio.PlugIns.Graphics2D
         this.Poly.Points.Clear();
         result = Tool.Result.Continue;
       }
-      else if (this.Poly.PointCount == 1)
+      else if (this.Poly.PointCount == 1 && this.optionsControl == null)
         this.optionsControl = (ToolOptionsControl) new DistanceOptionsControl((Tool) this);
       return result;
     }

@@ -479,7 +479,9 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
         /// <summary>The parallel line tool's options window closes with the tool (Escape), and the parallel polygon tool
         /// started next shows its own: 0.5 typed there puts its polyline 0.5 beside its points, and its window closes with
         /// it too. The tools dropped their options after each insert, so the window stayed open with the ended tool's
-        /// distance, which took the 0.5, and the polyline came out 0.25 off.</summary>
+        /// distance, which took the 0.5, and the polyline came out 0.25 off. Space in the view puts the focus into the
+        /// distance field shown for each line and polyline, the next ones too, which take the distance typed there; for those
+        /// the tools made new options the window never showed, and Space focused them, so the focus stayed in the view.</summary>
         [Fact]
         public void EachParallelToolsOptionsCloseWithItAndGiveItTheDistanceTyped()
         {
@@ -488,26 +490,41 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                 View2D view = NewDocumentWithTool(window, "Line");
                 ViewMap2D map = (ViewMap2D)view.ViewMap;
                 Func<Form> options = () => System.Windows.Forms.Application.OpenForms.Cast<Form>().SingleOrDefault(f => f is ToolOptionsWindow && f.Visible);
+                // Space in the view (where a click puts the focus) reaches the field shown, and a distance is typed there.
+                Action<string> typed = text =>
+                {
+                    view.Focus();
+                    ProgramWindow.Key(view, Keys.Space);
+                    TextBox distance = ProgramWindow.AllControls(options()).OfType<TextBox>().Single();
+                    Assert.True(distance.Focused);
+                    distance.Text = text;
+                };
                 window.InvokeToolClickEvent(ResourceHelper.GetGuid("LineHow2").ToString());
                 ClickAt(view, map.WCtoDC(new Vector3(0, 0, 0)));
                 ClickAt(view, map.WCtoDC(new Vector3(1, 0, 0)));
                 Assert.Single(Drawn<BaseLine>(view));
                 Assert.NotNull(options());
+                ClickAt(view, map.WCtoDC(new Vector3(0, 4, 0)));
+                typed("0.5");
+                ClickAt(view, map.WCtoDC(new Vector3(1, 4, 0)));
+                Assert.Equal(0.5, Math.Abs(Drawn<BaseLine>(view).Max(l => l.StartPoint.y) - 4), 2);
                 ProgramWindow.Key(view, Keys.Escape);
                 Assert.Null(options());
 
                 StartTool(window, "Polygon");
                 window.InvokeToolClickEvent(ResourceHelper.GetGuid("PolygonHow3").ToString());
                 ClickAt(view, map.WCtoDC(new Vector3(0, 2, 0)));
-                TextBox distance = ProgramWindow.AllControls(options()).OfType<TextBox>().Single();
-                distance.Focus();
-                distance.Text = "0.5";
-                ProgramWindow.Key(distance, Keys.Tab);
+                typed("0.5");
                 ClickAt(view, map.WCtoDC(new Vector3(1, 2, 0)));
                 ClickAt(view, map.WCtoDC(new Vector3(1, 3, 0)));
                 ProgramWindow.Key(view, Keys.Enter);
                 BasePoly polyline = Assert.Single(Drawn<BasePoly>(view));
                 Assert.Equal(0.5, Math.Abs(polyline.Polygon.FirstPoint.y - 2), 2);
+                ClickAt(view, map.WCtoDC(new Vector3(0, 5, 0)));
+                typed("0.75");
+                ClickAt(view, map.WCtoDC(new Vector3(1, 5, 0)));
+                ProgramWindow.Key(view, Keys.Enter);
+                Assert.Equal(0.75, Math.Abs(Drawn<BasePoly>(view).Max(p => p.Polygon.FirstPoint.y) - 5), 2);
                 ProgramWindow.Key(view, Keys.Escape);
                 Assert.Null(options());
                 window.InvokeToolClickEvent(ResourceHelper.GetGuid("PolygonHow1").ToString());
