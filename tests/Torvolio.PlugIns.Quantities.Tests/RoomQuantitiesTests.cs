@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Globalization;
 using System.IO;
 using System.Linq;
@@ -7,6 +8,7 @@ using System.Windows.Forms;
 using Infragistics.Win.UltraWinToolbars;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
+using Torvolio.CyCore.PlugIn;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo;
@@ -51,9 +53,12 @@ namespace Torvolio.PlugIns.Quantities.Tests
             });
         }
 
-        /// <summary>Six walls drawn round an L of 8 m x 7 m (legs 3 m and 4 m wide on their centre lines) and, with the
-        /// dissected volumes shown, the DIN 277 room book exported: the room's volume formula multiplies out to its
-        /// volume (it multiplied the long part's height by a piece of its side).</summary>
+        /// <summary>Six walls drawn round an L of 8 m x 7 m (legs 3 m and 4 m wide on their centre lines), the quantities
+        /// panel docked in the window as the plug-in's start-up docks it (each of its controls in its place: its list of
+        /// quantities ran off the pane over the Settings button), "Show dissected volumes" ticked in the dialog that its
+        /// Settings button opens (its dissection threshold is then on: it stayed off), OK, and the DIN 277 room book
+        /// exported: the room's volume formula is the sum of the L's two parts and multiplies out to its volume (it
+        /// multiplied the long part's height by a piece of its side; the button threw and opened no dialog).</summary>
         [Fact]
         public void TheRoomBooksVolumeFormulaOfAnLShapedRoomGivesItsVolume()
         {
@@ -61,18 +66,41 @@ namespace Torvolio.PlugIns.Quantities.Tests
             Directory.CreateDirectory(folder);
             string name = null;
             double volume = 0;
+            bool thresholdOn = false;
             ProgramWindow.Run(window =>
             {
                 BRoom room = DrawRoom(window, new Vector2(0, 0), new Vector2(8, 0), new Vector2(8, 3), new Vector2(4, 3), new Vector2(4, 7), new Vector2(0, 7));
                 name = room.Props.ObjectName;
                 volume = room.GetVolume();
-                StartUp(true);
+                StartUp();
+                var viewer = new QuantitiesViewer();
+                window.AddToolboxItem(new ToolboxItemData(viewer, ResourceHelper.GetString("strTabName"), ResourceHelper.LoadBitmap("imgTab")));
+                try
+                {
+                    window.ActivateToolboxItem(viewer);
+                    viewer.Document = CyApp.ActiveDocument;
+                    var misplaced = new List<string>();
+                    ProgramWindow.Misplaced(viewer, misplaced);
+                    Assert.Empty(misplaced);
+                    ProgramWindow.Answering(form =>
+                    {
+                        ProgramWindow.AllControls(form).OfType<CheckBox>().Single(c => c.Name == "chkShowDissectedVolumes").Checked = true;
+                        thresholdOn = ProgramWindow.AllControls(form).Single(c => c.Name == "numDissectionThreshold").Enabled;
+                        return ProgramWindow.Confirm(form);
+                    }, () => ProgramWindow.AllControls(viewer).OfType<Button>().Single(b => b.Name == "btnSettings").PerformClick());
+                    Assert.True(thresholdOn);
+                }
+                finally
+                {
+                    window.RemoveToolboxItem(viewer);
+                }
                 ExportRoomBook(folder);
             });
             try
             {
                 string row = Assert.Single(RoomBook(folder).Split('\n'), l => l.Contains("| " + name + " |"));
                 string formula = row.Substring(row.LastIndexOf(" | ") + 3).Replace(") Tj T*", "").Trim();
+                Assert.Equal(2, formula.Split('+').Length);
                 double product = formula.Split('+').Sum(term => term.Split('*').Aggregate(1.0, (p, f) => p * double.Parse(f, CultureInfo.InvariantCulture)));
                 Assert.True(Math.Abs(volume - product) < 0.01, formula + " = " + product + ", not " + volume);
             }
@@ -100,13 +128,12 @@ namespace Torvolio.PlugIns.Quantities.Tests
             return CyApp.ActiveDocument.FindBaseObjectsByType<BRoom>(false).Single();
         }
 
-        /// <summary>The plug-in's start-up (behind its host check): its defaults read, the dissected volumes shown or not
-        /// as the user set them on the panel's page, and its dissection settings applied.</summary>
-        static void StartUp(bool showDissectedVolumes)
+        /// <summary>The plug-in's start-up (behind its host check): its defaults read and its dissection settings
+        /// applied.</summary>
+        static void StartUp()
         {
             var defaults = new QuantitiesVisualizerProperties();
             defaults.ReadDefaults(new CyDialogDefaultsEventArgs(defaults, false));
-            defaults.ShowDissectedVolumes = showDissectedVolumes;
             defaults.GetType().GetMethod("UpdateDissectionSettings", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(defaults, null);
             typeof(Quantities).GetField("s_DefaultProps", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, defaults);
         }
@@ -115,7 +142,7 @@ namespace Torvolio.PlugIns.Quantities.Tests
         /// document: the story and the rooms' rows of the given kinds checked, the text its Details button shows.</summary>
         static string RoomDetails(QuantitiesType quantities, params object[] kinds)
         {
-            StartUp(false);
+            StartUp();
             using (var host = new Form { Width = 400, Height = 600 })
             {
                 var viewer = new QuantitiesViewer { Dock = DockStyle.Fill };

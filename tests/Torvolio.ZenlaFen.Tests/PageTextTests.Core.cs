@@ -67,8 +67,8 @@ namespace Torvolio.ZenlaFen.Tests
             Page(() => new Torvolio.CaltaRa.Controls.OpeningConstruction.CasementFillingControl()),
             Page(() => new Torvolio.CaltaRa.Controls.OpeningConstruction.CasementTypeControl()),
             // the plug-ins' pages and dialogs: a bar's page, the flat roof's warning, a grid's rotation, the converter's
-            // settings and scene, the 2D line, symbol and arrow, the reports' pages, the equip rooms wizard, a wall's 2D
-            // representation
+            // settings and scene, the 2D line, symbol and arrow, the reports' pages, the equip rooms wizard, the quantities
+            // panel's settings, a wall's 2D representation
             Page(() => Create("DortaRo.Elements.Pages.BarEleBasePage"), "textNote"),
             Page(() => Create("DortaRo.Elements.Pages.BarElePositionPage")),
             Page(() => Create("FenviVan.MelvaTix.Elements.FlatRoof.FlatRoofWarning1055", "The roof's pitch is 6.0°.", "Flat roof"), "lbMessage"),
@@ -87,6 +87,7 @@ namespace Torvolio.ZenlaFen.Tests
             Page(() => Create("Torvolio.PlugIns.PowerPlan.Wizard.PowerPlanWizard")),
             Page(() => Create("Torvolio.PlugIns.Quantities.Export.RoomBookDataPage"), "lbl_TemplateFile"),
             Page(() => Create("Torvolio.PlugIns.Quantities.Export.RoomBookDin277Page"), "lbl_TemplateFile"),
+            Page(() => Create("Torvolio.PlugIns.Quantities.QuantitiesVisualizerPropertiesPage"), "dropDownButton"),
             Page(() => Create("Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard.EditLayoutRepDialog")),
         };
 

@@ -141,6 +141,7 @@ namespace Torvolio.PlugIns.Quantities
         // Applied settings are copied into the shared defaults, so the next visualizer created
         // starts with the same per-type settings.
         filteredProps.CopyValuesTo(Quantities.DefaultVisualizerProperties);
+        filteredProps.UpdateDissectionSettings();
         // Raising the change after the copy lets listeners of the properties refresh once the
         // applied values are also the defaults for new visualizers.
         filteredProps.OnChanged(EventArgs.Empty);

@@ -264,6 +264,8 @@ namespace Torvolio.PlugIns.Quantities
         quantitiesVisualizer.ShowDialog(Torvolio.CyCore.Application.MDIWindow);
       else
         Quantities.DefaultVisualizerProperties.ShowDialog(Torvolio.CyCore.Application.MDIWindow);
+
+      Quantities.DefaultVisualizerProperties.UpdateDissectionSettings();
     }
 
     private void btnDetails_Click(object sender, System.EventArgs e)

@@ -35,6 +35,11 @@ namespace Torvolio.PlugIns.Quantities
 
 		private readonly Container components;
 
+		public QuantitiesVisualizerPropertiesPage()
+		{
+			this.InitializeComponent();
+		}
+
 		protected override void Dispose(bool disposing)
 		{
 			if (disposing && this.components != null)
@@ -156,9 +161,11 @@ namespace Torvolio.PlugIns.Quantities
 			componentResourceManager.ApplyResources(this.chkShowAreaFormula, "chkShowAreaFormula");
 			this.chkShowAreaFormula.Name = "chkShowAreaFormula";
 			this.chkShowAreaFormula.UseVisualStyleBackColor = true;
+			this.chkShowAreaFormula.CheckedChanged += new EventHandler(this.OnNonVisualParamChanged);
 			componentResourceManager.ApplyResources(this.chkShowDissectedAreas, "chkShowDissectedAreas");
 			this.chkShowDissectedAreas.Name = "chkShowDissectedAreas";
 			this.chkShowDissectedAreas.UseVisualStyleBackColor = true;
+			this.chkShowDissectedAreas.CheckedChanged += new EventHandler(this.OnNonVisualParamChanged);
 			this.grpVolumeDissection.Controls.Add(this.lblOutputThreshold);
 			this.grpVolumeDissection.Controls.Add(this.numOutputThreshold);
 			this.grpVolumeDissection.Controls.Add(this.lblDissectionThreshold);
@@ -186,6 +193,7 @@ namespace Torvolio.PlugIns.Quantities
 			componentResourceManager.ApplyResources(this.chkShowDissectedVolumes, "chkShowDissectedVolumes");
 			this.chkShowDissectedVolumes.Name = "chkShowDissectedVolumes";
 			this.chkShowDissectedVolumes.UseVisualStyleBackColor = true;
+			this.chkShowDissectedVolumes.CheckedChanged += new EventHandler(this.OnNonVisualParamChanged);
 			base.Controls.Add(this.grpVolumeDissection);
 			base.Controls.Add(this.grpAreaDissection);
 			base.Controls.Add(this.chkAutoAdjustElements);
