@@ -361,7 +361,9 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
         /// visible and its jamb sill page's jamb wall Distance, and each label of the jamb sill page shows its whole text. (They
         /// read their resource names: "Roof section title", "Jamp sill" and "Jamp sill page", "Jamp sill inf purlin", "Box manuel",
         /// "Free timber cons", "With fix rafter dist", "Height be", "Allways visible", "Jamp wall distance"; Lower edge and Upper
-        /// edge showed Lower and Upper, "Rafter fix distance" Rafter fix.)</summary>
+        /// edge showed Lower and Upper, "Rafter fix distance" Rafter fix.) The section type box names the kinds of section and
+        /// the jamb sill page's transfer heights name the edge each height is taken from (they read "Roof section roof" and
+        /// "0.2321Jamp sill cbo eaves").</summary>
         [Fact]
         public void TheRoofsPropertiesNameItsSectionPagesAndFields()
         {
@@ -369,7 +371,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
             {
                 BaseRoofShape roof = DrawRoof(window, out int pages);
                 CyApp.ActiveDocument.SelectObject(roof, true);
-                List<string> names = new List<string>(), fields = new List<string>(), cut = new List<string>();
+                List<string> names = new List<string>(), fields = new List<string>(), cut = new List<string>(), types = new List<string>(), heights = new List<string>();
                 string[] named = { "chkWithFixRafterDist", "lblMaxDistance", "lblHeightBE", "boxManuel", "chkFreeTimberCons", "optAllwaysVisible", "lblJampWallDistance" };
                 Assert.Single(ProgramWindow.Answering(form =>
                 {
@@ -382,6 +384,11 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                             ((CheckBox)ProgramWindow.AllControls(node.DialogPage).Single(c => c.Name == "chkWithFixRafterDist")).Checked = true;
                         fields.AddRange(ProgramWindow.AllControls(node.DialogPage).Where(c => named.Contains(c.Name)).Select(c => c.Text));
                         cut.AddRange(ProgramWindow.AllControls(node.DialogPage).OfType<Label>().Where(l => (node.DialogPage is JampSillPropertiesPage || l.Name == "lblMaxDistance") && TextRenderer.MeasureText(l.Text, l.Font).Width > l.Width).Select(l => l.Text));
+                        foreach (ComboBox box in ProgramWindow.AllControls(node.DialogPage).OfType<ComboBox>())
+                            if (box is RoofSectionTypeComboBox)
+                                types.AddRange(box.Items.Cast<Torvolio.CyGUI.Controls.ImageComboBoxItem>().Select(i => i.Text));
+                            else if (box.Name == "cboTransferHeight")
+                                heights.AddRange(box.Items.Cast<string>());
                     }
                     return ProgramWindow.AllControls(form).OfType<Button>().First(b => b.Text == "Cancel");
                 }, () => window.InvokeToolClickEvent("EditProperties")));
@@ -389,6 +396,9 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                     names.SkipWhile(n => !n.StartsWith("Roof section")));
                 Assert.Equal(new[] { "Manual", "Free timber construction", "Fixed distance", "Rafter distance", "Purlin height", "Always visible", "Distance" }, fields.Distinct());
                 Assert.Empty(cut);
+                Assert.Equal(new[] { "Pitched roof", "Flat roof", "Shed roof", "Shed roof, high side", "Gable", "Shed roof gable" }, types.Distinct());
+                Assert.NotEmpty(heights);
+                Assert.All(heights, h => Assert.Matches(@"^[0-9.]+ \((eaves|crease|sprocket)\)$", h));
             });
         }
 

@@ -279,7 +279,9 @@ namespace Torvolio.PlugIns.Terrain.Tests
 
         /// <summary>The north arrow button in a plan view: in its dialog the option "Direction from list", chosen after the
         /// other, turns on the list of directions and turns off the turn buttons. (The captions stood the wrong way round:
-        /// "Fixed direction" turned on the list, "Direction from list" the turn buttons.)</summary>
+        /// "Fixed direction" turned on the list, "Direction from list" the turn buttons.) Its groups are named and each of its
+        /// fields shows its whole value (the group of the move buttons read "Pos box step", the step size field showed "1" of
+        /// 1.000 and the Z scale field nothing).</summary>
         [Fact]
         public void TheNorthArrowsOptionNamedForTheListTurnsTheListOn()
         {
@@ -288,9 +290,13 @@ namespace Torvolio.PlugIns.Terrain.Tests
                 NewDocument(window);
                 window.InvokeToolClickEvent("New2DView");
                 bool[] enabled = null;
+                List<string> groups = null, cut = null;
                 ProgramWindow.Answering(dialog =>
                 {
                     List<Control> controls = ProgramWindow.AllControls(dialog).ToList();
+                    groups = ProgramWindow.AllControls(controls.OfType<NorthArrow.NorthArrowPropertiesPage>().Single()).OfType<GroupBox>().Select(g => g.Text).ToList();
+                    cut = controls.OfType<CyGUI.Controls.NumericEditor>().Select(n => ProgramWindow.AllControls(n).OfType<TextBox>().Single())
+                        .Where(t => t.Text.Length == 0 || TextRenderer.MeasureText(t.Text, t.Font).Width > t.ClientSize.Width).Select(t => t.Parent.Name + " '" + t.Text + "'").ToList();
                     // the other option first, then the one named for the list
                     foreach (RadioButton option in controls.OfType<RadioButton>().OrderBy(r => r.Text == "Direction from list"))
                         option.PerformClick();
@@ -298,6 +304,8 @@ namespace Torvolio.PlugIns.Terrain.Tests
                     return ProgramWindow.Confirm(dialog);
                 }, () => window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("NorthArrow").ToString()));
                 Assert.Equal(new[] { true, false }, enabled);
+                Assert.Empty(cut);
+                Assert.Equal(new[] { "Rotation", "Size", "Move", "North" }, groups);
             });
         }
 

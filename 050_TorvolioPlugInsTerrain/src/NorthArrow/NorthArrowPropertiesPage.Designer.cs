@@ -92,6 +92,7 @@ namespace Torvolio.PlugIns.Terrain.NorthArrow
 			resources.ApplyResources(this.groupSize, "groupSize");
 			this.numZScale.Name = "numZScale";
 			resources.ApplyResources(this.numZScale, "numZScale");
+			this.numZScale.Value = 100D;
 			this.numHeight.Name = "numHeight";
 			resources.ApplyResources(this.numHeight, "numHeight");
 			this.numHeight.ValueType = NumericValueType.Length;
