@@ -181,8 +181,9 @@ namespace Torvolio.PlugIns.ConstructionalParts
       // View managers stay off until the end so the many remove and insert calls do not trigger
       // redraws in between. Nothing here re-enables them if a later step throws.
       doc.DisableAllViewMans(ViewManEnableToggleFlags.None);
-      // A single undo entry covers every changed wall and every connected wall, so one undo
-      // reverts the whole transfer. It must be closed before InitializeUpdate runs.
+      // A single undo entry covers every changed wall and every connected wall, each once with its
+      // state before the transfer, so one undo reverts the whole transfer. It must be closed before
+      // InitializeUpdate runs.
       doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Modify, Resources.Strings.strWall);
 
       BaseObjectCollList connectedWalls = new BaseObjectCollList();
@@ -194,7 +195,8 @@ namespace Torvolio.PlugIns.ConstructionalParts
         {
           BaseWall wall = (BaseWall)walls[i];
           Vector3List endPoints = new Vector3List();
-          doc.DocUndoManager.AddElement(wall);
+          if (!doc.DocUndoManager.CurrentEntry.ObjStack.Contains(wall))
+            doc.DocUndoManager.AddElement(wall);
           doc.ViewManRemove(wall, false, typeof(ViewManTopView));
 
           wall.Props.CenterLineAdjustmentType = adjustment;
@@ -224,7 +226,8 @@ namespace Torvolio.PlugIns.ConstructionalParts
             BaseWall other = doc.FindBaseObjectByGuid(intersection.WallGuid) as BaseWall;
             if (other != null)
             {
-              doc.DocUndoManager.AddElement(other);
+              if (!doc.DocUndoManager.CurrentEntry.ObjStack.Contains(other))
+                doc.DocUndoManager.AddElement(other);
               Line2 centerLine = new Line2(wall.CenterLine);
               double distance1 = new Vector2(other.CenterLine.p1).GetDistanceTo(centerLine);
               double distance2 = new Vector2(other.CenterLine.p2).GetDistanceTo(centerLine);

@@ -122,10 +122,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
         }
 
         /// <summary>Change layout keeps the line that its choice names: the outer walls of a closed plan, given the
-        /// carrying inner wall's layout with "Inner", keep their inner faces, and a free-standing not carrying wall,
-        /// given it with "Axis" (the default), keeps its axis. (Axis moved the wall and Inner kept the outer face: the
-        /// dialog's values stood under names of their own, which the step that applies them did not read as theirs, and
-        /// that step took Inside for the outer face.)</summary>
+        /// carrying inner wall's layout with "Inner", keep their inner faces, with "Outer" their outer faces, and a
+        /// free-standing not carrying wall, given it with "Axis" (the default), keeps its axis. Undo gives the joined
+        /// walls and their room back as they were, Redo the change. (Axis moved the wall and Inner kept the outer face:
+        /// the dialog's values stood under names of their own, which the step that applies them did not read as theirs,
+        /// and that step took Inside for the outer face. Redo took the walls and their room out of the plan: the change
+        /// recorded a wall again, already changed, as the neighbour of the next; after Outer, Undo stopped half way: a
+        /// wall put back had an empty list of the materials its layers point into.)</summary>
         [Fact]
         public void ChangeLayoutKeepsTheAxisOrTheFaceItsChoiceNames()
         {
@@ -133,15 +136,27 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             {
                 View2D view = ConstructionalPartsTests.NewDocument(window);
                 BaseWall free = Draw(window, view, "WallNotCarryingInner", 0, -2, 4, -2);
-                BaseWall outer = Draw(window, view, "WallOuter", 0, 0, 6, 0, 6, 4, 0, 4, 0, 0);
-                outer = ConstructionalPartsTests.Inserted<BaseWall>(view).Single(w => w.CenterLine.p1.y == 0 && w.CenterLine.p2.y == 0);
-                double innerFace = outer.Thickness / 2;
+                Draw(window, view, "WallOuter", 0, 0, 6, 0, 6, 4, 0, 4, 0, 0);
+                Func<BaseWall> outer = () => ConstructionalPartsTests.Inserted<BaseWall>(view).Single(w => w.CenterLine.p1.y == w.CenterLine.p2.y && Math.Abs(w.CenterLine.p1.y) < 1);
+                double innerFace = outer().Thickness / 2;
                 BaseWall carrying = Draw(window, view, "WallCarryingInner", 1, 2, 5, 2);
                 CyApp.ActiveDocument.SelectObject(carrying, true);
+                Func<string> state = () => string.Join("; ", ConstructionalPartsTests.Inserted<BaseWall>(view).Select(w => w.CenterLine.p1 + "-" + w.CenterLine.p2 + " " + w.Thickness)
+                    .OrderBy(t => t).Concat(ConstructionalPartsTests.Inserted<Torvolio.CaltaRa.Model.BRoom>(view).Select(r => r.Contour.Area.ToString("0.0000"))));
+                string drawn = state();
 
-                ChangeLayout(view, Row(WallType.Outer), form => ProgramWindow.AllControls(form).OfType<RadioButton>().Single(o => o.Name == "optInner").PerformClick());
-                Assert.Equal(carrying.Thickness, outer.Thickness, 6);
-                Assert.Equal(innerFace, outer.CenterLine.p1.y + outer.Thickness / 2, 6);
+                foreach (int side in new[] { 1, -1 })
+                {
+                    ChangeLayout(view, Row(WallType.Outer), form => ProgramWindow.AllControls(form).OfType<RadioButton>().Single(o => o.Name == (side > 0 ? "optInner" : "optOuter")).PerformClick());
+                    Assert.Equal(carrying.Thickness, outer().Thickness, 6);
+                    Assert.Equal(side * innerFace, outer().CenterLine.p1.y + side * outer().Thickness / 2, 6);
+                    string changed = state();
+                    foreach (string step in new[] { "Undo", "Redo", "Undo" })
+                    {
+                        window.InvokeToolClickEvent(step);
+                        Assert.Equal(step + ": " + (step == "Redo" ? changed : drawn), step + ": " + state());
+                    }
+                }
 
                 ChangeLayout(view, Row(WallType.NotCarryingInner));
                 Assert.Equal(carrying.Thickness, free.Thickness, 6);

@@ -254,8 +254,11 @@ public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureInter
     public override object CloneUndo()
     {
         // Unlike Clone, the GUID and materials are kept, so undo restores the same object
-        // identity.
-        return new BaseWall(this);
+        // identity. The materials keep their places in the visualization material list, so the
+        // copy's own list is filled from them as Clone fills it.
+        BaseWall retval = new (this);
+        retval.Props.Materials.UpdateVisuMaterials(retval.visualizationMaterials);
+        return retval;
     }
 
     /// <summary>
