@@ -488,7 +488,13 @@ namespace Torvolio.ZenlaFen
 		public void MainToolbarsManager_ActivatePluginTools(object toolObj)
 		{
 			StateButtonTool categoryTool = toolObj as StateButtonTool;
-			if (categoryTool != null) categoryTool.Checked = true;
+			if (categoryTool == null) return;
+			// Checked and its tools shown as a click on it does: while a command runs (File > New) the window
+			// raises no click of its own for the check.
+			bool suspended = BeginToolbarUpdate();
+			SetCheckedTool(categoryTool, categoryToolbar, false);
+			EndToolbarUpdate(suspended);
+			HandleToolClick(categoryTool, MouseButtons.Left);
 		}
 
 		public void ActivateToolboxItem(Control control)

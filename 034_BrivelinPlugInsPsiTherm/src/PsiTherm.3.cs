@@ -282,6 +282,8 @@ namespace Brivelin.PlugIns.PsiTherm
                     if (psiDetail != null)
                     {
                         psiDetail.PsiProps.SetViewName(newView);
+                        // The view was activated before it was a detail view: its activation is handled now.
+                        s_psiTherm.OnViewActivated(new ViewEventArgs(newView));
                     }
                 }
                 catch

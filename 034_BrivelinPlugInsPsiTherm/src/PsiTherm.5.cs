@@ -382,6 +382,12 @@ namespace Brivelin.PlugIns.PsiTherm
 						}
 					}
 
+					// The form is created on demand, as the tool events and the settings menu create it.
+					if (bq == null)
+					{
+						RegisterToolBox();
+					}
+
 					// The properties reference is set before the toolbox item is activated, so the
 					// item shows this view's detail data.
 					bq.SetPsiDetailPropertiesReference(psiDetailElement.PsiProps, e.View);

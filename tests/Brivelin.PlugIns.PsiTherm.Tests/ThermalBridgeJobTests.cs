@@ -10,12 +10,14 @@ using Infragistics.Win.UltraWinToolbars;
 using Brivelin.PlugIns.PsiTherm.Elements;
 using Brivelin.PlugIns.PsiTherm.Elements.Boundarys;
 using Brivelin.PlugIns.PsiTherm.Elements.SuperElements;
+using Brivelin.PlugIns.PsiTherm.Elements.Pages;
 using Brivelin.PlugIns.PsiTherm.Elements.Tools;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Materials;
 using Torvolio.CyCore;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyCore.Tools;
+using Torvolio.CyGUI.Controls;
 using Torvolio.Tests;
 using Torvolio.ZenlaFen;
 using Xunit;
@@ -34,6 +36,9 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 		const string PolygonalArea = "420c9620-c875-11d5-98ca-00104b7a562d";
 		const string InsideBoundaryLine = "eacbf90c-7165-42d9-a6b0-25ba0ce875d8";
 		const string OutsideBoundaryLine = "fe580961-fa92-4bf2-a95b-3b046e2741ef";
+		// the tool bar's tools that show the rectangle's and the polygon's area tool and start it
+		const string RectangularAreas = "c4b0aaac-bf97-11d4-98c0-00104b7a562d";
+		const string PolygonalAreas = "2202ac98-c860-11d5-98ca-00104b7a562d";
 		const string MeshAndCalculate = "a2d9c9ef-38a4-4af2-8be1-8de6abac9724";
 		const string UValueSection = "d0e49760-dce1-11d5-98e9-00104b7a562d";
 		const string PrintBox = "491b8241-573f-4834-8e56-355704e0a491";
@@ -100,19 +105,19 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 			return detail;
 		}
 
-		/// <summary>The 1 m high wall's inside surface at x = 0 and its outside surface at x = width get their boundaries
-		/// (DIN 4108 supplement 2, as a user sets their defaults: inside 20 °C, Rsi 0.13; outside -5 °C, Rse 0.04); the
-		/// detail is calculated.</summary>
-		static void BoundAndCalculate(MDIParent window, double width)
+		/// <summary>The wall's inside surface at x = 0 and its outside surface at x = width (1 m high unless given) get their
+		/// boundaries (DIN 4108 supplement 2, as a user sets their defaults: inside 20 °C, Rsi 0.13; outside -5 °C, Rse
+		/// 0.04); the detail is calculated.</summary>
+		static void BoundAndCalculate(MDIParent window, double width, double height = 1.0)
 		{
 			SetBoundaryDefaults(0, 20.0, 0.13);
 			SetBoundaryDefaults(1, -5.0, 0.04);
 			window.InvokeToolClickEvent(InsideBoundaryLine);
 			ProgramWindow.Point(0.0, 0.0);
-			ProgramWindow.Point(0.0, 1.0);
+			ProgramWindow.Point(0.0, height);
 			window.InvokeToolClickEvent(OutsideBoundaryLine);
 			ProgramWindow.Point(width, 0.0);
-			ProgramWindow.Point(width, 1.0);
+			ProgramWindow.Point(width, height);
 			ProgramWindow.Answering(OkButCalculation, () => window.InvokeToolClickEvent(MeshAndCalculate));
 		}
 
@@ -138,6 +143,80 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 				Assert.Single(detail.Foil.BaseObjectList.Cast<object>().OfType<SuperElementRect>());
 				Assert.Equal(1.0 / (0.13 + 0.2 / 2.3 + 0.04), detail.ResultsPsiCalc.Value_L2D, 2);
 			});
+		}
+
+		/// <summary>In a thermal bridge detail (File/New, and one made from a plan) the category's tools are on the tool
+		/// bar and start from a click there; in a plan they are off.</summary>
+		[Fact]
+		public void TheDetailsToolsStartFromTheToolBarAndAreOffInAPlan()
+		{
+			ProgramWindow.Run(window =>
+			{
+				ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+				ClickOnToolBar(window, RectangularAreas);
+				Assert.IsType<ToolSuperElementRect>(CyApp.ActiveDocument.ToolStack.Peek());
+				Assert.True(ToolBarItem(window, MeshAndCalculate).Enabled);
+				CyApp.ActiveDocument.ToolStack.AbortAllTools();
+				window.InvokeToolClickEvent("New2DView");
+				Assert.False(ToolBarItem(window, MeshAndCalculate).Enabled);
+				UltraToolbarsManager toolbars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+				PopupMenuTool plugIns = (PopupMenuTool)((PopupMenuTool)toolbars.Toolbars["MainMenubar"].Tools["ToolsMenu"]).Tools["PlugIns"];
+				ProgramWindow.Answering("No", () => window.InvokeToolClickEvent(plugIns.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Thermal bridges").Key));
+				ClickOnToolBar(window, PolygonalAreas);
+				Assert.IsType<ToolSuperElementPoly>(CyApp.ActiveDocument.ToolStack.Peek());
+			});
+		}
+
+		/// <summary>The item that shows a tool on the window's tool bars.</summary>
+		static ToolStripItem ToolBarItem(MDIParent window, string key)
+		{
+			return window.Controls.OfType<UltraToolbarsDockArea>().SelectMany(area => area.Controls.OfType<ToolStrip>())
+				.SelectMany(strip => strip.Items.Cast<ToolStripItem>()).Single(item => item.Tag is ToolBase tool && tool.Key == key);
+		}
+
+		/// <summary>A user's click on a tool shown on the window's tool bars.</summary>
+		static void ClickOnToolBar(MDIParent window, string key)
+		{
+			ToolStripItem item = ToolBarItem(window, key);
+			Assert.True(item.Available && item.Enabled, key);
+			int x = item.Bounds.X + item.Bounds.Width / 2, y = item.Bounds.Y + item.Bounds.Height / 2;
+			ProgramWindow.Mouse(item.Owner, "MouseMove", x, y, MouseButtons.None);
+			ProgramWindow.Click(item.Owner, x, y);
+		}
+
+		/// <summary>The inside boundary's Rsi typed in its Properties dialog (Rs Psi, OK) is the one the next calculation
+		/// takes: the wall 0.25 m thick, 1.2 m high, λ 0.6 gives L2D = 1.2 / (Rsi + 0.25/0.6 + 0.04).</summary>
+		[Fact]
+		public void ABoundarysValueTypedInItsDialogIsTheOneCalculated()
+		{
+			ProgramWindow.Run(window =>
+			{
+				PsiDetailElement detail = NewDetail(window);
+				window.InvokeToolClickEvent(RectangularArea);
+				UseMaterial("Beiblatt 2 - Stahlbeton", 0.6);
+				ProgramWindow.Point(0.0, 0.0);
+				ProgramWindow.Point(0.25, 1.2);
+				BoundAndCalculate(window, 0.25, 1.2);
+				Assert.Equal(1.2 / (0.13 + 0.25 / 0.6 + 0.04), detail.ResultsPsiCalc.Value_L2D, 3);
+				CyApp.ActiveDocument.SelectObject(detail.Foil.BaseObjectList.Cast<BaseObject>().OfType<BoundaryElement>().Single(b => b.BoundProps.Data.psiTemp > 0), true);
+				Assert.Single(ProgramWindow.Answering(form =>
+				{
+					NumericEditor rs = ProgramWindow.AllControls(ProgramWindow.AllControls(form).OfType<BoundaryElementPage>().Single()).OfType<NumericEditor>().ElementAt(1);
+					TextBox field = ProgramWindow.AllControls(rs).OfType<TextBox>().Single();
+					Raise(field, "OnEnter");
+					field.Text = 0.25.ToString(CultureInfo.CurrentCulture);
+					Raise(field, "OnLeave");
+					return ProgramWindow.Confirm(form);
+				}, () => window.InvokeToolClickEvent("EditProperties")));
+				ProgramWindow.Answering(OkButCalculation, () => window.InvokeToolClickEvent(MeshAndCalculate));
+				Assert.Equal(1.2 / (0.25 + 0.25 / 0.6 + 0.04), detail.ResultsPsiCalc.Value_L2D, 3);
+			});
+		}
+
+		/// <summary>An event that a user's typing raises on a control (OnEnter, OnLeave).</summary>
+		static void Raise(Control control, string what)
+		{
+			typeof(Control).GetMethod(what, BindingFlags.Instance | BindingFlags.NonPublic, null, new[] { typeof(EventArgs) }, null).Invoke(control, new object[] { EventArgs.Empty });
 		}
 
 		/// <summary>A new detail's frame is drawn snappable: with the rectangular area tool running, the mouse two

@@ -202,10 +202,12 @@ namespace Torvolio.CyCore.Graphics2D {
                 if ((!Util.NearZero(objProps.Width) && !Util.NearEqual(currentW, objProps.Width)) ||
                 (!Util.NearZero(objProps.Height) && !Util.NearEqual(currentH, objProps.Height))) {
                     // the the current object is another dimension than the properties object 
-                    double scaleWidth = (double)(objProps.Width / currentW);
+                    // A polygon without extent along an axis (a straight line along the other)
+                    // keeps that axis: it cannot be scaled from nothing.
+                    double scaleWidth = Util.NearZero(currentW) ? 1.0 : (double)(objProps.Width / currentW);
                     // For example a 4 x 2 shape edited to width 8 gives scaleWidth 2 and
                     // scaleHeight 1.
-                    double scaleHeight = (double)(objProps.Height / currentH);
+                    double scaleHeight = Util.NearZero(currentH) ? 1.0 : (double)(objProps.Height / currentH);
                     if (this.objectFoil is BView2D) {
                         BView2D bview2D = (BView2D)this.objectFoil;
                         if (bview2D.IsSectionView) {
