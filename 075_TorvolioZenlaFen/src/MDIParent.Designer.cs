@@ -804,42 +804,42 @@ namespace Torvolio.ZenlaFen
             }
             {
                 var tool = new StateButtonTool("GuideHow1");
-                tool.SharedPropsInternal.Caption = "Guide How1";
+                tool.SharedPropsInternal.Caption = "Two Points";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("GuideHow2");
-                tool.SharedPropsInternal.Caption = "Guide How2";
+                tool.SharedPropsInternal.Caption = "Horizontal";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("GuideHow3");
-                tool.SharedPropsInternal.Caption = "Guide How3";
+                tool.SharedPropsInternal.Caption = "Vertical";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("GuideHow4");
-                tool.SharedPropsInternal.Caption = "Guide How4";
+                tool.SharedPropsInternal.Caption = "Parallel";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("GuideHow5");
-                tool.SharedPropsInternal.Caption = "Guide How5";
+                tool.SharedPropsInternal.Caption = "Perpendicular";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("GuideHow6");
-                tool.SharedPropsInternal.Caption = "Guide How6";
+                tool.SharedPropsInternal.Caption = "Angle Bisector";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("GuideHow7");
-                tool.SharedPropsInternal.Caption = "Guide How7";
+                tool.SharedPropsInternal.Caption = "Perpendicular Bisector";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("GuideHow8");
-                tool.SharedPropsInternal.Caption = "Guide How8";
+                tool.SharedPropsInternal.Caption = "Horizontal and Vertical";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
@@ -894,87 +894,87 @@ namespace Torvolio.ZenlaFen
             }
             {
                 var tool = new StateButtonTool("Guide3DHow1");
-                tool.SharedPropsInternal.Caption = "Guide3 D How1";
+                tool.SharedPropsInternal.Caption = "Two Points";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("Guide3DHow2");
-                tool.SharedPropsInternal.Caption = "Guide3 D How2";
+                tool.SharedPropsInternal.Caption = "Along X";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("Guide3DHow3");
-                tool.SharedPropsInternal.Caption = "Guide3 D How3";
+                tool.SharedPropsInternal.Caption = "Along Y";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("Guide3DHow4");
-                tool.SharedPropsInternal.Caption = "Guide3 D How4";
+                tool.SharedPropsInternal.Caption = "Along Z";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("Guide3DHow5");
-                tool.SharedPropsInternal.Caption = "Guide3 D How5";
+                tool.SharedPropsInternal.Caption = "Parallel";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("Guide3DHow6");
-                tool.SharedPropsInternal.Caption = "Guide3 D How6";
+                tool.SharedPropsInternal.Caption = "Perpendicular";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("Guide3DHow7");
-                tool.SharedPropsInternal.Caption = "Guide3 D How7";
+                tool.SharedPropsInternal.Caption = "Normal to Plane";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("Guide3DHow8");
-                tool.SharedPropsInternal.Caption = "Guide3 D How8";
+                tool.SharedPropsInternal.Caption = "Angle Bisector";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("Guide3DHow9");
-                tool.SharedPropsInternal.Caption = "Guide3 D How9";
+                tool.SharedPropsInternal.Caption = "Perpendicular Bisector";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("Guide3DHow10");
-                tool.SharedPropsInternal.Caption = "Guide3 D How10";
+                tool.SharedPropsInternal.Caption = "Along X and Y";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("Guide3DHow11");
-                tool.SharedPropsInternal.Caption = "Guide3 D How11";
+                tool.SharedPropsInternal.Caption = "Along X, Y and Z";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("Guide3DHow12");
-                tool.SharedPropsInternal.Caption = "Guide3 D How12";
+                tool.SharedPropsInternal.Caption = "Point by Point";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("SingleMeasurementHow1");
-                tool.SharedPropsInternal.Caption = "Single Measurement How1";
+                tool.SharedPropsInternal.Caption = "Aligned";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("SingleMeasurementHow2");
-                tool.SharedPropsInternal.Caption = "Single Measurement How2";
+                tool.SharedPropsInternal.Caption = "Horizontal";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("SingleMeasurementHow3");
-                tool.SharedPropsInternal.Caption = "Single Measurement How3";
+                tool.SharedPropsInternal.Caption = "Vertical";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("SingleMeasurementHow4");
-                tool.SharedPropsInternal.Caption = "Single Measurement How4";
+                tool.SharedPropsInternal.Caption = "Measure Distance";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("SingleMeasurementHow5");
-                tool.SharedPropsInternal.Caption = "Single Measurement How5";
+                tool.SharedPropsInternal.Caption = "Measure Distance from Line";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
@@ -1029,7 +1029,7 @@ namespace Torvolio.ZenlaFen
             }
             {
                 var tool = new StateButtonTool("TextHow1");
-                tool.SharedPropsInternal.Caption = "Text How1";
+                tool.SharedPropsInternal.Caption = "Place Text";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {

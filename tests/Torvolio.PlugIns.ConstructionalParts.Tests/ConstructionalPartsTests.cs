@@ -279,6 +279,31 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             return texts;
         }
 
+        /// <summary>The Casements tab's shape, type and filling of the casement shown and its parameters button (" cut" after
+        /// a text wider than its control); each type chosen in the type button's list shows on the button as the list names
+        /// it (a type shown otherwise is added).</summary>
+        static List<string> CasementTexts(Form form)
+        {
+            List<Control> all = ProgramWindow.AllControls(form).ToList();
+            Control[] casement = new[] { "lblCasementTypeValue", "typeEditor", "fillingEditor", "parameterEditor" }
+                .Select(n => all.Single(c => c.Name == n)).Select(c => c is Label ? c : c.Controls[0]).ToArray();
+            List<string> texts = casement.Select(c => c.Text + (TextRenderer.MeasureText(c.Text, c.Font).Width > c.Width ? " cut" : "")).ToList();
+            Infragistics.Win.Misc.UltraDropDownButton type = (Infragistics.Win.Misc.UltraDropDownButton)casement[1];
+            type.DropDown();
+            Control list = ((Infragistics.Win.Misc.UltraPopupControlContainer)type.PopupItem).PopupControl;
+            List<RadioButton> types = ProgramWindow.AllControls(list).Single(c => c.Name == "optType").Controls.OfType<RadioButton>().ToList();
+            RadioButton chosen = types.Single(t => t.Checked);
+            foreach (RadioButton option in types.Concat(new[] { chosen }))
+            {
+                option.PerformClick();
+                string listed = option.Text + ", " + ProgramWindow.AllControls(list).OfType<RadioButton>().Single(h => h.Parent.Name == "optHinge" && h.Checked).Text + " hinged";
+                if (type.Text != listed)
+                    texts.Add(type.Text + " for " + listed);
+            }
+            type.CloseUp();
+            return texts;
+        }
+
         /// <summary>The door tool places a door at each click on a wall and goes on until Escape, as the window tool does
         /// (a click beside the wall places nothing and the tool goes on too).</summary>
         [Fact]
@@ -312,7 +337,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
         /// view" and "Window rep section page", its top view labels Line properties and Fill properties, its tabs and measurement
         /// group Default, Dimension text, Outside, not "Page default", "Text props", "I outside", and its decimal places 0 to 3,
         /// as many as the dimension shows, not "Decimal places 1" to "Decimal places 4", Show measurement whole, not cut to
-        /// "Show", and Line in opening direction, not "Opening dir"); a width of 1.5
+        /// "Show", and Line in opening direction, not "Opening dir", its Casements tab the first casement's shape, type and
+        /// filling, not "Casement type value" and "Drop down button", and a Parameters button); a width of 1.5
         /// typed into it and OK widen the window and its hole in the wall. Undo gives the wall back the window as it was,
         /// with its hole of 1 x 1.</summary>
         [Fact]
@@ -349,7 +375,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                     width.Text = "1.5";
                     Button ok = ProgramWindow.Confirm(dialog);
                     ok.Focus();
-                    texts = PageTexts(dialog);
+                    texts = PageTexts(dialog).Concat(CasementTexts(dialog)).ToList();
                     return ok;
                 }, () => window.InvokeToolClickEvent("EditProperties"));
                 Assert.Single(answered);
@@ -357,7 +383,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 Assert.Equal(new[] { "Window construction properties", "Opening properties", "Top view", "Section", "Sill properties", "Additional opening elements",
                     "Outer edge line", "Inner edge line", "Line properties", "Fill properties", "Section line", "Dimension text", "Dimension line",
                     "Round last place to 0 or 5", "Outside", "Line position", "Show measurement", "Line in opening direction", "Default", "Symbol", "0, 1, 2, 3", "Lengths in m",
-                    "Casements", "Elements", "Parameters", "Profiles", "Materials" }, texts);
+                    "Casements", "Elements", "Parameters", "Profiles", "Materials", "Rectangle", "Turn and tilt, Left hinged", "Filling: Solid", "Parameters" }, texts);
                 Assert.Equal(1.5, opening.Width, 6);
                 Assert.Equal(whole - 1.5 * opening.Height * wall.Thickness, wall.GetVolume(), 6);
 
@@ -1017,7 +1043,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 // the building category chosen in the modification toolbar's category menu, then its tool
                 UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
                 PopupMenuTool categories = (PopupMenuTool)bars.Toolbars["Modification"].Tools["ModificationCategories"];
-                ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Edit building tool name")).Checked = true;
+                ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Edit building")).Checked = true;
                 List<string> answered = ProgramWindow.Answering(form =>
                 {
                     NumericEditor level = ProgramWindow.AllControls(form).OfType<NumericEditor>().FirstOrDefault(c => c.Name == "numNewLevel");
@@ -1062,7 +1088,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
 
                 UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
                 PopupMenuTool categories = (PopupMenuTool)bars.Toolbars["Modification"].Tools["ModificationCategories"];
-                ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Edit building tool name")).Checked = true;
+                ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Edit building")).Checked = true;
                 Assert.Single(ProgramWindow.Answering(form => ProgramWindow.Confirm(form),
                     () => window.InvokeToolClickEvent(ResourceHelper.GetGuid("EditBuildingHow6").ToString())));
                 Building.CopyBuildingTool tool = Assert.IsType<Building.CopyBuildingTool>(CyApp.ActiveDocument.ToolStack.Peek());
@@ -1206,7 +1232,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
 
                 UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
                 PopupMenuTool categories = (PopupMenuTool)bars.Toolbars["Modification"].Tools["ModificationCategories"];
-                ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Edit building tool name")).Checked = true;
+                ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Edit building")).Checked = true;
                 window.InvokeToolClickEvent(ResourceHelper.GetGuid("EditBuildingHow3").ToString());
                 ViewMap2D map = (ViewMap2D)view.ViewMap;
                 Click(view, map.WCtoDC(new Vector3(0, 0, 0)));
@@ -1433,7 +1459,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
 
                 UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
                 PopupMenuTool categories = (PopupMenuTool)bars.Toolbars["Modification"].Tools["ModificationCategories"];
-                ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Edit building tool name")).Checked = true;
+                ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Edit building")).Checked = true;
                 window.InvokeToolClickEvent(ResourceHelper.GetGuid("EditBuildingHow2").ToString());
                 ProgramWindow.Point(10, 0);
                 ProgramWindow.Point(10, 5);
@@ -1464,7 +1490,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
 
                 UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
                 PopupMenuTool categories = (PopupMenuTool)bars.Toolbars["Modification"].Tools["ModificationCategories"];
-                ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Edit building tool name")).Checked = true;
+                ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Edit building")).Checked = true;
                 window.InvokeToolClickEvent(ResourceHelper.GetGuid("EditBuildingHow5").ToString());
                 ProgramWindow.Point(10, 0);
                 ProgramWindow.Point(10, 5);
@@ -1483,7 +1509,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
         {
             UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
             PopupMenuTool categories = (PopupMenuTool)bars.Toolbars["Modification"].Tools["ModificationCategories"];
-            ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Edit wall tool name")).Checked = true;
+            ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Edit walls")).Checked = true;
             window.InvokeToolClickEvent(ResourceHelper.GetGuid(how).ToString());
         }
 

@@ -152,7 +152,8 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
         }
 
         /// <summary>The properties (Edit/Properties) of a box and of a subtraction placed in the plan: the box's material box
-        /// shows its material by name (it showed the type name of its items, which gave no text of their own) and its button
+        /// shows its material by name (it showed the type name of its items, which gave no text of their own), here the material
+        /// made when the database has none for solids, Default material (it read "Default material name"), and its button
         /// reads Delete material (it read "Del material"), and the top page's 2D group of each reads 2D view (it read "View2 d").</summary>
         [Fact]
         public void TheSolidsPagesShowTheMaterialsNameAndThe2DView()
@@ -178,7 +179,8 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
                         return ProgramWindow.Confirm(form);
                     }, () => window.InvokeToolClickEvent("EditProperties")));
                 }
-                Assert.Equal(new[] { ((Torvolio.CaltaRa.Materials.IAECMaterial)box.SolidProps.Materials[0]).Name, "Delete material", "2D view", "2D view" }, shown);
+                Assert.Equal("Default material", ((Torvolio.CaltaRa.Materials.IAECMaterial)box.SolidProps.Materials[0]).Name);
+                Assert.Equal(new[] { "Default material", "Delete material", "2D view", "2D view" }, shown);
             });
         }
 

@@ -14,7 +14,8 @@ namespace Torvolio.ZenlaFen.Tests
     {
         /// <summary>Every plug-in initializes in the window but those that refuse this host or an expired licence;
         /// a click on a roof, terrain, constructional parts or solid construction tool starts that tool, and the
-        /// plug-ins' entries of File > Import, Tools > Plug-ins, File, View and Help are placed and run their commands.</summary>
+        /// plug-ins' entries of File > Import, Tools > Plug-ins, File, View and Help are placed and run their commands. The
+        /// plug-ins' and the window's tools and How choices are captioned by what they are.</summary>
         [Fact]
         public void ThePlugInsToolsAndMenuEntriesStartFromAClick()
         {
@@ -41,6 +42,34 @@ namespace Torvolio.ZenlaFen.Tests
                     .First(t => t.SharedProps.Caption == "Two points" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
                 Assert.Equal("WallTool", Start(window, toolbars, "Constructional parts", "Wall tool"));
                 Assert.Equal("SolidToolOnePoint", Start(window, toolbars, "Solid constructions", "Box"));
+
+                // the tools and their How choices read as what they are, not as their resource keys ("Ceiling tool name",
+                // "Singe foundation", "Wall how 4", "Edit wall tool name", "Dormer how1", "Guide How1", "Text How1"; the triangle had none)
+                Start(window, toolbars, "Constructional parts", "Wall tool");
+                Assert.Subset(new HashSet<string>(Captions(toolbars, "What")), new HashSet<string> { "Ceiling", "Support",
+                    "Elliptical support", "Rectangular support", "Window", "Window construction", "Door", "Hole", "Hole in wall", "Hole in ceiling", "Cut-out",
+                    "Foundation", "Single foundation" });
+                Assert.Contains("Parallel", Captions(toolbars, "How"));
+                PopupMenuTool categories = (PopupMenuTool)toolbars.Toolbars["Modification"].Tools["ModificationCategories"];
+                Assert.Subset(new HashSet<string>(categories.Tools.Cast<ToolBase>().Select(t => t.SharedProps.Caption)), new HashSet<string> { "Edit walls", "Edit building" });
+                Start(window, toolbars, "Roof", "Dormer gable");
+                Assert.Equal(new[] { "One point", "Two points" }, Captions(toolbars, "How"));
+                Start(window, toolbars, "2D Graphics", "Triangle");
+                Assert.Equal(new[] { "Isosceles triangle", "Equilateral triangle" }, Captions(toolbars, "How"));
+                string[][] hows =
+                {
+                    new[] { "GuideLine", "Two Points", "Horizontal", "Vertical", "Parallel", "Perpendicular", "Angle Bisector", "Perpendicular Bisector", "Horizontal and Vertical" },
+                    new[] { "GuideLine3D", "Two Points", "Along X", "Along Y", "Along Z", "Parallel", "Perpendicular", "Normal to Plane", "Angle Bisector",
+                        "Perpendicular Bisector", "Along X and Y", "Along X, Y and Z", "Point by Point" },
+                    new[] { "SingleMeasurement", "Aligned", "Horizontal", "Vertical", "Measure Distance", "Measure Distance from Line" },
+                    new[] { "TextTool", "Place Text" },
+                };
+                foreach (string[] how in hows)
+                {
+                    window.InvokeToolClickEvent(how[0]);
+                    Assert.Equal(how.Skip(1), Captions(toolbars, "How"));
+                    CyApp.ActiveDocument.ToolStack.AbortAllTools();
+                }
 
                 PopupMenuTool import = (PopupMenuTool)((PopupMenuTool)toolbars.Toolbars["MainMenubar"].Tools["FileMenu"]).Tools["FileImport"];
                 ToolBase arCon = import.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "ArCon XML file...");
@@ -109,11 +138,20 @@ namespace Torvolio.ZenlaFen.Tests
         {
             CyApp.ActiveDocument.ToolStack.AbortAllTools();
             window.InvokeToolClickEvent(toolbars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == category).Key);
-            ToolBase tool = toolbars.Toolbars["What"].Tools.Cast<ToolBase>().Where(t => t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False)
-                .SelectMany(t => t is PopupMenuTool menu ? new[] { t }.Concat(menu.Tools.Cast<ToolBase>()) : new[] { t })
-                .First(t => t.SharedProps.Caption == caption);
-            window.InvokeToolClickEvent(tool.Key);
+            window.InvokeToolClickEvent(Shown(toolbars, "What").First(t => t.SharedProps.Caption == caption).Key);
             return CyApp.ActiveDocument.ToolStack.Peek()?.GetType().Name;
+        }
+
+        /// <summary>The tools a bar shows, and those in its popups.</summary>
+        static IEnumerable<ToolBase> Shown(UltraToolbarsManager toolbars, string bar)
+        {
+            return toolbars.Toolbars[bar].Tools.Cast<ToolBase>().Where(t => t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False)
+                .SelectMany(t => t is PopupMenuTool menu ? new[] { t }.Concat(menu.Tools.Cast<ToolBase>()) : new[] { t });
+        }
+
+        static List<string> Captions(UltraToolbarsManager toolbars, string bar)
+        {
+            return Shown(toolbars, bar).Select(t => t.SharedProps.Caption).ToList();
         }
     }
 }

@@ -215,6 +215,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
                 // every handler muted for good.
                 updating = false;
             }
+            // The chosen casement's name, type, profile and offsets are shown now: its handler returned early while the
+            // lists were filled.
+            cboCasementSelectedIndexChanged(cboCasement, EventArgs.Empty);
         }
 
         /// <summary>

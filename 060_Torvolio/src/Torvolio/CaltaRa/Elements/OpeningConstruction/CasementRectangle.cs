@@ -3,6 +3,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction {
   using System.Runtime.Serialization;
 
   using Torvolio.PrilaZo;
+  using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
 
   /// <summary>
 	/// A rectangular casement.
