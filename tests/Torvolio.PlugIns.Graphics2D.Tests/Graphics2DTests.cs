@@ -228,9 +228,11 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
         }
 
         /// <summary>A closed polygon's properties dialog; its border line preview clicked opens the line properties dialog,
-        /// whose New line type makes a line "Dashes" of one segment (length 4, distance 2): its row reads "Segment 1" and
-        /// fits its column (it read "Use Segments1", cut), the line is chosen, and the edit button's text fits the button
-        /// (it showed a whole sentence, cut to "Edit the chosen").</summary>
+        /// whose New line type makes a line "Dashes" of one segment (length 4, distance 2): the segment's dialog has its title
+        /// (it had none), its row reads "Segment 1" and fits its column (it read "Use Segments1", cut), the line is chosen,
+        /// and the edit button's text fits the button (it showed a whole sentence, cut to "Edit the chosen"). The line is
+        /// kept in the user's line type file, which the next start reads back (it was written to a file named by the
+        /// filter text "File in Program directory (*.tll)|*.tll").</summary>
         [Fact]
         public void TheEditButtonOfANewLineTypeShowsATextThatFits()
         {
@@ -243,7 +245,7 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                 ProgramWindow.Key(view, Keys.Enter);
                 CyApp.ActiveDocument.SelectObjects(new SelectionList { new Selection(Assert.Single(Drawn<BasePoly>(view)), 0.0) }, true);
                 int step = 0;
-                string chosen = null, row = null;
+                string chosen = null, row = null, title = null;
                 List<string> cut = new List<string>();
                 Action<string, Font, int> fits = (text, font, width) =>
                 {
@@ -277,6 +279,7 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                     }
                     else if (step == 3)
                     {
+                        title = form.Text;
                         ((NumericUpDown)named("numLength")).Value = 4;
                         ((NumericUpDown)named("numDistance")).Value = 2;
                     }
@@ -298,6 +301,11 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                 Assert.Equal("Dashes", chosen);
                 Assert.Equal("Segment 1", row);
                 Assert.Empty(cut);
+                Assert.Equal("Segment", title);
+                string kept = System.IO.Path.Combine(Torvolio.PrilaZo.GlobalConfig.GetLocalStoragePath(Torvolio.PrilaZo.Configuration.CyConfigStorageType.LocalUser, true), "UserLineTypes.tll");
+                Assert.True(System.IO.File.Exists(kept), kept);
+                Torvolio.CyGUI.Drawing.LineProperties.LoadUserTypes();
+                Assert.Contains("Dashes", Torvolio.CyGUI.Drawing.LineProperties.UserLines.Select(l => l.Name));
             });
         }
 

@@ -25,6 +25,8 @@ namespace Torvolio.ZenlaFen.Tests
             () => Create("Torvolio.PlugIns.Graphics2D.Arrows.ArrowPropertiesPage"),
             () => Create("Torvolio.PlugIns.Graphics2D.BaseRectRoundedPropertiesPage"),
             () => Create("Torvolio.PlugIns.Graphics2D.Editing.ToolCopyParallelOptionsControl"),
+            // the text tool's dialog (a click in the plan with Text)
+            () => new Torvolio.CyGUI.EditTextDialog("") { Title = Torvolio.CyCore.ResourceHelper.GetString("textTextDialogTitle") },
             // the coordinate dialog (K, Absolute, in a drawing tool) and the parallel line and polygon tools' options
             () => new Torvolio.CyGUI.EditPointDialog(new Torvolio.CyMath.Vector3()),
             () => Create("Torvolio.PlugIns.Graphics2D.DistanceOptionsControl", new object[] { null }),

@@ -18,6 +18,8 @@ namespace Torvolio.ZenlaFen.Tests
         static readonly Tuple<Func<Control>, string[]>[] Core =
         {
             Page(() => new Torvolio.CyGUI.EditPointDialog()),
+            // the text tool's dialog (a click in the plan with Text)
+            Page(() => new Torvolio.CyGUI.EditTextDialog("") { Title = Torvolio.CyCore.ResourceHelper.GetString("textTextDialogTitle") }),
             // the open and save dialogs (File > Open, Save as), the progress window of an export, the fill page, the
             // line and segment dialogs, the bounds, transform and text editors, a wizard and the document's page
             Page(() => new Torvolio.CyGUI.CyOpenFileDialog(CyFileType.TORVOLIODocument, IOManager.IORegistry[CyFileType.TORVOLIODocument].Loaders),

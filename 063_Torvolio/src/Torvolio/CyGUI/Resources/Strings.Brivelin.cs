@@ -69,7 +69,7 @@ namespace Torvolio.CyGUI.Resources {
         }
         
         /// <summary>
-        ///   Looks up a localized string similar to Toolset Line Type Files (*.tll)|*.tll|All Files (*.*)|*.*.
+        ///   Looks up a localized string similar to LineTypes.tll.
         /// </summary>
         internal static string filLineTypes {
             get {
@@ -78,7 +78,7 @@ namespace Torvolio.CyGUI.Resources {
         }
         
         /// <summary>
-        ///   Looks up a localized string similar to File in Program directory (*.tll)|*.tll.
+        ///   Looks up a localized string similar to UserLineTypes.tll.
         /// </summary>
         internal static string filUserLineTypes {
             get {
