@@ -27,6 +27,9 @@ namespace Torvolio.ZenlaFen.Tests
             () => Create("Torvolio.PlugIns.Graphics2D.Editing.ToolCopyParallelOptionsControl"),
             // the text tool's dialog (a click in the plan with Text)
             () => new Torvolio.CyGUI.EditTextDialog("") { Title = Torvolio.CyCore.ResourceHelper.GetString("textTextDialogTitle") },
+            // the dialog that asks for one value (the DXF import's scale: the real length of a measured distance)
+            () => new Torvolio.CyGUI.EditValueDialog(1) { Text = Torvolio.CyCore.ResourceHelper.GetString("strScaleTitle") + " 1.00 m",
+                Description = Torvolio.CyCore.ResourceHelper.GetString("strScaleDescription") },
             // the coordinate dialog (K, Absolute, in a drawing tool) and the parallel line and polygon tools' options
             () => new Torvolio.CyGUI.EditPointDialog(new Torvolio.CyMath.Vector3()),
             () => Create("Torvolio.PlugIns.Graphics2D.DistanceOptionsControl", new object[] { null }),

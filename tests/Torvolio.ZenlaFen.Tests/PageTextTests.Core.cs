@@ -20,6 +20,8 @@ namespace Torvolio.ZenlaFen.Tests
             Page(() => new Torvolio.CyGUI.EditPointDialog()),
             // the text tool's dialog (a click in the plan with Text)
             Page(() => new Torvolio.CyGUI.EditTextDialog("") { Title = Torvolio.CyCore.ResourceHelper.GetString("textTextDialogTitle") }),
+            // the dialog that asks for one value (the diagnostics' wall covering thickness)
+            Page(() => new Torvolio.CyGUI.EditValueDialog(0) { ValueType = NumericValueType.Length }),
             // the open and save dialogs (File > Open, Save as), the progress window of an export, the fill page, the
             // line and segment dialogs, the bounds, transform and text editors, a wizard and the document's page
             Page(() => new Torvolio.CyGUI.CyOpenFileDialog(CyFileType.TORVOLIODocument, IOManager.IORegistry[CyFileType.TORVOLIODocument].Loaders),
