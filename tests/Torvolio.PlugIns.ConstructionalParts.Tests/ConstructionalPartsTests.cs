@@ -281,7 +281,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
 
         /// <summary>The Casements tab's shape, type and filling of the casement shown and its parameters button (" cut" after
         /// a text wider than its control); each type chosen in the type button's list shows on the button as the list names
-        /// it (a type shown otherwise is added).</summary>
+        /// it (a type shown otherwise is added); the Elements and Parameters tabs' lists and type of the element and
+        /// parameter shown, and the boxes of the parameters button's editor, opened for the casement shown.</summary>
         static List<string> CasementTexts(Form form)
         {
             List<Control> all = ProgramWindow.AllControls(form).ToList();
@@ -301,6 +302,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                     texts.Add(type.Text + " for " + listed);
             }
             type.CloseUp();
+            texts.AddRange(new[] { "cboElements", "lblElementTypeValue", "cboParameter", "lblParameterTypeValue" }.Select(n => all.Single(c => c.Name == n).Text));
+            Infragistics.Win.Misc.UltraDropDownButton parameters = (Infragistics.Win.Misc.UltraDropDownButton)casement[3];
+            parameters.DropDown();
+            texts.AddRange(ProgramWindow.AllControls(((Infragistics.Win.Misc.UltraPopupControlContainer)parameters.PopupItem).PopupControl)
+                .Where(c => c.Visible).Select(c => c.Text + (c is CheckBox box && box.Checked ? " ticked" : "")));
+            parameters.CloseUp();
             return texts;
         }
 
@@ -338,7 +345,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
         /// group Default, Dimension text, Outside, not "Page default", "Text props", "I outside", and its decimal places 0 to 3,
         /// as many as the dimension shows, not "Decimal places 1" to "Decimal places 4", Show measurement whole, not cut to
         /// "Show", and Line in opening direction, not "Opening dir", its Casements tab the first casement's shape, type and
-        /// filling, not "Casement type value" and "Drop down button", and a Parameters button); a width of 1.5
+        /// filling, not "Casement type value" and "Drop down button", and a Parameters button, which opens the casement's
+        /// parameters (it threw: the editor was given no casement), and its Elements and Parameters tabs empty, as the window
+        /// has no element and no parameter, not "Element type value" and "Parameter type value"); a width of 1.5
         /// typed into it and OK widen the window and its hole in the wall. Undo gives the wall back the window as it was,
         /// with its hole of 1 x 1.</summary>
         [Fact]
@@ -383,7 +392,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 Assert.Equal(new[] { "Window construction properties", "Opening properties", "Top view", "Section", "Sill properties", "Additional opening elements",
                     "Outer edge line", "Inner edge line", "Line properties", "Fill properties", "Section line", "Dimension text", "Dimension line",
                     "Round last place to 0 or 5", "Outside", "Line position", "Show measurement", "Line in opening direction", "Default", "Symbol", "0, 1, 2, 3", "Lengths in m",
-                    "Casements", "Elements", "Parameters", "Profiles", "Materials", "Rectangle", "Turn and tilt, Left hinged", "Filling: Solid", "Parameters" }, texts);
+                    "Casements", "Elements", "Parameters", "Profiles", "Materials", "Rectangle", "Turn and tilt, Left hinged", "Filling: Solid", "Parameters",
+                    "", "", "", "", "Is door", "Opens first", "Create frame ticked" }, texts);
                 Assert.Equal(1.5, opening.Width, 6);
                 Assert.Equal(whole - 1.5 * opening.Height * wall.Thickness, wall.GetVolume(), 6);
 

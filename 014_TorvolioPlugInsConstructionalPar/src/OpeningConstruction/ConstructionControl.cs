@@ -422,6 +422,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
                     numCasementDepthOffset.Value = casement.DepthOffset;
                     typeEditor.Casement = casement;
                     fillingEditor.Casement = casement;
+                    parameterEditor.Casement = casement;
                 }
             }
             finally
