@@ -784,7 +784,7 @@ namespace Torvolio.ZenlaFen
             }
             {
                 var tool = new StateButtonTool("MeasuringLinePoint");
-                tool.SharedPropsInternal.Caption = "Measuring Line Point";
+                tool.SharedPropsInternal.Caption = "Measuring Distance from Line";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
@@ -849,7 +849,7 @@ namespace Torvolio.ZenlaFen
             }
             {
                 var tool = new StateButtonTool("GuideCircleHow1");
-                tool.SharedPropsInternal.Caption = "Guide Circle How1";
+                tool.SharedPropsInternal.Caption = "Center and Point";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
@@ -979,7 +979,7 @@ namespace Torvolio.ZenlaFen
             }
             {
                 var tool = new StateButtonTool("MultiMeasurementHow1");
-                tool.SharedPropsInternal.Caption = "Multi Measurement How1";
+                tool.SharedPropsInternal.Caption = "Along a Line";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
@@ -1034,7 +1034,7 @@ namespace Torvolio.ZenlaFen
             }
             {
                 var tool = new StateButtonTool("TextLabelHowLine");
-                tool.SharedPropsInternal.Caption = "Text Label How Line";
+                tool.SharedPropsInternal.Caption = "Label an Object";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {

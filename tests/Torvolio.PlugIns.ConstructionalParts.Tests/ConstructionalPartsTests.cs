@@ -1739,7 +1739,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             }
         }
 
-        /// <summary>"Wall input numeric": the walls of its chain stand as interim walls while it runs; another tool
+        /// <summary>"Numeric input": the walls of its chain stand as interim walls while it runs; another tool
         /// clicked in the middle of the chain ends it, takes the interim walls away and runs.</summary>
         [Fact]
         public void AnotherToolEndsANumericWallChainAndTakesItsInterimWallsAway()
@@ -1765,7 +1765,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
-        /// <summary>"Wall input numeric": Escape ends the chain of clicked walls and opens the numeric panel on its first
+        /// <summary>"Numeric input": Escape ends the chain of clicked walls and opens the numeric panel on its first
         /// wall; a length typed there (letters change nothing) moves the end of the wall and the walls after it, and OK
         /// puts the walls into the model with that length.</summary>
         [Fact]
@@ -1801,7 +1801,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
-        /// <summary>"Wall input numeric": Escape ends the chain of clicked walls and opens the numeric panel; Escape pressed in
+        /// <summary>"Numeric input": Escape ends the chain of clicked walls and opens the numeric panel; Escape pressed in
         /// the plan while the panel is open cancels it as its Cancel button does: the unfinished walls are taken away and
         /// the wall tool goes on, until a further Escape ends it.</summary>
         [Fact]

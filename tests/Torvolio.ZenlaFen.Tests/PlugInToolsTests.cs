@@ -44,16 +44,32 @@ namespace Torvolio.ZenlaFen.Tests
                 Assert.Equal("SolidToolOnePoint", Start(window, toolbars, "Solid constructions", "Box"));
 
                 // the tools and their How choices read as what they are, not as their resource keys ("Ceiling tool name",
-                // "Singe foundation", "Wall how 4", "Edit wall tool name", "Dormer how1", "Guide How1", "Text How1"; the triangle had none)
+                // "Singe foundation", "Wall how 4", "Edit wall tool name", "Dormer how1", "Guide How1", "Text How1", "Guide Circle How1", "Multi Measurement How1",
+                // "Measuring Line Point", "Text Label How Line", "Category text modification", "Wall input numeric"; the triangle had none)
                 Start(window, toolbars, "Constructional parts", "Wall tool");
                 Assert.Subset(new HashSet<string>(Captions(toolbars, "What")), new HashSet<string> { "Ceiling", "Support",
                     "Elliptical support", "Rectangular support", "Window", "Window construction", "Door", "Hole", "Hole in wall", "Hole in ceiling", "Cut-out",
                     "Foundation", "Single foundation" });
-                Assert.Contains("Parallel", Captions(toolbars, "How"));
+                Assert.Subset(new HashSet<string>(Captions(toolbars, "How")), new HashSet<string> { "Parallel", "Numeric input" });
+                // ("Support how free", "Window how free", "Hole how free", "How rect")
+                foreach (string what in new[] { "Support", "Window construction", "Hole in wall" })
+                {
+                    Start(window, toolbars, "Constructional parts", what);
+                    Assert.Contains("One point", Captions(toolbars, "How"));
+                }
+                Start(window, toolbars, "Constructional parts", "Ceiling");
+                Assert.Contains("Rectangle", Captions(toolbars, "How"));
                 PopupMenuTool categories = (PopupMenuTool)toolbars.Toolbars["Modification"].Tools["ModificationCategories"];
-                Assert.Subset(new HashSet<string>(categories.Tools.Cast<ToolBase>().Select(t => t.SharedProps.Caption)), new HashSet<string> { "Edit walls", "Edit building" });
-                Start(window, toolbars, "Roof", "Dormer gable");
+                Assert.Subset(new HashSet<string>(categories.Tools.Cast<ToolBase>().Select(t => t.SharedProps.Caption)), new HashSet<string> { "Edit walls", "Edit building", "Edit" });
+                // ("Edit building how 1".."Edit building how 8")
+                ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Edit building")).Checked = true;
+                Assert.Subset(new HashSet<string>(Captions(toolbars, "Modification")), new HashSet<string> { "Rotate building", "Mirror building",
+                    "Move building", "Rotate building about a point", "Mirror building as a copy", "Copy building", "Extend story", "Extend building" });
+                // ("Dormer gable", "How roof rect")
+                Start(window, toolbars, "Roof", "Gable dormer");
                 Assert.Equal(new[] { "One point", "Two points" }, Captions(toolbars, "How"));
+                Start(window, toolbars, "Roof", "Insert roof shape");
+                Assert.Contains("Rectangle", Captions(toolbars, "How"));
                 Start(window, toolbars, "2D Graphics", "Triangle");
                 Assert.Equal(new[] { "Isosceles triangle", "Equilateral triangle" }, Captions(toolbars, "How"));
                 string[][] hows =
@@ -63,11 +79,18 @@ namespace Torvolio.ZenlaFen.Tests
                         "Perpendicular Bisector", "Along X and Y", "Along X, Y and Z", "Point by Point" },
                     new[] { "SingleMeasurement", "Aligned", "Horizontal", "Vertical", "Measure Distance", "Measure Distance from Line" },
                     new[] { "TextTool", "Place Text" },
+                    new[] { "GuideCircle", null, "Center and Point" },
+                    new[] { "MultiMeasurement", null, "Along a Line" },
+                    new[] { "Measuring", null, "Measuring Distance from Line" },
+                    new[] { "TextLabelTool", null, "Label an Object" },
                 };
                 foreach (string[] how in hows)
                 {
                     window.InvokeToolClickEvent(how[0]);
-                    Assert.Equal(how.Skip(1), Captions(toolbars, "How"));
+                    if (how[1] == null)
+                        Assert.Contains(how[2], Captions(toolbars, "How"));
+                    else
+                        Assert.Equal(how.Skip(1), Captions(toolbars, "How"));
                     CyApp.ActiveDocument.ToolStack.AbortAllTools();
                 }
 
