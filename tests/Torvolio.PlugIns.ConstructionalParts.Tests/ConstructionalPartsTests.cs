@@ -9,6 +9,7 @@ using System.Windows.Forms;
 using Infragistics.Win.UltraWinToolbars;
 using Torvolio.CyGUI.Controls;
 using Torvolio.CaltaRa.Elements;
+using Torvolio.CaltaRa.Elements.OpeningConstruction;
 using Torvolio.CyCore;
 using Torvolio.CyCore.PlugIn;
 using Torvolio.CyCore.Serialization;
@@ -429,6 +430,61 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 var props = (CaltaRa.Elements.Openings.OpeningRepresentationProperties)opening.Properties.GetTypedObject(typeof(CaltaRa.Elements.Openings.OpeningRepresentationProperties), true);
                 Assert.Equal(CaltaRa.Elements.Openings.OpeningRepresentationProperties.MeasureLineRepresentation.Outside, props.MeasurelineRep);
             });
+        }
+
+        /// <summary>A window construction of two fields with a casement over each, saved by the writer the opening construction
+        /// plug-in saves with (the first of its register) into the folder its save dialog opens in; a window placed in a wall,
+        /// Edit/Properties: its construction page lists the saved file, and the file double-clicked there and OK give the
+        /// window the two casements (the list showed no construction file and a choice loaded nothing).</summary>
+        [Fact]
+        public void AConstructionSavedByTheUserIsChosenOnTheWindowsConstructionPage()
+        {
+            string folder = null, file = null;
+            bool made = false;
+            try
+            {
+                ProgramWindow.Run(window =>
+                {
+                    IORegister register = IOManager.IORegistry[CaltaRa.AECManager.CustomOpeningConstructionFileTypeID];
+                    folder = register.DefaultPaths[0].Path;
+                    made = !Directory.Exists(folder);
+                    Directory.CreateDirectory(folder);
+                    file = Path.GetFullPath(Path.Combine(folder, "Two casements.con"));
+                    Construction two = Construction.CreateDefaultConstruction();
+                    two.Raster.FieldsX.Add(1.0);
+                    CasementRectangle right = new CasementRectangle(two);
+                    right.NodeLeftBottom.CopyValuesFrom(new RasterNode(two.Raster, 1, 0));
+                    right.NodeRightTop.CopyValuesFrom(new RasterNode(two.Raster, 2, 1));
+                    two.Casements.Add(right);
+                    Assert.True(((IConstructionWriter)register.Writers[0]).Write(two, file));
+
+                    View2D view = NewDocument(window);
+                    BaseWindowConstruction opening = Assert.IsType<BaseWindowConstruction>(RoomWithAWindow(window, view, out _));
+                    CyApp.ActiveDocument.SelectObject(opening, true);
+                    List<string> listed = null;
+                    Assert.Single(ProgramWindow.Answering(form =>
+                    {
+                        CatalogFileSelector chooser = ProgramWindow.AllControls(form).OfType<CatalogFileSelector>().Single(c => c.Name == "catalogFileSelector");
+                        ProgramWindow.Key(chooser, Keys.F4);
+                        CatalogCategoryListView list = ((CatalogFileSelectionControl)chooser.ControlContainer.Control).CategoryListView;
+                        List<CatalogListViewItem> files = list.Items.OfType<CatalogListViewItem>().Where(i => !i.IsDir).ToList();
+                        listed = files.Select(i => Path.GetFileName(i.FileName)).ToList();
+                        files.ForEach(i => i.Selected = Path.GetFullPath(i.FileName) == file);
+                        typeof(Control).GetMethod("OnDoubleClick", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(list, new object[] { EventArgs.Empty });
+                        return ProgramWindow.Confirm(form);
+                    }, () => window.InvokeToolClickEvent("EditProperties")));
+                    Assert.Equal(new[] { "Two casements.con" }, listed);
+                    Assert.Equal(new[] { "0 0 1 1", "1 0 2 1" }, opening.WindowProps.Construction.Casements.Cast<Casement>()
+                        .Select(c => c.NodeLeftBottom.NodeX + " " + c.NodeLeftBottom.NodeY + " " + c.NodeRightTop.NodeX + " " + c.NodeRightTop.NodeY));
+                });
+            }
+            finally
+            {
+                if (file != null)
+                    File.Delete(file);
+                if (made)
+                    Directory.Delete(folder, true);
+            }
         }
 
         /// <summary>"No sill" chosen on a window's sill page (Edit/Properties) and OK: the page draws its preview without

@@ -316,7 +316,7 @@ public sealed partial class AECManager
 				new[] { AECCategoryType.SolarQuarivik, AECCategoryType.SolarPanels }, new[] { AECCategoryType.SolarPanelModule, AECCategoryType.SolarPanels },
 				new[] { AECCategoryType.Profile, AECCategoryType.Profiles }, new[] { AECCategoryType.ProfileCategory, AECCategoryType.Profiles },
 				new[] { AECCategoryType.CategoryPlantProfile, AECCategoryType.Profiles }, new[] { AECCategoryType.ProfileFrames, AECCategoryType.Profiles },
-				new[] { AECCategoryType.erbin, AECCategoryType.Profiles } })
+				new[] { AECCategoryType.erbin, AECCategoryType.Profiles }, new[] { AECCategoryType.CassettePartConstruction, AECCategoryType.WindowConstructions } })
 			{
 				IFileTypeCategory like = IOManager.IOCategories[named[1]];
 				AECCategory category = new AECCategory(named[0], like.FileType, like.CustomFileTypeID);
