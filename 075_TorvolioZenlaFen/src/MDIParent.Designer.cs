@@ -844,7 +844,7 @@ namespace Torvolio.ZenlaFen
             }
             {
                 var tool = new StateButtonTool("GuideRectHow1");
-                tool.SharedPropsInternal.Caption = "Guide Rect How1";
+                tool.SharedPropsInternal.Caption = "Two Corners";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
@@ -854,42 +854,42 @@ namespace Torvolio.ZenlaFen
             }
             {
                 var tool = new StateButtonTool("GuideCircleHow2");
-                tool.SharedPropsInternal.Caption = "Guide Circle How2";
+                tool.SharedPropsInternal.Caption = "Diameter";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("GuideCircleHow3");
-                tool.SharedPropsInternal.Caption = "Guide Circle How3";
+                tool.SharedPropsInternal.Caption = "Three Points";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("GuideCircleHow4");
-                tool.SharedPropsInternal.Caption = "Guide Circle How4";
+                tool.SharedPropsInternal.Caption = "Inscribed in a Triangle";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("GuideCircleHow5");
-                tool.SharedPropsInternal.Caption = "Guide Circle How5";
+                tool.SharedPropsInternal.Caption = "Concentric";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("GuideCircleHow6");
-                tool.SharedPropsInternal.Caption = "Guide Circle How6";
+                tool.SharedPropsInternal.Caption = "Center and Distance";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("GuideEllipseHow1");
-                tool.SharedPropsInternal.Caption = "Guide Ellipse How1";
+                tool.SharedPropsInternal.Caption = "Center and Axes";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("GuideEllipseHow2");
-                tool.SharedPropsInternal.Caption = "Guide Ellipse How2";
+                tool.SharedPropsInternal.Caption = "In a Rectangle";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("GuideEllipseHow3");
-                tool.SharedPropsInternal.Caption = "Guide Ellipse How3";
+                tool.SharedPropsInternal.Caption = "Ends of an Axis";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
@@ -984,32 +984,32 @@ namespace Torvolio.ZenlaFen
             }
             {
                 var tool = new StateButtonTool("MultiMeasurementHow2");
-                tool.SharedPropsInternal.Caption = "Multi Measurement How2";
+                tool.SharedPropsInternal.Caption = "Point by Point";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("MultiMeasurementHow3");
-                tool.SharedPropsInternal.Caption = "Multi Measurement How3";
+                tool.SharedPropsInternal.Caption = "Horizontal";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("MeasurementHeight1How1");
-                tool.SharedPropsInternal.Caption = "Measurement Height1 How1";
+                tool.SharedPropsInternal.Caption = "Measure Height";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("MeasurementHeight2How1");
-                tool.SharedPropsInternal.Caption = "Measurement Height2 How1";
+                tool.SharedPropsInternal.Caption = "Measure Total Height";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("CumulativeMeasurementHow1");
-                tool.SharedPropsInternal.Caption = "Cumulative Measurement How1";
+                tool.SharedPropsInternal.Caption = "Along a Line";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("CumulativeMeasurementHow2");
-                tool.SharedPropsInternal.Caption = "Cumulative Measurement How2";
+                tool.SharedPropsInternal.Caption = "Point by Point";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
@@ -1024,7 +1024,7 @@ namespace Torvolio.ZenlaFen
             }
             {
                 var tool = new StateButtonTool("AngleMeasurementHow1");
-                tool.SharedPropsInternal.Caption = "Angle Measurement How1";
+                tool.SharedPropsInternal.Caption = "Measure Angle";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {

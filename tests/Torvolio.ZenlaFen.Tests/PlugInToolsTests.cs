@@ -93,6 +93,18 @@ namespace Torvolio.ZenlaFen.Tests
                         Assert.Equal(how.Skip(1), Captions(toolbars, "How"));
                     CyApp.ActiveDocument.ToolStack.AbortAllTools();
                 }
+                // ("Guide Rect How1", "Guide Circle How2", "Guide Ellipse How1", "Multi Measurement How2", "Angle Measurement How1", ...):
+                // no How caption of the window's own tools reads as its key spelt out
+                List<string> read = new List<string>();
+                foreach (ToolBase what in Shown(toolbars, "What").Where(t => !(t is PopupMenuTool) && !System.Guid.TryParse(t.Key, out _)).ToList())
+                {
+                    window.InvokeToolClickEvent(what.Key);
+                    read.AddRange(Captions(toolbars, "How"));
+                    CyApp.ActiveDocument.ToolStack.AbortAllTools();
+                }
+                Assert.Empty(read.Where(caption => System.Text.RegularExpressions.Regex.IsMatch(caption, @"How\d")));
+                Assert.Subset(new HashSet<string>(read), new HashSet<string> { "Two Corners", "Diameter", "Three Points", "Inscribed in a Triangle", "Concentric",
+                    "Center and Distance", "Center and Axes", "In a Rectangle", "Ends of an Axis", "Point by Point", "Measure Height", "Measure Total Height", "Measure Angle" });
 
                 PopupMenuTool import = (PopupMenuTool)((PopupMenuTool)toolbars.Toolbars["MainMenubar"].Tools["FileMenu"]).Tools["FileImport"];
                 ToolBase arCon = import.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "ArCon XML file...");
