@@ -143,30 +143,42 @@ namespace Torvolio.PlugIns.Terrain.Tests
             });
         }
 
-        /// <summary>A height point placed with the height point button at a height of 3 gets its height text in the
-        /// plan: a text of "3" metres belonging to the point, in the point's foil; one Undo takes both back.</summary>
+        /// <summary>Height points of 3 at (-10, 10), -2 at (25, -25) and 1 at (30, 30), each placed with the height
+        /// point button and its dialog's OK, get their height texts in the plan: a text of "3" metres belongs to the
+        /// first point, in the point's foil. Undo takes the points back one by one, last first, each with its text and
+        /// the terrain's volume of before it; Redo puts them back in turn. (Undo of one point took a point back and
+        /// put it in again with the second Undo, the dialog having recorded a change of the point not yet inserted.)</summary>
         [Fact]
-        public void AHeightPointGetsItsHeightTextAndUndoTakesBothBack()
+        public void HeightPointsGetTheirHeightTextsAndUndoTakesThemBackOneByOne()
         {
             ProgramWindow.Run(window =>
             {
                 Document doc = NewDocument(window);
-                window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("TerrainContoursHow1").ToString());
-                ProgramWindow.Answering(dialog =>
+                List<double> volumes = new List<double> { AECManager.GetEnvironment(doc).Terrain.TerrainObject.GetVolume() };
+                foreach (double[] xyz in new[] { new[] { -10.0, 10, 3 }, new[] { 25.0, -25, -2 }, new[] { 30.0, 30, 1 } })
                 {
-                    var height = ProgramWindow.AllControls(dialog).OfType<CyGUI.Controls.NumericEditor>().Single(n => n.Name == "numHeight");
-                    ProgramWindow.AllControls(height).OfType<TextBoxBase>().First().Text = "3";
-                    return ProgramWindow.Confirm(dialog);
-                }, () => ProgramWindow.Point(10, 10));
+                    window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("TerrainContoursHow1").ToString());
+                    ProgramWindow.Answering(dialog =>
+                    {
+                        var height = ProgramWindow.AllControls(dialog).OfType<CyGUI.Controls.NumericEditor>().Single(n => n.Name == "numHeight");
+                        ProgramWindow.AllControls(height).OfType<TextBoxBase>().First().Text = xyz[2].ToString();
+                        return ProgramWindow.Confirm(dialog);
+                    }, () => ProgramWindow.Point(xyz[0], xyz[1]));
+                    volumes.Add(AECManager.GetEnvironment(doc).Terrain.TerrainObject.GetVolume());
+                }
 
-                TerrainFormHeightPoint point = doc.FindBaseObjectsByType<TerrainFormHeightPoint>(false).Single();
-                BHeightPointText text = doc.FindBaseObjectsByType<BHeightPointText>(false).Single();
-                Assert.Same(point, text.Parent);
+                TerrainFormHeightPoint point = doc.FindBaseObjectsByType<TerrainFormHeightPoint>(false).Single(p => p.Props.Point.z == 3);
+                BHeightPointText text = doc.FindBaseObjectsByType<BHeightPointText>(false).Single(t => t.Parent == point);
                 Assert.Same(point.Foil, text.Foil);
                 Assert.StartsWith("3", text.TextProps.Text);
-                window.InvokeToolClickEvent("Undo");
-                Assert.Empty(doc.FindBaseObjectsByType<TerrainFormHeightPoint>(false));
-                Assert.Empty(doc.FindBaseObjectsByType<BHeightPointText>(false));
+                foreach (string step in new[] { "Undo", "Undo", "Undo", "Redo", "Redo", "Redo" })
+                {
+                    int count = doc.FindBaseObjectsByType<TerrainFormHeightPoint>(false).Count + (step == "Undo" ? -1 : 1);
+                    window.InvokeToolClickEvent(step);
+                    Assert.Equal(new[] { -10.0, 25, 30 }.Take(count), doc.FindBaseObjectsByType<TerrainFormHeightPoint>(false).Select(p => p.Props.Point.x).OrderBy(x => x));
+                    Assert.Equal(count, doc.FindBaseObjectsByType<BHeightPointText>(false).Count);
+                    Assert.Equal(volumes[count], AECManager.GetEnvironment(doc).Terrain.TerrainObject.GetVolume(), 3);
+                }
             });
         }
 

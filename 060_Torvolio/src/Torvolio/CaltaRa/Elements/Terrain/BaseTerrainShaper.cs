@@ -123,6 +123,16 @@ namespace Torvolio.CaltaRa.Elements.Terrain
     }
 
     /// <summary>
+    /// A shaper that its document does not hold yet (a new one on its dialog before its tool inserts it) records no
+    /// change: its insertion is the undo step that takes it out again.
+    /// </summary>
+    protected override void InitializeUpdateUndo()
+    {
+      if (this.Foil != null)
+        base.InitializeUpdateUndo();
+    }
+
+    /// <summary>
     /// Adds the toggling offsets for inverting selected objects. These offsets should provide
     /// toggling for an amount = just above the objects maximum size in one axis, but alternate
     /// to only shifting movements. EG if an object is e.g. 1000 mm high and 500 mm wide then
