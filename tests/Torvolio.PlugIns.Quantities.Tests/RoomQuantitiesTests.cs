@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Drawing;
 using System.Globalization;
 using System.IO;
 using System.Linq;
@@ -9,6 +10,7 @@ using Infragistics.Win.UltraWinToolbars;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
 using Torvolio.CyCore.PlugIn;
+using Torvolio.CyCore.V2D;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo;
@@ -72,28 +74,18 @@ namespace Torvolio.PlugIns.Quantities.Tests
                 BRoom room = DrawRoom(window, new Vector2(0, 0), new Vector2(8, 0), new Vector2(8, 3), new Vector2(4, 3), new Vector2(4, 7), new Vector2(0, 7));
                 name = room.Props.ObjectName;
                 volume = room.GetVolume();
-                StartUp();
-                var viewer = new QuantitiesViewer();
-                window.AddToolboxItem(new ToolboxItemData(viewer, ResourceHelper.GetString("strTabName"), ResourceHelper.LoadBitmap("imgTab")));
-                try
+                Docked(window, viewer =>
                 {
-                    window.ActivateToolboxItem(viewer);
-                    viewer.Document = CyApp.ActiveDocument;
                     var misplaced = new List<string>();
                     ProgramWindow.Misplaced(viewer, misplaced);
                     Assert.Empty(misplaced);
-                    ProgramWindow.Answering(form =>
+                    Settings(viewer, form =>
                     {
                         ProgramWindow.AllControls(form).OfType<CheckBox>().Single(c => c.Name == "chkShowDissectedVolumes").Checked = true;
                         thresholdOn = ProgramWindow.AllControls(form).Single(c => c.Name == "numDissectionThreshold").Enabled;
-                        return ProgramWindow.Confirm(form);
-                    }, () => ProgramWindow.AllControls(viewer).OfType<Button>().Single(b => b.Name == "btnSettings").PerformClick());
+                    });
                     Assert.True(thresholdOn);
-                }
-                finally
-                {
-                    window.RemoveToolboxItem(viewer);
-                }
+                });
                 ExportRoomBook(folder);
             });
             try
@@ -108,6 +100,112 @@ namespace Torvolio.PlugIns.Quantities.Tests
             {
                 Directory.Delete(folder, true);
             }
+        }
+
+        /// <summary>A closed room of 7 m x 5 m drawn with the wall tool and the quantities panel docked: with the story and the
+        /// rooms' "Total" area ticked, the plan draws the area over the room (its objects were in the plan's view but not
+        /// visible: the screen showed the walls only); unticked, the area goes.</summary>
+        [Fact]
+        public void ATickedAreaIsDrawnInThePlanAndGoesWhenUnticked()
+        {
+            ProgramWindow.Run(window =>
+            {
+                DrawRoom(window, new Vector2(0, 0), new Vector2(7, 0), new Vector2(7, 5), new Vector2(0, 5));
+                var view = (View2D)window.ActiveMdiChild;
+                Docked(window, viewer =>
+                {
+                    Point inside = ((ViewMap2D)view.ViewMap).WCtoDC(new Vector3(1.5, 1.5, 0));
+                    Color empty = Screen(view).GetPixel(inside.X, inside.Y);
+                    TreeNode total = TickTotalArea(viewer);
+                    BQuantitiesVisualizer visualizer = CyApp.ActiveDocument.FoilInternal.BaseObjectList.OfType<BQuantitiesVisualizer>().Single();
+                    Assert.All(((ViewMan2D)view.ViewMap.ViewMan).ObjectV2DDictionary[visualizer].Cast<V2DObject>(), drawn => Assert.True(drawn.Visible));
+                    Assert.NotEqual(empty, Screen(view).GetPixel(inside.X, inside.Y));
+                    total.Checked = false;
+                    Assert.Empty(CyApp.ActiveDocument.FoilInternal.BaseObjectList.OfType<BQuantitiesVisualizer>());
+                    Assert.Equal(empty, Screen(view).GetPixel(inside.X, inside.Y));
+                });
+            });
+        }
+
+        /// <summary>The same room with "Show dissected areas" and "Show area formula" ticked in the panel's Settings dialog and
+        /// the rooms' "Total" area ticked: the room's one piece is labelled in the plan with its formula, the sides inside
+        /// the walls' faces multiplied, in dark letters on the piece (no piece got a formula: the pieces lost the formulas of
+        /// the dissection, and a formula was sized for paper, not for the plan).</summary>
+        [Fact]
+        public void ThePieceOfATickedAreaIsLabelledWithItsFormula()
+        {
+            ProgramWindow.Run(window =>
+            {
+                DrawRoom(window, new Vector2(0, 0), new Vector2(7, 0), new Vector2(7, 5), new Vector2(0, 5));
+                var view = (View2D)window.ActiveMdiChild;
+                Docked(window, viewer =>
+                {
+                    Settings(viewer, form =>
+                    {
+                        foreach (string box in new[] { "chkShowDissectedAreas", "chkShowAreaFormula" })
+                            ProgramWindow.AllControls(form).OfType<CheckBox>().Single(c => c.Name == box).Checked = true;
+                    });
+                    TickTotalArea(viewer);
+                    BQuantitiesVisualizer visualizer = CyApp.ActiveDocument.FoilInternal.BaseObjectList.OfType<BQuantitiesVisualizer>().Single();
+                    V2DText formula = Assert.Single(((ViewMan2D)view.ViewMap.ViewMan).ObjectV2DDictionary[visualizer].Cast<V2DObject>().OfType<V2DText>());
+                    Assert.Equal("4.635*6.635", formula.Text);
+                    Point[] box = formula.GetCorners().Select(((ViewMap2D)view.ViewMap).ViewManCtoDC).ToArray();
+                    Bitmap shot = Screen(view);
+                    Assert.Contains(Enumerable.Range(box.Min(p => p.X), box.Max(p => p.X) - box.Min(p => p.X) + 1)
+                        .SelectMany(x => Enumerable.Range(box.Min(p => p.Y), box.Max(p => p.Y) - box.Min(p => p.Y) + 1).Select(y => shot.GetPixel(x, y))),
+                        pixel => pixel.B < 128);
+                });
+            });
+        }
+
+        /// <summary>The quantities panel docked in the window as the plug-in's start-up docks it, on the active document, for
+        /// the job.</summary>
+        static void Docked(MDIParent window, Action<QuantitiesViewer> job)
+        {
+            StartUp();
+            var viewer = new QuantitiesViewer();
+            window.AddToolboxItem(new ToolboxItemData(viewer, ResourceHelper.GetString("strTabName"), ResourceHelper.LoadBitmap("imgTab")));
+            try
+            {
+                window.ActivateToolboxItem(viewer);
+                viewer.Document = CyApp.ActiveDocument;
+                job(viewer);
+            }
+            finally
+            {
+                window.RemoveToolboxItem(viewer);
+            }
+        }
+
+        /// <summary>The dialog the panel's Settings button opens, set as the user sets it, and OK.</summary>
+        static void Settings(QuantitiesViewer viewer, Action<Form> set)
+        {
+            ProgramWindow.Answering(form =>
+            {
+                set(form);
+                return ProgramWindow.Confirm(form);
+            }, () => ProgramWindow.AllControls(viewer).OfType<Button>().Single(b => b.Name == "btnSettings").PerformClick());
+        }
+
+        /// <summary>The story and the rooms' "Total" area ticked in the panel; the row.</summary>
+        static TreeNode TickTotalArea(QuantitiesViewer viewer)
+        {
+            ProgramWindow.AllControls(viewer).OfType<AECModelTree>().Single().Nodes[0].Checked = true;
+            TreeNode total = Flatten(ProgramWindow.AllControls(viewer).OfType<QuantitiesVisibilityTree>().Single().Nodes).First(n => n.Tag is Visibilities.RoomVisibility
+                && ((QuantitiesVisibility)n.Tag).QuantitiesType == QuantitiesType.Area && Equals(((QuantitiesVisibility)n.Tag).Params[0], BRoom.AreaType.Total));
+            total.Checked = true;
+            return total;
+        }
+
+        /// <summary>The plan as the screen shows it, once it has painted.</summary>
+        static Bitmap Screen(View2D view)
+        {
+            ProgramWindow.Wait(500);
+            Rectangle screen = view.RectangleToScreen(view.ClientRectangle);
+            var shot = new Bitmap(screen.Width, screen.Height);
+            using (Graphics graphics = Graphics.FromImage(shot))
+                graphics.CopyFromScreen(screen.Location, Point.Empty, screen.Size);
+            return shot;
         }
 
         /// <summary>A new document, its plan (Window/New 2D view) and the constructional parts' wall tool ("Multi two

@@ -506,14 +506,15 @@ namespace Torvolio.CyCore.V2D
 			// other bits as they are. Displayable, VisibleInLinework and VisisbleInFill are the names under which the
 			// roof's and the supports' plan drawings and the floor slabs set it, ObofResponsibleForDrawing the one of
 			// the walls' plan drawing, XY the one of the thermal bridge's material areas and labels, VisibleChangable the
-			// one of the stairs' and ceiling holes' plan drawings, UserEditable the one of the layer preview's lines.
-			get { return (behaviorFlags & (V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Displayable | V2DObjectBehaviorFlags.VisibleInLinework | V2DObjectBehaviorFlags.VisisbleInFill | V2DObjectBehaviorFlags.ObofResponsibleForDrawing | V2DObjectBehaviorFlags.XY | V2DObjectBehaviorFlags.VisibleChangable | V2DObjectBehaviorFlags.UserEditable)) != 0; }
+			// one of the stairs' and ceiling holes' plan drawings, UserEditable the one of the layer preview's lines,
+			// PreviewAndDeleteWhenReady the one of the quantities visualizer's areas, lengths and labels.
+			get { return (behaviorFlags & (V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Displayable | V2DObjectBehaviorFlags.VisibleInLinework | V2DObjectBehaviorFlags.VisisbleInFill | V2DObjectBehaviorFlags.ObofResponsibleForDrawing | V2DObjectBehaviorFlags.XY | V2DObjectBehaviorFlags.VisibleChangable | V2DObjectBehaviorFlags.UserEditable | V2DObjectBehaviorFlags.PreviewAndDeleteWhenReady)) != 0; }
 			set 
 			{
 				if (value)
 					behaviorFlags |= V2DObjectBehaviorFlags.Visible;
 				else
-					behaviorFlags &= ~(V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Displayable | V2DObjectBehaviorFlags.VisibleInLinework | V2DObjectBehaviorFlags.VisisbleInFill | V2DObjectBehaviorFlags.ObofResponsibleForDrawing | V2DObjectBehaviorFlags.XY | V2DObjectBehaviorFlags.VisibleChangable | V2DObjectBehaviorFlags.UserEditable);
+					behaviorFlags &= ~(V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Displayable | V2DObjectBehaviorFlags.VisibleInLinework | V2DObjectBehaviorFlags.VisisbleInFill | V2DObjectBehaviorFlags.ObofResponsibleForDrawing | V2DObjectBehaviorFlags.XY | V2DObjectBehaviorFlags.VisibleChangable | V2DObjectBehaviorFlags.UserEditable | V2DObjectBehaviorFlags.PreviewAndDeleteWhenReady);
 			}
 		}						
 

@@ -45,7 +45,7 @@ namespace Torvolio.CyMath.Collections
 
     /// <summary>
     /// The parts of all dissections as closed polygons: the polygons still to be cut, then the
-    /// rectangles, trapezoids and triangles of each dissection.
+    /// rectangles, trapezoids and triangles of each dissection, each part with its Tag.
     /// </summary>
     public Poly3List CreatePolygons()
     {
@@ -55,7 +55,11 @@ namespace Torvolio.CyMath.Collections
         foreach (Poly3 poly in dissection.Polygons)
           result.Add(poly);
         foreach (Rect3 rect in dissection.Rectangles)
-          result.Add(rect.CreatePolygon());
+        {
+          Poly3 poly = rect.CreatePolygon();
+          poly.Tag = rect.Tag;
+          result.Add(poly);
+        }
         foreach (Trapezoid3 trapezoid in dissection.Trapezoids)
         {
           Poly3 poly = new Poly3(4, true);
@@ -63,10 +67,15 @@ namespace Torvolio.CyMath.Collections
           poly.Points.Add(new Vector3(trapezoid.p2));
           poly.Points.Add(new Vector3(trapezoid.p3));
           poly.Points.Add(new Vector3(trapezoid.p4));
+          poly.Tag = trapezoid.Tag;
           result.Add(poly);
         }
         foreach (Triangle3 triangle in dissection.Triangles)
-          result.Add(triangle.CreatePolygon());
+        {
+          Poly3 poly = triangle.CreatePolygon();
+          poly.Tag = triangle.Tag;
+          result.Add(poly);
+        }
       }
       return result;
     }

@@ -593,6 +593,13 @@ namespace Torvolio.PlugIns.Quantities
           textWidth = aH * data.WorldHeight;
           textHeight = textWidth / modfac;
         }
+        else
+        {
+          // An unscaled text keeps its size on paper: the plan's scale makes world units of it.
+          double scale = ((ViewMan2D)view.ViewMap.ViewMan).Scale;
+          textWidth *= scale;
+          textHeight *= scale;
+        }
       }
     }
 
