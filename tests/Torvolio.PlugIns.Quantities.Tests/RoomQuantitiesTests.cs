@@ -127,34 +127,44 @@ namespace Torvolio.PlugIns.Quantities.Tests
             });
         }
 
-        /// <summary>The same room with "Show dissected areas" and "Show area formula" ticked in the panel's Settings dialog and
-        /// the rooms' "Total" area ticked: the room's one piece is labelled in the plan with its formula, the sides inside
-        /// the walls' faces multiplied, in dark letters on the piece (no piece got a formula: the pieces lost the formulas of
-        /// the dissection, and a formula was sized for paper, not for the plan).</summary>
+        /// <summary>The same room, and an L (legs 4 wide), with "Show dissected areas" and "Show area formula" ticked in the panel's
+        /// Settings dialog and the rooms' "Total" area ticked: each piece (the room's one, the L's two legs) is labelled in the
+        /// plan with its formula, the sides inside the walls' axes multiplied, in dark letters on the piece (no piece got a
+        /// formula: the pieces lost the formulas of the dissection, a formula was sized for paper, not for the plan, and the
+        /// L was cut into four triangles).</summary>
         [Fact]
         public void ThePieceOfATickedAreaIsLabelledWithItsFormula()
         {
             ProgramWindow.Run(window =>
             {
-                DrawRoom(window, new Vector2(0, 0), new Vector2(7, 0), new Vector2(7, 5), new Vector2(0, 5));
-                var view = (View2D)window.ActiveMdiChild;
-                Docked(window, viewer =>
+                foreach (var room in new[] {
+                    Tuple.Create(new[] { new Vector2(0, 0), new Vector2(7, 0), new Vector2(7, 5), new Vector2(0, 5) }, new[] { "4.635*6.635" }),
+                    Tuple.Create(new[] { new Vector2(0, 0), new Vector2(10, 0), new Vector2(10, 4), new Vector2(4, 4), new Vector2(4, 7), new Vector2(0, 7) },
+                        new[] { "3.635*6.635", "6.000*3.635" }) })
                 {
-                    Settings(viewer, form =>
+                    DrawRoom(window, room.Item1);
+                    var view = (View2D)window.ActiveMdiChild;
+                    Docked(window, viewer =>
                     {
-                        foreach (string box in new[] { "chkShowDissectedAreas", "chkShowAreaFormula" })
-                            ProgramWindow.AllControls(form).OfType<CheckBox>().Single(c => c.Name == box).Checked = true;
+                        Settings(viewer, form =>
+                        {
+                            foreach (string box in new[] { "chkShowDissectedAreas", "chkShowAreaFormula" })
+                                ProgramWindow.AllControls(form).OfType<CheckBox>().Single(c => c.Name == box).Checked = true;
+                        });
+                        TickTotalArea(viewer);
+                        BQuantitiesVisualizer visualizer = CyApp.ActiveDocument.FoilInternal.BaseObjectList.OfType<BQuantitiesVisualizer>().Single();
+                        V2DText[] formulas = ((ViewMan2D)view.ViewMap.ViewMan).ObjectV2DDictionary[visualizer].Cast<V2DObject>().OfType<V2DText>().ToArray();
+                        Assert.Equal(room.Item2, formulas.Select(t => t.Text).OrderBy(t => t));
+                        Bitmap shot = Screen(view);
+                        foreach (V2DText formula in formulas)
+                        {
+                            Point[] box = formula.GetCorners().Select(((ViewMap2D)view.ViewMap).ViewManCtoDC).ToArray();
+                            Assert.Contains(Enumerable.Range(box.Min(p => p.X), box.Max(p => p.X) - box.Min(p => p.X) + 1)
+                                .SelectMany(x => Enumerable.Range(box.Min(p => p.Y), box.Max(p => p.Y) - box.Min(p => p.Y) + 1).Select(y => shot.GetPixel(x, y))),
+                                pixel => pixel.B < 128);
+                        }
                     });
-                    TickTotalArea(viewer);
-                    BQuantitiesVisualizer visualizer = CyApp.ActiveDocument.FoilInternal.BaseObjectList.OfType<BQuantitiesVisualizer>().Single();
-                    V2DText formula = Assert.Single(((ViewMan2D)view.ViewMap.ViewMan).ObjectV2DDictionary[visualizer].Cast<V2DObject>().OfType<V2DText>());
-                    Assert.Equal("4.635*6.635", formula.Text);
-                    Point[] box = formula.GetCorners().Select(((ViewMap2D)view.ViewMap).ViewManCtoDC).ToArray();
-                    Bitmap shot = Screen(view);
-                    Assert.Contains(Enumerable.Range(box.Min(p => p.X), box.Max(p => p.X) - box.Min(p => p.X) + 1)
-                        .SelectMany(x => Enumerable.Range(box.Min(p => p.Y), box.Max(p => p.Y) - box.Min(p => p.Y) + 1).Select(y => shot.GetPixel(x, y))),
-                        pixel => pixel.B < 128);
-                });
+                }
             });
         }
 

@@ -258,8 +258,9 @@ namespace Torvolio.CyMath.Geo3D
 
     /// <summary>
     /// Cuts the planar polygon into parts without holes: rectangles, trapezoids, triangles and
-    /// other polygons. Holes are cut away in strips across the plane's horizontal axis, with a
-    /// cut at each end of every hole, so that no part keeps a hole.
+    /// other polygons. Holes and the inner corners of a concave outline are cut away in strips across
+    /// the plane's horizontal axis, with a cut at each end of every hole and at each corner of a concave
+    /// outline, so that no part keeps a hole or an inner corner (an L gives two rectangles).
     /// </summary>
     public DissectionResult3 Dissect()
     {
@@ -272,7 +273,7 @@ namespace Torvolio.CyMath.Geo3D
       Poly2 outline = ConvertInPlane(toPlane, contours[0]);
 
       Poly2List pieces = new Poly2List();
-      if (contours.Count == 1)
+      if (contours.Count == 1 && outline.Convex)
         pieces.Add(outline);
       else
       {
@@ -286,6 +287,9 @@ namespace Torvolio.CyMath.Geo3D
           cuts.Add(holeBox.max.x);
           holes.AddContour(hole);
         }
+        if (!outline.Convex)
+          foreach (Vector2 corner in outline.Points)
+            cuts.Add(corner.x);
         Poly2Ex region = Poly2Clipper.Clip(Poly2Clipper.OperationType.Difference, new Poly2Ex(outline), holes);
 
         BBox2 box = outline.GetBBox();
