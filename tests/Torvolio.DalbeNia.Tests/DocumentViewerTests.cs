@@ -353,9 +353,9 @@ namespace Torvolio.DalbeNia.Tests
                 Click(viewer, doc, building, "NewStoryAbove");
                 UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
                 window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Constructional parts").Key);
-                window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Wall tool").Key);
+                window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Wall").Key);
                 window.InvokeToolClickEvent(bars.Toolbars["How"].Tools.Cast<ToolBase>()
-                    .First(t => t.SharedProps.Caption == "Multi two points" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
+                    .First(t => t.SharedProps.Caption == "Point by point" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
                 foreach (double[] p in new[] { new[] { 0.0, 0 }, new[] { 4.0, 0 }, new[] { 4.0, 4 }, new[] { 0.0, 4 }, new[] { 0.0, 0 } })
                     ProgramWindow.Point(p[0], p[1]);
                 ProgramWindow.Key(window.ActiveMdiChild, System.Windows.Forms.Keys.Escape);
@@ -466,9 +466,9 @@ namespace Torvolio.DalbeNia.Tests
                 Click(viewer, doc, first, "SetCurrent");
                 UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
                 window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Constructional parts").Key);
-                window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Wall tool").Key);
+                window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Wall").Key);
                 window.InvokeToolClickEvent(bars.Toolbars["How"].Tools.Cast<ToolBase>()
-                    .First(t => t.SharedProps.Caption == "Multi two points" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
+                    .First(t => t.SharedProps.Caption == "Point by point" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
                 ProgramWindow.Point(0, 0);
                 ProgramWindow.Point(4, 0);
                 ProgramWindow.Key(window.ActiveMdiChild, System.Windows.Forms.Keys.Escape);

@@ -77,7 +77,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             Assert.True(expected.GetDistanceTo(actual) < 1e-6, "expected " + expected + ", got " + actual);
         }
 
-        /// <summary>"Multi two points" (0,0), (6,0), (6,4): the two walls are joined at the corner, and not only in
+        /// <summary>"Point by point" (0,0), (6,0), (6,4): the two walls are joined at the corner, and not only in
         /// the plan. Each wall's solid fills its part of the outer corner (6 + t/2, -t/2), as its plan outline does.</summary>
         [Fact]
         public void WallsDrawnAsACornerFillTheCornerWithTheirSolids()
@@ -133,7 +133,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
-        /// <summary>"Multi two points": each point after the first ends a wall that starts where the last one
+        /// <summary>"Point by point": each point after the first ends a wall that starts where the last one
         /// ended; a window placed "free" by a click on the first wall is inserted into it.</summary>
         [Fact]
         public void MultiTwoPointsWallsGetAWindowPlacedFree()
@@ -962,7 +962,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
         }
 
         /// <summary>The facade wall has its button among the wall tool's kinds in the window (Constructional parts,
-        /// Wall tool, Wall facade); clicked, and "Multi two points" after it, it draws a facade wall with its grid. An
+        /// Wall, Facade wall); clicked, and "Point by point" after it, it draws a facade wall with its grid. An
         /// Escape after the first point of a second wall ends that chain and keeps the tool.</summary>
         [Fact]
         public void TheFacadeWallIsClickedUnderTheWallToolAndDrawsAFacadeWall()
@@ -974,7 +974,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 window.InvokeToolClickEvent(ResourceHelper.GetGuid("ConstructionalParts").ToString());
                 PopupMenuTool walls = (PopupMenuTool)toolbars.Toolbars["What"].Tools[ResourceHelper.GetGuid("WallTool").ToString()];
                 ToolBase facade = walls.Tools.Cast<ToolBase>().Single(t => t.Key == ResourceHelper.GetGuid("WallFacade").ToString());
-                Assert.Equal("Wall facade", facade.SharedProps.Caption);
+                Assert.Equal("Facade wall", facade.SharedProps.Caption);
                 window.InvokeToolClickEvent(facade.Key);
                 window.InvokeToolClickEvent(ResourceHelper.GetGuid("WallHow1").ToString());
                 Assert.IsType<Wall.FacadeWallTool>(CyApp.ActiveDocument.ToolStack.Peek());
@@ -1171,7 +1171,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
-        /// <summary>A room of four outer walls ("Multi two points"), and a room-dividing wall drawn across it with its
+        /// <summary>A room of four outer walls ("Point by point"), and a room-dividing wall drawn across it with its
         /// own tool ("Two points") from the middle of one long wall to the middle of the other: the story then holds
         /// two rooms, each with half the room's floor area, its own text in the plan and its own floor slab.</summary>
         [Fact]

@@ -18,7 +18,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
     /// <summary>Walls as the plan view draws them.</summary>
     public class PlanViewWallDrawingTests
     {
-        /// <summary>"Multi two points" (0,0), (6,0), (6,4.5): the plan view draws the first wall's two faces, half its
+        /// <summary>"Point by point" (0,0), (6,0), (6,4.5): the plan view draws the first wall's two faces, half its
         /// thickness on either side of its centre line. (The wall's drawing marks its lines visible under a name that
         /// the view did not read, so the plan showed nothing of the walls.)</summary>
         [Fact]

@@ -15,7 +15,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
     /// <summary>Rooms that walls drawn with the wall tool enclose in the plan of a new document.</summary>
     public partial class ConstructionalPartsTests
     {
-        /// <summary>Outer walls drawn with "Multi two points" through the given points.</summary>
+        /// <summary>Outer walls drawn with "Point by point" through the given points.</summary>
         static void Walls(MDIParent window, View2D view, params double[] xy)
         {
             ClickPlugInTool(window, view, "WallOuter", "WallHow1");

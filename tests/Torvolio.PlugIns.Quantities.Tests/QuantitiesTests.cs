@@ -135,7 +135,7 @@ namespace Torvolio.PlugIns.Quantities.Tests
             });
         }
 
-        /// <summary>A 5 m wall drawn with the wall tool ("Multi two points") in the plan of a new document, and the
+        /// <summary>A 5 m wall drawn with the wall tool ("Point by point") in the plan of a new document, and the
         /// quantities panel on it: with the story and the walls' contact area checked, Details lists the wall's
         /// footprint, its length times its thickness.</summary>
         [Fact]
@@ -148,9 +148,9 @@ namespace Torvolio.PlugIns.Quantities.Tests
                 System.Windows.Forms.Application.DoEvents();
                 UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
                 window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Constructional parts").Key);
-                window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Wall tool").Key);
+                window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Wall").Key);
                 window.InvokeToolClickEvent(bars.Toolbars["How"].Tools.Cast<ToolBase>()
-                    .First(t => t.SharedProps.Caption == "Multi two points" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
+                    .First(t => t.SharedProps.Caption == "Point by point" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
                 ProgramWindow.Point(0, 0);
                 ProgramWindow.Point(5, 0);
                 var view = (Torvolio.ZenlaFen.View2D)window.ActiveMdiChild;
@@ -197,9 +197,9 @@ namespace Torvolio.PlugIns.Quantities.Tests
                 System.Windows.Forms.Application.DoEvents();
                 UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
                 window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Constructional parts").Key);
-                window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Wall tool").Key);
+                window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Wall").Key);
                 window.InvokeToolClickEvent(bars.Toolbars["How"].Tools.Cast<ToolBase>()
-                    .First(t => t.SharedProps.Caption == "Multi two points" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
+                    .First(t => t.SharedProps.Caption == "Point by point" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
                 foreach (var p in new[] { new Vector2(0, 0), new Vector2(5, 0), new Vector2(5, 4), new Vector2(0, 4), new Vector2(0, 0) })
                     ProgramWindow.Point(p.x, p.y);
                 var view = (Torvolio.ZenlaFen.View2D)window.ActiveMdiChild;

@@ -119,9 +119,9 @@ namespace Torvolio.PlugIns.Quantities.Tests
             System.Windows.Forms.Application.DoEvents();
             UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
             window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Constructional parts").Key);
-            window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Wall tool").Key);
+            window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Wall").Key);
             window.InvokeToolClickEvent(bars.Toolbars["How"].Tools.Cast<ToolBase>()
-                .First(t => t.SharedProps.Caption == "Multi two points" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
+                .First(t => t.SharedProps.Caption == "Point by point" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
             foreach (Vector2 p in corners.Concat(new[] { corners[0] }))
                 ProgramWindow.Point(p.x, p.y);
             ProgramWindow.Key((View2D)window.ActiveMdiChild, Keys.Escape);

@@ -56,7 +56,7 @@ namespace Torvolio.PlugIns.QuantitySurvey.Tests
                 Assert.Equal(volume, node.OutDataList.Single(i => i.Text == "Volume").Content);
             });
         }
-            /// <summary>Walls drawn with the wall tool ("Multi two points") through the given points in the plan of a new document.</summary>
+            /// <summary>Walls drawn with the wall tool ("Point by point") through the given points in the plan of a new document.</summary>
         static void DrawWalls(Torvolio.ZenlaFen.MDIParent window, params double[] xy)
         {
             ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
@@ -64,9 +64,9 @@ namespace Torvolio.PlugIns.QuantitySurvey.Tests
             System.Windows.Forms.Application.DoEvents();
             UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
             window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Constructional parts").Key);
-            window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Wall tool").Key);
+            window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Wall").Key);
             window.InvokeToolClickEvent(bars.Toolbars["How"].Tools.Cast<ToolBase>()
-                .First(t => t.SharedProps.Caption == "Multi two points" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
+                .First(t => t.SharedProps.Caption == "Point by point" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
             for (int i = 0; i < xy.Length; i += 2)
                 ProgramWindow.Point(xy[i], xy[i + 1]);
             // the first Escape ends the chain of walls, the second the wall tool

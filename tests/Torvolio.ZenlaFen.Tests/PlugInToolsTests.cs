@@ -2,6 +2,8 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
 using Infragistics.Win.UltraWinToolbars;
+using Torvolio.CaltaRa;
+using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore.Licensing;
 using Torvolio.CyCore.PlugIn;
 using Torvolio.Tests;
@@ -37,16 +39,16 @@ namespace Torvolio.ZenlaFen.Tests
                 Assert.Equal("TerrainFormHillToolRect", Start(window, toolbars, "Terrain", "Hill"));
                 // the wall category tool itself starts its chosen kind of wall, drawn the way last chosen (here "Two
                 // points": a how tool of another tool, clicked before, leaves none of the wall's chosen)
-                Start(window, toolbars, "Constructional parts", "Wall tool");
+                Start(window, toolbars, "Constructional parts", "Wall");
                 window.InvokeToolClickEvent(toolbars.Toolbars["How"].Tools.Cast<ToolBase>()
                     .First(t => t.SharedProps.Caption == "Two points" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
-                Assert.Equal("WallTool", Start(window, toolbars, "Constructional parts", "Wall tool"));
+                Assert.Equal("WallTool", Start(window, toolbars, "Constructional parts", "Wall"));
                 Assert.Equal("SolidToolOnePoint", Start(window, toolbars, "Solid constructions", "Box"));
 
                 // the tools and their How choices read as what they are, not as their resource keys ("Ceiling tool name",
                 // "Singe foundation", "Wall how 4", "Edit wall tool name", "Dormer how1", "Guide How1", "Text How1", "Guide Circle How1", "Multi Measurement How1",
                 // "Measuring Line Point", "Text Label How Line", "Category text modification", "Wall input numeric"; the triangle had none)
-                Start(window, toolbars, "Constructional parts", "Wall tool");
+                Start(window, toolbars, "Constructional parts", "Wall");
                 Assert.Subset(new HashSet<string>(Captions(toolbars, "What")), new HashSet<string> { "Ceiling", "Support",
                     "Elliptical support", "Rectangular support", "Window", "Window construction", "Door", "Hole", "Hole in wall", "Hole in ceiling", "Cut-out",
                     "Foundation", "Single foundation" });
@@ -93,19 +95,6 @@ namespace Torvolio.ZenlaFen.Tests
                         Assert.Equal(how.Skip(1), Captions(toolbars, "How"));
                     CyApp.ActiveDocument.ToolStack.AbortAllTools();
                 }
-                // ("Guide Rect How1", "Guide Circle How2", "Guide Ellipse How1", "Multi Measurement How2", "Angle Measurement How1", ...):
-                // no How caption of the window's own tools reads as its key spelt out
-                List<string> read = new List<string>();
-                foreach (ToolBase what in Shown(toolbars, "What").Where(t => !(t is PopupMenuTool) && !System.Guid.TryParse(t.Key, out _)).ToList())
-                {
-                    window.InvokeToolClickEvent(what.Key);
-                    read.AddRange(Captions(toolbars, "How"));
-                    CyApp.ActiveDocument.ToolStack.AbortAllTools();
-                }
-                Assert.Empty(read.Where(caption => System.Text.RegularExpressions.Regex.IsMatch(caption, @"How\d")));
-                Assert.Subset(new HashSet<string>(read), new HashSet<string> { "Two Corners", "Diameter", "Three Points", "Inscribed in a Triangle", "Concentric",
-                    "Center and Distance", "Center and Axes", "In a Rectangle", "Ends of an Axis", "Point by Point", "Measure Height", "Measure Total Height", "Measure Angle" });
-
                 PopupMenuTool import = (PopupMenuTool)((PopupMenuTool)toolbars.Toolbars["MainMenubar"].Tools["FileMenu"]).Tools["FileImport"];
                 ToolBase arCon = import.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "ArCon XML file...");
                 // the import asks for its file: the user cancels
@@ -129,6 +118,46 @@ namespace Torvolio.ZenlaFen.Tests
                 window.InvokeToolClickEvent(solar.Key);
                 Assert.DoesNotContain(System.Windows.Forms.Application.OpenForms.Cast<Form>(), form => form.GetType().Name == "SolarWidget");
                 Entry(Menu(toolbars, "HelpMenu"), "Training videos");
+            });
+        }
+
+        /// <summary>No caption reads as its resource key spelt out ("Guide Rect How1", "Wall tool", "Wall outer", "Multi two points",
+        /// "Hole how rect", "Ceiling on off", "Story singular", ...): not the categories, not the What tools of each (the kinds in
+        /// their popups too) nor the How choices of each, of the window and of its plug-ins, not the Window bar's ceiling switch,
+        /// not the story of a new building that the undo entries name.</summary>
+        [Fact]
+        public void TheBarsCaptionsReadAsWords()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                UltraToolbarsManager toolbars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                List<string> read = new List<string>(Captions(toolbars, "Window"))
+                    { AECManager.GetEnvironment(CyApp.ActiveDocument).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().First().Name };
+                foreach (ToolBase category in toolbars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().ToList())
+                {
+                    window.InvokeToolClickEvent(category.Key);
+                    read.Add(category.SharedProps.Caption);
+                    read.AddRange(Captions(toolbars, "What"));
+                    // the plug-ins' tools as the bar shows them (a kind chosen in a popup would stay chosen), the window's own in the popups too
+                    foreach (ToolBase what in toolbars.Toolbars["What"].Tools.Cast<ToolBase>().Where(t => System.Guid.TryParse(t.Key, out _)
+                        && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False && (t is StateButtonTool || t is PopupMenuTool))
+                        .Concat(Shown(toolbars, "What").Where(t => !(t is PopupMenuTool) && !System.Guid.TryParse(t.Key, out _))).ToList())
+                    {
+                        ProgramWindow.Answering("Cancel", () => window.InvokeToolClickEvent(what.Key));
+                        read.AddRange(Captions(toolbars, "How"));
+                        CyApp.ActiveDocument.ToolStack.AbortAllTools();
+                    }
+                }
+                Assert.Empty(read.Where(caption => System.Text.RegularExpressions.Regex.IsMatch(caption, @"How\d")));
+                Assert.Empty(read.Intersect(new[] { "How place free", "How place matrix", "How polygon", "How polyline", "How roof poly", "How roof auto",
+                    "Hole how circle", "Hole how rect", "Hole how polygon", "Multi two points", "Tool handrail", "Wall tool", "Bearer tool", "Chimney tool", "Roof insert",
+                    "Wall outer", "Wall carrying inner", "Wall not carrying inner", "Wall light weight", "Wall moveable", "Wall divide room", "Wall facade",
+                    "Bearer under beam", "Bearer upstand beam", "Dormer shed", "Dormer hip", "Dormer triangle", "Dormer trapez", "Dormer arc", "Dormer eyebrow",
+                    "Category roof cons ex", "Roof circ floor", "Roof hole poly", "Roof hole rect", "Roof verges", "Ceiling on off", "Story singular" }));
+                Assert.Subset(new HashSet<string>(read), new HashSet<string> { "Two Corners", "Diameter", "Three Points", "Inscribed in a Triangle", "Concentric",
+                    "Center and Distance", "Center and Axes", "In a Rectangle", "Ends of an Axis", "Point by Point", "Measure Height", "Measure Total Height", "Measure Angle" });
             });
         }
 

@@ -14,7 +14,7 @@ namespace Torvolio.ZenlaFen.Tests
 {
     public class UndoTests
     {
-        /// <summary>Four walls of a closed room drawn in a plan view ("Multi two points" of the wall tool), taken
+        /// <summary>Four walls of a closed room drawn in a plan view ("Point by point" of the wall tool), taken
         /// by a selection rectangle and deleted with the Delete tool: Undo brings the four back where they were,
         /// each joined to its two neighbours again, and Redo deletes them again (a second Redo, with nothing left to
         /// redo, does nothing).</summary>
@@ -225,7 +225,7 @@ namespace Torvolio.ZenlaFen.Tests
         }
 
         /// <summary>A new document with a plan view, the constructional parts' wall tool started in it with its way
-        /// of drawing "Multi two points"; returns the view.</summary>
+        /// of drawing "Point by point"; returns the view.</summary>
         internal static View2D StartWallTool(Torvolio.ZenlaFen.MDIParent window)
         {
             ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
@@ -233,9 +233,9 @@ namespace Torvolio.ZenlaFen.Tests
             System.Windows.Forms.Application.DoEvents();
             UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
             window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Constructional parts").Key);
-            window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Wall tool").Key);
+            window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Wall").Key);
             window.InvokeToolClickEvent(bars.Toolbars["How"].Tools.Cast<ToolBase>()
-                .First(t => t.SharedProps.Caption == "Multi two points" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
+                .First(t => t.SharedProps.Caption == "Point by point" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
             return (View2D)window.ActiveMdiChild;
         }
 
