@@ -272,6 +272,17 @@ namespace Torvolio.Tests
             }
         }
 
+        /// <summary>The control as the screen shows it after a short wait (Graphics.CopyFromScreen).</summary>
+        public static System.Drawing.Bitmap Screenshot(Control control)
+        {
+            Wait(500);
+            System.Drawing.Rectangle screen = control.RectangleToScreen(control.ClientRectangle);
+            var shot = new System.Drawing.Bitmap(screen.Width, screen.Height);
+            using (System.Drawing.Graphics graphics = System.Drawing.Graphics.FromImage(shot))
+                graphics.CopyFromScreen(screen.Location, System.Drawing.Point.Empty, screen.Size);
+            return shot;
+        }
+
         /// <summary>Every control below a parent, depth first.</summary>
         public static IEnumerable<Control> AllControls(Control parent)
         {

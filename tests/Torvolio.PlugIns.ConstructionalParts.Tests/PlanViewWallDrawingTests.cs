@@ -62,12 +62,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 BaseObjectV2DObjectListDictionary drawn = ((ViewMan2D)view.ViewMap.ViewMan).ObjectV2DDictionary;
                 BaseFloor floor = Assert.Single(ConstructionalPartsTests.Inserted<Torvolio.CaltaRa.Model.BRoom>(view)).Floor;
                 Assert.All(ConstructionalPartsTests.Inserted<BaseWall>(view), w => Assert.True(drawn.IndexOfKey(w) > drawn.IndexOfKey(floor)));
-                ProgramWindow.Wait(500);
-                Rectangle screen = view.RectangleToScreen(view.ClientRectangle);
-                using (Bitmap shot = new Bitmap(screen.Width, screen.Height))
+                using (Bitmap shot = ProgramWindow.Screenshot(view))
                 {
-                    using (Graphics graphics = Graphics.FromImage(shot))
-                        graphics.CopyFromScreen(screen.Location, Point.Empty, screen.Size);
                     ViewMapGeo map = (ViewMapGeo)view.ViewMap;
                     Point inside = map.WCtoDC(new Vector3(3.75, 0, 0)), from = map.WCtoDC(new Vector3(0.9, 3.5, 0)), to = map.WCtoDC(new Vector3(1.9, 3.5, 0));
                     for (int x = from.X; x <= to.X; x++)

@@ -74,13 +74,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
         /// <summary>The dark pixels of a control as the screen shows it.</summary>
         static int Dark(Control control)
         {
-            ProgramWindow.Wait(300);
             control.Refresh();
-            Rectangle screen = control.RectangleToScreen(control.ClientRectangle);
-            using (Bitmap shot = new Bitmap(screen.Width, screen.Height))
+            using (Bitmap shot = ProgramWindow.Screenshot(control))
             {
-                using (Graphics graphics = Graphics.FromImage(shot))
-                    graphics.CopyFromScreen(screen.Location, Point.Empty, screen.Size);
                 return Enumerable.Range(0, shot.Width * shot.Height).Count(i => shot.GetPixel(i % shot.Width, i / shot.Width).GetBrightness() < 0.5f);
             }
         }

@@ -115,14 +115,14 @@ namespace Torvolio.PlugIns.Quantities.Tests
                 Docked(window, viewer =>
                 {
                     Point inside = ((ViewMap2D)view.ViewMap).WCtoDC(new Vector3(1.5, 1.5, 0));
-                    Color empty = Screen(view).GetPixel(inside.X, inside.Y);
+                    Color empty = ProgramWindow.Screenshot(view).GetPixel(inside.X, inside.Y);
                     TreeNode total = TickTotalArea(viewer);
                     BQuantitiesVisualizer visualizer = CyApp.ActiveDocument.FoilInternal.BaseObjectList.OfType<BQuantitiesVisualizer>().Single();
                     Assert.All(((ViewMan2D)view.ViewMap.ViewMan).ObjectV2DDictionary[visualizer].Cast<V2DObject>(), drawn => Assert.True(drawn.Visible));
-                    Assert.NotEqual(empty, Screen(view).GetPixel(inside.X, inside.Y));
+                    Assert.NotEqual(empty, ProgramWindow.Screenshot(view).GetPixel(inside.X, inside.Y));
                     total.Checked = false;
                     Assert.Empty(CyApp.ActiveDocument.FoilInternal.BaseObjectList.OfType<BQuantitiesVisualizer>());
-                    Assert.Equal(empty, Screen(view).GetPixel(inside.X, inside.Y));
+                    Assert.Equal(empty, ProgramWindow.Screenshot(view).GetPixel(inside.X, inside.Y));
                 });
             });
         }
@@ -155,7 +155,7 @@ namespace Torvolio.PlugIns.Quantities.Tests
                         BQuantitiesVisualizer visualizer = CyApp.ActiveDocument.FoilInternal.BaseObjectList.OfType<BQuantitiesVisualizer>().Single();
                         V2DText[] formulas = ((ViewMan2D)view.ViewMap.ViewMan).ObjectV2DDictionary[visualizer].Cast<V2DObject>().OfType<V2DText>().ToArray();
                         Assert.Equal(room.Item2, formulas.Select(t => t.Text).OrderBy(t => t));
-                        Bitmap shot = Screen(view);
+                        Bitmap shot = ProgramWindow.Screenshot(view);
                         foreach (V2DText formula in formulas)
                         {
                             Point[] box = formula.GetCorners().Select(((ViewMap2D)view.ViewMap).ViewManCtoDC).ToArray();
@@ -207,19 +207,8 @@ namespace Torvolio.PlugIns.Quantities.Tests
             return total;
         }
 
-        /// <summary>The plan as the screen shows it, once it has painted.</summary>
-        static Bitmap Screen(View2D view)
-        {
-            ProgramWindow.Wait(500);
-            Rectangle screen = view.RectangleToScreen(view.ClientRectangle);
-            var shot = new Bitmap(screen.Width, screen.Height);
-            using (Graphics graphics = Graphics.FromImage(shot))
-                graphics.CopyFromScreen(screen.Location, Point.Empty, screen.Size);
-            return shot;
-        }
-
-        /// <summary>A new document, its plan (Window/New 2D view) and the constructional parts' wall tool ("Multi two
-        /// points") clicked round the corners and back to the first; the room they close.</summary>
+        /// <summary>A new document, its plan (Window/New 2D view) and the constructional parts' wall tool ("Point by
+        /// point") clicked round the corners and back to the first; the room they close.</summary>
         static BRoom DrawRoom(MDIParent window, params Vector2[] corners)
         {
             ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
