@@ -131,7 +131,9 @@ namespace Torvolio.PlugIns.Quantities.Tests
         /// Settings dialog and the rooms' "Total" area ticked: each piece (the room's one, the L's two legs) is labelled in the
         /// plan with its formula, the sides inside the walls' axes multiplied, in dark letters on the piece (no piece got a
         /// formula: the pieces lost the formulas of the dissection, a formula was sized for paper, not for the plan, and the
-        /// L was cut into four triangles).</summary>
+        /// L was cut into four triangles). With the row ticked, "Show area formula" unticked in Settings and OK takes the
+        /// labels out of the plan, ticked and Cancel leaves them out, ticked and OK puts them back (the plan kept what it
+        /// drew until the row was ticked again).</summary>
         [Fact]
         public void ThePieceOfATickedAreaIsLabelledWithItsFormula()
         {
@@ -153,7 +155,8 @@ namespace Torvolio.PlugIns.Quantities.Tests
                         });
                         TickTotalArea(viewer);
                         BQuantitiesVisualizer visualizer = CyApp.ActiveDocument.FoilInternal.BaseObjectList.OfType<BQuantitiesVisualizer>().Single();
-                        V2DText[] formulas = ((ViewMan2D)view.ViewMap.ViewMan).ObjectV2DDictionary[visualizer].Cast<V2DObject>().OfType<V2DText>().ToArray();
+                        Func<V2DText[]> labels = () => ((ViewMan2D)view.ViewMap.ViewMan).ObjectV2DDictionary[visualizer].Cast<V2DObject>().OfType<V2DText>().ToArray();
+                        V2DText[] formulas = labels();
                         Assert.Equal(room.Item2, formulas.Select(t => t.Text).OrderBy(t => t));
                         Bitmap shot = ProgramWindow.Screenshot(view);
                         foreach (V2DText formula in formulas)
@@ -163,6 +166,14 @@ namespace Torvolio.PlugIns.Quantities.Tests
                                 .SelectMany(x => Enumerable.Range(box.Min(p => p.Y), box.Max(p => p.Y) - box.Min(p => p.Y) + 1).Select(y => shot.GetPixel(x, y))),
                                 pixel => pixel.B < 128);
                         }
+                        Action<bool, bool> showFormula = (shown, ok) => Settings(viewer, form =>
+                            ProgramWindow.AllControls(form).OfType<CheckBox>().Single(c => c.Name == "chkShowAreaFormula").Checked = shown, ok);
+                        showFormula(false, true);
+                        Assert.Empty(labels());
+                        showFormula(true, false);
+                        Assert.Empty(labels());
+                        showFormula(true, true);
+                        Assert.Equal(room.Item2, labels().Select(t => t.Text).OrderBy(t => t));
                     });
                 }
             });
@@ -187,13 +198,13 @@ namespace Torvolio.PlugIns.Quantities.Tests
             }
         }
 
-        /// <summary>The dialog the panel's Settings button opens, set as the user sets it, and OK.</summary>
-        static void Settings(QuantitiesViewer viewer, Action<Form> set)
+        /// <summary>The dialog the panel's Settings button opens, set as the user sets it, and OK (or Cancel).</summary>
+        static void Settings(QuantitiesViewer viewer, Action<Form> set, bool ok = true)
         {
             ProgramWindow.Answering(form =>
             {
                 set(form);
-                return ProgramWindow.Confirm(form);
+                return ok ? ProgramWindow.Confirm(form) : form.CancelButton as Button;
             }, () => ProgramWindow.AllControls(viewer).OfType<Button>().Single(b => b.Name == "btnSettings").PerformClick());
         }
 

@@ -260,8 +260,12 @@ namespace Torvolio.PlugIns.Quantities
     {
       BQuantitiesVisualizer quantitiesVisualizer = GetQuantitiesVisualizer();
 
+      // OK redraws the ticked rows with the new settings, as ticking a row draws them.
       if (quantitiesVisualizer != null)
-        quantitiesVisualizer.ShowDialog(Torvolio.CyCore.Application.MDIWindow);
+      {
+        if (quantitiesVisualizer.ShowDialog(Torvolio.CyCore.Application.MDIWindow) == DialogResult.OK)
+          EvaluateChanges();
+      }
       else
         Quantities.DefaultVisualizerProperties.ShowDialog(Torvolio.CyCore.Application.MDIWindow);
 
