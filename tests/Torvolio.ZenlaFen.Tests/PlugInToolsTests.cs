@@ -161,6 +161,80 @@ namespace Torvolio.ZenlaFen.Tests
             });
         }
 
+        /// <summary>None of these texts reads as nothing or as its key spelt out ("Wall singular", "Category3 d", "How beam2 p",
+        /// "Section View How1", ...): each key read through the resource helper that the
+        /// program's code reads it with (the core's, the elements', and those of the constructional parts, the surface editor, the roof
+        /// construction, the roofs and the roof plug-in), and the window's captions written in code.</summary>
+        [Fact]
+        public void TheKeysTextsReadAsWords()
+        {
+            ProgramWindow.Run(window =>
+            {
+                var keys = new Dictionary<string, string[]>
+                {
+                    ["Torvolio.CyCore.ResourceHelper"] = new[] {
+                        "BaseInterlineTypeNameL", "Category3D", "Guide3D", "Measure3D", "strBaseMeasurementPlural", "CursorStart", "CursorLength", "CursorAngle",
+                        "strCircleSingular", "strPolySingular", "strReferencePoint", "strStatusHintStartPoint", "strStatusHintEndPoint", "strStatusToolStartPoint",
+                        "strStatusToolTwoPoints", "strStatusToolLength", "strStatusToolChoosePlane", "strStatusToolChooseMultiPlane", "strSumPartsList",
+                        "strHintActivateFoilIn3D" },
+                    ["Torvolio.CaltaRa.ResourceHelper"] = new[] {
+                        "AngleOnEndIsOver", "AngleOnStartingIsOver", "strApartmentGenitive", "strApartmentPlural", "strApartmentSingular", "strBarGenitive",
+                        "strBarPlural", "strBarSingular", "strBasePlateSingular", "strBaseSurfaceGenitive", "strBaseSurfacePlural", "strBaseSurfaceSingular",
+                        "strBucketFoundationSingular", "strBuildingGenitive", "strBuildingPlural", "strBuildingSingular", "strBuildingTypeMain",
+                        "strCeilingGenitive", "strCeilingPlural", "strCeilingSingular", "strColElementPlural", "strCutOutGenitive", "strCutOutPlural",
+                        "strCutOutSingular", "strDivideRoomWallGenitive", "strDivideRoomWallPlural", "strDivideRoomWallSingular", "strDoorGenitive",
+                        "strDoorPlural", "strDoorSingular", "strDormerGenitive", "strDormerPlural", "strDormerSingular", "strFacadeWallColumnPlural",
+                        "strFacadeWallGenitive", "strFacadeWallPlural", "strFacadeWallRowPlural", "strFacadeWallSingular", "strFencePlural", "strFloorGenitive",
+                        "strFloorPlural", "strFloorSingular", "strFoundationPlural", "strFoundationSingular", "strFullMeasurementSingular", "strHandrailPlural",
+                        "strHoleGenitive", "strHolePlural", "strHoleSingular", "strLintelPlural", "strObjectGroupsPlural", "strOnCladding", "strOnConstruction",
+                        "strOpenIn3D", "strOuterWallPlural", "strPoleSingular", "strRailingSegmentPlural", "strRoofGenitive", "strRoofPlural", "strRoofSingular",
+                        "strRoofWindowGenitive", "strRoofWindowPlural", "strRoofWindowSingular", "strRoomGenitive", "strRoomPlural", "strRowElementPlural",
+                        "strShutterPlural", "strSolarPanelGenitive", "strSolarPanelPlural", "strSolarPanelSingular", "strSolarPlantGenitive", "strSolarPlantPlural",
+                        "strSolarPlantSingular", "strSolidConstructionGenitive", "strSolidConstructionPlural", "strSolidConstructionSingular",
+                        "strSolidSubtractionGenitive", "strSolidSubtractionPathPlural", "strSolidSubtractionPlural", "strSolidSubtractionSingular",
+                        "strStatusChooseContour", "strStatusExtendWall", "strStoryGenitive", "strStoryPlural", "strStripFoundationPlural",
+                        "strStripFoundationSingular", "strSupportGenitive", "strSupportPlural", "strSupportSingular", "strSymbolSingular",
+                        "strTerrainFormHeightLinePlural", "strTerrainFormHeightPointPlural", "strTerrainHeightGenitive", "strTerrainHeightPlural",
+                        "strWallGenitive", "strWallPlural", "strWallSingular", "strWindowConstructionGenitive", "strWindowConstructionPlural",
+                        "strWindowConstructionSingular", "strWindowGenitive", "strWindowPlural", "strWindowSingular", "strWireGenitive", "strWirePlural",
+                        "strWireSingular", "strOnRoof", "strAssignPropertiesUndo" },
+                    ["Torvolio.PlugIns.ConstructionalParts.ResourceHelper"] = new[] {
+                        "NumInputWall", "WallCursorAngle", "WallCursorEnd", "WallCursorLength", "WallCursorStart", "WallMenuNumInput", "WallMenuToolDone",
+                        "strBalconyHowPolygon", "strBalconyHowRect", "strBalconyToolName", "strCeilingToolDescription", "strCutOutHowDistance", "strCutOutHowFree",
+                        "strDoorHowCentered", "strDoorHowDistance", "strDoorHowFree", "strEditWallHowDirection", "strEditWallHowExtend", "strEditWallHowIntersect",
+                        "strEditWallHowSplit", "strEditWallHowTrim", "strGridDeleteAddFieldTool", "strGridToolName", "strHoleToolPolygonDescription",
+                        "strHowPlaceMatrix", "strHowPlaceReference", "strHowPlaceRelative", "strRoofWindowToolName", "strSolarPanelToolName", "strStatusExtendWall",
+                        "strStatusParallelChooseLine", "strStatusSplitWall", "strStatusToolAngle", "strStatusToolChooseGridField", "strToolAbort",
+                        "strToolProperties", "strWallToolDescription", "strWallToolParallel" },
+                    ["Torvolio.PlugIns.SurfaceEditor.ResourceHelper"] = new[] {
+                        "strMainSurface" },
+                    ["Torvolio.PlugIns.RoofConstruction.ResourceHelper"] = new[] {
+                        "DormerHow2Points", "RoofHow1", "RoofHow2", "RoofHow3", "strCladdingOnOff", "strDormerToolPoint1", "strDormerToolPoint2",
+                        "strHowPlaceReference", "strRoofWindowPlural", "strStatusChooseContour", "strXML_Import_SDS" },
+                    ["FenviVan.MelvaTix.ResourceHelper"] = new[] {
+                        "Tasche3D", "howBeam2P", "howBeamPlane2P", "howBeamPlanePara", "howBeamPlanePlumb", "howDivideInvariable", "howDivideVariable",
+                        "howDormerArc", "howDormerEyebrow", "howDormerGable", "howDormerHip", "howDormerOnePoint", "howDormerShed", "howDormerTrapez",
+                        "howDormerTriangle", "howRoofAuto", "howRoofDragg", "howRoofPoly", "howRoofRect", "howRoofTile", "mnuToolAbort", "mnuToolBeamSelection",
+                        "mnuToolBeamSelectionEnd", "mnuToolBeamSelectionOverLine", "mnuToolBeamSelectionPlane3P", "statusSeparator", "statusSpace",
+                        "statusToolBeamSelect", "statusToolBeamSelectAndSide", "statusToolBeamSelectTarget", "statusToolBeamSelectTargetObjs",
+                        "statusToolBeamsOnLineEnd", "statusToolBeamsOnLineStart", "statusToolLastStep", "statusToolNextStep", "statusToolSelectMulti",
+                        "statusToolSelectPlane", "statusToolSelectPlane3P", "statusToolSelectPlane3P1", "statusToolSelectPlane3P2", "statusToolSelectPlane3P3",
+                        "statusToolSelectPlanes", "strCorrugatedSheetElementGenitive", "strRoofEdgeListVergeL", "strSolarAreaGenitive", "strSolarAreaPlural",
+                        "strSolarAreaSingular" },
+                    ["Torvolio.PlugIns.RoofConsEx.ResourceHelper"] = new[] {
+                        "strHallPurAllSurfaces", "strHallPurSingleSurfaces", "strInsertHallPur" }
+                };
+                UltraToolbarsManager toolbars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                var texts = keys.SelectMany(helper => helper.Value.Select(key => (key, text: (string)System.AppDomain.CurrentDomain.GetAssemblies()
+                        .Select(assembly => assembly.GetType(helper.Key)).First(type => type != null).GetMethod("GetString", new[] { typeof(string) })
+                        .Invoke(null, new object[] { key }))))
+                    .Concat(new[] { "SectionViewHow1", "SectionViewHow2", "MeasuringDistancePolygonText" }.Select(key => (key, text: toolbars.Tools[key].SharedProps.Caption)));
+                System.Func<string, string> letters = text => new string(text.Where(char.IsLetterOrDigit).ToArray()).ToLowerInvariant();
+                Assert.Empty(texts.Where(read => string.IsNullOrEmpty(read.text) || letters(read.text) == letters(read.key)
+                    || letters(read.text) == letters(System.Text.RegularExpressions.Regex.Replace(read.key, "^(str|mnu)", ""))).Select(read => read.key + " \"" + read.text + "\""));
+            });
+        }
+
         /// <summary>Every tool of the plug-ins' categories, and every sub and how tool of them, gets a tool in the
         /// window, whatever kind the plug-in gives it.</summary>
         [Fact]
