@@ -794,7 +794,7 @@ namespace Torvolio.ZenlaFen
             }
             {
                 var tool = new StateButtonTool("MeasuringDistancePolygonText");
-                tool.SharedPropsInternal.Caption = "Measuring Distance Polygon Text";
+                tool.SharedPropsInternal.Caption = "Measuring Distance Polygon as Text";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
@@ -1039,12 +1039,12 @@ namespace Torvolio.ZenlaFen
             }
             {
                 var tool = new StateButtonTool("SectionViewHow1");
-                tool.SharedPropsInternal.Caption = "Section View How1";
+                tool.SharedPropsInternal.Caption = "Straight Section";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
                 var tool = new StateButtonTool("SectionViewHow2");
-                tool.SharedPropsInternal.Caption = "Section View How2";
+                tool.SharedPropsInternal.Caption = "Section View";
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
