@@ -26,6 +26,7 @@ namespace Torvolio.Plugins.Terrain
         public TerrainFormDrainPropertiesPage()
         {
             Text = ResourceHelper.GetString("TerrainFormDrain");
+            Size = new Size(264, 124);
             lblHeight = new Label { Text = ResourceHelper.GetString("strHeight"), Location = new Point(8, 12), Size = new Size(120, 20) };
             numHeight = new NumericEditor { ValueType = NumericValueType.Length, Location = new Point(136, 10), Size = new Size(120, 22) };
             numHeight.ValueChanged += OnParamChanged;

@@ -63,6 +63,53 @@ namespace Torvolio.PlugIns.Terrain.Tests
             });
         }
 
+        /// <summary>The six terrain shapers started with their buttons and fed their points (hill, hollow and plateau a
+        /// rectangle, bank and drain a line, slope a rectangle and its direction): each dialog opens with no error logged and
+        /// its page's labels and fields lie whole within the page; 3 typed as the 20 x 20 m hill's height raises the new
+        /// terrain's volume from 5000 to 5251.433. (The pages had no design size in their resources: each dialog logged a
+        /// MissingManifestResourceException on opening and its page stayed 192 x 150, Height read "3.0", Segments "12" and
+        /// "Combine with terrain" "Ad".)</summary>
+        [Fact]
+        public void TheTerrainShapersDialogsOpenWholeAndTheHillTakesItsHeight()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                BaseTerrain terrain = AECManager.GetEnvironment(doc).Terrain.TerrainObject;
+                string log = Torvolio.PrilaZo.LogFileWriter.GetLogFileName();
+                int logged = System.IO.File.Exists(log) ? System.IO.File.ReadAllText(log).Length : 0;
+                var cut = new List<string>();
+                var volumes = new List<double> { terrain.GetVolume() };
+                foreach (var (shaper, page, points) in new[] { ("TerrainFormHillToolRect", typeof(TerrainFormHillPropertiesPage), 2),
+                    ("TerrainFormHollowToolRect", typeof(TerrainFormHollowPropertiesPage), 2), ("TerrainFormPlateauToolRect", typeof(TerrainFormPlateauPropertiesPage), 2),
+                    ("TerrainFormBankToolLine", typeof(TerrainFormBankPropertiesPage), 2), ("TerrainFormDrainToolLine", typeof(TerrainFormDrainPropertiesPage), 2),
+                    ("TerrainFormSlopeToolRect", typeof(TerrainFormSlopePropertiesPage), 3) })
+                {
+                    var answered = ProgramWindow.Answering(dialog =>
+                    {
+                        Control shown = ProgramWindow.AllControls(dialog).Single(c => c.GetType() == page);
+                        ProgramWindow.Misplaced(shown, cut);
+                        if (volumes.Count == 1)
+                            ProgramWindow.AllControls(shown.Controls.OfType<CyGUI.Controls.NumericEditor>().First()).OfType<TextBoxBase>().First().Text = "3";
+                        return ProgramWindow.Confirm(dialog);
+                    }, () =>
+                    {
+                        window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid(shaper).ToString());
+                        foreach (var point in new[] { new Vector2(20, 20), new Vector2(40, 40), new Vector2(30, 60) }.Take(points))
+                            ProgramWindow.Point(point.x, point.y);
+                    });
+                    Assert.Single(answered);
+                    doc.ToolStack.AbortAllTools();
+                    volumes.Add(terrain.GetVolume());
+                }
+
+                Assert.DoesNotContain("OnThreadException", System.IO.File.Exists(log) ? System.IO.File.ReadAllText(log).Substring(logged) : "");
+                Assert.Empty(cut);
+                Assert.Equal(5000, volumes[0], 3);
+                Assert.Equal(5251.433, volumes[1], 3);
+            });
+        }
+
         /// <summary>The terrain selected and its properties dialog opened with Edit/Properties: its page shows the
         /// terrain's foil's level above sea; the user types a sea level of 245 and a width of 50 and confirms with
         /// OK, and the terrain and its foil take them.</summary>
