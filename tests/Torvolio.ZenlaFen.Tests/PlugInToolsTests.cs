@@ -229,9 +229,10 @@ namespace Torvolio.ZenlaFen.Tests
                         .Select(assembly => assembly.GetType(helper.Key)).First(type => type != null).GetMethod("GetString", new[] { typeof(string) })
                         .Invoke(null, new object[] { key }))))
                     .Concat(new[] { "SectionViewHow1", "SectionViewHow2", "MeasuringDistancePolygonText" }.Select(key => (key, text: toolbars.Tools[key].SharedProps.Caption)));
-                System.Func<string, string> letters = text => new string(text.Where(char.IsLetterOrDigit).ToArray()).ToLowerInvariant();
-                Assert.Empty(texts.Where(read => string.IsNullOrEmpty(read.text) || letters(read.text) == letters(read.key)
-                    || letters(read.text) == letters(System.Text.RegularExpressions.Regex.Replace(read.key, "^(str|mnu)", ""))).Select(read => read.key + " \"" + read.text + "\""));
+                // A key spelt out: a space before each capital that follows a small letter or a digit ("Open in3 d", "How beam2 p")
+                System.Func<string, string> spelt = key => System.Text.RegularExpressions.Regex.Replace(key, "(?<=[a-z0-9])(?=[A-Z])", " ").ToLowerInvariant();
+                Assert.Empty(texts.Where(read => string.IsNullOrEmpty(read.text) || read.text.ToLowerInvariant() == spelt(read.key)
+                    || read.text.ToLowerInvariant() == spelt(System.Text.RegularExpressions.Regex.Replace(read.key, "^(str|mnu)", ""))).Select(read => read.key + " \"" + read.text + "\""));
             });
         }
 
