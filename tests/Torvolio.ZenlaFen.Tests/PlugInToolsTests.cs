@@ -164,7 +164,8 @@ namespace Torvolio.ZenlaFen.Tests
         /// <summary>None of these texts reads as nothing or as its key spelt out ("Wall singular", "Category3 d", "How beam2 p",
         /// "Section View How1", ...): each key read through the resource helper that the
         /// program's code reads it with (the core's, the elements', and those of the constructional parts, the surface editor, the roof
-        /// construction, the roofs and the roof plug-in), and the window's captions written in code.</summary>
+        /// construction, the roofs, the roof plug-in and the converter), and the window's captions written in code. Each format shows
+        /// the values its caller gives it, and each of these dialogs' texts is more than its control's name spelt out.</summary>
         [Fact]
         public void TheKeysTextsReadAsWords()
         {
@@ -176,7 +177,11 @@ namespace Torvolio.ZenlaFen.Tests
                         "BaseInterlineTypeNameL", "Category3D", "Guide3D", "Measure3D", "strBaseMeasurementPlural", "CursorStart", "CursorLength", "CursorAngle",
                         "strCircleSingular", "strPolySingular", "strReferencePoint", "strStatusHintStartPoint", "strStatusHintEndPoint", "strStatusToolStartPoint",
                         "strStatusToolTwoPoints", "strStatusToolLength", "strStatusToolChoosePlane", "strStatusToolChooseMultiPlane", "strSumPartsList",
-                        "strHintActivateFoilIn3D" },
+                        "strHintActivateFoilIn3D",
+                        "CategoryGuides", "CategoryText_MeasureTools", "Strings.NewMeasure3D", "strDisplayModeFullFeatured",
+                        "strDisplayModeGouraudTextured", "strDisplayModeHiddenLine", "strDisplayModeInklined", "strDisplayModeWire",
+                        "strAssignPropertiesInitializing", "strAssignPropertiesAssigning", "strAssignPropertiesEvaluating",
+                        "strAssignPropertiesFinalizing" },
                     ["Torvolio.CaltaRa.ResourceHelper"] = new[] {
                         "AngleOnEndIsOver", "AngleOnStartingIsOver", "strApartmentGenitive", "strApartmentPlural", "strApartmentSingular", "strBarGenitive",
                         "strBarPlural", "strBarSingular", "strBasePlateSingular", "strBaseSurfaceGenitive", "strBaseSurfacePlural", "strBaseSurfaceSingular",
@@ -197,7 +202,22 @@ namespace Torvolio.ZenlaFen.Tests
                         "strTerrainFormHeightLinePlural", "strTerrainFormHeightPointPlural", "strTerrainHeightGenitive", "strTerrainHeightPlural",
                         "strWallGenitive", "strWallPlural", "strWallSingular", "strWindowConstructionGenitive", "strWindowConstructionPlural",
                         "strWindowConstructionSingular", "strWindowGenitive", "strWindowPlural", "strWindowSingular", "strWireGenitive", "strWirePlural",
-                        "strWireSingular", "strOnRoof", "strAssignPropertiesUndo" },
+                        "strWireSingular", "strOnRoof", "strAssignPropertiesUndo",
+                        "strWallTypeOuter", "strWallTypeCarryingInner", "strWallTypeNotCarryingInner", "strWallTypeLightWeight",
+                        "strWallTypeMoveable", "strWallTypeVirtual", "strMatWallFaceTop", "strMatWallFaceBottom", "strMatWallFaceInner",
+                        "strMatWallFaceOuter", "strCategoryConstruction", "strCategoryFinishings", "strCategoryRoofConstruction",
+                        "strCategoryTerrain", "strTerrainFormBank", "strTerrainFormDrain", "strTerrainFormHeightLine", "strTerrainFormHeightPoint",
+                        "strTerrainFormHill", "strTerrainFormHollow", "strTerrainFormPlateau", "strTerrainFormSlope", "strTerrainElementBed",
+                        "strTerrainElementPath", "strTerrainElementTerrace", "strTerrainElementWater", "strRoomAreaContribution100",
+                        "strRoomAreaContribution050", "strRoomAreaContribution025", "strRoomAreaContribution000", "strRoomBoundaryTypeA",
+                        "strRoomBoundaryTypeB", "strRoomBoundaryTypeC", "strLayerNameBatton", "strLayerNamePlasterCarton", "strLayerNameCeiling",
+                        "strLayerNameStoneFloor", "strLayerNameDamping", "strLayerNameDefault", "strStripFoundationGenetive",
+                        "mnuConstruction2Subtraction", "strUpdateProgressInitializing", "strUpdateProgressGlobalClipping",
+                        "strChunkOpeningDescription", "strChunkOpeningElementDescription", "strChunkRoofPanelDescription",
+                        "strLayoutFileDescription", "strProfileFileDescription", "strSolidFileDescription", "strOpeningConstructionFileDescription",
+                        "strBarArrangementFileDescription", "strRailingFileDescription", "strFenceFileDescription", "strMeasureRoundLastPlace05",
+                        "strSuperscriptLastPlace", "strMeasurelineDir", "strMeasureLineRep", "strRepType", "strFrameTexTransform", "strNewBarHori",
+                        "strNewBarVert", "strMinStairvalue" },
                     ["Torvolio.PlugIns.ConstructionalParts.ResourceHelper"] = new[] {
                         "NumInputWall", "WallCursorAngle", "WallCursorEnd", "WallCursorLength", "WallCursorStart", "WallMenuNumInput", "WallMenuToolDone",
                         "strBalconyHowPolygon", "strBalconyHowRect", "strBalconyToolName", "strCeilingToolDescription", "strCutOutHowDistance", "strCutOutHowFree",
@@ -205,7 +225,10 @@ namespace Torvolio.ZenlaFen.Tests
                         "strEditWallHowSplit", "strEditWallHowTrim", "strGridDeleteAddFieldTool", "strGridToolName", "strHoleToolPolygonDescription",
                         "strHowPlaceMatrix", "strHowPlaceReference", "strHowPlaceRelative", "strRoofWindowToolName", "strSolarPanelToolName", "strStatusExtendWall",
                         "strStatusParallelChooseLine", "strStatusSplitWall", "strStatusToolAngle", "strStatusToolChooseGridField", "strToolAbort",
-                        "strToolProperties", "strWallToolDescription", "strWallToolParallel" },
+                        "strToolProperties", "strWallToolDescription", "strWallToolParallel",
+                        "strStatusIntersectWall1", "strStatusIntersectWall2", "strStatusTrimmingWall1", "strStatusTrimmingWall2",
+                        "strSplitWallUndo01", "strSplitWallUndo02", "strWallHow3", "strBearerFaceFront", "strBearerFaceLeft", "strBearerFaceRear",
+                        "strBearerFaceRight" },
                     ["Torvolio.PlugIns.SurfaceEditor.ResourceHelper"] = new[] {
                         "strMainSurface" },
                     ["Torvolio.PlugIns.RoofConstruction.ResourceHelper"] = new[] {
@@ -220,19 +243,111 @@ namespace Torvolio.ZenlaFen.Tests
                         "statusToolBeamsOnLineEnd", "statusToolBeamsOnLineStart", "statusToolLastStep", "statusToolNextStep", "statusToolSelectMulti",
                         "statusToolSelectPlane", "statusToolSelectPlane3P", "statusToolSelectPlane3P1", "statusToolSelectPlane3P2", "statusToolSelectPlane3P3",
                         "statusToolSelectPlanes", "strCorrugatedSheetElementGenitive", "strRoofEdgeListVergeL", "strSolarAreaGenitive", "strSolarAreaPlural",
-                        "strSolarAreaSingular" },
+                        "strSolarAreaSingular",
+                        "strWoodenListViewPos", "strWoodenListViewDis", "strWoodenListViewCnt", "strWoodenListViewWidth", "strWoodenListViewThickn",
+                        "strWoodenListViewLen", "strWoodenListViewLenSum", "strWoodenListViewArea", "strWoodenListViewVol", "strWoodenListViewCom",
+                        "strWoodenPartListSum", "strWoodenPartListRest", "strRoofEdgeListVergeR", "strRoofEdgeListEaves", "strRoofEdgeListRidge",
+                        "strRoofEdgeListHalfRidge", "strRoofEdgeListAngle", "strRoofEdgeListValley", "strRoofEdgeListHole",
+                        "strRoofSurfaceListCladding", "strRoofSurfaceListExternal", "strRoofSurfaceListInternal", "strRoofSurfaceListComment",
+                        "strCmtNo", "strCmtSidesPlaned", "strCmtHeadPlaned", "strCmtHeadContoured", "strGeometricalManuel1", "strGeometricalManuel2",
+                        "strRefPlaneDistA", "strRefPlaneDistB", "strBeamAreaPoint1", "strBeamAreaPoint2", "strBeamAreaPoint3",
+                        "strFlatroofWindzoneWarning002", "strErrSectionalSteelNotFound", "strErrSectionalSteelToMutchTypes", "strSectional_I",
+                        "strSectional_T", "strSectional_U", "strSectional_Z", "strProgressComputeRoofstyle", "strProgressRoofInsertComponents",
+                        "strProgressRoofUpdateDormerWalls", "strRoofMergeProgressConstructSolidGeometry", "strRoofMergeProgressMerging",
+                        "strRoofStructureProgressAnglerafters", "strRoofStructureProgressInitializing", "strRoofStructureProgressRafters",
+                        "strRoofDragg", "strChangeRoofDragg", "mnuSelectChangeRoofDragging", "strRoofTileSeperate", "mnuChangeCentrePurlinGroundDis",
+                        "mnuChangeCentrePurlinSuppHeight", "mnuChangeRidgePurlinSuppHeight" },
                     ["Torvolio.PlugIns.RoofConsEx.ResourceHelper"] = new[] {
-                        "strHallPurAllSurfaces", "strHallPurSingleSurfaces", "strInsertHallPur" }
+                        "strHallPurAllSurfaces", "strHallPurSingleSurfaces", "strInsertHallPur",
+                        "strEavesTypeParallel", "strEavesTypeVertical", "strEavesTypeVerticalTop", "strHallPurlinTypeDouble",
+                        "strHallPurlinTypeSingle", "strHallPurlinTypeBetween", "strBattensSingleSurfaces", "strBattensAllSurfaces",
+                        "strCategoryRoofConstruction" },
+                    ["Torvolio.PlugIns.Converter.ResourceHelper"] = new[] {
+                        "strConverting3DObjects" }
                 };
+                // Formats and the number of values their callers give them
+                var formats = new Dictionary<string, (string key, int values)[]>
+                {
+                    ["Torvolio.CaltaRa.ResourceHelper"] = new[] {
+                        ("strMountingFormatProfileH", 1), ("strMountingFormatProfileV", 1), ("strMountingFormatRoofHooks", 1), ("strMountingFormatEndClamps", 1),
+                        ("strMountingFormatMidClamps", 1), ("strMountingFormatRailClamps", 1), ("strMountingFormatModules", 1), ("strMountingFormatPeakPower", 1),
+                        ("strNetAreaUpper", 1), ("strNetAreaLower", 1), ("strUpdateProgressClippingFormat", 2), ("msgRoomExists", 1),
+                        ("msgFrameParameterNotApplied", 1), ("msgParameterNotApplied", 1), ("strLayoutDetailsFormat", 2), ("strProfileDetailsFormat", 2),
+                        ("strSolidDetailsFormat", 2), ("strOpeningConstructionDetailsFormat", 2), ("strBarArrangementDetailsFormat", 2),
+                        ("strRailingDetailsFormat", 2), ("strFenceDetailsFormat", 2), ("strPowerSymbolDetailsFormat", 2) },
+                    ["Torvolio.PlugIns.StartWizard.ResourceHelper"] = new[] { ("strWrongDimension", 1) },
+                    ["Torvolio.PlugIns.AcpLoader.ResourceHelper"] = new[] { ("strWarningUnknownOpening", 1) },
+                    ["FenviVan.MelvaTix.ResourceHelper"] = new[] { ("strFlatroofWindzoneWarning001", 1) },
+                    ["Torvolio.CyGUI.ResourceHelper"] = new[] { ("mnuChooseFile", 1) }
+                };
+                // Dialogs and the controls whose texts their resources hold
+                var forms = new Dictionary<string, string[]>
+                {
+                    ["Torvolio.PlugIns.ConstructionalParts.Bearer.BearerPropertiesPage"] = new[] { "grpDisplayFormat2D" },
+                    ["Torvolio.PlugIns.ConstructionalParts.Ceiling.CeilingPropertiesPage"] = new[] { "chkUseMaterialFillProps" },
+                    ["Torvolio.PlugIns.ConstructionalParts.Floor.FloorPropertiesPage"] = new[] { "chkUseMaterialFillProps" },
+                    ["Torvolio.PlugIns.ConstructionalParts.Openings.AdditionalOpeningElementsPage"] = new[] { "lbl3DObject", "btnRotRight45", "btnRotRight30",
+                        "btnRotLeft45", "btnRotRight90", "btnRotLeft30", "btnRotLeft90", "optFittingPos", "lbl3DFitting", "valueListItem5", "valueListItem6", "valueListItem7" },
+                    ["Torvolio.PlugIns.ConstructionalParts.Wall.ToolExtendWallControl"] = new[] { "valueListItem3", "valueListItem13", "valueListItem14",
+                        "valueListItem15", "valueListItem16" },
+                    ["Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard.EditLayoutRepDialog"] = new[] { "clmChangeRep" },
+                    ["Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard.TransferWallLayoutWizard"] = new[] { "clmActive" },
+                    ["Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard.WallChangeLayoutWizardPage1"] = new[] { "clmLockLayer" },
+                    ["Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard.WallChangeLayoutWizardPage2"] = new[] { "clmLockLayer" },
+                    ["Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard.WallEditLayoutWizardPage"] = new[] { "clmChangeRep" },
+                    ["Torvolio.PlugIns.ConstructionalParts.Wall.WallPropertiesPage"] = new[] { "lblRevealLineProps" },
+                    ["Torvolio.PlugIns.SolarPlants.Flat.SolarAreaPropertiesPage"] = new[] { "lblModuleLineProps", "lblAreaLineProps" },
+                    ["Torvolio.PlugIns.SolarPlants.Flat.Tools.SetGridOptionsControl"] = new[] { "optDirX", "optDirY", "lblDefaultDir" },
+                    ["Torvolio.PlugIns.SolarPlants.PartsList.SolarPartsListHandlingControl"] = new[] { "lblHintDelete" },
+                    ["Torvolio.PlugIns.RoofConstruction.Dormers.DormerWallPage"] = new[] { "btnFrontWallProps", "btnLeftWallProps", "btnRightWallProps", "grp2dView" },
+                    ["FenviVan.MelvaTix.Elements.Common.BeamMainPage"] = new[] { "labelLenX" },
+                    ["FenviVan.MelvaTix.Elements.Common.ElementPositionPage"] = new[] { "valueListItem46", "valueListItem47", "valueListItem48", "valueListItem49",
+                        "valueListItem50", "valueListItem51", "valueListItem52", "valueListItem53", "valueListItem54" },
+                    ["FenviVan.MelvaTix.IxreTia.SectionPair.AdjustEavesHeightDialog"] = new[] { "ultraGroupBox1", "ultraGroupBox2" },
+                    ["FenviVan.MelvaTix.IxreTia.SectionPair.AdjustRidgeHeightDialog"] = new[] { "ultraGroupBox1", "ultraGroupBox2", "ultraLabel1" },
+                    ["FenviVan.MelvaTix.IxreTia.WoodenPartListPreviewDlg"] = new[] { "commLen" },
+                    ["Torvolio.PlugIns.RoofConsEx.MetalCladding.TrapezoidaleProfileEditor"] = new[] { "ultraTab1", "ultraTab2", "ultraTab3", "ultraTab4" },
+                    ["Torvolio.PlugIns.RoofConsEx.RoofProfile.RoofBattensForm"] = new[] { "ultraLabel4", "ultraLabel8", "ultraLabel9", "ultraCheckEditor3",
+                        "ultraLabel10", "ultraLabel11", "ultraLabel12", "ultraCheckEditor4", "ultraLabel13" },
+                    ["Torvolio.PlugIns.Terrain.PathConstruction.PathConstructionPropertiesPage"] = new[] { "btnRotRight45", "btnRotRight30", "btnRotLeft45",
+                        "btnRotRight90", "btnRotLeft30", "btnRotLeft90" },
+                    ["Torvolio.PlugIns.Converter.ConvertTexToMatSettingsPage"] = new[] { "chkSaveDirStructure" },
+                    ["Torvolio.PlugIns.Converter.ConvertTexToObjSettingsPage"] = new[] { "chkSaveDirStructure" },
+                    ["Torvolio.CaltaRa.Controls.MoveAndAdjustWallDialog"] = new[] { "lblAdjustMsg" },
+                    ["Torvolio.CaltaRa.Elements.Grids.SurfaceGridControl"] = new[] { "valueListItem3", "valueListItem13", "valueListItem14", "valueListItem15",
+                        "valueListItem16" },
+                    ["Torvolio.CaltaRa.Elements.Openings.OpenIn3DDialog"] = new[] { "chkOpenIn3D" },
+                    ["Torvolio.CaltaRa.Elements.Wiring.WirePropertiesPage"] = new[] { "chkAdjustTargetPos", "chkAdjustSourcePos", "grpLineProps", "lblLineProps" },
+                    ["Torvolio.CaltaRa.Printing.PrintingSequenceDialog"] = new[] { "parentHeader2" },
+                    ["Torvolio.CaltaRa.ViewAECPropertiesPage"] = new[] { "lblRoofEdgesAboutCutLineProps", "lblRoofIsobaricHeight2", "lblRoofIsobaricLineProps2",
+                        "lblRoofIsobaricHeight1", "lblRoofIsobaricLineProps1", "lblWallsUnderRoofFillProps", "lblWallsUnderRoofLineProps", "lblRoofPitchLineProps",
+                        "lblRoofSurfaceLineProps", "lblRoofSurfaceFillProps" },
+                    ["Torvolio.CyNcStruct.FormTimberPartsListExample"] = new[] { "commLen" },
+                    ["Torvolio.ZenlaFen.MinimizeInfoDialog"] = new[] { "lblMinimizeMessage" },
+                    ["Torvolio.PlugIns.PowerPlan.Wizard.PowerPlanWizard"] = new[] { "lblSunProtectionPos", "lblSunProtectionSetPos", "lblTemperatureControl",
+                        "lblCO2Sensor", "lblValveControl" }
+                };
+                System.Func<string, System.Type> type = name => System.AppDomain.CurrentDomain.GetAssemblies().Select(assembly => assembly.GetType(name)).First(found => found != null);
+                System.Func<string, string, string> read = (helper, key) => (string)type(helper).GetMethod("GetString", new[] { typeof(string) }).Invoke(null, new object[] { key });
                 UltraToolbarsManager toolbars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
-                var texts = keys.SelectMany(helper => helper.Value.Select(key => (key, text: (string)System.AppDomain.CurrentDomain.GetAssemblies()
-                        .Select(assembly => assembly.GetType(helper.Key)).First(type => type != null).GetMethod("GetString", new[] { typeof(string) })
-                        .Invoke(null, new object[] { key }))))
+                var texts = keys.SelectMany(helper => helper.Value.Select(key => (key, text: read(helper.Key, key))))
                     .Concat(new[] { "SectionViewHow1", "SectionViewHow2", "MeasuringDistancePolygonText" }.Select(key => (key, text: toolbars.Tools[key].SharedProps.Caption)));
-                // A key spelt out: a space before each capital that follows a small letter or a digit ("Open in3 d", "How beam2 p")
-                System.Func<string, string> spelt = key => System.Text.RegularExpressions.Regex.Replace(key, "(?<=[a-z0-9])(?=[A-Z])", " ").ToLowerInvariant();
-                Assert.Empty(texts.Where(read => string.IsNullOrEmpty(read.text) || read.text.ToLowerInvariant() == spelt(read.key)
-                    || read.text.ToLowerInvariant() == spelt(System.Text.RegularExpressions.Regex.Replace(read.key, "^(str|mnu)", ""))).Select(read => read.key + " \"" + read.text + "\""));
+                // A key spelt out: a space before each capital that follows a small letter or a digit ("Open in3 d", "How beam2 p"), or also
+                // before each number ("Wall how 3"), an underscore as a space ("Sectional i")
+                System.Func<string, string, string> spelt = (key, between) => System.Text.RegularExpressions.Regex.Replace(key, between, " ").Replace('_', ' ').ToLowerInvariant();
+                System.Func<string, string, bool> spells = (text, key) => new[] { key, System.Text.RegularExpressions.Regex.Replace(key, "^(str|mnu|Strings\\.)", "") }
+                    .Any(name => new[] { "(?<=[a-z0-9])(?=[A-Z])", "(?<=[a-z0-9])(?=[A-Z])|(?<=[A-Za-z])(?=[0-9])" }.Any(between => text.ToLowerInvariant() == spelt(name, between)));
+                Assert.Empty(texts.Where(found => string.IsNullOrEmpty(found.text) || spells(found.text, found.key)).Select(found => found.key + " \"" + found.text + "\""));
+                // A format shows each value its caller gives it
+                Assert.Empty(formats.SelectMany(helper => helper.Value.Select(format => (format.key, text: read(helper.Key, format.key), format.values)))
+                    .Where(format => Enumerable.Range(0, format.values).Any(i => !string.Format(format.text ?? "", Enumerable.Range(0, format.values)
+                        .Select(value => (object)("#" + value + "#")).ToArray()).Contains("#" + i + "#"))).Select(format => format.key + " \"" + format.text + "\""));
+                // A control's text is more than its name spelt out ("Value list item5", "Co 2sensor", "Ultra group box1", "Rot right 45")
+                System.Func<string, string> letters = text => new string(text.Where(char.IsLetterOrDigit).ToArray()).ToLowerInvariant();
+                Assert.Empty(forms.SelectMany(form => form.Value.Select(control => (control, text: new System.ComponentModel.ComponentResourceManager(type(form.Key)).GetString(control + ".Text"))))
+                    .Where(found => string.IsNullOrEmpty(found.text) || letters(found.text) == letters(found.control)
+                        || letters(found.text) == letters(System.Text.RegularExpressions.Regex.Replace(found.control, "^[a-z]+", "")))
+                    .Select(found => found.control + " \"" + found.text + "\""));
             });
         }
 
