@@ -205,7 +205,7 @@ namespace Torvolio.ZenlaFen.Tests
                         "strWireSingular", "strOnRoof", "strAssignPropertiesUndo",
                         "strWallTypeOuter", "strWallTypeCarryingInner", "strWallTypeNotCarryingInner", "strWallTypeLightWeight",
                         "strWallTypeMoveable", "strWallTypeVirtual", "strMatWallFaceTop", "strMatWallFaceBottom", "strMatWallFaceInner",
-                        "strMatWallFaceOuter", "strCategoryConstruction", "strCategoryFinishings", "strCategoryRoofConstruction",
+                        "strMatWallFaceOuter", "strCategoryFinishings",
                         "strCategoryTerrain", "strTerrainFormBank", "strTerrainFormDrain", "strTerrainFormHeightLine", "strTerrainFormHeightPoint",
                         "strTerrainFormHill", "strTerrainFormHollow", "strTerrainFormPlateau", "strTerrainFormSlope", "strTerrainElementBed",
                         "strTerrainElementPath", "strTerrainElementTerrace", "strTerrainElementWater", "strRoomAreaContribution100",
