@@ -38,7 +38,7 @@ namespace Torvolio.Plugins.Terrain
             Controls.Add(lblSegments);
             Controls.Add(numSegments);
             lblSlope = new Label { Text = ResourceHelper.GetString("strSlope"), Location = new Point(8, 68), Size = new Size(120, 20) };
-            numSlope = new NumericEditor { ValueType = NumericValueType.Common, Location = new Point(136, 66), Size = new Size(120, 22) };
+            numSlope = new NumericEditor { ValueType = NumericValueType.Angle, Location = new Point(136, 66), Size = new Size(120, 22) };
             numSlope.ValueChanged += OnParamChanged;
             Controls.Add(lblSlope);
             Controls.Add(numSlope);

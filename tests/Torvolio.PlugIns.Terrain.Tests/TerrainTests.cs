@@ -110,6 +110,35 @@ namespace Torvolio.PlugIns.Terrain.Tests
             });
         }
 
+        /// <summary>The plateau button and a rectangle: the plateau's dialog shows its default slope of pi/4 as 45 degrees,
+        /// as the other angle fields show an angle; 60 typed there and OK give the plateau a slope of 60 degrees. (The field
+        /// was a plain number: it showed "1" and took the 60 as radians.)</summary>
+        [Fact]
+        public void ThePlateausSlopeFieldShowsAndTakesDegrees()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                string shown = null;
+                ProgramWindow.Answering(dialog =>
+                {
+                    TextBoxBase slope = ProgramWindow.AllControls(ProgramWindow.AllControls(dialog).OfType<TerrainFormPlateauPropertiesPage>().Single()
+                        .Controls.OfType<CyGUI.Controls.NumericEditor>().ElementAt(2)).OfType<TextBoxBase>().First();
+                    shown = slope.Text;
+                    slope.Text = "60";
+                    return ProgramWindow.Confirm(dialog);
+                }, () =>
+                {
+                    window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("TerrainFormPlateauToolRect").ToString());
+                    ProgramWindow.Point(20, 20);
+                    ProgramWindow.Point(40, 40);
+                });
+
+                Assert.Equal(45, double.Parse(shown.TrimEnd('°'), System.Globalization.CultureInfo.InvariantCulture), 6);
+                Assert.Equal(60, Util.RadiansToDegrees(doc.FindBaseObjectsByType<TerrainFormPlateau>(false).Single().Props.Slope), 3);
+            });
+        }
+
         /// <summary>The terrain selected and its properties dialog opened with Edit/Properties: its page shows the
         /// terrain's foil's level above sea; the user types a sea level of 245 and a width of 50 and confirms with
         /// OK, and the terrain and its foil take them.</summary>
