@@ -1377,9 +1377,14 @@ namespace Torvolio.CyCore
 			return new DragPointList();
 		}
 
+		/// <summary>
+		/// The tooltip of the object: its own text and the foil it lies on (lines broken with &lt;br/&gt;).
+		/// </summary>
 		public virtual ObjectToolTipInfo GetToolTipInfo()
 		{
-			return null;
+			ObjectToolTipInfo info = new ObjectToolTipInfo();
+			info.ToolTipText = this.objectFoil != null ? this.GetToolTipInfoObjectText() + ",<br/>" + this.objectFoil.NameExtended : this.GetToolTipInfoObjectText();
+			return info;
 		}
 
 		/// <summary>

@@ -15,6 +15,11 @@ namespace Torvolio.ZenlaFen
 {
 	public class View2D : MDIChild
 	{
+		// The tooltip of what the mouse rests over (the view map's), shown while View > Tool Tips is on.
+		private readonly ToolTip toolTip = new ToolTip();
+		private readonly Timer toolTipTimer = new Timer();
+		private Point toolTipPoint;
+
 		internal View2D() : this( null, null, null )
 		{}
 
@@ -75,6 +80,8 @@ namespace Torvolio.ZenlaFen
 			// The view map holds a single click back with the form timer (to tell it from a
 			// double click) and takes it at the timer's tick.
 			FormTimer.Tick += new System.EventHandler( this.OnView2DFormTimer );
+			toolTipTimer.Interval = toolTip.InitialDelay;
+			toolTipTimer.Tick += new System.EventHandler( this.OnView2DToolTipTimer );
 
 			string viewName = ResourceHelper.GetString( "strView2DTitle" );
 			// Title is the document name, the separator and the localized view name.
@@ -144,6 +151,7 @@ namespace Torvolio.ZenlaFen
 
 		void OnView2DDeactivated( Object sender, System.EventArgs e )
 		{
+			HideToolTip();
 			if ( viewMap != null )
 			{
 				viewMap.OnDeactivated( sender, e );
@@ -169,6 +177,7 @@ namespace Torvolio.ZenlaFen
 
 		void OnView2DMouseDown( Object sender, MouseEventArgs e )
 		{
+			HideToolTip();
 			if ( viewMap != null )
 			{
 				viewMap.OnMouseDown( sender, e );
@@ -181,6 +190,38 @@ namespace Torvolio.ZenlaFen
 			{
 				viewMap.OnMouseMove( sender, e );
 			}
+			// A move hides the tooltip; it comes again when the mouse rests without a button held.
+			if ( e.Location != toolTipPoint )
+			{
+				HideToolTip();
+				toolTipPoint = e.Location;
+				if ( e.Button == MouseButtons.None )
+					toolTipTimer.Start();
+			}
+		}
+
+		void OnView2DToolTipTimer( Object sender, System.EventArgs e )
+		{
+			toolTipTimer.Stop();
+			MDIParent main = MdiParent as MDIParent;
+			if ( viewMap == null || ( main != null && ( !main.ToolTipsEnabled || main.ActiveMdiChild != this ) ) )
+				return;
+			using ( ObjectToolTipInfo info = viewMap.GetToolTipInfoAtPoint( toolTipPoint ) )
+			{
+				if ( info != null && !info.IsEmpty )
+				{
+					toolTip.ToolTipTitle = info.ToolTipTitle;
+					// The texts break their lines with <br/>.
+					toolTip.Show( ( info.ToolTipText ?? "" ).Replace( "<br/>", Environment.NewLine ), this,
+						toolTipPoint.X, toolTipPoint.Y + SystemInformation.CursorSize.Height );
+				}
+			}
+		}
+
+		void HideToolTip()
+		{
+			toolTipTimer.Stop();
+			toolTip.Hide( this );
 		}
 
 		void OnView2DMouseUp( Object sender, MouseEventArgs e )
@@ -215,6 +256,7 @@ namespace Torvolio.ZenlaFen
 
 		void OnView2DMouseLeave( Object sender, System.EventArgs e )
 		{
+			HideToolTip();
 			if ( viewMap != null )
 			{
 				viewMap.OnMouseLeave( sender, e );
@@ -259,6 +301,8 @@ namespace Torvolio.ZenlaFen
 			// Cleared after Closed is forwarded; every handler checks for null, so later events
 			// are dropped.
 			viewMap = null;
+			toolTipTimer.Dispose();
+			toolTip.Dispose();
 		}
 
 		void OnView2DKeyUp( Object sender, System.Windows.Forms.KeyEventArgs e )

@@ -77,6 +77,39 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
             });
         }
 
+        /// <summary>Modules placed on the roof ("On roof"): the mouse left to rest over them in the plan shows the plant's
+        /// tooltip with its mounting result, each count on a line of its own: the roof hooks, clamps and modules the
+        /// plant has, and their peak power (300 Wp each) in kWp. Nothing showed it, and the plant's tooltip stopped at a
+        /// missing default (NullReferenceException).</summary>
+        [Fact]
+        public void TheMouseRestingOverAPlantShowsItsMountingNumbers()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocumentWithRoof(window);
+                View2D view = (View2D)window.ActiveMdiChild;
+                window.InvokeToolClickEvent(OnRoof);
+                window.InvokeToolClickEvent(OnRoofHow);
+                ProgramWindow.Point(5, 1.5);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseSolarPlant plant = Assert.Single(doc.FindBaseObjectsByType<BaseSolarPlant>(false, null));
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                // between two rafters of the roof
+                System.Drawing.Point p = map.ViewManCtoDC(map.WCtoViewManG(new Vector3(5, 1.5, 0)));
+                ProgramWindow.Mouse(view, "MouseMove", p.X + 20, p.Y, MouseButtons.None);
+                ProgramWindow.Wait(1500);
+                // the window that the view's tooltip shows
+                System.Reflection.BindingFlags hidden = System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance;
+                Control tip = view.GetType().GetFields(hidden).Where(f => f.FieldType == typeof(ToolTip))
+                    .Select(f => (Control)typeof(ToolTip).GetField("tooltip_window", hidden).GetValue(f.GetValue(view))).SingleOrDefault();
+                Assert.True(tip != null && tip.Visible, "no tooltip shown");
+                int modules = plant.PlantProps.GetNumberOfModules();
+                Assert.Contains(Environment.NewLine + "Modules: " + modules + Environment.NewLine, tip.Text);
+                Assert.Contains("Roof hooks: " + plant.PlantProps.MountingResult.AnchorPositions.Count, tip.Text);
+                Assert.Contains("Peak power: " + (modules * 0.3).ToString("0.##") + " kWp", tip.Text);
+            });
+        }
+
         /// <summary>A plant of modules on each of the hipped roof's four surfaces ("On roof", a click on each): the east and
         /// west hips have the same slope, module and azimuth, so the evaluation takes them as one section; it shows the
         /// modules of all four plants and their peak power (the second of the two plants added 1 module, not its own).</summary>
