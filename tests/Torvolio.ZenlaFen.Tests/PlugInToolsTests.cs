@@ -260,8 +260,7 @@ namespace Torvolio.ZenlaFen.Tests
                     ["Torvolio.PlugIns.RoofConsEx.ResourceHelper"] = new[] {
                         "strHallPurAllSurfaces", "strHallPurSingleSurfaces", "strInsertHallPur",
                         "strEavesTypeParallel", "strEavesTypeVertical", "strEavesTypeVerticalTop", "strHallPurlinTypeDouble",
-                        "strHallPurlinTypeSingle", "strHallPurlinTypeBetween", "strBattensSingleSurfaces", "strBattensAllSurfaces",
-                        "strCategoryRoofConstruction" },
+                        "strHallPurlinTypeSingle", "strHallPurlinTypeBetween", "strBattensSingleSurfaces", "strBattensAllSurfaces" },
                     ["Torvolio.PlugIns.Converter.ResourceHelper"] = new[] {
                         "strConverting3DObjects" }
                 };
