@@ -272,6 +272,18 @@ namespace Torvolio.Tests
             }
         }
 
+        /// <summary>The mouse moved to (x, y) of a control and left there, as a user rests it: the text of the tooltip the
+        /// control shows then (null: none), read from the window of the control's own ToolTip (Mono's).</summary>
+        public static string Rest(Control control, int x, int y)
+        {
+            Mouse(control, "MouseMove", x, y, MouseButtons.None);
+            Wait(1500);
+            System.Reflection.BindingFlags hidden = System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance;
+            ToolTip tip = control.GetType().GetFields(hidden).Where(f => f.FieldType == typeof(ToolTip)).Select(f => (ToolTip)f.GetValue(control)).SingleOrDefault();
+            Control shown = tip == null ? null : (Control)typeof(ToolTip).GetField("tooltip_window", hidden).GetValue(tip);
+            return shown != null && shown.Visible ? shown.Text : null;
+        }
+
         /// <summary>The control as the screen shows it after a short wait (Graphics.CopyFromScreen).</summary>
         public static System.Drawing.Bitmap Screenshot(Control control)
         {

@@ -96,17 +96,12 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
                 ViewMap2D map = (ViewMap2D)view.ViewMap;
                 // between two rafters of the roof
                 System.Drawing.Point p = map.ViewManCtoDC(map.WCtoViewManG(new Vector3(5, 1.5, 0)));
-                ProgramWindow.Mouse(view, "MouseMove", p.X + 20, p.Y, MouseButtons.None);
-                ProgramWindow.Wait(1500);
-                // the window that the view's tooltip shows
-                System.Reflection.BindingFlags hidden = System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance;
-                Control tip = view.GetType().GetFields(hidden).Where(f => f.FieldType == typeof(ToolTip))
-                    .Select(f => (Control)typeof(ToolTip).GetField("tooltip_window", hidden).GetValue(f.GetValue(view))).SingleOrDefault();
-                Assert.True(tip != null && tip.Visible, "no tooltip shown");
+                string tip = ProgramWindow.Rest(view, p.X + 20, p.Y);
+                Assert.True(tip != null, "no tooltip shown");
                 int modules = plant.PlantProps.GetNumberOfModules();
-                Assert.Contains(Environment.NewLine + "Modules: " + modules + Environment.NewLine, tip.Text);
-                Assert.Contains("Roof hooks: " + plant.PlantProps.MountingResult.AnchorPositions.Count, tip.Text);
-                Assert.Contains("Peak power: " + (modules * 0.3).ToString("0.##") + " kWp", tip.Text);
+                Assert.Contains(Environment.NewLine + "Modules: " + modules + Environment.NewLine, tip);
+                Assert.Contains("Roof hooks: " + plant.PlantProps.MountingResult.AnchorPositions.Count, tip);
+                Assert.Contains("Peak power: " + (modules * 0.3).ToString("0.##") + " kWp", tip);
             });
         }
 

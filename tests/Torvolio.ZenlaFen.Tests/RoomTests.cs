@@ -131,7 +131,7 @@ namespace Torvolio.ZenlaFen.Tests
                 View2D view = (View2D)window.ActiveMdiChild;
                 ProgramWindow.Key(view, Keys.Escape);
                 string nl = System.Environment.NewLine;
-                Assert.Equal("Floor," + nl + room.Props.ObjectName + "," + nl + view.ActiveFoil.NameExtended, Rest(view, 150, 130));
+                Assert.Equal("Floor," + nl + room.Props.ObjectName + "," + nl + view.ActiveFoil.NameExtended, ProgramWindow.Rest(view, 150, 130));
 
                 Infragistics.Win.UltraWinToolbars.UltraToolbarsManager bars = window.Controls.OfType<Infragistics.Win.UltraWinToolbars.UltraToolbarsDockArea>().First().ToolbarsManager;
                 window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<Infragistics.Win.UltraWinToolbars.ToolBase>().First(t => t.SharedProps.Caption == "2D Graphics").Key);
@@ -142,20 +142,8 @@ namespace Torvolio.ZenlaFen.Tests
                 view.Focus();
                 ProgramWindow.Mouse(view, "MouseMove", 200, 320, MouseButtons.None);
                 ProgramWindow.Click(view, 200, 320);
-                Assert.StartsWith("Move point" + nl + "- Click and drag: move freely" + nl, Rest(view, 300, 320));
+                Assert.StartsWith("Move point" + nl + "- Click and drag: move freely" + nl, ProgramWindow.Rest(view, 300, 320));
             });
-        }
-
-        /// <summary>The mouse moved to (x, y) of the view and left there: the text of the tooltip the view shows then
-        /// (null: none), read from the window of the view's tooltip.</summary>
-        static string Rest(View2D view, int x, int y)
-        {
-            ProgramWindow.Mouse(view, "MouseMove", x, y, MouseButtons.None);
-            ProgramWindow.Wait(1500);
-            System.Reflection.BindingFlags hidden = System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance;
-            ToolTip tip = typeof(View2D).GetFields(hidden).Where(f => f.FieldType == typeof(ToolTip)).Select(f => (ToolTip)f.GetValue(view)).SingleOrDefault();
-            Control shown = tip == null ? null : (Control)typeof(ToolTip).GetField("tooltip_window", hidden).GetValue(tip);
-            return shown != null && shown.Visible ? shown.Text : null;
         }
 
         /// <summary>The objects of a kind on all layers of the story.</summary>
