@@ -497,6 +497,8 @@ namespace Brivelin.PlugIns.AcpLoader
 						psl.Enabled=true;
 						
 						((ISceneNode)psl).Parent=objA;
+						if(objA==null)
+							objA=(ISceneNode)psl;
 					}
 				}
 				#endregion
@@ -595,7 +597,7 @@ namespace Brivelin.PlugIns.AcpLoader
 					}
 					for(int a=0;a<geo.SubObs[sind].ACnt;a++)
 					{
-						IGeometryNode geo2=geos[(int)geo.AllAreas[aind].MatInd];
+						IGeometryNode geo2=multimat?geos[(int)geo.AllAreas[aind].MatInd]:geos[0];
 						
 						int ind;
 						ind=(int)geo.AllAreas[aind].PInds[0];
