@@ -239,6 +239,7 @@ namespace Brivelin.PlugIns.AcpLoader
 					// DetectUserCancel, so the step in progress finishes first.
 					this.m_progressDialog.CancelClicked += OnCancelBtClicked;
 					this.m_progressDialog.Show(Application.MDIWindow);
+					bool clippingDisabled = false;
 
 					try
 					{
@@ -297,6 +298,7 @@ namespace Brivelin.PlugIns.AcpLoader
 
 						// disable clipping
 						AECManager.DisableClipping();
+						clippingDisabled = true;
 						// load environment
 						if (!io.LoadEnvironment(document))
 						{
@@ -405,6 +407,7 @@ namespace Brivelin.PlugIns.AcpLoader
 
 						// enable clipping
 						AECManager.EnableClipping();
+						clippingDisabled = false;
 						// Clipping stays off while elements are created and is rebuilt once for
 						// the whole document here.
 						AECManager.UpdateClipping(document);
@@ -459,6 +462,9 @@ namespace Brivelin.PlugIns.AcpLoader
 					{
 						io.myUserWindow = null;
 						io.myPrefsWindow = null;
+
+						// enable clipping if the load stopped while it was off
+						if (clippingDisabled) { AECManager.EnableClipping(); }
 
 						// close the dialogs
 						if (this.m_progressDialog != null) { this.m_progressDialog.Close(); }
