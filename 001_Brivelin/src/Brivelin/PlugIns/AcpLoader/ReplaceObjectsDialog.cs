@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Collections.Specialized;
 using Brivelin.CyCore;
 using Brivelin.CyGUI.Base;
@@ -84,19 +85,20 @@ namespace Brivelin.PlugIns.AcpLoader
 		private void btnSearchPaths_Click(object sender, EventArgs e)
 		{
 			StringCollection paths = new StringCollection();
+			List<Microsoft.Win32.RegistryKey> openedKeys = new List<Microsoft.Win32.RegistryKey>();
 
 			// Any exception ends the lookup and is logged, but folders found before it are still
 			// offered.
 			try
 			{
 				// HKCR: the install folder value plus the objects subfolder.
-				var subKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey("mb_Software", false);
+				var subKey = Track(openedKeys, Microsoft.Win32.Registry.ClassesRoot.OpenSubKey("mb_Software", false));
 				if (subKey != null)
 				{
-					subKey = subKey.OpenSubKey("ArCon", false);
+					subKey = Track(openedKeys, subKey.OpenSubKey("ArCon", false));
 					if (subKey != null)
 					{
-						subKey = subKey.OpenSubKey("DestDir", false);
+						subKey = Track(openedKeys, subKey.OpenSubKey("DestDir", false));
 						if (subKey != null)
 						{
 							var val = subKey.GetValue("");
@@ -108,13 +110,13 @@ namespace Brivelin.PlugIns.AcpLoader
 					}
 				}
 
-				var softwareKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software", false);
+				var softwareKey = Track(openedKeys, Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software", false));
 				if (softwareKey != null)
 				{
-					subKey = softwareKey.OpenSubKey("mb Software AG", false);
+					subKey = Track(openedKeys, softwareKey.OpenSubKey("mb Software AG", false));
 					if (subKey != null)
 					{
-						var dbEditKey = subKey.OpenSubKey("DBEdit", false);
+						var dbEditKey = Track(openedKeys, subKey.OpenSubKey("DBEdit", false));
 						if (dbEditKey != null)
 						{
 							var dbEditPath = dbEditKey.GetValue("Path");
@@ -129,13 +131,13 @@ namespace Brivelin.PlugIns.AcpLoader
 					}
 				}
 
-				softwareKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software", false);
+				softwareKey = Track(openedKeys, Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software", false));
 				if (softwareKey != null)
 				{
-					subKey = softwareKey.OpenSubKey("mb Software AG", false);
+					subKey = Track(openedKeys, softwareKey.OpenSubKey("mb Software AG", false));
 					if (subKey != null)
 					{
-						var arconPlayerKey = subKey.OpenSubKey("O2C Player", false);
+						var arconPlayerKey = Track(openedKeys, subKey.OpenSubKey("O2C Player", false));
 						if (arconPlayerKey != null)
 						{
 							var objectPath = arconPlayerKey.GetValue("ObjectPath");
@@ -147,13 +149,13 @@ namespace Brivelin.PlugIns.AcpLoader
 					}
 				}
 
-				softwareKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software", false);
+				softwareKey = Track(openedKeys, Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software", false));
 				if (softwareKey != null)
 				{
-					subKey = softwareKey.OpenSubKey("planTEK", false);
+					subKey = Track(openedKeys, softwareKey.OpenSubKey("planTEK", false));
 					if (subKey != null)
 					{
-						var dbEditKey = subKey.OpenSubKey("DBEdit", false);
+						var dbEditKey = Track(openedKeys, subKey.OpenSubKey("DBEdit", false));
 						if (dbEditKey != null)
 						{
 							var dbEditPath = dbEditKey.GetValue("Path");
@@ -166,16 +168,16 @@ namespace Brivelin.PlugIns.AcpLoader
 				}
 
 				// HKLM: the install directory plus the objects subfolder.
-				softwareKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software", false);
+				softwareKey = Track(openedKeys, Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software", false));
 				if (softwareKey != null)
 				{
-					subKey = softwareKey.OpenSubKey("planTEK", false);
+					subKey = Track(openedKeys, softwareKey.OpenSubKey("planTEK", false));
 					if (subKey != null)
 					{
-						var installationKey = subKey.OpenSubKey("INSTALLATION", false);
+						var installationKey = Track(openedKeys, subKey.OpenSubKey("INSTALLATION", false));
 						if (installationKey != null)
 						{
-							var arconKey = installationKey.OpenSubKey("planTEKArcon", false);
+							var arconKey = Track(openedKeys, installationKey.OpenSubKey("planTEKArcon", false));
 							if (arconKey != null)
 							{
 								var arconPath = arconKey.GetValue("ArcDir");
@@ -191,6 +193,13 @@ namespace Brivelin.PlugIns.AcpLoader
 			catch (Exception ex)
 			{
 				CyUtil.Logging.Log(null, "btnSearchPaths_Click", ex, LoggingType.Error);
+			}
+			finally
+			{
+				foreach (Microsoft.Win32.RegistryKey key in openedKeys)
+				{
+					key.Close();
+				}
 			}
 
 			// The confirm dialog appears only when at least one existing folder was found.
@@ -231,6 +240,15 @@ namespace Brivelin.PlugIns.AcpLoader
 			}
 
 			paths.Add(path);
+		}
+
+		private static Microsoft.Win32.RegistryKey Track(List<Microsoft.Win32.RegistryKey> keys, Microsoft.Win32.RegistryKey key)
+		{
+			if (key != null)
+			{
+				keys.Add(key);
+			}
+			return key;
 		}
 
 		#endregion
