@@ -93,6 +93,7 @@ namespace Brivelin.PlugIns.AcpLoader
 						AddPath(paths, System.IO.Path.Combine(destDir.ToString(), _strTextures));
 					}
 				}
+				CloseKeys(destDirKey, arconKey, arconRoot);
 
 				var vendorKey = OpenUserSoftwareKey("mb Software AG");
 				if (vendorKey != null)
@@ -108,6 +109,7 @@ namespace Brivelin.PlugIns.AcpLoader
 							AddPath(paths, dbEditPath.ToString().Replace(_strApplication, _strTextures));
 						}
 					}
+					CloseKeys(dbEditKey, vendorKey);
 				}
 
 				vendorKey = OpenUserSoftwareKey("mb Software AG");
@@ -122,6 +124,7 @@ namespace Brivelin.PlugIns.AcpLoader
 							AddPath(paths, texturePath.ToString());
 						}
 					}
+					CloseKeys(playerKey, vendorKey);
 				}
 
 				vendorKey = OpenUserSoftwareKey("planTEK");
@@ -136,6 +139,7 @@ namespace Brivelin.PlugIns.AcpLoader
 							AddPath(paths, dbEditPath.ToString().Replace(_strApplication, _strTextures));
 						}
 					}
+					CloseKeys(dbEditKey, vendorKey);
 				}
 
 				var machineSoftwareKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software", false);
@@ -150,6 +154,7 @@ namespace Brivelin.PlugIns.AcpLoader
 						AddPath(paths, System.IO.Path.Combine(arcDir.ToString(), _strTextures));
 					}
 				}
+				CloseKeys(installedArconKey, installationKey, vendorKey, machineSoftwareKey);
 			}
 			catch (Exception ex)
 			{
@@ -162,6 +167,7 @@ namespace Brivelin.PlugIns.AcpLoader
 				ConfirmPathsDialog dialog = new ConfirmPathsDialog
 				{ PathListType = ConfirmPathsDialog.PathListTypeValue.TexturePath, PathList = paths };
 				dialog.ShowDialog(Application.MDIWindow);
+				dialog.Dispose();
 			}
 
 			// in any case: update user interface
@@ -181,7 +187,23 @@ namespace Brivelin.PlugIns.AcpLoader
 		private static Microsoft.Win32.RegistryKey OpenUserSoftwareKey(string vendor)
 		{
 			var softwareKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software", false);
-			return softwareKey != null ? softwareKey.OpenSubKey(vendor, false) : null;
+			var vendorKey = softwareKey != null ? softwareKey.OpenSubKey(vendor, false) : null;
+			CloseKeys(softwareKey);
+			return vendorKey;
+		}
+
+		/// <summary>
+		/// Closes every key that is not null.
+		/// </summary>
+		private static void CloseKeys(params Microsoft.Win32.RegistryKey[] keys)
+		{
+			foreach (var key in keys)
+			{
+				if (key != null)
+				{
+					key.Close();
+				}
+			}
 		}
 
 		/// <summary>
