@@ -348,7 +348,7 @@ namespace DoorDialogs
         private bool ReadEntry(BinaryReader br, HashSet<uint> containerOffsets, Stack<KeyValuePair<AcpChunk, int>> pending)
         {
             Stream stream = br.BaseStream;
-            if (stream.Position + 12 > stream.Length)
+            if (stream.Position + 16 > stream.Length)
             {
                 return false;
             }
