@@ -218,9 +218,9 @@ namespace DoorDialogs {
     public bool Read(Stream inStream) {
       if (inStream == null)
         throw new BaseArgumentNullException("AcpChunkFile.Read(): inStream must not be null!");
-      // A stream with 100 bytes or fewer left cannot hold the header and is rejected without
+      // A stream with fewer than 100 bytes left cannot hold the header and is rejected without
       // reading.
-      if (inStream.Position + 100 >= inStream.Length)
+      if (inStream.Position + 100 > inStream.Length)
         return false;
       BinaryReader reader = null;
       try {
@@ -331,13 +331,13 @@ namespace DoorDialogs {
           // file stream after reading.
           MemoryStream stream1 = new MemoryStream(br.ReadBytes((int)imageSize1), 0, (int)imageSize1, false, true);
           image1 = new Bitmap(stream1);
-          stream1.Close();
           // 8-bit indexed previews are redrawn to 24-bit RGB; if conversion fails the indexed
           // image is kept.
           if (image1.PixelFormat == PixelFormat.Format8bppIndexed) {
             Bitmap converted1 = ConvertTo24bpp(image1);
             if (converted1 != null) {
               image1.Dispose();
+              stream1.Close();
               image1 = converted1;
             }
           }
@@ -346,11 +346,11 @@ namespace DoorDialogs {
           EnsureAvailable(br,imageSize2);
           MemoryStream stream2 = new MemoryStream(br.ReadBytes((int)imageSize2), 0, (int)imageSize2, false, true);
           image2 = new Bitmap(stream2);
-          stream2.Close();
           if (image2.PixelFormat == PixelFormat.Format8bppIndexed) {
             Bitmap converted2 = ConvertTo24bpp(image2);
             if (converted2 != null) {
               image2.Dispose();
+              stream2.Close();
               image2 = converted2;
             }
           }
@@ -358,6 +358,10 @@ namespace DoorDialogs {
       }
       catch (Exception ex) {
         Logging.Log(null,"ReadPreviewInfo",ex);
+        if (image1 != null)
+          image1.Dispose();
+        if (image2 != null)
+          image2.Dispose();
         return null;
       }
       // An empty or missing name falls back to defaultName, which may itself be null.
