@@ -234,6 +234,10 @@ namespace DoorDialogs
             this.warnings.Clear();
             // The project is named after the file without its extension.
             string prjName = Path.GetFileNameWithoutExtension(this.fileName);
+            if (this.projectInfo != null)
+            {
+                this.projectInfo.Dispose();
+            }
             this.projectInfo = new ProjectRoot(prjName);
             this.projectInfo.ReadFromFile(acpFile, this.fileName, prjName);
             // Stored user defaults are loaded into the extended data after the project has been
