@@ -1231,6 +1231,7 @@ namespace DoorDialogs
                             continue;
                     }
                     this.Context.AddWarning(string.Format(Torvolio.PlugIns.AcpLoader.ResourceHelper.GetString("strWarningUnknownOpening"), openingType));
+                    reader.BaseStream.Position = position + recordSize;
                 }
             }
             finally
@@ -1824,6 +1825,7 @@ namespace DoorDialogs
             BaseWall element = environment.GetObjectAtPos(ObjectSearchScope.ForFoil, foil, typeof(BaseWall), new Vector2(point)) as BaseWall;
             if (element == null)
             {
+                reader.BaseStream.Position = (position + recordSize) + extraSize;
                 return;
             }
             Vector3 normal = element.WallSides[WallSideType.Inside].GetNormal();
@@ -2232,11 +2234,18 @@ namespace DoorDialogs
                         {
                             var lines = AcpChunkFile.ReadString(reader, afmLength).Split(new char[] { '#' });
                             String path = Path.GetTempFileName();
-                            File.WriteAllLines(path, lines);
-                            Construction construction = loader.Load(path);
-                            if (construction != null)
+                            try
                             {
-                                constructionProps.Construction.CopyValuesFrom(construction);
+                                File.WriteAllLines(path, lines);
+                                Construction construction = loader.Load(path);
+                                if (construction != null)
+                                {
+                                    constructionProps.Construction.CopyValuesFrom(construction);
+                                }
+                            }
+                            finally
+                            {
+                                File.Delete(path);
                             }
                         }
                         else
@@ -2330,6 +2339,10 @@ namespace DoorDialogs
                 interiorItem.BuildingIndex = buildingIndex;
                 interiorItem.Parent = parent;
                 interiorItem.Transformation.CopyValuesFrom(matrix);
+                if (parent != null)
+                {
+                    parent.Objects.Add((IObjectData)interiorItem);
+                }
                 this.Context.Objects.Add((IObjectData)interiorItem);
                 for (Int32 i = 0; i < childCount; i++)
                 {
