@@ -49,10 +49,11 @@ namespace Torvolio.PlugIns.AcpLoader
 			string title = string.Empty;
 			string description = string.Empty;
 			Bitmap image = null;
+			Stream st = null;
 
 			try
 			{
-				Stream st = new FileStream(file, FileMode.Open, FileAccess.Read, FileShare.Read);
+				st = new FileStream(file, FileMode.Open, FileAccess.Read, FileShare.Read);
 				Encoding enc = Encoding.Default;
 				BinaryReader reader = new BinaryReader(st, enc);
 
@@ -100,6 +101,8 @@ namespace Torvolio.PlugIns.AcpLoader
 			}
 			catch
 			{
+				if (st != null)
+					st.Close();
 				return null;
 			}
 
@@ -653,8 +656,8 @@ namespace Torvolio.PlugIns.AcpLoader
 							gNode.Material = SceneManager.DefaultMaterial;
 
 						// With a single material, every slot points at the same node, so any
-						// MatInd below MatCnt maps to it.
-						for (int j2 = 0; j2 < file.MatCnt; ++j2)
+						// MatInd below the slot count maps to it.
+						for (int j2 = 0; j2 < geonodes.Length; ++j2)
 							geonodes[j2] = gNode;
 					} // else if (bMultipleMaterials)
 
@@ -673,7 +676,7 @@ namespace Torvolio.PlugIns.AcpLoader
 					{
 						// Indexes the per-material node, and the running iax walks AllAreas across
 						// subobjects in file order.
-						IGeometryNode geonode = geonodes[file.AllAreas[iax].MatInd];
+						IGeometryNode geonode = geonodes[file.AllAreas[iax].MatInd < geonodes.Length ? file.AllAreas[iax].MatInd : 0];
 
 						int a1 = (int)file.AllAreas[iax].PInds[0];
 						int a2 = (int)file.AllAreas[iax].PInds[1];
