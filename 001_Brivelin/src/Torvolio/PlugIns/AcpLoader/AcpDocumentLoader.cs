@@ -255,6 +255,7 @@ namespace Torvolio.PlugIns.AcpLoader
 				progressDialog.Show(Application.MDIWindow);
 				#endregion
 
+				bool clippingDisabled = false;
 				try
 				{
 					#region Create docuemnt, views and AECModel
@@ -295,6 +296,7 @@ namespace Torvolio.PlugIns.AcpLoader
 					newDoc.DisableAllViewMans(ViewManEnableToggleFlags.Geometry|ViewManEnableToggleFlags.Animation);
 					// disable clipping
 					AECManager.DisableClipping();
+					clippingDisabled = true;
                     //create geometry
                     if (!projectFile.ImportBuildings(newDoc))
 						throw new BaseException("Creating AECModel failed.");
@@ -353,6 +355,7 @@ namespace Torvolio.PlugIns.AcpLoader
 					progressDialog.OverallValue	= 0;
 					// Clipping is switched back on before it is recomputed for the whole document.
 					AECManager.EnableClipping();
+					clippingDisabled = false;
 					AECManager.UpdateClipping(newDoc);
 					#endregion
 
@@ -397,6 +400,8 @@ namespace Torvolio.PlugIns.AcpLoader
 				}
 				finally
 				{
+					if (clippingDisabled)
+						AECManager.EnableClipping();
 					projectFile.ProgressDialog = null;
 					projectFile.Context = null;
 					// close progress dialog
