@@ -121,12 +121,16 @@ namespace Torvolio.PlugIns.AcpLoader
 				if (clsKey != null)
 				{
 					key = clsKey.OpenSubKey("ArCon", false);
+					clsKey.Close();
 					if (key != null)
 					{
-						key = key.OpenSubKey("DestDir", false);
+						clsKey = key;
+						key = clsKey.OpenSubKey("DestDir", false);
+						clsKey.Close();
 						if (key != null)
 						{
 							object value = key.GetValue("");
+							key.Close();
 							if (value != null)
 							{
 								// Appends the "Objekte" subfolder to the install folder read from
@@ -141,12 +145,15 @@ namespace Torvolio.PlugIns.AcpLoader
 				if (key != null)
 				{
 					clsKey = key.OpenSubKey("mb Software AG", false);
+					key.Close();
 					if (clsKey != null)
 					{
 						key = clsKey.OpenSubKey("DBEdit", false);
+						clsKey.Close();
 						if (key != null)
 						{
 							object value = key.GetValue("Path");
+							key.Close();
 							if (value != null)
 							{
 								// Every occurrence of "Programm" in the stored path is replaced,
@@ -161,12 +168,15 @@ namespace Torvolio.PlugIns.AcpLoader
 				if (key != null)
 				{
 					clsKey = key.OpenSubKey("mb Software AG", false);
+					key.Close();
 					if (clsKey != null)
 					{
 						key = clsKey.OpenSubKey("O2C Player", false);
+						clsKey.Close();
 						if (key != null)
 						{
 							object value = key.GetValue("ObjectPath");
+							key.Close();
 							if (value != null)
 							{
 								// Used as stored, with no subfolder appended.
@@ -180,12 +190,15 @@ namespace Torvolio.PlugIns.AcpLoader
 				if (key != null)
 				{
 					clsKey = key.OpenSubKey("planTEK", false);
+					key.Close();
 					if (clsKey != null)
 					{
 						key = clsKey.OpenSubKey("DBEdit", false);
+						clsKey.Close();
 						if (key != null)
 						{
 							object value = key.GetValue("Path");
+							key.Close();
 							if (value != null)
 							{
 								AddPath(paths, value.ToString().Replace(programmStr, objectsStr));
@@ -198,15 +211,20 @@ namespace Torvolio.PlugIns.AcpLoader
 				if (key != null)
 				{
 					clsKey = key.OpenSubKey("planTEK", false);
+					key.Close();
 					if (clsKey != null)
 					{
 						key = clsKey.OpenSubKey("INSTALLATION", false);
+						clsKey.Close();
 						if (key != null)
 						{
-							key = key.OpenSubKey("planTEKArcon", false);
+							clsKey = key;
+							key = clsKey.OpenSubKey("planTEKArcon", false);
+							clsKey.Close();
 							if (key != null)
 							{
 								object value = key.GetValue("ArcDir");
+								key.Close();
 								if (value != null)
 								{
 									AddPath(paths, Path.Combine(value.ToString(), objectsStr));
