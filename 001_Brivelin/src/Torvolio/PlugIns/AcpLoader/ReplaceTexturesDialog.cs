@@ -119,13 +119,13 @@ namespace Torvolio.PlugIns.AcpLoader
 				clsKey = Registry.ClassesRoot.OpenSubKey("mb_Software", false);
 				if (clsKey != null)
 				{
-					key = clsKey.OpenSubKey("ArCon", false);
+					key = OpenSubKeyAndClose(clsKey, "ArCon");
 					if (key != null)
 					{
-						key = key.OpenSubKey("DestDir", false);
+						key = OpenSubKeyAndClose(key, "DestDir");
 						if (key != null)
 						{
-							object value = key.GetValue("");
+							object value = GetValueAndClose(key, "");
 							if (value != null)
 							{
 								// Appends the "Texturen" subfolder to the install folder read from
@@ -139,13 +139,13 @@ namespace Torvolio.PlugIns.AcpLoader
 				key = Registry.CurrentUser.OpenSubKey("Software", false);
 				if (key != null)
 				{
-					clsKey = key.OpenSubKey("mb Software AG", false);
+					clsKey = OpenSubKeyAndClose(key, "mb Software AG");
 					if (clsKey != null)
 					{
-						key = clsKey.OpenSubKey("DBEdit", false);
+						key = OpenSubKeyAndClose(clsKey, "DBEdit");
 						if (key != null)
 						{
-							object value = key.GetValue("Path");
+							object value = GetValueAndClose(key, "Path");
 							if (value != null)
 							{
 								// Replaces every "Programm" in the stored path, so C:\X\Programm
@@ -159,13 +159,13 @@ namespace Torvolio.PlugIns.AcpLoader
 				key = Registry.CurrentUser.OpenSubKey("Software", false);
 				if (key != null)
 				{
-					clsKey = key.OpenSubKey("mb Software AG", false);
+					clsKey = OpenSubKeyAndClose(key, "mb Software AG");
 					if (clsKey != null)
 					{
-						key = clsKey.OpenSubKey("O2C Player", false);
+						key = OpenSubKeyAndClose(clsKey, "O2C Player");
 						if (key != null)
 						{
-							object value = key.GetValue("TexturePath");
+							object value = GetValueAndClose(key, "TexturePath");
 							if (value != null)
 							{
 								// The stored texture path is used unchanged.
@@ -178,13 +178,13 @@ namespace Torvolio.PlugIns.AcpLoader
 				key = Registry.CurrentUser.OpenSubKey("Software", false);
 				if (key != null)
 				{
-					clsKey = key.OpenSubKey("planTEK", false);
+					clsKey = OpenSubKeyAndClose(key, "planTEK");
 					if (clsKey != null)
 					{
-						key = clsKey.OpenSubKey("DBEdit", false);
+						key = OpenSubKeyAndClose(clsKey, "DBEdit");
 						if (key != null)
 						{
-							object value = key.GetValue("Path");
+							object value = GetValueAndClose(key, "Path");
 							if (value != null)
 							{
 								AddPath(paths, value.ToString().Replace(programmStr, texturesStr));
@@ -196,16 +196,16 @@ namespace Torvolio.PlugIns.AcpLoader
 				key = Registry.LocalMachine.OpenSubKey("Software", false);
 				if (key != null)
 				{
-					clsKey = key.OpenSubKey("planTEK", false);
+					clsKey = OpenSubKeyAndClose(key, "planTEK");
 					if (clsKey != null)
 					{
-						key = clsKey.OpenSubKey("INSTALLATION", false);
+						key = OpenSubKeyAndClose(clsKey, "INSTALLATION");
 						if (key != null)
 						{
-							key = key.OpenSubKey("planTEKArcon", false);
+							key = OpenSubKeyAndClose(key, "planTEKArcon");
 							if (key != null)
 							{
-								object value = key.GetValue("ArcDir");
+								object value = GetValueAndClose(key, "ArcDir");
 								if (value != null)
 								{
 									AddPath(paths, Path.Combine(value.ToString(), texturesStr));
@@ -256,6 +256,36 @@ namespace Torvolio.PlugIns.AcpLoader
 			}
 
 			list.Add(path);
+		}
+
+		/// <summary>
+		/// Opens the named subkey read-only and closes the parent key.
+		/// </summary>
+		private static RegistryKey OpenSubKeyAndClose(RegistryKey parent, string name)
+		{
+			try
+			{
+				return parent.OpenSubKey(name, false);
+			}
+			finally
+			{
+				parent.Close();
+			}
+		}
+
+		/// <summary>
+		/// Reads the named value and closes the key.
+		/// </summary>
+		private static object GetValueAndClose(RegistryKey key, string name)
+		{
+			try
+			{
+				return key.GetValue(name);
+			}
+			finally
+			{
+				key.Close();
+			}
 		}
 
 		private void InitializeComponent()
