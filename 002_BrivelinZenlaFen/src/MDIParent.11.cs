@@ -228,6 +228,7 @@ namespace Brivelin.ZenlaFen {
             string fileName = Util.GetDragDropFileName(e.Data);
             try {
                 if (IOManager.IORegistry[CyFileType.Any].IsSupportedFileType(fileName)) {
+                    dragDropFileName = fileName;
                     e.Effect = DragDropEffects.Copy;
                 } else {
                     e.Effect = DragDropEffects.None;
