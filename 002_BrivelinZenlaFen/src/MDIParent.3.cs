@@ -461,7 +461,7 @@ namespace Brivelin.ZenlaFen
 			// the list that contains the match.
 			foreach ( var obj in cs.Values ) {
 				var myCategoryToolsData = obj as CategoryToolsData;
-				if ( myCategoryToolsData == null )
+				if ( myCategoryToolsData == null || myCategoryToolsData.CategoryTools == null )
 					continue;
 				foreach ( var myToolsData in myCategoryToolsData.CategoryTools ) {
 					if ( myToolsData.ToolID == toolsData.ToolID ) {
