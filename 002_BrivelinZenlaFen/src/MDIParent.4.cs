@@ -106,10 +106,10 @@ namespace Brivelin.ZenlaFen {
                         newTool.SharedProps.AppearancesSmall.Appearance = newToolAppearance;
                         newTool.SharedProps.Caption = toolData.ToolName;
                         newTool.SharedProps.CustomizerCaption = toolData.ToolName;
-                        // A state button is checked only when toolData is itself the first entry
-                        // of its own SubOrHowTools list.
-                        if (((toolData.SubOrHowTools != null) 
-                                    && ((toolData == toolData.SubOrHowTools[0]) 
+                        // A state button is checked only when toolData is the first entry of its
+                        // parent's SubOrHowTools list.
+                        if (((parentToolData.SubOrHowTools != null) 
+                                    && ((toolData == parentToolData.SubOrHowTools[0]) 
                                     && (newTool is Infragistics.Win.UltraWinToolbars.StateButtonTool)))) {
                             ((Infragistics.Win.UltraWinToolbars.StateButtonTool)(newTool)).Checked = true;
                         }
