@@ -116,12 +116,12 @@ namespace Brivelin.ZenlaFen
                     addTool.SharedProps.DisplayStyle = ToolDisplayStyle.ImageAndText;
                 }
 
-                // The descriptor is recorded under the tool key before the tool is added, so click
-                // handling can map the key back to its ToolsData.
-                di.Add(new KeyValuePair<String, ToolsData>(addTool.Key, toolDescriptor));
-
                 // The tool must exist in fn.Tools before a toolbar can reference it by key.
                 fn.Tools.Add(addTool);
+
+                // The descriptor is recorded under the tool key once the tool is added, so click
+                // handling can map the key back to its ToolsData.
+                di.Add(new KeyValuePair<String, ToolsData>(addTool.Key, toolDescriptor));
 
                 ToolBase newTool;
 
@@ -187,9 +187,19 @@ namespace Brivelin.ZenlaFen
                     }
                     if (ribbonTab != null)
                     {
-                        // The tool goes into the first group of the tab, so the tab must hold at
-                        // least one group.
-                        ribbonTab.Groups[0].Tools.Add(fn.Tools[key]);
+                        if (!String.IsNullOrEmpty(ribbonGroupKey))
+                        {
+                            RibbonTab groupTab;
+                            RibbonGroup ribbonGroup;
+                            GetUltraRibbonTabAndGroup(out groupTab, out ribbonGroup, ribbonTab.Key, ribbonGroupKey);
+                            ribbonGroup.Tools.Add(fn.Tools[key]);
+                        }
+                        else
+                        {
+                            // Without a group key the tool goes into the first group of the tab,
+                            // so the tab must hold at least one group.
+                            ribbonTab.Groups[0].Tools.Add(fn.Tools[key]);
+                        }
                     }
                 }
                 if (addToolBar != null && addToolBar.Tools.Count > 0)
@@ -323,6 +333,14 @@ namespace Brivelin.ZenlaFen
                 {
                     removeFromToolbar = fn.Toolbars["View3D"];
                 }
+                else if (toolBar == ApplicationToolbars.Taskbar)
+                {
+                    removeFromToolbar = fn.Toolbars["Taskbar"];
+                }
+                else if (toolBar == ApplicationToolbars.SimplePlugIn)
+                {
+                    removeFromToolbar = fn.Toolbars["SimplePlugIn"];
+                }
 
                 if (removeFromToolbar == null || String.IsNullOrEmpty(key))
                 {
@@ -393,6 +411,14 @@ namespace Brivelin.ZenlaFen
                 else if (toolBar == ApplicationToolbars.View3D)
                 {
                     enableTool = fn.Toolbars["View3D"];
+                }
+                else if (toolBar == ApplicationToolbars.Taskbar)
+                {
+                    enableTool = fn.Toolbars["Taskbar"];
+                }
+                else if (toolBar == ApplicationToolbars.SimplePlugIn)
+                {
+                    enableTool = fn.Toolbars["SimplePlugIn"];
                 }
 
                 if (enableTool == null || String.IsNullOrEmpty(key))
