@@ -202,7 +202,7 @@ namespace Brivelin.ZenlaFen
                     // below.
                     if (openingFilename != null)
                     {
-                        // The name is stored in df before the message is posted, so the message
+                        // The name is stored in df before the message is sent, so the message
                         // handler reads it from df rather than from the message arguments.
                         this.df = openingFilename;
                         if (callback == null)
@@ -211,14 +211,15 @@ namespace Brivelin.ZenlaFen
                             // since it captures nothing but this.
                             callback = delegate()
                             {
-                                // Posts message dc with wParam 0x01 to the form's own handle; the
-                                // handler runs later on the UI thread, after Invoke has returned.
-                                User32Api.PostMessage(this.Handle, MDIParent.dc, 0x01, 0);
+                                // Hands message dc with wParam 0x01 straight to the form's message
+                                // handler, which runs on the UI thread before Invoke returns.
+                                System.Windows.Forms.Message msg = System.Windows.Forms.Message.Create(this.Handle, (int)MDIParent.dc, new IntPtr(0x01), IntPtr.Zero);
+                                this.WndProc(ref msg);
                             };
                         }
                         // Invoke blocks this background thread until the UI thread has run the
-                        // callback, so df is not overwritten by the next client before the post is
-                        // queued.
+                        // callback, so df is not overwritten by the next client before the message
+                        // is handled.
                         this.Invoke(callback);
                     }
                     this.dd.DisconnectClient();
@@ -512,7 +513,10 @@ namespace Brivelin.ZenlaFen
                         subMenu.SharedProps.CustomizerCaption = item.ToolName;
                         subMenu.ToolClick += new Infragistics.Win.UltraWinToolbars.ToolClickEventHandler(tool_DropDownClick);
                         this.fn.Tools.Add(subMenu);
-                        (documentMenu.Tools as ToolsCollectionBase).Add(subMenu);
+                        if (documentMenu != null)
+                        {
+                            (documentMenu.Tools as ToolsCollectionBase).Add(subMenu);
+                        }
                     }
 
                     ToolBase toolCls = null;
@@ -720,7 +724,7 @@ namespace Brivelin.ZenlaFen
 
                 // The screen is taken from the client rectangle, so the fullscreen window covers
                 // that whole screen.
-                Screen screen = Screen.FromRectangle(this.ClientRectangle);
+                Screen screen = Screen.FromControl(this);
                 if (screen == null)
 				{
 					screen = Screen.PrimaryScreen;
