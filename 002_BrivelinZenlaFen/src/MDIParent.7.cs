@@ -379,13 +379,13 @@ namespace Brivelin.ZenlaFen
                     listTool.ListToolItems.Add(fileName, fileDisplayName);
                 }
             } //for
+            dt = category.GetValue("Ribbon", GlobalConfig.DefaultRibbonState);
             LoadToolbarLayout(category);
             SetTabbedMdiState(category.GetValue("TabbedMdiManager", GlobalConfig.DefaultTabbedMdiManagerState));
             IOManager.LoadMRUPaths(category);
             IOManager.LoadFavPaths(category);
 
             // Both the ribbon button and the toolbars button take the same saved value.
-            dt = category.GetValue("Ribbon", GlobalConfig.DefaultRibbonState);
             var stateButtonRibbon = (StateButtonTool)fn.Tools["UIRibbon"];
             stateButtonRibbon.Checked = dt;
 
@@ -495,11 +495,11 @@ namespace Brivelin.ZenlaFen
             category.SetValue("Ribbon", dt);
 
 
-            // Persisting happens before IOManager writes its path lists into the category.
-            GlobalConfig.UserConfig.PersistChanges();
             //write full path lists to settings XML file
             IOManager.WriteMRUPaths(category);
             IOManager.WriteFavPaths(category);
+            // Persisting happens after IOManager writes its path lists into the category.
+            GlobalConfig.UserConfig.PersistChanges();
         }
 
         /// <summary>
