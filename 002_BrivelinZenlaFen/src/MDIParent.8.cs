@@ -106,6 +106,7 @@ namespace Brivelin.ZenlaFen
 					var vPopupOpt = vTool as PopupMenuTool;
 
 					// parcour de l'ensemble des outils WHAT
+					if (vToolsDataWhat != null && vToolsDataWhat.SubOrHowTools != null)
 					foreach (var vData in vToolsDataWhat.SubOrHowTools)
 					{
 						Guid vGuid;
@@ -126,6 +127,7 @@ namespace Brivelin.ZenlaFen
 
 					// parcours de l'ensemble des outils de l'outil actif pour voir si l'un d'eux est un HOW
 
+					if (vPopupOpt != null)
 					foreach (var vTools in vPopupOpt.Tools)
 					{
 						var vPopupTool = vTools as PopupMenuTool;
@@ -137,7 +139,7 @@ namespace Brivelin.ZenlaFen
 						var vValue = Guid.TryParse(vKey, out vGuid);
 						if (!vValue) continue;
 
-						vToolsDataOpt = vToolsDataWhat.SubOrHowTools != null ? vToolsDataWhat.SubOrHowTools[vGuid] : null;
+						vToolsDataOpt = vToolsDataWhat != null && vToolsDataWhat.SubOrHowTools != null ? vToolsDataWhat.SubOrHowTools[vGuid] : null;
 
 						if (vToolsDataOpt == null) continue;
 
