@@ -1426,7 +1426,7 @@ namespace Brivelin.ZenlaFen
 				}
 				else if (mouseButton == MouseButtons.Right) {
 					// show right click popup menu
-					Measures.OnMeasureRightClick(view, "MeasurementHeight1");
+					Measures.OnMeasureRightClick(view, "AngleMeasurement");
 				}
 				break;
 			// SingleMeasurement
