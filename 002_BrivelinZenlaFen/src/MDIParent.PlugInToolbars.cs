@@ -180,21 +180,25 @@ namespace Brivelin.ZenlaFen
 
             StateButtonTool ribbonCategory = null;// ribbon-tool to add to
 
-            // FindRibbonTab may give null, and Groups[0] below then throws; the tab must exist and
-            // have at least one group.
+            // If FindRibbonTab gives null nothing is added; the tab must have at least one group.
             Infragistics.Win.UltraWinToolbars.RibbonTab ribbonTab = FindRibbonTab(ribbon);
+            if (ribbonTab == null)
+                return;
             
-            // MODIFICATION:
-            ribbonCategory = new StateButtonTool(categoryName);
-            Infragistics.Win.Appearance appear = new Infragistics.Win.Appearance();
-            appear.Image = categoryImages.Images[categoryImageIndex];
-            ribbonCategory.SharedProps.AppearancesSmall.Appearance.Image = appear.Image;
-            ribbonCategory.SharedProps.Caption = categoryName;
-            ribbonCategory.SharedProps.CustomizerCaption = categoryName;
-            // add new ToolBase instance to all tools
-            appToolbarManager.Tools.Add(ribbonCategory);
-            // add it to its group!!!
-            ribbonTab.Groups[0].Tools.AddTool(ribbonCategory.Key);            
+            if (!appToolbarManager.Tools.Exists(categoryName))
+            {
+                // MODIFICATION:
+                ribbonCategory = new StateButtonTool(categoryName);
+                Infragistics.Win.Appearance appear = new Infragistics.Win.Appearance();
+                appear.Image = categoryImages.Images[categoryImageIndex];
+                ribbonCategory.SharedProps.AppearancesSmall.Appearance.Image = appear.Image;
+                ribbonCategory.SharedProps.Caption = categoryName;
+                ribbonCategory.SharedProps.CustomizerCaption = categoryName;
+                // add new ToolBase instance to all tools
+                appToolbarManager.Tools.Add(ribbonCategory);
+                // add it to its group!!!
+                ribbonTab.Groups[0].Tools.AddTool(ribbonCategory.Key);
+            }
 
             #region ribbon Tool-Button
             // A null tool means only the category button is created.
@@ -213,6 +217,8 @@ namespace Brivelin.ZenlaFen
             iToolBase.SharedProps.Enabled = false;
             if (tool.DisplayStyle == ToolsData.ToolStyle.OnlyImage)
                 iToolBase.SharedProps.DisplayStyle = ToolDisplayStyle.ImageOnlyOnToolbars;
+            appToolbarManager.Tools.Add(iToolBase);
+            ribbonTab.Groups[0].Tools.AddTool(iToolBase.Key);
             #endregion ribbon Tool-Button
         } // RibbonTabAddTool()
 
@@ -307,24 +313,23 @@ namespace Brivelin.ZenlaFen
                     {
                         foreach (ToolsData subTool in tool.SubOrHowTools)
                         {
-                            // The range check tests the parent tool's index while reading the
-                            // sub-tool's index, so an out-of-range sub index throws and is logged
-                            // by the catch below.
-                            if (tool.ToolImageIndex >= 0 && tool.ToolImageIndex < toolbarToolsData.ToolbarToolsImageList.Images.Count)
+                            // Each sub-tool image is added only if its own index is within the
+                            // image list.
+                            if (subTool.ToolImageIndex >= 0 && subTool.ToolImageIndex < toolbarToolsData.ToolbarToolsImageList.Images.Count)
                                 ima.Add(toolbarToolsData.ToolbarToolsImageList.Images[subTool.ToolImageIndex]);
 
                             if (subTool.SubOrHowTools != null)
                             {
                                 foreach (ToolsData subsubTool in subTool.SubOrHowTools)
                                 {
-                                    if (tool.ToolImageIndex >= 0 && tool.ToolImageIndex < toolbarToolsData.ToolbarToolsImageList.Images.Count)
+                                    if (subsubTool.ToolImageIndex >= 0 && subsubTool.ToolImageIndex < toolbarToolsData.ToolbarToolsImageList.Images.Count)
                                         ima.Add(toolbarToolsData.ToolbarToolsImageList.Images[subsubTool.ToolImageIndex]);
 
                                     if (subsubTool.SubOrHowTools != null)
                                     {
                                         foreach (ToolsData subsubsubTool in subsubTool.SubOrHowTools)
                                         {
-                                            if (tool.ToolImageIndex >= 0 && tool.ToolImageIndex < toolbarToolsData.ToolbarToolsImageList.Images.Count)
+                                            if (subsubsubTool.ToolImageIndex >= 0 && subsubsubTool.ToolImageIndex < toolbarToolsData.ToolbarToolsImageList.Images.Count)
                                                 ima.Add(toolbarToolsData.ToolbarToolsImageList.Images[subsubsubTool.ToolImageIndex]);
                                         }
                                     }
