@@ -327,7 +327,7 @@ namespace Brivelin.ZenlaFen {
                     }
                 }
 
-                string strPMErrorTitle = ResourceHelper.GetString("strPostMortemMessage");
+                string strPMErrorTitle = ResourceHelper.GetString("strFatalErrorTitle");
                 string strPMErrorMessage = ResourceHelper.GetString("strPostMortemMessage");
                 strPMErrorMessage += "\n\n";
                 if (!String.IsNullOrEmpty(tempSaveMessage)) {
