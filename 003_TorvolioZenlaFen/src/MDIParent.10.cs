@@ -123,7 +123,7 @@ namespace Torvolio.ZenlaFen
                 case "PrintPreview":
                     break;
                 case "PrintSequence":
-                    if (buttons == MouseButtons.Left)
+                    if (buttons == MouseButtons.Left && spView != null)
                     {
                         // A 3D view cannot print. The break inside the if leaves the switch after
                         // the message, so AddRecentTool still runs.
@@ -1456,7 +1456,7 @@ namespace Torvolio.ZenlaFen
                         goto case "AngleMeasurementHow1";
                     }
                     else if (buttons == MouseButtons.Right)
-                        Measures.OnMeasureRightClick(spView, "MeasurementHeight1");
+                        Measures.OnMeasureRightClick(spView, "AngleMeasurement");
                     break;
                 // The family name is set before the how-tools are shown. The restored how-case
                 // then sets the same value again before it calls Measures.
