@@ -141,7 +141,7 @@ namespace Torvolio.ZenlaFen
                         subTool.SharedProps.AppearancesSmall.Appearance = appearance2;
                         subTool.SharedProps.Caption = toolData.ToolName;
                         subTool.SharedProps.CustomizerCaption = toolData.ToolName;
-                        if (toolData.SubOrHowTools != null && toolData == toolData.SubOrHowTools[0] && subTool is StateButtonTool)
+                        if (parentToolData.SubOrHowTools != null && toolData == parentToolData.SubOrHowTools[0] && subTool is StateButtonTool)
                             ((StateButtonTool)subTool).Checked = true;
 
                         // The shared tool is registered with the manager first. The menu then
