@@ -163,9 +163,9 @@ namespace Torvolio.ZenlaFen
       {
         // create tools..
         p_popupMenu.SharedProps.Enabled = true; // the menu..
-        // Checkable takes precedence over sub-entries when choosing the tool type.
+        // Sub-entries take precedence over checkable when choosing the tool type.
         ToolBase p_menuTool;
-        if (menuEntry.IsCheckable)
+        if (menuEntry.IsCheckable && menuEntry.SubEntries == null)
         {
           p_menuTool = new StateButtonTool(menuEntry.Key);
           ((StateButtonTool)p_menuTool).MenuDisplayStyle = StateButtonMenuDisplayStyle.DisplayToolImage;
