@@ -82,25 +82,23 @@ namespace Torvolio.ZenlaFen
               // add imageList images for nested subtools
               foreach (ToolsData firstLevelSubTool in toolsData.SubOrHowTools)
               {
-                if (toolsData.ToolImageIndex >= 0 &&
-                    toolsData.ToolImageIndex < toolbarToolsData.ToolbarToolsImageList.Images.Count)
-                  lstToolImages.Add(toolbarToolsData.ToolbarToolsImageList.Images[firstLevelSubTool.ToolImageIndex]);
+                lstToolImages.Add(firstLevelSubTool.ToolImageIndex >= 0 &&
+                    firstLevelSubTool.ToolImageIndex < toolbarToolsData.ToolbarToolsImageList.Images.Count
+                  ? toolbarToolsData.ToolbarToolsImageList.Images[firstLevelSubTool.ToolImageIndex] : null);
 
                 if (firstLevelSubTool.SubOrHowTools != null)
                   foreach (ToolsData secondLevelSubTool in firstLevelSubTool.SubOrHowTools)
                   {
-                    if (toolsData.ToolImageIndex >= 0 &&
-                        toolsData.ToolImageIndex < toolbarToolsData.ToolbarToolsImageList.Images.Count)
-                      lstToolImages.Add(
-                        toolbarToolsData.ToolbarToolsImageList.Images[secondLevelSubTool.ToolImageIndex]);
+                    lstToolImages.Add(secondLevelSubTool.ToolImageIndex >= 0 &&
+                        secondLevelSubTool.ToolImageIndex < toolbarToolsData.ToolbarToolsImageList.Images.Count
+                      ? toolbarToolsData.ToolbarToolsImageList.Images[secondLevelSubTool.ToolImageIndex] : null);
 
                     if (secondLevelSubTool.SubOrHowTools != null)
                       foreach (ToolsData thirdLevelSubTool in secondLevelSubTool.SubOrHowTools)
-                        if (toolsData.ToolImageIndex >= 0 &&
-                            toolsData.ToolImageIndex <
-                            toolbarToolsData.ToolbarToolsImageList.Images.Count)
-                          lstToolImages.Add(
-                            toolbarToolsData.ToolbarToolsImageList.Images[thirdLevelSubTool.ToolImageIndex]);
+                        lstToolImages.Add(thirdLevelSubTool.ToolImageIndex >= 0 &&
+                            thirdLevelSubTool.ToolImageIndex <
+                            toolbarToolsData.ToolbarToolsImageList.Images.Count
+                          ? toolbarToolsData.ToolbarToolsImageList.Images[thirdLevelSubTool.ToolImageIndex] : null);
                   }
               } //foreach
             } //if
