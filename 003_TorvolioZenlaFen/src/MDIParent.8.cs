@@ -91,6 +91,7 @@ namespace Torvolio.ZenlaFen
                         }
                     }
                     Infragistics.Win.UltraWinToolbars.PopupMenuTool popupMenu = clickedTool as Infragistics.Win.UltraWinToolbars.PopupMenuTool;
+                    if (null != toolData && null != toolData.SubOrHowTools)
                     foreach (var subTool in toolData.SubOrHowTools)
                     {
                         // The clicked tool's trailing 36 characters are compared with each
@@ -109,6 +110,7 @@ namespace Torvolio.ZenlaFen
                     // Next, the first child popup of the clicked popup whose trailing guid names a
                     // sub-tool receives the right click. Children that are not popups, or whose
                     // keys do not parse, are passed over.
+                    if (null != popupMenu && null != toolData)
                     foreach (Infragistics.Win.UltraWinToolbars.ToolBase childTool in popupMenu.Tools)
                     {
                         if (childTool is Infragistics.Win.UltraWinToolbars.PopupMenuTool childPopup)
