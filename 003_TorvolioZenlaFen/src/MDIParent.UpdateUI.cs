@@ -227,6 +227,7 @@ namespace Torvolio.ZenlaFen
 							if (data.DocumentRelated) continue;
 
 							activeCategoryTools.Add(data.CategoryID.ToString());
+							if (data.CategoryTools != null)
 							foreach (var toolData in data.CategoryTools)
 							{
 								activeCategoryTools.Add(toolData.ToolID.ToString());
@@ -652,7 +653,7 @@ namespace Torvolio.ZenlaFen
 			foreach (var tag in categoriesById.Values)
 			{
 				var data = tag as CategoryToolsData;
-				if (data == null) continue;
+				if ((data == null) || (data.CategoryTools == null)) continue;
 				// Searches three levels. A second-level tool that has its own SubOrHowTools is not
 				// compared itself; only its children are. `found` is the sibling list that holds
 				// the matched tool.
