@@ -297,9 +297,9 @@ namespace Torvolio.ZenlaFen
       {
          foreach (Infragistics.Win.UltraWinToolbars.ToolBase V_tool in currentToolbar.Tools)
          {
-            // Only tools whose Visible is explicitly True count as visible. Default and False are
-            // both skipped, and skipped state buttons keep their current check.
-            if (only_visible && V_tool.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.True) continue;
+            // Only tools whose Visible is explicitly False are skipped; Default counts as visible.
+            // Skipped state buttons keep their current check.
+            if (only_visible && V_tool.InstanceProps.Visible == Infragistics.Win.DefaultableBoolean.False) continue;
 
             Infragistics.Win.UltraWinToolbars.StateButtonTool V_stateTool = V_tool as Infragistics.Win.UltraWinToolbars.StateButtonTool;
             if (V_stateTool != null)
@@ -317,7 +317,7 @@ namespace Torvolio.ZenlaFen
 
                foreach (Infragistics.Win.UltraWinToolbars.ToolBase V_tool in V_clickedMenu.Tools)
                {
-                  if (only_visible && V_tool.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.True) continue;
+                  if (only_visible && V_tool.InstanceProps.Visible == Infragistics.Win.DefaultableBoolean.False) continue;
 
                   Infragistics.Win.UltraWinToolbars.StateButtonTool V_stateTool = V_tool as Infragistics.Win.UltraWinToolbars.StateButtonTool;
                   if (V_stateTool != null)
