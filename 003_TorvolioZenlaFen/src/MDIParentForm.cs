@@ -97,7 +97,7 @@ namespace Torvolio.ZenlaFen
                     // Switches starting with / or - are skipped. The executable path, which
                     // GetCommandLineArgs returns first, is skipped by the case-insensitive compare
                     // below.
-                    if ((s[0] == '/') || (s[0] == '-'))
+                    if ((s.Length == 0) || (s[0] == '/') || (s[0] == '-'))
                         continue;
 
                     if (String.Compare(s, System.Windows.Forms.Application.ExecutablePath, true) == 0)
@@ -339,7 +339,7 @@ namespace Torvolio.ZenlaFen
         private void HandleDragDrop(object sender, DragEventArgs e)
         {
             if (String.IsNullOrEmpty(droppedFilePath))
-                droppedFilePath = null;
+                return;
 
             try
             {
@@ -382,8 +382,9 @@ namespace Torvolio.ZenlaFen
             if (e.Button != MouseButtons.Left)
                 return;
 
-            // Undo runs one more time than the number of highlighted items. With three items
-            // highlighted, Undo is called four times.
+            // The list's own click has already unselected the clicked item, the last one
+            // highlighted, so it is counted back in: with three items highlighted, Undo is called
+            // three times.
             int numberToReturn = undoList.SelectedIndices.Count + 1;
 
             for (var counter = 0; counter < numberToReturn; counter++)
