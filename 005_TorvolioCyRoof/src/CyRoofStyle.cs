@@ -124,6 +124,10 @@ namespace Torvolio.CyRoof
           lSection.GetCrease(i);
         }
       }
+      if (lAnalyse!=null)
+      {
+        CRoofNet.Release(lAnalyse);
+      }
       GC.KeepAlive(this);
       return true;
     }
