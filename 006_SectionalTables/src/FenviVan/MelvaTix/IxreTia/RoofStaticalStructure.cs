@@ -491,6 +491,7 @@ namespace FenviVan.MelvaTix.IxreTia
 												ray.Dir = intersection - ray.Org;
 												purlinAxis.jointedAxisEnd = ray2;
 											}
+											length = ray.Dir.Length;
 										}
 									}
 								}
