@@ -39,20 +39,27 @@ public class RoofSurfaceListElements
 				// Every item must be a BaseRoofShape; any other type throws and the whole list is
 				// discarded by the catch.
 				BaseRoofShape roof = (BaseRoofShape)(object)item;
-				arrayList.Add(FillSurfaceList(roof, num));
+				ValueSurRoof roofEntry = FillSurfaceList(roof, num);
+				if (roofEntry != null)
+				{
+					arrayList.Add(roofEntry);
+				}
 				int num2 = 0;
 				// Dormer numbering restarts at 1 for each roof, so dormer labels repeat across
 				// roofs.
 				foreach (IBaseObject child in ((AECElement)roof).FindChildren(typeof(BaseDormerShape), true))
 				{
 					BaseDormerShape baseDormerShape = (BaseDormerShape)(object)child;
-					arrayList.Add(FillSurfaceList(baseDormerShape, num2));
+					ValueSurRoof dormerEntry = FillSurfaceList(baseDormerShape, num2);
+					if (dormerEntry != null)
+					{
+						arrayList.Add(dormerEntry);
+					}
 					num2++;
 				}
 				num++;
 			}
-			// A null from FillSurfaceList makes the cast here throw, which empties the whole
-			// result.
+			// Entries for which FillSurfaceList returned null were not added above.
 			foreach (object item2 in arrayList)
 			{
 				ValueSurStory valueSurStory = new ValueSurStory(((ValueSurRoof)item2).story);
@@ -107,25 +114,27 @@ public class RoofSurfaceListElements
 			ValueSurRoof valueSurRoof = new ValueSurRoof(text, ((BaseObject)roof.ParentStory).DialogTitle);
 			ArrayList roofRes = GetRoofPolygons(roof, inputData, eFinishRoofSurfaceTyp.claddingArea);
 			int num = 0;
+			int faceIdx = -1;
 			foreach (Poly3 item in (Poly3List)roofRes[0])
 			{
 				CyRoofSurface cyRoofSurface = (CyRoofSurface)item;
+				faceIdx++;
 				// Verge faces are skipped entirely and get no entry or number.
 				if (cyRoofSurface.Crease.IsVerge)
 				{
 					continue;
 				}
 				// Both clip passes are recomputed for the whole roof on every face; the results
-				// only depend on the roof, so they could be hoisted, but the indexing by num must
-				// stay the same.
+				// only depend on the roof, so they could be hoisted, but the indexing by faceIdx
+				// must stay the same.
 				ArrayList roofRes2 = GetRoofPolygons(roof, inputData, eFinishRoofSurfaceTyp.livingArea);
 				ArrayList roofRes3 = GetRoofPolygons(roof, inputData, eFinishRoofSurfaceTyp.outsideArea);
 				string text2 = "";
 				text2 = ((!(roof is BaseDormerShape)) ? (ResourceHelper.GetString("strRoofSurface") + " " + (num + 1)) : (ResourceHelper.GetString("strDormerSurface") + " " + (num + 1)));
 				ValueSurCommon valueSurCommon = new ValueSurCommon(text2);
 				valueSurCommon.valCompArea = ((Poly3)cyRoofSurface).Area;
-				valueSurCommon.valInnrArea = ComputeRoofFinishSurfaceArea((Poly3List)roofRes2[num]);
-				valueSurCommon.valOutrArea = ComputeRoofFinishSurfaceArea((Poly3List)roofRes3[num]);
+				valueSurCommon.valInnrArea = ComputeRoofFinishSurfaceArea((Poly3List)roofRes2[faceIdx]);
+				valueSurCommon.valOutrArea = ComputeRoofFinishSurfaceArea((Poly3List)roofRes3[faceIdx]);
 				valueSurCommon.parent = text;
 				// Roof overview: all faces greyed, the current face marked by a red first-point
 				// tag for DrawIt.
@@ -139,8 +148,8 @@ public class RoofSurfaceListElements
 				poly2List3.Add(new Poly2(cyRoofSurface, AxisType.ATZ));
 				Bitmap image2 = RoofSurfaceListData.DrawIt(poly2List3, Color.Red, 64, 64);
 				valueSurCommon.BitmapCompArea(image2);
-				Poly2List plsIn = ConvertPoly3List((Poly3List)roofRes2[num]);
-				Poly2List plsIn2 = ConvertPoly3List((Poly3List)roofRes3[num]);
+				Poly2List plsIn = ConvertPoly3List((Poly3List)roofRes2[faceIdx]);
+				Poly2List plsIn2 = ConvertPoly3List((Poly3List)roofRes3[faceIdx]);
 				// Outer preview: inside part drawn neutral, outside part highlighted; the inner
 				// preview below swaps the two.
 				Poly2List poly2List4 = ConvertPoly3List(plsIn, Color.White, Color.DarkGray);
@@ -159,8 +168,8 @@ public class RoofSurfaceListElements
 						CyRoofSurface cyRoofSurface2 = (CyRoofSurface)hole;
 						ValueSurHole valueSurHole = new ValueSurHole(ResourceHelper.GetString("strRoofOpening") + " " + (num2 + 1));
 						valueSurHole.valCompArea = ((Poly3)cyRoofSurface2).Area;
-						valueSurHole.valInnrArea = ComputeRoofHoleSurfaceArea((Poly3List)roofRes2[num], num2);
-						valueSurHole.valOutrArea = ComputeRoofHoleSurfaceArea((Poly3List)roofRes3[num], num2);
+						valueSurHole.valInnrArea = ComputeRoofHoleSurfaceArea((Poly3List)roofRes2[faceIdx], num2);
+						valueSurHole.valOutrArea = ComputeRoofHoleSurfaceArea((Poly3List)roofRes3[faceIdx], num2);
 						valueSurHole.parent = text2;
 						Poly2List plsIn3 = new Poly2List();
 						plsIn3.Add(new Poly2(cyRoofSurface2, AxisType.ATZ));
@@ -276,9 +285,8 @@ public class RoofSurfaceListElements
 		}
 		Poly2List poly2List = new Poly2List();
 		// The living/outside lists hold one entry per roof polygon in roof.GetRoofPolygons order,
-		// so roofRes2[num] and roofRes3[num] line up with the num-th face only while verge faces
-		// are also skipped here; num counts only non-verge faces, so a roof whose verge faces come
-		// before others would shift the index.
+		// so roofRes2 and roofRes3 are indexed by the face's position among all roof polygons,
+		// verge faces included.
 		foreach (Poly3 listIn2 in listIn)
 		{
 			poly2List.Add(new Poly2(listIn2, AxisType.ATZ));
