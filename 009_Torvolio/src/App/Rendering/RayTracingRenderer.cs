@@ -296,6 +296,8 @@ namespace App.Rendering
 
             // Initialize our mutual exclusion lock
             aborted = false;
+            if (assignMutex != null)
+                assignMutex.Close();
             assignMutex = new Mutex();
 
             RenderWorker[] threadInstances = new RenderWorker[numProcessors];
@@ -374,8 +376,9 @@ namespace App.Rendering
 
             this.Render(theScene, theCamera);
 
+            Bitmap image = Target;
             this.Resize(oldWidth, oldHeight);
-            return targetCache;
+            return image;
         }
 
         public virtual AntialiasMode AAMode
@@ -672,7 +675,7 @@ namespace App.Rendering
                             // Spherical maps
                             double v = Math.Acos(hitOutcome.direction.z) / Math.PI;
                             double uh = Math.Sin(v * Math.PI);
-                            if (uh < double.MaxValue || uh > double.MinValue)
+                            if (uh > 0.0)
                                 uh = Math.Acos(hitOutcome.direction.x / uh) / (2.0 * Math.PI);
                             if (hitOutcome.direction.y >= 0)
                                 uh = 1.0 - uh;
@@ -883,7 +886,7 @@ namespace App.Rendering
 
             public bool Contains(int objID)
             {
-                for (int i = 0; i < current_level; i++)
+                for (int i = 0; i <= current_level; i++)
                     if (objects[i] == objID)
                         return true;
                 return false;
@@ -892,6 +895,14 @@ namespace App.Rendering
             public double GetTop()
             {
                 // The index of the innermost medium, or 1.0 when the ray is outside all objects.
+                return eta[current_level];
+            }
+
+            public double GetTopWithout(int objID)
+            {
+                // The index of the innermost medium once objID is left behind.
+                if (current_level > 0 && objects[current_level] == objID)
+                    return eta[current_level - 1];
                 return eta[current_level];
             }
 
@@ -1105,7 +1116,7 @@ namespace App.Rendering
                     if (inside)
                     {
                         // We're inside, object to air
-                        eta = result.mat.Refraction / renderPath.GetTop();
+                        eta = result.mat.Refraction / renderPath.GetTopWithout((int)result.objID);
                     }
                     else
                     {
@@ -1474,9 +1485,18 @@ namespace App.Rendering
 
                                     // Shoot shadow rays towards an area light, rather than one light point
                                     double derp = Math.Sqrt(randomY * randomY + randomZ * randomZ);
-                                    subRay.direction.x = (derp) * x + (randomX) * z;
-                                    subRay.direction.y = (-randomX * randomY * x / derp + randomZ * y / derp) + (randomY) * z;
-                                    subRay.direction.z = (-randomX * randomZ * x / derp - randomY * y / derp) + (randomZ) * z;
+                                    if (derp > 0.0)
+                                    {
+                                        subRay.direction.x = (derp) * x + (randomX) * z;
+                                        subRay.direction.y = (-randomX * randomY * x / derp + randomZ * y / derp) + (randomY) * z;
+                                        subRay.direction.z = (-randomX * randomZ * x / derp - randomY * y / derp) + (randomZ) * z;
+                                    }
+                                    else
+                                    {
+                                        subRay.direction.x = (randomX) * z;
+                                        subRay.direction.y = x;
+                                        subRay.direction.z = y;
+                                    }
                                 }
                                 while (!(subRay.direction.Normalize() > double.Epsilon));
 
