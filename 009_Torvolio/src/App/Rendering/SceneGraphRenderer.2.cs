@@ -184,7 +184,7 @@ namespace App.Rendering
             IBounds box = snode.WorldBounds;
             
             // Enlarge the shown bounding box for user friendliness
-            Vector3 boxExtent = (box.SphereCenter - box.BoxMin) * (box.SphereRadius * 0.05);
+            Vector3 boxExtent = (box.SphereCenter - box.BoxMin) * 0.05;
             
             Vector3 low = box.BoxMin - boxExtent;
             Vector3 up = box.BoxMax + boxExtent;
