@@ -29,8 +29,8 @@ namespace App.Rendering
 										{
 										// The shared selection material takes the node's two-sided
 										// flag so the selected surface culls like its own
-										// material. A highlighted node leaves the flag as it is.
-										if(!node.IsHighlighted) SceneManager.SelectionMaterial.TwoSided = material.TwoSided;
+										// material, whether or not the node is highlighted.
+										SceneManager.SelectionMaterial.TwoSided = material.TwoSided;
 										material = SceneManager.SelectionMaterial;
 										}
 								else if(node.IsTransparent) material = SceneManager.TransparentMaterial;
@@ -46,7 +46,7 @@ namespace App.Rendering
 										}
 
 								// Check if we need 2 pass drawing for volumetric surface
-								if(node.HasGhost)
+								if(node.HasGhost && !(material.HasTransparency && !drawingSelection))
 										{
 										// The inverse world matrix with its translation row zeroed
 										// only rotates and scales, so the world-space ghost offset
@@ -303,7 +303,7 @@ namespace App.Rendering
 										if(SelectionMethod == SelectionMode.Material && node.IsSelected)
 												{
 												// In this mode the two-sided flag is copied even for
-												// highlighted selected nodes, unlike the plain
+												// highlighted selected nodes, as in the plain
 												// surface mode.
 												SceneManager.SelectionMaterial.TwoSided = material.TwoSided;
 												material = SceneManager.SelectionMaterial;
