@@ -450,7 +450,7 @@ namespace App.Rendering
 			// drawn afterwards.
 			Gl.glDisable(Gl.GL_LIGHTING);
 			Gl.glDisable(Gl.GL_DEPTH_TEST);
-			Gl.glDisable(Gl.GL_DEPTH_WRITEMASK);
+			Gl.glDepthMask(Gl.GL_FALSE);
 
 			Gl.glDisable(Gl.GL_CULL_FACE);
 
@@ -465,7 +465,7 @@ namespace App.Rendering
 				if (textureId < 0)
 				{
 					Gl.glEnable(Gl.GL_DEPTH_TEST);
-					Gl.glEnable(Gl.GL_DEPTH_WRITEMASK);
+					Gl.glDepthMask(Gl.GL_TRUE);
 					Gl.glEnable(Gl.GL_CULL_FACE);
 
 					return;
@@ -501,7 +501,7 @@ namespace App.Rendering
 			}
 
 			Gl.glEnable(Gl.GL_DEPTH_TEST);
-			Gl.glEnable(Gl.GL_DEPTH_WRITEMASK);
+			Gl.glDepthMask(Gl.GL_TRUE);
 			Gl.glEnable(Gl.GL_CULL_FACE);
 		}
 		#endregion
@@ -1088,11 +1088,12 @@ namespace App.Rendering
 			int[] errorFlag = new int[1];
 			errorFlag[0] = 0;
 			Gl.glGetShaderiv(shader, Gl.GL_COMPILE_STATUS, errorFlag);
-			// A failed compile returns -1 after logging, and the shader object is not deleted
+			// A failed compile returns -1 after logging, and the shader object is deleted
 			// here.
 			if (errorFlag[0] == Gl.GL_FALSE)
 			{
 				ReportShaderLog(shader, "CompileShader()");
+				Gl.glDeleteShader(shader);
 				return -1;
 			}
 			return shader;
