@@ -5,7 +5,7 @@ namespace App.Rendering {
     internal partial class SceneGraphRenderer : SceneRenderer {
         /// <summary>
         /// Returns -1 when the link status query reports failure, after logging the program's log.
-        /// The shaders stay attached and are not deleted here.
+        /// The failed program is deleted; the shaders themselves are not deleted here.
         /// </summary>
         private int LinkProgram2(int vertexShader, int fragmentShader) {
             int program = Tao.OpenGl.Gl.glCreateProgram();
@@ -17,6 +17,7 @@ namespace App.Rendering {
             Tao.OpenGl.Gl.glGetProgramiv(program, 35714, status);
             if (status[0] == 0) {
                 this.ReportProgramLog(program, "LinkProgram()");
+                Tao.OpenGl.Gl.glDeleteProgram(program);
                 return -1;
             }
             return program;
@@ -283,6 +284,8 @@ namespace App.Rendering {
             Tao.OpenGl.Gl.glUseProgram(program);
             this.SetUniform(program, "tex", 0);
             Tao.OpenGl.Gl.glBindTexture(3553, textureId);
+            Tao.OpenGl.Gl.glTexParameteri(3553, 10242, 10497);
+            Tao.OpenGl.Gl.glTexParameteri(3553, 10243, 10497);
             if (backgroundImage.AlphaChannel) {
                 Tao.OpenGl.Gl.glEnable(3042);
                 Tao.OpenGl.Gl.glBlendFunc(771, 770);
