@@ -155,6 +155,7 @@ namespace App.Rendering {
 
 
 			// *********** Generate ShadowMap Texture ************
+			bool sceneIsEmpty = false;
 			try {
 				GLEnum.glBindTexture(GL_TEXTURE_2D, 0);
 				GLEnum.glBindTexture(GL_TEXTURE_CUBE_MAP, 0);
@@ -185,6 +186,7 @@ namespace App.Rendering {
 				// An empty scene has no bounds to fit a light frustum to. Returning here still
 				// goes through the finally block, so the GL state is restored.
 				if (radius < 1e-8) { // Scene is empty.
+					sceneIsEmpty = true;
 					return -1;
 				}
 
@@ -681,7 +683,7 @@ namespace App.Rendering {
 				sm.lightView = LightView;
 				sm.lightProjection = LightProjection;
 				sm.lightFarPlane = LightZfar;
-				sm.needsUpdate = false;
+				sm.needsUpdate = sceneIsEmpty;
 			}
 		}
 
@@ -857,6 +859,7 @@ namespace App.Rendering {
 					#endregion
 
 					#region text
+					if (position0 == null || position1 == null) continue;
 					// Distance is measured between world positions and multiplied by m.Factor.
 					// Format "F" gives two decimals under the current culture.
 					double distance = m.Position1.Transformed(m.Node1.WorldTransform.Matrix).GetDistanceTo(m.Position2.Transformed(m.Node2.WorldTransform.Matrix)) * m.Factor; 
@@ -907,7 +910,7 @@ namespace App.Rendering {
 			#region The Holy Grail - renders lines in world space.
 			bool placedOntop = false;
 			float linewidth = 1.0F;
-			System.Drawing.Color previousselectedcolor = Color.FromArgb(255, 255, 255, 255);
+			System.Drawing.Color previousselectedcolor = Color.Empty;
 
 			// Loop through all the lines in the scene.
 			GLEnum.glBegin(Tao.OpenGl.Gl.GL_LINES);
@@ -938,7 +941,7 @@ namespace App.Rendering {
 				}
 
 				// The uniform is likewise only changed outside a glBegin/glEnd pair. The initial
-				// white means a white first line sets no colour and keeps the current one.
+				// empty colour matches no line colour, so the first line always sets it.
 				if (lc != previousselectedcolor) {
 					GLEnum.glEnd();
 					this.SetUniform(shader, "fixedColor", new Color4(lc));
