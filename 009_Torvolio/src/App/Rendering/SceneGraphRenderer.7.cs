@@ -1041,10 +1041,10 @@ namespace App.Rendering
 
                             Gl.glTranslated(-ghostOffset.x, -ghostOffset.y, -ghostOffset.z);
                             // The ghost copy is drawn at half the material's opacity; the
-                            // transparency uniform keeps this value for later objects until the
-                            // material is loaded again.
+                            // transparency uniform is set back to the full value afterwards.
                             SetUniform(idx, "transparency", alpha * 0.5);
                             Gl.glDrawArrays(Gl.GL_TRIANGLES, 0, list.FaceCount * 3);
+                            SetUniform(idx, "transparency", alpha);
                         }
                         Gl.glPopMatrix();
                     }
