@@ -938,6 +938,7 @@ namespace App.Rendering
 				{
 					glProperties.CanDoVertexBufferObjects = false;
 					DrawDisplayList(dataTrialangles);
+					return;
 				}
 			}
 
@@ -971,6 +972,7 @@ namespace App.Rendering
 					this.useElementArrays = false;
 
 					this.DrawDisplayList(dataTrialangles);
+					return;
 				}
 			}
 			if (this.useElementArrays == false)
