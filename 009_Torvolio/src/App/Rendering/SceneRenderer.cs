@@ -1620,8 +1620,8 @@ namespace App.Rendering
         public virtual Vector3 DCtoWC3(Vector3 devicePoint)
         {
             var v = new Vector3(devicePoint);
-            // Flips the row the same way GetRay does before mapping back to -1..1.
-            v.y = viewHeight - v.y - 1;
+            // Flips the row about the integer center used by WCtoDC3 before mapping back to -1..1.
+            v.y = 2 * (viewHeight / 2) - v.y;
             v.x = v.x - viewWidth / 2;
             v.y = v.y - viewHeight / 2;
             v.x = v.x / (viewWidth / 2);
