@@ -56,7 +56,7 @@ namespace Lighting
 
 			base.CopyFrom(sourceNode, cloneMaterials, cloneTextures);
 
-			this.enabled = ((ILightNode)sourceNode).Enabled;
+			this.enabled = (sourceNode is LightNode) ? ((LightNode)sourceNode).enabled : ((ILightNode)sourceNode).Enabled;
 			this.intensity = ((ILightNode)sourceNode).Intensity;
 			this.ambientIntensity = ((ILightNode)sourceNode).AmbientIntensity;
 			// The vectors are cloned so the two lights do not share mutable Position or Direction
