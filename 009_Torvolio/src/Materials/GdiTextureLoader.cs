@@ -76,17 +76,21 @@ namespace Materials
 
 					WebRequest request =  System.Net.WebRequest.Create(fileName);
 					request.Timeout = 2000; // 2 sec
-					WebResponse response = request.GetResponse();
-					// put the parts together
-					fsi = new MemoryStream();
-					Stream responseStream = response.GetResponseStream();
-					byte[] data = new byte[4096];
-					int bytes = 0;
-					do
+					using (WebResponse response = request.GetResponse())
 					{
-						bytes = responseStream.Read(data, 0, 4096);
-						fsi.Write(data, 0, bytes);
-					} while(bytes > 0);
+						// put the parts together
+						fsi = new MemoryStream();
+						using (Stream responseStream = response.GetResponseStream())
+						{
+							byte[] data = new byte[4096];
+							int bytes = 0;
+							do
+							{
+								bytes = responseStream.Read(data, 0, 4096);
+								fsi.Write(data, 0, bytes);
+							} while(bytes > 0);
+						}
+					}
 					fsi.Seek(0, System.IO.SeekOrigin.Begin);
 				}
 				else if(File.Exists(fileName))
@@ -120,15 +124,17 @@ namespace Materials
 			try
 			{
 				// A stream that cannot be decoded throws here and leads to a null result.
-				Bitmap img = new Bitmap(inStream);
-				if(success)
+				using (Bitmap img = new Bitmap(inStream))
 				{
-					t = SceneManager.CreateBaseTexture();
-					if(t == null || !success)
-						return null;
+					if(success)
+					{
+						t = SceneManager.CreateBaseTexture();
+						if(t == null || !success)
+							return null;
 
-					t.CreateFromImage(img);
-					img.Dispose();
+						t.CreateFromImage(img);
+						img.Dispose();
+					}
 				}
 			}
 			catch
