@@ -90,10 +90,11 @@ namespace Materials
 			if(inStream == null)
 				throw new BaseArgumentNullException("inStream");
 			bool success = true;
+			Bitmap b = null;
 
 			try
 			{
-				Bitmap b = tex.CreateBitmap();
+				b = tex.CreateBitmap();
 				if(b == null)
 					success = false;
 				else
@@ -114,6 +115,8 @@ namespace Materials
 			}
 			catch
 			{
+				if(b != null)
+					b.Dispose();
 				success = false;
 			}
 			if(!success)
