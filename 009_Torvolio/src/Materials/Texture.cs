@@ -260,8 +260,8 @@ namespace Materials
 				BitmapData data = image.LockBits(
 					new Rectangle(0, 0, width, height),
 					ImageLockMode.ReadWrite, PixelFormat.Format8bppIndexed);
-				// Like the 32-bit path, this assumes the rows are not padded, so the stride equals
-				// the width.
+				// Rows are padded to a multiple of four bytes, so the padding is skipped at the end
+				// of each row.
 				int length = (data.Height * data.Width);
 				unsafe
 				{
@@ -271,6 +271,8 @@ namespace Materials
 						// to internal format AARRGGBB
 						this.imgData[i] = (uint)map[*bmpIdx];
 						bmpIdx++;
+						if ((i + 1) % width == 0)
+							bmpIdx += data.Stride - width;
 					}
 					image.UnlockBits(data);
 				}
