@@ -555,6 +555,8 @@ namespace SceneControls
 		{
 			// Lock renderer
 			SceneManager.GetRenderLock();
+			try
+			{
 
 
 			// Get a list of objects that are added due to the added base node
@@ -636,10 +638,12 @@ namespace SceneControls
 				// list.
 				r.ObjectAddedToSceneGraph(displayListsToAdd);
 			}
-
-
+			}
+			finally
+			{
 			// Release renderer
 			SceneManager.ReleaseRenderLock();
+			}
 		}
 
 		/// <summary>
@@ -650,6 +654,8 @@ namespace SceneControls
 		{
 			// Lock renderer
 			SceneManager.GetRenderLock();
+			try
+			{
 
 
 			// Get a list of objects that are removed
@@ -751,10 +757,12 @@ namespace SceneControls
 			// Don't listen to bounds change events
 			node.BoundsChanged -= NodeBoundsChanged;
 			mUpdateBounds = true;
-
-
+			}
+			finally
+			{
 			// Release renderer
 			SceneManager.ReleaseRenderLock();
+			}
 		}
 
 		/// <summary>
@@ -845,6 +853,10 @@ namespace SceneControls
 
 			// Clear renderable objects
 			mDrawableObjects.Clear();
+			foreach (ISceneNode root in mObjects)
+			{
+				GetDrawableObjectUpdateList(root, mDrawableObjects);
+			}
 
 
 			// Update bounds
