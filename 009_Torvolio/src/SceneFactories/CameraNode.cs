@@ -51,9 +51,9 @@ namespace SceneFactories {
 				return this.position.x;
 			}
 			set {
-				// The check compares the new coordinate with the current position, so changes
-				// under 0.001 are dropped, not moves onto the target.
-				if( new Vector3( value, this.position.y, this.position.z ).GetDistanceTo( this.position ) < 0.001 ) {
+				// The check compares the new position with the target, so moves closer than
+				// 0.001 to the target are dropped.
+				if( new Vector3( value, this.position.y, this.position.z ).GetDistanceTo( this.target ) < 0.001 ) {
 					return;
 				}
 				this.position.x = value;
@@ -66,7 +66,7 @@ namespace SceneFactories {
 				return this.position.y;
 			}
 			set {
-				if( new Vector3( this.position.x, value, this.position.z ).GetDistanceTo( this.position ) < 0.001 ) {
+				if( new Vector3( this.position.x, value, this.position.z ).GetDistanceTo( this.target ) < 0.001 ) {
 					return;
 				}
 				this.position.y = value;
@@ -79,7 +79,7 @@ namespace SceneFactories {
 				return this.position.z;
 			}
 			set {
-				if( new Vector3( this.position.x, this.position.y, value ).GetDistanceTo( this.position ) < 0.001 ) {
+				if( new Vector3( this.position.x, this.position.y, value ).GetDistanceTo( this.target ) < 0.001 ) {
 					return;
 				}
 				this.position.z = value;
