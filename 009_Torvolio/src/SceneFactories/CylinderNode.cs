@@ -257,8 +257,8 @@ namespace SceneFactories {
 					c1 = Math.Cos( x * stepDeg );
 					c2 = Math.Cos( ( x + 1 ) * stepDeg );
 
-					// This seam check has no 1e-5 tolerance, unlike the hull and top cap.
-					if( ( x == this.rotationSteps - 1 ) && ( this.thetaMax >= 2 * Math.PI ) ){
+					// This seam check uses the same 1e-5 tolerance as the hull and top cap.
+					if( ( x == this.rotationSteps - 1 ) && ( this.thetaMax >= 2 * Math.PI - 1e-5 ) ){
 						s2 = Math.Sin( 0 );
 						c2 = Math.Cos( 0 );
 					}
