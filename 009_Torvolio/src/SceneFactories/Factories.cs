@@ -40,6 +40,10 @@ namespace SceneFactories
 			get { return referencedNode; }
 			set
 			{
+				// A reference to a reference is collapsed one level to that reference's target.
+				// Chains longer than one level are not followed further.
+				if (value != null && value is ISceneNodeReference)
+					value = ((ISceneNodeReference)value).ReferencedNode;
 				if (referencedNode == value) return;
 				if (referencedNode != null)
 				{
@@ -50,10 +54,6 @@ namespace SceneFactories
 					SceneManager.DisposeSceneNode(node);
 				}
 				referencedNode = value;
-				// A reference to a reference is collapsed one level to that reference's target.
-				// Chains longer than one level are not followed further.
-				if (referencedNode != null && referencedNode is ISceneNodeReference)
-					referencedNode = ((ISceneNodeReference)referencedNode).ReferencedNode;
 				// Bounds are derived from the target, so they become stale whenever the target
 				// changes.
 				InvalidateBounds(true);
