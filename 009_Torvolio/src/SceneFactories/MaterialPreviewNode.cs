@@ -186,10 +186,10 @@ namespace SceneFactories
 			double lz = gsize / 2;
 			// Three quads form a floor and two back walls meeting at a corner; each quad takes
 			// four vertices, then AddFace closes it.
-			this.ground.AddVertex(lx, -lz, -ly, 0, 0, -1, 1, 1);
-			this.ground.AddVertex(lx, lz, -ly, 0, 0, -1, 0, 1);
-			this.ground.AddVertex(-lx, lz, -ly, 0, 0, -1, 0, 0);
-			this.ground.AddVertex(-lx, -lz, -ly, 0, 0, -1, 1, 0);
+			this.ground.AddVertex(lx, -lz, -ly, 0, 0, 1, 1, 1);
+			this.ground.AddVertex(lx, lz, -ly, 0, 0, 1, 0, 1);
+			this.ground.AddVertex(-lx, lz, -ly, 0, 0, 1, 0, 0);
+			this.ground.AddVertex(-lx, -lz, -ly, 0, 0, 1, 1, 0);
 			this.ground.AddFace();
 			this.ground.AddVertex(lx, lz, ly, 0, -1, 0, 0, 0);
 			this.ground.AddVertex(-lx, lz, ly, 0, -1, 0, 1, 0);
