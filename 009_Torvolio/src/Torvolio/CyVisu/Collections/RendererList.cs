@@ -474,8 +474,8 @@ namespace Torvolio.CyVisu.Collections
 			// until every check passes, so a duplicate leaves the list unchanged.
 			if (this._data.IsUnique)
 			{
-				foreach (var item in items)
-					CheckUnique(item);
+				for (var i = 0; i < count; ++i)
+					CheckUnique(items[i]);
 			}
 			// The capacity is raised only when the new total does not fit. Example: with 16 slots,
 			// 10 used and 8 added, EnsureCapacity(18) is called and the array grows to 32.
