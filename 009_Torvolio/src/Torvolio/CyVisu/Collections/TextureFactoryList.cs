@@ -694,8 +694,8 @@ namespace Torvolio.CyVisu.Collections {
                 {
                     // Each element is compared only with what the list already holds, not with the
                     // others in the same batch.
-                    foreach( var v in array )
-                        CheckUnique(v);
+                    for( int i = 0; i < count; i++ )
+                        CheckUnique(array[i]);
                 }
             
             // Growth reaches at least Count + count in one step. For example, Count 10, adding 30
