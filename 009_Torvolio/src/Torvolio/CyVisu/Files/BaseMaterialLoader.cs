@@ -104,19 +104,23 @@ namespace Torvolio.CyVisu.Files
               WebRequest req = WebRequest.Create(fileName);
               // Network reads give up after 2000 ms.
               req.Timeout = 2000;
-              WebResponse response = req.GetResponse();
-              lStream = new MemoryStream();
-              Stream str = response.GetResponseStream();
-              byte[] lBuffer = new byte[4096];
-              int    lCount  = 0;
-              // The response is buffered fully into memory because the stream loader needs a
-              // stream it can rewind; it is set back to position 0 after the copy.
-              do
+              using (WebResponse response = req.GetResponse())
                 {
-                  lCount = str.Read(lBuffer, 0, 4096);
-                  lStream.Write(lBuffer, 0, lCount);
+                  lStream = new MemoryStream();
+                  using (Stream str = response.GetResponseStream())
+                    {
+                      byte[] lBuffer = new byte[4096];
+                      int    lCount  = 0;
+                      // The response is buffered fully into memory because the stream loader needs a
+                      // stream it can rewind; it is set back to position 0 after the copy.
+                      do
+                        {
+                          lCount = str.Read(lBuffer, 0, 4096);
+                          lStream.Write(lBuffer, 0, lCount);
+                        }
+                      while (lCount > 0);
+                    }
                 }
-              while (lCount > 0);
               lStream.Seek(0, SeekOrigin.Begin);
             }
           else
