@@ -188,9 +188,10 @@ namespace Torvolio.CyVisu.Files
                 {
                   // A preview failure is swallowed here and the file is written without the
                   // preview.
+                  Bitmap lBmp = null;
                   try
                     {
-                      Bitmap lBmp = SceneManager.CreatePreviewForMaterial(mat, this.mPreviewWidth, this.mPreviewHeight);
+                      lBmp = SceneManager.CreatePreviewForMaterial(mat, this.mPreviewWidth, this.mPreviewHeight);
                       if (lBmp == null)
                         throw new IOException();
 
@@ -216,8 +217,8 @@ namespace Torvolio.CyVisu.Files
                         throw new IOException();
                       lTorvolioFile.Chunks.Add(lMat);
                       
-                      // Not reached if a preview step throws, so the bitmap is then left
-                      // undisposed.
+                      // Not reached if a preview step throws; the finally below then disposes
+                      // the bitmap.
                       lBmp.Dispose();
                     }
                   catch
@@ -225,6 +226,11 @@ namespace Torvolio.CyVisu.Files
                       // we continue if we haven't been able to write the preview
                       // picture since it is obviously the only thing node that can't
                       // be written!
+                    }
+                  finally
+                    {
+                      if (lBmp != null)
+                        lBmp.Dispose();
                     }
                 }
               
