@@ -269,7 +269,7 @@ namespace Torvolio.CyVisu.Files
                 string objName = this.objectName;
                 // A blank configured name falls back to the node's own name only for a single
                 // node; with several nodes the name entry keeps the empty or null value.
-                if ((string.IsNullOrEmpty(objName)) && (objs.Count == 1))
+                if ((string.IsNullOrEmpty(objName)) && (objs.Count == 1) && (objs[0] != null))
                     objName = objs[0].Name;
 
                 // add files information to global dictionary
