@@ -1140,6 +1140,7 @@ namespace Torvolio.CyVisu.Files {
 						if (result.NormalMap != null) nrmID = result.NormalMap.GUID;
 						stringID = result.NameGUID;
 						alreadyLoaded = true;
+						theChunk.Close();
 						return result;
 					}
 				}
@@ -1256,6 +1257,8 @@ namespace Torvolio.CyVisu.Files {
 						if (fileTypeCategory == FileTypeCategoryType.Unknown || fullPath == null) {
 							fullPath = IOManager.IORegistry[CyFileType.Texture].DefaultPaths.GetAbsolutePath(tex.Name);
 						}
+					} else if (File.Exists(tex.Name)) {
+						fullPath = tex.Name;
 					}
 					bool pathFound = (fullPath != null);
 
