@@ -106,14 +106,14 @@ namespace Torvolio.CyVisu.Files
                 this.toolTipImage = null;
             }
             // Layouts before version 3 stored plain strings. Empty strings are skipped so the
-            // getters still return String.Empty without a stored entry. Product is keyed by
-            // cultureLCID, but the remaining fields are keyed by the current culture at load time.
+            // getters still return String.Empty without a stored entry. All of these fields are
+            // keyed by the current culture at load time.
             if(this.infoVersion < 3)
             {
                 string keyContent = info.GetString("product");
                 if(!String.IsNullOrEmpty(keyContent))
                 {
-                    this.product.Add(this.cultureLCID, keyContent);
+                    this.product.Add(Torvolio.PrilaZo.Globalization.Dictionary.CurrentCultureLCID, keyContent);
                 }
                 keyContent = info.GetString("productLink");
                 if(!String.IsNullOrEmpty(keyContent))
@@ -371,11 +371,11 @@ namespace Torvolio.CyVisu.Files
                 return this.toolTipImage;
             }
             // The previous image is disposed before the new one is stored, so a caller must not
-            // keep using an image it handed in earlier. Assigning the same instance again disposes
-            // the image that is then stored.
+            // keep using an image it handed in earlier. Assigning the same instance again leaves
+            // the stored image undisposed.
             set
             {
-                if(this.toolTipImage != null)
+                if(this.toolTipImage != null && !object.ReferenceEquals(this.toolTipImage, value))
                 {
                     this.toolTipImage.Dispose();
                 }
