@@ -68,13 +68,14 @@ namespace Torvolio.CyVisu.Files
         }
         /// <summary>
         /// This only increments the count and returns the same instance; the entry is not cloned.
-        /// Unlike Get and Release, the count changes outside the lock.
+        /// As in Get and Release, the count changes under the lock.
         /// </summary>
         public ICachedSceneNode CopySceneNodeRef(ICachedSceneNode cachedSceneNode)
         {
             SceneNodeCacheEntry cachedObj = cachedSceneNode as SceneNodeCacheEntry;
             if (cachedObj != null)
-                cachedObj.ReferenceCount++;
+                lock (cachedobjects)
+                    cachedObj.ReferenceCount++;
 
             return cachedSceneNode;
         }
@@ -83,13 +84,12 @@ namespace Torvolio.CyVisu.Files
             SceneNodeCacheEntry cachedObj = cachedSceneNode as SceneNodeCacheEntry;
             if (cachedObj != null)
             {
-                // The decrement runs outside the lock, so concurrent releases of the same entry
-                // may race. At zero or below the entry is removed by its original key and its node
-                // is disposed.
-                cachedObj.ReferenceCount--;
-                if (cachedObj.ReferenceCount <= 0)
+                // The decrement runs under the lock, as do Get and Copy. At zero or below the
+                // entry is removed by its original key and its node is disposed.
+                lock (cachedobjects)
                 {
-                    lock (cachedobjects)
+                    cachedObj.ReferenceCount--;
+                    if (cachedObj.ReferenceCount <= 0)
                     {
                         cachedobjects.Remove(cachedSceneNode.FileName);
 
