@@ -503,6 +503,7 @@ namespace Torvolio.CyVisu.Geometry
 			if (snipVertices.Count < 3)
 			{
 				snipVertices.Reset();
+				polyline?.Contours.Clear();
 				return;
 			}
 
@@ -515,7 +516,10 @@ namespace Torvolio.CyVisu.Geometry
 
 			// at least one contour left?
 			if (polyline.ContourCount == 0)
+			{
+				snipVertices.Reset();
 				return;
+			}
 
 			// check for NaN values!
 			for (int v = 0; v < snipVertices.Count; v++)
