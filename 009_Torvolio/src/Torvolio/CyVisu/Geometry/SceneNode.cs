@@ -426,7 +426,7 @@ namespace Torvolio.CyVisu.Geometry
 			}
 			set
 			{
-				_guid = new Guid(value);
+				GUID = new Guid(value);
 			}
 		}
 
@@ -699,7 +699,7 @@ namespace Torvolio.CyVisu.Geometry
 			Name = sourceNode.Name;
 
 			// First let's remove all current children
-			_parent = null;
+			Parent = null;
 
 			if (_children != null)
 			{
@@ -951,8 +951,11 @@ namespace Torvolio.CyVisu.Geometry
 			if (!Visible)
 				return false;
 
-			// Only the bounds are refreshed here, not the world transform. The ray test relies on
-			// _cachedWorldTransform already being current.
+			// The world transform and the bounds are refreshed here, as the ray test relies on
+			// _cachedWorldTransform being current.
+			if (_worldTransformDirty)
+				CalcWorldTransform();
+
 			if (_worldBoundsDirty)
 				CalcWorldBounds();
 
@@ -992,6 +995,9 @@ namespace Torvolio.CyVisu.Geometry
 			face = -1;
 			if (!Visible)
 				return false;
+
+			if (_worldTransformDirty)
+				CalcWorldTransform();
 
 			if (_worldBoundsDirty)
 				CalcWorldBounds();
