@@ -140,8 +140,8 @@ namespace Torvolio.CyVisu.Geometry
 		{
 			base.UpdateGeometry();
 
-			// Each row spans Tau/rotationSteps of latitude, so half as many rows cover the half
-			// turn from pole to pole. With 32 steps there are 16 rows, each about 0.196 radians.
+			// Each row spans PI/steps2 of latitude, so steps2 rows cover the half turn from pole
+			// to pole. With 32 steps there are 16 rows, each about 0.196 radians.
 			int steps2 = rotationSteps / 2;
 			double deltaS = 1.0 / rotationSteps;
 			double deltaT = 1.0 / steps2;
@@ -165,11 +165,11 @@ namespace Torvolio.CyVisu.Geometry
 			{
 				// Latitude starts at -PI/2, so row 0 touches one pole and the last row touches the
 				// other.
-				double theta1 = ((i * Tau) / rotationSteps) - (System.Math.PI / 2.0);
+				double theta1 = ((i * System.Math.PI) / steps2) - (System.Math.PI / 2.0);
 				double cosTheta1 = System.Math.Cos(theta1);
 				double sinTheta1 = System.Math.Sin(theta1);
 
-				double theta2 = (((i + 1) * Tau) / rotationSteps) - (System.Math.PI / 2.0);
+				double theta2 = (((i + 1) * System.Math.PI) / steps2) - (System.Math.PI / 2.0);
 				double cosTheta2 = System.Math.Cos(theta2);
 				double sinTheta2 = System.Math.Sin(theta2);
 
