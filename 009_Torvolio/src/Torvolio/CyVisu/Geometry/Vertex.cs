@@ -236,16 +236,9 @@ namespace Torvolio.CyVisu.Geometry
 		/// </summary>
 		public override int GetHashCode()
 		{
-			// Raw field hashes are XOR-ed, but Equals allows a tolerance. Vertices that are equal
-			// within Eps0 can therefore hash differently, so hash-based lookups may miss them.
-			return x.GetHashCode() ^
-					y.GetHashCode() ^
-					z.GetHashCode() ^
-					u.GetHashCode() ^
-					v.GetHashCode() ^
-					nx.GetHashCode() ^
-					ny.GetHashCode() ^
-					nz.GetHashCode();
+			// Equals allows a tolerance that is not transitive, so no field-based hash can agree
+			// with it. A constant hash keeps vertices that are equal within Eps0 in one bucket.
+			return 0;
 		}
 
 		/// <summary>
