@@ -431,8 +431,8 @@ namespace Torvolio.CyVisu.Geometry
 		public int IndexOfSorted(ref Vertex vtx)
 		{
 			// Lower-bound search over the full comparison order, with the fixed tolerance Eps0. An
-			// empty array still reads slot 0.
-			int left = 0, right = count - 1, mid;
+			// empty array reads no slot.
+			int left = 0, right = count, mid;
 			while (left < right)
 			{
 				mid = (left + right) >> 1;
@@ -441,7 +441,7 @@ namespace Torvolio.CyVisu.Geometry
 				else
 					left = mid + 1;
 			}
-			if (Compare(left, ref vtx) == 0)
+			if (left < count && Compare(left, ref vtx) == 0)
 				return left;
 			// If there is no match, the result is the complement of the insertion point, which is
 			// always negative.
