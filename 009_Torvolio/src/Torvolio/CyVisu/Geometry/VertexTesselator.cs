@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Runtime.InteropServices;
 using Tao.OpenGl;
 
@@ -112,6 +113,7 @@ namespace Torvolio.CyVisu.Geometry
                   lVert[7] = lV.v;
                   // The same array goes in as the coordinates and as the user data handed back to
                   // privOnVertex, so one record carries both.
+                  this.mPinned.Add(GCHandle.Alloc(lVert, GCHandleType.Pinned));
                   Glu.gluTessVertex(lTess, lVert, lVert);
                 }
             } // for P
@@ -121,6 +123,9 @@ namespace Torvolio.CyVisu.Geometry
       // returns, and the tessellator is deleted only afterwards.
       Glu.gluTessEndPolygon(lTess);
       Glu.gluDeleteTess(lTess);
+      foreach (GCHandle lH in this.mPinned)
+        lH.Free();
+      this.mPinned.Clear();
     }
 
     /// <summary>
@@ -156,9 +161,9 @@ namespace Torvolio.CyVisu.Geometry
         lP[1] = ((double*)coords)[1];
         lP[2] = ((double*)coords)[2];
         // normals and texture coordinates
-        lP[3] = ((float*)weight)[0] * ((double*)vertex_data)[3] + ((float*)weight)[1] * ((double*)vertex_data)[3] + ((float*)weight)[2] * ((double*)vertex_data)[3] + ((float*)weight)[3] * ((double*)vertex_data)[3];
-        lP[4] = ((float*)weight)[0] * ((double*)vertex_data)[4] + ((float*)weight)[1] * ((double*)vertex_data)[4] + ((float*)weight)[2] * ((double*)vertex_data)[4] + ((float*)weight)[3] * ((double*)vertex_data)[4];
-        lP[5] = ((float*)weight)[0] * ((double*)vertex_data)[5] + ((float*)weight)[1] * ((double*)vertex_data)[5] + ((float*)weight)[2] * ((double*)vertex_data)[5] + ((float*)weight)[3] * ((double*)vertex_data)[5];
+        lP[3] = privBlend(vertex_data, weight, 3);
+        lP[4] = privBlend(vertex_data, weight, 4);
+        lP[5] = privBlend(vertex_data, weight, 5);
         // normalise normal
         double lLen = System.Math.Sqrt(lP[3] * lP[3] + lP[4] * lP[4] + lP[5] * lP[5]);
         // A zero-length blended normal is kept as it is rather than divided by zero.
@@ -168,15 +173,28 @@ namespace Torvolio.CyVisu.Geometry
             lP[4] /= lLen;
             lP[5] /= lLen;
           }
-        lP[6]      = ((float*)weight)[0] * ((double*)vertex_data)[6] + ((float*)weight)[1] * ((double*)vertex_data)[6] + ((float*)weight)[2] * ((double*)vertex_data)[6] + ((float*)weight)[3] * ((double*)vertex_data)[6];
-        lP[7]      = ((float*)weight)[0] * ((double*)vertex_data)[7] + ((float*)weight)[1] * ((double*)vertex_data)[7] + ((float*)weight)[2] * ((double*)vertex_data)[7] + ((float*)weight)[3] * ((double*)vertex_data)[7];
-        // outData receives a pointer into a managed array, and that pinning ends when the fixed
-        // block closes.
-        fixed (void* voidPt = lP)
-          {
-            outData[0] = new IntPtr(voidPt);
-          }
+        lP[6]      = privBlend(vertex_data, weight, 6);
+        lP[7]      = privBlend(vertex_data, weight, 7);
+        // outData receives a pointer into a managed array that stays pinned until the
+        // tessellation ends.
+        GCHandle lHandle = GCHandle.Alloc(lP, GCHandleType.Pinned);
+        this.mPinned.Add(lHandle);
+        outData[0] = lHandle.AddrOfPinnedObject();
       }
+    }
+
+    /// <summary>
+    /// Weighted sum of one field over the (up to four) source records.
+    /// </summary>
+    private static unsafe double privBlend(IntPtr vertex_data, IntPtr weight, int Field)
+    {
+      double** lData = (double**)vertex_data;
+      float*   lW    = (float*)weight;
+      double   lSum  = 0.0;
+      for (int lI = 0; lI < 4; lI++)
+        if (lData[lI] != null)
+          lSum += lW[lI] * lData[lI][Field];
+      return lSum;
     }
 
     /// <summary>
@@ -328,5 +346,10 @@ namespace Torvolio.CyVisu.Geometry
     /// The result vertices. Empty (not null!) at the beginning.
     /// </summary>
     private VertexArray mResult       = new VertexArray();
+    /// <summary>
+    /// Handles of the records kept pinned while glu32 holds pointers to them.
+    /// </summary>
+    [NonSerialized]
+    private List<GCHandle> mPinned    = new List<GCHandle>();
   }
 }
