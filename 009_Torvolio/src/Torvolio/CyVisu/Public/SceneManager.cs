@@ -698,6 +698,7 @@ namespace Torvolio.CyVisu.Public
 			{
 				if (PathListItem.IsRelativePath(fileName))
 				{
+					string requestedName = fileName;
 					// this is added for support of custom search paths
 					if ( fileTypeCategory == FileTypeCategoryType.Image )
 					{
@@ -711,7 +712,7 @@ namespace Torvolio.CyVisu.Public
 					// fallback to default search paths
 					if ( fileTypeCategory == FileTypeCategoryType.None || fileName == null )
 					{
-						fileName = IOManager.IORegistry[CyFileType.Texture].DefaultPaths.GetAbsolutePath(fileName);
+						fileName = IOManager.IORegistry[CyFileType.Texture].DefaultPaths.GetAbsolutePath(requestedName);
 					}
 				}
 				
@@ -1937,6 +1938,7 @@ namespace Torvolio.CyVisu.Public
 		/// </summary>
 		public static Bitmap CreatePreviewForObject(ISceneNodeList theNodes, int width, int height)
 		{
+			RayTracingRenderer rd = null;
 			try
 			{
 				// create a scene graph
@@ -1983,7 +1985,7 @@ namespace Torvolio.CyVisu.Public
                 dirlight4.CastsShadows = false;
 
                 // create an image renderer
-				RayTracingRenderer rd = (RayTracingRenderer)CreateRenderer("RendererImage");
+				rd = (RayTracingRenderer)CreateRenderer("RendererImage");
 				// The image renderer is run without a window handle, so all output goes to its
 				// Target bitmap.
 				rd.GotWindow(IntPtr.Zero);
@@ -2020,7 +2022,7 @@ namespace Torvolio.CyVisu.Public
 					// object to be rendered to warrant a sufficient back clip distance;
 					// since it takes the smaller screen dimension it should be
 					// always valid for the larger one as well
-					double projsz = wh*Math.Sqrt(r*r*5.5d);	// 5.5 = 2^2 + 1^2 + 1/2^2 + (1/3)^2 with w/h = 1/2	
+					double projsz = Math.Sqrt(r*r*5.5d)/wh;	// 5.5 = 2^2 + 1^2 + 1/2^2 + (1/3)^2 with w/h = 1/2	
 					// The camera is placed along +Y from the sphere centre, and SetPhiPsi then
 					// turns it to the fixed preview viewing angles.
 					cam.Position = new Vector3( c.x, c.y+projsz, c.z);
@@ -2044,11 +2046,19 @@ namespace Torvolio.CyVisu.Public
 				{
 					sg.RemoveObject(node);
 				}
+				// the lights and the camera were only needed for this preview
+				ms_sceneNodes.Remove(ambient.GUID);
+				ms_sceneNodes.Remove(dirlight1.GUID);
+				ms_sceneNodes.Remove(dirlight2.GUID);
+				ms_sceneNodes.Remove(dirlight3.GUID);
+				ms_sceneNodes.Remove(dirlight4.GUID);
+				ms_sceneNodes.Remove(cam.GUID);
 				
 				return retImage;
 			}
 			catch
 			{
+				DisposeRenderer(rd);
 				return null;
 			}
 		}
@@ -2100,8 +2110,10 @@ namespace Torvolio.CyVisu.Public
 				rd.LostWindow();
 				DisposeRenderer(rd);
 				
-				// remove nodes from sg, so they won't be disposed ...
+				// the preview node, its children and the camera were only needed for this preview
 				sg.RemoveObject(node);
+				DisposeSceneNode(node);
+				ms_sceneNodes.Remove(cam.GUID);
                 
 				return retImage;
 			}
@@ -2170,8 +2182,10 @@ namespace Torvolio.CyVisu.Public
                 rd.LostWindow();
                 DisposeRenderer(rd);
 
-                // remove nodes from sg, so they won't be disposed ...
+                // the preview node, its children and the camera were only needed for this preview
                 sg.RemoveObject(node);
+                DisposeSceneNode(node);
+                ms_sceneNodes.Remove(cam.GUID);
                 
 				return resultImages;
 			}
@@ -2195,10 +2209,13 @@ namespace Torvolio.CyVisu.Public
 			{
 				// The critical section is created lazily on the first lock request;
 				// ReleaseRenderLock does nothing until this has happened.
-				if (ms_lockNotInitialized)
+				lock (ms_lockInitSync)
 				{
-					Kernel32Api.InitializeCriticalSection(ref ms_renderLock);
-					ms_lockNotInitialized = false;
+					if (ms_lockNotInitialized)
+					{
+						Kernel32Api.InitializeCriticalSection(ref ms_renderLock);
+						ms_lockNotInitialized = false;
+					}
 				}
 				// Every GetRenderLock must be matched by a ReleaseRenderLock on the same thread,
 				// or other threads block for ever.
@@ -2367,9 +2384,10 @@ namespace Torvolio.CyVisu.Public
 		// global render lock
 		private static Kernel32Api.CRITICAL_SECTION ms_renderLock;
 		/// <summary>
-		/// Guards the lazy set-up of ms_renderLock; this check is itself not synchronised.
+		/// Guards the lazy set-up of ms_renderLock; the set-up is synchronised on ms_lockInitSync.
 		/// </summary>
 		private static bool ms_lockNotInitialized = true;
+		private static readonly object ms_lockInitSync = new object();
 		#endregion
 	}
 }
