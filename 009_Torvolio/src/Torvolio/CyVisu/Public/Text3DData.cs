@@ -135,9 +135,9 @@ namespace Torvolio.CyVisu.Public
 			this.fontColor = fontColor;
 			this.fontStyle = theFont.Style;
 			this.isScaled = scaled;
-			// Font.Size is read in the font's own unit, while CreateFontInternally always builds
-			// with millimetres. A font given in points is therefore rebuilt at a different size.
-			this.height = theFont.Size;
+			// The size is converted from points to millimetres, the unit CreateFontInternally
+			// always builds with.
+			this.height = theFont.SizeInPoints * 25.4f / 72f;
 			this.worldHeight = worldHeight;
 			this.fontCharset = theFont.GdiCharSet;
 		}
@@ -171,9 +171,15 @@ namespace Torvolio.CyVisu.Public
 			height			 = (float)		info.GetValue( "Height",				typeof( float ) );
 			worldHeight		 = (double)	info.GetValue( "WorldHeight",			typeof( double ) );
 			text			 = (string)	info.GetValue( "text",					typeof( string ) );
-			// The charset is not restored here even though GetObjectData writes "CharSet".
-			// Deserialised data therefore always ends up with charset 0.
+			// The charset is restored when "CharSet" is present; data without it keeps charset 0.
 			fontCharset		 = 0;
+			foreach ( SerializationEntry entry in info )
+			{
+				if ( entry.Name == "CharSet" )
+				{
+					fontCharset = Convert.ToByte( entry.Value );
+				}
+			}
 		}
 		#endregion
 
@@ -512,9 +518,9 @@ namespace Torvolio.CyVisu.Public
 		/// <returns>the hashcode</returns>
 		public override int GetHashCode()
 		{
-			// Mirrors Equals by hashing only the height of the active mode. This hash depends on
-			// the family's case while Equals does not, and it throws when the family name is null.
-			return fontFamilyName.GetHashCode() ^ fontColor.GetHashCode() ^ fontStyle.GetHashCode() ^
+			// Mirrors Equals by hashing only the height of the active mode. Like Equals, the family
+			// is hashed without regard to case.
+			return ( fontFamilyName == null ? 0 : StringComparer.OrdinalIgnoreCase.GetHashCode( fontFamilyName ) ) ^ fontColor.GetHashCode() ^ fontStyle.GetHashCode() ^
 				(isScaled ? worldHeight.GetHashCode() : height.GetHashCode() );  
 		}
 
@@ -560,7 +566,7 @@ namespace Torvolio.CyVisu.Public
 			info.AddValue( "Scaled",     isScaled );
 			info.AddValue( "Height",     height  );
 			info.AddValue( "WorldHeight",worldHeight );
-			// The version and charset are written but never read back by the deserialising
+			// The version is written but never read back by the deserialising
 			// constructor.
 			info.AddValue( "currentDataVersion",  currentVersion );
 			info.AddValue( "CharSet", fontCharset );
