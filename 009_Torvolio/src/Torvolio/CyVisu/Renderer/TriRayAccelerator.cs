@@ -760,9 +760,9 @@ namespace Torvolio.CyVisu.Renderer
             }
 
             // Node 0 starts as a leaf holding every triangle. The capacity starts at the triangle
-            // count and grows in AddNode when needed.
+            // count (at least 1) and grows in AddNode when needed.
             nodeCount = 1;
-            nodeCapacity = triangleCount;
+            nodeCapacity = System.Math.Max(triangleCount, 1);
             nodes = new TreeNode[nodeCapacity];
             nodes[0] = new TreeNode(axis: 3);
             nodes[0].trias = 0;
@@ -884,7 +884,7 @@ namespace Torvolio.CyVisu.Renderer
             }
 
             nodeCount = 1;
-            nodeCapacity = triangleCount;
+            nodeCapacity = System.Math.Max(triangleCount, 1);
             nodes = new TreeNode[nodeCapacity];
             nodes[0] = new TreeNode(axis: 3);
             nodes[0].trias = 0;
