@@ -198,7 +198,7 @@ namespace Torvolio.CyVisu.Public
 			// A null plane in the source stays null rather than being copied.
 			referencePlane = (l2.ReferencePlane != null) ? 
 							new Plane(l2.ReferencePlane) : null;
-			overPaint = false;
+			overPaint = l2.StayOnTop;
 			width = l2.width;
 		
 		}
