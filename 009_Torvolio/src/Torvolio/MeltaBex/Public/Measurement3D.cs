@@ -76,6 +76,10 @@ namespace Torvolio.CyVisu.Public
 			this.Label = other.Label;
 			this.Factor = other.Factor;
 			this.Selected = other.Selected;
+			this.Color = other.Color;
+			this.TextHeight = other.TextHeight;
+			this.IsAngleMeasurement = other.IsAngleMeasurement;
+			this.ShowSimpleAngleMeasurement = other.ShowSimpleAngleMeasurement;
 			// The positions are filled in place rather than replaced, so this object keeps its own
 			// vector instances.
 			this.Position1.CopyValuesFrom(other.Position1);
