@@ -114,6 +114,8 @@ namespace Torvolio.Preview
                 _Flags = _Flags | (int)CyVisuMouseEventsFlags.ControlKey;
             if ((Control.ModifierKeys & Keys.Shift) == Keys.Shift)
                 _Flags = _Flags | (int)CyVisuMouseEventsFlags.ShiftKey;
+            if (!withFlags)
+                _Flags = 0;
         }
 
         public ISceneNode TopNode
