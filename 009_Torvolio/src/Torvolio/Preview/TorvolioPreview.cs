@@ -178,9 +178,6 @@ public class TorvolioPreview : System.Windows.Forms.UserControl, ITorvolioPrevie
 		// Global Setup
 		// ============
 
-		// Enable WM_PAINT optimizations
-		CreateParams.ClassStyle|=CS_HREDRAW|CS_VREDRAW|CS_OWNDC;
-
 		// Define the style
 		SetStyle(System.Windows.Forms.ControlStyles.AllPaintingInWmPaint,true);
 		SetStyle(System.Windows.Forms.ControlStyles.Opaque,true);
@@ -284,6 +281,17 @@ public class TorvolioPreview : System.Windows.Forms.UserControl, ITorvolioPrevie
 		// Events
 		BackColorChanged+=new EventHandler(OnBackColorChanged);
 		DragOver+=new DragEventHandler(OnDragOver);
+	}
+
+	// Window class styles for WM_PAINT optimizations
+	protected override CreateParams CreateParams
+	{
+		get
+		{
+			CreateParams cp=base.CreateParams;
+			cp.ClassStyle|=CS_HREDRAW|CS_VREDRAW|CS_OWNDC;
+			return cp;
+		}
 	}
 
 	// Abort rendering by clearing the scene
@@ -397,10 +405,10 @@ public class TorvolioPreview : System.Windows.Forms.UserControl, ITorvolioPrevie
 			}
 
 			// Control category
-			using (k.CreateSubKey("}\\Implemented Categories\\{7DD95801-9882-11CF-9FA9-00AA006C42C4}")){} 
+			using (k.CreateSubKey("Implemented Categories\\{7DD95801-9882-11CF-9FA9-00AA006C42C4}")){} 
 
 			// Doc object category
-			using (k.CreateSubKey("}\\Implemented Categories\\{7DD95802-9882-11CF-9FA9-00AA006C42C4}")){} 
+			using (k.CreateSubKey("Implemented Categories\\{7DD95802-9882-11CF-9FA9-00AA006C42C4}")){} 
 		}
 	}
 
@@ -471,6 +479,8 @@ public class TorvolioPreview : System.Windows.Forms.UserControl, ITorvolioPrevie
 
 	protected override void OnPaint(System.Windows.Forms.PaintEventArgs e)
 	{
+		vecCached2DPoint=new Point(-1,-1);
+
 		if(bBusy)
 			return;
 
@@ -919,6 +929,8 @@ public class TorvolioPreview : System.Windows.Forms.UserControl, ITorvolioPrevie
 							// polyline; Escape ends it.
 							if(bChainMeasurement){
 								Measurement3D	m=cScene.NewMeasure();
+								m.Factor=dMeasurementFactor;
+								m.Label=strMeasurementLabel;
 								m.Node1=cLatestMeasurement.Node2;
 								m.Position1.CopyValuesFrom(cLatestMeasurement.Position2);
 							
@@ -2887,7 +2899,7 @@ public class TorvolioPreview : System.Windows.Forms.UserControl, ITorvolioPrevie
 			// Current object (full pathname)
 			string	strAbsolute=strObjectURL;
 			if(PathListItem.IsRelativePath(strObjectURL)){
-				strAbsolute=IOManager.IORegistry[CyFileType.Texture].DefaultPaths.GetAbsolutePath(strObjectURL);
+				strAbsolute=IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetAbsolutePath(strObjectURL);
 			}
 
 			// Snapshot to transfer
@@ -2917,6 +2929,8 @@ public class TorvolioPreview : System.Windows.Forms.UserControl, ITorvolioPrevie
 			pipe.Open();
 		}
 		catch{
+			if(pipe!=null)
+				pipe.Dispose();
 			MessageBox.Show(ResourceHelper.GetString("strErrNoBrivelinInstanceFound"),ResourceHelper.GetString("strErrTitle"));			
 			return;
 		}
@@ -2997,6 +3011,8 @@ public class TorvolioPreview : System.Windows.Forms.UserControl, ITorvolioPrevie
 	// Redraw current scene
 	public void	Redraw()
 	{
+		vecCached2DPoint=new Point(-1,-1);
+
 		if(UIBlocked)
 			return;
 
