@@ -3,6 +3,7 @@ namespace Torvolio.DalbeNia.ApartmentViews {
    using System.Collections;
    using System.Drawing;
    using System.Linq;
+   using System.Runtime.InteropServices;
    using System.Runtime.Serialization;
 
    using Torvolio.CaltaRa.Elements;
@@ -39,9 +40,18 @@ namespace Torvolio.DalbeNia.ApartmentViews {
          base.OnDeserializationFinished();
          Form viewForm = this.View.ViewMap.ViewForm as Form;
          if (viewForm != null) {
-            viewForm.Icon = Icon.FromHandle(ResourceHelper.LoadBitmap("Apartment_16x16.bmp").GetHicon());
+            using (Bitmap bitmap = ResourceHelper.LoadBitmap("Apartment_16x16.bmp")) {
+               IntPtr hIcon = bitmap.GetHicon();
+               using (Icon tempIcon = Icon.FromHandle(hIcon)) {
+                  viewForm.Icon = (Icon)tempIcon.Clone();
+               }
+               DestroyIcon(hIcon);
+            }
          }
       }
+
+      [DllImport("User32.dll")]
+      private static extern bool DestroyIcon(IntPtr hIcon);
 
       public override Image CreateTreeImage() {
          return ResourceHelper.LoadBitmap("Apartment_16x16.bmp");
