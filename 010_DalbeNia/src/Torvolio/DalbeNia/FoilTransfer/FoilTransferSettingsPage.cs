@@ -136,6 +136,7 @@ namespace Torvolio.DalbeNia.FoilTransfer {
             foreach (Type eType in treeVisibleCategories.CheckedTypes) {
                m_Params.ExcludedTypes.Remove(eType);
             }
+            m_Params.ExcludedSubTypes.Clear();
             foreach (VisibilitySubType visibilitySubType in treeVisibleCategories.CheckedSubTypes) {
                // Only sub types with some flag unchecked are recorded, each inverted so that it
                // lists the excluded flags.
