@@ -120,7 +120,11 @@ namespace TimberExport {
 			}
 			// The list is rebuilt before the file check, so the preview also shows current data.
 			// GetTimberList returns null when anything throws.
-			genericExportList = GetTimberList(data);
+			List<WoodenListStory> timberList = GetTimberList(data);
+			if(timberList == null) {
+				return ExportError.Internal;
+			}
+			genericExportList = timberList;
 			// Do not open file stream dialog when just updating the preview.
 			if(exportMode == ExportMode.Normal && !GetExportFile()) {
 				return ExportError.Cancel;
