@@ -225,7 +225,7 @@ namespace Torvolio.PlugIns.StairConstruction
 
                 // The user picks how the length change is spread; cancelling leaves the data
                 // unchanged and returns false.
-                StairLenChangeDlg optDialog = new StairLenChangeDlg();
+                using (StairLenChangeDlg optDialog = new StairLenChangeDlg())
                 if (optDialog.ShowDialog() == DialogResult.OK)
                 {
                     // The checked option index is passed through unchanged as the mode argument.
@@ -323,7 +323,7 @@ namespace Torvolio.PlugIns.StairConstruction
 
             if (Math.Abs(diff) > 0.0001)
             {
-                StairLenChangeDlg optDialog = new StairLenChangeDlg();
+                using (StairLenChangeDlg optDialog = new StairLenChangeDlg())
                 if (optDialog.ShowDialog() == DialogResult.OK)
                 {
                     int iCheckIndex = optDialog.opt.CheckedIndex;
@@ -366,7 +366,7 @@ namespace Torvolio.PlugIns.StairConstruction
             if (aData.StairType == eStairType.Spindle || aData.StairType == eStairType.Quarter)
             {
 
-                StairLenChangeDlg optDialog = new StairLenChangeDlg();
+                using (StairLenChangeDlg optDialog = new StairLenChangeDlg())
                 if (optDialog.ShowDialog() == DialogResult.OK)
                 {
                     int iCheckIndex = optDialog.opt.CheckedIndex;
@@ -412,9 +412,8 @@ namespace Torvolio.PlugIns.StairConstruction
             //oberes und unteres level neu wenn LevelEnd geaendert wird
             double dStairHeight = numStairHeight.Value;
             double dLevelStart = numLevelStart.Value;
-            // This runs from the LevelStart handler, also while the page is being filled, because
-            // it is called before the updatingDialogData check.
-            numStairHeight.Value = dStairHeight - dLevelStart;
+            // This runs from the LevelStart handler only when the page is not being filled.
+            numStairHeight.Value = numLevelEnd.Value - dLevelStart;
 
             //Going neu wegen den Steps
             double dStepCount = numStepCount.Value;
@@ -584,9 +583,10 @@ namespace Torvolio.PlugIns.StairConstruction
         /// </summary>
         private void numLevelStart_ValueChanged(object sender, EventArgs e)
         {
-            // This runs before the updatingDialogData check, so it also runs when the control is
-            // filled from the data.
-            RecalcLastValues();
+            // The derived values are recalculated only for edits, not when the control is filled
+            // from the data.
+            if (!updatingDialogData)
+                RecalcLastValues();
 
             EditedBottom = false;
 
