@@ -236,10 +236,11 @@ namespace Torvolio.PlugIns.StairConstruction
                         break;
                 }
 
-                // The dialog title comes from the tool clicked most recently, not from the edited
-                // stair. Editing an existing stair shows whichever drawing mode was last chosen,
-                // or the two-points title if no tool was clicked yet.
-                switch (_StairMenuType)
+                // Landing stairs always get the landing title. For other stairs the title comes
+                // from the tool clicked most recently, not from the edited stair. Editing an
+                // existing stair shows whichever drawing mode was last chosen, or the two-points
+                // title if no tool was clicked yet.
+                switch (IsStairTypeLanding ? eStairMenuType.StairMenuLanding : _StairMenuType)
                 {
                     case eStairMenuType.StairMenu2Points:
                         e.PageDialog.Text = ResourceHelper.GetString("StairConObjectHow1");
