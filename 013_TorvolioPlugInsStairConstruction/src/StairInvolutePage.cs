@@ -235,11 +235,11 @@ namespace Torvolio.PlugIns.StairConstruction
                 foreach (StepPoint p in stepsCollection)
                 {
                     // Walking line joins consecutive step points starting from (0, 0); distance
-                    // and height are scaled by 100 here, unlike the step profile below.
-                    Torvolio.CyMath.Geo2D.Line2 line = new Torvolio.CyMath.Geo2D.Line2(x10, z10, p.mDistance * 100.0, p.mKoord.z * 100.0);
+                    // and height are used unscaled, like the step profile below.
+                    Torvolio.CyMath.Geo2D.Line2 line = new Torvolio.CyMath.Geo2D.Line2(x10, z10, p.mDistance, p.mKoord.z);
                     DrawBoneLine(sketchDynamic, line);
-                    x10 = p.mDistance * 100.0;
-                    z10 = p.mKoord.z * 100.0;
+                    x10 = p.mDistance;
+                    z10 = p.mKoord.z;
                     // Only points with a positive going add a riser and a tread; points with zero
                     // going extend just the walking line.
                     if (p.mGoing > 0.0)
