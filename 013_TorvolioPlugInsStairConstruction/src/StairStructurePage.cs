@@ -623,11 +623,15 @@ namespace Torvolio.PlugIns.StairConstruction
         }
 
         /// <summary>
-        /// Unlike the handler above, this one does not check updatingDialogData, so values assigned
-        /// from code also raise the page-changed notification.
+        /// Like the handler above, this one checks updatingDialogData, so values assigned from code
+        /// do not raise the page-changed notification.
         /// </summary>
         private void numStepShoulder_ValueChanged(object sender, EventArgs e)
         {
+            if (this.updatingDialogData)
+            {
+                return;
+            }
             this.OnDialogPageChanged(this, null);
         }
 
