@@ -197,7 +197,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
 
                 // Stops before the direction is normalized, because a zero-length segment has no
                 // direction.
-                if (start.NearEqual(end)) return;
+                if (new Vector3(start2d).NearEqual(new Vector3(end2d))) return;
 
                 // In Axis mode the picked line is the centre line. Left and Right shift it by half
                 // the thickness, so the picked line becomes one long edge. Example: Thickness 0.2
@@ -321,12 +321,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
                         break;
 
                     case WallTool.InputMode.Left:
+                        if (new Vector3(start2d).NearEqual(new Vector3(end2d))) goto case WallTool.InputMode.Axis;
                         Vector2 lnormal = end2d.Subtracted(start2d).Normalized().PerpendicularedRight();
                         start2d.AddToPoint(tool.WallProps.Thickness / 2, lnormal);
                         end2d.AddToPoint(tool.WallProps.Thickness / 2, lnormal);
                         Create3DCursorBox(tool, new Vector3(start2d.x, start2d.y, point.z), new Vector3(end2d.x, end2d.y, point.z));
                         break;
                     case WallTool.InputMode.Right:
+                        if (new Vector3(start2d).NearEqual(new Vector3(end2d))) goto case WallTool.InputMode.Axis;
                         Vector2 rnormal = end2d.Subtracted(start2d).Normalized().Perpendiculared();
                         start2d.AddToPoint(tool.WallProps.Thickness / 2, rnormal);
                         end2d.AddToPoint(tool.WallProps.Thickness / 2, rnormal);
