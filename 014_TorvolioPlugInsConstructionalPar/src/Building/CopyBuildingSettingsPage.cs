@@ -152,6 +152,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 			else
 			{
 				optOtherProject.Checked = settings.ChangeProject;
+				if (settings.NewProject && !settings.ChangeProject)
+					optNewProject.Checked = true;
 				edtName.Text = settings.BuildingName;
 				
 				if (Application.DocList.Count > 1)
