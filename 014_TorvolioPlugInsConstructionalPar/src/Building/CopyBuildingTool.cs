@@ -99,7 +99,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 				Poly2 convexHull = GetConvexHull();
 				// With empty bounds the start point stays unset and a cross cursor is shown, so
 				// TransferPoint then asks for a reference point as in the withReferencePoint case.
-				if (!withReferencePoint && !boundingBox.Empty)
+				if (!withReferencePoint && !boundingBox.Empty && convexHull != null)
 				{
 					translationStart = new Vector3(convexHull.GetCenter());
 					translationStart.z = boxMin.z;
@@ -113,10 +113,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 					this.cursor = new CursorStandard(this, CursorStandard.CursorType.eCross);
 				}
 				// convexHull can be null when no story outline and no element outline exists; this
-				// loop then throws.
-				foreach (Vector2 point2 in convexHull.Points)
+				// loop is then skipped, as it is while the start point is unset.
+				if (convexHull != null && !(translationStart == (Vector3)null))
 				{
-					toggleOffsets.Add(translationStart - new Vector3(point2));
+					foreach (Vector2 point2 in convexHull.Points)
+					{
+						toggleOffsets.Add(translationStart - new Vector3(point2));
+					}
 				}
 				if (!withReferencePoint)
 				{
