@@ -130,8 +130,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                 m_settings.NewProject = this.chkNewProjekt.Checked || (this.optOtherProject.Checked && Application.DocList.Count == 1);
                 // The last entry of the building combo is the "new building" item, but it is only
                 // appended when the source has more than one building; with one building, index 0
-                // is also the last and counts as new.
-                m_settings.NewBuilding = this.cboChooseBuilding.SelectedIndex == this.cboChooseBuilding.Items.Count - 1 ? true : false;
+                // is that building and does not count as new.
+                m_settings.NewBuilding = this.cboChooseBuilding.Items.Count > 1 && this.cboChooseBuilding.SelectedIndex == this.cboChooseBuilding.Items.Count - 1 ? true : false;
                 m_settings.NewLevel = this.numNewLevel.Value;
                 // TargetView and TargetDoc are only taken when a view list exists; otherwise the
                 // values already in the settings stay as they are.
@@ -156,7 +156,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                 {
                     // The new-project box is only loaded when another document exists; with one
                     // document its state is forced elsewhere.
-                    chkNewProjekt.Checked = m_settings.ChangeProject;
+                    chkNewProjekt.Checked = m_settings.NewProject;
                  }
                 this.chkMaxView.Checked = m_settings.MaximizeView;
                 Result = UpdateDialogDataResult.DialogChanged;
