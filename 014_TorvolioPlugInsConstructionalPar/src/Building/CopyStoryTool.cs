@@ -425,9 +425,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                     BFoilAEC foilAEC = new BFoilAEC(document, newStory, foilView.Name, workingPlane);
                     newStory.AddFoil(foilAEC);
 
-                    // The one-way references are gathered from the tool's source foil on every
-                    // pass, not from the foil being copied.
-                    BaseObjectCollList oneWayRefs = story.Building.CollectOneWayReferences(foil, props);
+                    // The one-way references are gathered from the foil being copied on every
+                    // pass.
+                    BaseObjectCollList oneWayRefs = story.Building.CollectOneWayReferences(foilView, props);
 
                     // Liste von Guids, die im Ziel-Geschoss noch gecheckt werden muessen, ob sie zu gueltigen Referenzen wurden
                     GuidCollList oldRefs = new GuidCollList();
