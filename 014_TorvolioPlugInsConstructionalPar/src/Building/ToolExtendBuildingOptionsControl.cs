@@ -52,17 +52,24 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             // The editors start from the tool's current translation, so the panel shows the
             // offsets already in effect. Setting Value can raise the editor's change events, which
             // write the same value back into Translation.
-            numDX.Value = ParentToolAsTool.Translation.x;
-            numDY.Value = ParentToolAsTool.Translation.y;
-            numDZ.Value = ParentToolAsTool.Translation.z;
+            if (ParentToolAsTool != null)
+            {
+                numDX.Value = ParentToolAsTool.Translation.x;
+                numDY.Value = ParentToolAsTool.Translation.y;
+                numDZ.Value = ParentToolAsTool.Translation.z;
+            }
             numDX.Enabled = !disableX;
             numDY.Enabled = !disableY;
             numDZ.Enabled = !disableZ;
-            // Setting Checked runs the CheckedChanged handler. For a disabled axis the box ends
+            // The boxes start unchecked, so setting Checked to false raises no CheckedChanged;
+            // the handlers are therefore also run directly. For a disabled axis the box ends
             // unchecked, which sets that editor and the matching Translation component to 0.
             chkDX.Checked = !disableX;
             chkDY.Checked = !disableY;
             chkDZ.Checked = !disableZ;
+            chkDX_CheckedChanged(chkDX, EventArgs.Empty);
+            chkDY_CheckedChanged(chkDY, EventArgs.Empty);
+            chkDZ_CheckedChanged(chkDZ, EventArgs.Empty);
             chkDX.Enabled = !disableX;
             chkDY.Enabled = !disableY;
             chkDZ.Enabled = !disableZ;
