@@ -61,10 +61,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             }
             numDX.Enabled = !disableX;
             numDY.Enabled = !disableY;
-            // Setting Checked runs the handler. An unchecked (disabled) axis is set to 0 in both
+            // The check handlers are run for both axes. An unchecked (disabled) axis is set to 0 in both
             // the editor and the tool's translation.
             chkDX.Checked = !disableX;
             chkDY.Checked = !disableY;
+            chkDX_CheckedChanged(chkDX, EventArgs.Empty);
+            chkDY_CheckedChanged(chkDY, EventArgs.Empty);
             chkDX.Enabled = !disableX;
             chkDY.Enabled = !disableY;
         }
