@@ -46,7 +46,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Ceiling
       var story = AECManager.GetStoryFromFoil(document, this.foil);
       var data = baseProps.GetTypedObject(typeof(BaseCeilingProperties)) as BaseCeilingProperties;
       if(story != null && data != null)
-        this.workingPlaneOffset = story.Height;
+        this.workingPlaneOffset = story.Height - data.Thickness;
 
       if(cursor == null)
         CreateDefaultCursor(true);
