@@ -308,6 +308,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
 
                 chkWithSymbol.Checked = props.UseSymbol;
 
+                chkAllStories.Checked = props.DefaultMaterialStoryID >= 0;
+                if (props.DefaultMaterialStoryID >= 0 && props.DefaultMaterialStoryID < cboStories.Items.Count)
+                    cboStories.SelectedIndex = props.DefaultMaterialStoryID;
+
                 result = UpdateDialogDataResult.UpdateDialog;
             }
 
