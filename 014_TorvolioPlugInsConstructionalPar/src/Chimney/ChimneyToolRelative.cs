@@ -300,7 +300,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
       {
         // The cursor shows the preview chimney as a 3D object plus the face outlines of each of
         // its solids.
-        _cursor.TypeOfCursor   = CursorStandard.CursorType.Traffic;
+        _cursor.TypeOfCursor   = CursorStandard.CursorType.Cursor3D;
         _cursor.Lines3DClear();
         _cursor.Cursor3D       = cursoringObject.GetVisualizationObject();
         foreach(Solid s in cursoringObject.Solids)
