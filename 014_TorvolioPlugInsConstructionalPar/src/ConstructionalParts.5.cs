@@ -324,6 +324,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
                     // parent's fill styles.
                     if (WallLayoutType.WallLayoutLayerSimilar(item, parent, true))
                     {
+                      bool removed = false;
                       try
                       {
                         switch (dlg.Transfer2DRepOptions)
@@ -346,9 +347,13 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
                         // The wall is recorded before its fill styles are copied, so a wall that
                         // fails part-way is still in the list.
+                        if (changedList.Count == 0)
+                          doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Modify, Resources.Strings.strWall);
                         changedList.Add(item);
+                        doc.DocUndoManager.AddElement(item);
 
                         doc.ViewManRemove(item, true, typeof(ViewManTopView));
+                        removed = true;
                         for (int j = 0; j < dlg.LayoutProps.Layers.Count; j++)
                         {
                           // Fill styles are copied by layer index only up to the target's material
@@ -358,13 +363,28 @@ namespace Torvolio.PlugIns.ConstructionalParts
                             if (((IMaterialInfo)dlg.LayoutProps.Materials[j])?.FillStyle != null)
                               ((IMaterialInfo)item.LayoutProps.Materials[j]).FillStyle.CopyValuesFrom(((IMaterialInfo)dlg.LayoutProps.Materials[j]).FillStyle);
                         }
+                        removed = false;
                         doc.ViewManInsert(item, true, typeof(ViewManTopView));
                       }
                       catch
                       {
+                        if (removed)
+                          doc.ViewManInsert(item, true, typeof(ViewManTopView));
                       }
                     }
                   }
+                }
+
+                if (changedList.Count > 0)
+                {
+                  doc.DocUndoManager.CloseEntry();
+                  BaseObjectCollList changedWalls = new BaseObjectCollList();
+                  for (int i = 0; i < changedList.Count; i++)
+                  {
+                    changedList[i].FireAppliedData(new AppliedDataEventArgs(changedList[i].Properties, null));
+                    changedWalls.Add(changedList[i]);
+                  }
+                  doc.FireObjectsChangedEvent(new ChangeObjectsEventArgs(doc, changedWalls));
                 }
             }
 
