@@ -128,6 +128,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Floor
 			}
 
 			// attach to the layout properties thickness changed event
+			if (this._uiLayoutProps != null && floorProps != null)
+				this._uiLayoutProps.ThicknessChanged -= new ThicknessChangedFunc(floorProps.OnThicknessChanged);
 			this._uiLayoutProps = this.GetLayoutProperties();
 			if (this._uiLayoutProps != null && floorProps!= null)
 			{
