@@ -249,7 +249,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
             {
 
               Vector3 lastPos = this.Cursor3D.GetWorldPosition();
-              lastPos.z = point.z;
+              BaseStripFoundationProperties lastProps = (BaseStripFoundationProperties)ctool.WallProps;
+              lastPos.z = point.z - lastProps.Height + lastProps.Level + ctool.StoryHeight;
 
               base.Draw3D(viewMap, lastPos);
 
@@ -257,6 +258,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
             }
           }
 
+
+          // Equal points would give a zero direction to normalize, so the preview is dropped.
+          if (new Vector3(sp_.x, sp_.y, 0).NearEqual(new Vector3(ep_.x, ep_.y, 0)))
+          {
+            this.Cursor3D = null;
+            return;
+          }
 
           switch (ctool.InputMode)
           {
