@@ -45,7 +45,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
       // create new properties if none are registered
       if (this.wallProps == null)
       {
-        this.wallProps = new BaseStripFoundationProperties(typeof (BaseStripFoundationProperties), 10, true);
+        this.wallProps = new BaseStripFoundationProperties(typeof (BaseStripFoundation), 10, true);
 
         CyDialogDefaultsEventArgs e = new CyDialogDefaultsEventArgs();
         e.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.UNDEFINED, wallProps)];
@@ -60,9 +60,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
     
       wallProps.Materials.InstantiateVisuMaterials(true);
       
-      // The layout properties are looked up under BaseBearer but created under BaseStripFoundation
-      // when missing.
-      this.layoutProps = (BaseLayoutProperties)Application.BaseProps.FindBaseProperties(typeof(BaseBearer), 10,
+      // The layout properties are looked up and, when missing, created under BaseStripFoundation.
+      this.layoutProps = (BaseLayoutProperties)Application.BaseProps.FindBaseProperties(typeof(BaseStripFoundation), 10,
        typeof(BaseLayoutProperties));
 
       // create new properties if none are registered
@@ -147,8 +146,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
         {
           document.Insert(wall, targetFoil, undoText);
         }
-        catch
+        catch (Exception insertEx)
         {
+          Logging.Log(this, insertEx);
           // Something fails during insertion, so we need to undo whatever has been done
           document.DocUndoManager.RemoveOneEntry();
           document.Remove(wall, Document.UndoMode.CONTINUE_UNDO);
