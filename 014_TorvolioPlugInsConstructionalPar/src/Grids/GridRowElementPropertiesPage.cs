@@ -87,7 +87,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Grids
             // properties.
             updatingDialogData = true;
             BaseGridRowElementProperties props = this.Data as BaseGridRowElementProperties;
-            if (props == null) return;
+            if (props == null)
+            {
+                updatingDialogData = false;
+                base.OnInitDialogPage(sender, e);
+                return;
+            }
             // When fixed heights exist, a combo replaces the height editor at the same left
             // position.
             this.cbHeights.Visible = props.FixDimensions.Count > 0;
