@@ -1136,6 +1136,18 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
             openingConstruction.Materials[index].DisposeVisuMaterial();
             openingConstruction.Materials.RemoveAt(index);
             openingConstruction.TexTransformations.RemoveAt(index);
+            // Profiles that use a material behind the removed one move down with it.
+            foreach (var profile in openingConstruction.Construction.Profiles)
+            {
+                if (profile.MaterialIndexInside > index)
+                {
+                    profile.MaterialIndexInside--;
+                }
+                if (profile.MaterialIndexOutside > index)
+                {
+                    profile.MaterialIndexOutside--;
+                }
+            }
             RemoveMaterial(index);
 
             // The selection falls back to material 0, which always exists after this check.
