@@ -64,10 +64,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 			get   {	return constructionProps;	}
 			set   {
 				constructionProps = value;
-				// Assigning properties without a construction leaves the previous sketch content
-				// on screen, because only RenderConstruction clears it.
+				// Assigning properties without a construction clears the previous sketch content.
 				if(constructionProps != null && constructionProps.Construction != null)
 					 RenderConstruction();
+				else
+					Clear(true);
 			}
 		}
 		/// <summary>
@@ -173,22 +174,21 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 						sketchPoly.LineProps.LineColor = this.colorOutline;
 						AddPrimitive(sketchPoly);
 					
-						// This loop sits inside the outline loop, so frame elements are added once
-						// per frame outline polygon.
-						foreach(var element in constructionProps.Construction.Frame.Elements)   {
-							var outlineElement = new SketchPolygon(this, element.CreateOutlinePoly2(0d));
-							outlineElement.Filling.FillStyle = FillStyle.Color;
-							outlineElement.Filling.FillColor = this.colorFrame;
-							outlineElement.LineProps.LineColor = this.colorOutline;
-							// With a hosting control, primitives are linked to its property groups
-							// so clicks on them select the matching item; otherwise they are
-							// display only.
-							if(controlList != null)   {
-								var elementProp = controlList.GetElementIndex(element);								
-								AddPrimitive(outlineElement, controlList.cboElement, elementProp);
-							} else  {
-								AddPrimitive( outlineElement);
-							}
+					}
+					// Frame elements are added once, after all frame outline polygons.
+					foreach(var element in constructionProps.Construction.Frame.Elements)   {
+						var outlineElement = new SketchPolygon(this, element.CreateOutlinePoly2(0d));
+						outlineElement.Filling.FillStyle = FillStyle.Color;
+						outlineElement.Filling.FillColor = this.colorFrame;
+						outlineElement.LineProps.LineColor = this.colorOutline;
+						// With a hosting control, primitives are linked to its property groups
+						// so clicks on them select the matching item; otherwise they are
+						// display only.
+						if(controlList != null)   {
+							var elementProp = controlList.GetElementIndex(element);								
+							AddPrimitive(outlineElement, controlList.cboElement, elementProp);
+						} else  {
+							AddPrimitive( outlineElement);
 						}
 					}
 				}
