@@ -93,6 +93,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 					viewMap2D.ViewMan2D.ViewMap.WCtoDC(new Vector3(wLine.p1)),
 					viewMap2D.ViewMan2D.ViewMap.WCtoDC(new Vector3(wLine.p2)));
 				base.DrawArrows2D(viewMap2D, graphics, new Line3(wLine), brush, 12, true, false);
+				brush.Dispose();
 
 				Torvolio.CyCore.Cursors.Cursor.DrawMeasureText(viewMap2D, graphics, 
 					new Line3(wLine), null, Brushes.Red, false, true);
