@@ -237,10 +237,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 				{
 					bool old = updatingDialogData;
 					updatingDialogData = true;
-					// Passing true subtracts the rolling shutter box height whenever a rolling
-					// shutter is set, whether LeaveHeight is on or off. So with LeaveHeight off,
-					// an edit here is not exactly reversed by InitializeElementHeight.
-					double AddToHeight = GetAdditionalHeightForRight(true);
+					// Passing false subtracts the rolling shutter box height only when LeaveHeight
+					// is set, so an edit here is exactly reversed by InitializeElementHeight.
+					double AddToHeight = GetAdditionalHeightForRight(false);
 					if (props.RabbetType != RabbetType.None)
 					{
 						// Opening 1.51 with rabbets 0.02 and 0.02 and a box of 0.25 gives an
@@ -319,8 +318,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 							}
 							else
 							{
-								construction.Width = props.Width;
-								construction.Height = props.Height;
+								props.Construction.Width = props.Width;
+								props.Construction.Height = props.Height;
 							}
 							props.InvokeEvent(DialogDataEventType.DataChanged, this, EventArgs.Empty);
 						}
