@@ -208,7 +208,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
             FormCursor = System.Windows.Forms.Cursors.Default;
             Poly3ExList windowPolys = wc.GetOpeningPolys();
 
-            if (arrowEdges != null)
+            if (arrowEdges != null && windowPolys != null)
             {
                 // The arrow edges are copied because the rotations below change the list in place
                 // and would otherwise turn the shared arrow edges as well.
