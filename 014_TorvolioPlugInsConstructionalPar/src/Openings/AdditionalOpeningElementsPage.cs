@@ -228,6 +228,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                     Solid rightCut = new Solid();
                     rightCut.Sweep(outline, new Vector3(0d, wall.Thickness * 2d, 0d));
                     wallSolid.Difference(rightCut);
+                    rightCut.Dispose();
                     UpdatePreview();
                 }
             }
@@ -255,8 +256,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 elementsProps.Height = numHeight.Value;
                 elementsProps.Depth = numDepth.Value;
                 elementsProps.LeaveHeight = chkLeaveHeight.Checked;
-                elementsProps.Overlap.x = numOverlap.Value;
-                elementsProps.Overlap.y = numOverlapRight.Value;
+                if (elementsProps.ShutterType == ShutterType.Porch) {
+                    elementsProps.OverlapPorch.x = numOverlap.Value;
+                    elementsProps.OverlapPorch.y = numOverlapRight.Value;
+                } else {
+                    elementsProps.Overlap.x = numOverlap.Value;
+                    elementsProps.Overlap.y = numOverlapRight.Value;
+                }
                 // The option indices 0 to 3 map to RollerShutter, Porch, Simple and None. This
                 // order must match the designer item order and the read-back mapping in the other
                 // branch.
@@ -368,11 +374,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             if (oldShutterType == ShutterType.RollerShutter || elementsProps.ShutterType == ShutterType.RollerShutter) {
                 if (Math.Abs(oldHeight - elementsProps.Height) > 1e-05) {
                     // With LeaveHeight set, a height change moves the support. Otherwise it
-                    // changes the opening height. Example: 0.25 to 0.30 gives an offset of 0.05.
+                    // changes the opening height. Example: 0.25 to 0.30 gives a support offset of
+                    // 0.05, or an opening height offset of -0.05.
                     if (oldLeaveHeight) {
                         supportOffset = elementsProps.Height - oldHeight;
                     } else {
-                        heightOffset = elementsProps.Height - oldHeight;
+                        heightOffset = oldHeight - elementsProps.Height;
                     }
                 } else if (oldLeaveHeight != elementsProps.LeaveHeight) {
                     if (oldLeaveHeight) {
@@ -465,7 +472,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             parapetHeight = 0d;
             heightOffset = 0d;
             // Recentres vertically when the preview opening's height differs from the real
-            // opening. Example: 1.40 against 1.20 gives a downward shift of 0.10.
+            // opening, whose centre the preview keeps. Example: 1.40 against 1.20 gives an upward
+            // shift of 0.10, so the bottom stays at the parapet height like the cut below.
             heightOffset -= (previewOpening.Height - openingHeight) / 2d;
             if (previewOpening is BaseWindowConstruction) {
                 parapetHeight += (previewOpening as BaseWindowConstruction).WindowProps.ParapetHeight;
@@ -494,6 +502,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                     solids.Add(cutWall);
                     solids.Add(openingSolid);
                     cutWall.Difference(openingSolid);
+                    openingSolid.Dispose();
                     MaterialList materials = new MaterialList();
                     // The wall materials are cloned so that changing transparency below does not
                     // alter the wall's own materials.
@@ -569,7 +578,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         private void OnFittingevChanged(object sender, FileChangedEventArgs e) {
             previewFittings.ClearScene();
             if (fitting != null) {
-                previewFittings.AddObject(fitting.FitmentFile);
+                previewFittings.AddObject(fileSelFittings.File);
             }
             previewFittings.Redraw();
             previewFittings.ShowAll();
@@ -660,7 +669,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             // The combo index is used directly as the casement index. This holds only while the
             // list contains every casement in order.
             casement = constructionProps.Construction.Casements[cboCasement.SelectedIndex];
+            fitting = casement.Fittings.Count > 0 ? casement.Fittings[0] : null;
+            updatingDialogData = true;
             chkUseFittings.Checked = casement.Fittings.Count > 0;
+            if (fitting != null) {
+                fileSelFittings.File = fitting.FitmentFile;
+                numFittingOffset.Value = fitting.Offset.y + casement.Shape.Contour.GetCenter().y;
+            }
+            updatingDialogData = false;
             OnDialogPageChanged(this, null);
         }
 
