@@ -149,6 +149,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                     Brush brush = new SolidBrush(Color.Red);
                     graphics.DrawLine(Pens.Red, viewMap2D.ViewMan2D.ViewMap.WCtoDC(new Vector3(line.p1)), viewMap2D.ViewMan2D.ViewMap.WCtoDC(new Vector3(line.p2)));
                     base.DrawArrows2D(viewMap2D, graphics, new Line3(line), brush, 12, true, false);
+                    brush.Dispose();
                     Cursor.DrawMeasureText(viewMap2D, graphics, new Line3(line), null, Brushes.Red, false, true);
                 }
             }
