@@ -129,8 +129,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 // The opening sizes are refreshed after the element sizes are set, because they
                 // are computed from numElementWidth and numElementHeight.
                 BaseOpeningProperties openingProperties = this.GetOpeningProperties();
-                this.SetWidthToParamDialog(openingProperties);
-                this.SetHeightToParamDialog(openingProperties);
+                if (openingProperties != null)
+                {
+                    this.SetWidthToParamDialog(openingProperties);
+                    this.SetHeightToParamDialog(openingProperties);
+                }
                 optHinge.CheckedIndex = (baseDoorProperties.LeftHinge ? 0 : 1);
                 catalogFileSelector.File = baseDoorProperties.ObjectFile;
                 numDoorOverlap.Value = baseDoorProperties.DoorOverlap;
@@ -149,8 +152,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         }
 
         /// <summary>
-        /// Detaches the handler from the opening page so that page no longer calls into this
-        /// finished page.
+        /// Detaches the handlers from the opening page and the additional elements page so those
+        /// pages no longer call into this finished page.
         /// </summary>
         protected override void OnFinishedDialogPage(object sender, CyFinishDialogEventArgs e)
         {
@@ -159,6 +162,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             if (openingPropertiesPage != null)
             {
                 openingPropertiesPage.OpeningPropertiesChanged -= OnWidthHeightChanged;
+            }
+            foreach (CyPageNode current in base.PageNode.DialogPageContainer.PageNodes)
+            {
+                AdditionalOpeningElementsPage additionalOpeningElementsPage = current.DialogPage as AdditionalOpeningElementsPage;
+                if (additionalOpeningElementsPage != null)
+                {
+                    additionalOpeningElementsPage.ShutterSupportPropertiesChanged -= OnWidthHeightChanged;
+                }
             }
         }
 
@@ -255,8 +266,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                         numElementWidth.Value = Torvolio.CyMath.Util.Round(worldExtends.x, 4);
                         numElementHeight.Value = Torvolio.CyMath.Util.Round(worldExtends.z, 4);
                         BaseOpeningProperties openingProperties = this.GetOpeningProperties();
-                        this.SetWidthToParamDialog(openingProperties);
-                        this.SetHeightToParamDialog(openingProperties);
+                        if (openingProperties != null)
+                        {
+                            this.SetWidthToParamDialog(openingProperties);
+                            this.SetHeightToParamDialog(openingProperties);
+                        }
                     }
                 }
             }
