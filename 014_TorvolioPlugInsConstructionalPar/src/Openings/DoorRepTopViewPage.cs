@@ -61,7 +61,6 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 
         public DoorRepTopViewPage() : this(false)
         {
-            this.InitializeComponent();
         }
 
         /// <summary>
