@@ -147,7 +147,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                     monit += (int)l.Tag + 1;
 
                 Line2 cl = new Line2(l.CreateParallel(vm.GetDistancePerPixel() * 15.0 * monit));
-                Brush redbrush = new SolidBrush(Color.Red);
+                Brush redbrush = Brushes.Red;
 
                 graphics.DrawLine(Pens.Red, vm.ViewMan2D.ViewMap.WCtoDC(new Vector3(cl.p1)), vm.ViewMan2D.ViewMap.WCtoDC(new Vector3(cl.p2)));
 
