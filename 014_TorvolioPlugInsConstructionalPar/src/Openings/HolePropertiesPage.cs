@@ -103,8 +103,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             // Derive the opening sizes from the element sizes just loaded, before the contour is
             // set, so they show the stored values and not the designer defaults.
             BaseOpeningProperties opProps = GetOpeningProperties ();
-            ConfigOpeningElement (opProps);
-            ConfigOpening (opProps);
+            if (opProps != null)
+            {
+               ConfigOpeningElement (opProps);
+               ConfigOpening (opProps);
+            }
 
             // CheckedIndex matches the ContourType value because the option items carry data
             // values 0, 1 and 2 in that order.
