@@ -138,7 +138,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			}
 			this.FormCursor = System.Windows.Forms.Cursors.Default;
 			Poly3ExList solidLines3D = hole.GetOpeningPolys();
-			if (arrowEdges != null)
+			if (solidLines3D != null && arrowEdges != null)
 			{
 				//clone to avoid exception from while-iteration
 				solidLines3D.AddRange(arrowEdges.Copy());
