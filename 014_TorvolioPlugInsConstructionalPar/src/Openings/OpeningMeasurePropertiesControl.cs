@@ -122,6 +122,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 				if (this.chkUseDefaultText.Checked) openingProps.UseMeasureProps = this.chkUseDefaultText.Checked;
 				else
 				{
+					openingProps.UseMeasureProps = false;
 					// Any custom setting clears the nominal-dimension-only flag, so the measure is
 					// no longer restricted to that form.
 					openingProps.MeasureFlags &= ~OpeningRepresentationProperties.MeasureRepresentation.MeasureRepresentationDisplayOnlyNominalDimension;
