@@ -58,11 +58,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 		/// </summary>
 		public override void PostInitialize()
 		{
+			bool buildControls = preInitialized;
 			base.PostInitialize();
 
-			// Builds the controls for both construction paths; for a page created without
-			// pre-initialization, the constructor has already built them once.
-			InitializeComponent();
+			// Builds the controls only for a pre-initialized page; for a page created without
+			// pre-initialization, the constructor has already built them.
+			if (buildControls) InitializeComponent();
 		}
 		#endregion
 
