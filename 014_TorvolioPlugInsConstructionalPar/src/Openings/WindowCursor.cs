@@ -120,10 +120,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 
                     Line2 dimLine = new Line2(line.CreateParallel(viewMap2D.GetDistancePerPixel() * 15 * offset));
 
-                    var colorSolid = new SolidBrush(Color.Red);
-                    graphics.DrawLine(Pens.Red, viewMap2D.ViewMan2D.ViewMap.WCtoDC(new Vector3(dimLine.p1)),
-                        viewMap2D.ViewMan2D.ViewMap.WCtoDC(new Vector3(dimLine.p2)));
-                    DrawArrows2D(viewMap2D, graphics, new Line3(dimLine), colorSolid, 12, true, false);
+                    using (var colorSolid = new SolidBrush(Color.Red))
+                    {
+                        graphics.DrawLine(Pens.Red, viewMap2D.ViewMan2D.ViewMap.WCtoDC(new Vector3(dimLine.p1)),
+                            viewMap2D.ViewMan2D.ViewMap.WCtoDC(new Vector3(dimLine.p2)));
+                        DrawArrows2D(viewMap2D, graphics, new Line3(dimLine), colorSolid, 12, true, false);
+                    }
                     DrawMeasureText(viewMap2D, graphics, new Line3(dimLine), null, Brushes.Red, false, true);
                 }
             }
