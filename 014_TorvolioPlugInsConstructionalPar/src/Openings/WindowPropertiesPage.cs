@@ -148,8 +148,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         }
 
         /// <summary>
-        /// Only the opening properties page subscription is removed here; the shutter support page
-        /// subscription made in OnInitDialogPage stays.
+        /// Removes the opening properties page and shutter support page subscriptions made in
+        /// OnInitDialogPage.
         /// </summary>
         protected override void OnFinishedDialogPage(object sender, CyFinishDialogEventArgs e)
         {
@@ -159,6 +159,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             OpeningPropertiesPage openPropPage = GetBaseOpeningDialogPage() as OpeningPropertiesPage;
             if (openPropPage != null)
                 openPropPage.OpeningPropertiesChanged -= OnWidthHeightChanged;
+
+            foreach (CyPageNode pageNode in PageNode.DialogPageContainer.PageNodes)
+            {
+                AdditionalOpeningElementsPage addElemPropPage = pageNode.DialogPage as AdditionalOpeningElementsPage;
+                if (addElemPropPage != null)
+                    addElemPropPage.ShutterSupportPropertiesChanged -= OnWidthHeightChanged;
+            }
         }
 
         protected override void OnDialogPageChanged(object sender, EventArgs e)
