@@ -200,7 +200,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 Poly3ExList polys = cursoredWindow.GetOpeningPolys();
 
                 // Append the arrow polys.
-                if (arrowEdges != null)
+                if (arrowEdges != null && polys != null)
                 {
                     // The arrow edges are copied because the list is rotated in place below.
                     polys.AddRange(arrowEdges.Copy());
