@@ -284,13 +284,17 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
 		    mode = InputMode.Axis;
 		    }
 
-		if (inputModes.Count < Poly.PointCount -1 )
+		// Before the first point the mode is only kept in mode; TransferPoint records it.
+		if (inputModes != null && Poly.PointCount > 0)
 		    {
-		    inputModes.Add(mode);
-		    }
-		else
-		    {
-		    inputModes[Poly.PointCount - 1] = mode;
+		    if (inputModes.Count < Poly.PointCount -1 )
+			{
+			inputModes.Add(mode);
+			}
+		    else
+			{
+			inputModes[Poly.PointCount - 1] = mode;
+			}
 		    }
 
 		UpdateAllViews( ViewUpdateReason.ToolTip );
