@@ -101,7 +101,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
         {
             ExtendWallTool tool = Tool as ExtendWallTool;
 
-            if (tool != null)
+            if (tool != null && tool.Wall != null)
             {
                 Vector2 start2D = new Vector2(currentWallPoint1);
                 Vector2 end2D = new Vector2(currentWallPoint2);
@@ -139,6 +139,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 
             Lines3D.Clear();
             Poly3ExList polys = etool.Wall.CursorPolys(line, viewMap);
+            if (polys == null)
+                return null;
 
             Poly2ExList poly2ExList = new Poly2ExList();
             foreach (Poly3Ex poly in polys)
