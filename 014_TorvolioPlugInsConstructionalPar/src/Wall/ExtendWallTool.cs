@@ -327,6 +327,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                     document.EnableAllViewMans(true);
                 wall = null;
                 wallStartPoint = null;
+                wallPoint2 = null;
                 adjustAtObjectFlags = 0;
                 wallDirection = null;
                 HighlightWalls(false);
