@@ -94,12 +94,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.FacadeGrid
             // User interface is currently being updated.
             this.updatingDialogData = true;
 
-            // On this early return updatingDialogData stays true, so every later UpdateDialogData
-            // call returns None.
+            // On this early return updatingDialogData is reset and the base class is still
+            // initialised.
             FacadeWallGridProperties data = this.Data as FacadeWallGridProperties;
 
             if (data == null)
             {
+                this.updatingDialogData = false;
+                base.OnInitDialogPage(sender, e);
                 return;
             }
 
