@@ -122,7 +122,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                     document.Insert(wall, foil, Document.UndoMode.NoUndo);
 
                     BaseObjectCollList sj = new BaseObjectCollList();
-                    Torvolio.CaltaRa.Elements.Wall.WallIntersector.AddOneWall(wall, this.foil, IntersectionMode.Fillet, true, false, sj);
+                    Torvolio.CaltaRa.Elements.Wall.WallIntersector.AddOneWall(wall, foil, IntersectionMode.Fillet, true, false, sj);
                     foreach (IBaseObject o in sj)
                     {
                         BaseWall w = (BaseWall)o;
@@ -145,11 +145,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             catch (Exception e)
             {
                 Logging.Log(this, e);
-                // Only a wall that actually reached the document is rolled back; its undo entry is
-                // dropped first so the undo stack does not point at the removed wall.
+                // Only a wall that actually reached the document is rolled back; its undo entry, if
+                // one was made, is dropped first so the undo stack does not point at the removed wall.
                 if (wall != null && this.document.FindBaseObjectByGuid(wall.ObjectGuid) != null)
                 {
-                    document.DocUndoManager.RemoveOneEntry();
+                    if (!numericRefinish)
+                        document.DocUndoManager.RemoveOneEntry();
                     document.Remove(wall, Document.UndoMode.NoUndo);
                     // In sequenced two-point input the failed end point becomes the new start, so
                     // the user continues from the point just picked instead of restarting.
