@@ -178,6 +178,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 						wall2.AdjustLength();
 
 						AECManager.ChangeElement(wall1, false);
+						foreach (object oldConnected in oldConnectedWalls)
+						{
+							BaseWall oldConnectedWall = oldConnected as BaseWall;
+							if (oldConnectedWall == null)
+								continue;
+							oldConnectedWall.Reset();
+							AECManager.ChangeElement(oldConnectedWall, false);
+						}
 					}
 					// The selection is cleared only when the join or disconnect finished; after an
 					// exception both walls stay picked.
