@@ -213,6 +213,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             // Closing the chain only works from either end of it; any other current index leaves
             // everything unchanged.
             if (m_Index != 0 && m_Index != OwnerTool.Walls.Count - 1) return;
+            if (OwnerTool.Walls.Count < 2) return;
             Torvolio.CaltaRa.Elements.BaseWall firstW = OwnerTool.Walls[0];
             Torvolio.CaltaRa.Elements.BaseWall lastW = OwnerTool.Walls[OwnerTool.Walls.Count - 1];
             bool oldEnableUndoMode = Document.DisableAllViewMans(ViewManEnableToggleFlags.Interim);
