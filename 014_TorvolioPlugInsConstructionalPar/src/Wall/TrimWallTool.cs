@@ -135,9 +135,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             if(document.DocUndoManager.CurrentEntry != null) return Tool.Result.ABORT;
             if(trimmingWall != null)
             {
-                // Only this wall's fixed intersection is checked on click. Finding one clears the
+                // Fixed intersections in both directions are checked on click. Finding one clears the
                 // trimming wall, so the user must pick again, and the trim wall stays selected.
-                if(wallToTrim.HasFixedIntersection(trimmingWall))
+                if(wallToTrim.HasFixedIntersection(trimmingWall) || trimmingWall.HasFixedIntersection(wallToTrim))
                 {
                     trimmingWall = null;
                     return Tool.Result.CONTINUE;
@@ -249,8 +249,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 trimWallCursor.Lines3DAddLine(new Line3(wallToTrim.TopViewEdges[3].x, wallToTrim.TopViewEdges[3].y, wallToTrim.UpperLevel, wallToTrim.TopViewEdges[0].x, wallToTrim.TopViewEdges[0].y, wallToTrim.UpperLevel));
                 return;
             }
-            // Unlike the click check, both directions are tested here, so the No cursor can show
-            // even though a click would still go through the other direction's check.
+            // As in the click check, both directions are tested here, so the No cursor shows
+            // exactly when a click would be refused.
             if(wallToTrim.HasFixedIntersection(trimmingWall) || trimmingWall.HasFixedIntersection(wallToTrim))
             {
                 this.FormCursor = System.Windows.Forms.Cursors.No;
