@@ -368,9 +368,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                             else
                             {
                                 Line2 mergedLine = new Line2(((Line2)wallSide.Segments[0]).p1, ((Line2)wallSide.Segments[0]).p2);
-                                // Merging starts at index 2, so the second segment is never
-                                // merged.
-                                for (int index = 2; index < wallSide.Segments.Count; ++index)
+                                // Merging starts at index 1, after the first segment.
+                                for (int index = 1; index < wallSide.Segments.Count; ++index)
                                 {
                                     Line2 segment = wallSide.Segments[index];
                                     mergedLine.Merge(segment, true);
@@ -429,7 +428,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             // earlier.
             if (!flag)
                 tool.AffectedWall = (Torvolio.CaltaRa.Elements.BaseWall)null;
-            Pen window1LengthLinePen = new Pen((Brush)new SolidBrush(Color.DarkViolet));
+            Pen window1LengthLinePen = new Pen(Color.DarkViolet);
             Line3 line3_1;
             // The second face gets its own dimension only when it is non-zero and differs from the
             // first. This avoids two identical labels.
@@ -469,6 +468,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             else
                 tool.CurrentWallSideLength = line3_1.Length > line3_2.Length ? line3_1.Length : line3_2.Length;
             tool.CurrentWallSideLength = Util.Round(tool.CurrentWallSideLength, 6);
+            window1LengthLinePen.Dispose();
         }
 
         /// <summary>
