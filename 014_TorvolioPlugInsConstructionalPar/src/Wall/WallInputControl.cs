@@ -32,12 +32,15 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			this.InitializeComponent();
 			this.numDistance.LostFocus += new EventHandler(this.OnEditorLostFocus);
 			this.numAngle.LostFocus += new EventHandler(this.OnEditorLostFocus);
-			WallTool wallTool = (WallTool)parentTool;
-			this.numDistance.Value = wallTool.CurrentWallSideLength;
-			// Stores how much longer the wall side is than the start-to-cursor distance. The
-			// editor shows the side length, but points are placed at editor value minus this
-			// offset.
-			this.distanceOffset = wallTool.CurrentWallSideLength - new Vector2(wallTool.CurrentPoint).GetDistanceTo(new Vector2(wallTool.StartPoint));
+			WallTool wallTool = parentTool as WallTool;
+			if (wallTool != null)
+			{
+				this.numDistance.Value = wallTool.CurrentWallSideLength;
+				// Stores how much longer the wall side is than the start-to-cursor distance. The
+				// editor shows the side length, but points are placed at editor value minus this
+				// offset.
+				this.distanceOffset = wallTool.CurrentWallSideLength - new Vector2(wallTool.CurrentPoint).GetDistanceTo(new Vector2(wallTool.StartPoint));
+			}
 			WallTool wallTool2 = parentTool as WallTool;
 			double num;
 			if (wallTool2 != null && wallTool2.AffectedWall != null)
@@ -50,8 +53,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			}
 			// The editor angle is relative to the adjoining wall's centre line, or to zero when
 			// there is no affected wall.
-			this.numAngle.Value = Util.NormalizeAngle(Util.NormalizeAngle(this.NextPointTool.CurrentAngle) - num);
-			this.initialToolAngle = this.NextPointTool.CurrentAngle;
+			INextPointTool nextPointTool = this.NextPointTool;
+			double toolAngle = nextPointTool != null ? nextPointTool.CurrentAngle : 0.0;
+			this.numAngle.Value = Util.NormalizeAngle(Util.NormalizeAngle(toolAngle) - num);
+			this.initialToolAngle = toolAngle;
 			if (this.numAngle.Value < 0.0)
 			{
 				this.numAngle.Value += 6.2831853071795862;
