@@ -102,14 +102,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 
         #region public properties
         /// <summary>
-        /// None when neither transfer box is ticked; otherwise the first checked scope in order,
+        /// None when transfer is not ticked; otherwise the first checked scope in order,
         /// falling back to selected elements.
         /// </summary>
         public ItemListSearchOptions Transfer2DRepOptions
         {
             get
             {
-                if (!chkTransfer2DRep.Checked && !chkTransferSameType.Checked)
+                if (!chkTransfer2DRep.Checked)
                 {
                     return ItemListSearchOptions.None;
                 }
