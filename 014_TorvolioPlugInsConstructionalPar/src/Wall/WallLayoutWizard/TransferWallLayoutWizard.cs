@@ -181,6 +181,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 		private void OnWallTypeChanged()
 		{
 			_grdWallTypes.Rows.Clear();
+			_baseWallLayout = null;
 			// The wall list is recomputed on each call, so changing the search option changes
 			// which wall types are listed.
 			_wallLayoutData.ComputeWalls(null);
@@ -243,15 +244,17 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 			foreach (var layerProp in _wallLayoutData.WallLayoutTypes[e.RowIndex].LayoutProps.Layers)
 			{
 				_grdLayout.Rows.Add(layerProp.Name, layerProp.Width, Resources.Strings.strChange2DRep);
-				var cell = (DataGridViewButtonCell)_grdLayout.Rows[_grdLayout.Rows.Count - 1].Cells[2];
-				cell.Value = Resources.Strings.strChange2DRep;
+				var cell = _grdLayout.Columns.Count > 2 ? _grdLayout.Rows[_grdLayout.Rows.Count - 1].Cells[2] as DataGridViewButtonCell : null;
+				if (cell != null) cell.Value = Resources.Strings.strChange2DRep;
 
-				_baseWallLayout = _wallLayoutData.WallLayoutTypes[e.RowIndex].LayoutProps;
+				if (e.ColumnIndex != 0 || _baseWallLayout == null) _baseWallLayout = _wallLayoutData.WallLayoutTypes[e.RowIndex].LayoutProps;
 				_lastSelectedIndex = _currentRow;
 				// A click in the checkbox column does not change the current row, so toggling a
 				// checkbox does not make that row the base layout.
 				if (e.ColumnIndex != 0) _currentRow = e.RowIndex;
+				var oldPreview = _tbLayerPreview.Image;
 				_tbLayerPreview.Image = _baseWallLayout.CreatePreviewImage(_tbLayerPreview.Width, _tbLayerPreview.Height, true, _tbLayerPreview.Width, _tbLayerPreview.Height);
+				if (oldPreview != null) oldPreview.Dispose();
 			}
 		}
 
@@ -553,6 +556,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 			resources.ApplyResources(this._btnCopyToNearEqualLayers, "btnCopyToNearEqualLayers");
 			this._btnCopyToNearEqualLayers.Name = "btnCopyToNearEqualLayers";
 			this._btnCopyToNearEqualLayers.UseVisualStyleBackColor = true;
+			this._btnCopyToNearEqualLayers.Click += new System.EventHandler(this.OnCopyToNearEqualLayers);
 			// 
 			// dgvLayout
 			// 
