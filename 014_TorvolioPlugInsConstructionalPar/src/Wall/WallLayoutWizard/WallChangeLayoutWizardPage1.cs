@@ -35,6 +35,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 		/// </summary>
 		private void UpdateDataGrid()
 		{
+			foreach(DataGridViewRow row in this.dgvTargetWalls.Rows)
+			{
+				(row.Cells[2].Value as Image)?.Dispose();
+			}
+
 			this.dgvTargetWalls.Rows.Clear();
 
 			// Walls are recomputed for the current search options before listing; with no data the
@@ -69,9 +74,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 		/// <param name="e">The selection args.</param>
 		public override void OnPageDeactivating(CyWizard sender, CyWizardPageSelectionCancelEventArgs e)
 		{
-			// Blocks leaving the page only when nothing is selected and the wizard already asked
+			// Blocks leaving the page when nothing is selected, unless the wizard already asked
 			// to cancel.
-			if(dgvTargetWalls.SelectedRows.Count == 0 && e.Cancel)
+			if(dgvTargetWalls.SelectedRows.Count == 0 && !e.Cancel)
 			{
 				MessageBox.Show(Strings.msgNoWallSelected, Strings.strNoWallSelectedCaption);
 
