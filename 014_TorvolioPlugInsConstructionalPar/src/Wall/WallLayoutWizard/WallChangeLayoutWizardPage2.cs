@@ -53,11 +53,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 
 			BaseLayoutProperties layoutProperties = this.target.LayoutProps;
 
+			Unit u = (Unit)GlobalConfig.Units[1].Clone();
+
 			foreach(BaseLayer layer in layoutProperties.Layers)
 			{
-				// Width is added raw here, while OnPageActivated converts it to the display unit
-				// and rounds it.
-				this.dgvLayout.Rows.Add(new object[] { layer.Name, layer.Width, false });
+				// Width is converted to the display unit and rounded, as in OnPageActivated.
+				this.dgvLayout.Rows.Add(new object[] { layer.Name, Util.Round(u.GetDefaultValue(layer.Width), u.DefaultDescription.DecimalPlaces), false });
 
 				if(this.lockedLayerGuid == layer.LayerGuid)
 				{
@@ -111,8 +112,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 			this.lockedLayerGuid = this.layoutControl.LockedLayer != null ? this.layoutControl.LockedLayer.LayerGuid : Guid.Empty;
 			// Layer alignment is only possible when a layer is locked, so the option is disabled
 			// and cleared otherwise.
+			this.updatingDialogData = true;
 			this.optLayer.Enabled = this.target.LockedLayerIndex > -1;
 			this.optLayer.Checked = this.target.LockedLayerIndex > -1;
+			this.updatingDialogData = false;
 
 			// Pushes the stored adjustment type into the radio buttons.
 			this.UpdateDialogData(/* updateDialogData = */false);
