@@ -168,8 +168,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
                 {
                     // set the current layer
                     bool isNull = CurrentLayoutProperties == null;
-                    // Type 0 is taken as current whenever the list is rebuilt, even though the
-                    // layer grid below uses CurrentLayoutPropertiesIndex.
+                    // Type 0 is taken as current whenever the list is rebuilt; the layer grid
+                    // below follows it.
                     CurrentLayoutProperties = WallLayoutData.WallLayoutTypes[0].LayoutProps;
                     ////when page is initialized, disable search option selection if there are no selected walls
                     if (isNull)
@@ -191,8 +191,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 
                 //set grid selection
                 dgvWallTypes.Rows[0].Selected = true;
-                // The stored index may come from an earlier, longer list. If the new list is
-                // shorter, this indexing throws.
+                // Row 0 is selected and type 0 is current, so the layer grid shows type 0.
+                CurrentLayoutPropertiesIndex = 0;
                 ComputeLayerGridData(CurrentLayoutPropertiesIndex);
             }
         }
