@@ -204,9 +204,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
                     walls = new List<BaseWall>();
                     foreach (IBaseObject baseObject in environment.Document.SelectedObjects)
                     {
-                        // Only objects whose exact runtime type is BaseWall pass this check, so
-                        // instances of any subclass are excluded.
-                        if (baseObject.GetType() == typeof(BaseWall) && baseObject.GetType().BaseType != typeof(BaseWall))
+                        // Objects of type BaseWall or any subclass pass this check, as in the
+                        // other scopes.
+                        if (baseObject is BaseWall)
                         {
                             walls.Add(baseObject as BaseWall);
                         }
