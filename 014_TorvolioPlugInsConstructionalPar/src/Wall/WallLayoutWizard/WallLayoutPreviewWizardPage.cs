@@ -101,6 +101,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
                 _sourceViewMap = viewMap2D;
                 _sourceViewMap.ViewForm.BackColor = Color.White;
 
+                view2DControl.MouseWheel -= EventMouseWheel;
+                view2DControl.MouseMove -= EventMouseMove;
+                view2DControl.KeyDown -= EventKeyDown;
+                view2DControl.KeyUp -= EventKeyUp;
                 view2DControl.MouseWheel += EventMouseWheel;
                 view2DControl.MouseMove += EventMouseMove;
                 view2DControl.KeyDown += EventKeyDown;
