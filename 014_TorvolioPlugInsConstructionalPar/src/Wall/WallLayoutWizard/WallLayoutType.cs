@@ -62,6 +62,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 			// unchanged.
 			this.layerNameList = new List<string>(source.layerNameList);
 			this.layerThicknessList = new List<double>(source.layerThicknessList);
+			this.layerRepList = new List<HatchFillProperties>(source.layerRepList);
+			this.LayerImage = source.LayerImage == null ? null : (Image)source.LayerImage.Clone();
 			this.lockedLayerIndex = source.lockedLayerIndex;
 			this.lockedLayerNewIndex = source.LockedLayerNewIndex;
 			this._layoutProps = new BaseLayoutProperties(source._layoutProps);
