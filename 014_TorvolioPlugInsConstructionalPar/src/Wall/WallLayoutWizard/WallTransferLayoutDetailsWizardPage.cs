@@ -54,7 +54,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 
             _layout?.ComputeWalls(null);
 
-            if (_layout.WallLayoutTypes.Count > 0)
+            if (_layout != null && _layout.WallLayoutTypes.Count > 0)
             {
                 for (int i = 0; i < _layout.WallLayoutTypes.Count; i++)
                 {
@@ -108,6 +108,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
         {
             _layout.CurrentIndex = e.RowIndex >= _layout.SourceIndex ? e.RowIndex + 1 : e.RowIndex;
 
+            var oldSourceImage = pbSourceLayerPreview.Image;
+            var oldNewImage = pbNewLayerPreview.Image;
+
             pbSourceLayerPreview.Image = _layout.WallLayoutTypes[_layout.SourceIndex].LayoutProps.CreatePreviewImage(pbSourceLayerPreview.Width,
                                                                                                                      pbSourceLayerPreview.Height,
                                                                                                                      true,
@@ -118,6 +121,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
                                                                                                                  true,
                                                                                                                  pbSourceLayerPreview.Width,
                                                                                                                  pbSourceLayerPreview.Height);
+
+            oldSourceImage?.Dispose();
+            oldNewImage?.Dispose();
 
             FillTargetLayoutLists(_layout.CurrentIndex);
         }
