@@ -195,12 +195,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
             dgvLayout.Rows.Clear();
             if (dgvWallTypes.Rows.Count < 1)
                 return;
+            Unit unit = (Unit)(GlobalConfig.Units[1].Clone());
             foreach (BaseLayer layer in wallLayoutData.WallLayoutTypes[i].LayoutProps.Layers)
             {
                 dgvLayout.Rows.Add(new object[]
                 {
                        layer.Name,
-                       layer.Width,
+                       Util.Round(unit.GetDefaultValue(layer.Width), unit.DefaultDescription.DecimalPlaces),
                        false
                 });
             }
@@ -393,6 +394,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
                             wallLayout.LayoutProps.Materials[j].FillStyle.CopyValuesFrom(layoutProps.Materials[j].FillStyle);
                         }
                     }
+                }
+
+                DataGridViewImageCell cell = dgvWallTypes.Rows[i].Cells[2] as DataGridViewImageCell;
+                if (cell != null)
+                {
+                    cell.Value = null;
+                    cell.Value = CreatePreviewImage(wallLayout.LayoutProps);
                 }
             }
         }
