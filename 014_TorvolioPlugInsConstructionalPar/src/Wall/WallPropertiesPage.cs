@@ -383,7 +383,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 		/// Fills the face list from the material list. For an inner wall, material index 2 is left
 		/// out, so list positions and material indices no longer line up one to one. The last
 		/// material reported as integrated becomes the preselection; if none is reported, index 2
-		/// is used. selMat holds the material index, not the list position.
+		/// is used, or index 1 for an inner wall. selMat holds the material index, not the list position.
 		/// </summary>
 		private void InitializeWallSideLocal(BaseWallProperties props)
 		{
@@ -403,9 +403,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 					selIndex = i;
 			}
 			
-			// For an inner wall the list is one entry shorter, so the list position is one less
-			// than the material index.
-			if (this.isInnerWall == true)
+			if (this.isInnerWall == true && selIndex == 2)
+				selIndex = 1;
+
+			// For an inner wall, materials after the skipped one sit one list position lower
+			// than their material index.
+			if (this.isInnerWall == true && selIndex > 2)
 				this.cboWallFace.SelectedIndex = (selIndex - 1);
 			else
 				this.cboWallFace.SelectedIndex = selIndex;
@@ -489,9 +492,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			if (wallTypeProps.WallType == WallType.DoubleInclined)
 				props.IntersectionMode = wallTypeProps.IntersectionMode;
 
-			this.layout.CopyValuesFrom(wallTypeProplist);
+			if (this.layout != null)
+			{
+				this.layout.CopyValuesFrom(wallTypeProplist);
 
-			edtWidth.Value = this.layout.Thickness;
+				edtWidth.Value = this.layout.Thickness;
+			}
 			this.OnDialogPageChanged(this, e);
 		}
 
@@ -578,8 +584,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			this.selMat = cboWallFace.SelectedIndex;
 
 			// The reverse of the shift applied at initialisation: for an inner wall, one is added
-			// to the list position to get the material index.
-			if (this.isInnerWall == true)
+			// to the list position from the third entry onward to get the material index.
+			if (this.isInnerWall == true && cboWallFace.SelectedIndex >= 2)
 				this.selMat = (cboWallFace.SelectedIndex + 1);
 			
 			// The paneling editor and line preview are cleared and disabled first, and stay that
