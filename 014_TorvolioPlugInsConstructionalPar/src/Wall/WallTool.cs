@@ -452,7 +452,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 					UpdateCurrentFields(viewMap, pt.X, pt.Y);
 					UpdateSnapInfo();
                     viewMap.UpdateView(ViewUpdateReason.REPAINT_ALL, viewMap);
-                    DrawCursor(vm2d.ViewControl.CreateGraphics(), viewMap, this.CurrentPoint);
+                    using (Graphics graphics = vm2d.ViewControl.CreateGraphics())
+                    {
+                        DrawCursor(graphics, viewMap, this.CurrentPoint);
+                    }
 				}
 			}
 			return result;
@@ -618,7 +621,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 // undo entry. A sequenced chain resumes from the failed end point.
                 if ((baseWall != null) && (document.FindBaseObjectByGuid(baseWall.ObjectGuid) != null))
                 {
-                    document.DocUndoManager.RemoveOneEntry();
+                    if (!this.numericRefinish)
+                    {
+                        document.DocUndoManager.RemoveOneEntry();
+                    }
                     document.Remove(baseWall, Document.UndoMode.NONE);
                     if (this.theCursorType == WallTool.CursorType.TwoPointsSequenced)
                     {
