@@ -761,8 +761,8 @@ namespace DraraLio.Fem2DHeat.Plot
                     }
                     else
                         temps.Add(actTemp);
-                    // The increment never drops below 0.1, so the loop always moves forward.
-                    actTemp += Math.Max(temperaturStep, 0.1f);
+                    // The step is at least about 0.05, so the loop always moves forward.
+                    actTemp += temperaturStep;
                 }
 
                 foreach (float readTemp in temps)
