@@ -70,8 +70,8 @@ namespace DraraLio.Fem2DHeat.Plot
                     pt[i] = pm.WCtoDC(nodes[i].coords[0], nodes[i].coords[1]);
 
                 // draw polyline
-                Pen p = new Pen(color, penWidth);
-                pm.G.DrawLines(p, pt);
+                using (Pen p = new Pen(color, penWidth))
+                    pm.G.DrawLines(p, pt);
             }
             catch
             {
