@@ -347,9 +347,9 @@ namespace DraraLio.FemMath
         /// <returns>сколько байт памяти жрет матрица</returns>
         public override long GetSizeOfMemory()
         {
-            // 8 bytes per double plus 8. The product is computed in int, so very large sizes wrap
-            // before the widening to long.
-            return (columns * rows * 8) + 8;
+            // 8 bytes per double plus 8. The product is computed in long, so very large sizes do
+            // not wrap.
+            return ((long)columns * rows * 8) + 8;
         }
         /// <summary>
         /// Conjugate gradients on this dense matrix. ud is updated in place, while r starts as PQ
