@@ -318,7 +318,7 @@ namespace DraraLio.FemMath
             ReportStatus(str_required_err, eps);
 
             // main loop 
-            while (count_it < iter)
+            while (count_it < iter && norm_f != 0.0)
             {
                 count_it++;
 
@@ -476,9 +476,9 @@ namespace DraraLio.FemMath
         /// <param name="vector"> directive vector </param>
         private static void CGP_method_v_(int number_dofs, FemVector externsl_force, FemVector vector, int counter, double coef1, double coef2, ref double coef21)
         {
-            // At counter 2 the direction restarts as a plain copy of the residual. On every other
+            // At counter 1 the direction starts as a plain copy of the residual. On every other
             // call it is residual + (coef1/coef2) * old direction.
-            if (counter == 2)
+            if (counter == 1)
             {
                 for (int i = 1; i <= number_dofs; i++)
                 {
