@@ -369,9 +369,9 @@ namespace DraraLio.FemMath
             ReportStatus(str_required_err, eps);
             int count_it = 0;                // number of iterations
             double res_error = 0.0;          // error in residuum
-            // The iteration cap passed here is matrix_width, and the final error arrives in
+            // The iteration cap passed here is iter, and the final error arrives in
             // res_error.
-            cgp_denom.CGP_denom(externsl_force_vector, U_vector, eps, matrix_width, ref count_it, out res_error);
+            cgp_denom.CGP_denom(externsl_force_vector, U_vector, eps, iter, ref count_it, out res_error);
 
             ReportStatus(str_achieved_it, count_it);
 
@@ -522,7 +522,9 @@ namespace DraraLio.FemMath
                 // sort stiffness matrix in dictionaries
                 var lst = r_nop[j].OrderBy(q => q.Key);
 
-                // Marks the first entry of column j; only that entry sets index[j].
+                // Column j starts at the current count, also when it has no entries; flip_flop
+                // marks the first entry of column j.
+                index[j] = pom_data.Count;
                 int flip_flop = 0;
                 foreach (var pair in lst)
                 {
