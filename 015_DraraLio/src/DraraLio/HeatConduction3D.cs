@@ -429,8 +429,9 @@ namespace DraraLio
 				reader.V(true);
 				return true;
 			}
-			catch (Exception)
+			catch (Exception ex)
 			{
+				excepion = ex;
 				return false;
 			}
 		}
@@ -447,8 +448,9 @@ namespace DraraLio
 				reader.V(false);
 				return true;
 			}
-			catch (Exception)
+			catch (Exception ex)
 			{
+				excepion = ex;
 				return false;
 			}
 		}
