@@ -247,8 +247,8 @@ namespace Torvolio.CyOpenSolid
         }
 
         /// <summary>
-        /// Unlike the other entry points, any failure here, including a null argument, is
-        /// swallowed, leaving the solid without a sweep and with no error.
+        /// As with the other entry points, any failure here, including a null argument, is
+        /// passed on to the caller.
         /// </summary>
         public static void SolidSweep(IntPtr solid, Poly3 basePolygon, Vector3 sweepVector, int topSf, int bottomSf, int lateralSf)
         {
@@ -266,8 +266,9 @@ namespace Torvolio.CyOpenSolid
                     Module1.SweepSimple((int*)solid.ToPointer(), poly, vector, topSf, bottomSf, lateralSf);
                 }
             }
-            catch (Exception)
+            catch (Exception exception)
             {
+                throw;
             }
         }
 
@@ -449,8 +450,7 @@ namespace Torvolio.CyOpenSolid
         }
 
         /// <summary>
-        /// Exceptions, including a zero handle, are swallowed, so a failed difference leaves no
-        /// sign to the caller.
+        /// Exceptions, including a zero handle, are passed on to the caller.
         /// </summary>
         public static void Difference(IntPtr solidOperand1, IntPtr solidOperand2)
         {
@@ -465,8 +465,9 @@ namespace Torvolio.CyOpenSolid
                     Module1.Difference((int*)solidOperand1.ToPointer(), (int*)solidOperand2.ToPointer());
                 }
             }
-            catch (Exception)
+            catch (Exception exception)
             {
+                throw;
             }
         }
 
@@ -624,7 +625,8 @@ namespace Torvolio.CyOpenSolid
         }
 
         /// <summary>
-        /// min and max are filled in place by the kernel, with no facOut applied here.
+        /// min and max are filled in place by the kernel, already in the caller's units, so no facOut
+        /// is applied here.
         /// </summary>
         public static void GetBounds(IntPtr solid, Vector3 min, Vector3 max)
         {
