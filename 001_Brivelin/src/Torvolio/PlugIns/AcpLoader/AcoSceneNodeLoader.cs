@@ -437,7 +437,7 @@ namespace Torvolio.PlugIns.AcpLoader
 				} // if (file.AllACnt > 0)
 
 				// A group root is made only when there is more than one subobject or lamp
-				// together. Otherwise the first subobject node itself becomes the root.
+				// together. Otherwise the single subobject or lamp node itself becomes the root.
 				if (file.SubobjCnt + file.LampCnt > 1)
 				{
 					snRoot = SceneManager.CreateGroupNode();
@@ -564,6 +564,8 @@ namespace Torvolio.PlugIns.AcpLoader
 						light.Intensity = 1.0;
 						light.Enabled = true;
 						light.Parent = snRoot;
+						if (snRoot == null)
+							snRoot = light;
 					}// for il
 				}// if (file.Lamps != null)
 
