@@ -208,6 +208,7 @@ namespace Brivelin.PlugIns.AcpLoader
 				ConfirmPathsDialog dialog = new ConfirmPathsDialog
 				{ PathListType = ConfirmPathsDialog.PathListTypeValue.ObjectPath, PathList = paths };
 				dialog.ShowDialog(Application.MDIWindow);
+				dialog.Dispose();
 			}
 
 			// in any case: update user interface
