@@ -247,6 +247,7 @@ namespace Torvolio.PlugIns.AcpLoader
 				ppd.PathListType = ConfirmPathsDialog.PathListTypeValue.ObjectPath;
 				ppd.PathList = paths;
 				ppd.ShowDialog(Torvolio.CyCore.Application.MDIWindow);
+				ppd.Dispose();
 			}
 
 			ImportContext id = this.Data as ImportContext;
