@@ -227,6 +227,7 @@ namespace Torvolio.PlugIns.AcpLoader
 				ppd.PathListType = ConfirmPathsDialog.PathListTypeValue.TexturePath;
 				ppd.PathList = paths;
 				ppd.ShowDialog(Torvolio.CyCore.Application.MDIWindow);
+				ppd.Dispose();
 			}
 
 			ImportContext id = this.Data as ImportContext;
