@@ -9,6 +9,7 @@ using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
 using Torvolio.CyCore.PlugIn;
 using Torvolio.CyCore.Serialization;
+using Torvolio.CyVisu.Public;
 using Torvolio.PrilaZo.IO;
 using Torvolio.Tests;
 using Xunit;
@@ -104,6 +105,79 @@ namespace Torvolio.PlugIns.AcpLoader.Tests
             Document doc = null;
             answered = ProgramWindow.Answering("OK", () => doc = ProjectLoader().Load(file, events));
             return doc;
+        }
+
+        /// <summary>The object loader, registered as the plug-in's Initialize registers it after its host check.</summary>
+        static ISceneNodeLoader ObjectLoader()
+        {
+            IORegister register = IOManager.IORegistry[CyFileType.ArchicadScene];
+            ISceneNodeLoader loader = register.Loaders.OfType<ISceneNodeLoader>().FirstOrDefault();
+            if (loader == null)
+            {
+                loader = (ISceneNodeLoader)Activator.CreateInstance(PlugIn.PlugIn.GetType().Assembly.GetType("Torvolio.PlugIns.AcpLoader.AcoSceneNodeLoader"));
+                register.Loaders.Add(loader);
+            }
+            return loader;
+        }
+
+        /// <summary>
+        /// An ArCon object as its loader reads it: the 256-byte header (object name at 121, geometry offset at 220),
+        /// the eight counts (lamps, materials, textures, subobjects, point normals, area normals, points, areas) and
+        /// 32 reserved bytes, then the lamps; with a triangle, one subobject, one area normal, three points (no own
+        /// normal) and one area of material index 0. No materials.
+        /// </summary>
+        static string WriteObject(string name, int lamps, bool triangle)
+        {
+            string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".aco");
+            using (var w = new BinaryWriter(File.Create(file), Encoding.Default))
+            {
+                Put(w, 121, name);
+                Put(w, 220, 256u);
+                int n = triangle ? 1 : 0;
+                Put(w, 256, lamps, 0, 0, n, 0, n, 3 * n, n);
+                w.BaseStream.Position = 320;
+                for (int i = 0; i < lamps; i++)
+                    Put(w, w.BaseStream.Position, 1f, 1f, 1f, 0f, 0f, 2f, 0, 0);
+                if (triangle)
+                {
+                    // subobject: bounding box, 3 points, 1 area, start offsets
+                    Put(w, w.BaseStream.Position, 0f, 0f, 0f, 1f, 1f, 0f, 3u, 1, 0u, 0u);
+                    Put(w, w.BaseStream.Position, 0f, 0f, 1f);
+                    float[][] points = { new[] { 0f, 0f }, new[] { 1f, 0f }, new[] { 0f, 1f } };
+                    foreach (float[] pt in points)
+                    {
+                        Put(w, w.BaseStream.Position, pt[0], pt[1], 0f, 0f, 0f);
+                        w.Write((ushort)0xFFFF);
+                        w.Write((ushort)0);
+                    }
+                    // area: d, point indices 0 1 2 0, normal indices, flags, area normal 0, material 0, texture 0
+                    w.Write(0f);
+                    foreach (ushort v in new ushort[] { 0, 1, 2, 0, 0, 0, 0, 0, 0, 0, 0, 0 })
+                        w.Write(v);
+                }
+            }
+            return file;
+        }
+
+        /// <summary>An object without materials whose one subobject has a triangle is read into its geometry
+        /// node.</summary>
+        [Fact]
+        public void AnObjectWithoutMaterialsIsReadIntoItsGeometryNode()
+        {
+            string file = WriteObject("Tisch", 0, true);
+            try
+            {
+                ProgramWindow.Run(window =>
+                {
+                    ISceneNode node = ObjectLoader().Load(file);
+                    Assert.IsAssignableFrom<IGeometryNode>(node);
+                    Assert.Equal("Tisch", node.Name);
+                });
+            }
+            finally
+            {
+                File.Delete(file);
+            }
         }
 
         [Fact]
