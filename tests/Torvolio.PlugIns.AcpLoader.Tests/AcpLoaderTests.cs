@@ -180,6 +180,26 @@ namespace Torvolio.PlugIns.AcpLoader.Tests
             }
         }
 
+        /// <summary>An object that holds one lamp and nothing else is read into that lamp.</summary>
+        [Fact]
+        public void AnObjectWithOneLampOnlyIsReadIntoTheLamp()
+        {
+            string file = WriteObject("Leuchte", 1, false);
+            try
+            {
+                ProgramWindow.Run(window =>
+                {
+                    ISceneNode node = ObjectLoader().Load(file);
+                    Assert.IsAssignableFrom<ILightNode>(node);
+                    Assert.Null(node.Parent);
+                });
+            }
+            finally
+            {
+                File.Delete(file);
+            }
+        }
+
         [Fact]
         public void TheHostCreatesThePlugInWhoseHostCheckRefusesThisApplication()
         {
