@@ -1,6 +1,7 @@
 using System;
 using System.Drawing;
 using System.Drawing.Drawing2D;
+using System.Runtime.InteropServices;
 using System.Runtime.Serialization;
 using System.Windows.Forms;
 using Torvolio.CyCore;
@@ -80,8 +81,17 @@ namespace Torvolio.DalbeNia.ApartmentViews {
             // the view map and its form are not available before then.
             Form viewForm = view.ViewMap.ViewForm as Form;
             if (viewForm != null) {
-                viewForm.Icon = Icon.FromHandle(ResourceHelper.LoadBitmap("Apartment_16x16.bmp").GetHicon());
+                using (Bitmap bitmap = ResourceHelper.LoadBitmap("Apartment_16x16.bmp")) {
+                    IntPtr hIcon = bitmap.GetHicon();
+                    using (Icon tempIcon = Icon.FromHandle(hIcon)) {
+                        viewForm.Icon = (Icon)tempIcon.Clone();
+                    }
+                    DestroyIcon(hIcon);
+                }
             }
         }
+
+        [DllImport("User32.dll")]
+        private static extern bool DestroyIcon(IntPtr hIcon);
     }
 }
