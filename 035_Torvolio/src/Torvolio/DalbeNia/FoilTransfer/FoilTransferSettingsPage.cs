@@ -157,6 +157,7 @@ namespace Torvolio.DalbeNia.FoilTransfer {
                     _dialogData.ExcludedTypes.Remove(type);
                 }
 
+                _dialogData.ExcludedSubTypes.Clear();
                 foreach (VisibilitySubType subtype in treeVisibleCategories.CheckedSubTypes) {
                     if (subtype.HasUncheckedFlags) {
                         // Only subtypes with some unchecked flags are stored, inverted so that the
