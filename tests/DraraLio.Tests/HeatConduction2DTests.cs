@@ -99,6 +99,19 @@ namespace DraraLio.Tests
         }
 
         [Fact]
+        public void IsothermsFollowAStepBelowATenth()
+        {
+            HeatConduction2D heat = Wall(StiffnessMatrixBase.SolverType.SkylineMatrix);
+            Assert.True(heat.ExternStep005_Solve());
+            var plot = heat.GetSolutionToDraw(0.08f, null);
+            // Levels run from -3.2 in steps of 0.08, so 10.08 is one of them.
+            var iso = plot.IsoThermList.Find(p => Math.Abs(p.nodes[0].temperature - 10.08f) < 1e-3f);
+            Assert.NotNull(iso);
+            foreach (var n in iso.nodes)
+                Assert.Equal((Expected(0.0) - 10.08) / Q, n.X, 4);
+        }
+
+        [Fact]
         public void ModelWithoutTemperatureBoundaryFailsWithException()
         {
             HeatConduction2D heat = Wall(StiffnessMatrixBase.SolverType.SkylineMatrix, withTemperatures: false);
