@@ -13,7 +13,7 @@ namespace DraraLio.Tests
         private static readonly double[] Xs = { 0.0, 0.1, 0.2, 0.25, 0.3 };
         private const double Q = 25.0 / 0.57;
 
-        private static HeatConduction2D Wall(StiffnessMatrixBase.SolverType solver, bool withTemperatures = true)
+        private static HeatConduction2D Wall(StiffnessMatrixBase.SolverType solver, bool withTemperatures = true, double inside = 20.0, double outside = -5.0)
         {
             HeatConduction2D heat = new HeatConduction2D(solver);
             int cols = Xs.Length;
@@ -34,8 +34,8 @@ namespace DraraLio.Tests
                 heat.ExternStep004_SetElement(e++, c, d, a, mat, true);
             }
             int s = 1;
-            heat.ExternStep004_SetBoundary(s++, 1, cols + 1, 1, withTemperatures ? 1 : 2, 20.0, 0.13);
-            heat.ExternStep004_SetBoundary(s++, 2, cols, 2 * cols, withTemperatures ? 1 : 2, -5.0, 0.04);
+            heat.ExternStep004_SetBoundary(s++, 1, cols + 1, 1, withTemperatures ? 1 : 2, inside, 0.13);
+            heat.ExternStep004_SetBoundary(s++, 2, cols, 2 * cols, withTemperatures ? 1 : 2, outside, 0.04);
             for (int i = 0; i < cols - 1; i++)
             {
                 heat.ExternStep004_SetBoundary(s++, 3, i + 1, i + 2, 2, 0.0, 0.0);
@@ -109,6 +109,15 @@ namespace DraraLio.Tests
             Assert.NotNull(iso);
             foreach (var n in iso.nodes)
                 Assert.Equal((Expected(0.0) - 10.08) / Q, n.X, 4);
+        }
+
+        [Fact]
+        public void WallAtZeroOnBothSidesIsZeroThroughout()
+        {
+            HeatConduction2D heat = Wall(StiffnessMatrixBase.SolverType.Invalid, inside: 0.0, outside: 0.0);
+            Assert.True(heat.ExternStep005_Solve(), heat.Exception?.ToString());
+            for (int i = 1; i <= 2 * Xs.Length; i++)
+                Assert.Equal(0.0, heat.GetTemperature(i), 9);
         }
 
         [Fact]
