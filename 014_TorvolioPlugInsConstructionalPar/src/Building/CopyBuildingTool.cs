@@ -281,9 +281,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 						wp.PlanePoint.z = story.Level;
 						BFoilAEC bFoilAEC = new BFoilAEC(settings.TargetDoc, bStory, bFoil.Name, wp);
 						bStory.AddFoil(bFoilAEC);
-						// Collected for the tool's own foil, not for bFoil, so every foil gets the
-						// same set.
-						BaseObjectCollList oneWayReferences = sourceBuilding.CollectOneWayReferences(foil, offsetInclusive);
+						// Collected for the foil being copied.
+						BaseObjectCollList oneWayReferences = sourceBuilding.CollectOneWayReferences(bFoil, offsetInclusive);
 						GuidCollList dependentGuids = new GuidCollList();
 						GuidCollList guidCollList = new GuidCollList();
 						List<BaseSurfaceArea> list = new List<BaseSurfaceArea>();
