@@ -212,8 +212,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                         var newFoil = new BFoilAEC(this.document, newStory, ((BGroup)originalFoil).Name, workingPlane);
                         newStory.AddFoil(newFoil);
 
-                        // The same references are collected again for every foil.
-                        var oneWayRefs = this.building.CollectOneWayReferences(this.foil, copySource);
+                        // The references are collected for the foil being copied.
+                        var oneWayRefs = this.building.CollectOneWayReferences(originalFoil, copySource);
 
                         var aMap = new GuidCollList();
                         var sMap = new GuidCollList();
