@@ -1171,6 +1171,33 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>"Copy building" of a building with nothing drawn in it: there is no outline to take a centre from,
+        /// so the tool asks for a reference point; a click sets it, the next click makes the new building. (The tool
+        /// threw as it started.)</summary>
+        [Fact]
+        public void CopyBuildingOfAnEmptyBuildingAsksForAReferencePoint()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                Torvolio.CaltaRa.Model.BEnvironment env = Torvolio.CaltaRa.AECManager.GetEnvironment(CyApp.ActiveDocument);
+
+                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                PopupMenuTool categories = (PopupMenuTool)bars.Toolbars["Modification"].Tools["ModificationCategories"];
+                ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Edit building")).Checked = true;
+                Assert.Single(ProgramWindow.Answering(form => ProgramWindow.Confirm(form),
+                    () => window.InvokeToolClickEvent(ResourceHelper.GetGuid("EditBuildingHow6").ToString())));
+                Building.CopyBuildingTool tool = Assert.IsType<Building.CopyBuildingTool>(CyApp.ActiveDocument.ToolStack.Peek());
+                Assert.Null(tool.StartPoint);
+
+                Click(view, ((ViewMap2D)view.ViewMap).WCtoDC(new Vector3(2, 3, 0)));
+                Assert.NotNull(tool.StartPoint);
+                Assert.Equal(1, env.Buildings.Count);
+                Click(view, ((ViewMap2D)view.ViewMap).WCtoDC(new Vector3(10, 20, 0)));
+                Assert.Equal(2, env.Buildings.Count);
+            });
+        }
+
         /// <summary>A room of four outer walls ("Point by point"), and a room-dividing wall drawn across it with its
         /// own tool ("Two points") from the middle of one long wall to the middle of the other: the story then holds
         /// two rooms, each with half the room's floor area, its own text in the plan and its own floor slab.</summary>
