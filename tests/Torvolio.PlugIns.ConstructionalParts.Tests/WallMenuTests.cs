@@ -239,5 +239,58 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                     o => o.Visible && o.FillProps != null && o.FillProps.FillStyle == FillStyle.Hatch && o.FillProps.HatchStyle == chosen);
             });
         }
+
+        /// <summary>Edit 2D representation with "Transfer the 2D representation" ticked passes the fill chosen for the
+        /// selected wall on to another wall of its kind; Undo gives that wall its fill back and leaves both walls in
+        /// the plan. (The walls passed on to were in no undo entry: Undo took back the drawing of the selected
+        /// wall.)</summary>
+        [Fact]
+        public void UndoTakesBackTheTwoDRepresentationPassedOnToAnotherWall()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = ConstructionalPartsTests.NewDocument(window);
+                BaseWall other = Draw(window, view, "WallOuter", 0, 3, 4, 3);
+                BaseWall wall = Draw(window, view, "WallOuter", 0, 0, 6, 0);
+                CyApp.ActiveDocument.SelectObject(wall, true);
+                FillStyle before = other.LayoutProps.Materials[0].FillStyle.FillStyle;
+                bool clicked = false;
+                System.Drawing.Drawing2D.HatchStyle chosen = 0;
+                List<string> answered = ProgramWindow.Answering(form =>
+                {
+                    List<Control> controls = ProgramWindow.AllControls(form).ToList();
+                    if (form is Torvolio.CyGUI.Base.CyPageDialog)
+                    {
+                        controls.OfType<Infragistics.Win.UltraWinEditors.UltraOptionSet>().Single(c => c.Name == "optFillStyle").Value = (int)FillStyle.Hatch;
+                        Torvolio.CyGUI.Controls.HatchStyleComboBox hatches = controls.OfType<Torvolio.CyGUI.Controls.HatchStyleComboBox>().Single();
+                        hatches.SelectedIndex = 6;
+                        chosen = hatches.SelectedHatchStyle;
+                        return ProgramWindow.Confirm(form);
+                    }
+                    Wall.WallLayoutWizard.EditLayoutRepDialog dialog = (Wall.WallLayoutWizard.EditLayoutRepDialog)form;
+                    if (!clicked)
+                    {
+                        controls.OfType<CheckBox>().Single(c => c.Name == "chkTransfer2DRep").Checked = true;
+                        DataGridView layers = controls.OfType<DataGridView>().Single();
+                        Rectangle cell = layers.GetCellDisplayRectangle(0, 0, false);
+                        clicked = true;
+                        form.BeginInvoke((MethodInvoker)(() => ProgramWindow.Click(layers, cell.X + cell.Width / 2, cell.Y + cell.Height / 2)));
+                        return null;
+                    }
+                    return dialog.LayoutProps.Materials[0].FillStyle.FillStyle == FillStyle.Hatch ? ProgramWindow.Confirm(form) : null;
+                }, Entry(view, "Edit 2D representation").PerformClick);
+                Assert.Equal(2, answered.Count);
+                Assert.NotEqual(FillStyle.Hatch, before);
+                Assert.Equal(FillStyle.Hatch, other.LayoutProps.Materials[0].FillStyle.FillStyle);
+                Assert.Equal(chosen, other.LayoutProps.Materials[0].FillStyle.HatchStyle);
+
+                window.InvokeToolClickEvent("Undo");
+                List<BaseWall> walls = ConstructionalPartsTests.Inserted<BaseWall>(view);
+                Assert.Equal(2, walls.Count);
+                BaseWall undone = (BaseWall)CyApp.ActiveDocument.FindBaseObjectByGuid(other.ObjectGuid);
+                Assert.Contains(undone, walls);
+                Assert.Equal(before, undone.LayoutProps.Materials[0].FillStyle.FillStyle);
+            });
+        }
     }
 }
