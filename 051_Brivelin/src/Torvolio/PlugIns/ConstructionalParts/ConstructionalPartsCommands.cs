@@ -373,6 +373,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
                                         { //Walllayout correct
                                             if (WallLayoutType.WallLayoutLayerSimilar(tmpWall, wall, true))
                                             { //Layersimilar
+                                                bool removed = false;
                                                 try
                                                 {
                                                     switch (transfer2DOptions)
@@ -393,9 +394,13 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
                                                     // Walls are collected here, but the hatching is
                                                     // copied in place below, one wall at a time.
+                                                    if (updateList.Count == 0)
+                                                        doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Standard, Resources.Strings.strWall);
                                                     updateList.Add(tmpWall);
+                                                    doc.DocUndoManager.AddElement(tmpWall);
 
                                                     doc.ViewManRemove(tmpWall, true, typeof(ViewManTopView));
+                                                    removed = true;
 
                                                     for (int j = 0; j < editLayoutRepDialog.LayoutProps.Layers.Count; j++) //highLoop
                                                     {
@@ -413,15 +418,30 @@ namespace Torvolio.PlugIns.ConstructionalParts
                                                         }
                                                     }
 
+                                                    removed = false;
                                                     doc.ViewManInsert(tmpWall, true, typeof(ViewManTopView));
                                                 }
                                                 catch (Exception ex)
                                                 {
+                                                    if (removed)
+                                                        doc.ViewManInsert(tmpWall, true, typeof(ViewManTopView));
                                                 }
                                             }
                                         }
                                     }
                                 }
+                            }
+
+                            if (updateList.Count > 0)
+                            {
+                                doc.DocUndoManager.CloseEntry();
+                                BaseObjectCollList changedWalls = new BaseObjectCollList();
+                                for (int i = 0; i < updateList.Count; i++)
+                                {
+                                    updateList[i].FireAppliedData(new AppliedDataEventArgs(updateList[i].Properties, null));
+                                    changedWalls.Add(updateList[i]);
+                                }
+                                doc.FireObjectsChangedEvent(new ChangeObjectsEventArgs(doc, changedWalls));
                             }
                         }
                     }
