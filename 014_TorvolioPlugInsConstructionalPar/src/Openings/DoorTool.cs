@@ -174,7 +174,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             // Aktuelle Türposition abfragen
             Poly3ExList polys = door.GetOpeningPolys();
 
-            if (arrowEdges != null)
+            if (arrowEdges != null && polys != null)
             {
                 // A copy of the arrow edges is added so the rotation below does not turn the
                 // tool's own arrow edges.
