@@ -119,7 +119,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                     if (baseCutOut != null)
                     {
                         Poly3ExList polys = baseCutOut.GetOpeningPolys();
-                        if (this.arrowEdges != null)
+                        if (this.arrowEdges != null && polys != null)
                         {
                             polys.AddRange(this.arrowEdges.Copy());
                         }
