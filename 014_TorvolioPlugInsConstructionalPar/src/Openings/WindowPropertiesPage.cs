@@ -135,8 +135,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 // Element sizes are set first because the outer sizes are derived from them.
                 BaseOpeningProperties baseOpeningDialogProps = GetBaseOpeningDialogProperties();
 
-                SetDialogWidth(baseOpeningDialogProps);
-                SetDialogHeight(baseOpeningDialogProps);
+                if (baseOpeningDialogProps != null)
+                {
+                    SetDialogWidth(baseOpeningDialogProps);
+                    SetDialogHeight(baseOpeningDialogProps);
+                }
                 optHinge.CheckedIndex = bwp.LeftHinge ? 0 : 1;
                 catalogFileSelector.File = bwp.ObjectFile;
 
@@ -251,8 +254,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                         numElementWidth.Value = Util.Round(extends.x, 4);
                         numElementHeight.Value = Util.Round(extends.z, 4);
                         BaseOpeningProperties o = GetBaseOpeningDialogProperties();
-                        SetDialogWidth(o);
-                        SetDialogHeight(o);
+                        if (o != null)
+                        {
+                            SetDialogWidth(o);
+                            SetDialogHeight(o);
+                        }
                     }
                 }
             }
