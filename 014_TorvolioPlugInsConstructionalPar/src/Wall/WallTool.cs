@@ -594,7 +594,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 				{
                     document.Insert(baseWall, foilNode, Document.UndoMode.NONE);
 					BaseObjectCollList baseObjectCollList = new BaseObjectCollList();
-					WallIntersector.AddOneWall(baseWall, foil, IntersectionMode.NO_INTERSECTION, true, false, baseObjectCollList);
+					WallIntersector.AddOneWall(baseWall, foilNode, IntersectionMode.NO_INTERSECTION, true, false, baseObjectCollList);
 					foreach (IBaseObject current in baseObjectCollList)
 					{
 						BaseWall baseWall2 = (BaseWall)current;
