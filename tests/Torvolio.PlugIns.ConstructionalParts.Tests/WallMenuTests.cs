@@ -240,6 +240,51 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>Edit 2D representation of one of two outer walls, with Transfer ticked, then "only the same type"
+        /// ticked and Transfer unticked again: the fill chosen for the layer is the selected wall's only; the other
+        /// outer wall keeps its own. (The same-type box, left ticked while greyed out, passed the fill on to the other
+        /// wall although transfer was switched off.)</summary>
+        [Fact]
+        public void EditTwoDRepresentationWithTransferSwitchedOffLeavesTheOtherWallsFill()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = ConstructionalPartsTests.NewDocument(window);
+                BaseWall other = Draw(window, view, "WallOuter", 0, 5, 6, 5);
+                BaseWall wall = Draw(window, view, "WallOuter", 0, 0, 6, 0);
+                CyApp.ActiveDocument.SelectObject(wall, true);
+                FillStyle before = other.LayoutProps.Materials[0].FillStyle.FillStyle;
+                bool clicked = false;
+                ProgramWindow.Answering(form =>
+                {
+                    List<Control> controls = ProgramWindow.AllControls(form).ToList();
+                    if (form is Torvolio.CyGUI.Base.CyPageDialog)
+                    {
+                        controls.OfType<Infragistics.Win.UltraWinEditors.UltraOptionSet>().Single(c => c.Name == "optFillStyle").Value = (int)FillStyle.Hatch;
+                        return ProgramWindow.Confirm(form);
+                    }
+                    Wall.WallLayoutWizard.EditLayoutRepDialog dialog = (Wall.WallLayoutWizard.EditLayoutRepDialog)form;
+                    if (!clicked)
+                    {
+                        CheckBox transfer = controls.OfType<CheckBox>().Single(c => c.Name == "chkTransfer2DRep");
+                        transfer.Checked = true;
+                        controls.OfType<CheckBox>().Single(c => c.Name == "chkTransferSameType").Checked = true;
+                        transfer.Checked = false;
+                        DataGridView layers = controls.OfType<DataGridView>().Single();
+                        Rectangle cell = layers.GetCellDisplayRectangle(0, 0, false);
+                        clicked = true;
+                        form.BeginInvoke((MethodInvoker)(() => ProgramWindow.Click(layers, cell.X + cell.Width / 2, cell.Y + cell.Height / 2)));
+                        return null;
+                    }
+                    return dialog.LayoutProps.Materials[0].FillStyle.FillStyle == FillStyle.Hatch ? ProgramWindow.Confirm(form) : null;
+                }, Entry(view, "Edit 2D representation").PerformClick);
+
+                Assert.Equal(FillStyle.Hatch, wall.LayoutProps.Materials[0].FillStyle.FillStyle);
+                Assert.NotEqual(FillStyle.Hatch, before);
+                Assert.Equal(before, other.LayoutProps.Materials[0].FillStyle.FillStyle);
+            });
+        }
+
         /// <summary>Edit 2D representation with "Transfer the 2D representation" ticked passes the fill chosen for the
         /// selected wall on to another wall of its kind; Undo gives that wall its fill back and leaves both walls in
         /// the plan. (The walls passed on to were in no undo entry: Undo took back the drawing of the selected
