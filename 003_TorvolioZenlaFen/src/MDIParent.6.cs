@@ -553,6 +553,7 @@ namespace Torvolio.ZenlaFen
                 }
             }
 
+            ribbonEnabled = cyCfgCat.GetValue("Ribbon", GlobalConfig.DefaultRibbonState);
             LoadToolbars(cyCfgCat);
             SetTabbedMdiEnabled(cyCfgCat.GetValue("TabbedMdiManager", GlobalConfig.DefaultTabbedMdiManagerState));
             IOManager.LoadMRUPaths(cyCfgCat);
@@ -571,8 +572,6 @@ namespace Torvolio.ZenlaFen
                     if (toolbarsManager.Tools.Exists(key)) toolbarsManager.Ribbon.QuickAccessToolbar.Tools.AddTool(key);
                 }
             }
-
-            ribbonEnabled = cyCfgCat.GetValue("Ribbon", GlobalConfig.DefaultRibbonState);
 
             ((StateButtonTool) toolbarsManager.Tools["UIRibbon"]).Checked = ribbonEnabled;
             ((StateButtonTool) toolbarsManager.Tools["UIToolBars"]).Checked = ribbonEnabled;
@@ -679,12 +678,10 @@ namespace Torvolio.ZenlaFen
                 qatCat.SetValue(i.ToString(), toolbarsManager.Ribbon.QuickAccessToolbar.Tools[i].Key);
             }
 
-            GlobalConfig.UserConfig.PersistChanges();
-
-
             //IO
             IOManager.WriteMRUPaths(cyCfgCat);
             IOManager.WriteFavPaths(cyCfgCat);
+            GlobalConfig.UserConfig.PersistChanges();
 
             //DockManager
             string fileString = System.IO.Path.Combine(GlobalConfig.GetLocalStoragePath(CyConfigStorageType.User, true), "DockManager.xml");
