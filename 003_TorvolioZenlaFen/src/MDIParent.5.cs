@@ -640,14 +640,16 @@ namespace Torvolio.ZenlaFen
 
                     if (receivedString != null)
                     {
-                        // The text is handed over in a field. The posted window message with
+                        // The text is handed over in a field. The window message with
                         // m_viewerInteropMessage tells the UI thread to read it.
                         m_draggedObjectBitmapFilename = receivedString;
-                        // Invoke runs the post on the UI thread, where the window handle is read.
-                        // This thread waits until that is done.
+                        // Invoke hands the message to the window's handler on the UI thread. This
+                        // thread waits until it is handled, so the next client cannot overwrite
+                        // the field first.
                         Invoke((MethodInvoker) delegate
                         {
-                            User32Api.PostMessage(Handle, m_viewerInteropMessage, 1, 0);
+                            Message msg = Message.Create(Handle, m_viewerInteropMessage, new IntPtr(1), IntPtr.Zero);
+                            WndProc(ref msg);
                         });
                     }
 
