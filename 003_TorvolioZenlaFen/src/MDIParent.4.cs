@@ -245,11 +245,11 @@ namespace Torvolio.ZenlaFen
         if (toolDescriptor.DisplayStyle == ToolsData.ToolStyle.ImageAndText) // Text beim Icon anzeigen
           newTool.SharedProps.DisplayStyle = ToolDisplayStyle.ImageAndText;
           
-        // The key-to-descriptor entry is removed again by ToolbarRemoveTool.
-        toolDataByKey.Add(new KeyValuePair<string, ToolsData>(newTool.Key, toolDescriptor));
         // The tool must be registered in the manager's root Tools before the toolbar can place it
         // by key.
         toolbarsManager.Tools.Add(newTool);
+        // The key-to-descriptor entry is removed again by ToolbarRemoveTool.
+        toolDataByKey.Add(new KeyValuePair<string, ToolsData>(newTool.Key, toolDescriptor));
 
         // Any position outside the current range, including -1, appends to the end.
         if (position >= 0 && position < tb.Tools.Count) // Werkzeug an Position einfuegen
@@ -330,8 +330,8 @@ namespace Torvolio.ZenlaFen
       } //switch
       UltraToolbar targetToolbar = !string.IsNullOrEmpty(toolbarKey) ? toolbarsManager.Toolbars[toolbarKey] : null;
 
-      // Tools go into the first group of the tab, so the tab must have at least one group. An
-      // unmapped ribbon value gives null and skips the ribbon.
+      // Without a group key tools go into the first group of the tab, so the tab must have at
+      // least one group. An unmapped ribbon value gives null and skips the ribbon.
       RibbonTab targetRibbonTab = GetRibbonTab(ribbon);
 
       foreach (string toolKey in toolkeys)
@@ -341,7 +341,14 @@ namespace Torvolio.ZenlaFen
         {
           if (targetToolbar != null)
             targetToolbar.Tools.Add(toolbarsManager.Tools[toolKey]);
-          if(targetRibbonTab != null)
+          if(targetRibbonTab != null && !string.IsNullOrEmpty(ribbonGroupKey))
+          {
+            RibbonTab groupTab;
+            RibbonGroup ribbonGroup;
+            GetOrCreateRibbonGroup(out groupTab, out ribbonGroup, targetRibbonTab.Key, ribbonGroupKey);
+            ribbonGroup.Tools.Add(toolbarsManager.Tools[toolKey]);
+          }
+          else if(targetRibbonTab != null)
             targetRibbonTab.Groups[0].Tools.Add(toolbarsManager.Tools[toolKey]);          
         }
 
@@ -528,7 +535,7 @@ namespace Torvolio.ZenlaFen
         hideToolTips = BeginToolbarUpdate();
         string toolId = toolGuid.ToString();
         UltraToolbar tb = null;
-        // Only three toolbars are handled here. For any other toolbar nothing is removed.
+        // Only these five toolbars are handled here. For any other toolbar nothing is removed.
         if (toolBar == ApplicationToolbars.StandardTools)
         {
           tb = toolbarsManager.Toolbars["Standard"];
@@ -540,6 +547,14 @@ namespace Torvolio.ZenlaFen
         else if (toolBar == ApplicationToolbars.View3D)
         {
           tb = toolbarsManager.Toolbars["View3D"];
+        } //if
+        else if (toolBar == ApplicationToolbars.Taskbar)
+        {
+          tb = toolbarsManager.Toolbars["Taskbar"];
+        } //if
+        else if (toolBar == ApplicationToolbars.SimplePlugIn)
+        {
+          tb = toolbarsManager.Toolbars["SimplePlugIn"];
         } //if
         if (tb == null || string.IsNullOrEmpty(toolId))
           return;
@@ -607,6 +622,14 @@ namespace Torvolio.ZenlaFen
         else if (toolBar == ApplicationToolbars.View3D)
         {
           ultraToolbar = toolbarsManager.Toolbars["View3D"];
+        } //if
+        else if (toolBar == ApplicationToolbars.Taskbar)
+        {
+          ultraToolbar = toolbarsManager.Toolbars["Taskbar"];
+        } //if
+        else if (toolBar == ApplicationToolbars.SimplePlugIn)
+        {
+          ultraToolbar = toolbarsManager.Toolbars["SimplePlugIn"];
         } //if
 
         if (ultraToolbar == null || string.IsNullOrEmpty(toolId))
