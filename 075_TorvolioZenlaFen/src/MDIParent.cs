@@ -307,7 +307,7 @@ namespace Torvolio.ZenlaFen
                     }
                 }
 
-                string caption = Torvolio.ZenlaFen.ResourceHelper.GetString("strPostMortemMessage");
+                string caption = Torvolio.ZenlaFen.ResourceHelper.GetString("strFatalErrorTitle");
                 string text = Torvolio.ZenlaFen.ResourceHelper.GetString("strPostMortemMessage");
                 text += "\n\n";
                 // The save section appears only when at least one save message exists.
