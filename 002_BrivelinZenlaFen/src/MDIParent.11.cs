@@ -79,7 +79,7 @@ namespace Brivelin.ZenlaFen {
                     // Switches starting with '-' or '/' are skipped. So is the executable path,
                     // compared without regard to case, and so is any path that does not exist on
                     // disk.
-                    if ((arg[0] != '-') && (arg[0] != '/') &&              // exclude switches
+                    if ((arg.Length > 0) && (arg[0] != '-') && (arg[0] != '/') && // exclude empty arguments and switches
                         (string.Compare(arg, System.Windows.Forms.Application.ExecutablePath, true) != 0) && // exclude the executable
                         (File.Exists(arg))) {                              // include only existing files
                         filesToOpen.Add(arg);
@@ -245,7 +245,7 @@ namespace Brivelin.ZenlaFen {
 
         private void MDIParentDragDrop(object sender, DragEventArgs e) {
             if (String.IsNullOrEmpty(dragDropFileName)) {
-                dragDropFileName = null;
+                return;
             }
             try {
                 CyCore.Application.DocManager.OpenDocument(dragDropFileName);
