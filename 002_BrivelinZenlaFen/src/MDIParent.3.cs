@@ -172,6 +172,7 @@ namespace Brivelin.ZenlaFen
 								var myCategoryToolsData = obj as CategoryToolsData;
 								if ( myCategoryToolsData != null && myCategoryToolsData.DocumentRelated == false ) {
 									idList.Add(myCategoryToolsData.CategoryID.ToString());
+									if ( myCategoryToolsData.CategoryTools != null )
 									foreach ( ToolsData toolsData in myCategoryToolsData.CategoryTools ) {
 										idList.Add(toolsData.ToolID.ToString());
 										foreach ( ToolsData mySubOrHowTool in toolsData.SubOrHowTools ) {
