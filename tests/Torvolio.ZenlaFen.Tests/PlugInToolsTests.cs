@@ -395,6 +395,27 @@ namespace Torvolio.ZenlaFen.Tests
             return CyApp.ActiveDocument.ToolStack.Peek()?.GetType().Name;
         }
 
+        /// <summary>A checkable plug-in entry of the File menu that has sub-entries is placed there as a menu
+        /// holding its sub-entry.</summary>
+        [Fact]
+        public void ACheckableMenuEntryWithSubEntriesIsPlacedAsAMenu()
+        {
+            ProgramWindow.Run(window =>
+            {
+                MenuEntryEventHandler none = (view, key) => { };
+                PlugInMenuEntry sub = new PlugInMenuEntry(null, "Sub entry " + System.Guid.NewGuid().ToString("N"), MenuCategories.File, SubMenuCategories.FileNew, none);
+                PlugInMenuEntry entry = new PlugInMenuEntry(null, "Checkable entry " + System.Guid.NewGuid().ToString("N"), MenuCategories.File,
+                    SubMenuCategories.FileNew, none, -1, new List<PlugInMenuEntry> { sub }) { IsCheckable = true };
+                window.AddPlugInMenuEntry(entry);
+
+                UltraToolbarsManager toolbars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                PopupMenuTool fileMenu = (PopupMenuTool)toolbars.Toolbars["MainMenubar"].Tools["FileMenu"];
+                PopupMenuTool placed = Assert.IsType<PopupMenuTool>(fileMenu.Tools[entry.Key]);
+                Assert.Contains(placed.Tools.Cast<ToolBase>(), t => t.Key == sub.Key);
+                fileMenu.Tools.Remove(placed);
+            });
+        }
+
         /// <summary>The tools a bar shows, and those in its popups.</summary>
         static IEnumerable<ToolBase> Shown(UltraToolbarsManager toolbars, string bar)
         {
