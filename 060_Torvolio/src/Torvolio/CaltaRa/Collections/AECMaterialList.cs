@@ -863,9 +863,9 @@ namespace Torvolio.CaltaRa.Collections
 												}
 											if(_data.IsUnique==true)
 												{
-												foreach(IAECMaterial item in array)
+												for(int i=0;i<count;i++)
 													{
-													CheckUnique(item);
+													CheckUnique(array[i]);
 													}
 												}
 											if(_data.Count+count>_data.Items.Length)
