@@ -877,11 +877,11 @@ namespace Torvolio.CyGUI.Drawing
 			if (_data.IsUnique)
 			{
 				// Items are checked against the existing contents only, never against each other.
-				// The whole array is walked, including slots past collectionCount, so when a
-				// list's backing array is passed, trailing null slots are checked too.
-				foreach (TextVariable item in collection)
+				// Only the first collectionCount slots are checked, so the unused slots of a
+				// list's backing array are skipped.
+				for (int i = 0; i < collectionCount; i++)
 				{
-					CheckUnique(item);
+					CheckUnique(collection[i]);
 				}
 			}
 			// Capacity grows once for the whole range and not per item.
