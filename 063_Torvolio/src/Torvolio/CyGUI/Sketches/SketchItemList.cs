@@ -470,12 +470,12 @@ public class SketchItemList : ISketchItemList, ISketchItemCollection, IList, ICo
 		}
 		if (data.IsUnique)
 		{
-			// This checks every element of the array, not just the first count, and it only
-			// compares against items already in the list. Duplicates inside the incoming range
-			// itself are not detected.
-			foreach (SketchItem obj in array)
+			// This checks only the first count elements of the array, and it only compares
+			// against items already in the list. Duplicates inside the incoming range itself are
+			// not detected.
+			for (int i = 0; i < count; i++)
 			{
-				CheckUniqueState(obj);
+				CheckUniqueState(array[i]);
 			}
 		}
 		if (data.Count + count > data.Items.Length)
