@@ -162,20 +162,23 @@ namespace Torvolio.CyVisu.Files
                     // Timeout is in milliseconds. A timeout throws, which is caught below and
                     // turns into a null result.
                     webrequest.Timeout = 2000;
-                    WebResponse webresponse = webrequest.GetResponse();
-
-                    inFile = new MemoryStream();
-
-                    Stream streamRead = webresponse.GetResponseStream();
-                    Byte[] buffer = new Byte[4096];
-
-                    int bytesRead;
-                    do
+                    using (WebResponse webresponse = webrequest.GetResponse())
                     {
-                        bytesRead = streamRead.Read(buffer, 0, 4096);
-                        inFile.Write(buffer, 0, bytesRead);
+                        inFile = new MemoryStream();
+
+                        using (Stream streamRead = webresponse.GetResponseStream())
+                        {
+                            Byte[] buffer = new Byte[4096];
+
+                            int bytesRead;
+                            do
+                            {
+                                bytesRead = streamRead.Read(buffer, 0, 4096);
+                                inFile.Write(buffer, 0, bytesRead);
+                            }
+                            while(bytesRead > 0);
+                        }
                     }
-                    while(bytesRead > 0);
 
                     // Rewinds the buffer so reading starts at the first byte that was copied in.
                     inFile.Seek(0, SeekOrigin.Begin);
