@@ -58,6 +58,27 @@ namespace Torvolio.CyVisu.Tests
         }
 
         [Fact]
+        public void ImageRendererReturnsTheRenderedPicture()
+        {
+            ISceneGraph scene = SceneManager.CreateSceneGraph();
+            scene.AddObject(SceneManager.CreateSceneNode("BoxNode"));
+            ICameraNode camera = SceneManager.CreateCameraNode();
+            camera.Target = new Vector3(0, 0, 0);
+            camera.Position = new Vector3(0, -5, 0);
+            IRenderer renderer = SceneManager.CreateRenderer("RendererImage");
+            renderer.GotWindow(System.IntPtr.Zero);
+            renderer.Resize(16, 16);
+
+            System.Drawing.Bitmap image = renderer.RenderToImage(scene, camera, 40, 30);
+            Assert.NotNull(image);
+            Assert.Equal(40, image.Width);
+            Assert.Equal(30, image.Height);
+
+            renderer.LostWindow();
+            SceneManager.DisposeRenderer(renderer);
+        }
+
+        [Fact]
         public void TesselatedPolygonWithHoleCoversOnlyTheRing()
         {
             Poly3Ex ring = new Poly3Ex(Square(0, 0, 10));
