@@ -79,6 +79,22 @@ namespace Torvolio.CyVisu.Tests
         }
 
         [Fact]
+        public void ClearingASceneKeepsItsInternalObjectsDrawn()
+        {
+            ISceneGraph scene = SceneManager.CreateSceneGraph();
+            ISceneNode grid = SceneManager.CreateSceneNode("BoxNode");
+            grid.IsInternal = true;
+            scene.AddObject(grid);
+            scene.AddObject(SceneManager.CreateSceneNode("BoxNode"));
+            Assert.Equal(2, scene.DrawableObjects.Count);
+
+            scene.ClearScene();
+            Assert.Equal(1, scene.Objects.Count);
+            Assert.Equal(1, scene.DrawableObjects.Count);
+            Assert.Same(grid.DisplayList, scene.DrawableObjects[0]);
+        }
+
+        [Fact]
         public void TesselatedPolygonWithHoleCoversOnlyTheRing()
         {
             Poly3Ex ring = new Poly3Ex(Square(0, 0, 10));
