@@ -58,6 +58,18 @@ namespace Torvolio.CyVisu.Tests
         }
 
         [Fact]
+        public void CameraRefusesACoordinateThatPutsItOnItsTarget()
+        {
+            ICameraNode camera = SceneManager.CreateCameraNode();
+            camera.Target = new Vector3(0, 0, 0);
+            camera.Position = new Vector3(0, -10, 0);
+
+            camera.PositionY = 0;
+            Assert.Equal(-10.0, camera.PositionY, 6);
+            Assert.Equal(1.0, camera.Direction.y, 6);
+        }
+
+        [Fact]
         public void ImageRendererReturnsTheRenderedPicture()
         {
             ISceneGraph scene = SceneManager.CreateSceneGraph();
