@@ -2076,6 +2076,7 @@ namespace Torvolio.CyVisu.Public
 		/// </summary>
 		public static Bitmap CreatePreviewForMaterial(IMaterial theMaterial, int width, int height, AntialiasMode aaMode)
 		{
+			RayTracingRenderer rd = null;
 			try
 			{
 				// create a scene graph
@@ -2087,7 +2088,7 @@ namespace Torvolio.CyVisu.Public
 				sg.AddObject(node);
 
 				// create an image renderer
-				RayTracingRenderer rd = (RayTracingRenderer)CreateRenderer("RendererImage");
+				rd = (RayTracingRenderer)CreateRenderer("RendererImage");
 				rd.GotWindow(IntPtr.Zero);
 				rd.Resize(width, height);
 				rd.BackgroundColor = new Color4(.5, .5, .5, 0.0);
@@ -2119,6 +2120,7 @@ namespace Torvolio.CyVisu.Public
 			}
 			catch
 			{
+				DisposeRenderer(rd);
 				return null;
 			}
 		}
@@ -2141,6 +2143,7 @@ namespace Torvolio.CyVisu.Public
 				return new System.Collections.Generic.List<Bitmap>();
 			}
 
+			RayTracingRenderer rd = null;
 			try
 			{
                 // create a scene graph
@@ -2152,7 +2155,7 @@ namespace Torvolio.CyVisu.Public
                 sg.AddObject(node);
 
                 // create an image renderer
-                RayTracingRenderer rd = (RayTracingRenderer)CreateRenderer("RendererImage");
+                rd = (RayTracingRenderer)CreateRenderer("RendererImage");
                 rd.GotWindow(IntPtr.Zero);
                 rd.Resize(width, height);
                 rd.BackgroundColor = new Color4(.5, .5, .5, 0.0);
@@ -2193,6 +2196,7 @@ namespace Torvolio.CyVisu.Public
 			{
 				// Any failure, including one part-way through the list, gives null rather than the
 				// images rendered so far.
+				DisposeRenderer(rd);
 				return null;
 			}
 		}
