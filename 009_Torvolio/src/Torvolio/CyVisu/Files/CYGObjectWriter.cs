@@ -406,21 +406,25 @@ namespace Torvolio.CyVisu.Files
                     if ((bool)this.writerOptions["WithPreview"])
                     {
                         // A preview failure is swallowed so the file is still written without a
-                        // preview chunk. If adding the chunk throws, the bitmap is not disposed.
+                        // preview chunk.
+                        System.Drawing.Bitmap preview = null;
                         try
                         {
                             // create preview
-                            System.Drawing.Bitmap preview = Public.SceneManager.CreatePreviewForObject(objs, (int)this.writerOptions["PreviewWidth"], (int)this.writerOptions["PreviewHeight"]);
+                            preview = Public.SceneManager.CreatePreviewForObject(objs, (int)this.writerOptions["PreviewWidth"], (int)this.writerOptions["PreviewHeight"]);
                             
                             // create and add preview chunk
                             fChunk = Torvolio.PrilaZo.IO.TorvolioFile.CreatePreviewChunk(preview, objName);
                             cyg_file.Chunks.Add(fChunk);
-
-                            // dispose preview
-                            preview.Dispose();
                         }
                         catch
                         {
+                        }
+                        finally
+                        {
+                            // dispose preview
+                            if (preview != null)
+                                preview.Dispose();
                         }
                     }
 
