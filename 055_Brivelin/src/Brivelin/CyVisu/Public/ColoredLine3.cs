@@ -60,9 +60,9 @@ namespace Brivelin.CyVisu.Public {
 			this.selColor = new Color4( l2.SelectedColor);
 			this.selected = l2.Selected;
 			this.referencePlane = ( l2.ReferencePlane != null) ? new Plane( l2.ReferencePlane) : null;
-			// StayOnTop and ParentNode are not taken from the source, so a copy or clone always
-			// starts with stayOnTop false and no parent node.
-			stayOnTop = false;
+			// ParentNode is not taken from the source, so a copy or clone always starts with no
+			// parent node.
+			stayOnTop = l2.StayOnTop;
 			width = l2.width;
 		}
 
