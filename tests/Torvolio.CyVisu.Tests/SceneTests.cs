@@ -117,6 +117,18 @@ namespace Torvolio.CyVisu.Tests
             Assert.Equal(96.0, area, 6);
         }
 
+        /// <summary>A preview of a box scaled to a millionth shows the preview's grey background: in the world each of the
+        /// box's faces is too small to be hit and is left out of the ray tracer's tree, which had room for as many nodes as
+        /// triangles, none, so writing its first node threw and the preview was left blank.</summary>
+        [Fact]
+        public void APreviewIsMadeOfABoxScaledToAMillionth()
+        {
+            ISceneNode box = SceneManager.CreateSceneNode("BoxNode");
+            box.TransformControl.ScaleBy(1e-6, 1e-6, 1e-6);
+            using (System.Drawing.Bitmap preview = SceneManager.CreatePreviewForObject(box, 16, 16))
+                Assert.Equal(System.Drawing.Color.FromArgb(0, 127, 127, 127), preview.GetPixel(8, 8));
+        }
+
         private static Poly3 Square(double x, double y, double size)
         {
             Vector3List points = new Vector3List();
