@@ -129,6 +129,17 @@ namespace Torvolio.CyVisu.Tests
                 Assert.Equal(System.Drawing.Color.FromArgb(0, 127, 127, 127), preview.GetPixel(8, 8));
         }
 
+        /// <summary>A box moved 10 along x is hit by a ray through its new place before anything draws it again: the hit
+        /// test took the box's place in the world from before the move, so the ray missed the box.</summary>
+        [Fact]
+        public void AMovedBoxIsHitWhereItWasMovedTo()
+        {
+            ISceneNode box = SceneManager.CreateSceneNode("BoxNode");
+            Assert.True(box.IntersectsRay(new Ray(new Vector3(0, -5, 0), new Vector3(0, 1, 0))));
+            box.TransformControl.MoveBy(10, 0, 0);
+            Assert.True(box.IntersectsRay(new Ray(new Vector3(10, -5, 0), new Vector3(0, 1, 0))));
+        }
+
         private static Poly3 Square(double x, double y, double size)
         {
             Vector3List points = new Vector3List();
