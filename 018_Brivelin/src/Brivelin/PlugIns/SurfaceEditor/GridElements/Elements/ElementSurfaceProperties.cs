@@ -99,6 +99,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.Elements
             : base(editorType, typeId, AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatGridCommon"), hideFields)
         {               
             _usage = usage;
+            _hideFields = hideFields;
             partsGrid = new ElementPartsGrid();
             _maxWidth = INITIAL_WIDTH;
             _maxHeight = INITIAL_HEIGHT;
@@ -115,8 +116,8 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.Elements
 
         /// <summary>
         /// Restores the fields written by GetObjectData. Any missing or mismatched entry throws
-        /// partway through, so every field after it keeps its initializer value or stays null, and
-        /// only the info text is recreated.
+        /// partway through, so every field after it keeps its initializer value, and the info text
+        /// plus any missing grid, article or transform list is recreated.
         /// </summary>
         public ElementSurfaceProperties(SerializationInfo info, StreamingContext context) : base(info, context)
         {
@@ -148,8 +149,17 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.Elements
             catch
             {
                 // A fresh TextData is set so callers still get an info text after a failed
-                // restore; the grid, article and transform list may still be null here.
+                // restore; a missing grid, article or transform list is recreated with defaults.
                 _infoText = new TextData();
+                if (partsGrid == null)
+                    partsGrid = new ElementPartsGrid();
+                if (_article == null)
+                    _article = new FacadeElementArticle(ArticleType.Module);
+                if (_transforms == null)
+                {
+                    _transforms = new Transform3DList();
+                    _transforms.Add(new Transform3D());
+                }
             }
         }
 
@@ -222,11 +232,13 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.Elements
                     // exists. Otherwise the path is still stored, but nothing is shown.
                     if (this.Materials.Count > 0 && this.texture != null && File.Exists(this.texture))
                     {
-                        Bitmap image = Image.FromFile(this.texture) as Bitmap;
-                        // A base texture is created on demand so CreateFromImage has a target.
-                        if (this.Materials[0].VisuMaterial.BaseTexture == null)
-                            this.Materials[0].VisuMaterial.BaseTexture = SceneManager.CreateBaseTexture();
-                        this.Materials[0].VisuMaterial.BaseTexture.CreateFromImage(image);
+                        using (Bitmap image = Image.FromFile(this.texture) as Bitmap)
+                        {
+                            // A base texture is created on demand so CreateFromImage has a target.
+                            if (this.Materials[0].VisuMaterial.BaseTexture == null)
+                                this.Materials[0].VisuMaterial.BaseTexture = SceneManager.CreateBaseTexture();
+                            this.Materials[0].VisuMaterial.BaseTexture.CreateFromImage(image);
+                        }
                     }
                 }
             }
@@ -533,14 +545,16 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.Elements
             // passed in is moved in place, so the caller's instance changes.
             if(insertionPolygon!=null)
             {
-                this.LineProps.LineColor = Color.LightGray;
+                var insertionLineProps = new LineProperties(this.LineProps);
+                insertionLineProps.LineColor = Color.LightGray;
                 insertionPolygon.Translate(-insertionPolygon.GetCenter());
                 FrontViewDisplayItem item = new FrontViewDisplayItem(new V2DPolygon(insertionPolygon,
-                    new HatchFillProperties(holeFillProps), new LineProperties(this.LineProps), V2DObjectBehaviorFlags.Fill | V2DObjectBehaviorFlags.Measurable | V2DObjectBehaviorFlags.Translateable), true);
+                    new HatchFillProperties(holeFillProps), new LineProperties(insertionLineProps), V2DObjectBehaviorFlags.Fill | V2DObjectBehaviorFlags.Measurable | V2DObjectBehaviorFlags.Translateable), true);
                 itemList.Add(item);
             }
-            // Resets the line color changed above, so the field outlines are drawn black.
-            this.LineProps.LineColor = Color.Black;
+            // The field outlines are drawn black.
+            var fieldLineProps = new LineProperties(this.LineProps);
+            fieldLineProps.LineColor = Color.Black;
             // Each material's texture bitmap is created only once and then reused by every field
             // that has the same material id.
             var textImages = new Dictionary<int, Image>();
@@ -593,7 +607,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.Elements
                             }
                         }
 
-                        var handledPoly = new V2DPolygon(polys, new HatchFillProperties(holeFillProps), this.LineProps, V2DObjectBehaviorFlags.Fill | V2DObjectBehaviorFlags.Measurable | V2DObjectBehaviorFlags.Translateable);
+                        var handledPoly = new V2DPolygon(polys, new HatchFillProperties(holeFillProps), fieldLineProps, V2DObjectBehaviorFlags.Fill | V2DObjectBehaviorFlags.Measurable | V2DObjectBehaviorFlags.Translateable);
 
                         item = new FrontViewDisplayItem(handledPoly, true);
                         item.Tag = field;
