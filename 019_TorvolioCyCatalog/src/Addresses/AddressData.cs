@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using System.Windows.Forms;
 using System.Drawing;
 
@@ -221,7 +222,7 @@ namespace Torvolio.CyCatalog.Addresses
 
             return strCompany == p.strCompany && strFirstName == p.strFirstName && strTown == p.strTown &&
             strAddress == p.strAddress && strPhone == p.strPhone && strFax == p.strFax && strEMail == p.strEMail &&
-            workingRadius == p.workingRadius && imgLogo == p.imgLogo && businessSegmentInfo.Equals(p.businessSegmentInfo) &&
+            RadiusEquals(workingRadius, p.workingRadius) && imgLogo == p.imgLogo && businessSegmentInfo.Equals(p.businessSegmentInfo) &&
             strUrl == p.strUrl && workingStatus == p.workingStatus && jobTitle == p.jobTitle && comment == p.comment;
         }
 
@@ -231,8 +232,25 @@ namespace Torvolio.CyCatalog.Addresses
             // string field set to null throws here.
             return strCompany.GetHashCode() ^ strFirstName.GetHashCode() ^ strTown.GetHashCode() ^
             strAddress.GetHashCode() ^ strPhone.GetHashCode() ^ strFax.GetHashCode() ^ strEMail.GetHashCode() ^
-            workingRadius.GetHashCode() ^ (imgLogo != null ? imgLogo.GetHashCode() : 0) ^ businessSegmentInfo.GetHashCode() ^ strUrl.GetHashCode() ^
+            RadiusHash(workingRadius) ^ (imgLogo != null ? imgLogo.GetHashCode() : 0) ^ businessSegmentInfo.GetHashCode() ^ strUrl.GetHashCode() ^
             workingStatus.GetHashCode() ^ jobTitle.GetHashCode() ^ comment.GetHashCode();
+        }
+
+        private static bool RadiusEquals(List<string> a, List<string> b)
+        {
+            if (ReferenceEquals(a, b))
+                return true;
+            if (a == null || b == null)
+                return false;
+            return a.SequenceEqual(b);
+        }
+
+        private static int RadiusHash(List<string> list)
+        {
+            int hash = 0;
+            foreach (string s in list)
+                hash = unchecked(hash * 31 + (s != null ? s.GetHashCode() : 0));
+            return hash;
         }
 
         /// <summary>
