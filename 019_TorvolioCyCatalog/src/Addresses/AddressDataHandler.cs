@@ -247,14 +247,16 @@ namespace Torvolio.CyCatalog.Addresses
 			if (entriesNode != null)
 			{
 				// The whole Entries element is removed. The first AddAdressToDatabase call then
-				// recreates it empty. With an empty list nothing is saved, so the file on disk
-				// stays unchanged.
+				// recreates it empty. With an empty list the document is saved once without
+				// entries.
 				catNode.RemoveChild(entriesNode);
 			}
 			foreach (AddressData address in addresses)
 			{
 				this.AddAdressToDatabase(address, doc);
 			}
+			if (addresses.Count == 0)
+				doc.Save(adressesPath);
 		}
 	
 		/// <summary>
@@ -279,10 +281,10 @@ namespace Torvolio.CyCatalog.Addresses
 				}
 				// The counter is incremented until it is not used as a key, so the new ID never
 				// collides with an existing one.
-				while (categories.ContainsKey(_iOccupationsID.ToString()))
+				while (occupationGroups.ContainsKey(_iOccupationsID.ToString()))
 					_iOccupationsID++;
 				info = new BusinessSegmentInfo(occupation, _iOccupationsID.ToString());
-				this.occupationGroups.Add(_iCateogriesID.ToString(), occupation);
+				this.occupationGroups.Add(_iOccupationsID.ToString(), info);
 				string occupationsPath = Path.Combine(GlobalConfig.DatabasePath, @"Addresses\OccupationGroups.xml");
 				XmlDocument doc = new XmlDocument();
 				doc.Load(occupationsPath);
@@ -291,8 +293,8 @@ namespace Torvolio.CyCatalog.Addresses
 				XmlElement child = doc.CreateElement("OccupationGroup");
 				child.SetAttribute("ID", _iOccupationsID.ToString());
 				// The new group is written to the file as a single OccupationGroup element with ID
-				// and Name attributes.
-				child.SetAttribute("Name", occupation);
+				// and Names attributes, the names given as occupation IDs.
+				child.SetAttribute("Names", GetConcatValues(info.Names, this.occupations));
 				root.AppendChild(child);
 				doc.Save(occupationsPath);
 			}
@@ -317,8 +319,12 @@ namespace Torvolio.CyCatalog.Addresses
 					// The XPath contains() test on @ID matches substrings, so the ID "1" also
 					// matches "10" and "21".
 					string xmlPath = @"//Professions/OccupationGroup//*[contains(@ID,'$')]".Replace("$", info.ID);
-					XPathNavigator nav = navigator.Select(xmlPath).Current;
-					nav.DeleteSelf();
+					XPathNodeIterator groupIter = navigator.Select(xmlPath);
+					if (groupIter.MoveNext())
+					{
+						XPathNavigator nav = groupIter.Current;
+						nav.DeleteSelf();
+					}
 					XmlNode root = doc.FirstChild;
 					XmlElement child = doc.CreateElement("OccupationGroup");
 					child.SetAttribute("ID", _iOccupationsID.ToString());
@@ -340,7 +346,7 @@ namespace Torvolio.CyCatalog.Addresses
 				// The counter only grows, so IDs are never reused within one handler instance.
 				while (categories.ContainsKey(_iCateogriesID.ToString()))
 					_iCateogriesID++;
-				this.occupationGroups.Add(_iCateogriesID.ToString(), category);
+				this.categories.Add(_iCateogriesID.ToString(), category);
 				string activitiesPath = Path.Combine(GlobalConfig.DatabasePath, @"Addresses\Categories.xml");
 				XmlDocument doc = new XmlDocument();
 				doc.Load(activitiesPath);
@@ -486,7 +492,9 @@ namespace Torvolio.CyCatalog.Addresses
 			{
 				if (!string.IsNullOrEmpty(state))
 				{
-					data.WorkingRadius.Add(this.federalStates.GetByKey(state).ToString());
+					object stateName = this.federalStates.GetByKey(state);
+					if (stateName != null)
+						data.WorkingRadius.Add(stateName.ToString());
 				}
 			}
 
@@ -544,7 +552,10 @@ namespace Torvolio.CyCatalog.Addresses
 				stream = new MemoryStream(Convert.FromBase64String(image));
 				if (stream.Length > 0)
 				{
-					data.Logo = Image.FromStream(stream);
+					using (Image loaded = Image.FromStream(stream))
+					{
+						data.Logo = new Bitmap(loaded);
+					}
 				}
 			}
 			catch
