@@ -187,9 +187,9 @@ namespace Brivelin.CyCatalog.Addresses
 				if (File.Exists(_AddressFilePath))
 				{
 					XPathDocument doc = new XPathDocument(_AddressFilePath);					
-					XPathNodeIterator path = doc.CreateNavigator().Select("Addresses/Address");					
-					// The results of these moves are not checked; the code expects at least one
-					// Address element with a child, and reads that child and all its following
+					XPathNodeIterator path = doc.CreateNavigator().Select("Addresses/AddressList");					
+					// The results of these moves are not checked; the code expects an
+					// AddressList element with a child, and reads that child and all its following
 					// siblings as address nodes.
 					bool hasAddress = path.MoveNext();
                     bool hasChild = path.Current.MoveToFirstChild();					                    
@@ -212,7 +212,7 @@ namespace Brivelin.CyCatalog.Addresses
                 if (File.Exists(_AddressFilePath))
                 {
                     XPathDocument doc = new XPathDocument(_AddressFilePath);
-                    XPathNodeIterator path = doc.CreateNavigator().Select("Addresses/Address");
+                    XPathNodeIterator path = doc.CreateNavigator().Select("Addresses/AddressList");
                     // The do-while processes the first child before testing for siblings, so it
                     // expects at least one address node to be present.
                     bool hasAddress = path.MoveNext();
@@ -238,7 +238,7 @@ namespace Brivelin.CyCatalog.Addresses
         private void AddFilteredData(XPathNavigator metadataNav, AddressDataFilter filter, XPathNavigator addressDataNav, List<AddressData> list)
         {
             // Federal States
-            if (CheckOccupation(metadataNav.Select("FederalStates"), filter.FederaleStates))
+            if (CheckOccupation(metadataNav.Select("WorkRadius"), filter.FederaleStates))
             {
                 // Business Indices
                 if (CheckOccupation(metadataNav.Select("BusinessIndices"), filter.BusinessFilter.Names))
@@ -373,7 +373,7 @@ namespace Brivelin.CyCatalog.Addresses
 		}
 		/// <summary>
 		/// Removes the existing AddressList and rebuilds it from the given addresses. The file is
-		/// saved once per address, so with an empty list the removal is never written.
+		/// saved after the removal and again once per address.
 		/// </summary>
 		public void ReplaceAddresses(List<AddressData> addresses)
 		{
@@ -384,6 +384,7 @@ namespace Brivelin.CyCatalog.Addresses
 			if (addressListNode != null)
 			{
 				XmlNode removed = addressesNode.RemoveChild(addressListNode);
+				xmlDoc.Save(_AddressFilePath);
 			}
 			
 			foreach (AddressData address in addresses)
@@ -409,7 +410,7 @@ namespace Brivelin.CyCatalog.Addresses
 						BusinessSegmentInfo currInfo = item.Value as BusinessSegmentInfo;
 						if (currInfo != null)
 						{
-							if (currInfo.Names[0] == occupation)
+							if (currInfo.Names.Count > 0 && currInfo.Names[0] == occupation)
 								return null;
 						}
 					}
@@ -430,6 +431,7 @@ namespace Brivelin.CyCatalog.Addresses
 					System.Xml.XmlElement occupationElement = doc.CreateElement("OccupationsGroup");
 					occupationElement.SetAttribute("ID", _LastOccupationGroupIndex.ToString());
 					occupationElement.SetAttribute("Value", occupation);
+					occupationElement.SetAttribute("Occupation", GetElementsIDString(new List<string>(new string[] { occupation }), _Occupations));
 					XmlNode nod = occupations.AppendChild(occupationElement);
 					doc.Save(filepath);
 				}
@@ -453,14 +455,18 @@ namespace Brivelin.CyCatalog.Addresses
 						XmlDocument xmlDoc = new XmlDocument();
 						xmlDoc.Load(filepath);
 						XPathNavigator nav = xmlDoc.CreateNavigator();
-						string path = "OccupationsGroups/OccupationsGroup[@ID=ID]";
-						// Every "ID" in the template is replaced, including the attribute name,
-						// giving a predicate of the form [@<id>=<id>].
-						path = path.Replace("ID", info.ID);
-						nav.Select(path).Current.DeleteSelf();
+						string path = "OccupationsGroups/OccupationsGroup[@ID='GROUPID']";
+						// The group's ID is inserted as a quoted value into the predicate.
+						path = path.Replace("GROUPID", info.ID);
+						XPathNodeIterator groupIterator = nav.Select(path);
+						if (groupIterator.MoveNext())
+							groupIterator.Current.DeleteSelf();
 						XmlNode response = xmlDoc.FirstChild;
 						System.Xml.XmlElement resp = xmlDoc.CreateElement("OccupationsGroup");
-						resp.SetAttribute("ID", _LastOccupationGroupIndex.ToString());
+						resp.SetAttribute("ID", info.ID);
+						resp.SetAttribute("Occupation", GetElementsIDString(info.Names, _Occupations));
+						resp.SetAttribute("CategoryIndices", GetElementsIDString(info.Categories, _Categories));
+						resp.SetAttribute("MainCategoryIndices", GetElementsIDString(info.MainCategories, _MainCategories));
 						XmlNode newUser = response.AppendChild(resp);
 						xmlDoc.Save(filepath);
 						return;
