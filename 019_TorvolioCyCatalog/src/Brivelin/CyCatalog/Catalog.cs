@@ -968,14 +968,15 @@ namespace Brivelin.CyCatalog {
                         node.NodeType = CatalogTreeNodeType.ProducerInfoNode;
                         node.PreviewDescription = ResourceHelper.GetString("ProducerCatalog_ProducerSearchNoResult");
                         root = new TreeNode();
-                        root.Nodes.Add(node.PreviewDescription);
+                        TreeNode infoNode = root.Nodes.Add(node.PreviewDescription);
+                        infoNode.Tag = node;
 
                         this.producerCatalogTreeView.ShowNodeList(root, true);
                     }
                 }
 
                 // update combobox
-                if (this._categoryCatalogFilter == null) {
+                if (this.producerCatalogItem.DataValue == null) {
                     this.producerCatalogItem.DataValue = Strings.Identifiers.CatalogProducerCatalogComboBoxSearchValue;
                     this.producerCatalogItem.DisplayText = ResourceHelper.GetString("ProducerCatalog_ProducerSearchText");
                     this.producerCatalogItem.Tag = Strings.Identifiers.CatalogProducerCatalogComboBoxSearchText;
@@ -1014,7 +1015,7 @@ namespace Brivelin.CyCatalog {
                 }
 
                 // update combobox
-                if (this._categoryCatalogFilter == null) {
+                if (this.producerCatalogItem.DataValue == null) {
                     this.producerCatalogItem.DataValue = Strings.Identifiers.CatalogProducerCatalogComboBoxSearchValue;
                     this.producerCatalogItem.DisplayText = ResourceHelper.GetString("ProducerCatalog_ProducerSearchText");
                     this.producerCatalogItem.Tag = Strings.Identifiers.CatalogProducerCatalogComboBoxSearchText;
@@ -1422,6 +1423,9 @@ namespace Brivelin.CyCatalog {
             // remove preview images added before
             while (this.ostView.LargeImageList.Images.Count > Enum.GetValues(typeof(ProducerCatImageIndex)).Length) {
                 this.ostView.LargeImageList.Images.RemoveAt(this.ostView.LargeImageList.Images.Count - 1);
+            }
+            while (this.ostView.SmallImageList.Images.Count > Enum.GetValues(typeof(ProducerCatImageIndex)).Length) {
+                this.ostView.SmallImageList.Images.RemoveAt(this.ostView.SmallImageList.Images.Count - 1);
             }
 
             // set modified nodes in listview
