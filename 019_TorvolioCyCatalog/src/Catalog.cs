@@ -1204,7 +1204,7 @@ namespace Torvolio.CyCatalog
 		/// Indicating which toolbar items should not be visible.
 		/// </summary>
 		[Category("Catalog")]
-		[DefaultValue(CatalogToolbarFlags.None),
+		[DefaultValue(CatalogToolbarFlags.NoProducer | CatalogToolbarFlags.NoArchitects),
 		Description("Indicating which toolbar items should not be visible.")]
 		public CatalogToolbarFlags ToolbarFlags
 		{
@@ -1564,7 +1564,7 @@ namespace Torvolio.CyCatalog
 			    }
 		    }
 		    //add valuelist item for search catalog for a new search is not required
-		    if (pcLastSelectedFilter == null)
+		    if (_ValueListItem.Tag == null)
 		    {
 			    _ValueListItem.DataValue = "ValueListItem4";
 			    _ValueListItem.DisplayText = ResourceHelper.GetString("strSearchResult");
@@ -2103,6 +2103,10 @@ namespace Torvolio.CyCatalog
       while ( producerListView.LargeImageList.Images.Count > Enum.GetValues( typeof( ProducerCatImageIndex ) ).Length )
       {
         producerListView.LargeImageList.Images.RemoveAt( producerListView.LargeImageList.Images.Count - 1 );
+      }
+      while ( producerListView.SmallImageList.Images.Count > Enum.GetValues( typeof( ProducerCatImageIndex ) ).Length )
+      {
+        producerListView.SmallImageList.Images.RemoveAt( producerListView.SmallImageList.Images.Count - 1 );
       }
       for (var i = 0; i < nodesToUse.Count; i++)
       {
