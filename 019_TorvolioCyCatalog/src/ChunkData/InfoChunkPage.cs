@@ -165,7 +165,8 @@ namespace Torvolio.CyCatalog.ChunkData
 				txtToolTipText.Text = info.ToolTipText;
                 
 				// The image label is refreshed before the preview so both reflect tempImage, which
-				// is still null after a fresh read.
+				// takes the image from the chunk that was read.
+				tempImage = info.ToolTipImage;
 				UpdateToolTipImageInfo();
 				UpdateToolTip();
 			}
@@ -215,11 +216,17 @@ namespace Torvolio.CyCatalog.ChunkData
 			
 			if(od.ShowDialog(this) == DialogResult.OK)
 			{
-				// Image.FromFile keeps the chosen file locked while the image lives; the image
-				// label is not refreshed here, only the preview.
-				tempImage = Image.FromFile(od.ChosenFile);
+				// The chosen image is copied so the file is not kept locked; the image label and
+				// the preview are both refreshed, then the replaced image is released.
+				Image oldImage = tempImage;
+				using(Image loadedImage = Image.FromFile(od.ChosenFile))
+					tempImage = new Bitmap(loadedImage);
 				
+				UpdateToolTipImageInfo();
 				UpdateToolTip();
+
+				if(oldImage != null)
+					oldImage.Dispose();
 			}
 		}
 
