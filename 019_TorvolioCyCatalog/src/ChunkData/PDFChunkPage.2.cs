@@ -53,8 +53,8 @@ namespace Torvolio.CyCatalog.ChunkData
 			this.fileChunk = fileChunk;
 
 			btnShowPDF.Enabled = true;
-			// After a read the label holds a display string, not a path, so WriteChunk can only
-			// reload bytes once a file has been picked.
+			// After a read the label holds a display string, not a path, so WriteChunk keeps the
+			// read bytes until a file has been picked.
 			pathLabel.Text = ResourceHelper.GetString("strEmbeddedFile");
 			initNew = false;
 		}
@@ -67,16 +67,27 @@ namespace Torvolio.CyCatalog.ChunkData
 			{
 				pdfChunk = new FileChunk(TorvolioChunkIDs.CYG_CHUNK_ID_PDF);
 
+				if(initNew == false && !File.Exists(pathLabel.Text))
+				{
+					pdfChunk.ChunkData = this.fileChunk.ChunkData;
+					return pdfChunk;
+				}
+
 				FileInfo fileInfo = new FileInfo(pathLabel.Text);
 				FileStream input  = fileInfo.Open(FileMode.Open);
-				BinaryReader reader = new BinaryReader(input);
+				try
+				{
+					BinaryReader reader = new BinaryReader(input);
 
-				// The whole file is read into one array; the int cast limits this to files under 2
-				// GB.
-				pdfChunk.ChunkData = new byte[input.Length];
-				reader.Read(pdfChunk.ChunkData, 0, (int)input.Length);
-
-				input.Close();
+					// The whole file is read into one array; the int cast limits this to files under 2
+					// GB.
+					pdfChunk.ChunkData = new byte[input.Length];
+					reader.Read(pdfChunk.ChunkData, 0, (int)input.Length);
+				}
+				finally
+				{
+					input.Close();
+				}
 			}
 			catch
 			{
@@ -113,29 +124,41 @@ namespace Torvolio.CyCatalog.ChunkData
 				int idx = 1;
 
                 bool nameOK = false;
-				// Starts from a fixed name and appends 1, 2, ... while the write fails, so a copy
-				// still open in a viewer makes the next click use a new name.
+				// Starts from a fixed name and appends 1, 2, ... while the write to an existing file
+				// fails, so a copy still open in a viewer makes the next click use a new name.
 				tmpFile = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "CygObj.pdf");
 
 				// open it
 				while(nameOK == false)
 				{
+					bool existed = System.IO.File.Exists(tmpFile);
 					try
 					{	
 						// write contents to file located in AppData\Local\Temp
 						FileInfo fi = new FileInfo(tmpFile);
-						// OpenOrCreate does not truncate, so a longer older file keeps its
-						// trailing bytes after this write.
-						System.IO.FileStream fileStream = fi.Open(FileMode.OpenOrCreate);
+						// Create truncates, so no trailing bytes of a longer older file remain
+						// after this write.
+						System.IO.FileStream fileStream = fi.Open(FileMode.Create);
 						
-						fileStream.Write(this.fileChunk.ChunkData, 0, this.fileChunk.ChunkData.Length);
-						fileStream.Close();
+						try
+						{
+							fileStream.Write(this.fileChunk.ChunkData, 0, this.fileChunk.ChunkData.Length);
+						}
+						finally
+						{
+							fileStream.Close();
+						}
 
 						nameOK = true;
 						tmpFile = fileStream.Name;
 					}
-					catch(System.Exception)
+					catch(System.Exception ex)
 					{
+						if(existed == false)
+						{
+							MessageBox.Show(ex.Message);
+							return;
+						}
 						// try another name
 						string name = System.IO.Path.GetFileNameWithoutExtension(tmpFile);
 						name += (idx++).ToString();
@@ -148,7 +171,7 @@ namespace Torvolio.CyCatalog.ChunkData
 			System.Diagnostics.Process p = new System.Diagnostics.Process();
 
 			// set file
-			p.StartInfo.FileName = System.IO.Path.Combine(System.IO.Path.GetTempPath(), tmpFile);
+			p.StartInfo.FileName = initNew ? pathLabel.Text : System.IO.Path.Combine(System.IO.Path.GetTempPath(), tmpFile);
 			
 			try
 			{
