@@ -98,7 +98,7 @@ namespace Torvolio.CyCatalog.ChunkData
 			try
 			{
 				IORegister	reg				= IOManager.IORegistry[CyFileType.Symbol];
-				var			dialog			= new CyOpenFileDialog( CyFileType.Symbol, reg.Loaders );
+				using (var	dialog			= new CyOpenFileDialog( CyFileType.Symbol, reg.Loaders ))
 
 				if (dialog.ShowDialog() == DialogResult.OK)
 				{
