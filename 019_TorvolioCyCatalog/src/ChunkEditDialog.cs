@@ -78,6 +78,9 @@ namespace Torvolio.CyCatalog
 				if(pogLoader != null)
 				{
 					pog = pogLoader.Load(m_ObjectFile, true);
+				}
+				if(pog != null)
+				{
 					m_Preview.Scene.AddObject(pog.SceneNode);
 					m_Preview.CurrentObject = pog.SceneNode;
 					m_ObjectNode = pog.SceneNode;
@@ -85,9 +88,8 @@ namespace Torvolio.CyCatalog
 			}
 			else m_ObjectNode = m_Preview.AddObject(ObjectFile);
 
-			// HardCenterObject is called before the null check below, so it throws if the file
-			// could not be loaded.
-			m_ObjectNode.HardCenterObject();
+			// HardCenterObject is only called when the file could be loaded.
+			if(m_ObjectNode != null) m_ObjectNode.HardCenterObject();
 			m_Preview.CurrentObject = m_ObjectNode;
 			m_Preview.ShowAll();
 
@@ -148,7 +150,9 @@ namespace Torvolio.CyCatalog
 			// only act if we don't cancel
 			if(e.Result != DialogResult.OK) return;
 
-			// now, perform the chunk operations
+			// first resolve the operations, then perform the chunk operations
+			ChunkDataOperationType[] opTypes = new ChunkDataOperationType[m_chunkTypeCombobox.Items.Count];
+			int index = 0;
 			foreach(ChunkDataComboBoxItem item in m_chunkTypeCombobox.Items)
 			{
 				// Starts from the operation chosen in the operation combo box; a "No" answer below
@@ -173,6 +177,13 @@ namespace Torvolio.CyCatalog
 						opType = ChunkDataOperationType.AddReplace;
 				}
 					
+				opTypes[index++] = opType;
+			}
+
+			index = 0;
+			foreach(ChunkDataComboBoxItem item in m_chunkTypeCombobox.Items)
+			{
+				ChunkDataOperationType opType = opTypes[index++];
 				FileChunk chunk = null;
 				// None and Remove need no chunk from the page, so WriteChunk is only called for
 				// the operations that write data.
