@@ -119,9 +119,14 @@ namespace Torvolio.CyCatalog
           _image = null;
         }
         if (!string.IsNullOrEmpty(file) && System.IO.File.Exists(file)) {
-          _image = new System.Drawing.Bitmap(file);
-          UpdateDialogData(false);
+          try {
+            _image = new System.Drawing.Bitmap(file);
+          }
+          catch (System.Exception ex) {
+            Logging.Log(this, new BaseInvalidOperationException(file, ex));
+          }
         }
+        UpdateDialogData(false);
       }
     }
 
@@ -208,26 +213,35 @@ namespace Torvolio.CyCatalog
         string pathFile = pathFilename;
         if (System.IO.File.Exists(pathFile)) {
           PathFile file = new PathFile();
-          if (file.Read(pathFile)) {
-            file.Name = _name;
-            // The file gets its own clone, so disposing it does not affect _image, which the
-            // dialog still owns.
-            file.Image = (System.Drawing.Image)_image.Clone();
+          try {
+            if (file.Read(pathFile)) {
+              file.Name = _name;
+              // The file gets its own clone, so disposing it does not affect _image, which the
+              // dialog still owns. Without an image the file keeps an empty one, as its preview
+              // needs an image to hold the name.
+              file.Image = _image != null ? (System.Drawing.Image)_image.Clone() : new System.Drawing.Bitmap(1, 1);
 
-            string backup = System.IO.Path.ChangeExtension(pathFile, ".old");
-            // The existing file is moved aside to an ".old" file before writing and removed only
-            // after Write returns, so a failed write leaves the previous contents on disk.
-            System.IO.File.Move(pathFile, backup);
-            file.Write(pathFile);
-            System.IO.File.Delete(backup);
+              string backup = System.IO.Path.ChangeExtension(pathFile, ".old");
+              // The existing file is moved aside to an ".old" file before writing and removed only
+              // after Write returns, so a failed write leaves the previous contents on disk.
+              System.IO.File.Move(pathFile, backup);
+              file.Write(pathFile);
+              System.IO.File.Delete(backup);
+            }
           }
-          file.Dispose();
+          finally {
+            file.Dispose();
+          }
         }
         else {
-          PathFile file = new PathFile(_name, (System.Drawing.Image)_image.
-            Clone());
-          file.Write(pathFile);
-          file.Dispose();
+          PathFile file = new PathFile(_name, _image != null ?
+            (System.Drawing.Image)_image.Clone() : new System.Drawing.Bitmap(1, 1));
+          try {
+            file.Write(pathFile);
+          }
+          finally {
+            file.Dispose();
+          }
         }
       }
       catch (System.Exception ex) {
