@@ -462,10 +462,10 @@ namespace Torvolio.CyCatalog
             numDepth.Value = dfExtends.y;
 
             //Gucken ob es undokumentierte Chunks gibt, und wenn ja die anzeigen
+            this.btnPDF.PdfChunk = null;
             foreach( FileChunk chunk in prvControl.CurrentObject.NonVisualChunks )
             {
-               // btnPDF is assigned only when a PDF chunk exists, so a chunk from the previously
-               // shown entry can remain.
+               // btnPDF is cleared above and assigned only when this entry has a PDF chunk.
                if( chunk.ChunkID == TorvolioChunkIDs.CYG_CHUNK_ID_PDF )
                {
                   this.btnPDF.PdfChunk = chunk;
