@@ -988,8 +988,12 @@ using CatalogTreeView = Torvolio.CyGUI.Controls.CatalogTreeView;
             this.torvolioPreview.ClearScene();
             // The scene is cleared first, so that only the group being shown is in the preview
             // when stepping between entries.
-            this.torvolioPreview.Scene.AddObject(pog.SceneNode);
-            this.torvolioPreview.CurrentObject = pog.SceneNode;
+            if (pog != null)
+            {
+                this.torvolioPreview.Scene.AddObject(pog.SceneNode);
+            }
+
+            this.torvolioPreview.CurrentObject = pog?.SceneNode;
             if (this.torvolioPreview.CurrentObject != null)
             {
                 // The object is made fixed so that it cannot be dragged in the preview; only the
