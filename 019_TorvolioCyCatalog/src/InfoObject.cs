@@ -401,6 +401,8 @@ namespace Torvolio.CyCatalog
       lnkCompanyLink.SetValues(ResourceHelper.GetString("strDefaultObjectCompanyLink"),
         ResourceHelper.GetString("strDefaultObjectCompanyLinkText"));
 
+      btnPDF.PdfChunk = null;
+
       if (_preview.CurrentObject != null)
       {
         // The size is only refreshed when an object has loaded. It is the baseline for all
