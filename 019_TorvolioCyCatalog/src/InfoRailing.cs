@@ -93,7 +93,7 @@ namespace Torvolio.CyCatalog
         {
             InitializeComponent();
             // Without a tree node the navigation buttons keep their designer state, and clicking
-            // them would dereference a null currentTreeNode.
+            // them does nothing.
             if (treeNode != null)
             {
                 currentTreeNode = treeNode;
@@ -316,6 +316,8 @@ namespace Torvolio.CyCatalog
         /// <param name="x"></param>
         private void btnPrevious_Click(object e, EventArgs x)
         {
+            if (itemCollection == null && currentTreeNode == null)
+                return;
             // Offers to save the current object before the navigation replaces it, since
             // LoadCurrentItem overwrites the stored initial values.
             AskSaveChanges();
@@ -343,6 +345,8 @@ namespace Torvolio.CyCatalog
         /// <param name="x"></param>
         private void btnNext_Click(object e, EventArgs x)
         {
+            if (itemCollection == null && currentTreeNode == null)
+                return;
             AskSaveChanges();
             if (itemCollection != null)
             {
@@ -490,6 +494,7 @@ namespace Torvolio.CyCatalog
                 this.numDepth.Value = this.worldExtends.y;
 
                 // If several chunks share an ID, the last one wins.
+                this.btnPDF.PdfChunk = null;
                 foreach (FileChunk item in this.prvControl.CurrentObject.NonVisualChunks)
                 {
                     if (item.ChunkID == TorvolioChunkIDs.CYG_CHUNK_ID_PDF)
