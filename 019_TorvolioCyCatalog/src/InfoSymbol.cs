@@ -188,8 +188,11 @@ namespace Torvolio.CyCatalog
                     if (sl != null)
                         symbol = sl.LoadSymbol(this.fileName);
 
-                    // The view, width and height are replaced only when the symbol has drawing
-                    // objects. Otherwise they keep what the previous symbol showed.
+                    // The view, width and height are reset first and filled only when the symbol
+                    // has drawing objects. Otherwise they stay empty.
+                    this.view2DControl.ClearView();
+                    this.numWidth.Value = 0;
+                    this.numHeight.Value = 0;
                     if (symbol?.V2DObjects != null &&
                         symbol.V2DObjects.Count > 0)
                     {
@@ -237,7 +240,7 @@ namespace Torvolio.CyCatalog
                     this.fileName = this.itemCollection[this.itemIndex].FileName;
                 }
             }
-            else if (this.currentNode.NextNode != null)
+            else if (this.currentNode?.NextNode != null)
             {
                 this.currentNode = this.currentNode.NextNode;
                 // In tree mode only sibling nodes are visited. Each node's Tag is expected to be a
@@ -265,7 +268,7 @@ namespace Torvolio.CyCatalog
                     this.fileName = this.itemCollection[this.itemIndex].FileName;
                 }
             }
-            else if (this.currentNode.PrevNode != null)
+            else if (this.currentNode?.PrevNode != null)
             {
                 this.currentNode = this.currentNode.PrevNode;
                 this.fileName = ((CatalogTreeNodeProduct)this.currentNode.Tag).AssemblyDrawingPath;
@@ -289,8 +292,8 @@ namespace Torvolio.CyCatalog
             }
             else
             {
-                this.btnPrevious.Enabled = (this.currentNode.PrevNode != null);
-                this.btnNext.Enabled = (this.currentNode.NextNode != null);
+                this.btnPrevious.Enabled = (this.currentNode?.PrevNode != null);
+                this.btnNext.Enabled = (this.currentNode?.NextNode != null);
             }
         }
 
