@@ -104,6 +104,7 @@ public partial class InfoTexture : CyDialog
             {
                 components.Dispose();
             }
+            m_ShownPreviewImage?.Dispose();
         }
         base.Dispose(disposing);
     }
@@ -181,7 +182,7 @@ public partial class InfoTexture : CyDialog
         if (m_EditImageData != null)
         {
             // Removes the translation entry added in ReInitControls. When the user stepped through
-            // several items, only the entry of the last one shown is removed here.
+            // several items, entries of earlier items were removed while navigating.
             Dictionary.RemoveEntry(m_EditImageData.NameGuid);
         }
     }
@@ -240,6 +241,7 @@ public partial class InfoTexture : CyDialog
         // Product
         this.productDetails.Product = internalName;
 
+        var previousPreviewImage = m_ShownPreviewImage;
         m_ShownPreviewImage = IconUtils.ReadImageFromFile(fileName);
         if (m_ShownPreviewImage != null)
         {
@@ -252,6 +254,7 @@ public partial class InfoTexture : CyDialog
         }
 
         this.picPreview.PreviewImage = m_ShownPreviewImage;
+        previousPreviewImage?.Dispose();
 
         // Set preview name
         if (IOManager.FindLoaderByExtension(fileName) is ITextureLoader loader && ((ILoaderPreviewProvider)loader).CreatePreviewInfo(fileName) is { } info)
@@ -267,11 +270,16 @@ public partial class InfoTexture : CyDialog
         // Set Tooltip
         this.ToolTips.SetToolTip(this.lblPathValue, this.lblPathValue.Text);
 
+        if (m_EditImageData != null)
+        {
+            Dictionary.RemoveEntry(m_EditImageData.NameGuid);
+        }
+
         if (imageDataObject != null)
         {
             // Edits go to a clone, so the caller's object is untouched until the ImageDataChanged
             // event carries the edited copy. A fresh NameGuid gives this copy its own translation
-            // entry, which OnFinishedDialog removes again.
+            // entry, which the next ReInitControls or OnFinishedDialog removes again.
             m_EditImageData = (ImageData)imageDataObject.Clone();
             m_EditImageData.NameGuid = Guid.NewGuid();
             Dictionary.AddEntry(m_EditImageData.NameGuid, imageDataObject.Name);
