@@ -71,8 +71,9 @@ namespace Torvolio.CyCatalog
             }
             catch (Exception ex)
             {
-                // Errors are logged and not rethrown, so the caller is not told the rename failed.
+                // Errors are logged and shown to the user, not rethrown, so the caller is not told the rename failed.
                 Logging.Log(this, "WriteChunkToObject", ex.ToString(), LoggingType.Error);
+                MessageBox.Show(this, ex.Message, this.Text, MessageBoxButtons.OK, MessageBoxIcon.Error);
             }
         }
 
