@@ -550,11 +550,8 @@ namespace Torvolio.CyCatalog.ProducerCatalog
                                                         Application.CurrentCulture.Name + "']");//get description in current language
                         if (iterSubElem.MoveNext())
                         {
-                            // The description comes from the first child element of the category,
-                            // not from the caption matched above. It is the localized caption only
-                            // when that caption is the first child.
-                            iterElemsTop.Current.MoveToChild(XPathNodeType.Element);
-                            strCategoryDescriptionValue = iterElemsTop.Current.Value;//get category description
+                            // The description comes from the caption matched above.
+                            strCategoryDescriptionValue = iterSubElem.Current.Value;//get category description
                             //now we have the categoryID, the current culture and description and add this info to the array list
                             PCCategoryInformation thisCategoryInformation = new PCCategoryInformation();
                             thisCategoryInformation.CategoryID = strCategoryIDValue;
@@ -569,10 +566,11 @@ namespace Torvolio.CyCatalog.ProducerCatalog
                     Logging.Log(this,
                         "GetVicaboFirstLevelCategoriesUnFiltered",
                         e.ToString(), LoggingType.Error);
+                    return categoryArray;
                 }
             }
-            // The flag is set even after an exception or when the handler is not initialized, so
-            // an empty result is cached permanently.
+            // The flag is set even when the handler is not initialized, so an empty result is
+            // cached permanently.
             firstLevelUnfilteredRead = true;
             firstLevelCategoriesUnfiltered = categoryArray;
             return categoryArray;
