@@ -93,8 +93,8 @@ namespace Torvolio.CyCatalog.ProducerCatalog
 				this.producer.Address2			= txtAddress2.Text;
 				this.producer.PostalCode		= txtPostalCode.Text;
 				this.producer.Town				= txtTown.Text;
-				// Throws if no country is selected, because SelectedItem is then null.
-				this.producer.Country			= cboCountry.SelectedItem.ToString();
+				// If no country is selected, the stored country is kept.
+				this.producer.Country			= cboCountry.SelectedItem != null ? cboCountry.SelectedItem.ToString() : this.producer.Country;
 				this.producer.Url				= txtUrl.Text;
 				this.producer.MailAddress		= txtMail.Text;
 				this.producer.Phone				= txtPhone.Text;
@@ -112,10 +112,10 @@ namespace Torvolio.CyCatalog.ProducerCatalog
 			
 			if( dGetFile.ShowDialog(this) == DialogResult.OK )
 			{
-				// The chosen logo goes straight to the producer, so it is kept even if the dialog
-				// is later cancelled.
-				this.producer.Logo			= System.Drawing.Image.FromFile( dGetFile.ChosenFile );
-				this.picLogo.Image			= this.producer.Logo;
+				// The chosen logo is only shown here; it reaches the producer when the dialog
+				// ends with OK.
+				System.Drawing.Image	logo	= System.Drawing.Image.FromFile( dGetFile.ChosenFile );
+				this.picLogo.Image			= logo;
 			}
 		}
 
@@ -127,10 +127,10 @@ namespace Torvolio.CyCatalog.ProducerCatalog
 			
 			if( dGetFile.ShowDialog(this) == DialogResult.OK )
 			{
-				// Like the logo, the small icon is assigned to the producer at once, independent
-				// of OK or Cancel.
-				this.producer.SmallIcon		= System.Drawing.Image.FromFile( dGetFile.ChosenFile );
-				this.picSmallIcon.Image		= this.producer.SmallIcon;
+				// Like the logo, the small icon is only shown here until the dialog ends with
+				// OK.
+				System.Drawing.Image	smallIcon	= System.Drawing.Image.FromFile( dGetFile.ChosenFile );
+				this.picSmallIcon.Image		= smallIcon;
 			}
 		}
 		
