@@ -39,7 +39,7 @@ namespace Torvolio.CyCatalog
             // if the delfault logo is used display the logo
             string m_ResourcesFile = System.IO.Path.Combine(GlobalConfig.AppDataPath, "version.resources");
 
-            if (System.IO.File.Exists(m_ResourcesFile))
+            if (m_Info.Logo == null && System.IO.File.Exists(m_ResourcesFile))
             {
                 System.Resources.ResourceReader rr = new System.Resources.ResourceReader(m_ResourcesFile);
                 System.Collections.IDictionaryEnumerator id = rr.GetEnumerator();
@@ -51,6 +51,7 @@ namespace Torvolio.CyCatalog
                         break;
                     }
                 }
+                rr.Close();
             }
 		}
 
@@ -167,6 +168,7 @@ namespace Torvolio.CyCatalog
 				m_Changed = true;
 				DrawInfo();
 			}
+			dialog.Dispose();
         }
 
         /// <summary>
