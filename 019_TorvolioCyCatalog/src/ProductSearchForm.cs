@@ -80,6 +80,7 @@ namespace Torvolio.CyCatalog
 		public ProductSearchForm()
 		{
 			InitializeComponent();
+			pnlPrice.Enabled = !chkNoPrice.Checked;
 			
 			//
 			// Calculate the different heights depending on extended size
