@@ -30,7 +30,10 @@ namespace Torvolio.CyCatalog
         /// </summary>
         public static System.Drawing.Bitmap LoadBitmap(string name)
         {
-            return new System.Drawing.Bitmap((System.Drawing.Image)ResourceHelper.imageResources.GetObject(name));
+            using (System.Drawing.Image source = (System.Drawing.Image)ResourceHelper.imageResources.GetObject(name))
+            {
+                return new System.Drawing.Bitmap(source);
+            }
         }
 
         public static string GetString(string name)
