@@ -162,12 +162,14 @@ namespace Torvolio.CyCatalog
             Torvolio.CyMath.Vector3 vector3 = new Torvolio.CyMath.Vector3();
             // The dialog edits vector3 in place, so after OK the same instance holds the entered
             // coordinates.
-            Torvolio.CyGUI.EditPointDialog editPointDialog = new Torvolio.CyGUI.EditPointDialog(vector3);
-            editPointDialog.Title = ResourceHelper.GetString("strNewSnapPointTitle");
-            if (System.Windows.Forms.DialogResult.OK == editPointDialog.ShowDialog(this))
+            using (Torvolio.CyGUI.EditPointDialog editPointDialog = new Torvolio.CyGUI.EditPointDialog(vector3))
             {
-                this.previewControl.AddSnapPoint(vector3);
-                this.UpdateDialogData(false);
+                editPointDialog.Title = ResourceHelper.GetString("strNewSnapPointTitle");
+                if (System.Windows.Forms.DialogResult.OK == editPointDialog.ShowDialog(this))
+                {
+                    this.previewControl.AddSnapPoint(vector3);
+                    this.UpdateDialogData(false);
+                }
             }
         }
 
@@ -187,12 +189,14 @@ namespace Torvolio.CyCatalog
             // The point from the local copy is passed and edited in place, then written back to
             // the preview by index. The list index and the copy index stay aligned because both
             // are filled in the same order.
-            Torvolio.CyGUI.EditPointDialog editPointDialog = new Torvolio.CyGUI.EditPointDialog(this.snapPoints[this.snapPointList.SelectedIndex]);
-            editPointDialog.Title = ResourceHelper.GetString("strEditSnapPointTitle");
-            if (System.Windows.Forms.DialogResult.OK == editPointDialog.ShowDialog(this))
+            using (Torvolio.CyGUI.EditPointDialog editPointDialog = new Torvolio.CyGUI.EditPointDialog(this.snapPoints[this.snapPointList.SelectedIndex]))
             {
-                this.previewControl.UpdateSnapPoint(this.snapPointList.SelectedIndex, this.snapPoints[this.snapPointList.SelectedIndex]);
-                this.UpdateDialogData(false);
+                editPointDialog.Title = ResourceHelper.GetString("strEditSnapPointTitle");
+                if (System.Windows.Forms.DialogResult.OK == editPointDialog.ShowDialog(this))
+                {
+                    this.previewControl.UpdateSnapPoint(this.snapPointList.SelectedIndex, this.snapPoints[this.snapPointList.SelectedIndex]);
+                    this.UpdateDialogData(false);
+                }
             }
         }
 
@@ -217,11 +221,13 @@ namespace Torvolio.CyCatalog
 
         private void OnViewClick(object sender, System.EventArgs e)
         {
-            CyListDialog cyListDialog = new CyListDialog(CyGUI.Base.DialogCreateFlags.MaximizeButton);
-            // Changes are applied to the preview only on OK.
-            if (System.Windows.Forms.DialogResult.OK == cyListDialog.ShowDialog(this, this.visuSettings))
+            using (CyListDialog cyListDialog = new CyListDialog(CyGUI.Base.DialogCreateFlags.MaximizeButton))
             {
-                this.visuSettings.ApplyToPreview(this.previewControl);
+                // Changes are applied to the preview only on OK.
+                if (System.Windows.Forms.DialogResult.OK == cyListDialog.ShowDialog(this, this.visuSettings))
+                {
+                    this.visuSettings.ApplyToPreview(this.previewControl);
+                }
             }
         }
 
