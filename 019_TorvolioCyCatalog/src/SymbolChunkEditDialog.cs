@@ -178,8 +178,8 @@ namespace Torvolio.CyCatalog
 
     /// <summary>
     /// Applies each page's chosen operation to the in-memory file, then writes the file. If the
-    /// user cancels the duplicate-add prompt, e.Cancel keeps the dialog open. Changes already
-    /// applied to earlier items stay in memory.
+    /// user cancels the duplicate-add prompt, e.Cancel keeps the dialog open. The prompts come
+    /// first, so a cancel leaves the file in memory unchanged.
     /// </summary>
     protected override void OnFinishingDialog( object sender, CyFinishDialogEventArgs e )
       {
@@ -187,7 +187,9 @@ namespace Torvolio.CyCatalog
       if( e.Result != DialogResult.OK )
         return;
 
-      // go through all types combobox items
+      // first resolve the operations, then perform the chunk operations
+      ChunkDataOperationType[] operationTypes = new ChunkDataOperationType[ this.cboChunkType.Items.Count ];
+      int index = 0;
       foreach( ChunkDataComboBoxItem item in this.cboChunkType.Items )
         {
         // get the operation
@@ -202,8 +204,8 @@ namespace Torvolio.CyCatalog
           // cancel
           if( result == DialogResult.Cancel )
             {
-            // Cancel stops the whole commit and leaves the dialog open. Items processed before
-            // this one have already been changed in memory.
+            // Cancel stops the whole commit and leaves the dialog open. No item has been
+            // changed in memory yet.
             e.Cancel = true;
             return;
             }
@@ -215,6 +217,14 @@ namespace Torvolio.CyCatalog
             operationType = ChunkDataOperationType.AddReplace;
             }
           }
+
+        operationTypes[ index++ ] = operationType;
+        }
+
+      index = 0;
+      foreach( ChunkDataComboBoxItem item in this.cboChunkType.Items )
+        {
+        ChunkDataOperationType operationType = operationTypes[ index++ ];
 
         // create the chunk
         FileChunk chunk = null;
