@@ -62,8 +62,20 @@ namespace Torvolio.PrilaZo.Win32
 		/// <param name="hMask">handle to the monochrome bitmap for the mask (or if you don't work with masks
 		/// just pass IntPtr.Zero here</param>
 		/// <returns>success of this method</returns>
-		[DllImport("ComCtl32.dll")]
-		public static extern Boolean ImageList_Add(
+		public static Boolean ImageList_Add(
+			IntPtr hImageList,
+			IntPtr hBitmap,
+			IntPtr hMask
+		)
+		{
+			return ImageList_AddIndex(hImageList, hBitmap, hMask) != -1;
+		}
+
+		/// <summary>
+		/// comctl32.dll -> ImageList_Add, returns the index of the new image or -1
+		/// </summary>
+		[DllImport("ComCtl32.dll", EntryPoint = "ImageList_Add")]
+		private static extern int ImageList_AddIndex(
 			IntPtr hImageList,
 			IntPtr hBitmap,
 			IntPtr hMask
