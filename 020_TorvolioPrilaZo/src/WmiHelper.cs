@@ -45,6 +45,10 @@ namespace Torvolio.PrilaZo
 				catch
 				{
 				}
+				finally
+				{
+					managementObject.Dispose();
+				}
 			}
 
 			return result;
