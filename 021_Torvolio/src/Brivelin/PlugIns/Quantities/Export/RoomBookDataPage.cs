@@ -118,11 +118,13 @@ namespace Brivelin.PlugIns.Quantities.Export
             // 
             resources.ApplyResources(this.btnSelectNothing, "btnSelectNothing");
             this.btnSelectNothing.Name = "btnSelectNothing";
+            this.btnSelectNothing.Click += new System.EventHandler(this.btnSelectNothing_Click);
             // 
             // btnSelectAll
             // 
             resources.ApplyResources(this.btnSelectAll, "btnSelectAll");
             this.btnSelectAll.Name = "btnSelectAll";
+            this.btnSelectAll.Click += new System.EventHandler(this.btnSelectAll_Click);
             // 
             // grpRooms
             // 
@@ -401,6 +403,28 @@ namespace Brivelin.PlugIns.Quantities.Export
             updatingProperty = false;
 
             this.OnDialogPageChanged(sender, e);
+        }
+
+        private void btnSelectAll_Click(object sender, EventArgs e)
+        {
+            SetAllNodesChecked(true);
+            this.OnDialogPageChanged(sender, e);
+        }
+
+        private void btnSelectNothing_Click(object sender, EventArgs e)
+        {
+            SetAllNodesChecked(false);
+            this.OnDialogPageChanged(sender, e);
+        }
+
+        private void SetAllNodesChecked(bool isChecked)
+        {
+            updatingProperty = true;
+            for (int i = 0; i < projectTree.Nodes.Count; i++)
+            {
+                UpdateSubNodesCheckedState(projectTree.Nodes[i], isChecked);
+            }
+            updatingProperty = false;
         }
         #endregion Event-Handler
 
