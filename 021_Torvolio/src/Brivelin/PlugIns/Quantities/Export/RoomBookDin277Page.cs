@@ -59,7 +59,7 @@ namespace Brivelin.PlugIns.Quantities.Export
 			{
 				preInitialized = true;
 
-				System.Resources.ResourceManager resources = new System.Resources.ResourceManager( typeof( RoomBookDataPage ) );
+				System.Resources.ResourceManager resources = new System.Resources.ResourceManager( typeof( RoomBookDin277Page ) );
 				preInitSize = ( System.Drawing.Size )( resources.GetObject( "$this.Size" ) );
 				preInitText = resources.GetString( "$this.Text" );
 				return;
