@@ -288,6 +288,7 @@ namespace Brivelin.PlugIns.Quantities
 				details.lblDetail.Text = "";
 			}
 			details.ShowDialog(CyCore.Application.MDIWindow);
+			details.Dispose();
 		}
 
 		#region Helper methods
@@ -383,6 +384,11 @@ namespace Brivelin.PlugIns.Quantities
 					Boolean disabledViewMen = m_Document.DisableAllViewMans(ViewManEnableToggleFlags.All);
 					try
 					{
+						// Elements of the previous choice are reset before the choice changes.
+						if (props.VisualizerProps.AutoAdjustElements)
+						{
+							util_AutoAdjustElements(props.VisualizerProps, true);
+						}
 						// The visualizer is removed from the views before its settings change and
 						// reinserted after, so the views rebuild from the new choice.
 						m_Document.ViewManRemove(props, false);
@@ -454,7 +460,7 @@ namespace Brivelin.PlugIns.Quantities
 					if (hideTypes.Contains(ofCompType))
 					{
 						// Hidden types are removed from the views and not reinserted. They come
-						// back only through a later reset's reinsertion of construction elements.
+						// back only through a later reset's reinsertion.
 						m_Document.ViewManRemove(ofCompObj as BaseObject, false);
 						continue;
 					}
@@ -462,6 +468,11 @@ namespace Brivelin.PlugIns.Quantities
 					BConstructionalElement curElem = ofCompObj as BConstructionalElement;
 					if (curElem == null)
 					{
+						if (reset)
+						{
+							m_Document.ViewManRemove(ofCompObj as BaseObject, false);
+							m_Document.ViewManInsert(ofCompObj as BaseObject, false);
+						}
 						continue;
 					}
 
