@@ -222,9 +222,9 @@ namespace Brivelin.PlugIns.Quantities
             if (obj == null)
                 return false;
 			QuantitiesVisibility other = obj as QuantitiesVisibility;
-			// Entries are equal only when both are visible and their type and sub type index
-			// match; an invisible entry does not even equal itself.
-			return other != null && this.baseObjectType == other.baseObjectType &&this.baseObjectSubTypeIndex == other.baseObjectSubTypeIndex && this.visible == true && other.visible == true;
+			// Entries are equal only when their visible flags, type and sub type index all
+			// match.
+			return other != null && this.baseObjectType == other.baseObjectType &&this.baseObjectSubTypeIndex == other.baseObjectSubTypeIndex && this.visible == other.visible;
 		}
 
         public override int GetHashCode()
