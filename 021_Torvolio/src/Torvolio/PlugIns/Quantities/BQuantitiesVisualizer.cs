@@ -55,7 +55,7 @@ namespace Torvolio.PlugIns.Quantities
     public BQuantitiesVisualizer(BQuantitiesVisualizer source)
       : base(source)
     {
-      // empty
+      UpdateLocalData();
     }
 
     protected BQuantitiesVisualizer(System.Runtime.Serialization.SerializationInfo info, System.Runtime.Serialization.StreamingContext context)
@@ -434,6 +434,7 @@ namespace Torvolio.PlugIns.Quantities
                 {
                   IGeometryNode area = SceneManager.CreateGeometryNode();
                   area.AddPolygons(res2.Polygons);
+                  area.Material = SceneManager.CreateBaseMaterial();
                   area.Material.BaseColor.CopyValuesFrom(AreaColor);
                   area.Material.TwoSided = true;
                   root.AddChild(area);
