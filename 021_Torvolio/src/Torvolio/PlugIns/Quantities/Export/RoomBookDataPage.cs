@@ -104,11 +104,13 @@ namespace Torvolio.PlugIns.Quantities.Export
             // 
             resources.ApplyResources(this.btnSelectNothing, "btnSelectNothing");
             this.btnSelectNothing.Name = "btnSelectNothing";
+            this.btnSelectNothing.Click += new System.EventHandler(this.btnSelectNothing_Click);
             // 
             // btnSelectAll
             // 
             resources.ApplyResources(this.btnSelectAll, "btnSelectAll");
             this.btnSelectAll.Name = "btnSelectAll";
+            this.btnSelectAll.Click += new System.EventHandler(this.btnSelectAll_Click);
             // 
             // grpRooms
             // 
@@ -322,6 +324,28 @@ namespace Torvolio.PlugIns.Quantities.Export
 
                 this.OnDialogPageChanged(sender, e);
             }
+        }
+
+        private void btnSelectAll_Click(object sender, EventArgs e)
+        {
+            this.CheckAllNodes(true);
+            this.OnDialogPageChanged(sender, e);
+        }
+
+        private void btnSelectNothing_Click(object sender, EventArgs e)
+        {
+            this.CheckAllNodes(false);
+            this.OnDialogPageChanged(sender, e);
+        }
+
+        private void CheckAllNodes(bool checkContent)
+        {
+            this.updatingTreeCheck = true;
+            for (int i = 0; i < this.projectTree.Nodes.Count; i++)
+            {
+                this.TreeNodeCheckChildren(this.projectTree.Nodes[i], checkContent);
+            }
+            this.updatingTreeCheck = false;
         }
 
         /// <summary>
