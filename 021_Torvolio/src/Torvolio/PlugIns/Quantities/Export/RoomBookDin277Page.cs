@@ -36,14 +36,13 @@ namespace Torvolio.PlugIns.Quantities.Export
         public RoomBookDin277Page() : this(false) { }
         /// <summary>
         /// With preInitialize set, only size and caption are read from resources and building the
-        /// controls waits for PostInitialize. These resources are looked up under RoomBookDataPage,
-        /// not under this page type.
+        /// controls waits for PostInitialize. These resources are looked up under this page type.
         /// </summary>
         public RoomBookDin277Page(bool preInitialize)
         {
             if (preInitialize)
             {
-                System.Resources.ResourceManager resources = new System.Resources.ResourceManager(typeof(RoomBookDataPage));
+                System.Resources.ResourceManager resources = new System.Resources.ResourceManager(typeof(RoomBookDin277Page));
                 this.preInitialized = true;
                 this.preInitSize = (System.Drawing.Size)resources.GetObject("$this.Size");
                 this.preInitText = resources.GetString("$this.Text");
