@@ -85,6 +85,10 @@ namespace Torvolio.PlugIns.Quantities.Export
                         this.areaFormulaWoFlV = "(" + result.Formula + ") * " + areaProps.ContributionFactor.ToString();
                     }
                 }
+                else
+                {
+                    this.areaFormulaWoFlV = result.Formula;
+                }
             }
 
             this.roomType = typeOption.Value.ToString();
