@@ -55,7 +55,7 @@ namespace Torvolio.PlugIns.Quantities.Export
             if (volumeResult != null && volumeResult.Solid != null)
             {
                 this.volume = volumeResult.Solid.Volume();
-                this.volumeFormula = volumeResult.Formula;
+                this.volumeFormula = volumeResult.Formula ?? string.Empty;
             }
             else
             {
