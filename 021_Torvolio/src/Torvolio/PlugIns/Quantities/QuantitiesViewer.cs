@@ -240,6 +240,7 @@ namespace Torvolio.PlugIns.Quantities
       }
 
       detailsForm.ShowDialog(Torvolio.CyCore.Application.MDIWindow);
+      detailsForm.Dispose();
     }
 
     #endregion
