@@ -94,9 +94,10 @@ namespace Torvolio.PlugIns.Quantities
       this.m_Visible = info.GetBoolean("Visible");
       this.m_quantitiesType = (QuantitiesType)info.GetValue("QuantitiesType", typeof(QuantitiesType));
 
+      drawingFlags = DrawingFlags.DrawInTopViews | DrawingFlags.DrawInSections | DrawingFlags.DrawIn3DViews;
       SerializationContext sc = context.Context as SerializationContext;
       // Data version and drawing flags exist only in document files of format 0.2 or later; older
-      // files keep the constructor-less default of no flags.
+      // files keep the default of drawing in every view kind.
       if (sc != null && sc.CurrentLoader is DocumentLoader)
       {
         if (sc.FileVersionHigh > 0 || sc.FileVersionLow >= 2)
@@ -221,9 +222,8 @@ namespace Torvolio.PlugIns.Quantities
       {
         return false;
       }
-      // Two visibilities are equal only if both are visible; a hidden one never equals anything,
-      // not even itself through Equals.
-      return (this.m_baseObjectType == right.m_baseObjectType && this.m_subTypeIndex == right.m_subTypeIndex && this.m_Visible == true && right.m_Visible == true);
+      // Two visibilities are equal if they share base object type, subtype index and visibility state.
+      return (this.m_baseObjectType == right.m_baseObjectType && this.m_subTypeIndex == right.m_subTypeIndex && this.m_Visible == right.m_Visible);
     }
 
     public override int GetHashCode()

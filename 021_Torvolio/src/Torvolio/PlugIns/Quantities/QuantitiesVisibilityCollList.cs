@@ -77,7 +77,7 @@ namespace Torvolio.PlugIns.Quantities
 
 		public int IndexOf(QuantitiesVisibility value)
 		{
-			// By reference: a hidden visibility never equals anything through Equals.
+			// By reference, not through Equals: another entry of the same kind and flag is equal.
 			for (int i = 0; i < items.Count; i++)
 			{
 				if (object.ReferenceEquals(items[i], value))
