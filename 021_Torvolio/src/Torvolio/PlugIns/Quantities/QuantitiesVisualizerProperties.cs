@@ -214,7 +214,8 @@ namespace Torvolio.PlugIns.Quantities
 			this.m_CheckedModelNodes = new AECModelNodeList(this.m_CheckedModelNodeGuids.Count);
 			// Each newer block is read only when the stored version has it. A field that is
 			// missing or unreadable falls back to defaults inside the try. Older data skips the
-			// block and keeps the type defaults, such as false and 0.0.
+			// block and keeps the type defaults, such as false and 0.0; the formula text still
+			// gets the default text settings.
 			if (base.DataVersion >= 1)
 			{
 				try
@@ -235,6 +236,13 @@ namespace Torvolio.PlugIns.Quantities
 					this.m_AreaFormulaText.HAlign = HAlignment.Center;
 					this.m_AreaFormulaText.VAlign = VAlignment.Baseline;
 				}
+			}
+			if (this.m_AreaFormulaText == null)
+			{
+				this.m_AreaFormulaText = new TextData();
+				this.m_AreaFormulaText.WorldHeight = 2.5;
+				this.m_AreaFormulaText.HAlign = HAlignment.Center;
+				this.m_AreaFormulaText.VAlign = VAlignment.Baseline;
 			}
 			if (base.DataVersion >= 2)
 			{
