@@ -106,8 +106,8 @@ namespace Torvolio.PlugIns.Quantities
 		}
 
 		/// <summary>
-		/// Enabling follows the checkbox states, not the data. The formula text selector ignores
-		/// whether dissected areas are checked.
+		/// Enabling follows the checkbox states, not the data. The formula text selector also requires
+		/// dissected areas to be checked.
 		/// </summary>
 		private void SetEnabled(QuantitiesVisualizerProperties data)
 		{
@@ -116,7 +116,7 @@ namespace Torvolio.PlugIns.Quantities
 				return;
 			}
 			this.chkShowAreaFormula.Enabled = this.chkShowDissectedAreas.Checked;
-			this.textDataSelector.Enabled = this.chkShowAreaFormula.Checked;
+			this.textDataSelector.Enabled = this.chkShowDissectedAreas.Checked && this.chkShowAreaFormula.Checked;
 			this.lblDissectionThreshold.Enabled = this.chkShowDissectedVolumes.Checked;
 			this.numDissectionThreshold.Enabled = this.chkShowDissectedVolumes.Checked;
 			this.lblOutputThreshold.Enabled = this.chkShowDissectedVolumes.Checked;
