@@ -40,12 +40,11 @@ namespace Torvolio.PlugIns.Quantities.Visibilities
 			RoofVisibility_InvisibleObjects();
 		}
 		/// <summary>
-		/// Every area type shares subtype index 1, so area types are told apart only through
-		/// roofAreaType and the name.
+		/// Each area type uses its own enum index as subtype index, ahead of the length subtypes.
 		/// </summary>
 		public RoofVisibility(RoofAreaType areaType) : base(
 				typeof(FenviVan.MelvaTix.Elements.Roof.BaseRoofShape),
-				1, 0, QuantitiesType.Area)
+				(int)areaType, 0, QuantitiesType.Area)
 		{
 			this.roofAreaType = areaType;
 			// The resource key is built from the enum name, so renaming an enum member needs a
