@@ -281,10 +281,11 @@ namespace Torvolio.CySolid.Csg
 		private Solid CreateDifferenceSolid()
 		{
 			BBox2 polyBBox = poly.GetBBox();
-			// r is twice the larger bounding box side, so the wedge reaches past the revolved
-			// body. For example, a 1 by 0.5 box gives r = 2. The x range is padded by 1 on each
-			// side.
-			double r = 2 * Util.Max(polyBBox.Width, polyBBox.Height);
+			// r is twice the larger of the bounding box sides and the farthest y distance from the
+			// axis, so the wedge reaches past the revolved body. For example, a 1 by 0.5 box
+			// spanning y 1..1.5 gives r = 3. The x range is padded by 1 on each side.
+			double r = 2 * Util.Max(Util.Max(polyBBox.Width, polyBBox.Height),
+				Util.Max(Math.Abs(polyBBox.min.y), Math.Abs(polyBBox.max.y)));
 
 			double xmin = polyBBox.min.x - 1;
 			double xmax = polyBBox.max.x + 1;
