@@ -205,9 +205,12 @@ namespace Torvolio.CySolid.Csg {
       destNode.Name = name;
       destNode.MaterialIndex = matIndex;
       // Copies values into the target's existing path and profile instead of sharing references,
-      // because those fields are readonly. Planes are not copied.
+      // because those fields are readonly. Planes are copied into the target's existing list.
       csgNodeSweep.path.CopyValuesFrom(path);
       csgNodeSweep.profile.CopyValuesFrom(profile);
+      csgNodeSweep.planes.Clear();
+      foreach (Plane plane in planes)
+        csgNodeSweep.planes.Add(plane);
       csgNodeSweep.topMatIndex = topMatIndex;
       csgNodeSweep.bottomMatIndex = bottomMatIndex;
     }
