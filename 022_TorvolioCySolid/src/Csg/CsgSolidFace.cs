@@ -113,7 +113,7 @@ namespace Torvolio.CySolid.Csg
 						// The direction is inferred from where the second source vertex lands. If
 						// it is not v1+1, the walk goes backwards and wraps: with 4 vertices, 0
 						// steps to 3.
-						bool dir = (v2 == v1 + 1);
+						bool dir = (v2 == (v1 + 1) % face.loops[k].vertexCount);
 
 						// Only normals and UVs are copied. Positions are matched within tolerance
 						// and are never changed.
@@ -182,9 +182,12 @@ namespace Torvolio.CySolid.Csg
 			{
 				// Poly, plane and vertices are transformed together so they stay consistent. The
 				// plane is recomputed from the transformed poly, and its cached Tag is refreshed.
-				poly.Transform(transformation);
-				plane.CopyValuesFrom(poly.GetPolygonPlane());
-				plane.Tag = plane.Normal.Inverted();
+				if (poly != null)
+				{
+					poly.Transform(transformation);
+					plane.CopyValuesFrom(poly.GetPolygonPlane());
+					plane.Tag = plane.Normal.Inverted();
+				}
 
 				for (int loopIndex = 0; loopIndex < face.loopCount; loopIndex++)
 					for (int vertexIndex = 0; vertexIndex < face.loops[loopIndex].vertexCount; vertexIndex++)
