@@ -259,6 +259,8 @@ namespace Torvolio.CySolid.Csg {
         return null;
       List<FaceEqualityComparesResult> ecrs = new List<FaceEqualityComparesResult>();
       foreach (CsgSolidInfo leafSolidInfo in leafSolidInfos) {
+        if (leafSolidInfo.faces == null)
+          continue;
         foreach (CsgSolidFace leafSolidFace in leafSolidInfo.faces) {
           if (solidFace.Poly.ContourCount == 0)
             continue;
