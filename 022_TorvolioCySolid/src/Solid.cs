@@ -673,14 +673,17 @@ namespace Torvolio.CySolid
 			}
 			try
 			{
-				// The result is copied into this instance. The temporary solids are not disposed
-				// here.
-				this.solid = Adapter.CopySolid(localSolidCollList[0].solid);
+				// The result is copied into this instance, replacing its previous kernel solid.
+				IntPtr copy = Adapter.CopySolid(localSolidCollList[0].solid);
+				Adapter.DisposeSolid(ref this.solid);
+				this.solid = copy;
 			}
 			catch (Exception ex)
 			{
 				Logging.Log(this, "PolyBoxWithHoles", ex.Message, LoggingType.Error);
 			}
+			localSolidCollList.ClearAndDispose();
+			localSolidCollList2.ClearAndDispose();
 			if (this.solid == IntPtr.Zero)
 			{
 				throw new InvalidSolidException("External solid creation failed.");
@@ -993,6 +996,7 @@ namespace Torvolio.CySolid
 			for (int l = 0; l < edgeCount; l++)
 			{
 				this.Merge(array3[l]);
+				array3[l].Dispose();
 			}
 		}
 
@@ -1169,6 +1173,7 @@ namespace Torvolio.CySolid
 			for (int l = 0; l < edgeCount; l++)
 			{
 				this.Union(array3[l]);
+				array3[l].Dispose();
 			}
 		}
 
@@ -2058,8 +2063,7 @@ namespace Torvolio.CySolid
 				Poly3Ex localPoly3Ex = Solid.FaceToPoly(oFace);
 				if (localPoly3Ex != null && localPoly3Ex.Contours.Count != 0 && plane.EqualsEx(localPoly3Ex.Contours[0].GetPolygonPlane(), 1E-05))
 				{
-					// The face is converted a second time, so the added polygon is a fresh object.
-					localPoly3ExList.Add(Solid.FaceToPoly(oFace));
+					localPoly3ExList.Add(localPoly3Ex);
 				}
 			}
 			return localPoly3ExList;
@@ -2355,6 +2359,7 @@ namespace Torvolio.CySolid
 				foreach (Solid item3 in localSolidCollList)
 				{
 					this.Union(item3);
+					item3.Dispose();
 				}
 				return true;
 			}
@@ -3089,9 +3094,8 @@ namespace Torvolio.CySolid
 				double localV = solid.Volume();
 				for (int i = 0; i < list.Count; i++)
 				{
-					// Once a cut has taken a piece off, the rest no longer has the volume that the cuts are
-					// checked against, so no later plane can pass: the rest is handed over whole at once
-					// instead of being cut and put back for every plane left.
+					// The rest is checked against the volume it had after the last accepted cut; a rest
+					// whose volume no longer matches is handed over whole.
 					if (!Util.NearEqual(localV, solid.Volume()))
 					{
 						flag = false;
@@ -3143,6 +3147,8 @@ namespace Torvolio.CySolid
 							}
 							solid.Dispose();
 							solid = (Solid)solidAbove.Clone();
+							solidAbove.Dispose();
+							localV = volumeAbove;
 						}
 					}
 					else
