@@ -57,6 +57,7 @@ namespace ArConImport {
 			document = doc;
 
 			bool wasViewVisible = false;
+			bool clippingDisabled = false;
 			try {
 				xmlDoc = new XmlDocument();
 				xmlDoc.XmlResolver = null;
@@ -66,6 +67,7 @@ namespace ArConImport {
 				wasViewVisible = doc.DisableAllViewMans(ViewManEnableToggleFlags.ViewMansOnlyFlag);
 
 				AECManager.DisableClipping();
+				clippingDisabled = true;
 
 				IViewMapGeo viewMapGeo = Application.ActiveViewMap as IViewMapGeo;
 				if(viewMapGeo == null) {
@@ -78,8 +80,8 @@ namespace ArConImport {
 				}
 				if(viewMapGeo == null) {
 					Application.DocManager.New2DView();
+					viewMapGeo = Application.ActiveViewMap as IViewMapGeo;
 				}
-				viewMapGeo = Application.ActiveViewMap as IViewMapGeo;
 				if(viewMapGeo != null) {
 					viewMapGeo.ViewMan.ViewVisibilities.ExcludedBaseObjectTypes.Add(typeof(BaseTerrain));
 					viewMapGeo.ViewMan.AdjustVisibility();
@@ -88,7 +90,7 @@ namespace ArConImport {
 
 				//Xml
 				XPathNavigator navigator = xmlDoc.CreateNavigator();
-				// Sum of all wall, storey, window, door and support elements in the file, used as
+				// Sum of all building, wall, storey, window, door and support elements in the file, used as
 				// the progress maximum. Windows and doors are halved because each one appears
 				// twice: once as a reference under its wall and once in the top-level Windows or
 				// Doors list, which is where ParseWindow and ParseDoor read the data from.
@@ -96,7 +98,8 @@ namespace ArConImport {
 									navigator.Select("//Story").Count +
 									navigator.Select("//Window").Count / 2 +
 									navigator.Select("//Door").Count / 2 +
-									navigator.Select("//Support").Count;
+									navigator.Select("//Support").Count +
+									navigator.Select("ArCon/Building").Count;
 
 				//progress
 				progressDlg = new CyProgressDialog();
@@ -109,7 +112,6 @@ namespace ArConImport {
 				while(bldgNodes.MoveNext()) {
 					ParseBuilding(bldgNodes.Current,
 						bldgCounter++);
-					progressDlg.OverallValue = progressDlg.OverallValue + 1;
 				}
 
 				//finish progress
@@ -120,10 +122,15 @@ namespace ArConImport {
 				}
 
 				AECManager.EnableClipping();
+				clippingDisabled = false;
 				AECManager.UpdateClipping(doc);
-			} catch {
-				Logging.Log(this, "ArCon Import Error");
+			} catch(Exception ex) {
+				Logging.Log(this, "ArCon Import Error: " + ex.ToString());
+				throw;
 			} finally {
+				if(clippingDisabled) {
+					AECManager.EnableClipping();
+				}
 				if(progressDlg != null) {
 					progressDlg.Close();
 				}
@@ -132,7 +139,10 @@ namespace ArConImport {
 				}
 			}
 
-			((IViewMapGeo)Application.ActiveViewMap).ZoomAll();
+			IViewMapGeo activeMapGeo = Application.ActiveViewMap as IViewMapGeo;
+			if(activeMapGeo != null) {
+				activeMapGeo.ZoomAll();
+			}
 		}
 
 		private void UpdateStories() {
@@ -188,6 +198,7 @@ namespace ArConImport {
 			//there is always an environment with one building
 			//but we should check this anyway
 			BBuilding bldg;
+			bool reusedBuilding = false;
 			// The first imported building reuses the building that comes with the environment, but
 			// only while it still looks untouched: one storey, four objects on the building foil,
 			// and a single empty AEC foil on that storey. Any other state gets a new building, so
@@ -198,6 +209,7 @@ namespace ArConImport {
 				environment.Buildings[0].Stories[0].Foils.BaseObjectList[0] is BFoilAEC &&
 				((BFoilAEC)environment.Buildings[0].Stories[0].Foils.BaseObjectList[0]).BaseObjectList.Count == 0) {
 				bldg = environment.Buildings[0];
+				reusedBuilding = true;
 			} else {
 				bldg = new BBuilding(document, environment);
 				environment.AddBuilding(bldg);
@@ -212,7 +224,7 @@ namespace ArConImport {
 				ParseStory(storyNodes.Current, bldg, storyCounter++);
 			}
 
-			if(buildingLevel > 0) {
+			if(!reusedBuilding) {
 				//insert building first
 				document.Insert(bldg, environment.Foil, Document.UndoMode.DontRecordUndo,
 					false, false);
@@ -221,7 +233,7 @@ namespace ArConImport {
 			// On the reused building, storey 0 is already in the document, so insertion starts at
 			// index 1. On a new building every storey has to be inserted, after the building
 			// itself.
-			for(int i = (buildingLevel == 0 ? 1 : 0); i < bldg.Stories.Count; i++) {
+			for(int i = (reusedBuilding ? 1 : 0); i < bldg.Stories.Count; i++) {
 				BStory story = bldg.Stories[i];
 				document.Insert(story.CurrentFoil, null, Document.UndoMode.DontRecordUndo,
 					false, false);
@@ -389,6 +401,8 @@ namespace ArConImport {
 				BaseSupport support = new BaseSupport(document, pos, props);
 				support.Rotate(pos, Vector3.unitZ, angle, false);
 				((BGroup)story.CurrentFoil).AddBaseObject(support);
+
+				progressDlg.OverallValue++;
 			}
 		}
 
