@@ -237,7 +237,10 @@ namespace Torvolio.PlugIns.Diagnostics
 			{
 				// Modal, so the host window is blocked until the log file dialog closes; a new
 				// dialog is built on each click.
-				DialogResult result = new LogfileDialog().ShowDialog(Application.MDIWindow);
+				using (LogfileDialog dialog = new LogfileDialog())
+				{
+					DialogResult result = dialog.ShowDialog(Application.MDIWindow);
+				}
 			}
 			catch(Exception ex)
 			{
@@ -252,7 +255,10 @@ namespace Torvolio.PlugIns.Diagnostics
 			try
 			{
 				// Modal like the log file viewer; each click builds a new hardware dialog.
-				DialogResult result = new HardwareDialog().ShowDialog(Application.MDIWindow);
+				using (HardwareDialog dialog = new HardwareDialog())
+				{
+					DialogResult result = dialog.ShowDialog(Application.MDIWindow);
+				}
 			}
 			catch(Exception ex)
 			{
