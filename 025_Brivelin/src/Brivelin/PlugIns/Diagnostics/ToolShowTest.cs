@@ -73,7 +73,7 @@ namespace Brivelin.PlugIns.Diagnostics
                         if ( oValue is int )
                         {
                             Image image = manager.ImageListLarge.Images[( int ) oValue];
-                            udrvRow.SetCellValue( 0, image );
+                            udrvRow.SetCellValue( 3, image );
                         }
                         else if ( oValue is Bitmap )
                         {
@@ -91,7 +91,7 @@ namespace Brivelin.PlugIns.Diagnostics
                     udrvRow.SetCellValue( 1, sCaption );
 
                     // Cell indices follow the data source columns: 0 image, 1 name, 2 toolbar
-                    // name.
+                    // name, 3 large image.
                     udrvRow.SetCellValue( 2, eCurrentToolbar.ToString() );
                 }
             }
@@ -121,6 +121,7 @@ namespace Brivelin.PlugIns.Diagnostics
             Infragistics.Win.UltraWinDataSource.UltraDataColumn udcImage = new Infragistics.Win.UltraWinDataSource.UltraDataColumn( "Image" );
             Infragistics.Win.UltraWinDataSource.UltraDataColumn udcName = new Infragistics.Win.UltraWinDataSource.UltraDataColumn( "Name" );
             Infragistics.Win.UltraWinDataSource.UltraDataColumn udcToolbarName = new Infragistics.Win.UltraWinDataSource.UltraDataColumn( "ToolbarName" );
+            Infragistics.Win.UltraWinDataSource.UltraDataColumn udcImage1 = new Infragistics.Win.UltraWinDataSource.UltraDataColumn( "Image1" );
             this._ugToolDisplay = new Infragistics.Win.UltraWinGrid.UltraGrid();
             this._udsItems = new Infragistics.Win.UltraWinDataSource.UltraDataSource( this.components );
             ( ( System.ComponentModel.ISupportInitialize ) ( this._ugToolDisplay ) ).BeginInit();
@@ -177,10 +178,13 @@ namespace Brivelin.PlugIns.Diagnostics
             udcImage.ReadOnly = Infragistics.Win.DefaultableBoolean.True;
             udcName.ReadOnly = Infragistics.Win.DefaultableBoolean.True;
             udcToolbarName.ReadOnly = Infragistics.Win.DefaultableBoolean.True;
+            udcImage1.DataType = typeof( System.Drawing.Bitmap );
+            udcImage1.ReadOnly = Infragistics.Win.DefaultableBoolean.True;
             this._udsItems.Band.Columns.AddRange( new object[] {
             udcImage,
             udcName,
-            udcToolbarName} );
+            udcToolbarName,
+            udcImage1} );
             this._udsItems.ReadOnly = true;
             // 
             // ToolShowTest
