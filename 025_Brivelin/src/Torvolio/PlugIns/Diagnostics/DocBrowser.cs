@@ -102,7 +102,10 @@ namespace Torvolio.PlugIns.Diagnostics
 			// view manager holds no section that owns them.
 			try
 			{
-				ViewCollList colViews = Application.ActiveDocument.Views;
+				Document doc = Application.ActiveDocument;
+				if (doc == null)
+					return;
+				ViewCollList colViews = doc.Views;
 				for (int i = 0; i < colViews.Count; i++)
 				{
 					IView view = colViews[i];
@@ -167,8 +170,8 @@ namespace Torvolio.PlugIns.Diagnostics
 			chkSceneManager.Checked = m_bShowUsage;
 			chkMaterials.Checked = m_bSceneManagerMaterials;
 			chkTextures.Checked = m_bSceneManagerTextures;
-			chkMaterials.Enabled = chkShowInternals.Checked;
-			chkTextures.Enabled = chkShowInternals.Checked;
+			chkMaterials.Enabled = chkSceneManager.Checked;
+			chkTextures.Enabled = chkSceneManager.Checked;
 			UpdateTree();
 		}
 
