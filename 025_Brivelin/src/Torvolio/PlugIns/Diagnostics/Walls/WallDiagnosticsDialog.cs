@@ -253,7 +253,7 @@ namespace Torvolio.PlugIns.Diagnostics.Walls
             {
                 errorPointsCache.Add(new IntersectionInfo(wall2, true, ir.Intersection2, GetIntersectionErrorType(line2.p2, ir.Intersection2, line2.Length, wall.Thickness / 2.0)));
             }
-            else if (dist2 < dist && dist2 > (wall.Thickness / 2.0))
+            else if (dist2 <= dist && dist2 > (wall.Thickness / 2.0))
             {
                 errorPointsCache.Add(new IntersectionInfo(wall2, false, ir.Intersection2, GetIntersectionErrorType(line2.p1, ir.Intersection2, line2.Length, wall.Thickness / 2.0)));
             }
@@ -398,7 +398,7 @@ namespace Torvolio.PlugIns.Diagnostics.Walls
             {
                 error = IntersectionErrorType.Outside;
             }
-            else if (outsideFlag && Util.Round(inv, 12) == 0.0 || ((inv > CyGlobal.EPS5) && (inv < CyGlobal.EPS5)))
+            else if (outsideFlag && Util.Round(inv, 12) == 0.0 || ((inv > -CyGlobal.EPS5) && (inv < CyGlobal.EPS5)))
             {
                 error = IntersectionErrorType.Overlapping;
             }
@@ -443,7 +443,7 @@ namespace Torvolio.PlugIns.Diagnostics.Walls
             if (!ir.Intersection2.OnLineSegment(line2.p1, line2.p2, true, eps))
             {
                 Vector2 perpPt2 = line.PerpendicularPoint(ir.Intersection2);
-                if (!line2.OnLineSegment(perpPt2) || perpPt2.GetDistanceTo(line2.p1) > 0.5 && perpPt2.GetDistanceTo(line2.p2) > 0.5)
+                if (!line2.OnLineSegment(perpPt2) && perpPt2.GetDistanceTo(line2.p1) > 0.5 && perpPt2.GetDistanceTo(line2.p2) > 0.5)
                     return 1;
             }
 
