@@ -70,8 +70,9 @@ namespace Torvolio.PlugIns.HtmlHelp {
             /// </remarks>
             public CheckableHtmlHelpEntry(CheckableHtmlHelpEntry source)
             {
-                // The copy leaves out _buttonId and _subEntries, so a clone has a null ButtonId
-                // and no sub-entries.
+                // The copy takes over _buttonId and the sub-entries of the source.
+                _buttonId = source._buttonId;
+                _subEntries.AddRange(source._subEntries);
                 _id = source._id;
                 _link = source._link;
                 _checkedState = source._checkedState;
