@@ -171,13 +171,12 @@ namespace Torvolio.PlugIns.HtmlHelp
         {
             //if no nvidia driver is installed, do not show
             var mos = new System.Management.ManagementObjectSearcher("SELECT * FROM Win32_VideoController");
-            // A Description property with a null value makes ToString throw here, which aborts
-            // Initialize.
+            // A Description property with a null value is skipped and does not count as a match.
             foreach (var query in mos.Get())
             {
                 foreach (PropertyData pd in ((ManagementObject)query).Properties)
                     {
-                        if (pd.Name == "Description" && pd.Value.ToString().ToLower().Contains("nvidia"))
+                        if (pd.Name == "Description" && pd.Value != null && pd.Value.ToString().ToLower().Contains("nvidia"))
                         {
                             _containsNvidia = true;
                             // This break leaves only the property loop; the remaining controllers
