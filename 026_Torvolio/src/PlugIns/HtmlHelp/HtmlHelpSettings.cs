@@ -30,6 +30,10 @@ namespace Torvolio.PlugIns.HtmlHelp
             // This is a shallow copy: the new list holds the same entry instances as the source.
             this.displayHelpList = new List<CheckableHtmlHelpEntry>();
             this.displayHelpList.AddRange(source.displayHelpList);
+            this.DialogLeft = source.DialogLeft;
+            this.DialogTop = source.DialogTop;
+            this.DialogWidth = source.DialogWidth;
+            this.DialogHeight = source.DialogHeight;
         }
         #endregion
 
