@@ -180,9 +180,8 @@ namespace Torvolio.PlugIns.SolarPlants
                 roofPitch = info.GetInt32("RoofPitch");
                 anchorId = info.GetString("AnchorId");
                 profileDirection = (MountingDirection)info.GetValue("ProfileDirection", typeof(MountingDirection));
-                // This gate compares the current class version of the runtime type, not the stored
-                // DataVersion the blocks below use.
-                if (CyUtil.Serialization.Util.GetCurrentClassVersion(this.GetType().FullName) > 105)
+                // This gate compares the stored DataVersion, like the blocks below.
+                if (this.DataVersion > 105)
                 {
                     rafterStep = info.GetInt32("RafterStep");
                     distanceX = info.GetDouble("DistanceX");
@@ -228,7 +227,7 @@ namespace Torvolio.PlugIns.SolarPlants
                 {
                     this.calculateOptLaying = info.GetBoolean("calculateOptLaying");
                 }
-                if (this.DataVersion > 114)
+                if (this.DataVersion > 113)
                 {
                     mountingType = (eRoofCreaseAxisType) info.GetInt32("mountingType");
                 }
@@ -532,11 +531,11 @@ namespace Torvolio.PlugIns.SolarPlants
         {
             get
             {
-                return maxAnchorDist;
+                return realAnchorDistanceHori;
             }
             set
             {
-                maxAnchorDist = value;
+                realAnchorDistanceHori = value;
             }
         }
 
@@ -547,11 +546,11 @@ namespace Torvolio.PlugIns.SolarPlants
         {
             get
             {
-                return maxAnchorDistVer;
+                return realAnchorDistanceVert;
             }
             set
             {
-                maxAnchorDistVer = value;
+                realAnchorDistanceVert = value;
             }
         }
 
