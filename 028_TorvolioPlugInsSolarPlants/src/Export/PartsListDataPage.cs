@@ -256,6 +256,12 @@ namespace Torvolio.PlugIns.SolarPlants.Export
                     if (item.Checked)
                         props.PlantsToExport.Add((string)item.Tag);
                 }
+                props.ViewsToExport.Clear();
+                foreach (ListViewItem item in listViewViews.Items)
+                {
+                    if (item.Checked)
+                        props.ViewsToExport.Add(new Guid(item.Name));
+                }
                 result = UpdateDialogDataResult.DataUpdated;
             }
             else
