@@ -110,13 +110,13 @@ namespace Torvolio.PlugIns.SolarPlants.Export
         public PartsListWriter(PartsListHandler handler, PartsListExportProps reportData, BaseSolarData solarData) : this(reportData, solarData)
         {
             // Starts at 1, so the first entry of the handler's plant list is never added. Plants
-            // are put into PlantsToExport by name.
+            // are put into PlantsToExport by ID.
             for (int i = 1; i < handler.PlantList.Count; i++)
             {
                 PlantListItem plantListItem = handler.PlantList[i];
                 var plant = handler.BuildPartsList(plantListItem.Guid);
                 reportData.PlantsList.Add(plant);
-                reportData.PlantsToExport.Add(plant.Name);
+                reportData.PlantsToExport.Add(plant.ID);
             }
         }
         #endregion
@@ -245,6 +245,7 @@ namespace Torvolio.PlugIns.SolarPlants.Export
                     rotBitmap.SetPixel(rotBitmap.Width-1-y, x, imageMap.GetPixel(x, y));
                 }
             }
+            imageMap.Dispose();
 
             return rotBitmap;
         }
