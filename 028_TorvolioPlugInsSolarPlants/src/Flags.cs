@@ -45,17 +45,17 @@ namespace Torvolio.PlugIns.SolarPlants
         #region SnowLoadProfile
 
         /// <summary>
-        /// 22 is 16 | 4 | 2, so testing for it also matches SnowLoad or WindLoad alone.
+        /// 16 is a single bit, so it does not overlap any other flag.
         /// </summary>
-        SnowLoadProfile = 22,
+        SnowLoadProfile = 16,
         #endregion
 
         #region WindLoadProfile
 
         /// <summary>
-        /// 50 is 32 | 16 | 2, so it overlaps SnowLoad and SnowLoadProfile.
+        /// 32 is a single bit, so it does not overlap any other flag.
         /// </summary>
-        WindLoadProfile = 50,
+        WindLoadProfile = 32,
         #endregion
 
         #region NoValidStandardDistance
