@@ -626,7 +626,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
             // Existing row children are reused in order, so num1 counts only occupied rows while
             // index1 counts all grid rows; a new row element is made once the old ones run out or
             // the plant type changed.
-            if (index1 >= baseObjectCollList1.Count)
+            if (num1 >= baseObjectCollList1.Count)
             {
               SolarModulRowElement rowElement = this.CreateRowElement(rowElementType, rowProps, index1, gridLayout);
               this.AddChildElement((IAECElement) rowElement, false);
@@ -1164,7 +1164,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
       if (activeViewMap is ViewMap3D && !ReferenceEquals((object) activeViewMap.ActiveFoil, (object) this.objectFoil))
       {
         stringBuilder.Append(",<br/>");
-        stringBuilder.Append(Torvolio.CyCore.ResourceHelper.GetString("strHintActivateFoilIn3D)"));
+        stringBuilder.Append(Torvolio.CyCore.ResourceHelper.GetString("strHintActivateFoilIn3D"));
       }
       objectToolTipInfo.ToolTipText = stringBuilder.ToString();
       return objectToolTipInfo;
