@@ -335,7 +335,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
 			{
 				SolarModulRowProperties props = RowProps;
 
-				if (props == null) return null;
+				if (props == null || props.Contour.ContourCount == 0) return null;
 				else return new Poly3(props.Contour[0]);
 			}
 		}
@@ -354,7 +354,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
 		public override bool AddToggleOffsets(Vector3List toggleOffsets, Torvolio.CyCore.Modifications modification)
 		{
 			SolarModulRowProperties rowProps = RowProps;
-			if (rowProps == null) return false;
+			if (rowProps == null || rowProps.Contour.ContourCount == 0) return false;
 
 			// Toggle offsets run from each outline corner to the centre of the first contour.
 			Vector3 centerPos = rowProps.Contour.Contours[0].GetCenter();
