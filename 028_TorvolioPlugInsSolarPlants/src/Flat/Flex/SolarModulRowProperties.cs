@@ -153,7 +153,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
 		}
 
 		/// <summary>
-		/// The deep flag is not consulted: the dictionary is always shared by reference, so changes
+		/// With the deep flag the dictionary is copied; otherwise it is shared by reference, so changes
 		/// through one instance show in the other.
 		/// </summary>
 		private void CopyMembersTo(SolarModulRowProperties target, bool deep)
@@ -161,7 +161,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
 			target.distanceToNext = distanceToNext;
 			target.rowIndex = rowIndex;
 			target.useCommonRowDistance = useCommonRowDistance;
-			target.dialogDistanceList = dialogDistanceList;
+			target.dialogDistanceList = (deep && dialogDistanceList != null) ? new Dictionary<string, double>(dialogDistanceList) : dialogDistanceList;
 		}
 
 		#endregion
@@ -257,14 +257,20 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
 		#endregion
 
 		/// <summary>
-		/// Exceptions thrown by handlers are swallowed, so one failing subscriber stops the rest
-		/// from being called but never reaches the caller.
+		/// Each handler is called in turn; an exception from one is traced and does not stop the rest
+		/// from being called, and never reaches the caller.
 		/// </summary>
 		public static void FireRowDistanceChanged(object sender, EventArgs e)
 		{
-			try
-			{ if (RowDistanceChanged != null) RowDistanceChanged(sender, e); }
-			catch { }
+			EventHandler handlers = RowDistanceChanged;
+			if (handlers == null)
+				return;
+			foreach (EventHandler handler in handlers.GetInvocationList())
+			{
+				try
+				{ handler(sender, e); }
+				catch (Exception ex) { System.Diagnostics.Trace.TraceError(ex.ToString()); }
+			}
 		}
 	}
 }
