@@ -203,7 +203,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
                 // Automatic shadow distance holds only while the distance equals three times the
                 // module projection height and applies to all rows; any other setting turns it
                 // off.
-                if (rowProp.DistanceToNext != areaProp.ModulProjectionHeight * 3d ||
+                if (Math.Abs(rowProp.DistanceToNext - areaProp.ModulProjectionHeight * 3d) > 0.00001 ||
                     !rowProp.UseCommonRowDistance)
                     areaProp.ShadowDistAuto = false;
             }
