@@ -159,9 +159,8 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
                 if (prop == null)
                     return;
 
-                // Both branches add the same default profile, and the switch below adds it again.
-                // For either known orientation the list ends with two equal entries, and index 0
-                // is selected.
+                // Both branches add the same default profile, and the switch below adds it only if
+                // it is not listed yet. The list ends with a single entry, and index 0 is selected.
                 cboProfileH.Items.Clear();
                 if (prop.StandOnTheEnds)
                 {
@@ -176,11 +175,13 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
                 switch (prop.ModuleOrientation)
                 {
                     case FlatBase.eModulOrientation.horizontal:
-                        cboProfileH.Items.Add(Strings.strDefaultProfile);
+                        if (!cboProfileH.Items.Contains(Strings.strDefaultProfile))
+                            cboProfileH.Items.Add(Strings.strDefaultProfile);
                         cboProfileH.SelectedIndex = 0;
                         break;
                     case FlatBase.eModulOrientation.vertical:
-                        cboProfileH.Items.Add(Strings.strDefaultProfile);
+                        if (!cboProfileH.Items.Contains(Strings.strDefaultProfile))
+                            cboProfileH.Items.Add(Strings.strDefaultProfile);
                         cboProfileH.SelectedIndex = 0;
                         break;
                 }
@@ -375,7 +376,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
                 numDistanceBetween.Value = data.ModuleDistance;
                 numRidgeDistance.Value = data.RidgeDistance;
 
-                cBStandBetweenModul.Checked = data.StandOnTheEnds;
+                cBStandBetweenModul.Checked = data.StandOnTheEnds && data.ModuleOrientation != FlatBase.eModulOrientation.horizontal;
                 numStandDistance.Value = data.StandDistance;
                 numFieldX.Value = data.FieldSize.x;
                 numFieldY.Value = data.FieldSize.y;
