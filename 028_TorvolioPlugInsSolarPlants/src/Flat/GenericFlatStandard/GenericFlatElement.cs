@@ -417,7 +417,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
                     // Pulls the rotated module back so its world y matches the field point, then
                     // raises it onto the stands.
                     solarModule.TransformControl.MoveBy(0.0, gridFieldPoint.y - value2, genericFlatProperties.ProfileDepthH + genericFlatProperties.StandHeight2);
-                    var matrix5 = matrix4 * Matrix4.RotationZ(num13) * Matrix4.Translation(gridFieldPoint.x, gridFieldPoint.y, num14);
+                    var matrix5 = matrix4 * Matrix4.Translation(gridFieldPoint.x, gridFieldPoint.y, num14);
                     list.Transform(matrix5);
                 }
                 foreach (V2DObject item in list)
