@@ -393,7 +393,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
                     // Whole stand spacings that fit in the run. For example, a length of 5.3 with
                     // a spacing of 2.0 gives 2 spacings and 1.3 left over.
                     int numerator = (int)(num17 / (!gridProps.IsNewVersion ? gridProps.StandDistance : this.SizeX));
-                    var num18 = gridProps.StandDistance * numerator;
+                    var num18 = (!gridProps.IsNewVersion ? gridProps.StandDistance : this.SizeX) * numerator;
                      num2 = numerator;
                     var val = num17 - num18;
                     double num19 = item.p1.y + gridProps.StandLengthY * 0.5;
