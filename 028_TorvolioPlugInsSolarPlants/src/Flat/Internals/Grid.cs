@@ -215,6 +215,8 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
 
             dirY = new Vector3(srcGrid.dirY);
 
+            profileAxes = srcGrid.profileAxes;
+
 
             // Fields, nodes and axes were copied above, so only the remaining values are taken
             // over here.
@@ -1996,6 +1998,8 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
 
                 cloneGrid.dirY.CopyValuesFrom(dirY);
 
+                cloneGrid.profileAxes = profileAxes;
+
             }
 
 
@@ -2087,6 +2091,13 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
             cloneGrid.sizeX = sizeX;
 
             cloneGrid.sizeY = sizeY;
+
+
+            cloneGrid.gridOffsetX = gridOffsetX;
+
+            cloneGrid.gridOffsetY = gridOffsetY;
+
+            cloneGrid.swapEastWest = swapEastWest;
 
         }
 
@@ -2246,7 +2257,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
 
                         // Padding fields are flagged so that Compute skips them and never places a
                         // module there.
-                        if (i >= cntX && j >= cntY)
+                        if (i >= cntX || j >= cntY)
                             fields[i, j].IgnoreField = true;
                     }
                 }
