@@ -537,9 +537,9 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
                         fields[i, j].ModuleIndex = -1;
                         fields[i, j].SystemIndex = new SystemIndex(-1, -1);
 
-                        // Both conditions must hold, so only cells past the column count and past
-                        // the row count are ignored.
-                        if (i >= cntX && j >= cntY)
+                        // Either condition suffices, so cells past the column count or past the
+                        // row count are ignored.
+                        if (i >= cntX || j >= cntY)
                         {
                             fields[i, j].IgnoreField = true;
                         }
@@ -561,7 +561,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
             {
                 // Without variable distances the base even spacing is used. Negative indices give
                 // the origin, and any exception gives null.
-                if (rowDistances == null)
+                if (rowDistances == null || rowPositionsY == null)
                     return base.GetGridNodePoint(index0, index1);
 
                 if ((index0 < 0) || (index1 < 0))
@@ -644,9 +644,8 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
             
             Vector2 bMin = GetGridNodePoint(0, index1);
 
-            // lenX + 1 is one past the last node column, so the box extends a full field width
-            // beyond the grid on the right.
-            Vector2 bMax = GetGridNodePoint(lenX + 1, index1);
+            // lenX is the last node column, so the box ends at the right edge of the grid.
+            Vector2 bMax = GetGridNodePoint(lenX, index1);
 
             bMax.y += sizeY;
 
