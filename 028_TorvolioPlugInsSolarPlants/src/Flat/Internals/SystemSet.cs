@@ -27,6 +27,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
 
         public SystemSet(SystemSet source) : base(source)
         {
+            supposedGeneratorType = source.supposedGeneratorType;
         }
 
         protected SystemSet(SerializationInfo a, StreamingContext b) : base(a, b)
@@ -54,6 +55,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
         {
             SystemSet copy = new SystemSet(Count);
             DeepCopyFieldsTo(copy);
+            copy.supposedGeneratorType = supposedGeneratorType;
             return copy;
         }
 
