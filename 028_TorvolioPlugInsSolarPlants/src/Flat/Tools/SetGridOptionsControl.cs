@@ -198,6 +198,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
             resources.ApplyResources(this.chkRemoveExistingSystems, "chkRemoveExistingSystems");
             this.chkRemoveExistingSystems.Name = "chkRemoveExistingSystems";
             this.chkRemoveExistingSystems.UseVisualStyleBackColor = true;
+            this.chkRemoveExistingSystems.CheckedChanged += new System.EventHandler(this.mChkAutoDetect_CheckedChanged);
             // 
             // SetGridOptionsControl
             // 
