@@ -177,22 +177,29 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
 
             try
             {
-                // InitializeUpdate and FinalizeUpdate bracket the edit. An exception in between is
-                // only logged.
+                // InitializeUpdate and FinalizeUpdate bracket the edit. FinalizeUpdate runs even if
+                // an exception occurs in between; the exception is logged.
                 bool initUpdate = mArea.InitializeUpdate();
-                mArea.Props.Contour.CopyValuesFrom(poly3Ex);
-                mArea.Transformation.Reset();
-                // The transformation is reset and then moved to the centre of the first contour,
-                // so the object origin follows the new outer outline.
-                mArea.Transformation.MoveTo(poly3Ex.Contours[0].GetCenter());
-                mArea.Rebuild(true);
-                mArea.FinalizeUpdate(initUpdate);
+                try
+                {
+                    mArea.Props.Contour.CopyValuesFrom(poly3Ex);
+                    mArea.Transformation.Reset();
+                    // The transformation is reset and then moved to the centre of the first contour,
+                    // so the object origin follows the new outer outline.
+                    mArea.Transformation.MoveTo(poly3Ex.Contours[0].GetCenter());
+                    mArea.Rebuild(true);
+                }
+                finally
+                {
+                    mArea.FinalizeUpdate(initUpdate);
+                }
             }
             catch (Exception ex)
             {
                 Logging.Log(this, ex);
+                return false;
             }
-            // Returns true even if the update threw. The failure only shows in the log.
+            // Returns true only if the update completed without an exception.
             return true;
         }
 
