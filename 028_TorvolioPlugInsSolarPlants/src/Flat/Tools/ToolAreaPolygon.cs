@@ -84,9 +84,9 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
 
         public override void OnDataReceived(Result result)
         {
-            if (resultingObject is Poly3)
+            if (resultingObject is Poly3 && !((resultingObject as Poly3).Tag is Plane))
             {
-                // The first Poly3 branch catches every Poly3. It takes only the plane from it, and
+                // The first Poly3 branch catches a Poly3 without a plane tag. It takes only the plane from it, and
                 // it marks flat-roof properties as new.
                 Poly3 tmp = resultingObject as Poly3;
                 referencePlane = tmp.GetPolygonPlane();
