@@ -111,6 +111,7 @@ namespace GridTools
         private void ApplyGrid(Vector3 a, Vector3 b, Vector3 c)
         {
             bool running = false;
+            bool removed = false;
             try
             {
                 running = document.DisableAllViewMans(ViewManEnableToggleFlags.All);
@@ -119,13 +120,20 @@ namespace GridTools
                                                     referenceArea, undoText);
 
                 referenceArea.RemoveTreeFromDocument(TreeArgs.defaultTreeArgs);
+                removed = true;
                 referenceArea.Props.Grid.Initialize(referencePlane, a, b, c);
                 referenceArea.Rebuild(true);
                 referenceArea.InsertTreeToDocument(TreeArgs.defaultTreeArgs, foil, true);
+                removed = false;
 
                 referenceArea.AreaRebuilded?.Invoke(referenceArea, new EventArgs());
             }
-            catch { }
+            catch (Exception ex)
+            {
+                if (removed)
+                    referenceArea.InsertTreeToDocument(TreeArgs.defaultTreeArgs, foil, true);
+                Torvolio.PrilaZo.Logging.Log(this, ex);
+            }
             finally
             {
                 if (running)
@@ -177,6 +185,7 @@ namespace GridTools
 
                         if (setPlaneDlg.ShowDialog() != System.Windows.Forms.DialogResult.OK)
                         {
+                            setPlaneDlg.Dispose();
                             step = 0;
                             return Result.JobOverNoAbort;
                         }
@@ -188,6 +197,7 @@ namespace GridTools
                         {
                             num = setPlaneDlg.Angle;
                         }
+                        setPlaneDlg.Dispose();
 
                         value = new Vector3(Math.Cos(num), Math.Sin(num), 0);
 
