@@ -87,8 +87,9 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
         this.objectFile = System.IO.Path.Combine(@"Solar\Flat\Solar_vertikal", ArticleName.Replace(" ", "_")) + ".cyg";
         this.objectFile = System.IO.Path.Combine(GlobalConfig.AECPaths.GetDefaultPath(), this.objectFile);
       }
-      catch
+      catch (Exception ex)
       {
+        Logging.Log(this, ex.ToString() + ": " + ArticleNumber);
       }
     }
 
@@ -160,7 +161,7 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
         }
         else
           this.objectFile = System.IO.Path.Combine(GlobalConfig.AECPaths.GetDefaultPath(),
-                                                   this.objectFile);
+                                                   System.IO.Path.Combine(@"Solar\Flat\Solar_vertikal", ArticleName.Replace(" ", "_")) + ".cyg");
       }
       else this.objectFile = file;
     }
