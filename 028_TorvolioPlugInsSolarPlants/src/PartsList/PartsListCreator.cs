@@ -147,7 +147,10 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
                 moduleAmount *= 2;
             }
 
-            AddToPartsList(moduleArticle, moduleAmount,partsListProps.ModulePrice);
+            if (moduleArticle != null)
+            {
+                AddToPartsList(moduleArticle, moduleAmount,partsListProps.ModulePrice);
+            }
 
             partsListProps.PartsList.ItemList.CopyValuesFrom(_partsListItems);
         }
@@ -219,7 +222,7 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
 
             if (!string.IsNullOrEmpty(profileIdC))
             {
-                PlantBaseArticle profileArticleC = PartsListHandler.AssemblySystemArticles.Find(a => a.ArticleNumber == profileIdC.ToString());
+                PlantBaseArticle profileArticleC = PartsListHandler.AssemblySystemArticles.Find(a => a.ArticleNumber == profileIdC.ToString())?.Clone() as PlantBaseArticle;
 
                 if (profileArticleC != null)
                 {
@@ -347,9 +350,9 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
 
         private static PlantBaseArticle CreateModuleArticle(string filename)
         {
-            // Matches the file name of ArticleName regardless of case. Unlike CreateArticle, the
-            // match is returned without cloning.
-            return PartsListHandler.Panels.Find(a => Path.GetFileName(a.ArticleName.ToLower()) == filename.ToLower());
+            // Matches the file name of ArticleName regardless of case. Like CreateArticle, a
+            // clone of the match is returned.
+            return PartsListHandler.Panels.Find(a => Path.GetFileName(a.ArticleName.ToLower()) == filename.ToLower())?.Clone() as PlantBaseArticle;
         }
 
         private static void AddToPartsList(string articleNumber, int count, double price, bool countProfile = false)
