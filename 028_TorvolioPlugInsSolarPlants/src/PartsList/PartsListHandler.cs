@@ -133,8 +133,8 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
     private void OnDocumentLoaded(DocumentEventArgs e)
     {
       e.Document.DocumentBaseObjectModified += OnBaseObjectModified;
-      RebuildPlantList(true);
       activeDocument = e.Document;
+      RebuildPlantList(true);
     }
 
     private void OnActiveDocumentChanged(DocumentEventArgs e)
@@ -258,7 +258,7 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
 
     private void OnDocumentClosed(DocumentEventArgs e)
     {
-      e.Document.SelectingBaseObject += OnSelectingBaseObject;
+      e.Document.SelectingBaseObject -= OnSelectingBaseObject;
       e.Document.DocumentBaseObjectModified -= OnBaseObjectModified;
       plantItems.Clear();
     }
