@@ -78,6 +78,7 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
         protected PlantPartsList(
             SerializationInfo info,
             StreamingContext context)
+            : base(info, context)
         {
         }
 

@@ -29,6 +29,13 @@ namespace Torvolio.CyCore.Export
 			this.id = source.id;
 		}
 
+		protected BasePartsList(SerializationInfo info, StreamingContext context)
+		{
+			this.itemList = (BaseList<PartsListItem>)info.GetValue("ItemList", typeof(BaseList<PartsListItem>));
+			this.name = info.GetString("Name");
+			this.id = info.GetString("ID");
+		}
+
 		/// <summary>
 		/// The positions of the list.
 		/// </summary>
