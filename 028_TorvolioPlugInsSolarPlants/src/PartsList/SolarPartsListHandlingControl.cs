@@ -22,6 +22,7 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
         /// into itself.
         /// </summary>
         bool m_formatColumns;
+        private bool[] m_columnsReadOnly;
         private readonly PartsListHandler m_handler;
 
         private System.ComponentModel.IContainer components;
@@ -189,10 +190,27 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
             // When index 0 is selected, every column except column 0 (the amount) is read-only.
             if (this.dataGridPartsList.Columns.Count > 0 && cboPlantList.SelectedIndex == 0)
             {
+                bool store = m_columnsReadOnly == null;
+                if (store)
+                {
+                    m_columnsReadOnly = new bool[this.dataGridPartsList.Columns.Count];
+                }
                 for (int i = 1; i < this.dataGridPartsList.Columns.Count; i++)
                 {
+                    if (store)
+                    {
+                        m_columnsReadOnly[i] = this.dataGridPartsList.Columns[i].ReadOnly;
+                    }
                     this.dataGridPartsList.Columns[i].ReadOnly = true;
                 }
+            }
+            else if (m_columnsReadOnly != null)
+            {
+                for (int i = 1; i < m_columnsReadOnly.Length && i < this.dataGridPartsList.Columns.Count; i++)
+                {
+                    this.dataGridPartsList.Columns[i].ReadOnly = m_columnsReadOnly[i];
+                }
+                m_columnsReadOnly = null;
             }
 
             m_formatColumns = true;
@@ -328,8 +346,8 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
                     case 3:
                         if (dataSource.Count > 0)
                         {
-                            // This acts on the first item of the list, not the edited row.
-                            plantPartsList = (PlantPartsListItem) dataSource[0];
+                            // This acts on the item of the edited row.
+                            plantPartsList = (PlantPartsListItem) dataSource[e.RowIndex];
                             if (plantPartsList.Amount == 0)
                             {
                                 dataSource.Remove(plantPartsList);
@@ -399,6 +417,13 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
         }
         protected override void Dispose(bool disposing)
         {
+            if (disposing)
+            {
+                CyCore.Application.DocManager.ActiveDocumentChanged -= this.OnActiveDocumentChange;
+                CyCore.Application.DocManager.DocumentClosed -= this.OnActiveDocumentChange;
+                CyCore.Application.DocManager.DocumentCreated -= this.OnActiveDocumentChange;
+                CyCore.Application.DocManager.DocumentLoaded -= this.OnActiveDocumentChange;
+            }
             if (disposing && (this.components != null))
             {
                 this.components.Dispose();
