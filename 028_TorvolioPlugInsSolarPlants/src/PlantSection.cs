@@ -106,11 +106,11 @@ namespace Torvolio.PlugIns.SolarPlants
 				// The inverted RefNormal is used as the outward normal of the panel.
 				Vector3 panelRefNormal = roofPanel.RefNormal.Inverted();
 
-				// A normal with z near plus or minus one gives a slope of pi/2, the same as a
-				// normal with z near zero; both branches give the same value.
+				// A normal with z near plus or minus one is a flat panel and gives a slope of 0;
+				// a normal with z near zero gives a slope of pi/2.
 				if (Util.NearEqual(panelRefNormal.z, +1) || Util.NearEqual(panelRefNormal.z, -1))
 				{
-					this.slope = Math.PI / 2.0;
+					this.slope = 0.0;
 				}
 				else if (Util.NearZero(panelRefNormal.z))
 				{
@@ -262,9 +262,9 @@ namespace Torvolio.PlugIns.SolarPlants
 
 				if (this.flatOpposed)
 				{
-					// The opposed side faces the other way; this value can be above pi and is not
-					// folded.
-					this.azimuthOpposed = this.azimuth + Math.PI;
+					// The opposed side faces the other way; its angle to south is pi minus the
+					// first side's angle, so it stays within 0 to pi.
+					this.azimuthOpposed = Math.PI - this.azimuth;
 				}
 			}
 
