@@ -312,8 +312,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
     {
 
       // Everything read after a failing key stays at its default, and the exception is only
-      // logged. A stream missing "Connectors", for example, leaves connectors null, and later list
-      // access then fails.
+      // logged. A list that could not be read is created empty after the read.
       try
 
       {
@@ -363,6 +362,12 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
         Torvolio.PrilaZo.Logging.Log(this, ex);
 
       }
+
+      anchors        = anchors ?? new BaseList<MountingSystemItem>();
+
+      singleProfiles = singleProfiles ?? new BaseList<MountingProfileItem>();
+
+      connectors     = connectors ?? new BaseList<MountingSystemItem>();
 
 
 
