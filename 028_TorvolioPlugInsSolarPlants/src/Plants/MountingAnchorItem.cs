@@ -129,6 +129,9 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 
         Torvolio.PrilaZo.Serialization.Util.GetCurrentClassVersion(GetType().FullName);
 
+      // Standard wie im Konstruktor: beide Montagerichtungen zulässig
+      mountingDirections = MountingDirection.Vertical | MountingDirection.Horizontal;
+
 
 
       try
@@ -137,7 +140,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 
         // The version is the current class version from the attribute, not one stored in the
         // stream. Older data without these keys throws, is logged, and keeps defaults: maxDistance
-        // 0, and mountingDirections 0 rather than both directions.
+        // 0, and mountingDirections both directions.
         if (classVersion > 1)
 
         {
