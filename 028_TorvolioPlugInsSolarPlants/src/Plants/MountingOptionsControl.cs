@@ -153,7 +153,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
             if (mSystemProps.ProfileDirection == MountingDirection.Horizontal)
             {
                 chkVerticalTopLayer.Checked = mSystemProps.CrossProfileDirection == MountingDirection.Vertical;
-                optLayerType.CheckedIndex = 0;
+                optLayerType.CheckedIndex = mSystemProps.CrossProfileDirection == MountingDirection.None ? 0 : 1;
                 numMaxAnchorDistanceBottom.Value = mSolarPlant.MountingData.MaxAnchorDistanceHori;
                 numMaxAnchorDistanceTop.Value = mSolarPlant.MountingData.MaxAnchorDistanceVert;
                 numMaxOverHangBottom.Value = mSolarPlant.MountingData.MaxExtensionHori;
@@ -328,7 +328,8 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
             SetValues();
             
             //Put the current settings of the mounting into the UI
-            catalogFileSelector.File = mSystemProps.SystemSettings.Module.ObjectFile;
+            if (mSystemProps.SystemSettings.Module != null)
+                catalogFileSelector.File = mSystemProps.SystemSettings.Module.ObjectFile;
         }
 
         /// <summary>
