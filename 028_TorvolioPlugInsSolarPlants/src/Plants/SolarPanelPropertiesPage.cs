@@ -179,8 +179,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 
             Vector3 extends = new Vector3();
             // The size is taken only when the selector asks for the object size and the node
-            // loaded. Otherwise extends stays a zero vector, and the later uses of it below see
-            // zeros.
+            // loaded. Otherwise the editors keep their values, which the module built below takes.
             if (e.UseObjectSize == true && newObject != null)
             {
                 extends.CopyValuesFrom(newObject.GetWorldExtends());
@@ -246,14 +245,13 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
                             else
                             {
                                 roofPlantProps.SystemSettings.Module = new ModuleArticle(this.edtWidth.Value, this.edtHeight.Value, 100, false, e.FileName);
-                                roofPlantProps.SystemSettings.Module = new ModuleArticle(extends.x, extends.y, 100, false, e.FileName);
-                                roofPlantProps.SystemSettings.Module.Depth = extends.z;
+                                roofPlantProps.SystemSettings.Module.Depth = this.edtDepth.Value;
                                 roofPlantProps.SystemSettings.Module.ArticleName = Path.GetFileNameWithoutExtension(e.FileName);
                                 roofPlantProps.SystemSettings.Module.ArticleNumber = roofPlantProps.SystemSettings.Module.ArticleName + "_1";
                                 roofPlantProps.SystemSettings.Module.Price = 99;
-                                panelProperties.Width = extends.x;
-                                panelProperties.Height = extends.y;
-                                panelProperties.Depth = extends.z;
+                                panelProperties.Width = this.edtWidth.Value;
+                                panelProperties.Height = this.edtHeight.Value;
+                                panelProperties.Depth = this.edtDepth.Value;
                             }
                         }
                     }
