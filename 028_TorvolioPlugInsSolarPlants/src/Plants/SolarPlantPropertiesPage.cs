@@ -75,12 +75,16 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 		/// </summary>
 		protected override void OnInitDialogPage(object sender, CyInitDialogEventArgs e)
 		{
-			// The flag stays set if data is null, and UpdateDialogData then reports
-			// InvalidParameter for every later call.
+			// The flag is cleared again if data is null, so later UpdateDialogData calls are
+			// not refused.
 			updatingDialogData = true;
 			Torvolio.CaltaRa.Elements.RoofPanels.BaseSolarPlantProperties data = this.Data as Torvolio.CaltaRa.Elements.RoofPanels.BaseSolarPlantProperties;
 			if (data == null)
+			{
+				updatingDialogData = false;
+				base.OnInitDialogPage(sender, e);
 				return;
+			}
 			
 			if ((data.DialogDataObjects) != null)
 			{
