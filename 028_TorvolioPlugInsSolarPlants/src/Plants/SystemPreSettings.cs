@@ -73,9 +73,9 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 		/// </summary>
 		public SystemPreSettings(SystemPreSettings source)
 		{
-			// The module is copied here because CopyBaseTo is told to skip it; this throws if the
-			// source module is null.
-			module = new ModuleArticle(source.module);
+			// The module is copied here because CopyBaseTo is told to skip it; a null source
+			// module stays null.
+			module = source.module != null ? new ModuleArticle(source.module) : null;
 			source.CopyBaseTo(this, true);
 		}
 
@@ -101,6 +101,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 					clearWidth		= info.GetDouble("clearWidth");
 					ledgeWidth		= info.GetDouble("ledgeWidth");
 				}
+				anchorsOnTile		= info.GetBoolean("AnchorsOnTile");
 			}
 			catch (Exception e)
 			{
@@ -157,8 +158,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 
 			info.AddValue("RafterDistance", rafterDistance);
 			info.AddValue("RoofAttachementType", (int)roofAttachementType);
-			// AnchorsOnTile is written but the deserialization constructor never reads it, so
-			// after loading it stays false.
+			// AnchorsOnTile is read back last by the deserialization constructor.
 			info.AddValue("AnchorsOnTile", anchorsOnTile);
 			info.AddValue("roofCladdingType", (int)roofCladdingType);
 			info.AddValue("RoofType", (int)roofType);
@@ -200,8 +200,8 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 			config.SetValue("RafterDistance", rafterDistance);
 			config.SetValue("roofCladdingType", (int)roofCladdingType);
 			config.SetValue("RoofAttachementType", (int)roofAttachementType);
-			// Only four values are written here; AnchorsOnTile is read in ReadDefaults but never
-			// saved, so it always comes back false.
+			// AnchorsOnTile is written here so that ReadDefaults can read it back.
+			config.SetValue("AnchorsOnTile", anchorsOnTile);
 			config.SetValue("RoofType", roofType);
 			return config.Configuration.PersistChanges();
 		}
