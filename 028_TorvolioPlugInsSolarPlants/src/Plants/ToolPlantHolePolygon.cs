@@ -167,26 +167,28 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
       if ((poly.IsValid == false) || poly.IsSelfIntersecting)
         return false;
       
-      // A failure during the update is only logged and true is still returned, so the tool ends
-      // even when the plant update failed.
+      // A failure during the update is logged, the hole is taken out again, the update is
+      // finalized and false is returned.
+      //collect old properties and others
+      var initState = this.Solar.InitializeUpdate();
       try
       {
-        //collect old properties and others
-        var initState = this.Solar.InitializeUpdate();
-         
         this.Solar.UserPlantHoles.Add(poly);
 
         this.Solar.UpdateSolarPlant(false, false, true, false);
-
-        this.Solar.FinalizeUpdate(initState);
-
-        SolarPlants.UpdatePartsList(this.Solar);
       }
       catch(System.Exception ex)
       {
         Logging.Log(this, ex);
+        this.Solar.UserPlantHoles.Remove(poly);
+        return false;
+      }
+      finally
+      {
+        this.Solar.FinalizeUpdate(initState);
       }
 
+      SolarPlants.UpdatePartsList(this.Solar);
       return true;
     }
   }
