@@ -259,7 +259,7 @@ namespace Torvolio.PlugIns.SolarPlants
 			// which is 1.8.
 			double val = mountingData.MaxAnchorDistanceHori / dist;
 			if (val < 1)
-				val = 1;
+				val = dist;
 			else
 				val = dist * Math.Floor(val);
 
@@ -403,7 +403,7 @@ namespace Torvolio.PlugIns.SolarPlants
 							}
 							if (addUp)
 							{
-								Line3 testAxis = new Line3(xPos1_, newY_, anchorY, xPos2, startY + maxDist, anchorY);
+								Line3 testAxis = new Line3(xPos1_, newY_, anchorY, xPos2, newY_, anchorY);
 								if (!FindInvalidAxis(testAxis, i, j, true))
 								{
 									newY = newY_;
@@ -419,7 +419,7 @@ namespace Torvolio.PlugIns.SolarPlants
 						if (!hasLeftField)
 							hasModule = FindInvalidPositionsH(rafterAxes, field.Axes, i, j, mountingData.MaxExtensionHori, true);
 						if (!hasRightField)
-							hasModule = FindInvalidPositionsH(rafterAxes, field.Axes, i, j, mountingData.MaxExtensionHori, false);
+							hasModule &= FindInvalidPositionsH(rafterAxes, field.Axes, i, j, mountingData.MaxExtensionHori, false);
 					}
 
 					field.IsVirtual = !hasModule;
@@ -551,7 +551,7 @@ namespace Torvolio.PlugIns.SolarPlants
 					
 					for (int k = numAnchh; k < curRafters.Count && curRafters[k] < pos6; k++)
 					{
-						if (add.Contains(curRafters[k]))
+						if (add.Contains(Util.Round(curRafters[k])))
 						{
 							numAnchh = k;
 							lastAnchorPos = curRafters[numAnchh++];
