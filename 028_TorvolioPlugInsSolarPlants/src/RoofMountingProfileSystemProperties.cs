@@ -303,9 +303,9 @@ namespace Torvolio.PlugIns.SolarPlants
 			crossProfileId = root.GetValue("CrossProfileId", DEFAULT_CROSS_PROFILE_ID);
 			clampId = root.GetValue("ClampId", DEFAULT_CLAMP_ID);
 			midClampId = root.GetValue("midClampId", DEFAULT_MID_CLAMP_ID);
-			// This falls back to the mid clamp default, and the key differs in case from the one
-			// used elsewhere.
-			crossClampId = root.GetValue("crossClampId", DEFAULT_MID_CLAMP_ID);
+			// This falls back to the cross clamp default, and the key differs in case from the one
+			// used in serialization.
+			crossClampId = root.GetValue("crossClampId", DEFAULT_CROSS_CLAMP_ID);
 			crossProfileDirection = root.GetValue("CrossProfileDirection", DEFAULT_CROSS_PROFILE_DIRECTION);
 
 			return base.ReadDefaults(eventArgs);
@@ -329,8 +329,8 @@ namespace Torvolio.PlugIns.SolarPlants
 			root.SetValue("CrossProfileId", crossProfileId);
 			root.SetValue("ClampId", clampId);
 			root.SetValue("midClampId", midClampId);
-			// The cross clamp id is not written here, so it always comes back from its fallback on
-			// the next read.
+			// The cross clamp id uses the same key as in ReadDefaults.
+			root.SetValue("crossClampId", crossClampId);
 			root.SetValue("CrossProfileDirection", crossProfileDirection);
 
 			return base.WriteDefaults(eventArgs);
@@ -439,9 +439,8 @@ namespace Torvolio.PlugIns.SolarPlants
             {
                 plantProps.DistanceX = DistanceX;
             }
-			// The mounting data is replaced only when the system changes; this reads
-			// mountingSystem before the null check below.
-			if (plantProps.MountingData.Identifier != mountingSystem.Identifier)
+			// The mounting data is replaced only when the system changes.
+			if (mountingSystem != null && plantProps.MountingData.Identifier != mountingSystem.Identifier)
 			{
 				plantProps.MountingData = new RoofMountingData(mountingSystem.Identifier);
 			}
@@ -646,6 +645,7 @@ namespace Torvolio.PlugIns.SolarPlants
 			destination.crossProfileId = crossProfileId;
 			destination.clampId = clampId;
 			destination.midClampId = midClampId;
+			destination.railDistanceRatio = railDistanceRatio;
 			destination.crossProfileDirection = crossProfileDirection;
 			// Deep-copies the system so that source and destination never share it.
 			destination.mountingSystem = new RoofMountingProfileSystem(mountingSystem as RoofMountingProfileSystem);
