@@ -65,8 +65,9 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
         : base(info, context)
         {
             // When a field is missing or unreadable, the exception is logged and the remaining
-            // fields keep their defaults (offset stays null). The article is still looked up
+            // fields keep their defaults (offset stays a zero vector). The article is still looked up
             // afterwards.
+            this.offset = new Vector3();
             try
             {
                 this.name = info.GetString("name");
@@ -193,8 +194,8 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
         #region Private Methods
 
         /// <summary>
-        /// In the end, destination.offset refers to the same Vector3 as this instance, so later
-        /// changes to one offset show up in the other.
+        /// In the end, destination.offset holds a copy of this instance's offset values, so later
+        /// changes to one offset do not show up in the other.
         /// </summary>
         private void CopyFieldsTo(MountingSystemItem destination)
         {
@@ -209,7 +210,6 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
             destination.supportHeight = this.supportHeight;
             destination.roofCladdingTypes = this.roofCladdingTypes;
             destination.roofTypes = this.roofTypes;
-            destination.offset = this.offset;
             destination.supportHeight = this.supportHeight;
             destination.assemblySystemArticle = this.assemblySystemArticle;
         }
