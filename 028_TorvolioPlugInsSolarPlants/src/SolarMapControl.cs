@@ -113,6 +113,8 @@ namespace Torvolio.PlugIns.SolarPlants
 						imageSelect?.Dispose();
 						imagePan?.Dispose();
 						imageZoom?.Dispose();
+						mapImage?.Dispose();
+						toolTip?.Dispose();
 					}
 					// others
 					DoubleClick -= OnMapDoubleClick;
