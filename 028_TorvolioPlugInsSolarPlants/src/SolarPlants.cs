@@ -1636,7 +1636,7 @@ namespace Torvolio.PlugIns.SolarPlants
         /// on first access and keeps them for the rest of the session. Nothing in this file resets
         /// the cache, so configuration changes made later are not picked up. A missing required
         /// option or category, or a value of the wrong type, throws from this getter, and the cache
-        /// is then left half filled.
+        /// then stays unset, so the next access reads the configuration again.
         /// </summary>
         internal static List<BaseRoofMountingSystem> AssemblySystems
         {
@@ -1644,7 +1644,7 @@ namespace Torvolio.PlugIns.SolarPlants
             {
                 if (_mCurrentFlatRoofFrames == null)
                 {
-                    _mCurrentFlatRoofFrames = new List<BaseRoofMountingSystem>();
+                    List<BaseRoofMountingSystem> frames = new List<BaseRoofMountingSystem>();
 
                     CyConfigCategory cat = GlobalConfig.SolarConfig.Categories["Mounting"];
                     CyConfigCategory catSys = cat.Categories["Systems"];
@@ -1892,8 +1892,9 @@ namespace Torvolio.PlugIns.SolarPlants
                             }
                         }
 
-                        _mCurrentFlatRoofFrames.Add(roofMountingSystem);
+                        frames.Add(roofMountingSystem);
                     }
+                    _mCurrentFlatRoofFrames = frames;
                 }
                 return _mCurrentFlatRoofFrames;
             }
