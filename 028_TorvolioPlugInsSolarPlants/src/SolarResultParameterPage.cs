@@ -228,13 +228,14 @@ namespace Torvolio.PlugIns.SolarPlants
             {
                 // The previous reimbursement values are discarded and the defaults of the new
                 // locale are used.
-                data.ReimbursementData = SolarReimbursementData.CreateDefaultData(localeData.Identifier);
-                if (data.ReimbursementData == null)
+                var defaultData = SolarReimbursementData.CreateDefaultData(localeData.Identifier);
+                if (defaultData == null)
                 {
-                    // When no defaults exist for the locale, ReimbursementData stays null, the old
-                    // editor stays in the panel, and no change notification is raised.
+                    // When no defaults exist for the locale, the previous ReimbursementData and the
+                    // old editor are kept, and no change notification is raised.
                     return;
                 }
+                data.ReimbursementData = defaultData;
                 data.ReimbursementData.Locale = localeData.Identifier;
                 solarYieldDropDownButton.Locale = data.ReimbursementData.Locale;
 
