@@ -635,14 +635,15 @@ namespace Torvolio.PlugIns.SolarPlants
       dest.m_reimbursementPerYear = m_reimbursementPerYear;
       dest.m_reimbursementPerSquareMeter = m_reimbursementPerSquareMeter;
       dest.m_reimbursementAverage = m_reimbursementAverage;
+      dest.m_resultFlags = m_resultFlags;
 
       if (!skipSections)
       {
         dest.m_plantSections.Clear();
         foreach (PlantSection section in m_plantSections)
         {
-          // The new sections are created with this as the owner argument, not dest.
-          dest.m_plantSections.Add(new PlantSection(this, section));
+          // The new sections are created with dest as the owner argument.
+          dest.m_plantSections.Add(new PlantSection(dest, section));
         }
       }
 
