@@ -50,7 +50,7 @@ namespace Torvolio.PlugIns.SolarPlants
 			{
 				// Moves made by Relocate itself must not overwrite the offsets the user dragged
 				// to.
-				if (this.relocating) { return; }
+				if (this.relocating || this.Owner == null) { return; }
 				// This is the inverse of the Left formula in Relocate, so the dragged position
 				// comes back after relocating. For example, with Owner.Right 1000, Width 200 and
 				// Left 500, dx becomes -300.
