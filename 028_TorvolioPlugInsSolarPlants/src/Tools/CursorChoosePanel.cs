@@ -32,11 +32,10 @@ namespace Torvolio.PlugIns.SolarPlants.Tools
 	{
 		ToolRemovePanel toolRp = tool as ToolRemovePanel;
 
+		// Only this view's polygon is drawn; the lines are rebuilt on every draw.
+		Lines3DClear();
 		if (toolRp != null && toolRp.ViewMapPolys.ContainsKey(viewMap))
 		{
-			// Only this view's polygon is drawn; the lines are rebuilt on every draw.
-			Lines3DClear();
-
 			Poly3 poly3 = toolRp.ViewMapPolys[viewMap];
 			if (poly3 != null)
 			{
