@@ -607,12 +607,13 @@ namespace Torvolio.PlugIns.SolarPlants.Tools
       catch (Exception e)
       {
         Logging.Log(this, e);
+        return Result.Cancel;
       }
       finally
       {
         if (modified) document.EnableAllViewMans(true);
       }
-      // Ok is returned even when insertion failed and a message was shown or the error was logged.
+      // Ok is returned even when insertion failed and a message was shown.
       return Result.Ok;
     }
    }
