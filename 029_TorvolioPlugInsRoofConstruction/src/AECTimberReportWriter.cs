@@ -45,6 +45,8 @@ namespace Torvolio.PlugIns.RoofConstruction {
       // Builds the list before asking for the file, so data errors surface before any file is
       // created.
       this.genericExportList = GetTimberList(exportData);
+      if (this.genericExportList == null)
+        return ExportError.InvalidData;
       if (exportMode == ExportMode.File)
         if (this.GetExportFile() == false)
           return ExportError.CannotCreateFile;
