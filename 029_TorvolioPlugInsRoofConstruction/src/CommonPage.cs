@@ -147,9 +147,10 @@ namespace Torvolio.PlugIns.RoofConstruction
 				return;
 
 			// The default section is shifted too, so sections created later start at the raised
-			// height; only its first crease is moved.
+			// height; every one of its creases is moved.
 			props.DefaultSection.InferiorPurlin.SuppHeight += offset;
-			props.DefaultSection.RoofCreases[0].Height += offset;
+			foreach(RoofCrease crease in props.DefaultSection.RoofCreases)
+				crease.Height += offset;
 
 			// Each section's lower purlin support and every crease move by the same amount, e.g.
 			// an offset of 0.25 lifts a crease at 3.0 to 3.25.
