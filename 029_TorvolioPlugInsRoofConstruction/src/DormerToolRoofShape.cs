@@ -156,9 +156,11 @@ namespace Torvolio.PlugIns.RoofConstruction
                 // later picks.
                 this.CreateSufaceBuffer();
               }
+              else
+                obj.Dispose();
 
-              // Finished even when no section element was found; the dormer is then neither
-              // inserted nor disposed.
+              // Finished even when no section element was found; the dormer is then disposed
+              // without being inserted.
               return Tool.Result.Finished;
             }
             finally
