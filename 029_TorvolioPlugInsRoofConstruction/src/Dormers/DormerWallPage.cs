@@ -114,14 +114,14 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
 					this.chkShowSideWalls.Checked = pr.ShowSideWalls;
 				}
 				else {
-					pr.SecFront.WallInfo.Create = this.chkCreateFrontWall.Checked;
-					pr.SecLeft.WallInfo.Create = this.chkCreateLeftWall.Checked;
-					pr.SecRight.WallInfo.Create = this.chkCreateRightWall.Checked;
+					if (pr.SecFront?.WallInfo != null) pr.SecFront.WallInfo.Create = this.chkCreateFrontWall.Checked;
+					if (pr.SecLeft?.WallInfo != null) pr.SecLeft.WallInfo.Create = this.chkCreateLeftWall.Checked;
+					if (pr.SecRight?.WallInfo != null) pr.SecRight.WallInfo.Create = this.chkCreateRightWall.Checked;
 					pr.ShowSideWalls = this.chkShowSideWalls.Checked;
 					pr.ShowFrontWall = this.chkHideFrontWall.Checked;
 					// An index other than 0 or 1, such as no selection, leaves the stored
 					// supporting point type as it is.
-					switch (this.optSupportingType.CheckedIndex) {
+					switch (pr.SecFront?.WallInfo != null ? this.optSupportingType.CheckedIndex : -1) {
 						case 0:
 							pr.SecFront.WallInfo.SupportingPointType = eSupportingPoint.OuterCorner;
 							break;
