@@ -282,7 +282,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 					// Spitze des Sparrens wird angeschnitten 
 					// Schnittkante verluft orthogonal zur Sparrenmitte
 					// Sparren wird am Gesims ausgeklinkt
-					rp.HeadDistance = rsProps.DefaultCrease.Cornice.Height - rsProps.DefaultCrease.Cornice.BoardWidth;
+					rp.HeadDistance = numHeight.Value - numBoardWidth.Value;
 					// The rafter tip is cut square to the rafter axis and notched at the cornice.
 					rp.CutType1 = eRafterCutType.TransverseToAxes;
 					rp.CutType2 = eRafterCutType.RebateNotch;
