@@ -102,6 +102,8 @@ namespace Torvolio.PlugIns.RoofConstruction
 				return UpdateDialogDataResult.None;
 			}
 			updatingDialogData = true;
+			try
+			{
 			RoofStyleBaseProperties roofStyle = Data as RoofStyleBaseProperties;
 			// The first crease of the section is the reference crease. A section index out of
 			// range, or a section without creases, throws here.
@@ -140,6 +142,11 @@ namespace Torvolio.PlugIns.RoofConstruction
 			}
 			updatingDialogData = false;
 			return result;
+			}
+			finally
+			{
+				updatingDialogData = false;
+			}
 		}
 		
 		protected Poly3List mSurfaces = new Poly3List();
@@ -479,9 +486,9 @@ namespace Torvolio.PlugIns.RoofConstruction
 					// Setting the editor value also raises numEavesHeight_ValueChanged.
 					this.numEavesHeight.Value += distance;
 					double height=this.ReferenceCrease.Height;
-					this.ReferenceCrease.Height = this.ReferenceCrease.ParentSection.JampSillProps.SetEavesHeight(this.numEavesHeight.Value);
+					this.ReferenceCrease.Height = this.ReferenceCrease.ParentSection.JampSillProps.SetEavesHeightTopCladding(this.numEavesHeight.Value);
 					// The purlin support is moved by the same distance as the eaves.
-					this.ReferenceCrease.ParentSection.InferiorPurlin.SuppHeight += distance;
+					this.ReferenceCrease.ParentSection.InferiorPurlin.SuppHeight -= (height - this.ReferenceCrease.Height);
 					roofProps.StartFireUpdateDialog();
 					this.OnDialogPageChanged(this, e);
 				}
