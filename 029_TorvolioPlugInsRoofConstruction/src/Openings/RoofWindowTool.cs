@@ -161,16 +161,22 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 				// The roof is removed from its view manager before a child is added and put back
 				// after insertion, so it is drawn again with the new opening.
 				document.ViewManRemove(InsertionRoofCrease.ParentRoofElement, false);
-				// The transformation is rebuilt from scratch: rotate about Z first, then move, so
-				// the offset is not rotated.
-				roofWindow.Transformation.Reset();
-				roofWindow.Transformation.RotateZ(roofWindow.RefNormalRotationZ);
-				roofWindow.Transformation.Move( currentPoint + this.ToggleOffset );
+				try
+				{
+					// The transformation is rebuilt from scratch: rotate about Z first, then move, so
+					// the offset is not rotated.
+					roofWindow.Transformation.Reset();
+					roofWindow.Transformation.RotateZ(roofWindow.RefNormalRotationZ);
+					roofWindow.Transformation.Move( currentPoint + this.ToggleOffset );
 
-				InsertionRoofCrease.ParentRoofElement.AddChildElement(roofWindow, false);
+					InsertionRoofCrease.ParentRoofElement.AddChildElement(roofWindow, false);
 
-				document.Insert(roofWindow, InsertionRoofCrease.ParentRoofElement.Foil, undoText);
-				document.ViewManInsert( InsertionRoofCrease.ParentRoofElement, false );
+					document.Insert(roofWindow, InsertionRoofCrease.ParentRoofElement.Foil, undoText);
+				}
+				finally
+				{
+					document.ViewManInsert( InsertionRoofCrease.ParentRoofElement, false );
+				}
 			}
 			catch (Exception x)
 			{
