@@ -134,7 +134,8 @@ namespace Torvolio.PlugIns.RoofConstruction
                         break;
                     case eRafterCutType.ect_RightAngle:
                         this.chkSectionTwo.Checked = true;
-                        this.optRightAngled.Checked = true;
+                        this.optSectTwoHoriz.Checked = false;
+                        this.optSectionAngle.Checked = false;
                         break;
                 }
                 this.numAngle.Value = this.rafterProperties.CutAngle1;
@@ -248,7 +249,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             {
                 return eRafterCutType.ect_AngleOfProjectedUpperEdge;
             }
-            if (this.optRightAngled.Checked)
+            if (this.rafterProperties.CutType2 == eRafterCutType.ect_RightAngle)
             {
                 return eRafterCutType.ect_RightAngle;
             }
@@ -500,7 +501,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             {
                 case eRafterCutType.ect_Horizontal:
                     {
-                        if (props.CutType1 != eRafterCutType.ect_Horizontal)
+                        if (props.CutType1 != eRafterCutType.ect_Horizontal && poly.PointCount > 2)
                         {
                             // Points 1 and 2 are the ends of the second section when one exists.
                             sketchMeasureLength = new SketchMeasureLength(this.sketchDynamic, new Line2(poly[1], poly[2]), 25);
@@ -510,8 +511,11 @@ namespace Torvolio.PlugIns.RoofConstruction
                     }
                 case eRafterCutType.ect_AngleOfProjectedUpperEdge:
                     {
-                        sketchMeasureLength = new SketchMeasureLength(this.sketchDynamic, new Line2(poly[1], poly[2]), 25);
-                        this.sketchDynamic.AddPrimitive(sketchMeasureLength, this.sketchDynamic);
+                        if (poly.PointCount > 2)
+                        {
+                            sketchMeasureLength = new SketchMeasureLength(this.sketchDynamic, new Line2(poly[1], poly[2]), 25);
+                            this.sketchDynamic.AddPrimitive(sketchMeasureLength, this.sketchDynamic);
+                        }
                         break;
                     }
                 case eRafterCutType.ect_None:
