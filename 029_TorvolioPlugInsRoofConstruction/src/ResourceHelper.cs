@@ -26,7 +26,10 @@ namespace Torvolio.PlugIns.RoofConstruction
     {
       // Copies the stored image into a new Bitmap. Each call therefore returns an independent
       // image the caller owns and should dispose.
-      return new Bitmap((Image) ResourceHelper.imageResources.GetObject(name));
+      using (Image image = (Image) ResourceHelper.imageResources.GetObject(name))
+      {
+        return new Bitmap(image);
+      }
     }
 
     public static string GetString(string name)
