@@ -103,7 +103,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
                 if (sn != null)
                 {
                     var extends = sn.GetWorldExtends();
-                    if (sizeUpdate && extends != null && !extends.x.NearZero() && !extends.z.NearZero())
+                    if (sizeUpdate && extends != null && !extends.x.NearZero() && !extends.y.NearZero())
                     {
                         // x, y is top plane
                         props.Width = Math.Round(extends.x, 4);
@@ -421,10 +421,14 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
 
                 // All panels from one click form a single undo step.
                 document.DocUndoManager.OpenEntry(UndoManager.UndoType.None, undoText);
-                document.Insert(objects, InsertionRoofCrease.ParentRoofElement.Foil, Document.UndoMode.AddToParent);
-                document.DocUndoManager.CloseEntry();
-
-                document.ViewManInsert(InsertionRoofCrease.ParentRoofElement);
+                try
+                {
+                    document.Insert(objects, InsertionRoofCrease.ParentRoofElement.Foil, Document.UndoMode.AddToParent);
+                }
+                finally
+                {
+                    document.DocUndoManager.CloseEntry();
+                }
             }
             catch (CyUtil.BaseUserException ex)
             {
@@ -438,6 +442,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
             }
             finally
             {
+                document.ViewManInsert(InsertionRoofCrease.ParentRoofElement);
                 if (enableViewMan)
                     document.EnableAllViewMans();
             }
