@@ -308,14 +308,15 @@ namespace Torvolio.PlugIns.RoofConstruction
             if ( ! updateDialogData )
             {
                 this.cboSectionType.SelectedIndex = cboSectionType.FindIndex(rs.Type);
-                // The crease list is only built when it is empty. CreateCreaseList also resets the
-                // selection to 0, which would overwrite creaseIndex.
-                if ( cboCurrentCrease.Items.Count == 0 )
+                // The crease list is only built when its item count differs from the crease count.
+                // Rebuilding resets the selection to 0, so creaseIndex goes back to 0 as well.
+                if ( cboCurrentCrease.Items.Count != rs.RoofCreases.Count )
                 {
                     CreateCreaseList(rs.RoofCreases.Count);
+                    this.creaseIndex = 0;
                 }
-                // This assumes creaseIndex is still within rs.RoofCreases. It is only reset
-                // through the combo box selection.
+                // This assumes creaseIndex is still within rs.RoofCreases. It is reset through
+                // the combo box selection or when the list is rebuilt.
                 this.cboCurrentCrease.SelectedIndex = this.creaseIndex;
                 this.numPitch.Value = rs.RoofCreases[this.creaseIndex].Pitch;
                 this.numHeight.Value = rs.RoofCreases[this.creaseIndex].Height;
@@ -374,8 +375,10 @@ namespace Torvolio.PlugIns.RoofConstruction
                 CreateCreaseList(rs.RoofCreases.Count);
                 this.OnDialogPageChanged(this, null); //This page is now modified
             }
-            catch
+            catch (Exception ex)
             {
+                Logging.Log(this, ex.StackTrace, LoggingType.Error);
+                this.OnDialogPageChanged(this, null);
             }
         }
 
@@ -437,7 +440,7 @@ namespace Torvolio.PlugIns.RoofConstruction
                 foreach (RoofSection rs in dat.RoofSections)
                     listOldDialogPages.Add(rs.DialogPage);
                 
-                RoofsideCopyDlg frm = new RoofsideCopyDlg(this.sIdx, newRoof);
+                using (RoofsideCopyDlg frm = new RoofsideCopyDlg(this.sIdx, newRoof))
                 if (DialogResult.OK == frm.ShowDialog())
                 {
                     newRoof.ReplaceRoof(frm.TheChangedRoof, false);
@@ -483,10 +486,11 @@ namespace Torvolio.PlugIns.RoofConstruction
                 double delta = this.numHeight.Value - rs.RoofCreases[this.creaseIndex].Height;
                 rs.InferiorPurlin.SuppHeight += delta;
                 rs.RoofCreases[this.creaseIndex].EavesHeight += delta;
+                rs.RoofCreases[this.creaseIndex].Height = this.numHeight.Value;
             }
-            catch
+            catch (Exception ex)
             {
-                return;
+                Logging.Log(this, ex.StackTrace, LoggingType.Error);
             }
 
             this.OnDialogPageChanged(this, null);
