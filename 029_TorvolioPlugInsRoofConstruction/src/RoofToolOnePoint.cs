@@ -31,7 +31,8 @@ namespace Torvolio.PlugIns.RoofConstruction
 			// left unchanged.
 			if (properties.Materials != null && properties.Materials.Count <= 0)
 				properties.CreateDefaultMaterials();
-			properties.Materials.InstantiateVisuMaterials(true);
+			if (properties.Materials != null)
+				properties.Materials.InstantiateVisuMaterials(true);
 		}
 
 		public override BasePropertiesCollList Properties
