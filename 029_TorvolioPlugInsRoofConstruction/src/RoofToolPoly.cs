@@ -39,8 +39,9 @@ namespace Torvolio.PlugIns.RoofConstruction
 			// points do not carry over to the next use.
 			if(!aborted)
 			{
-				RoofToolUtil.CreateAndInsertRoof(this.document, this.foil, this.undoText, this.Poly, this.properties);
-				return Tool.Result.Finished;
+				if (ToolStack.Kind(result) == ToolStack.Kind(Tool.Result.Finished))
+					RoofToolUtil.CreateAndInsertRoof(this.document, this.foil, this.undoText, this.Poly, this.properties);
+				return result;
 			}
 			else
 				this.Poly.Points.Clear();
