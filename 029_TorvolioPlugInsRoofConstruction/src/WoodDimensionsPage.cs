@@ -303,8 +303,8 @@ namespace Torvolio.PlugIns.RoofConstruction
 						rCrease.SetWoodDimension(RoofComponentType.Collar, true, this.numCollarBeamHeight.Value);
 						rCrease.SetWoodDimension(RoofComponentType.Purlin, false, this.numCommonPurlinWidth.Value);
 						rCrease.SetWoodDimension(RoofComponentType.Purlin, true, this.numCommonPurlinHeight.Value);
-						rCrease.SetWoodDimension(RoofComponentType.RidgeValleyRafter, false, this.numCollarBoardWidth.Value);
-						rCrease.SetWoodDimension(RoofComponentType.RidgeValleyRafter, true, this.numCollarBoardHeight.Value);
+						rCrease.SetWoodDimension(RoofComponentType.RidgeValleyRafter, false, this.numRidgeValleyRafterWidth.Value);
+						rCrease.SetWoodDimension(RoofComponentType.RidgeValleyRafter, true, this.numRidgeValleyRafterHeight.Value);
 					}
 				}
 				// A write-back returns UpdateOk, while a load returns FullUpdateOk. Callers can
