@@ -333,7 +333,8 @@ namespace Brivelin.PlugIns.PsiThermIFC
                 // Overwritten again in addSectional with the active view at the moment of export.
                 sourceView = view;
 
-                importDlg = new ImportDialog(defaultFilename);
+                ImportDialog shownDlg = new ImportDialog(defaultFilename);
+                importDlg = shownDlg;
                 importDlg.Text = LocalizedTexts.IfcSetup;
                 // Both handlers are attached per dialog instance, and the dialog is dropped
                 // afterwards.
@@ -346,6 +347,7 @@ namespace Brivelin.PlugIns.PsiThermIFC
                 }
                 // Cleared so that saveModel and the back handler see that no dialog is open.
                 importDlg = null;
+                shownDlg.Dispose();
             }
             catch (Exception exc)
             {
@@ -491,9 +493,13 @@ namespace Brivelin.PlugIns.PsiThermIFC
                         PosTxt = dlg.Description,
                         GuidId = defaultElement.ObjectGuid
                     };
+                dlg.Dispose();
             }
             else
+            {
+                dlg.Dispose();
                 return false;
+            }
             #region Schnittmodell mit Linien
             {
                 GuideLineType guideLineType = GuideLineType.Segment;
@@ -535,11 +541,10 @@ namespace Brivelin.PlugIns.PsiThermIFC
             foreach (IfcSectional.PsiThermContour pC in sectionalResults.TheResults.Contours)
             {
                 // Contours whose material keyword matches either of these two choices are skipped
-                // and create no heat area. This comparison reads pC.Material before the null check
-                // below, so a null material throws here.
-                if (pC.Material.ElementKeyWord == LocalizedTexts.IfcChoice2)
+                // and create no heat area. A null material skips these comparisons.
+                if (pC.Material != null && pC.Material.ElementKeyWord == LocalizedTexts.IfcChoice2)
                     continue;
-                if (pC.Material.ElementKeyWord == LocalizedTexts.IfcChoice3)
+                if (pC.Material != null && pC.Material.ElementKeyWord == LocalizedTexts.IfcChoice3)
                     continue;
 
                 AECMaterial material = null;
