@@ -241,6 +241,7 @@ namespace evrilix.ListLabel14.Design
           Thread UIStarter = new Thread(new ThreadStart(ShowInfoDialog));
           UIStarter.Start();
         }
+        Key.Close();
       }
 
       base.Initialize(component);
