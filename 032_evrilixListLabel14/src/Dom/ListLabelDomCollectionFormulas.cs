@@ -84,10 +84,11 @@ namespace evrilix.ListLabel14.Dom
         /// <param name="objectNames">A hashtable used to check which objects are already used. This method adds new used object names to the table.</param>
         internal override void GenerateCode(CodeMemberMethod method, String prefix, ref Hashtable objectNames)
         {
-            // Each formula becomes one generated call prefix.Add(formula), emitted in list order.
-            foreach (string formula in this)
+            // Each formula becomes one generated call prefix.Add(formula). Add inserts at the front,
+            // so the calls are emitted from the end of the list to keep the order.
+            for (int pos = Count - 1; pos >= 0; pos--)
             {
-                CodeExpression[] param = { new CodePrimitiveExpression(formula) };
+                CodeExpression[] param = { new CodePrimitiveExpression(this[pos]) };
                 // The prefix is emitted as a type reference expression, so the generated call
                 // reads as prefix.Add(...).
                 CodeMethodInvokeExpression createMember = new CodeMethodInvokeExpression(new CodeTypeReferenceExpression(prefix), "Add", param);
@@ -114,9 +115,9 @@ namespace evrilix.ListLabel14.Dom
             Clear();
 
             ListLabelDomCollectionFormulas collection = source as ListLabelDomCollectionFormulas;
-            // Copying with Add, which inserts at the front, means source formulas A, B, C end up
-            // as C, B, A.
-            for (int pos = 0; pos < collection.Count; pos++)
+            // Copying with Add, which inserts at the front, walks the source from its end so the
+            // formulas A, B, C keep the order A, B, C.
+            for (int pos = collection.Count - 1; pos >= 0; pos--)
             {
                 Add(collection[pos]);
             }
