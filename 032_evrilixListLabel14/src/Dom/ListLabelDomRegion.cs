@@ -23,11 +23,9 @@ namespace evrilix.ListLabel14.Dom
 		{
 			// adjust index if needed
 			if (index >= regionCollection.Count)
-				index = regionCollection.Count - 1;
+				index = regionCollection.Count;
 
-			// After clamping, an append request inserts before the last region instead of after
-			// it, e.g. with 3 regions index 3 becomes 2. With an empty collection the index
-			// becomes -1.
+			// After clamping, an index at or past the end appends the region after the last one.
 			ListLabelDomItem item = regionCollection.NewItem(index, "");
 
 			domHandle = item.Handle;
@@ -42,8 +40,7 @@ namespace evrilix.ListLabel14.Dom
 		/// <param name="regionCollection"><see cref="evrilix.ListLabel14.Dom.ListLabelDomCollectionRegions"/> where this Item should be placed</param>
 		public ListLabelDomRegion(ListLabelDomCollectionRegions regionCollection) : base(regionCollection.DomItem.Parent, 0)
 		{
-			// Count is passed but is clamped in Initialize, so this constructor never places the
-			// region last.
+			// Count is passed so this constructor places the region last.
 			Initialize(regionCollection, regionCollection.Count);
 		}
 		
