@@ -30,11 +30,10 @@ namespace evrilix.ListLabel14.Dom
 		}
 
 		/// <summary>
-		/// The finalizer closes the project, so the core is called from the finalizer thread.
+		/// The finalizer does not close the project; the core is not called from the finalizer thread.
 		/// </summary>
 		~ListLabelDomProjectBase()
 		{
-			this.Close();
 		}
 		#endregion
 		
@@ -43,6 +42,7 @@ namespace evrilix.ListLabel14.Dom
 			// Takes the parent's current project handle without setting projectLoaded, so Save
 			// does nothing for it and Close does not close it in the core.
 			this.Close();
+			this.ResetInformation();
 			domHandle = this.internalParentComponent.Core.LlDomGetProject();
 		}
 
@@ -65,6 +65,7 @@ namespace evrilix.ListLabel14.Dom
 		public void Open(String projectFile, LlDomFileMode fileMode, LlDomAccessMode accessMode, LlDomSettings settings)
 		{
 			this.Close();
+			this.ResetInformation();
 			// File mode, access mode and settings are OR-combined into one flag value.
 			this.internalParentComponent.Core.LlProjectOpen(this.currentProjectType, projectFile, (int)fileMode | (int)accessMode | (int)settings);
 			this.domHandle = this.internalParentComponent.Core.LlDomGetProject();
