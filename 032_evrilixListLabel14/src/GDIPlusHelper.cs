@@ -45,6 +45,7 @@ namespace evrilix.ListLabel14
 				c.ScaleTransform(100.0f / c.DpiX, 100.0f / c.DpiY);
 			else
 				c.ScaleTransform(desktopGraphics.DpiX / c.DpiX, desktopGraphics.DpiY / c.DpiY);
+			desktopGraphics.Dispose();
 
 			// An empty rectangle means no clip is set.
 			if(clipRectangle != Rectangle.Empty)
@@ -52,7 +53,7 @@ namespace evrilix.ListLabel14
 				Rectangle inflatedClipRectangle = clipRectangle;
 				// Grows the clip by 2 on every side: (0,0,10,10) becomes (-2,-2,14,14).
 				inflatedClipRectangle.Inflate(2, 2);
-				c.Clip = new Region(inflatedClipRectangle);
+				c.SetClip(inflatedClipRectangle);
 			}
 			return c;
 
