@@ -731,7 +731,7 @@ namespace evrilix.ListLabel14
             UseChartFields = false;
             // EnableCallbacks only stores the flag. Callbacks were already registered or skipped
             // above, based on the constructor argument.
-            EnableCallbacks = true;
+            EnableCallbacks = enableCallbacks;
             Dialog3DText = LlDialog3DText.Texts_2D;
             CompressStorage = false;
             PreviewZoom = 100;
@@ -2033,7 +2033,7 @@ namespace evrilix.ListLabel14
                 printCancel = false; newMetafile = false;
                 // The outer loop is the page loop. It continues while records remain, or while a
                 // line is pending after a page break (newMetafile).
-                while ((newMetafile && bIsLastRec != true && printCancel == false)
+                while ((newMetafile && printCancel == false)
                         || (bIsLastRec == false && printCancel == false))
                 {
                     // After the last record only the new-page event is raised, so a pending line
@@ -2075,7 +2075,7 @@ namespace evrilix.ListLabel14
                         break;
                     }
 
-                    while ((newMetafile && bIsLastRec != true && printCancel == false)
+                    while ((newMetafile && printCancel == false)
                         || (bIsLastRec == false && printCancel == false))
                     {
                         // After a page break (newMetafile) the same record is printed again
@@ -2212,9 +2212,15 @@ namespace evrilix.ListLabel14
             int ExpressionHandle = Core.LlExprParse(expression, includeFields);
             if (ExpressionHandle != 0)
             {
-                object result = Core.LlExprEvaluateVar(ExpressionHandle);
-                Core.LlExprFree(ExpressionHandle);
-                return result;
+                try
+                {
+                    object result = Core.LlExprEvaluateVar(ExpressionHandle);
+                    return result;
+                }
+                finally
+                {
+                    Core.LlExprFree(ExpressionHandle);
+                }
             }
             throw new LL_Expression_Exception(String.Format("Expression invalid: \"{0}\"", Core.LlExprError()));
         }
@@ -3703,7 +3709,7 @@ namespace evrilix.ListLabel14
                                 {
                                     // Fields are declared from the first row, or from an empty
                                     // schema row if the table or filtered view has no rows.
-                                    if (myTable.Rows.Count != 0)
+                                    if (myTable.DefaultView.Count != 0)
                                         DefineData(myTable.DefaultView[0].Row, 1);
                                     else
                                         DefineData(GetSchemaRow(myTable), 1);
