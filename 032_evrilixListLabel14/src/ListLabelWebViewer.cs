@@ -224,6 +224,7 @@ namespace evrilix.ListLabel14
 			html = html + " <param name=\"ToolbarEnabled\" value=\"" + (ToolBarEnabled ? "True" : "False") + "\">\n";
 			html = html + " <param name=\"ShowThumbnails\" value=\"" + (ShowThumbnails ? "True" : "False") + "\">\n";
 			html = html + " <param name=\"Enabled\" value=\"" + (Enabled ? "True" : "False") + "\">\n";
+			html = html + ActiveXNotSupportedText + "\n";
 			html = html + "</object>\n";
 
 			writer.Write(html);
