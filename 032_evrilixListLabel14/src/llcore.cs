@@ -2492,6 +2492,10 @@ namespace evrilix.ListLabel14
             // it needs through the two ref arguments. The second call then gets buffers of exactly
             // those sizes. The return values of both calls are not checked.
             _LlGetPrinterFromPrinterFile (m_hJob, (int)projectType, projectFile, (int)printerIndex, null, ref nBufferSize, IntPtr.Zero, ref nDevModeBufSize);
+            if (nDevModeBufSize <= 0)
+            {
+                return brReturnValue;
+            }
 
             IntPtr devMode = Marshal.AllocHGlobal(nDevModeBufSize);
             StringBuilder printerBuilder = new StringBuilder(nBufferSize);
@@ -2537,9 +2541,15 @@ namespace evrilix.ListLabel14
             // a pointer for the call, then unlocked and released with GlobalFree.
             IntPtr devMode = printerSettings.GetHdevmode();
             IntPtr lpDevMode = GlobalLock(devMode);
-            LLException.CheckReturn(_LlSetPrinterInPrinterFile( m_hJob, (int)projectType, projectFile, (int)printerIndex, printerSettings.PrinterName, (int)lpDevMode ));
-            GlobalUnlock(devMode);
-            GlobalFree(devMode);
+            try
+            {
+                LLException.CheckReturn(_LlSetPrinterInPrinterFile( m_hJob, (int)projectType, projectFile, (int)printerIndex, printerSettings.PrinterName, (int)lpDevMode ));
+            }
+            finally
+            {
+                GlobalUnlock(devMode);
+                GlobalFree(devMode);
+            }
         }
 
         public void LlSetPrinterInPrinterFile(LlProject projectType, string projectFile, LlPrinterIndex printerIndex, System.Drawing.Printing.PrinterSettings printerSettings, System.Drawing.Printing.PageSettings pageSettings)
@@ -2548,9 +2558,15 @@ namespace evrilix.ListLabel14
             // DEVMODE by GetHdevmode(pageSettings) before it is locked.
             IntPtr devMode = printerSettings.GetHdevmode(pageSettings);
             IntPtr lpDevMode = GlobalLock(devMode);
-            LLException.CheckReturn(_LlSetPrinterInPrinterFile(m_hJob, (int)projectType, projectFile, (int)printerIndex, printerSettings.PrinterName, (int)lpDevMode));
-            GlobalUnlock(devMode);
-            GlobalFree(devMode);
+            try
+            {
+                LLException.CheckReturn(_LlSetPrinterInPrinterFile(m_hJob, (int)projectType, projectFile, (int)printerIndex, printerSettings.PrinterName, (int)lpDevMode));
+            }
+            finally
+            {
+                GlobalUnlock(devMode);
+                GlobalFree(devMode);
+            }
         }
 
         #endregion
