@@ -60,8 +60,8 @@ namespace DortaRo.Elements.SlabElements
     }
 
     /// <summary>
-    /// Unlike DrawPolygon3D there is no fallback to the base class here, so nothing is drawn when
-    /// the tool is not a slab tool or the sweep vector is null or short.
+    /// Like DrawPolygon3D this falls back to the base class when the tool is not a slab tool, the
+    /// sweep vector is null or short, or no rectangle can be built.
     /// </summary>
     protected override void DrawRect3D(TorvolioTool3dUniversal theTool, Vector3 point)
     {
@@ -87,6 +87,7 @@ namespace DortaRo.Elements.SlabElements
           }
         }
       }
+      base.DrawRect3D(theTool, point);
     }
 
     /// <summary>
