@@ -248,9 +248,9 @@ namespace DortaRo.Elements.SlabElements
       {
         if (eventArgs.EventArgs != null)
         {
-          // Only BeforeToolRedo and an event without dialog arguments go on to rebuild the
-          // geometry. BeforeToolUndo only recolours the existing visualization, and every other
-          // reason, such as DeletedLayer, returns early.
+          // DeletedLayer returns early and BeforeToolUndo only recolours the existing
+          // visualization. Every other reason, and an event without dialog arguments, goes on to
+          // rebuild the geometry.
           switch (eventArgs.EventArgs.Reason)
           {
             case Brivelin.CyGUI.Base.DialogChangeReason.DeletedLayer:
@@ -268,7 +268,7 @@ namespace DortaRo.Elements.SlabElements
               }
             default:
               {
-                return;
+                break;
               }
           }
         }
