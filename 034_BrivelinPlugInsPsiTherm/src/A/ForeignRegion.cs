@@ -752,11 +752,10 @@ namespace A {
 
                         double dx = line.p1.x - node.F;
                         double dy = line.p1.y - node.U;
-                        // The break leaves the line loop at the first vertex inside the square
-                        // window but outside the circle; later vertices are not tested for this
-                        // node.
+                        // A vertex inside the square window but outside the circle is skipped;
+                        // later vertices are still tested for this node.
                         if (!(Math.Sqrt(dx * dx + dy * dy) < MinElementSize)) {
-                            break;
+                            continue;
                         }
 
                         node[1] = line.p1.x;
@@ -953,7 +952,7 @@ namespace A {
                             } else if (source.iy == null && target.iy != null) {
                                 source = shortEdge.hc;
                                 target = shortEdge.hd;
-                            } else if (source.L.Count < target.L.Count) {
+                            } else if (source.L.Count > target.L.Count) {
                                 AR swap = source;
                                 source = target;
                                 target = swap;
@@ -1245,15 +1244,17 @@ namespace A {
             foreach (Poly2 ring in polygon.Contours) {
                 if (ring.IsPointOfPoly(edge.hc.L(), 1e-8)) {
                     edge.hc.iz = true;
+                    edge.hc.iy = polygon;
                 }
 
                 if (ring.IsPointOfPoly(edge.hd.L(), 1e-8)) {
                     edge.hd.iz = true;
+                    edge.hd.iy = polygon;
                 }
             }
 
-            // A node that already sits on a contour vertex is not given a segment reference as
-            // well.
+            // A node that already sits on a contour vertex keeps the reference set above and is
+            // not tested against the segments.
             if (!edge.hc.iz) {
                 if (IsOnContour(edge.hc.L(), polygon)) {
                     edge.hc.iy = polygon;
@@ -1732,9 +1733,9 @@ namespace A {
                 for (int i = 0; i < element.hm.Length; i++) {
                     int next = (i + 1) % element.hm.Length;
                     WM edge = element.hm[i];
-                    // Each edge end is set to the start node of the previous edge, so consecutive
+                    // Each edge end is set to the start node of the next edge, so consecutive
                     // edges of an element share node objects after the renumbering above.
-                    element.hm[next].hd = edge.hc;
+                    edge.hd = element.hm[next].hc;
                     edge.hc.L(edge);
                 }
 
