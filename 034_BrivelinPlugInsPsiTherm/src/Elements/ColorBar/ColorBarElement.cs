@@ -296,7 +296,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.ColorBar
 				long dxCntStepFlow = Math.Max(1, props.TextCntStepFlow);
 				double flowStep = flowRange / dxCntStepFlow;
 				String flowFormat = A.ZT.L(69615);
-				InsertLabelTexts(viewMan, props, flowStep, dxCntStepFlow, flowRange, flowFormat);
+				InsertLabelTexts(viewMan, props, flowStep, dxCntStepFlow, flowPlot.maxT, flowFormat);
 				
 				return ;
 			}
@@ -591,7 +591,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.ColorBar
                     V.Add(new DragPoint
                     {
                         Type = DragPoint.eType.TYPE_FREE_POINT,
-                        LinkPoint1 = null,
+                        LinkPoint1 = A,
                         LinkPoint2 = null,
                         IsModified = false
                     });
