@@ -1235,8 +1235,8 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			// One factor scales every value so that the largest of |max|, |min| and max - min maps
 			// to maxValueLine. Example: values -5..20 with height 0.5 give factS 25 and factor
 			// 0.02, so 20 maps to 0.4. If all values are zero factS is zero and the factor is
-			// infinite.
-			truningFactor	= maxValueLine / factS;
+			// maxValueLine itself.
+			truningFactor	= factS > 0.0 ? maxValueLine / factS : maxValueLine;
 
 			return ECreateELine(truningFactor, scaleData);
 		}
@@ -1797,7 +1797,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 
 			// Same scaling rule as ECreateELine: the largest of |max|, |min| and the range maps to
 			// maxHeight.
-			double factor	= maxHeight / maxSV;
+			double factor	= maxSV > 0.0 ? maxHeight / maxSV : maxHeight;
 
 			for (int i = cnt - 1; i >= 0; i--)
 			{
@@ -1921,8 +1921,6 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			{
 				Visible = true
 			};
-
-			drawingData.OwnerV2Dlist.Add (tempV2DLine);
 
 			return tempV2DLine;
 		}
