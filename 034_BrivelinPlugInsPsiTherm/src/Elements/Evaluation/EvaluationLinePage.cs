@@ -218,6 +218,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			}
 			catch (Exception ex)
 			{
+				updatingDialogData = false;
 				Logging.Log(this, ex.StackTrace, LoggingType.System);
 				return UpdateDialogDataResult.None;
 			}
