@@ -465,7 +465,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 					
 					// Enums travel through the config as plain ints, matching the casts in
 					// WriteDefaults. The value is cast back without a range check.
-					int dummy1 = 0;
+					int dummy1 = (int)this.seqType;
 					Utils.PsiThermUtils.GetConfigValueInt(configCategory, "SequenceTyp", ref dummy1);
 					this.seqType = (eSequenceTyp)dummy1;
 
