@@ -103,6 +103,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
         /// </summary>
         public override void UpdateModified(BaseObjectEventArgs eventArgs)
         {
+            base.UpdateModified(eventArgs);
             BaseObjectEventDescription effect = eventArgs.Description;
         }
 
