@@ -263,9 +263,9 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.SuperElements
       if (matrix != null)
       {
         bool revert = NeedToRevert(matrix);
-        // Polygon is reverted unconditionally, whether or not the matrix mirrors; only the bound
-        // polys depend on the revert flag.
-        Polygon.Revert();
+        // Polygon and bound polys are reverted only when the matrix mirrors.
+        if (revert)
+          Polygon.Revert();
         // Transform all bound polys which are used for the schematic polys
         foreach (Poly2Ex poly2D in boundPolys)
         {
@@ -356,10 +356,9 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.SuperElements
       {
         // The index label is drawn only for materials whose name contains the gap marker and only
         // for MaterialIndex above zero.
-        if (-1 != super.Material.Name.IndexOf(ResourceHelper.csGAP_MATERIAL))
+        if (-1 != super.Material.Name.IndexOf(ResourceHelper.csGAP_MATERIAL) && element.BoundPolys.Count > 0)
         {
-          // BoundPolys[0] is read without a count check, so a gap material element with no bound
-          // polys throws here.
+          // Only the first bound poly is used to place the label.
           Poly2Ex poly = element.BoundPolys[0];
           if (poly.Contours.Count > 0)
           {
