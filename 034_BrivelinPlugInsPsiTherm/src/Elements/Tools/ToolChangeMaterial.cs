@@ -287,11 +287,12 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 
 		private void ApplyMaterial()
 		{
+			BaseObjectCollList baseObjectCollList = null;
 			try
 			{
 				// InitializeUpdate and FinalizeUpdate bracket the changes so they form one undo
 				// step with the given text.
-				BaseObjectCollList baseObjectCollList = base.Document.InitializeUpdate(targetObjects, Strings.strEditMaterialTrans, false);
+				baseObjectCollList = base.Document.InitializeUpdate(targetObjects, Strings.strEditMaterialTrans, false);
 				ISuperElement super = this.secondHovering as ISuperElement;
 				ISuperElement super2;
 				foreach (IBaseObject sourceObject in targetObjects)
@@ -312,8 +313,20 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 				}
 				base.Document.FinalizeUpdate(targetObjects, baseObjectCollList);
 			}
-			catch
+			catch (Exception ex)
 			{
+				Logging.Log(this, ex.ToString(), LoggingType.Error);
+				if (baseObjectCollList != null)
+				{
+					try
+					{
+						base.Document.FinalizeUpdate(targetObjects, baseObjectCollList);
+					}
+					catch (Exception ex2)
+					{
+						Logging.Log(this, ex2.ToString(), LoggingType.Error);
+					}
+				}
 			}
 		}
 
