@@ -52,10 +52,12 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
                 return Result.error;
 
             bool b = document.DisableAllViewMans(ViewManEnableToggleFlags.all);
+            ModulePlaceHelper dlg = null;
+            bool entryOpen = false;
 
             try
             {
-                ModulePlaceHelper dlg = new ModulePlaceHelper();
+                dlg = new ModulePlaceHelper();
 
                 dlg.StartPosition = FormStartPosition.Manual;
 
@@ -102,6 +104,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 
                 // Insertion and the detail reference are grouped in one additive undo entry.
                 bool newEntry = document.DocUndoManager.OpenEntry(UndoManager.UndoType.Additive, undoText);
+                entryOpen = true;
 
                 if (startViewMap.ViewMan is ViewManTopView)
                     document.Insert(obj, foil, Document.UndoMode.dontUndo);
@@ -120,10 +123,17 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
                 }
 
 
+                entryOpen = false;
                 document.DocUndoManager.CloseEntry();
             }
-            catch { }
-            finally { if (b) document.EnableAllViewMans(true); }
+            catch (Exception ex)
+            {
+                Logging.Log(this, ex.StackTrace);
+                if (entryOpen)
+                    document.DocUndoManager.CloseEntry();
+                return Result.error;
+            }
+            finally { if (dlg != null) dlg.Dispose(); if (b) document.EnableAllViewMans(true); }
 
             return Result.redrawAllViews;
         }
