@@ -165,9 +165,9 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
                     {
                         ChangeSelectionOfHitObjects(true);
                         UpdateCursor();
-                        // Starts the translation at the clicked point; UpdateTranslation replaces
+                        // Starts the translation at zero offset; UpdateTranslation replaces
                         // it on the next mouse move.
-                        m_translation.CopyValuesFrom(point);
+                        m_translation.CopyValuesFrom(new Vector3());
                     }
 
                     // Dynamic reference lines are switched off while picking the line and only
