@@ -155,6 +155,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             {
                 // The arrow poly is built lazily the first time it is needed.
                 if (poly == null) ConstructSolidGeometry();
+                if (poly == null) return null;
                 return new Poly3(poly, 0);
             }
         }
@@ -907,11 +908,10 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 
                             //get saved
                             double dbSavedFx = desProps.FxValue;
-                            // If the saved index is out of range, the exception is ignored and
-                            // dbSavedFx stays equal to FxValue. A matching preset then restores
-                            // the saved index.
+                            // If the saved index is out of range, dbSavedFx is set to NaN so it
+                            // never matches, and a matching preset uses its own combo index.
                             try { dbSavedFx = PsiTherm.L.Fxlist[desProps.SavFxTypeIndex].Fx; }
-                            catch { }
+                            catch { dbSavedFx = double.NaN; }
 
                             if(comboIndex >= 0)
                             {
