@@ -70,8 +70,8 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
 		}
 
 		/// <summary>
-		/// Any exception from RunCalculation is swallowed here, so RunWorkerCompleted then sees
-		/// neither an error nor a cancellation, and the result flag is discarded.
+		/// Any exception from RunCalculation is passed on, so RunWorkerCompleted then sees it as
+		/// its error; the result flag is discarded.
 		/// </summary>
 		private void WorkerAccess_DoWork(object sender, DoWorkEventArgs e)
 		{
@@ -81,6 +81,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
 			}
 			catch
 			{
+				throw;
 			}
 		}
 
@@ -178,7 +179,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
 			}
 			catch
 			{
-				return false;
+				throw;
 			}
 		}
 
