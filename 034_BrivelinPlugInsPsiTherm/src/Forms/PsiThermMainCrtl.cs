@@ -492,6 +492,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
                 currentDialogProps.PrintPixelHeight1 = psiPrintoutExDlg.PrintPixelHeight1;
                 currentDialogProps.PrintPixelWidth1 = psiPrintoutExDlg.PrintPixelWidth1;
             }
+            psiPrintoutExDlg.Dispose();
         }
 
         private void OnOptionClicked(object sender, EventArgs e)
