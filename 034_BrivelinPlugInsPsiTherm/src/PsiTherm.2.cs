@@ -387,6 +387,7 @@ namespace Brivelin.PlugIns.PsiTherm
 				{
 					tdNet.ToolBarSetting = eToolBarSetting.SubToolBar;
 					tdNetPoly.ToolBarSetting = eToolBarSetting.SubToolBar;
+					tdNetCross.ToolBarSetting = eToolBarSetting.SubToolBar;
 					tdHeatSource.ToolBarSetting = eToolBarSetting.SubToolBar;
 					tdBoundary.ToolBarSetting = eToolBarSetting.SubToolBar;
 					tdBoundaryType.ToolBarSetting = eToolBarSetting.SubToolBar;
