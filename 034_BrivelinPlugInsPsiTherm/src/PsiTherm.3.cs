@@ -615,8 +615,7 @@ namespace Brivelin.PlugIns.PsiTherm
 
 
                 string prompt = ResourceHelper.GetString(Constants.PsiDetailViewLabel);
-                CreatePsiDetailView(view, prompt, disabled);
-                return true;
+                return CreatePsiDetailView(view, prompt, disabled) != null;
             }
             catch (Exception ee)
             {
