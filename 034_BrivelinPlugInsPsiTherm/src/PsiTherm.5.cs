@@ -524,8 +524,8 @@ namespace Brivelin.PlugIns.PsiTherm
 			{
 				// The detail element and its mode are read before the document checks, and the
 				// mode decides the module branch further down.
-				PsiDetailElement psiDetailElement=bq.atx();
-				ePsiThermModus modus = psiDetailElement.PsiProps.Modus;
+				PsiDetailElement psiDetailElement=bq?.atx();
+				ePsiThermModus? modus = psiDetailElement?.PsiProps.Modus;
 
 				#region Creating FileName
 
@@ -554,7 +554,7 @@ namespace Brivelin.PlugIns.PsiTherm
 								docName = PsiThermUtils.RemoveInvalidPathCharacters(docName);
 								docName = docName.Trim();
 
-								if (psiDetailElement.PsiProps.Modus == ePsiThermModus.psiTherm_Module)
+								if (psiDetailElement?.PsiProps.Modus == ePsiThermModus.psiTherm_Module)
 								{
 									PsiModuleElement partner=psiDetailElement.GetChildPsiModuleElement();
 									if (partner != null)
@@ -646,8 +646,10 @@ namespace Brivelin.PlugIns.PsiTherm
 					        // once it is set.
 					        if (!ShowMessagePsiThemSymbol.dontShow)
 					        {
-					            ShowMessagePsiThemSymbol messagePsiThemSymbol = new ShowMessagePsiThemSymbol();
-					            DialogResult dr = messagePsiThemSymbol.ShowDialog();
+					            using (ShowMessagePsiThemSymbol messagePsiThemSymbol = new ShowMessagePsiThemSymbol())
+					            {
+					                DialogResult dr = messagePsiThemSymbol.ShowDialog();
+					            }
 					        }
 					    }
 					}
