@@ -331,6 +331,7 @@ namespace Torvolio.DalbeNia
                 // Change the foil to the new layer...
                 doc.ChangeObjectFoil(doc.SelectedObjects, cfDlg.DestinationFoil, true);
             }
+            cfDlg.Dispose();
         }
 
         // APARTMENT VIEW - CHANGE OBJECT LAYER(S)
@@ -364,6 +365,7 @@ namespace Torvolio.DalbeNia
                 // Change the foil to the new layer...
                 doc.ChangeObjectFoil(doc.SelectedObjects, cfDlg.DestinationFoil, true);
             }
+            cfDlg.Dispose();
         }
 
         /// <summary>
