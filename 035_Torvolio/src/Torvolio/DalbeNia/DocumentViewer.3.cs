@@ -286,6 +286,7 @@ namespace Torvolio.DalbeNia
                         foreach (ViewCategory category in document.ViewCategories)
                         {
                             // The category name is used as the tool key as well as the caption.
+                            if (toolbarsManager.Tools.Exists(category.ViewCategoryName)) continue;
                             ButtonTool button = new ButtonTool(category.ViewCategoryName);
                             button.SharedProps.Caption = category.ViewCategoryName;
                             button.SharedProps.AppearancesSmall.Appearance = new Infragistics.Win.Appearance { Image = null };
