@@ -694,9 +694,10 @@ namespace Torvolio.DalbeNia
 				{
 					// The document name replaces everything before the first colon, and the colon
 					// is kept: a view "Plan:Top" in a document renamed "House" becomes
-					// "House:Top". A view name without a colon makes IndexOf return -1, and Remove
-					// then throws ArgumentOutOfRangeException.
+					// "House:Top". A view name without a colon is left as it is.
 					int index = view.ViewName.IndexOf(":", 0);
+					if (index < 0)
+						continue;
 					string viewstring = view.ViewName.Remove(0, index);	//grab the last bit of the tag of this view name
 
 					view.ViewName = tempDoc.DocumentName + viewstring;					
