@@ -1559,7 +1559,7 @@ namespace Torvolio.CyCatalog
 				    tinfo.PreviewDescription = ResourceHelper.GetString("strNoEntriesAvailableShort");
 
 				    availableProducts = new TreeNode();
-				    availableProducts.Nodes.Add(tinfo.PreviewDescription);
+				    availableProducts.Nodes.Add(tinfo.PreviewDescription).Tag = tinfo;
 				    _ProducerCatalogTreeView.ShowNodeList(availableProducts, true);
 			    }
 		    }
@@ -1612,7 +1612,7 @@ namespace Torvolio.CyCatalog
             }
 				}
 	    //add valuelist item for search catalog for a new search is not required
-	    if (pcLastSelectedFilter == null)
+	    if (_ValueListItem.Tag == null)
 	    {
 		    _ValueListItem.DataValue = "ValueListItem4";
 		    _ValueListItem.DisplayText = ResourceHelper.GetString("strSearchResult");
