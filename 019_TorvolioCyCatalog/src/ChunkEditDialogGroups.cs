@@ -136,6 +136,8 @@ namespace Torvolio.CyCatalog
 			// keep their defaults, while chunk editing still works on objectFile.
 			if (loader != null) {
 				result = loader.Load(DataPath, true);
+			}
+			if (result != null) {
 				previewControl.Scene.AddObject(result.SceneNode);
 				previewControl.CurrentObject = result.SceneNode;
 				SelectedObject = result;
@@ -181,6 +183,8 @@ namespace Torvolio.CyCatalog
 			if (e.Result != DialogResult.OK) {
 				return;
 			}
+			ChunkDataOperationType[] operations = new ChunkDataOperationType[cboChunkType.Items.Count];
+			int index = 0;
 			foreach (ChunkDataComboBoxItem cbItem in cboChunkType.Items) {
 				ChunkDataOperationType operation = cbItem.Operation;
 				if (operation == ChunkDataOperationType.Add && cbItem.Existing) {
@@ -195,10 +199,15 @@ namespace Torvolio.CyCatalog
 						// Answering No turns the add into an add-or-replace, so the existing
 						// chunk's data is overwritten in place instead of a second chunk with the
 						// same ID being appended. Cancel keeps the dialog open and stops before
-						// any later item is processed.
+						// any chunk is written.
 						operation = ChunkDataOperationType.AddReplace;
 					}
 				}
+				operations[index++] = operation;
+			}
+			index = 0;
+			foreach (ChunkDataComboBoxItem cbItem in cboChunkType.Items) {
+				ChunkDataOperationType operation = operations[index++];
 				FileChunk fileChunk = null;
 				// None and Remove never call WriteChunk, so pages the user left alone or marked
 				// for removal are not serialized.
