@@ -1010,6 +1010,7 @@ using CatalogTreeView = Torvolio.CyGUI.Controls.CatalogTreeView;
             this.lnkProductLink.SetValues(this.torvolioPreview.ObjectURL, this.torvolioPreview.ObjectURL);
             this.lblCompanyValue.Text = ResourceHelper.GetString("strDefaultObjectCompany");
             this.lnkCompanyLink.SetValues(ResourceHelper.GetString("strDefaultObjectCompanyLink"), ResourceHelper.GetString("strDefaultObjectCompanyLinkText"));
+            this.btnPDF.PdfChunk = null;
             if (this.torvolioPreview.CurrentObject != null)
             {
                 // The extents are read once per load and reused for the size fields and for every
