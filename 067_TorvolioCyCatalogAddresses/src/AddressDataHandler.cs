@@ -470,6 +470,8 @@ namespace Torvolio.CyCatalog.Addresses
             {
                 AddAdressToDatabase(data, doc);
             }
+            if (addresses.Count == 0)
+                doc.Save(_dataBasePath);
         }
 
         /// <summary>
@@ -515,7 +517,7 @@ namespace Torvolio.CyCatalog.Addresses
 
                 var occupationGroup = doc.CreateElement("OccupationGroup");
                 occupationGroup.SetAttribute("ID", _occupationGroupID.ToString());
-                occupationGroup.SetAttribute("Name", occupation);
+                occupationGroup.SetAttribute("Names", GetOccupationGroupIDs(branchInfo.Names, para_occupations));
                 root.AppendChild(occupationGroup);
 
                 doc.Save(filePath);
@@ -549,7 +551,8 @@ namespace Torvolio.CyCatalog.Addresses
 
                     var text = rootNav.Select(searchString);
 
-                    text.Current.DeleteSelf();
+                    if (text.MoveNext())
+                        text.Current.DeleteSelf();
 
                     var root = doc.FirstChild;
 
@@ -578,7 +581,7 @@ namespace Torvolio.CyCatalog.Addresses
                     _categoryID++;
                 }
 
-                para_occupationGroups.Add(_categoryID.ToString(), category);
+                para_categories.Add(_categoryID.ToString(), category);
 
                 var filePath = Path.Combine(GlobalConfig.DatabasePath, @"Addresses\Categories.xml");
                 var doc = new XmlDocument();
@@ -620,13 +623,14 @@ namespace Torvolio.CyCatalog.Addresses
             returnData.Url = entryData.GetAttribute("Url", "");
             returnData.Comment = entryData.GetAttribute("Comment", "");
 
-            // WorkingRadius on the entry holds federal state IDs joined by ';'. Empty parts are
-            // skipped, so a missing attribute adds nothing.
+            // WorkingRadius on the entry holds federal state IDs joined by ';'. Empty parts and
+            // IDs that are not in the federal states are skipped, so a missing attribute adds
+            // nothing.
             var wrs = new List<string>(entryData.GetAttribute("WorkingRadius", "").Split(SEPERATOR_OCCUPATIONS));
 
             foreach (var element in wrs)
             {
-                if (!string.IsNullOrEmpty(element))
+                if (!string.IsNullOrEmpty(element) && para_federalStates.GetByKey(element) != null)
                     returnData.WorkingRadius.Add(para_federalStates.GetByKey(element).ToString());
 
             }
@@ -711,7 +715,8 @@ namespace Torvolio.CyCatalog.Addresses
                 // does not stop the whole list from loading.
                 ms = new MemoryStream(Convert.FromBase64String(imgData));
                 if (ms.Length > 0)
-                    returnData.Logo = Image.FromStream(ms);
+                    using (var loaded = Image.FromStream(ms))
+                        returnData.Logo = new Bitmap(loaded);
             }
             catch
             {
