@@ -520,11 +520,11 @@ namespace Brivelin.CyCatalog.Addresses
             Retval.Comment = nav.GetAttribute("Comment", "");
 
             // Stored region IDs are turned into region names through the federal-state lookup;
-            // empty entries from a trailing or doubled separator are skipped.
+            // empty entries from a trailing or doubled separator and unknown IDs are skipped.
             List<string> workingRadiusIndicies = new List<string>(nav.GetAttribute("WorkingRadius", "").Split(SeparationChar));
             foreach (string wrIndex in workingRadiusIndicies)
             {
-                if (!String.IsNullOrEmpty(wrIndex))
+                if (!String.IsNullOrEmpty(wrIndex) && _FederalStates.GetByKey(wrIndex) != null)
                 {
                     Retval.WorkingRadius.Add(_FederalStates.GetByKey(wrIndex).ToString());
                 }
@@ -585,7 +585,8 @@ namespace Brivelin.CyCatalog.Addresses
                 // loaded, just without a logo.
                 memStr = new MemoryStream(Convert.FromBase64String(nodeEntry2));
                 if (memStr.Length > 0)
-                    Retval.Logo = Image.FromStream(memStr);
+                    using (Image loaded = Image.FromStream(memStr))
+                        Retval.Logo = new Bitmap(loaded);
             }
             catch {}
             finally
