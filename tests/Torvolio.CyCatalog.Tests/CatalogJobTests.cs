@@ -334,6 +334,38 @@ namespace Torvolio.CyCatalog.Tests
             }
         }
 
+        /// <summary>A folder's name changed through its properties (the objects tab's context menu, the name typed, OK)
+        /// is written into the folder's path file, also when the folder has no image.</summary>
+        [Fact]
+        public void AFoldersChangedNameIsWrittenWithoutAnImage()
+        {
+            string folder = Path.Combine(Root, "Objects", "Folder" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(folder);
+            try
+            {
+                ProgramWindow.Run(window =>
+                {
+                    CatalogListView list = ShowCategory(window, "Objects");
+                    list.Items.Cast<CatalogListViewItem>().Single(item => !item.IsDirUp && Path.GetFullPath(item.FileName) == folder).Selected = true;
+                    ProgramWindow.Answering(form =>
+                    {
+                        ProgramWindow.AllControls(form).Single(c => c.Name == "txtName").Text = "Renamed folder";
+                        return (Button)form.AcceptButton;
+                    }, ContextMenuItem(window, "Folder properties...").PerformClick);
+                });
+                using (PathFile file = new PathFile())
+                {
+                    Assert.True(file.Read(folder + ".path"));
+                    Assert.Equal("Renamed folder", file.Name);
+                }
+            }
+            finally
+            {
+                Directory.Delete(folder);
+                File.Delete(folder + ".path");
+            }
+        }
+
         /// <summary>The producer search (the database view's search dialog) finds the shipped producer by a part of
         /// its name.</summary>
         [Fact]
