@@ -366,6 +366,29 @@ namespace Torvolio.CyCatalog.Tests
             }
         }
 
+        /// <summary>The data dialog of an object file that does not load (the objects tab's context menu) opens, with
+        /// no object in its preview, and is cancelled.</summary>
+        [Fact]
+        public void TheDataDialogOfAnObjectThatDoesNotLoadOpens()
+        {
+            string broken = Path.Combine(Root, "Objects", "Basics", "Broken" + Guid.NewGuid().ToString("N") + ".cyg");
+            File.WriteAllText(broken, "not an object");
+            try
+            {
+                ProgramWindow.Run(window =>
+                {
+                    CatalogListView list = ShowCategory(window, "Objects");
+                    list.CurrentPath = Path.GetDirectoryName(broken);
+                    list.Items.Cast<CatalogListViewItem>().Single(item => !item.IsDirUp && Path.GetFullPath(item.FileName) == broken).Selected = true;
+                    Assert.Single(ProgramWindow.Answering(form => (Button)form.CancelButton, ContextMenuItem(window, "Edit data...").PerformClick));
+                });
+            }
+            finally
+            {
+                File.Delete(broken);
+            }
+        }
+
         /// <summary>The producer search (the database view's search dialog) finds the shipped producer by a part of
         /// its name.</summary>
         [Fact]
