@@ -274,6 +274,66 @@ namespace Torvolio.CyCatalog.Tests
             }
         }
 
+        /// <summary>In a symbol's data dialog (the 2D graphics tab's context menu) an info is added and the PDF the
+        /// symbol holds is added again; the user cancels the question whether to add it, then confirms again and
+        /// answers it with No (replace): the symbol holds the info once.</summary>
+        [Fact]
+        public void ASymbolsDataAddedBeforeACancelledQuestionIsWrittenOnce()
+        {
+            string symbol = Path.Combine(Root, "Graphics2D", "Basics", "Data" + Guid.NewGuid().ToString("N") + ".cys");
+            File.Copy(Path.Combine(Root, "Graphics2D", "Basics", "Square.cys"), symbol);
+            TorvolioFile file = new TorvolioFile();
+            file.Read(symbol);
+            file.Chunks.Add(new FileChunk(TorvolioChunkIDs.CYG_CHUNK_ID_PDF) { ChunkData = new byte[] { 1, 2, 3 } });
+            file.Write(symbol);
+            try
+            {
+                ProgramWindow.Run(window =>
+                {
+                    CatalogListView list = ShowCategory(window, "Graphics2D");
+                    list.CurrentPath = Path.GetDirectoryName(symbol);
+                    list.Items.Cast<CatalogListViewItem>().Single(item => !item.IsDirUp && Path.GetFullPath(item.FileName) == symbol).Selected = true;
+                    var answers = new System.Collections.Generic.Queue<string>(new[] { "Cancel", "No" });
+                    bool chosen = false;
+                    ProgramWindow.Answering(form =>
+                    {
+                        if (!(form is SymbolChunkEditDialog))
+                        {
+                            string answer = answers.Dequeue();
+                            return form.Controls.Cast<Control>().Concat(ProgramWindow.AllControls(form)).OfType<Button>().First(b => b.Text.Replace("&", "") == answer);
+                        }
+                        // the dialog waits while its question is open
+                        if (System.Windows.Forms.Application.OpenForms.Cast<Form>().Count(f => f.Modal && f.Visible) > 1)
+                            return null;
+                        if (!chosen)
+                        {
+                            ComboBox types = ProgramWindow.AllControls(form).OfType<ComboBox>().Single(c => c.Name == "cboChunkType");
+                            ComboBox operations = ProgramWindow.AllControls(form).OfType<ComboBox>().Single(c => c.Name == "cboOperation");
+                            foreach (int type in new[] { 0, 1 })
+                            {
+                                types.SelectedIndex = type;
+                                operations.SelectedIndex = 1;
+                            }
+                            chosen = true;
+                        }
+                        return ProgramWindow.Confirm(form);
+                    }, ContextMenuItem(window, "Edit data...").PerformClick);
+                    Assert.Empty(answers);
+                });
+                file = new TorvolioFile();
+                file.Read(symbol);
+                int infos = 0;
+                foreach (FileChunk chunk in file.Chunks)
+                    if (chunk.ChunkID == TorvolioChunkIDs.CYG_CHUNK_ID_INFO)
+                        infos++;
+                Assert.Equal(1, infos);
+            }
+            finally
+            {
+                File.Delete(symbol);
+            }
+        }
+
         /// <summary>The shipped texture, double-clicked in the textures tab, opens its info page with its name, size and
         /// file; its context menu's Assign image size asks to assign the texture's size.</summary>
         [Fact]
