@@ -38,6 +38,17 @@ namespace Torvolio.CyCatalog.Tests
         }
 
         [Fact]
+        public void AFirstLevelCategoryIsDescribedByItsCaptionInTheCurrentCulture()
+        {
+            System.Windows.Forms.Application.CurrentCulture = new CultureInfo("de-DE");
+            var handler = new PCCategoriesHandler(Database);
+
+            var firstLevel = Assert.Single(handler.GetVicaboFirstLevelCategoriesUnFiltered().Cast<PCCategoryInformation>());
+
+            Assert.Equal(("100", "M\u00f6bel"), (firstLevel.CategoryID, firstLevel.CategoryDescription));
+        }
+
+        [Fact]
         public void ProducerCategoryListsItsTwoProductsSorted()
         {
             var handler = new ProducerCatalogHandler(Database);
