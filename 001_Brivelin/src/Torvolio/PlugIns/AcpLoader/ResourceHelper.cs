@@ -57,7 +57,10 @@ namespace Torvolio.PlugIns.AcpLoader
 
 			// Returns a separate Bitmap that the caller owns and may dispose without touching the
 			// resource manager's object.
-			return new Bitmap(img);
+			using (img)
+			{
+				return new Bitmap(img);
+			}
 		}
 
 		#endregion
