@@ -23,9 +23,12 @@ namespace Torvolio.PlugIns.StairConstruction
 
     public static Bitmap LoadBitmap(string name)
     {
-      // A copy is returned, so the caller may dispose it without touching the image the manager
-      // has cached.
-      return new Bitmap((Image) ResourceHelper.ImageResource.GetObject(name));
+      // A copy is returned, so the caller may dispose it; the image the manager returns for
+      // this call is disposed here.
+      using (Image image = (Image)ResourceHelper.ImageResource.GetObject(name))
+      {
+        return new Bitmap(image);
+      }
     }
 
     public static string GetString(string name)
