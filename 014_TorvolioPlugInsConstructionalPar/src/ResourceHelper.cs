@@ -39,7 +39,10 @@ namespace Torvolio.PlugIns.ConstructionalParts
                 Logging.Log(null, "ResourceHelper.LoadBitmap", $"Image '{name}' not found.", LoggingType.Error);
                 return null;
             }
-            return new Bitmap(img);
+            using (img)
+            {
+                return new Bitmap(img);
+            }
         }
 
         /// <summary>
