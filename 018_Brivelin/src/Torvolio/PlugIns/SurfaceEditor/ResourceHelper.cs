@@ -30,7 +30,10 @@ namespace Torvolio.PlugIns.SurfaceEditor
 		{				
 			// The resource image is copied into a new Bitmap; a missing name fails in the Bitmap
 			// constructor.
-			return new Bitmap((System.Drawing.Image)resManImg.GetObject(name));
+			using (System.Drawing.Image image = (System.Drawing.Image)resManImg.GetObject(name))
+			{
+				return new Bitmap(image);
+			}
 		}		
 		 
 		public static string GetString(string name)
