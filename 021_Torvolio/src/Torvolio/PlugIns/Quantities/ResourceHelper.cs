@@ -32,7 +32,10 @@ namespace Torvolio.PlugIns.Quantities
 		public static Bitmap LoadBitmap(string name)
 		{
 			Image source = (Image)ResourceHelper.s_ImageManager.GetObject(name);
-			return new Bitmap(source);
+			using (source)
+			{
+				return new Bitmap(source);
+			}
 		}
 
 		public static string GetString(string name)
