@@ -30,7 +30,10 @@ namespace Brivelin.PlugIns.ArConXmlImport
 		public static Bitmap LoadBitmap(string name) 
 		{ 
 			// The result is a new Bitmap copy of the stored image.
-			return new Bitmap((Image)resImages.GetObject(name));
+			using (Image image = (Image)resImages.GetObject(name))
+			{
+				return new Bitmap(image);
+			}
 		}
 	
 		/// <summary>
