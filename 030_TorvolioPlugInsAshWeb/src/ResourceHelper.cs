@@ -22,7 +22,10 @@ namespace Torvolio.PlugIns.AshWeb
 		{
 			// The result is copied into a new Bitmap, so callers never share the resource
 			// manager's image.
-			return new Bitmap((Image) ImageManager.GetObject(name));
+			using (Image image = (Image)ImageManager.GetObject(name))
+			{
+				return new Bitmap(image);
+			}
 		}
 
 		public static string GetString(string name)
