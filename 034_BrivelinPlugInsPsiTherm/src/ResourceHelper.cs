@@ -54,7 +54,10 @@ namespace Brivelin.PlugIns.PsiTherm
 		/// </summary>
 		public static Bitmap LoadBitmap(string name)
 		{
-			return new Bitmap((Image)rmImages.GetObject(name));
+			using (Image image = (Image)rmImages.GetObject(name))
+			{
+				return new Bitmap(image);
+			}
 		}
 
 		/// <summary>
@@ -62,7 +65,10 @@ namespace Brivelin.PlugIns.PsiTherm
 		/// </summary>
 		public static Bitmap LoadBitmap(string name, int size)
 		{
-			return new Bitmap((Image)rmImages.GetObject(name), size, size);
+			using (Image image = (Image)rmImages.GetObject(name))
+			{
+				return new Bitmap(image, size, size);
+			}
 		}
 
 		/// <summary>
