@@ -25,7 +25,10 @@ namespace Torvolio.DalbeNia
 		{
 			// Returns a copy of the resource image. A name missing from the resources gives null
 			// here, and the Bitmap constructor then fails.
-			return new Bitmap((Image)ImagesResources.GetObject(name));
+			using (Image image = (Image)ImagesResources.GetObject(name))
+			{
+				return new Bitmap(image);
+			}
 		}
 
 		/// <summary>
