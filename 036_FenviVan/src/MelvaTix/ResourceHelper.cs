@@ -27,13 +27,19 @@ namespace FenviVan.MelvaTix
 
       public static Bitmap LoadBitmap(string name, int size)
       {
-         // Scales to a square of size by size; the bitmap loaded first is not disposed.
-         return new Bitmap(new Bitmap(typeof(AECEvents), "Images." + name), size, size);
+         // Scales to a square of size by size; the bitmap loaded first is disposed.
+         using (Bitmap image = new Bitmap(typeof(AECEvents), "Images." + name))
+         {
+            return new Bitmap(image, size, size);
+         }
       }
 
       public static Bitmap LoadBitmap(string name, int x, int y)
       {
-         return new Bitmap(new Bitmap(typeof(AECEvents), "Images." + name), x, y);
+         using (Bitmap image = new Bitmap(typeof(AECEvents), "Images." + name))
+         {
+            return new Bitmap(image, x, y);
+         }
       }
 
       public static string GetString(string name)
