@@ -26,7 +26,10 @@ namespace Torvolio.PlugIns.RoofConsEx
         {
             // Copies the stored image into a new Bitmap; a name not found gives null and the
             // constructor throws.
-            return new Bitmap((Image)imagesResources.GetObject(name));
+            using (Image image = (Image)imagesResources.GetObject(name))
+            {
+                return new Bitmap(image);
+            }
         }
 
 
@@ -46,7 +49,10 @@ namespace Torvolio.PlugIns.RoofConsEx
             // Reads the image by manifest name "Images." + name in the namespace of ResourceHelper,
             // not through imagesResources, and stretches it to a size by size square whatever its
             // aspect ratio.
-            return new Bitmap(new Bitmap(typeof(RoofConsEx), "Images." + name), size, size);
+            using (Bitmap image = new Bitmap(typeof(RoofConsEx), "Images." + name))
+            {
+                return new Bitmap(image, size, size);
+            }
         }
     }
 }
