@@ -21,7 +21,10 @@ namespace Torvolio.PlugIns.Graphics2D
 		public static Bitmap LoadBitmap(string name)
 		{
 			// Returns a new Bitmap copy, which the caller owns and disposes.
-			return new Bitmap((Image)imageMgr.GetObject(name));
+			using (Image image = (Image)imageMgr.GetObject(name))
+			{
+				return new Bitmap(image);
+			}
 		}
 
 		public static string GetString(string name)
