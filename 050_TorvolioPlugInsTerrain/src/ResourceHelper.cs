@@ -39,7 +39,10 @@ namespace Torvolio.Plugins.Terrain
 
 			// The loaded image is copied into a new Bitmap, so the caller owns an independent
 			// object.
-			bmpLoaded = new Bitmap ((Image) resManagerImages.GetObject (name));
+			using (Image image = (Image) resManagerImages.GetObject (name))
+			{
+				bmpLoaded = new Bitmap (image);
+			}
 			return bmpLoaded;
 		}
 
