@@ -21,7 +21,9 @@ namespace Torvolio.PlugIns.Converter {
 
     public static Bitmap LoadBitmap(string name) {
       // Returns a new Bitmap, so the caller owns it and may dispose it.
-      return new Bitmap((Image)_images.GetObject(name));
+      using (Image image = (Image)_images.GetObject(name)) {
+        return new Bitmap(image);
+      }
     }
     public static string GetString(string name) {
       return _strings.GetString(name);
