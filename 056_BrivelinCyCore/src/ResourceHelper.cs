@@ -42,7 +42,10 @@ namespace Torvolio.CyCore
         {
             // Each call gives a new bitmap, which the caller owns; null when there is none.
             Bitmap bitmap = this.images.GetObject(name) as Bitmap;
-            return bitmap != null ? new Bitmap(bitmap) : null;
+            using (bitmap)
+            {
+                return bitmap != null ? new Bitmap(bitmap) : null;
+            }
         }
 
         public static String GetString(String name)
