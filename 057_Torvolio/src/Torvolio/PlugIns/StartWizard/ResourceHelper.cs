@@ -25,7 +25,10 @@ namespace Torvolio.PlugIns.StartWizard
 		public static Bitmap LoadBitmap(string name)
 		{
 			Image image = images.GetObject(name) as Image;
-			return image != null ? new Bitmap(image) : null;
+			using (image)
+			{
+				return image != null ? new Bitmap(image) : null;
+			}
 		}
 
 		public static Guid GetGuid(string name)
