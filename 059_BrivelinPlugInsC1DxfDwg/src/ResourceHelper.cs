@@ -46,8 +46,11 @@ namespace Brivelin.Plugins.C1DxfDwg
 		/// <returns>the bitmap (or null)</returns>
 		public static Bitmap LoadBitmap (string name, int size)
 		{
-			// Resizes by drawing into a new bitmap; the source bitmap made here is not disposed.
-			return new Bitmap (new Bitmap (typeof(C1DxfDwg), "Resources." + name), size, size);
+			// Resizes by drawing into a new bitmap; the source bitmap made here is disposed.
+			using(Bitmap image = new Bitmap (typeof(C1DxfDwg), "Resources." + name))
+			{
+				return new Bitmap (image, size, size);
+			}
 		}
 
 		/// <summary>
@@ -60,7 +63,10 @@ namespace Brivelin.Plugins.C1DxfDwg
 		/// <returns>the bitmap (or null)</returns>
 		public static Bitmap LoadBitmap (string name, int sizeX, int sizeY)
 		{
-			return new Bitmap (new Bitmap (typeof(C1DxfDwg), "Resources." + name), sizeX, sizeY);
+			using(Bitmap image = new Bitmap (typeof(C1DxfDwg), "Resources." + name))
+			{
+				return new Bitmap (image, sizeX, sizeY);
+			}
 		}
 
 		/// <summary>
