@@ -64,9 +64,12 @@ namespace Torvolio.CaltaRa
 		/// <returns>A copy of the read bitmap resource.</returns>
 		public Bitmap ReadBitmap(string name)
 		{
-			// A new Bitmap copy is returned so callers may dispose it without affecting the
-			// resource manager's cached image.
-			return new Bitmap((Image)imageResource.GetObject(name));
+			// A new Bitmap copy is returned so callers may dispose it; the resource manager's
+			// image for this call is disposed here.
+			using (Image image = (Image)imageResource.GetObject(name))
+			{
+				return new Bitmap(image);
+			}
 		}
 
 		#endregion
