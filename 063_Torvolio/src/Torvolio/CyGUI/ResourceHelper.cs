@@ -33,7 +33,10 @@ namespace Torvolio.CyGUI
         {
             // Wraps the resource image in a new bitmap; a missing name gives a null image and the
             // constructor throws.
-            return new Bitmap((Image)resManImages.GetObject(name));
+            using (Image image = (Image)resManImages.GetObject(name))
+            {
+                return new Bitmap(image);
+            }
         }
 
         /// <summary>
