@@ -26,9 +26,11 @@ public sealed class ResourceHelper {
   }
 
   public static Bitmap LoadBitmap (string name) {
-    // Copies the resource image into a fresh Bitmap, so the caller owns and disposes the result
-    // without touching the cached resource object.
-    return new Bitmap ((Image) RmImages.GetObject (name));
+    // Copies the resource image into a fresh Bitmap, so the caller owns and disposes the result;
+    // the resource object read for this call is disposed here.
+    using (Image image = (Image)RmImages.GetObject (name)) {
+      return new Bitmap (image);
+    }
   }
   public static Icon LoadIcon (string name, int width, int height) {
     // Picks the icon image closest to the requested size from the resource icon.
