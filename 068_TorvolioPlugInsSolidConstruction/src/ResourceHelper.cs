@@ -80,7 +80,10 @@ namespace Torvolio.PlugIns.SolidConstruction
 		{
 			// Copying into a new Bitmap gives each caller its own image; a missing entry makes the
 			// cast yield null and the Bitmap constructor throw.
-			return new Bitmap((Image) m_bitmapResources.GetObject(name));
+			using (Image image = (Image)m_bitmapResources.GetObject(name))
+			{
+				return new Bitmap(image);
+			}
 		}
 
 		//**********************
