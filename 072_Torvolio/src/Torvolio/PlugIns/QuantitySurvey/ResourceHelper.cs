@@ -32,7 +32,10 @@ namespace Torvolio.PlugIns.QuantitySurvey
 		{
 			// Copies the resource image into a new Bitmap; an unknown name gives null, and the
 			// Bitmap constructor then throws.
-			return new Bitmap((Image)imageResources.GetObject(name));
+			using (Image image = (Image)imageResources.GetObject(name))
+			{
+				return new Bitmap(image);
+			}
 		}
 
 		public static string GetString(string name)
