@@ -32,7 +32,10 @@ namespace Torvolio.ZenlaFen
 		{
 			// The copy can be disposed by the caller without touching the ResourceManager's
 			// object. An unknown name gives null, and the Bitmap constructor then throws.
-			return new Bitmap( (Image)imageResManager.GetObject( name ) );
+			using (Image image = (Image)imageResManager.GetObject( name ))
+			{
+				return new Bitmap( image );
+			}
 		}
 
 		public static string GetString( string name )
