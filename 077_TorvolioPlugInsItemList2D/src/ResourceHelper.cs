@@ -35,7 +35,10 @@ namespace Torvolio.PlugIns.ItemList2D
         {
             // Returns a copy of the stored image. A name missing from the resources makes this
             // throw.
-            return new Bitmap((Image)s_ResManImages.GetObject(name));
+            using (Image image = (Image)s_ResManImages.GetObject(name))
+            {
+                return new Bitmap(image);
+            }
         }
 
         public static string GetString(string name)
