@@ -92,11 +92,13 @@ namespace Torvolio.PlugIns.Quantities.Export
             // 
             resources.ApplyResources(this.btnSelectNothing, "btnSelectNothing");
             this.btnSelectNothing.Name = "btnSelectNothing";
+            this.btnSelectNothing.Click += new System.EventHandler(this.OnSelectAllOrNothing);
             // 
             // btnSelectAll
             // 
             resources.ApplyResources(this.btnSelectAll, "btnSelectAll");
             this.btnSelectAll.Name = "btnSelectAll";
+            this.btnSelectAll.Click += new System.EventHandler(this.OnSelectAllOrNothing);
             // 
             // grpRooms
             // 
@@ -283,6 +285,18 @@ namespace Torvolio.PlugIns.Quantities.Export
                 initializingTree = false;
                 base.OnDialogPageChanged(sender, e);
             }
+        }
+
+        /// <summary>
+        /// Select all / Select none tick or untick every node and its room.
+        /// </summary>
+        private void OnSelectAllOrNothing(object sender, EventArgs e)
+        {
+            initializingTree = true;
+            for (int i = 0; i < projectTree.Nodes.Count; i++)
+                SetCheckState(projectTree.Nodes[i], sender == btnSelectAll);
+            initializingTree = false;
+            base.OnDialogPageChanged(sender, e);
         }
 
         /// <summary>
