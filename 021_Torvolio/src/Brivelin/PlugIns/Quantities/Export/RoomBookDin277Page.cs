@@ -112,11 +112,13 @@ namespace Brivelin.PlugIns.Quantities.Export
 			// 
 			resources.ApplyResources(this.btnSelectNothing, "btnSelectNothing");
 			this.btnSelectNothing.Name = "btnSelectNothing";
+			this.btnSelectNothing.Click += new System.EventHandler(this.btnSelectAllOrNothing_Click);
 			// 
 			// btnSelectAll
 			// 
 			resources.ApplyResources(this.btnSelectAll, "btnSelectAll");
 			this.btnSelectAll.Name = "btnSelectAll";
+			this.btnSelectAll.Click += new System.EventHandler(this.btnSelectAllOrNothing_Click);
 			// 
 			// grpRooms
 			// 
@@ -329,6 +331,21 @@ namespace Brivelin.PlugIns.Quantities.Export
 				//adjust page changedState;
 				OnDialogPageChanged( sender, e );
 			}
+		}
+
+		/// <summary>
+		/// Select all / Select none tick or untick every node and its room.
+		/// </summary>
+		private void btnSelectAllOrNothing_Click( object sender, EventArgs e )
+		{
+			updatingTree = true;
+
+			for ( int i = 0; i < projectTree.Nodes.Count; ++i )
+				RecurseTreeCheck( projectTree.Nodes[ i ], sender == btnSelectAll );
+
+			updatingTree = false;
+
+			OnDialogPageChanged( sender, e );
 		}
 
 		/// <summary>
