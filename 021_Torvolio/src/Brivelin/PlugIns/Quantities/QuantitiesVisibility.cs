@@ -104,9 +104,10 @@ namespace Brivelin.PlugIns.Quantities
 			this.visible = info.GetBoolean("Visible");
 			this.quantitiesType = (QuantitiesType) info.GetValue("QuantitiesType", typeof(QuantitiesType));
 
+			this.drawingFlags = DrawingFlags.DrawInTopViews | DrawingFlags.DrawInSections | DrawingFlags.DrawIn3DViews;
 			SerializationContext serializationContext = context.Context as SerializationContext;
 			// DataVersion and DrawingFlags are read only from documents of file version 0.2 or
-			// higher; for older files the version stays 0 and the flags None.
+			// higher; for older files the version stays 0 and the flags draw in every view kind.
 			if (serializationContext != null && serializationContext.CurrentLoader is DocumentLoader)
 			{
 				if (serializationContext.FileVersionHigh > 0 || serializationContext.FileVersionLow >= 2)
