@@ -360,6 +360,10 @@ namespace Torvolio.PlugIns.Quantities
           bool visViewManDisable = document.DisableAllViewMans(ViewManEnableToggleFlags.Long|ViewManEnableToggleFlags.Short);
           try
           {
+            // The elements of the previous choice are reset before the choice changes.
+            if (quantitiesVisualizer.VisualizerProps.AutoAdjustElements)
+              FinalizeVisualization(quantitiesVisualizer.VisualizerProps, true);
+
             // The visualizer is taken out of its view manager before its properties change and
             // inserted again afterwards, so it is redrawn with the new selection.
             document.ViewManRemove(quantitiesVisualizer, false);
