@@ -101,6 +101,36 @@ namespace Torvolio.PlugIns.Quantities.Tests
             }
         }
 
+        /// <summary>The room book (living area or DIN 277) of two rooms, all of them ticked at first, with "Select none"
+        /// clicked in its dialog, is exported without a room (the button did nothing: both rooms were exported).</summary>
+        [Theory]
+        [InlineData("ExportRoomBookWoflV")]
+        [InlineData("ExportRoomBookDIN277")]
+        public void SelectNoneLeavesTheRoomsOutOfTheRoomBook(string export)
+        {
+            string folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(folder);
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                BStory story = AECManager.GetEnvironment(CyApp.ActiveDocument).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().First();
+                AddRoom(story, "Kitchen", 4, 5);
+                AddRoom(story, "Bath", 2, 3);
+                ExportRoomBook(folder, export, "btnSelectNothing");
+            });
+            try
+            {
+                string text = RoomBook(folder);
+                Assert.StartsWith("%PDF", text);
+                Assert.DoesNotContain("Kitchen", text);
+                Assert.DoesNotContain("Bath", text);
+            }
+            finally
+            {
+                Directory.Delete(folder, true);
+            }
+        }
+
         /// <summary>The quantities panel (made as the plug-in's start-up makes it, behind its host check) on a new
         /// document: with the story and the walls' first area kind checked, Details lists that kind under its name.</summary>
         [Fact]
@@ -234,17 +264,20 @@ namespace Torvolio.PlugIns.Quantities.Tests
             });
         }
 
-        /// <summary>The DIN 277 room book of the active view's rooms exported as roombook.pdf into the folder: the
-        /// plug-in refuses this host (its application guid is another), so it puts no menu entry in the window and
-        /// the room book is started from the plug-in object the host created; the user leaves the file unopened.</summary>
-        static void ExportRoomBook(string folder)
+        /// <summary>The DIN 277 (or another kind of) room book of the active view's rooms exported as roombook.pdf into
+        /// the folder, the dialog's button of the given name clicked first: the plug-in refuses this host (its
+        /// application guid is another), so it puts no menu entry in the window and the room book is started from the
+        /// plug-in object the host created; the user leaves the file unopened.</summary>
+        static void ExportRoomBook(string folder, string kind = "ExportRoomBookDIN277", string click = null)
         {
             IPlugIn plugIn = CyPlugInHost.PlugIns.Cast<PlugInData>().Select(d => d.PlugIn).Single(p => p is Quantities);
-            MethodInfo export = plugIn.GetType().GetMethod("ExportRoomBookDIN277", BindingFlags.NonPublic | BindingFlags.Static);
+            MethodInfo export = plugIn.GetType().GetMethod(kind, BindingFlags.NonPublic | BindingFlags.Static);
             ProgramWindow.Answering(form =>
             {
                 foreach (CheckBox launch in ProgramWindow.AllControls(form).OfType<CheckBox>().Where(c => c.Name == "chk_LaunchApp"))
                     launch.Checked = false;
+                foreach (Button button in ProgramWindow.AllControls(form).OfType<Button>().Where(b => b.Name == click))
+                    button.PerformClick();
                 return ProgramWindow.Confirm(form, folder, "roombook.pdf");
             },
                 () => export.Invoke(null, new object[] { CyApp.ActiveView, string.Empty }));
