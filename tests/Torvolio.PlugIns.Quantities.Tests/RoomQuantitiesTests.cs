@@ -127,6 +127,36 @@ namespace Torvolio.PlugIns.Quantities.Tests
             });
         }
 
+        /// <summary>A closed room drawn with the wall tool in the first of two stories and the quantities panel docked: with
+        /// the building (both stories) and the walls' area ticked, the walls leave the plan; with the first story unticked
+        /// and the second still ticked, they are drawn again (they stayed out of the plan).</summary>
+        [Fact]
+        public void TheWallsOfAStoryUntickedInThePanelAreDrawnAgain()
+        {
+            ProgramWindow.Run(window =>
+            {
+                DrawRoom(window, new Vector2(0, 0), new Vector2(7, 0), new Vector2(7, 5), new Vector2(0, 5));
+                var view = (View2D)window.ActiveMdiChild;
+                BBuilding building = Torvolio.CaltaRa.AECManager.GetEnvironment(CyApp.ActiveDocument).Buildings.Cast<BBuilding>().Single();
+                BStory first = building.CurrentStory;
+                building.AddStory();
+                building.CurrentStory = first;
+                var wall = CyApp.ActiveDocument.FindBaseObjectsByType<Torvolio.CaltaRa.Elements.BaseWall>(false).First();
+                Func<bool> drawn = () => ((ViewMan2D)view.ViewMap.ViewMan).ObjectV2DDictionary.ContainsKey(wall);
+                Assert.True(drawn());
+                Docked(window, viewer =>
+                {
+                    TreeNode buildingNode = ProgramWindow.AllControls(viewer).OfType<AECModelTree>().Single().Nodes[0];
+                    buildingNode.Checked = true;
+                    Flatten(ProgramWindow.AllControls(viewer).OfType<QuantitiesVisibilityTree>().Single().Nodes)
+                        .First(n => n.Tag is Visibilities.WallVisibility).Checked = true;
+                    Assert.False(drawn());
+                    buildingNode.Nodes.Cast<TreeNode>().Single(n => n.Tag == first).Checked = false;
+                    Assert.True(drawn());
+                });
+            });
+        }
+
         /// <summary>The same room, and an L (legs 4 wide), with "Show dissected areas" and "Show area formula" ticked in the panel's
         /// Settings dialog and the rooms' "Total" area ticked: each piece (the room's one, the L's two legs) is labelled in the
         /// plan with its formula, the sides inside the walls' axes multiplied, in dark letters on the piece (no piece got a
