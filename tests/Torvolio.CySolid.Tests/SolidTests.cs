@@ -101,4 +101,15 @@ public class SolidTests
             Assert.Equal(0.5, s.Volume(), 6);
         }
     }
+
+    [Fact]
+    public void FacesOnAPlaneComeBackFacingAlongIt()
+    {
+        using (Solid a = Box(2, 2, 2, -1, -1, -1))
+        {
+            Poly3Ex face = Assert.Single(a.GetFacesPolysPlaneSpecific(new Plane(Vector3.negativeUnitZ, new Vector3(0, 0, -1))));
+            Assert.True(face.Contours[0].GetPolygonPlane().Normal.NearEqual(Vector3.negativeUnitZ));
+        }
+    }
+
 }
