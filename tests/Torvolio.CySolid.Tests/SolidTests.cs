@@ -112,4 +112,17 @@ public class SolidTests
         }
     }
 
+    [Fact]
+    public void HalfRotationOfAProfileFarFromTheAxisIsHalfTheFullOne()
+    {
+        CsgTree tree = new CsgTree(PrimitiveType.Rotation);
+        CsgNodeRotation node = (CsgNodeRotation)tree.Root;
+        node.Poly.Translate(0, 4);    // the 1 by 0.5 profile now spans y 5..5.5
+        double full;
+        using (Solid s = tree.Root.ComputeSolid(new Transform3DList()))
+            full = s.Volume();
+        node.Angle = Math.PI;
+        using (Solid s = tree.Root.ComputeSolid(new Transform3DList()))
+            Assert.Equal(full / 2, s.Volume(), 3);
+    }
 }
