@@ -55,6 +55,22 @@ namespace evrilix.ListLabel14.Tests
         }
 
         [Fact]
+        public void OpeningAnotherProjectShowsItsObjects()
+        {
+            using (ListLabel ll = new ListLabel(LlLanguage.German))
+            {
+                ListLabelDomProjectList project = new ListLabelDomProjectList(ll);
+                project.Open(NewProjectFile(), LlDomFileMode.Create);
+                project.Objects.AddNewText();
+
+                project.Open(NewProjectFile(), LlDomFileMode.Create);
+
+                Assert.Empty(project.Objects);
+                project.Close();
+            }
+        }
+
+        [Fact]
         public void PrintingWithoutPrinterFailsAndLeavesNoJobRunning()
         {
             using (ListLabel ll = new ListLabel(LlLanguage.German))
