@@ -355,7 +355,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
                     // Number of whole spacings. Example: length 5.0 and StandDistance 1.2 give
                     // count 4, len 4.8 and remainder 0.2.
                     var count = (int)(lenght / (props.IsNewVersion ? this.SizeX : props.StandDistance));
-                    var len = props.StandDistance * count;
+                    var len = (props.IsNewVersion ? this.SizeX : props.StandDistance) * count;
 
                     var mr = (lenght - len);
                     var mg = m_l3.p1.y + props.StandLengthY * 0.5;
