@@ -385,9 +385,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
                         var minY = pSolar.GetWorldPosition().y;
                         pSolar.TransformControl.MoveBy(0, coord.y - minY, GenericFlatProps.ProfileDepthH + GenericFlatProps.StandHeight2);
 
-                        // The outline takes the rotation about Z twice here: once through mat_loc
-                        // and once explicitly.
-                        v2d_copy.Transform(mat_loc*Matrix4.RotationZ(angleX)*Matrix4.Translation(coord.x, coord.y, dy));
+                        v2d_copy.Transform(mat_loc*Matrix4.Translation(coord.x, coord.y, dy));
                     }
 
                     // Assignable fields use the module line style. All other placed fields use the
