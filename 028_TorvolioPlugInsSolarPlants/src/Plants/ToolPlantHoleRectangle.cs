@@ -65,24 +65,30 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
           return Result.Repeat;
         }
         
-        // As in the polygon tool, an exception is logged and Success is still returned.
+        // As in the polygon tool, a failure during the update is logged, the hole is taken out
+        // again, the update is finalized and the rectangle starts over.
+        //collect old properties and others
+        var initState = this.Solar.InitializeUpdate();
         try
         {
-          //collect old properties and others
-          var initState = this.Solar.InitializeUpdate();
           this.Solar.UserPlantHoles.Add(poly);
 
           this.Solar.UpdateSolarPlant(false, false, true, false);
-
-          this.Solar.FinalizeUpdate(initState);
-
-          SolarPlants.UpdatePartsList(this.Solar);
         }
         catch(System.Exception ex)
         {
           Logging.Log(this, ex);
+          this.Solar.UserPlantHoles.Remove(poly);
+          this.Points.Clear();
+          this.Count = 0;
+          return Result.Repeat;
+        }
+        finally
+        {
+          this.Solar.FinalizeUpdate(initState);
         }
 
+        SolarPlants.UpdatePartsList(this.Solar);
         return Result.Success;
       }
 
