@@ -262,7 +262,7 @@ namespace Torvolio.PlugIns.SolarPlants
 			double tempDist = mountingData.MaxAnchorDistanceHori / extensionDistance;
 
 			if (tempDist < 1.0)
-				tempDist = 1.0;
+				tempDist = extensionDistance;
 			else
 				tempDist = extensionDistance * System.Math.Floor(tempDist);
 
@@ -444,8 +444,7 @@ namespace Torvolio.PlugIns.SolarPlants
 							
 							if (usedOtherField)
 							{
-								Line3 curAxis = new Line3(tempLeftInner, tempPos, anchorZ, tempRightInner, tempAnchorPos
-                                    + anchorOffset, anchorZ);
+								Line3 curAxis = new Line3(tempLeftInner, tempPos, anchorZ, tempRightInner, tempPos, anchorZ);
 								if (!FindInvalidAxis(curAxis, x, y, true))
 									tempValue = tempPos;
 							}
@@ -465,7 +464,7 @@ namespace Torvolio.PlugIns.SolarPlants
                                 mountingData.MaxExtensionHori, true);
 
 						if (!upperNeighbour)
-							hasModule = FindInvalidPositionsH(rafterAxes, currentField.Axes, x, y,
+							hasModule &= FindInvalidPositionsH(rafterAxes, currentField.Axes, x, y,
                                 mountingData.MaxExtensionHori, false);
 
 					}
@@ -651,7 +650,7 @@ namespace Torvolio.PlugIns.SolarPlants
 						if (currentRafterPositions[i] >= currentRight)
 							break;
 
-						if (tempPositions.Contains(currentRafterPositions[i]))
+						if (tempPositions.Contains(Math.Round(currentRafterPositions[i])))
 						{
 							addIdx = i;
 							tempAxisXpos = currentRafterPositions[addIdx++];
