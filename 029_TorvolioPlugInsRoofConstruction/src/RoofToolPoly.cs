@@ -27,7 +27,8 @@ namespace Torvolio.PlugIns.RoofConstruction
 				properties = new RoofShapeProperties();
 			if (properties.Materials != null && properties.Materials.Count <= 0)
 				properties.CreateDefaultMaterials();
-			properties.Materials.InstantiateVisuMaterials(true);
+			if (properties.Materials != null)
+				properties.Materials.InstantiateVisuMaterials(true);
 			if(cursor == null) CreateDefaultCursor (true);
 		}
 
