@@ -4155,7 +4155,10 @@ namespace FenviVan.MelvaTix.Elements.Roof
             if (!Util.NearZero(levelDistZ,0.0001))
             {
                 RoofProps.DefaultSection.InferiorPurlin.SuppHeight += levelDistZ;
-                RoofProps.DefaultSection.RoofCreases[0].Height += levelDistZ;
+                foreach (RoofCrease crease in RoofProps.DefaultSection.RoofCreases)
+                {
+                    crease.Height += levelDistZ;
+                }
 
                 foreach (RoofSection sec in RoofProps.RoofSections)
                 {
