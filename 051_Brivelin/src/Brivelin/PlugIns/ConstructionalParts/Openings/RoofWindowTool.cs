@@ -159,16 +159,21 @@ namespace Brivelin.PlugIns.ConstructionalParts.Openings
 			// afterwards, so it is redrawn with the new opening.
 			document.ViewManRemove(InsertionRoofCrease.ParentRoof, true);
 
-			cursoringRoofWindow.Transformation.Reset();
-			// The transformation is reset first so the clone carries only the Z rotation and the
-			// move, not leftovers from the preview.
-			cursoringRoofWindow.Transformation.RotateZ(cursoringRoofWindow.RefNormalRotationZ);
-			cursoringRoofWindow.Transformation.Move(currentPoint + ToggleOffset);
+			try
+			{
+				cursoringRoofWindow.Transformation.Reset();
+				// The transformation is reset first so the clone carries only the Z rotation and the
+				// move, not leftovers from the preview.
+				cursoringRoofWindow.Transformation.RotateZ(cursoringRoofWindow.RefNormalRotationZ);
+				cursoringRoofWindow.Transformation.Move(currentPoint + ToggleOffset);
 			
-			InsertionRoofCrease.ParentRoof.AddChildElement(cursoringRoofWindow, false);
-			document.Insert(cursoringRoofWindow, foil, undoText);
-
-			document.ViewManInsert(InsertionRoofCrease.ParentRoof, true);
+				InsertionRoofCrease.ParentRoof.AddChildElement(cursoringRoofWindow, false);
+				document.Insert(cursoringRoofWindow, foil, undoText);
+			}
+			finally
+			{
+				document.ViewManInsert(InsertionRoofCrease.ParentRoof, true);
+			}
 
 			return Result.Success;
 		}
