@@ -77,7 +77,10 @@ namespace Brivelin.ZenlaFen
 		public static Bitmap LoadBitmap(string name)
 		{
 			// Each call returns a new Bitmap, which the caller must dispose.
-			return new Bitmap((Image)resourceImages.GetObject(name));
+			using (Image image = (Image)resourceImages.GetObject(name))
+			{
+				return new Bitmap(image);
+			}
 		}
 
 		/// <summary>
