@@ -463,7 +463,10 @@ namespace Torvolio.PlugIns.DxfImport
 
         public static Bitmap LoadBitmap(string name)
         {
-            return new Bitmap((Image)ResourceHelper.imageResources.GetObject(name));
+            using (Image image = (Image)ResourceHelper.imageResources.GetObject(name))
+            {
+                return new Bitmap(image);
+            }
         }
     }
 
