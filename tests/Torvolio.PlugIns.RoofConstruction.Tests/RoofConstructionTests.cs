@@ -578,6 +578,34 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
             });
         }
 
+        /// <summary>The roof's eaves details (Edit/Properties on the selected roof): the cornice with a notched rafter chosen and a
+        /// cornice 0.35 m high with a 0.025 m board typed are taken by OK: every rafter of the roof is notched 0.325 m from its head,
+        /// the typed height less the board (it was the height less the board the roof had before).</summary>
+        [Fact]
+        public void ACorniceTypedInTheEavesDetailsSetsTheRaftersHeadDistance()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseRoofShape roof = DrawRoof(window, out int pages);
+                CyApp.ActiveDocument.SelectObject(roof, true);
+                Assert.Single(ProgramWindow.Answering(form =>
+                {
+                    CyPageDialog dialog = (CyPageDialog)form;
+                    CyPageNode node = Nodes(dialog.PageContainer.PageNodes).First(n => n.DialogPage is EavesDetails);
+                    dialog.PageContainer.SelectedPageNode = node;
+                    ((RadioButton)ProgramWindow.AllControls(node.DialogPage).Single(c => c.Name == "optCornice1")).Checked = true;
+                    Type(node.DialogPage, "numHeight", 0.35);
+                    Type(node.DialogPage, "numBoardWidth", 0.025);
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties")));
+
+                roof = Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false));
+                List<RoofCrease> creases = roof.RoofProps.RoofSections.Cast<RoofSection>().SelectMany(s => s.RoofCreases.Cast<RoofCrease>()).ToList();
+                Assert.NotEmpty(creases);
+                Assert.All(creases, c => Assert.Equal(0.325, c.Rafter.HeadDistance, 6));
+            });
+        }
+
         /// <summary>The roof's properties (Edit/Properties on the selected roof): the wood dimensions page shows the common
         /// purlins' own width (0.12 m, not the rafters' 0.08 m), and "With common purlin" unticked on the wood construction
         /// page takes the common purlins out of the roof's timber structure on OK, leaving the ridge purlin; Undo puts them
