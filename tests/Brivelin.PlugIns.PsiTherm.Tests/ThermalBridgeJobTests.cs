@@ -9,6 +9,7 @@ using Brivelin.PlugIns.PsiTherm.Forms;
 using Infragistics.Win.UltraWinToolbars;
 using Brivelin.PlugIns.PsiTherm.Elements;
 using Brivelin.PlugIns.PsiTherm.Elements.Boundarys;
+using Brivelin.PlugIns.PsiTherm.Elements.Evaluation;
 using Brivelin.PlugIns.PsiTherm.Elements.SuperElements;
 using Brivelin.PlugIns.PsiTherm.Elements.Pages;
 using Brivelin.PlugIns.PsiTherm.Elements.Tools;
@@ -43,6 +44,7 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 		const string UValueSection = "d0e49760-dce1-11d5-98e9-00104b7a562d";
 		const string PrintBox = "491b8241-573f-4834-8e56-355704e0a491";
 		const string ShowTemperatureColours = "a27f119d-70ac-4c08-9aad-bf14f26ed8e9";
+		const string EvaluationLine = "706e826c-f842-11d5-98f4-00104b7a562d";
 
 		/// <summary>A new thermal bridge detail (File/New), its category's tools shown.</summary>
 		internal static PsiDetailElement NewDetail(MDIParent window)
@@ -286,6 +288,25 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 					Assert.Contains(view.ObjectV2DDictionary[area].Cast<V2DObject>(), drawn => drawn.Visible);
 				window.InvokeToolClickEvent(ShowTemperatureColours);
 				Assert.Contains(view.ObjectV2DDictionary[objects.OfType<PsiColorElement>().Single()].Cast<V2DObject>(), drawn => drawn.Visible);
+			});
+		}
+
+		/// <summary>An evaluation line drawn across the calculated wall (its start, its end, then the point below the
+		/// wall where its diagrams go) draws with the program's defaults the temperature curve's diagram at that
+		/// point, not only the curve on the line.</summary>
+		[Fact]
+		public void AnEvaluationLineDrawsItsTemperatureDiagramWhereItsThirdPointIs()
+		{
+			ProgramWindow.Run(window =>
+			{
+				CalculatedWall(window);
+				window.InvokeToolClickEvent(EvaluationLine);
+				ProgramWindow.Point(0.0, 0.5);
+				ProgramWindow.Point(0.36, 0.5);
+				ProgramWindow.Point(0.0, -0.5);
+				ViewMan2D view = (ViewMan2D)CyApp.ActiveView.ViewMap.ViewMan;
+				EvaluationLineElement line = CyApp.ActiveView.ActiveFoil.BaseObjectList.Cast<object>().OfType<EvaluationLineElement>().Single();
+				Assert.Contains(view.ObjectV2DDictionary[line].Cast<V2DObject>(), drawn => drawn is V2DText text && text.Position.y < -0.4);
 			});
 		}
 
