@@ -129,7 +129,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 
         Torvolio.PrilaZo.Serialization.Util.GetCurrentClassVersion(GetType().FullName);
 
-      // Standard wie im Konstruktor: beide Montagerichtungen zulässig
+      // The default, as in the constructor: both mounting directions are allowed.
       mountingDirections = MountingDirection.Vertical | MountingDirection.Horizontal;
 
 
