@@ -54,7 +54,7 @@ namespace Torvolio.DalbeNia {
 							doc.DocumentGroup.BaseObjectList.Insert(destIndex, temp);
 						}
 						var s = doc.Views.IndexOf(view);
-						var d = doc.Views.IndexOf(node.Parent.Nodes[index - 1].Tag as IView);
+						var d = doc.Views.IndexOf(node.Parent.Nodes[index].Tag as IView);
 						var v = doc.Views[s];
 						doc.Views.Remove(v);
 						doc.Views.Insert(d, v);
@@ -84,7 +84,7 @@ namespace Torvolio.DalbeNia {
 						}
 
 						var s = doc.Views.IndexOf(view);
-						var d = doc.Views.IndexOf(node.Parent.Nodes[index + 1].Tag as IView);
+						var d = doc.Views.IndexOf(node.Parent.Nodes[index].Tag as IView);
 						var v = doc.Views[d];
 						doc.Views.Remove(v);
 						doc.Views.Insert(s, v);
@@ -340,6 +340,7 @@ namespace Torvolio.DalbeNia {
 			isUpdating = true;
 			IViewMap map = Torvolio.CyCore.Application.ActiveViewMap;
 			if (map == null) {
+				isUpdating = false;
 				return;
 			}
 			var man = map.ViewMan;
@@ -385,15 +386,18 @@ namespace Torvolio.DalbeNia {
 			}
 			Document doc = node.Tag as Document;
 			if (doc == null) {
+				isUpdating = false;
 				return;
 			}
 			BEnvironment env = AECManager.GetEnvironment(doc);
 			if (env == null) {
+				isUpdating = false;
 				return;
 			}
 			if (man == null) {
 				IViewMap map = Torvolio.CyCore.Application.ActiveViewMap;
 				if (map == null) {
+					isUpdating = false;
 					return;
 				}
 				man = map.ViewMan;
