@@ -21,7 +21,6 @@ namespace Torvolio.DalbeNia
     {
         private void UpdateCheckedStates(ViewMan viewMan, Infragistics.Win.UltraWinTree.UltraTreeNode docNode)
 		{
-			isUpdating = true;
 			Document aecDoc = docNode.Tag as Document;
 			if (null==aecDoc)
 				return;
@@ -34,6 +33,7 @@ namespace Torvolio.DalbeNia
 					return;
 				viewMan = viewMap.ViewMan;
 			}
+			isUpdating = true;
 
 			//
 			//	Check	new views
@@ -76,7 +76,7 @@ namespace Torvolio.DalbeNia
 
 					if (fsNode.CheckedState==System.Windows.Forms.CheckState.Checked && fsNode.Override.NodeAppearance.ForeColor==IndianRedColor) {
 						hasCheckedFoilShells = true;
-						break;
+						continue;
 					}
 					foreach (Infragistics.Win.UltraWinTree.UltraTreeNode vsNode in fsNode.Nodes) {
 						if (vsNode.CheckedState==System.Windows.Forms.CheckState.Checked && vsNode.Override.NodeAppearance.ForeColor==IndianRedColor) {
@@ -485,7 +485,7 @@ namespace Torvolio.DalbeNia
 			try {
                 if (document != null)
                 {
-                    viewNode = parentNode.Nodes.Add(key, document.DocumentName + Document.docNameViewNameSeperator + bview.ViewName);
+                    viewNode = parentNode.Nodes.Add(key, document.DocumentName + Document.docNameViewNameSeperator + (bview != null ? bview.ViewName : ((Form)view.ViewMap.ViewForm).Text));
                 }
 			} catch (System.Exception ex) {
 				Logging.Log(null, "InsertViewNode", ex, LoggingType.Exception);
@@ -610,7 +610,8 @@ namespace Torvolio.DalbeNia
 					if (f != null)
 						InsertFoilNode(node, foilNode, f);
 				}
-			} catch {
+			} catch (System.Exception ex) {
+				Logging.Log(null, "InsertFoilNode", ex, LoggingType.Exception);
             }
 		}
 
