@@ -484,9 +484,10 @@ namespace Torvolio.DalbeNia
             environment.CurrentBuilding = building;
             if ( building.CurrentStory == null )
             {
-                if ( activeView != null )
+                BStory activeStory = activeView != null ? AECManager.GetStoryFromFoil( building.Document, activeView.ActiveFoil ) : null;
+                if ( activeStory != null && activeStory.Building == building )
                 {
-                    building.CurrentStory = AECManager.GetStoryFromFoil( building.Document, activeView.ActiveFoil );
+                    building.CurrentStory = activeStory;
                 }
                 else if ( building.Stories.Count > 0 )
                 {
@@ -502,11 +503,11 @@ namespace Torvolio.DalbeNia
                 // If the active foil is on no story, or belongs to another building, the view
                 // jumps to this building's current layer. Otherwise the active foil is recorded as
                 // the current layer of the building's story.
-                if ( storyFromFoil == null || (storyFromFoil.Building != building && building.CurrentStory != null) )
+                if ( building.CurrentStory != null && (storyFromFoil == null || storyFromFoil.Building != building) )
                 {
                     activeView.ViewMap.ActiveFoil = building.CurrentStory.CurrentFoil;
                 }
-                else
+                else if ( building.CurrentStory != null )
                 {
                     building.CurrentStory.CurrentFoil = activeView.ViewMap.ActiveFoil;
                 }
