@@ -458,7 +458,7 @@ namespace Torvolio.DalbeNia.FoilTransfer {
             // under that storey node.
             if (story == null) {
                 selectedNode = treeView.SelectedNodes[0].Parent;
-                story = selectedNode.Tag as BStory;
+                story = selectedNode?.Tag as BStory;
             }
 
             if (story == null) {
