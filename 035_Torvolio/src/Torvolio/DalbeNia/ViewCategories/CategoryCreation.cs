@@ -33,7 +33,7 @@ namespace Torvolio.DalbeNia.ViewCategories
 		/// </summary>
 		protected override void OnClosing(CancelEventArgs e)
 		{
-			if (txtCategoryName.Text != string.Empty)
+			if (this.DialogResult == DialogResult.OK && txtCategoryName.Text != string.Empty)
 			{
 				Torvolio.CyCore.ViewCategories.ViewCategory check = _document.ViewCategories.Find(delegate(Torvolio.CyCore.ViewCategories.ViewCategory x) { return x.ViewCategoryName == txtCategoryName.Text; });
 				if (check == null)
