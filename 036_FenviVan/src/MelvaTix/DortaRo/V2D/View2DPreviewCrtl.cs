@@ -468,7 +468,7 @@ namespace FenviVan.MelvaTix.DortaRo.V2D
             if (view_123d == null)
                 return null;
 
-            MeasureProperties prop = new MeasureProperties(MeasureType.Height);
+            MeasureProperties prop = new MeasureProperties(MeasureType.Angle);
             prop.TextProps.TextData.Height = 10f;
             prop.TextProps.Text = prop.GetFormatedText(pitch);
 
@@ -668,6 +668,9 @@ namespace FenviVan.MelvaTix.DortaRo.V2D
 
         private void View2DPreview_MouseMove(object sender, MouseEventArgs e)
         {
+            if (ViewMap == null)
+                return;
+
             if (isMouseDown && clickable && (e.Button == MouseButtons.Left))
             {
                 // A left-button drag that starts while the control has focus pushes a
@@ -681,7 +684,7 @@ namespace FenviVan.MelvaTix.DortaRo.V2D
             }
 
             // Every move is forwarded, so a pushed zoom tool can track the rubber-band rectangle.
-            // This line has no ViewMap null check, unlike the other mouse handlers.
+            // The ViewMap null check at the top of this handler covers this line.
             ViewMap.OnMouseMove(sender, e);
         }
 
