@@ -322,8 +322,8 @@ namespace FenviVan.MelvaTix.DortaRo.V2D
             }
             else
             {
-                g.DrawLine(Pens.Blue, 0, 0, this.ClientRectangle.Width, this.ClientRectangle.Height);
-                g.DrawLine(Pens.Blue, 0, this.ClientRectangle.Height, this.ClientRectangle.Width, 0);
+                g.DrawLine(Pens.Blue, 0, 0, g.VisibleClipBounds.Width, g.VisibleClipBounds.Height);
+                g.DrawLine(Pens.Blue, 0, g.VisibleClipBounds.Height, g.VisibleClipBounds.Width, 0);
             }
 		}
 
