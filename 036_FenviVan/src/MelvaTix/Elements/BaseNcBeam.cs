@@ -85,8 +85,11 @@ namespace FenviVan.MelvaTix.Elements
       Vector3List axisPoints = new Vector3List();
       axisPoints.Add( globalMatrix.MultPointX( 0.0 ) );
       axisPoints.Add( globalMatrix.MultPointX( axisLen ) );
-      // Always sets the default name here, while the node is still created with properties.Name.
-      BeamProperties.Name = ResourceHelper.GetString( "strBeam" );
+      // Empty names fall back to the localized default beam name.
+      if( properties.Name.Length < 1 )
+      {
+        BeamProperties.Name = ResourceHelper.GetString( "strBeam" );
+      }
       NcTree tree = new NcTree();
       // Only the first cross-section polygon is used.
       Bough = tree.Root.CreateBeamNode( true, properties.Name, globalMatrix, axisLen, axisPoints, crossSection[0], 1 );
@@ -248,6 +251,7 @@ namespace FenviVan.MelvaTix.Elements
       catch( Exception ex )
       {
         Logging.Log( this, ex.StackTrace, LoggingType.Debug );
+        throw;
       }
     }
 
