@@ -351,10 +351,9 @@ namespace FenviVan.MelvaTix.Elements.BeamTools {
                 if (reversed)
                 {
                     arrowSize = new Vector3(size.x, size.y + epsilon, size.z + epsilon);
-                    // The extra shift in z of half of (0.02 + epsilon) moves the 2D reversed arrow
-                    // off centre; the 3D version in DrawBoxes3D has no such shift.
+                    // The 2D reversed arrow is centred on the beam axis, as in DrawBoxes3D.
                     mt = Matrix34.Scaling(0.25, arrowSize.y, arrowSize.z) *
-                            Matrix34.Translation(0, -0.5 * arrowSize.y, -0.5 * arrowSize.z - 0.5 * (0.02 + epsilon)) *
+                            Matrix34.Translation(0, -0.5 * arrowSize.y, -0.5 * arrowSize.z) *
                             mtx;
 
                     foreach (Triangle3 tri in triUnitBoxFront)
@@ -807,6 +806,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools {
 
                 foreach (object o in theObjects)
                 {
+                    epsilon = 0.02;
                     AECNcNodeElement beam = null;
                     TargetBeam targetBeam = null;
                     TransparentBeam transparenBeam = null;
@@ -828,9 +828,8 @@ namespace FenviVan.MelvaTix.Elements.BeamTools {
                         {
                             beam = transparenBeam.beam;
                             // Transparent boxes are drawn at their true size with no padding. Note
-                            // that epsilon stays 0 for every later object in this loop, so once a
-                            // transparent beam is seen, beams and target beams after it are no
-                            // longer padded either.
+                            // that epsilon is reset for every object in this loop, so beams and
+                            // target beams after a transparent beam are still padded.
                             epsilon = 0;
                         }
 
