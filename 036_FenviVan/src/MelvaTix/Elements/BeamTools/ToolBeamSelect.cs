@@ -55,7 +55,9 @@ namespace FenviVan.MelvaTix.Elements.BeamTools {
         }
         public override Tool.Result OnKeyUp( object sender, KeyEventArgs e, IViewMapGeo viewMap ) {
             //shift-Taste um rauszugehen
-            ShiftSelectionActive = false;
+            if( e.KeyCode == Keys.ShiftKey ) {
+                ShiftSelectionActive = false;
+            }
             return base.OnKeyUp( sender, e, viewMap );
         }
 
