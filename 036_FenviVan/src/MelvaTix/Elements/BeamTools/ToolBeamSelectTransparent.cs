@@ -46,11 +46,10 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 			if (this.ResultingObject == null)
 			{
 				CursorBeamSelect cur = this.Cursor as CursorBeamSelect;
-				if (cur == null)
+				if (cur != null)
 				{
-					return;
+					cur.ClearTransparentBeams(this.Document);
 				}
-				cur.ClearTransparentBeams(this.Document);
 			}
 			base.OnDeactivate(result);
 		}
