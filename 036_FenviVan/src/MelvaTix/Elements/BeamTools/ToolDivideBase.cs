@@ -667,7 +667,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
             referencePlanePN = new PlanePN(planeTmp.Normal * planeTmp.D, planeTmp.Normal);
 
             this.mTheRoofSurface = roofSurfaceLine;
-            this.mAecParent = tmpBeamArea;
+            this.mAecParent = roofSurface;
 
             this.referencePlaneMatrix = roofCrease.CreaseMatrix;
 		    this.referencePlaneMatrixInvers = roofCrease.MatrixToLocal;
