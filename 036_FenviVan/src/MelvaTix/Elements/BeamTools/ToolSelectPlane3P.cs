@@ -33,6 +33,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools {
         /// and by mouse-move previews.
         /// </summary>
         Triangle3 triangle = new Triangle3();
+        Triangle3List fakePoints;
 
         public ToolSelectPlane3P( Document doc, BFoil foil, string undoText, Cursor cursor )
             : base( doc, foil, undoText, cursor, null ) {
@@ -95,9 +96,14 @@ namespace FenviVan.MelvaTix.Elements.BeamTools {
             if( cursor == null ) {
                 return;
             }
-            Triangle3List fakePoints = new Triangle3List();
+            if( fakePoints != null ) {
+                fakePoints.Clear();
+                fakePoints.Add( triangle );
+                return;
+            }
+            fakePoints = new Triangle3List();
             fakePoints.Add( triangle );
-            // The plane is added on every mouse move without clearing earlier ones here.
+            // The plane is added once; later mouse moves refresh its triangle in place.
             cursor.AddPlane( fakePoints );
         }
         #endregion
