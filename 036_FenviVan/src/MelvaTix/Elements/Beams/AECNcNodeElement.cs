@@ -613,9 +613,14 @@ namespace FenviVan.MelvaTix.Elements.Beams
 
     public override ISceneNode GetVisualizationObject()
     {
-      // Bore holes (client type 600) get black 3D lines added; each call adds them again to the
-      // same visualization object, and errors are ignored.
+      // Bore holes (client type 600) get black 3D lines added once per visualization object, and
+      // errors are ignored.
       base.GetVisualizationObject();
+      if (visualizationObject == null || ReferenceEquals(visualizationObject, boreHoleVisuObject))
+      {
+        return visualizationObject;
+      }
+      boreHoleVisuObject = visualizationObject;
       try
       {
         foreach (NcNode client in Bough.Clients)
@@ -1266,7 +1271,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
       {
         // The first property is checked first as the common case; if no property of this type
         // exists a default free-timber property is added and returned, so this never returns null.
-        AECNcNodeElementProperties cncBeamProps = Properties[0] as AECNcNodeElementProperties;
+        AECNcNodeElementProperties cncBeamProps = Properties.Count > 0 ? Properties[0] as AECNcNodeElementProperties : null;
         if (cncBeamProps != null)
         {
           return cncBeamProps;
@@ -1357,5 +1362,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
     public int viewTypeFlags = 0;
     protected SolidObjCollection mExternResultObjs = null;
     internal bool bHardManual = false;
+    [NonSerialized]
+    private ISceneNode boreHoleVisuObject = null;
   }
 }
