@@ -124,9 +124,8 @@ namespace FenviVan.MelvaTix.Elements.Beams
 			if (destination == this)
 				return;
 
-			// This is a direct cast, so a destination of another type throws InvalidCastException
-			// here and the null test below never sees it.
-			AECNcNodeElementProperties dest = (AECNcNodeElementProperties)destination;
+			// A destination of another type yields null here and is rejected by the test below.
+			AECNcNodeElementProperties dest = (destination as AECNcNodeElementProperties);
 			if (dest == null)
 				throw new BaseArgumentException("Parameter has not type 'AECNcNodeElementProperties'.", "destination");
 
@@ -229,13 +228,13 @@ namespace FenviVan.MelvaTix.Elements.Beams
 			{
 				CyConfigOption opt;
 
-				// An option is only written when it already holds a value, so options that were
-				// just created with no value stay empty.
-				opt = cat.Options["Width",  true];	if (opt != null && opt.Value != null)	opt.Value = mNode.GetParaDouble("WY");
-				opt = cat.Options["Height", true];	if (opt != null && opt.Value != null)	opt.Value = mNode.GetParaDouble("HZ");
-				opt = cat.Options["Length", true];	if (opt != null && opt.Value != null)	opt.Value = mNode.GetParaDouble("LX");
-				opt = cat.Options["Name",   true];	if (opt != null && opt.Value != null)	opt.Value = mNode.Name;
-				opt = cat.Options["AxisPos", true];	if (opt != null && opt.Value != null)	opt.Value = AxisPosture;
+				// Each option is written whenever it exists, including options that were just
+				// created with no value.
+				opt = cat.Options["Width",  true];	if (opt != null)	opt.Value = mNode.GetParaDouble("WY");
+				opt = cat.Options["Height", true];	if (opt != null)	opt.Value = mNode.GetParaDouble("HZ");
+				opt = cat.Options["Length", true];	if (opt != null)	opt.Value = mNode.GetParaDouble("LX");
+				opt = cat.Options["Name",   true];	if (opt != null)	opt.Value = mNode.Name;
+				opt = cat.Options["AxisPos", true];	if (opt != null)	opt.Value = AxisPosture;
 			}
 			else
 				ret = false;
