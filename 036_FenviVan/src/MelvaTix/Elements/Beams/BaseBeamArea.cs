@@ -143,14 +143,17 @@ namespace FenviVan.MelvaTix.Elements.Beams
         if (!(FlagSet.AnyFlagsSet(DivideProperties.ManuelStatus, (int)ComponentManuelFlags.AreaNetPolyAdaptAll)
           || FlagSet.AnyFlagsSet(DivideProperties.ManuelStatus, (int)ComponentManuelFlags.DividePosAdaptAll)))
         {
-          // Old children are removed first so that regenerated beams never duplicate the previous
-          // ones.
-          RemoveChildren();
+          // Old children are removed before the new beams are added so that regenerated beams
+          // never duplicate the previous ones.
           var beamList = GetBeams();
-          foreach (var beam in beamList)
+          if (beamList != null)
           {
-            AECElement child = (AECElement)beam;
-            AddChildElement(child, false);
+            RemoveChildren();
+            foreach (var beam in beamList)
+            {
+              AECElement child = (AECElement)beam;
+              AddChildElement(child, false);
+            }
           }
         }
         ConstructSolidGeometry();
@@ -426,6 +429,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
       {
         if (viewMan is ViewManTopView && borderPolyList != null)
         {
+          bool symbolsDrawn = false;
           for (int i = 0; i < borderPolyList.Count; i++)
           {
             Poly3 border = borderPolyList[i];
@@ -440,8 +444,9 @@ namespace FenviVan.MelvaTix.Elements.Beams
               viewMan.InsertPoly3Ex(this, new Poly3Ex(border), new LineProperties(), new HatchFillProperties(), V2DObjectBehaviorFlags.PolyHatchLines);
               // The gray symbol lines are drawn once, with the first non-vertical border, not once
               // per border.
-              if (i == 0)
+              if (!symbolsDrawn)
               {
+                symbolsDrawn = true;
                 LineProperties grayLines = new LineProperties();
                 grayLines.LineColor = Color.DarkGray;
                 grayLines.Width = 0.5f;
