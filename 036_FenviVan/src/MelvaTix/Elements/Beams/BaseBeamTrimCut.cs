@@ -134,7 +134,8 @@ namespace FenviVan.MelvaTix.Elements.Beams
       }
       catch(Exception ex)
       {
-        Logging.Log(null, ex.StackTrace, LoggingType.Error);
+        Logging.Log(null, ex.ToString(), LoggingType.Error);
+        MessageBox.Show(Torvolio.CyCore.Application.MDIParent as IWin32Window, ex.Message, ResourceHelper.GetString("strTrimCut"), MessageBoxButtons.OK, MessageBoxIcon.Error);
       }
       finally
       {
@@ -182,7 +183,8 @@ namespace FenviVan.MelvaTix.Elements.Beams
       }
       catch(Exception ex)
       {
-        Logging.Log(null, ex.StackTrace, LoggingType.Error);
+        Logging.Log(null, ex.ToString(), LoggingType.Error);
+        MessageBox.Show(Torvolio.CyCore.Application.MDIParent as IWin32Window, ex.Message, ResourceHelper.GetString("strTrimCut"), MessageBoxButtons.OK, MessageBoxIcon.Error);
       }
     }
 
