@@ -201,7 +201,10 @@ namespace FenviVan.MelvaTix.Elements.Beams
         /// </summary>
         static void CopyValues(BeamTrimCutProperties c1, BeamTrimCutProperties c2)
         {
-            c1.m_previewObjects = c2.m_previewObjects.Clone() as BaseObjectCollList;
+            c1.m_previewObjects = c2.m_previewObjects != null ? c2.m_previewObjects.Clone() as BaseObjectCollList : null;
+            c1.m_baseObjects = c2.m_baseObjects != null ? (BaseObjectCollList)c2.m_baseObjects.Clone() : null;
+            c1.m_addCut = c2.m_addCut;
+            c1.m_distance = c2.m_distance;
             c1.m_planeList = c2.m_planeList;
             c1.m_RefPointsList = c2.m_RefPointsList;
         }
