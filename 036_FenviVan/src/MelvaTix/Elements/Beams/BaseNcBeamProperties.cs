@@ -137,9 +137,9 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 return;
             }
 
-            // The direct cast throws InvalidCastException on a wrong type, so the null check that
-            // follows catches only a null value, which was already rejected.
-            BaseNcBeamProperties otherProps = (BaseNcBeamProperties)(object)destination;
+            // Here "as" gives null on a wrong type, so the BaseArgumentException below is what
+            // callers see.
+            BaseNcBeamProperties otherProps = destination as BaseNcBeamProperties;
             if (otherProps == null)
             {
                 throw new BaseArgumentException("Parameter has not type " +
