@@ -141,9 +141,8 @@ namespace FenviVan.MelvaTix.Elements.Beams
             if (destination == this)
                 return;
 
-            // A direct cast throws InvalidCastException for a wrong type before the null check is
-            // reached.
-            BaseNcJointProperties p = (BaseNcJointProperties)destination;
+            // A wrong type yields null here and is reported by the check below.
+            BaseNcJointProperties p = destination as BaseNcJointProperties;
             if (p == null)
                 throw new BaseArgumentException("Parameter has not type 'BaseNcJointProperties'.", "destination");
 
@@ -240,18 +239,17 @@ namespace FenviVan.MelvaTix.Elements.Beams
             CyConfigCategory configCat = eventArgs.ConfigCategory;
             if (configCat != null)
             {
-                // Options are opened with true; values are written only into options that already
-                // hold a value.
+                // Options are opened with true; values are written into every option obtained.
                 CyConfigOption option = configCat.Options["Width", true];
-                if (option != null && option.Value != null)
+                if (option != null)
                     option.Value = this.mNode.GetParaDouble("WY");
 
                 option = configCat.Options["Height", true];
-                if (option != null && option.Value != null)
+                if (option != null)
                     option.Value = this.mNode.GetParaDouble("HZ");
 
                 option = configCat.Options["Name", true];
-                if (option != null && option.Value != null)
+                if (option != null)
                     option.Value = this.mNode.Name;
             }
             else
