@@ -144,7 +144,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 return;
             }
 
-            BaseSteelGirderProperties otherProps = (BaseSteelGirderProperties)(object)destination;
+            BaseSteelGirderProperties otherProps = destination as BaseSteelGirderProperties;
             if (otherProps == null)
             {
                 throw new BaseArgumentException("Parameter has not type " +
@@ -276,6 +276,15 @@ namespace FenviVan.MelvaTix.Elements.Beams
                         "aecMatSteel"), false, true);
                     this.materials.Add(mat);
                 }
+                else
+                {
+                    if (this.materials.Count > 0)
+                    {
+                        this.materials.DisposeVisuMaterials();
+                        this.materials.Clear();
+                    }
+                    this.materials.Add(mat);
+                }
             }
             else
             {
@@ -305,15 +314,14 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 // write steel girder type
 
                 CyConfigOption cnfOpt = category.Options["Series", true];
-                // An option that was just created with no value is not filled in, so series and
-                // size are written only over existing values.
-                if (cnfOpt != null && cnfOpt.Value != null)
+                // Series and size are written whether or not the options already held a value.
+                if (cnfOpt != null)
                 {
                     cnfOpt.Value = this.aecSeries;
                 }
 
                 cnfOpt = category.Options["Size", true];
-                if (cnfOpt != null && cnfOpt.Value != null)
+                if (cnfOpt != null)
                 {
                     cnfOpt.Value = this.aecSize;
                 }
