@@ -589,6 +589,10 @@ namespace FenviVan.MelvaTix.Elements.Beams
       plane1 = plane2;
       plane2 = thePity;
 
+      double theThickness = thickness1;
+      thickness1 = thickness2;
+      thickness2 = theThickness;
+
       Vector3 thePoint = vec1;
       // Swap the caller's two vectors too, so they stay paired with the planes they were derived
       // from.
@@ -683,10 +687,12 @@ namespace FenviVan.MelvaTix.Elements.Beams
 
             mtimberPoint = RayXYZ.InterSectionTwoRays(ray1, ray2);
             this.SwapPlanes(ref dir01, ref dir02);
+            b1 = this.thickness1;
+            b2 = this.thickness2;
           }
 
-          // Both operands test b2, so only b2 decides this branch. b1 is not checked.
-          if (((Math.Abs(b2) > 0.001) && (Math.Abs(b2) > 0.001)))
+          // Both thicknesses must be set for this branch.
+          if (((Math.Abs(b1) > 0.001) && (Math.Abs(b2) > 0.001)))
           {
             pitch1 = PlanePN.Pitch(this.plane1.Normal);
             pitch2 = PlanePN.Pitch(this.plane2.Normal);
@@ -767,6 +773,8 @@ namespace FenviVan.MelvaTix.Elements.Beams
             ray2 = new RayXYZ(0.0, 0.0, (-dir02.z), dir02.y);
             mtimberPoint = RayXYZ.InterSectionTwoRays(ray1, ray2);
             this.SwapPlanes(ref dir01, ref dir02);
+            b1 = this.thickness1;
+            b2 = this.thickness2;
           }
 
           if (groundMove || deepMove)
@@ -778,8 +786,8 @@ namespace FenviVan.MelvaTix.Elements.Beams
             rafty = -mtimberPoint.y;
           }
 
-          // As in the valley branch, only b2 is tested here.
-          if (((Math.Abs(b2) > 0.001) && (Math.Abs(b2) > 0.001)))
+          // As in the valley branch, both thicknesses are tested here.
+          if (((Math.Abs(b1) > 0.001) && (Math.Abs(b2) > 0.001)))
           {
             pitch1 = PlanePN.Pitch(this.plane1.Normal);
             pitch2 = PlanePN.Pitch(this.plane2.Normal);
