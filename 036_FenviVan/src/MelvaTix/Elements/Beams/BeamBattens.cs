@@ -139,7 +139,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
         for(int i = 1; i < sideBoardPoly.Count; i++)
         {
           Vector2 position = sideBoardPoly[i].Points[0];
-          LathRays.Add(new Torvolio.CyNcStruct.Lib3D.RayXYZ(0.0, position.x + x, position.y + y, 1.0, 0.0, 0.0));
+          LathRays.Add(new Torvolio.CyNcStruct.Lib3D.RayXYZ(0.0, position.x + x, position.y, 1.0, 0.0, 0.0));
         }
 
         // On a double roof, clipping uses the second crease's surfaces when it has one.
@@ -253,12 +253,11 @@ namespace FenviVan.MelvaTix.Elements.Beams
           double sideBoardPos = doorRay.Org.y + lathing.FirstLathingDistance;
           double y2 = sideBoardPos - lathing.LathingDistance - lathing.LathHeight;
           // Example: y2 = 3.0, masonryY = 1.0 and distance 0.35 give (int)(5.71)+1 = 6 laths,
-          // stepping down from y2. If numLathes is not positive, the earlier lath rays are clipped
-          // and drawn again.
+          // stepping down from y2. If numLathes is not positive, no masonry laths are made.
           int numLathes = (int)((y2 - masonryY) / lathing.LathingDistance) + 1;
+          LathRays = new RayXYZArray();
           if(numLathes > 0)
           {
-            LathRays = new RayXYZArray();
             double offset = y2;
             for(int i = 0; i < numLathes; i++)
             {
