@@ -152,9 +152,8 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 return;
             }
 
-            // The direct cast throws on a wrong type, so the null check that follows does not
-            // catch a wrong type.
-            BeamDivideProperties otherProps = (BeamDivideProperties)(object)destination;
+            // A wrong type yields null here, which the check that follows reports.
+            BeamDivideProperties otherProps = destination as BeamDivideProperties;
             if (otherProps == null)
             {
                 throw new BaseArgumentException("Parameter has not type " +
