@@ -232,8 +232,9 @@ namespace FenviVan.MelvaTix.Elements.Beams
                     }
                 }
                 // Cut points are kept in ascending lambda order. Each one is compared with the
-                // previous point by the running index, and a point is added only if its lambda is
-                // above that point's lambda minus 0.0001.
+                // previous kept point by the running index, and a point is added only if its lambda is
+                // above that point's lambda plus 0.0001. Of two points closer than that, a crossing
+                // beam's point replaces a guide line's, so the piece ends keep the beam's face cut.
                 ArrayList arrayList2 = new ArrayList();
                 arrayList2.Add(arrayList1[0]);
                 int index = 0;
@@ -241,10 +242,15 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 {
                     cutPlaneInfo p1 = arrayList1[index] as cutPlaneInfo;
                     cutPlaneInfo p2 = arrayList1[count] as cutPlaneInfo;
-                    if (p2.lambda > p1.lambda - 0.0001)
+                    if (p2.lambda > p1.lambda + 0.0001)
                     {
                         arrayList2.Add(p2);
-                        ++index;
+                        index = count;
+                    }
+                    else if (!(p1.crossRay.Tag is NcPage) && p2.crossRay.Tag is NcPage)
+                    {
+                        arrayList2[arrayList2.Count - 1] = p2;
+                        index = count;
                     }
                 }
                 arrayList1.Clear();
