@@ -584,7 +584,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                         {
                             foreach (AECElement eleChd in owner.Children)
                             {
-                                if ((object)eleChd == (object)guid)
+                                if (this.HasReferenceTo(eleChd))
                                 {
                                     return eleChd;
                                 }
