@@ -111,7 +111,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 return;
             }
 
-            BeamValleyBoardProperties prop = (BeamValleyBoardProperties)destination;
+            BeamValleyBoardProperties prop = destination as BeamValleyBoardProperties;
             if(prop == null) {
                 throw new BaseArgumentException("Parameter has not type 'BeamValleyBoardProperties'.", "destination");
             }
@@ -214,14 +214,14 @@ namespace FenviVan.MelvaTix.Elements.Beams
 				if (config != null)
 				{
 					CyConfigOption option;
-					// Only an option that already holds a non-null value is overwritten.
+					// A missing option is created, and its value is then overwritten.
 					option = config.Options["CutAlong", true];
-					if (option != null && option.Value != null)
+					if (option != null)
 					{
 						option.Value = CutAlong;
 					}
 					option = config.Options["EditionHeight", true];
-					if (option != null && option.Value != null)
+					if (option != null)
 					{
 						option.Value = EditionHeight;
 					}
