@@ -846,13 +846,13 @@ namespace FenviVan.MelvaTix.Elements.Beams
             Double auxMeasure1 = mStartPos;
             if (mFixStart)
             {
-                // Both fixed ends use mBeamWidth here, not the left and right widths.
-                auxMeasure1 += 0.5 * mBeamWidth / rWidth;
+                // Fixed ends use the left and right widths.
+                auxMeasure1 += 0.5 * mBeamWidthLeft / rWidth;
             }
             Double auxMeasure2 = mEndPos;
             if (mFixEnd)
             {
-                auxMeasure2 -= 0.5 * mBeamWidth / rWidth;
+                auxMeasure2 -= 0.5 * mBeamWidthRight / rWidth;
             }
 
             // A span under 1 length unit yields no beams.
