@@ -88,10 +88,9 @@ namespace FenviVan.MelvaTix.Elements.Common
         public static void WriteDef(CyConfigCategory configCategory, string name, string defVal)
         {
             // The second indexer argument appears to request the option's creation. The value is
-            // still written only when the option already holds a non-null value, so a newly
-            // created or empty option keeps no value.
+            // written whenever the option is available, including a newly created or empty option.
             CyConfigOption xOption = configCategory.Options[name, true];
-            if (xOption != null && xOption.Value != null)
+            if (xOption != null)
             {
                 xOption.Value = defVal;
             }
@@ -99,7 +98,7 @@ namespace FenviVan.MelvaTix.Elements.Common
         public static void WriteDef(CyConfigCategory configCategory, string name, double defVal)
         {
             CyConfigOption xOption = configCategory.Options[name, true];
-            if (xOption != null && xOption.Value != null)
+            if (xOption != null)
             {
                 xOption.Value = defVal;
             }
@@ -108,7 +107,7 @@ namespace FenviVan.MelvaTix.Elements.Common
         public static void WriteDef(CyConfigCategory configCategory, string name, bool defVal)
         {
             CyConfigOption xOption = configCategory.Options[name, true];
-            if (xOption != null && xOption.Value != null)
+            if (xOption != null)
             {
                 xOption.Value = defVal;
             }
@@ -117,7 +116,7 @@ namespace FenviVan.MelvaTix.Elements.Common
         public static void WriteDef(CyConfigCategory configCategory, string name, int defVal)
         {
             CyConfigOption xOption = configCategory.Options[name, true];
-            if (xOption != null && xOption.Value != null)
+            if (xOption != null)
             {
                 xOption.Value = defVal;
             }
