@@ -664,10 +664,10 @@ namespace FenviVan.MelvaTix.Elements.Common
                 chkCNC_Auto.Checked = !mCNC_ModuleFlag;
                 numLenX.Value = mProps.Length;
 
-                // Valley boards show width and height swapped: the Width box shows Height and the
-                // Height box shows Width. The write-back below must swap them again or each
-                // confirm would exchange the two values.
-                if ((mProps as BeamValleyBoardProperties) != null)
+                // Valley boards with a straight axis show width and height swapped: the Width box
+                // shows Height and the Height box shows Width. The write-back below must swap them
+                // again or each confirm would exchange the two values.
+                if ((mProps as BeamValleyBoardProperties) != null && mProps.WithCurvedAxis == false)
                 {
                     numWidth.Value = mProps.Height;
                     numHeight.Value = mProps.Width;
@@ -735,8 +735,7 @@ namespace FenviVan.MelvaTix.Elements.Common
                 mProps.Width = numWidth.Value;
                 mProps.Height = numHeight.Value;
                 // The swap back applies only when the axis is not curved. A curved valley board
-                // keeps the values unswapped, so its displayed and stored dimensions differ from
-                // the straight case.
+                // is shown unswapped and so keeps the values unswapped here as well.
                 if ((mProps as BeamValleyBoardProperties) != null && mProps.WithCurvedAxis == false)
                 {
                     mProps.Height = numWidth.Value;
