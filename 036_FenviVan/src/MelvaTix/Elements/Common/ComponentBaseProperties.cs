@@ -234,7 +234,7 @@ namespace FenviVan.MelvaTix.Elements.Common
 				}
 				else
 				{
-					this.Materials.Add((IAECMaterial)(AECMaterial.Default.Clone() as AECMaterial));
+					this.Materials.Add(value);
 				}
 			}
 		}
