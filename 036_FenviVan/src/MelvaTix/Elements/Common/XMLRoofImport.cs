@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using System.Xml;
 using System.Diagnostics;
 using System.Collections.Generic;
@@ -203,13 +204,13 @@ if (xRoofElement == null)
                                 double sectionPolygonZ = 0.0;
 
                                 XmlNode xmlSectionPolygonX = xmlRoofShapeNode.Attributes.GetNamedItem("x");
-                                // double.Parse uses the current culture. A value whose decimal
-                                // separator does not match the culture throws, and the catch below
+                                // double.Parse uses the invariant culture, so a dot is the decimal
+                                // separator. A value that is no number throws, and the catch below
                                 // then drops the whole roof.
-                                if (xmlSectionPolygonX != null) sectionPolygonX = double.Parse(xmlSectionPolygonX.Value);
+                                if (xmlSectionPolygonX != null) sectionPolygonX = double.Parse(xmlSectionPolygonX.Value, CultureInfo.InvariantCulture);
 
                                 XmlNode xmlSectionPolygonY = xmlRoofShapeNode.Attributes.GetNamedItem("y");
-                                if (xmlSectionPolygonY != null) sectionPolygonY = double.Parse(xmlSectionPolygonY.Value);
+                                if (xmlSectionPolygonY != null) sectionPolygonY = double.Parse(xmlSectionPolygonY.Value, CultureInfo.InvariantCulture);
 
                                 // One anchor point is added per section that was read
                                 // successfully, so sectionPolygon.Points and sectionList stay
@@ -303,21 +304,21 @@ if (xRoofElement == null)
                 WallType eWallType = WallType.Exterior;
 
                 XmlNode xmlWallX1 = xmlWallNode.Attributes.GetNamedItem("x1");
-                if (xmlWallX1 != null) p1.x = double.Parse(xmlWallX1.Value);
+                if (xmlWallX1 != null) p1.x = double.Parse(xmlWallX1.Value, CultureInfo.InvariantCulture);
 
                 XmlNode xmlWallY1 = xmlWallNode.Attributes.GetNamedItem("y1");
-                if (xmlWallY1 != null) p1.y = double.Parse(xmlWallY1.Value);
+                if (xmlWallY1 != null) p1.y = double.Parse(xmlWallY1.Value, CultureInfo.InvariantCulture);
 
                 XmlNode xmlWallX2 = xmlWallNode.Attributes.GetNamedItem("x2");
-                if (xmlWallX2 != null) p2.x = double.Parse(xmlWallX2.Value);
+                if (xmlWallX2 != null) p2.x = double.Parse(xmlWallX2.Value, CultureInfo.InvariantCulture);
 
                 XmlNode xmlWallY2 = xmlWallNode.Attributes.GetNamedItem("y2");
-                if (xmlWallY2 != null) p2.y = double.Parse(xmlWallY2.Value);
+                if (xmlWallY2 != null) p2.y = double.Parse(xmlWallY2.Value, CultureInfo.InvariantCulture);
 
                 XmlNode xmlWallWidth = xmlWallNode.Attributes.GetNamedItem("width");
                 // The width is parsed but never assigned, so a bad number still throws here. The
                 // wall thickness comes from the wall properties instead.
-                if (xmlWallWidth != null) double.Parse(xmlWallWidth.Value);
+                if (xmlWallWidth != null) double.Parse(xmlWallWidth.Value, CultureInfo.InvariantCulture);
 
                 XmlNode xmlWallOrientation = xmlWallNode.Attributes.GetNamedItem("orientation");
                 // The orientation and wall type are cast from raw integers, so out-of-range
@@ -465,13 +466,13 @@ if (xRoofElement == null)
                 double dHeight = 0.0;
 
                 XmlNode xmlCreaseOverhang = xmlCreaseNode.Attributes.GetNamedItem("overhang");
-                if (xmlCreaseOverhang != null) dOverhang = double.Parse(xmlCreaseOverhang.Value);
+                if (xmlCreaseOverhang != null) dOverhang = double.Parse(xmlCreaseOverhang.Value, CultureInfo.InvariantCulture);
 
                 XmlNode xmlCreasePitch = xmlCreaseNode.Attributes.GetNamedItem("pitch");
-                if (xmlCreasePitch != null) dPitch = double.Parse(xmlCreasePitch.Value);
+                if (xmlCreasePitch != null) dPitch = double.Parse(xmlCreasePitch.Value, CultureInfo.InvariantCulture);
 
                 XmlNode xmlCreaseHeight = xmlCreaseNode.Attributes.GetNamedItem("height");
-                if (xmlCreaseHeight != null) dHeight = double.Parse(xmlCreaseHeight.Value);
+                if (xmlCreaseHeight != null) dHeight = double.Parse(xmlCreaseHeight.Value, CultureInfo.InvariantCulture);
 
                 // The crease starts from the configured default crease values, and the overhang,
                 // pitch and height from the XML then override them. Attributes that are absent
@@ -567,13 +568,13 @@ if (xSurfaceElement == null)
                 int iEdgeType = 0;
 
                 XmlNode xmlX = xmlNode.Attributes.GetNamedItem("x");
-                if (xmlX != null) dx = double.Parse(xmlX.Value);
+                if (xmlX != null) dx = double.Parse(xmlX.Value, CultureInfo.InvariantCulture);
 
                 XmlNode xmlY = xmlNode.Attributes.GetNamedItem("y");
-                if (xmlY != null) dy = double.Parse(xmlY.Value);
+                if (xmlY != null) dy = double.Parse(xmlY.Value, CultureInfo.InvariantCulture);
 
                 XmlNode xmlZ = xmlNode.Attributes.GetNamedItem("z");
-                if (xmlZ != null) dz = double.Parse(xmlZ.Value);
+                if (xmlZ != null) dz = double.Parse(xmlZ.Value, CultureInfo.InvariantCulture);
 
                 XmlNode xmlType = xmlNode.Attributes.GetNamedItem("type");
                 if (xmlType != null) iEdgeType = int.Parse(xmlType.Value);
