@@ -388,7 +388,7 @@
                             // a 1e-5 tolerance. This matches by position only, not by edge.
                             for (var o = 0; o < oldGeo.Points.Count && oldVertexBefore < 0; o++)
                                 if (nextVertex.GetDistanceTo(oldGeo.Points[o]) < 1e-05)
-                                    oldVertexBefore = o;
+                                    oldVertexBefore = (o + oldGeo.Points.Count - 1) % oldGeo.Points.Count;
                             // Otherwise search backwards for the current vertex.
                             if (oldVertexBefore < 0)
                             {
@@ -399,6 +399,8 @@
                                 {
                                     if (o < 0)
                                         o += oldGeo.Points.Count;
+                                    if (o >= oldGeo.Points.Count)
+                                        o %= oldGeo.Points.Count;
                                     if (currVertex.GetDistanceTo(oldGeo.Points[o]) < 1e-05)
                                         oldVertexBefore = o;
                                     o--;
