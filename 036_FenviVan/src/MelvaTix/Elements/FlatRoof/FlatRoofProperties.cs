@@ -220,8 +220,7 @@
             {
                 destination.contour.CopyValuesFrom(contour);
                 destination.m_DefaultOverhang = m_DefaultOverhang;
-                if (m_OverhangList != null)
-                    destination.m_OverhangList = m_OverhangList.Clone() as double[];
+                destination.m_OverhangList = m_OverhangList?.Clone() as double[];
 
                 // Older or deserialized targets may lack a surface, so one is created before
                 // copying into it.
