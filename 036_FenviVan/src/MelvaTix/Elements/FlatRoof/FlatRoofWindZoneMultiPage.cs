@@ -162,6 +162,7 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
 				{
 					cbAutomatic.Checked = rod.Automatic;
 					numH.Value = rod.MaxH;
+					numSolarPlantHeight.Value = rod.SolarPlantHight;
 					num2xH.Value = rod.MaxH*2;
 					numB0.Value = item.Width_0;
 					numE0.Value = item.EffectWidth_0;
@@ -206,7 +207,8 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
 						{
 						}
 					}
-					item.Width_0 = numB0.Value;
+					else
+						item.Width_0 = numB0.Value;
 					// The effective width depends on both MaxH and the width, so it is recomputed
 					// after either one changes.
 					item.EffectWidth_0 = RoofWindZoneElement.CalcEffectWidth(rod.MaxH,item.Width_0);
@@ -268,6 +270,7 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
 			}
 			catch
 			{
+				updatingDialogData=false;
 			}
 			return UpdateDialogDataResult.eNothingChanged;
 		}
@@ -356,6 +359,8 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
 			try
 			{
 				if(updatingDialogData==true)
+					return;
+				if(drawPath==null || drawPath.RoofSurface==null)
 					return;
 				FlatRoofWindZoneProperties rod = this.Data as FlatRoofWindZoneProperties;
 				int index = markedContourPt+1;
