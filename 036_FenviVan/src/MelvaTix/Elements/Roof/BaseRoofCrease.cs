@@ -609,16 +609,15 @@ namespace FenviVan.MelvaTix.Elements.Roof
 			try
 			{			
 				var redundant = new List<CyRoofEdge>();
-				// A point counts as redundant when it is near-equal within 0.0001 to any point in
-				// the list; since k also reaches i, every point matches itself, so every point is
-				// marked and the collinear test below is never reached.
+				// A point counts as redundant when it is near-equal within 0.0001 to a later point
+				// in the list; otherwise the collinear test below decides.
 				for(int i = 0 ; i < surface.PointCount ; i++)
 				{
 					var edge = surface.Points[i] as CyRoofEdge;
                     CyRoofEdge previous, next;
 
 					// auf gleich testen
-					for(int k = 0 ; k < surface.PointCount; k++)
+					for(int k = i + 1 ; k < surface.PointCount; k++)
 					{
 						var other = surface.Points[k] as CyRoofEdge;
 						if(edge.NearEqual(other, 0.0001))
@@ -717,9 +716,8 @@ namespace FenviVan.MelvaTix.Elements.Roof
                         }
                     }
 
-                    // surfaces is read here outside the null check, so a null list throws and is
-                    // caught below.
-                    count = surfaces.Count;
+                    // A null list counts as no surfaces, so all surface elements are removed.
+                    count = surfaces != null ? surfaces.Count : 0;
                 }
 			    
                 for(int i = count; i < surfaceElements.Count; i++)
