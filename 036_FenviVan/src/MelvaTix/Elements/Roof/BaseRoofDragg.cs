@@ -382,6 +382,7 @@ namespace FenviVan.MelvaTix.Elements.Roof {
          double eps = 0.0001;
          double distNext = 0;
          double distBack = 0;
+         bool foundNext = false;
 
          DoubleCollection distList = tileSep.TileProperties.GetAxisDists();
          foreach (DoubleObject distItem in distList) {
@@ -401,11 +402,12 @@ namespace FenviVan.MelvaTix.Elements.Roof {
             }
             else if (distItem.Value > pos) {
                distNext = distItem.Value;
+               foundNext = true;
                break;
             }
          }
          double rc;
-         if (pos - distBack > distNext - pos) {
+         if (foundNext && pos - distBack > distNext - pos) {
             rc = distNext;
          }
          else {
