@@ -54,7 +54,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
   public BaseRoofMergeGroup(BaseRoofMergeGroup source)
    :base(source)
   {
-   
+   ParentStory=source.ParentStory;
   }
   	
   //[Private] Serialization Constructor
@@ -1486,6 +1486,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
     oldRoof=src.oldRoof;
     newRoof=src.newRoof;
     computeSurfaces=src.computeSurfaces;
+    removeOldRoof=src.removeOldRoof;
    }
    public DocumentReplaceParameter(BaseRoofShape oldRoof,BaseRoofShape newRoof,Boolean computeSurfaces)
    {
