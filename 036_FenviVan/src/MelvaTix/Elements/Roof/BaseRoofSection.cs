@@ -80,7 +80,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 // setting of AEC element heights and positions
                 Crease dummy = null;
 
-                if (section.RoofCreases.Count < 0)
+                if (section.RoofCreases.Count < 1)
                 {
                     dummy = props.DefaultCrease as FenviVan.MelvaTix.IxreTia.Crease;
                 }
