@@ -312,10 +312,11 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				// Save current parameters
 				BFoil foil = this.Foil;
 				RoofShapeProperties props = (RoofShapeProperties)Application.BaseProps.FindBaseProperties(typeof(BaseRoofShape), 0);
-				props = props ?? new RoofShapeProperties();
-				// Default materials are created only when the list exists but is empty; a null
-				// Materials list is left unchanged here and is then used on the next line.
-				if (props.Materials != null && props.Materials.Count <= 0)
+				// Properties without a material list are replaced by fresh defaults, which bring
+				// their own materials; an empty list gets the default materials.
+				if (props == null || props.Materials == null)
+					props = new RoofShapeProperties();
+				if (props.Materials.Count <= 0)
 					props.CreateDefaultMaterials();
 				props.Materials.InstantiateVisuMaterials(true);
 
@@ -567,7 +568,10 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				// replace purlins
 				ReplacePurlins();
 			}
-			catch { }
+			catch (Exception ex)
+			{
+				Logging.Log(this, ex);
+			}
 		}
 
 		/// <summary>
@@ -913,7 +917,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
 			foreach (IBaseObject ibo in FindChildren(null, true))
 			{
-				IBarNcBaseElement ibnbe = (IBarNcBaseElement)ibo;
+				IBarNcBaseElement ibnbe = ibo as IBarNcBaseElement;
 
 			}
 
