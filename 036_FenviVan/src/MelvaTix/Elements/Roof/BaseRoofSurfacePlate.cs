@@ -184,6 +184,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                                     {
                                         holeSolid.Sweep(holePoly, holeSweepVector);
                                         holeSolid.Translate(holeSweepVector * -0.5);
+                                        holeSolid.Transform(Matrix4.Translation(0.0, 0.0, levelZ));
                                         solid.Difference(holeSolid);
                                     }
                                 }
@@ -574,24 +575,23 @@ namespace FenviVan.MelvaTix.Elements.Roof
                                     }
                                     else
                                     {
-                                        CyRoofSurface cyRoofSurface = new CyRoofSurface();
-                                        // All pieces of one intersection are joined into a single
-                                        // point list. This is a single polygon only when the hole
-                                        // overlaps the plate in one piece.
+                                        // Each piece of one intersection becomes its own hole, so
+                                        // a hole that overlaps the plate in several pieces gives
+                                        // several holes with the same tag.
                                         foreach (Poly2 clipped in poly2List)
                                         {
+                                            CyRoofSurface cyRoofSurface = new CyRoofSurface();
                                             foreach (Vector2 point2 in clipped.Points)
                                             {
                                                 Vector3 pip2 = Vector3.PiercingVertialWidthPlane(new Vector3(point2), plRung.Point, plRung.Normal);
 
                                                 cyRoofSurface.Points.Add(new CyRoofEdge(pip2.x, pip2.y, pip2.z, new CyRoofEdgeInfo(roofSurface)));
                                             }
-                                        }
-                                        cyRoofSurface[0].Tag = holeIndex;
-
-                                        if (cyRoofSurface.PointCount > 2 && cyRoofSurface.Area > 0.0001)
-                                        {
-                                            poly3.AddHole(cyRoofSurface);
+                                            if (cyRoofSurface.PointCount > 2 && cyRoofSurface.Area > 0.0001)
+                                            {
+                                                cyRoofSurface[0].Tag = holeIndex;
+                                                poly3.AddHole(cyRoofSurface);
+                                            }
                                         }
 
                                         holeIndex++;
