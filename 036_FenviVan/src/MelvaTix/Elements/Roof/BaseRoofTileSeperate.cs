@@ -252,8 +252,8 @@ namespace FenviVan.MelvaTix.Elements.Roof
             {
                 return;
             }
-            // The node is built only once; ConstructSolidGeometry empties the lines but does not
-            // reset the node, so later line changes need a fresh node.
+            // The node is built only once per rebuild; ConstructSolidGeometry empties the lines and
+            // releases the node, so later line changes get a fresh node.
             if (node3D == null)
             {
                 node3D = SceneManager.CreateGroupNode();
@@ -296,6 +296,12 @@ namespace FenviVan.MelvaTix.Elements.Roof
                     this.DisposeVisualizationObject(false);
                 }
                 this.ClearSolidGeometry();
+                if (node3D != null)
+                {
+                    node3D.LockDispose = false;
+                    SceneManager.DisposeSceneNode(node3D);
+                    node3D = null;
+                }
                 this.lineList3.Clear();
                 //Crease Parent
                 BaseRoofCrease creaseParent = this.FindParent(typeof(BaseRoofCrease)) as BaseRoofCrease;
@@ -399,6 +405,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                     // crease.
                     new_tile.Transformation.Matrix = new Matrix4(crease_parent.GetGlobalMatrix());
                     new_tile.ConstructSolidGeometry();
+                    doc.ViewManInsert(new_tile, true);
                 }                
             }
             catch (Exception ex)
