@@ -119,7 +119,12 @@ namespace FenviVan.MelvaTix.Elements.Roof.Cladding
 						{
 							// Each intersection uses a fresh clone so the area's DiffSolid is
 							// never changed by the operation.
-							current.Intersection(sheetCladdingAreaElement.DiffSolid.Clone() as global::Torvolio.CySolid.Solid);
+							global::Torvolio.CySolid.Solid diffClone = sheetCladdingAreaElement.DiffSolid.Clone() as global::Torvolio.CySolid.Solid;
+							current.Intersection(diffClone);
+							if (diffClone != null)
+							{
+								diffClone.Dispose();
+							}
 						}
 						BaseRoofCrease baseRoofCrease = base.FindParent(typeof(BaseRoofCrease)) as BaseRoofCrease;
 						if (baseRoofCrease != null)
@@ -251,6 +256,7 @@ namespace FenviVan.MelvaTix.Elements.Roof.Cladding
 		{
 			// Reset before rebuilding so a stale clipped state never triggers top-face collection.
 			this.isClipped = false;
+			this.topFaces = null;
 			base.ConstructSolidGeometry();
 			this.ClipSolids();
 			// Top faces are collected only after clipping. Unclipped sheets use the base 2D
