@@ -293,9 +293,9 @@ namespace FenviVan.MelvaTix.Elements.Roof.Cladding
             }
             else if (data.GetType() == typeof(StandingSeamData))
             {
-                // Unlike the other two branches, this lookup passes the properties type as the
-                // element type.
-                BaseNcBeamProperties props = (StandingSeamProperties)Application.BaseProps.FindBaseProperties(typeof(StandingSeamProperties), 0, typeof(StandingSeamProperties));
+                // Like the other two branches, this lookup passes the element type and the
+                // properties type.
+                BaseNcBeamProperties props = (StandingSeamProperties)Application.BaseProps.FindBaseProperties(typeof(StandingSeamElement), 0, typeof(StandingSeamProperties));
                 if (null == props)
                 {
                     props = new StandingSeamProperties(typeof(StandingSeamElement), true);
@@ -346,7 +346,7 @@ namespace FenviVan.MelvaTix.Elements.Roof.Cladding
                     return assemblyColl;
                 }
 
-                CyRoofSurface polyRoof = this.PolyClone(parentShape, mCyRoofSurface, creaseInvMatr);
+                CyRoofSurface polyRoof = this.PolyClone(parentShape, RoofSurface, creaseInvMatr);
 
                 BBox3 bb = polyRoof.GetBBox();
                 Vector3 center = new Vector3(bb.min.x + (0.5 * bb.Width), 0, 0);
