@@ -433,7 +433,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
 		/// <summary>
 		/// Builds the detailed preview on the buffered shape itself, so the preview and the buffer
-		/// are the same object. Returns null on any failure.
+		/// are the same object. Logs and rethrows any failure.
 		/// </summary>
 		private BaseRoof createPreviewEx()
 		{
@@ -455,9 +455,10 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
 				return roofShape;
 			}
-			catch
+			catch (Exception ex)
 			{
-				return null;
+				Logging.Log(null, ex.ToString(), LoggingType.LogFile);
+				throw;
 			}
 			finally
 			{
@@ -493,6 +494,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 			}
 			catch
 			{
+				throw;
 			}
 			finally
 			{
