@@ -50,9 +50,8 @@ namespace FenviVan.MelvaTix.Elements.Roof
             // Copying onto itself does nothing.
             if (destination == this) return;
 
-            // A hard cast throws InvalidCastException on a wrong type before the null check can
-            // run, so that check only catches what the first one already caught.
-            RoofSurfaceProperties roofSurfaceDest = (RoofSurfaceProperties) destination;
+            // "as" yields null on a wrong type, so it reaches the BaseArgumentException below.
+            RoofSurfaceProperties roofSurfaceDest = destination as RoofSurfaceProperties;
             if (roofSurfaceDest == null)
             {
                 throw new BaseArgumentException("Parameter has not type 'RoofSurfaceProperties'.", "destination");
@@ -72,7 +71,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
             if (source == this) return;
 
-            // Unlike CopyValuesTo, "as" is used here, so a wrong type reaches the
+            // As in CopyValuesTo, "as" is used here, so a wrong type reaches the
             // BaseArgumentException below.
             RoofSurfaceProperties roofSurfaceSource = source as RoofSurfaceProperties;
             if (roofSurfaceSource == null)
