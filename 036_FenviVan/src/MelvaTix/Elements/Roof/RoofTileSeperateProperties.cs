@@ -99,9 +99,8 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				{
 					return;
 				}
-				// A direct cast throws InvalidCastException for a wrong type, so the null check
-				// below only handles a null result.
-				RoofTileSeperateProperties roofTileSeperateProperty = (RoofTileSeperateProperties)destination;
+				// A wrong type gives null here, which the check below rejects.
+				RoofTileSeperateProperties roofTileSeperateProperty = destination as RoofTileSeperateProperties;
 				if (roofTileSeperateProperty == null)
 				{
 					throw new BaseArgumentException("Parameter has not type 'RoofTileSeperateProperties'.", "destination");
@@ -429,6 +428,10 @@ namespace FenviVan.MelvaTix.Elements.Roof
 					{
 						fixWidthRight = fixWidthRight - this.widthHalf;
 					}
+				}
+				if (fixWidthRight < fixWidthLeft)
+				{
+					return doubleCollection1;
 				}
 				double widthMin = fixWidthRight - fixWidthLeft;
 				double widthMin1 = 0.5 * (this.widthMin + this.widthMax);
