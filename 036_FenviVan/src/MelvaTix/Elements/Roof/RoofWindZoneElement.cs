@@ -574,6 +574,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
       catch
       {
         ResetAreaLists();
+        Reset2DLists();
       }
     }
 
