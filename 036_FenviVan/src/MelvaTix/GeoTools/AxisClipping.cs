@@ -120,7 +120,7 @@ namespace FenviVan.MelvaTix.GeoTools
 
               // Hole overlap test is done only when the surface was changed by its holes.
               Poly3List dif = Poly3W.Intersection( pli1, holeList );
-              if( dif == null || dif.Count < 0 )
+              if( dif == null || dif.Count == 0 )
               {
                 continue;
               }
@@ -172,7 +172,7 @@ namespace FenviVan.MelvaTix.GeoTools
       foreach( Poly3 poly in polys )
       {
         Vector3List hp = new Vector3List();
-        if( IntersectAxisWithPoly( ray, poly, rayAsLine, out hp ) )
+        if( IntersectAxisWithPoly( ray, poly, rayAsLine, out hp ) || hp.Count > 0 )
         {
           intersectionPoints.AddRange( hp );
         }
@@ -426,7 +426,7 @@ namespace FenviVan.MelvaTix.GeoTools
           if( rayLength < 0.00001 ) continue;
 
           Vector3List intp = ( IntersectAxisWithPoly( ray, holeUnion, raysAsLine ) );
-          if( intp != null && intp.Count > 1 ) // ignore tangents
+          if( intp != null && intp.Count > 0 ) // ray touches a hole edge
           {
             Vector2 rayStartPoint = new Vector2( ray.Org );
             Vector2 rayEndPoint = new Vector2( ray.End );
