@@ -163,7 +163,7 @@ namespace FenviVan.MelvaTix.GeoTools
             }
             else if (n.z < 1e-8)
             {
-                return Math.Atan2(xy, Math.Abs(n.z)) + (0.5 * Math.PI);
+                return Math.Atan2(xy, Math.Abs(n.z));
             }
             else
             {
