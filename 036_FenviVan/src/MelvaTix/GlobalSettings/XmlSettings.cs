@@ -175,7 +175,7 @@ namespace FenviVan.MelvaTix.GlobalSettings
                         {
                             this.beta_activateDovetailJoint = true;
                         }
-                        else if (currNode.Name == "cantilerJoint")
+                        else if (currNode.Name == "cantilerJoint" || currNode.Name == "cantileverJoint")
                         {
                             this.beta_activateCantileverJoint = true;
                         }
