@@ -1315,13 +1315,13 @@ namespace FenviVan.MelvaTix.IxreTia
 
             // Clear the double-roof flag so the nested CreateRafterView call below draws a plain
             // rafter outline and does not trim it to the double-roof cut. The flag is set back to
-            // true just before the final mirroring.
+            // true before the method returns.
             this.mWithDoubleRoof = false;
 
             double rH = Rafter.Height;
             // Borrow the rafter outline, drawn at the double-roof height, as the second layer's
             // profile. The real rafter height is saved in rH and put back before the method
-            // returns true.
+            // returns.
             Rafter.Height = this.DoubleRoofHeight;
             // Drawn at position 0 without mirroring, because the whole polygon is shifted and
             // mirrored once at the end of this method.
@@ -1337,17 +1337,22 @@ namespace FenviVan.MelvaTix.IxreTia
             Line2 l7 = new Line2(LayerDistance + this.DoubleRoofGroundDistance, 0, LayerDistance + this.DoubleRoofGroundDistance, 100);
 
             if (l6.IntersectLine(l7, tmp) == Line2.IntersectLineResult.eLinesParallel)
+            {
+                this.mWithDoubleRoof = true;
+                this.Rafter.Height = rH;
                 return false;
+            }
 
             // The start of l7 becomes the point on the lower edge at the ground distance. Its end
-            // is set to (-100·sin(Pitch), 100·cos(Pitch)), a point taken as a position and not
-            // added to the start.
+            // is the start plus (-100·sin(Pitch), 100·cos(Pitch)), perpendicular to the roof.
             l7.p1 = tmp;
-            l7.p2.x = -100.0f * Util.Sin(this.Pitch);
-            l7.p2.y = 100.0f * Util.Cos(this.Pitch);
+            l7.p2.x = tmp.x - 100.0f * Util.Sin(this.Pitch);
+            l7.p2.y = tmp.y + 100.0f * Util.Cos(this.Pitch);
 
             if ((l5.IntersectLine(l7, tmp2) == Line2.IntersectLineResult.eLinesParallel))
             {
+                this.mWithDoubleRoof = true;
+                this.Rafter.Height = rH;
                 return false;
             }
 
@@ -1356,7 +1361,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
             poly.Points[0].Tag = null;
             poly.Points[1].Tag = null;
-            if (this.Tag is CyDialogPage)
+            if (this.Rafter.Tag is CyDialogPage)
             {
                 poly.Points[1].Tag = (this.Rafter.Tag as CyDialogPage).PageNodes[0].DialogPage;
             }
@@ -2311,13 +2316,14 @@ namespace FenviVan.MelvaTix.IxreTia
             if (Torvolio.CyMath.Util.Abs(plumbDis) < 1E-05)
             {
                 verticalPlumbDis = 0;
+                pitch = ComputePitch(adjustedPoint, referencePoint, purlin, verticalPlumbDis, newValue);
             }
             currentPlumbDis = CalcPlumbDistance(pitch, verticalPlumbDis);
             if (Torvolio.CyMath.Util.Abs(currentPlumbDis - plumbDis) < 1E-05)
             {
-                // If the first estimate already matches, the current Pitch is kept unchanged
-                // rather than taking the recomputed value.
-                return Pitch;
+                // If the first estimate already matches, it is taken, unless it collapses to zero
+                // or below, in which case the current Pitch is kept.
+                return (pitch < 1E-05) ? Pitch : pitch;
             }
             for (int i = 1; i < 1000; i++)
             {
