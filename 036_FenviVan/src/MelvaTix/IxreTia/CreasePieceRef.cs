@@ -41,9 +41,10 @@ namespace FenviVan.MelvaTix.IxreTia
         {
             try
             {
-                // Reads the CreasePieceRef straight from the axis tag. The overload below reads it
-                // from IxreTiaAxisInfo.axisEdgeRefs instead.
-                return (n.Tag as RayXYZ).Tag as CreasePieceRef;
+                // Reads the CreasePieceRef from RafterBeamInfo.axisEdgeRefs on the axis tag,
+                // as the overload below does.
+                ab.RafterBeamInfo bri = (n.Tag as RayXYZ).Tag as ab.RafterBeamInfo;
+                return bri.axisEdgeRefs;
             }
             catch (Exception ex)
             {
