@@ -49,8 +49,7 @@ namespace FenviVan.MelvaTix.IxreTia
 		public EavesCap(EavesCap source)
             : base((Crease)source) 
 		{
-            // Only CreateEavesCap and Tag are copied here. mEavesHeight and mOverhang are not
-            // copied by the shown code, so the new object keeps the zero offsets for now.
+            // CreateEavesCap, Tag and the eaves height and overhang offsets are copied here.
             EavesCap.CopyValues(this, source);
         }
 		
@@ -275,6 +274,8 @@ namespace FenviVan.MelvaTix.IxreTia
 
             // a is the target and b the source, which is the reverse of CopyValuesTo's naming.
             a.CreateEavesCap = b.CreateEavesCap;
+            a.mEavesHeight = b.mEavesHeight;
+            a.mOverhang = b.mOverhang;
             a.Tag = b.Tag;            
         }
 
