@@ -273,11 +273,10 @@ namespace FenviVan.MelvaTix.IxreTia
 			CyConfigCategory	oSection = eventArgs.ConfigCategory ;
 			if ( oSection != null )
 			{
-				// Defaults are read from "BattensProperties" but written to
-				// "HallPurlinsProperties", so values written by WriteDefaults are not the ones
-				// read back here. If the category is missing, nothing is changed and true is still
+				// Defaults are read from "HallPurlinsProperties", the category WriteDefaults
+				// writes to. If the category is missing, nothing is changed and true is still
 				// returned.
-				CyConfigCategory	oCateg = oSection.FindCategory( "BattensProperties" ) ;
+				CyConfigCategory	oCateg = oSection.FindCategory( "HallPurlinsProperties" ) ;
 				if ( oCateg != null )
 				{
 					CyConfigOption	oOption = oCateg.Options[ "mCircaPurlinDistance" ] ;
@@ -702,7 +701,7 @@ namespace FenviVan.MelvaTix.IxreTia
 				}
 
 				// Pruefen Ende des Balkens
-				if ( dRidge < dRidge - width )
+				if ( dRidge < d1st )
 				{
 					return true ;
 				}
