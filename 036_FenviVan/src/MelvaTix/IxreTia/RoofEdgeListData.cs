@@ -59,8 +59,10 @@ namespace FenviVan.MelvaTix.IxreTia
                 List<IxreTia.StoryWithRoofElements> list = roofList.GetRoofEdgeList();                
                 if (preview)
                 {
-                    RoofEdgeListPreviewDlg dlg = new RoofEdgeListPreviewDlg(list);
-                    dlg.ShowDialog();
+                    using (RoofEdgeListPreviewDlg dlg = new RoofEdgeListPreviewDlg(list))
+                    {
+                        dlg.ShowDialog();
+                    }
                 }
 
                 return true;
