@@ -689,7 +689,6 @@ namespace FenviVan.MelvaTix.IxreTia
                         if (joinRay == null) continue;
 
                         var hitP2D0 = (wallLoc.InterSection(projPlane));
-                        hitP2D0.z += victHei;
                         var saw2D0 = n.CNC_RequestSaw(hitP2D0, projPlane, null, 0, CncSaws.eVCutTyp.automatic);
 
                         var paraSaw = saw2D0 as CncSaws.ParaBaseSaw;
