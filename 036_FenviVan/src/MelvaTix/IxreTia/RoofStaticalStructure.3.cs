@@ -911,8 +911,8 @@ namespace FenviVan.MelvaTix.IxreTia
 
             ParamFieldDivider param = property.Divider;
             // Spacing example: 3 rays at x = 0, 600 and 1200 with width 80 span −40 to 1240,
-            // giving (1280 − 80) / 3 = 400.
-            param.AxisMeasure = (maxPos - minPos - rafterWidth) / a.Count;
+            // giving (1280 − 80) / 2 = 600.
+            param.AxisMeasure = (maxPos - minPos - rafterWidth) / Math.Max(a.Count - 1 , 1);
             param.mStartPos = minPos;
             param.mEndPos = maxPos;
             param.mBeamHeight = rafterHeight;
@@ -939,7 +939,7 @@ namespace FenviVan.MelvaTix.IxreTia
             //get terminated beams
             RayXYZArray terminatedRayz = new RayXYZArray();
             // The generated area beams are passed as surface beams against an empty main list.
-            foreach (Object data in TerminateBeams(b , bcoll1 , bcoll2 , terminatedRayz).Rays)
+            foreach (Object data in (TerminateBeams(b , bcoll1 , bcoll2 , terminatedRayz) ?? new RayXYZArray()).Rays)
                {
                ab.RafterBeamInfo axis = (data as RayXYZ).Tag as ab.RafterBeamInfo;
 
