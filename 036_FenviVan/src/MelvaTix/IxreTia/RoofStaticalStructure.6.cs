@@ -191,7 +191,7 @@ namespace FenviVan.MelvaTix.IxreTia
 									// used to look up the neighbouring edge of type 6 and then of
 									// type 1.
 									global::Torvolio.CyMath.Vector3 corner = startEdge1.P2;
-									if (corner.z < ((global::Torvolio.CyMath.Vector3)startEdge1).z)
+									if (corner.z > ((global::Torvolio.CyMath.Vector3)startEdge1).z)
 									{
 										corner = startEdge1;
 									}
