@@ -237,6 +237,21 @@ namespace FenviVan.MelvaTix.IxreTia
                 // Curved surfaces are handled first, so their valley boards claim the shared edges
                 // before the straight-edge pass below.
                 BaseObjectCollList DRSList = this.roof.FindChildren(typeof(BaseRoofSurface), true);
+				if (RV_ERA == null)
+				{
+					foreach (IBaseObject element in DRSList)
+					{
+						BaseRoofSurface RoofSurface = (BaseRoofSurface)element;
+						if (RoofSurface.RoofSurface != null)
+						{
+							foreach (RayXYZ ray in RoofSurface.RoofSurface.GetEdges(true).Rays)
+							{
+								CyRoofEdge edge2 = ray.Tag as CyRoofEdge;
+								edge2.Info.NcComponent = null;
+							}
+						}
+					}
+				}
 				foreach (IBaseObject element in DRSList)
 				{
 					BaseRoofSurface RoofSurface = (BaseRoofSurface)element;
@@ -283,10 +298,6 @@ namespace FenviVan.MelvaTix.IxreTia
 						{
 							CyRoofEdge edge2 = ray.Tag as CyRoofEdge;
 							CyRoofEdgeInfo info = edge2.Info;
-							if (RV_ERA == null)
-							{
-								info.NcComponent = null;
-							}
 							// Only active edges without a component get a rafter here.
 							if (info.IsActive && info.NcComponent == null)
 							{
