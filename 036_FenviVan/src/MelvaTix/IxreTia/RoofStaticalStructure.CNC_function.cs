@@ -127,6 +127,7 @@ namespace FenviVan.MelvaTix.IxreTia
                                 else
                                 {
                                     listRayXYZ[n].Tag = null;
+                                    listRayXYZ[nn].Tag = null;
                                     // The seat moves to the higher purlin nn. Any pair found
                                     // earlier is dropped, because it belonged to the lower purlin.
                                     magMount = listMount[nn];
