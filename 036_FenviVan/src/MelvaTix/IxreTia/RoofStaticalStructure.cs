@@ -446,13 +446,13 @@ namespace FenviVan.MelvaTix.IxreTia
 						{
 							continue;
 						}
-						if (val < 0.0 - num && val > length + num)
+						if (val < 0.0 - num || val > length + num)
 						{
 							continue;
 						}
 						double length2 = ray2.Dir.Length;
 						double lambdaPlumb = CyNcStruct.Lib3D.RayXYZ.GetLambdaPlumb(ray2, vector);
-						if ((lambdaPlumb < 0.0 - num && lambdaPlumb > length2 + num) || Math.Abs(val - length) < 0.01)
+						if ((lambdaPlumb < 0.0 - num || lambdaPlumb > length2 + num) || Math.Abs(val - length) < 0.01)
 						{
 							continue;
 						}
