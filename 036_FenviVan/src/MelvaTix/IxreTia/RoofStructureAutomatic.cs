@@ -68,7 +68,7 @@ namespace FenviVan.MelvaTix.IxreTia
 			if (!crease.CreaseProperties.Data.IsComponentUsed (RoofComponentType.Rafter)) return null;
 			try {
 				BaseRoofSurface rs = surface.Tag as BaseRoofSurface;
-				crease.RafterAxes = new RayXYZArray ();
+				if (crease.RafterAxes == null) crease.RafterAxes = new RayXYZArray ();
 				double w = crease.CreaseProperties.Data.Rafter.Width;
 				double h = crease.CreaseProperties.Data.Rafter.Height;
 				// These start at extreme values, so the first point always replaces them. With no
@@ -296,7 +296,7 @@ namespace FenviVan.MelvaTix.IxreTia
 				// rebuild always follows.
 				if (children.Count < 1)
                 {
-                    return crateAutoBeams (axis1, roofCrease, rs, (int)BaseBeamArea.InsertFlags.roof_auto_placed);
+                    return crateAutoBeams (axis2, roofCrease, rs, (int)BaseBeamArea.InsertFlags.roof_auto_placed);
                 }
 
                 return null;
