@@ -96,21 +96,20 @@ namespace FenviVan.MelvaTix.IxreTia
 						// Roofs
 						StoryWithRoofSurfaces dormer = new StoryWithRoofSurfaces(ResourceHelper.GetString("strDormer") + " " + dormerNumer.ToString(), (string)dormerShape.ParentStory.DialogTitle, true);
 
-						// A null base polygon leaves the previous outline in place, so a dormer
-						// then reuses the storey outline or the outline of the dormer handled
-						// before it.
+						// A null base polygon leaves the storey outline in place for this dormer.
+						CyMath.Collections.Poly2List dormerOutline = outline;
 						CyMath.Collections.Poly3List outlineDormer = dormerShape.GetBasePolygon(dormerShape.Roof, 0);
 						if (null!=outlineDormer) // is it planar
 						{
 							CyMath.Collections.Poly2List outlineDormer2 = new CyMath.Collections.Poly2List();
 							foreach (Poly3 p in outlineDormer)
 								outlineDormer2.Add(new Poly2(p, CyMath.Util.AxisType.Z));
-							outline = outlineDormer2;
+							dormerOutline = outlineDormer2;
 						}
 
-						dormer.claddings = GetRoofSurface(dormerShape, outline, eFinishRoofSurfaceTyp.claddingArea);
-						dormer.livingAreas = GetRoofSurface(dormerShape, outline, eFinishRoofSurfaceTyp.livingArea);
-						dormer.outerAreas = GetRoofSurface(dormerShape, outline, eFinishRoofSurfaceTyp.outsideArea);
+						dormer.claddings = GetRoofSurface(dormerShape, dormerOutline, eFinishRoofSurfaceTyp.claddingArea);
+						dormer.livingAreas = GetRoofSurface(dormerShape, dormerOutline, eFinishRoofSurfaceTyp.livingArea);
+						dormer.outerAreas = GetRoofSurface(dormerShape, dormerOutline, eFinishRoofSurfaceTyp.outsideArea);
 						// Dormer entries follow their roof in the list and carry the roof name to
 						// show which roof they belong to.
 						dormer.parentName = roofName;
@@ -125,8 +124,8 @@ namespace FenviVan.MelvaTix.IxreTia
 
 				if (preview)
 				{
-					RoofSurfaceListPreviewDlg dlg = new RoofSurfaceListPreviewDlg(storysWithRoofSurfaces);
-					dlg.ShowDialog();				
+					using (RoofSurfaceListPreviewDlg dlg = new RoofSurfaceListPreviewDlg(storysWithRoofSurfaces))
+						dlg.ShowDialog();				
 				}
 
 				return true;
@@ -237,25 +236,24 @@ namespace FenviVan.MelvaTix.IxreTia
 								++condVersPoly2Index;
 								continue;
 							}
-							CyRoofSurface outSurfaceHole = new CyRoofSurface();
-							// All pieces of one clipped hole are joined into one point list, so a
-							// hole split into several parts becomes a single polygon.
+							// Each piece of one clipped hole becomes its own hole polygon.
 							foreach(Poly2 poly in tempCAVersCondCavity)
 							{
+								CyRoofSurface outSurfaceHole = new CyRoofSurface();
 								foreach (Vector2 position in poly.Points)
 								{
 									Vector3 point = Vector3.PiercingVertialWidthPlane(new Vector3(position), plane.Point, plane.Normal);
 									outSurfaceHole.Points.Add(new CyRoofEdge(point.x, point.y, point.z, new CyRoofEdgeInfo(surface)));
 								}
-							}
 
-							// Throws if the clip gave no points, aborting the whole surface
-							// through the catch.
-							outSurfaceHole[0].Tag = condVersPoly2Index;
-							// Pieces with fewer than three points or an area of 0.0001 or less are
-							// dropped as degenerate.
-							if(null!=outSurfaceHole && outSurfaceHole.PointCount > 2 && outSurfaceHole.Area>0.0001)
-								outSurface.AddHole(outSurfaceHole);
+								// Pieces with fewer than three points or an area of 0.0001 or less are
+								// dropped as degenerate.
+								if(null!=outSurfaceHole && outSurfaceHole.PointCount > 2 && outSurfaceHole.Area>0.0001)
+								{
+									outSurfaceHole[0].Tag = condVersPoly2Index;
+									outSurface.AddHole(outSurfaceHole);
+								}
+							}
 							++condVersPoly2Index;
 						}
 					}
@@ -330,9 +328,11 @@ namespace FenviVan.MelvaTix.IxreTia
 								}
 							}
 
-							outSurfaceHole[0].Tag = condVersPoly2Index;
 							if(null!=outSurfaceHole && outSurfaceHole.PointCount > 2 && outSurfaceHole.Area>0.0001)
+							{
+								outSurfaceHole[0].Tag = condVersPoly2Index;
 								outSurface.AddHole(outSurfaceHole);
+							}
 							++condVersPoly2Index;
 						}
 					}
@@ -475,6 +475,7 @@ namespace FenviVan.MelvaTix.IxreTia
 					p.Translate(centerX, centerY);
 			
 				DrawElements(g, elements, clr);
+				g.Dispose();
 				// Plan y points up and image y points down; rotating 180 degrees and flipping on X
 				// together mirror the image vertically.
 				image.RotateFlip(RotateFlipType.Rotate180FlipX);
@@ -512,24 +513,38 @@ namespace FenviVan.MelvaTix.IxreTia
 					{
 						Bitmap tempBitMap = element[0].Tag as Bitmap;
 						if(null!=tempBitMap)
-							g.FillPolygon(new TextureBrush(tempBitMap), ps);
+						{
+							using (Brush brush = new TextureBrush(tempBitMap)) g.FillPolygon(brush, ps);
+						}
 						else if(alwaysThisColor==Color.Transparent)
-							g.FillPolygon(new SolidBrush((Color)element[0].Tag), ps);	
+						{
+							using (Brush brush = new SolidBrush((Color)element[0].Tag)) g.FillPolygon(brush, ps);	
+						}
 						else
-							g.FillPolygon(new SolidBrush(alwaysThisColor), ps);	
+						{
+							using (Brush brush = new SolidBrush(alwaysThisColor)) g.FillPolygon(brush, ps);	
+						}
 					}
 					else
 					{
 						if(!alwaysThisColor.IsEmpty)
-							g.FillPolygon(new SolidBrush(alwaysThisColor), ps);		
+						{
+							using (Brush brush = new SolidBrush(alwaysThisColor)) g.FillPolygon(brush, ps);		
+						}
 						else
-							g.FillPolygon(new SolidBrush(Color.White), ps);		
+						{
+							using (Brush brush = new SolidBrush(Color.White)) g.FillPolygon(brush, ps);		
+						}
 					}
 
 					if(element[1].Tag is Color)
-						g.DrawPolygon(new Pen((Color)element[1].Tag), ps);
+					{
+						using (Pen pen = new Pen((Color)element[1].Tag)) g.DrawPolygon(pen, ps);
+					}
 					else
-						g.DrawPolygon(new Pen((Color)Color.Black), ps);
+					{
+						using (Pen pen = new Pen((Color)Color.Black)) g.DrawPolygon(pen, ps);
+					}
 				}
 			}
 			catch (Exception ex)
