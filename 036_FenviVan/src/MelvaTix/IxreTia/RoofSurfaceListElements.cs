@@ -34,23 +34,30 @@ namespace FenviVan.MelvaTix.IxreTia
             try
             {
                 ArrayList values = new ArrayList();
+                surfaces = new List<ValueSurStory>();
 
                 int jj = 0;
                 foreach (BaseRoofShape aecRoof in roof)
                 {
                     // jj numbers roofs across the whole collection, while ii starts at 1 again for
                     // each roof, so dormer names repeat between roofs.
-                    values.Add(GetRoofSurfaceList(aecRoof, jj));
+                    ValueSurRoof roofValue = GetRoofSurfaceList(aecRoof, jj);
+                    if (roofValue != null)
+                    {
+                        values.Add(roofValue);
+                    }
 
                     //Dormer
                     BaseObjectCollList dormers = aecRoof.FindChildren(typeof(BaseDormerShape), true);
                     int ii = 0;
                     foreach (BaseDormerShape dormer in dormers)
                     {
-                        // A failing element returns null, and the grouping below then throws on
-                        // roof.story, so a single failure makes the whole call return an empty
-                        // list.
-                        values.Add(GetRoofSurfaceList(dormer, ii));
+                        // A failing element returns null and is left out of the list.
+                        ValueSurRoof dormerValue = GetRoofSurfaceList(dormer, ii);
+                        if (dormerValue != null)
+                        {
+                            values.Add(dormerValue);
+                        }
                         ii++;
                     }
                     jj++;
@@ -66,8 +73,7 @@ namespace FenviVan.MelvaTix.IxreTia
                     }
                 }
                 
-                // surfaces is a field and is never cleared, so a second call on the same instance
-                // adds the stories again.
+                // surfaces is a field and is rebuilt at the start of each call.
                 foreach (ValueSurStory story in surfaces)
                 {
                     foreach (ValueSurRoof roof in values)
@@ -137,8 +143,10 @@ namespace FenviVan.MelvaTix.IxreTia
                 var polyList = ComputeInsideOutsideLivKocArea(roofElement, polygonsStory, eFinishRoofSurfaceTyp.claddingArea);
 
                 int surface = 0;
+                int polyIndex = -1;
                 foreach (CyRoofSurface side in (Poly3List)polyList[0])
                 {
+                    polyIndex++;
                     if (!side.Crease.IsVerge)
                     {
                         // Both lists are rebuilt for every non-verge face although they do not
@@ -160,10 +168,9 @@ namespace FenviVan.MelvaTix.IxreTia
                         ValueSurCommon value = new ValueSurCommon(name);
                         value.valCompArea = ((Poly3)side).Area;
                         // AInside and AOutside hold one Poly3List per model roof polygon, verges
-                        // included, while surface only counts non-verge faces; the index lines up
-                        // with side only while no verge comes before it in polyList[0].
-                        value.valInnrArea = GetInsideOutsideLivKocArea((Poly3List)AInside[surface]);
-                        value.valOutrArea = GetInsideOutsideLivKocArea((Poly3List)AOutside[surface]);
+                        // included, so they are indexed by the polygon's position in polyList[0].
+                        value.valInnrArea = GetInsideOutsideLivKocArea((Poly3List)AInside[polyIndex]);
+                        value.valOutrArea = GetInsideOutsideLivKocArea((Poly3List)AOutside[polyIndex]);
                         value.parent = nameRoofDormer;
 
                         Poly2List sideMainView2D = ConvertPoly2ListToColor(ConvertPoly3ListToPoly2List((Poly3List)polyList[0]), Color.LightGray, Color.Gray);
@@ -180,8 +187,8 @@ namespace FenviVan.MelvaTix.IxreTia
                         Bitmap CompArea = RoofSurfaceListData.DrawIt(surface2D, Color.Red, 64, 64);
                         value.BitmapCompArea(CompArea);
 
-                        Poly2List areaInside2D = ConvertPoly3ListToPoly2List((Poly3List)AInside[surface]);
-                        Poly2List areaOutside2D = ConvertPoly3ListToPoly2List((Poly3List)AOutside[surface]);
+                        Poly2List areaInside2D = ConvertPoly3ListToPoly2List((Poly3List)AInside[polyIndex]);
+                        Poly2List areaOutside2D = ConvertPoly3ListToPoly2List((Poly3List)AOutside[polyIndex]);
 
                         Poly2List areaOut = ConvertPoly2ListToColor(areaInside2D, Color.White, Color.DarkGray);
                         areaOut.AddRange(ConvertPoly2ListToColor(areaOutside2D, Color.LightSkyBlue));
@@ -203,8 +210,8 @@ namespace FenviVan.MelvaTix.IxreTia
                                 // The opening counter is only a match for the tag if no hole of
                                 // this face was dropped for having fewer than three points; a
                                 // dropped hole shifts later indices by one.
-                                valueHole.valInnrArea = GetInsideOutsideLivKocArea((Poly3List)AInside[surface], skartch);
-                                valueHole.valOutrArea = GetInsideOutsideLivKocArea((Poly3List)AOutside[surface], skartch);
+                                valueHole.valInnrArea = GetInsideOutsideLivKocArea((Poly3List)AInside[polyIndex], skartch);
+                                valueHole.valOutrArea = GetInsideOutsideLivKocArea((Poly3List)AOutside[polyIndex], skartch);
                                 valueHole.parent = name;
 
                                 Poly2List hole2D = new Poly2List();
