@@ -190,6 +190,7 @@ namespace FenviVan.MelvaTix.IxreTia
 			{
 				this.Text = ResourceHelper.GetString("strRoofSurfaceList");
 				ArrayList roofSurItemColl = new ArrayList();
+				this.ultraListView.Items.Clear();
 
 				int i = 1;
 
