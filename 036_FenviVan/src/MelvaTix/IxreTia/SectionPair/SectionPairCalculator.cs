@@ -92,7 +92,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 				mSecRight.OppoSection = mSecLeft;
 			}
 			mCeilingHeight = source.mCeilingHeight;
-			mDormerOffset = source.mDormerOffset.Clone() as Vector2;
+			mDormerOffset = source.mDormerOffset == null ? null : source.mDormerOffset.Clone() as Vector2;
 			mSetStandards = source.mSetStandards;
 			mSectionExchanged = source.mSectionExchanged;
 		}
@@ -213,7 +213,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 				middleBorderOvrd.Points.Add(
 					 new Vector2(aboveP2.x, (aboveP2.y - downP2.y) / 2 + 0.5));
 				middleBorderOvrd.Points.Add(
-					 new Vector2(aboveP2.x, (aboveP2.y - downP2.y) / 2 + 0.5));
+					 new Vector2(aboveP2.x, (aboveP2.y - downP2.y) / 2 - 0.5));
 				PairMath.MirroringHor(sec.Mirroring, sec.MirrorPosition, middleBorderOvrd);
 				DrawPrimitive(middleBorderOvrd, Color.Red, 1, PenStyle.Dot, false);
 
@@ -276,7 +276,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 					return;
 				double measureFaktor = PairMath.GetMeasureFaktor(xmax);
 				Line2 measSample = new Line2(new Vector2(xOffset, 0), new Vector2(xmax + xOffset, 0));
-                PairMath.DrawMeasureLength(sketchDynamic, measSample, -1.4 * measureFaktor, false, mSecLeft.Tag as CyUserDialogPage);
+                PairMath.DrawMeasureLength(sketchDynamic, measSample, -1.4 * measureFaktor, false, (mSecLeft != null ? mSecLeft.Tag : mSecRight.Tag) as CyUserDialogPage);
 
 				if (mSecLeft != null)
 				{
@@ -961,7 +961,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 
 			try
 			{
-				Elements.Roof.BaseRoofSection clonedSection = mTheRoofBuffer.FindRoofSection(mSecLeft.BaseObjectReference);
+				Elements.Roof.BaseRoofSection clonedSection = mTheRoofBuffer.FindRoofSection((mSecLeft != null ? mSecLeft : mSecRight).BaseObjectReference);
 
 				if (clonedSection == null)
 					return hipWidth;
