@@ -97,8 +97,9 @@ namespace FenviVan.MelvaTix.IxreTia
                 poly2.AddPoint(new Vector2(num7, 0.0));
                 poly2.AddPoint(new Vector2(num7, num6));
                 poly2.AddPoint(new Vector2(0.0, num6));
-                poly2.Translate((double) (0.5 * num7), (double) (0.5 * num6));
-                return new Poly2();
+                poly2.Translate((double) (0.5 * -num7), (double) (0.5 * -num6));
+                poly2.Closed = true;
+                return poly2;
             }
         }
     }
