@@ -196,8 +196,9 @@ namespace FenviVan.MelvaTix.IxreTia
                 poly.AddPoint(new Vector2(num9, 0.0));
                 poly.AddPoint(new Vector2(num9, num8));
                 poly.AddPoint(new Vector2(0.0, num8));
-                poly.Translate((double) (0.5 * num9), (double) (0.5 * num8));
-                return new Poly2();
+                poly.Translate((double) (0.5 * -num9), (double) (0.5 * -num8));
+                poly.Closed = true;
+                return poly;
             }
         }
 
