@@ -118,8 +118,9 @@ namespace FenviVan.MelvaTix.IxreTia
             }
             catch (Exception ex)
             {
-                // Errors are only logged, so the table can be left partly filled.
+                // Errors are logged and passed on, so a partly filled table is never written.
                 Logging.Log(this, ex.StackTrace, LoggingType.Error);
+                throw;
             }
         }
 
