@@ -147,8 +147,9 @@ namespace FenviVan.MelvaTix.IxreTia
 				}
 				// The preview is modal, so this call does not return until the dialog is closed.
 				if (preview) {
-					WoodenPartListPreviewDlg dlg = new WoodenPartListPreviewDlg(list_story);
-					dlg.ShowDialog();
+					using (WoodenPartListPreviewDlg dlg = new WoodenPartListPreviewDlg(list_story)) {
+						dlg.ShowDialog();
+					}
 				}
 				return true;
 			} catch (Exception e) {
