@@ -115,7 +115,7 @@ namespace FenviVan.MelvaTix.IxreTia
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.Error);
+                Logging.Log(this, ex.ToString(), LoggingType.Error);
                 return null;
             }
         }
@@ -225,6 +225,7 @@ namespace FenviVan.MelvaTix.IxreTia
                         foreach (WoodenListBeam beam in mat.beams)
                         {
                             beam.position = currentPositioNumber;
+                            beam.part.PosNumber = currentPositioNumber;
                             // Every node merged into this part gets TLIST_POS. Nodes whose Tag is
                             // not an AECNcNodeElement are skipped.
                             foreach (NcNode node in beam.part.NodeRefList)
