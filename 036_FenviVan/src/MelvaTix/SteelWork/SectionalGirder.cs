@@ -786,8 +786,8 @@ namespace FenviVan.MelvaTix.SteelWork
 
         int i;
 
-        // d is the web height outside h1. It sets where the web inner corner centres c3 and c4 sit
-        // along the web.
+        // d is the web height outside h1. The web inner corner centres c3 and c4 sit one flange
+        // thickness plus one fillet radius from the outer faces.
         double d = H - H1;
         double wd = W - R;
         double td = T - R;
@@ -799,8 +799,8 @@ namespace FenviVan.MelvaTix.SteelWork
         {
           Vector2 c1 = new Vector2(-S1 + wd, -H + td);
           Vector2 c2 = new Vector2(S1 - wd, H - td);
-          Vector2 c3 = new Vector2(S1 + T2, -H + d);
-          Vector2 c4 = new Vector2(-S1 - T2, H - d);
+          Vector2 c3 = new Vector2(S1 + T2, -H + T + T2);
+          Vector2 c4 = new Vector2(-S1 - T2, H - T - T2);
 
           double theta = Math.PI * 0.5;
           theta /= segments;
@@ -832,7 +832,7 @@ namespace FenviVan.MelvaTix.SteelWork
           foreach (Vector2 v in SurfaceList)
             poly.Points.Add(new Vector2(c3.x - v.y, c3.y - v.x));
 
-          poly.Points.Add(new Vector2(S1, -H + d));
+          poly.Points.Add(new Vector2(S1, -H + T + T2));
           poly.Points.Add(new Vector2(S1, H));
           poly.Points.Add(new Vector2(S1 - W, H));
           poly.Points.Add(new Vector2(S1 - W, H - T + R));
@@ -999,8 +999,8 @@ namespace FenviVan.MelvaTix.SteelWork
         // returns null.
         double D = vals[0] * 0.001;
         double S = vals[1] * 0.001;
-        // D2 = D - S is used as the inner diameter, so the radius r2 used below is (D - S) / 2.
-        double D2 = D - S;
+        // D2 = D - 2S is used as the inner diameter, so the radius r2 used below is (D - 2S) / 2.
+        double D2 = D - 2.0 * S;
 
         // The circle gets four segments per quarter, with a floor of three points so a zero or
         // negative count still gives a triangle rather than an empty polygon. For example,
@@ -1073,7 +1073,7 @@ namespace FenviVan.MelvaTix.SteelWork
         if (model[0] == 'w')
         {
           T = 1.5 * D;
-          T2 = D;
+          T2 = 0.5 * D;
         }
         else
         {
