@@ -781,9 +781,9 @@ namespace FenviVan.MelvaTix.Tools
 
                         if (FlagSet.AnyFlagsSet(flags, CursorMulti3DFlags.beamArrowOnEnd))
                         {
-                            // beamArrowLen is declared outside the loop. Once it has been shrunk
-                            // for a short beam, every later beam in the list keeps the shorter
-                            // arrow.
+                            // beamArrowLen is declared outside the loop, so it is reset for each
+                            // beam before the shrink check.
+                            beamArrowLen = 0.2;
                             if (beamArrowLen > (BeamLength + 0.1))
                             {
                                 beamArrowLen = 0.3*BeamLength;
@@ -870,8 +870,9 @@ namespace FenviVan.MelvaTix.Tools
 
                 if (FlagSet.AnyFlagsSet(flags, CursorMulti3DFlags.beamArrowOnEnd))
                 {
-                    // beamArrowLen is declared outside the loop. Once it has been shrunk for a
-                    // short beam, every later beam in the list keeps the shorter arrow.
+                    // beamArrowLen is declared outside the loop, so it is reset for each beam
+                    // before the shrink check.
+                    beamArrowLen = 0.2;
                     if (beamArrowLen > (BeamLength + 0.1))
                     {
                         beamArrowLen = 0.3*BeamLength;
