@@ -35,7 +35,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.HouseLapJoints
 
                 // A width B or length L of zero gives a term like &DSize*(&L==0)+&L, so the brick
                 // falls back to DSize. With L = 0.08 the term stays 0.08.
-                SolidBrick brick = new SolidBrick(m_CncStruct, "BRICK", "&DSize", "&DSize,&DSize*(&L==0)+&L", "&DSize*(&B==0)+&B");
+                SolidBrick brick = new SolidBrick(m_CncStruct, "BRICK", "&DSize", "&DSize*(&L==0)+&L", "&DSize*(&B==0)+&B");
                 // The movements apply in list order: centre on DSize, shift by depth T, turn by
                 // 90-Wi, centre on the beam width WY, then mirror.
                 brick.Movements.Add(new NcMovementTranslation("-&DSize*0.5", "0", "0"));
