@@ -38,10 +38,10 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LogJoinery
 					NcNode_Diff1.Solids.Add(SolidBrick_1);
 
 
-					// The bottom block is subtracted from the top block, so the cut is the result
-					// of their difference and not their union.
+					// The bottom block is unioned onto the top block, so the cut is the result of
+					// their union.
 					SolidBrick SolidBrick_2 = new SolidBrick(NcNode_Diff1, "BRICK", "&B",  "3*&Wy", "2*&Tu");
-						SolidBrick_2.BooleanOperation = eBooleanOperation.subtract;
+						SolidBrick_2.BooleanOperation = eBooleanOperation.eUnion;
 					NcNode_Diff1.Solids.Add(SolidBrick_2);
 				
 
