@@ -56,7 +56,10 @@ namespace FenviVan.MiviLio.NcStruct.CAM.MortiseTenon
 
 				return NcNode_0;
 			}
-			catch{;}
+			catch(System.Exception ex)
+			{
+				Torvolio.PrilaZo.Logging.Log(this, ex);
+			}
 
 			return null;
 		}
