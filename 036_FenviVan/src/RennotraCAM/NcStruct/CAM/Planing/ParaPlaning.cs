@@ -120,7 +120,11 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Planing
                 //------------------------------------------------------------
                 return root;
             }
-            catch { return null; }
+            catch (System.Exception ex)
+            {
+                Torvolio.PrilaZo.Logging.Log(this, ex);
+                return null;
+            }
         }
     }
 }
