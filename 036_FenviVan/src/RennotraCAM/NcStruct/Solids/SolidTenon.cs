@@ -112,6 +112,7 @@ namespace FenviVan.MiviLio.NcStruct.Solids
                     double r = lx;
                     double phi = dAngle;
                     double br = wy - r;
+                    poly.Points.Add(new Vector3(lx, br, -hz));
                     for (int i = 1; i < cntSegs; i++)
                     {
                         poly.Points.Add(new Vector3(r * Math.Cos(phi),
