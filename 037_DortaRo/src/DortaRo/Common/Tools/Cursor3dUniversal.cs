@@ -215,13 +215,17 @@ namespace DortaRo.Common.Tools
                 if (BaseRoofSurface != null)
                 {
                     BaseRoofShape BaseRoofShape = BaseRoofSurface.FindParent(typeof(BaseRoofShape)) as BaseRoofShape;
-                    if (BaseRoofShape != null)
+                    if (BaseRoofShape != null && theTool.GlobalRoofSurfacesRep != null)
                     {
-                        // This loop needs GlobalRoofSurfacesRep to be set and every entry's roof
-                        // surface to be tagged with a BaseRoofSurface.
+                        // Entries whose roof surface is not tagged with a BaseRoofSurface are
+                        // skipped.
                         foreach (RepRoofSurface surfRep in theTool.GlobalRoofSurfacesRep)
                         {
                             BaseRoofSurface surface = ((surfRep.roofSurface).Tag as BaseRoofSurface);
+                            if (surface == null)
+                            {
+                                continue;
+                            }
                             BaseRoofShape surfBaseRoofShape = surface.FindParent(typeof(BaseRoofShape)) as BaseRoofShape;
                             if (BaseRoofShape == surfBaseRoofShape)
                             {
@@ -831,8 +835,9 @@ namespace DortaRo.Common.Tools
                         if (FlagSet.AnyFlagsSet(cursorFlags, Cursor3dUniversalFlags.barEleArrowOnEnd))
                         {
 
-                            // arrowLength is declared outside the loop, so once one short axis
-                            // shrinks it, later axes keep the shrunken value.
+                            // arrowLength starts from the 0.2 default for each axis, so a short
+                            // axis does not shrink the arrows of later axes.
+                            arrowLength = 0.2;
                             if (arrowLength > length + 0.1)
                             {
                                 arrowLength = 0.3 * length;
@@ -918,6 +923,7 @@ namespace DortaRo.Common.Tools
                 if (FlagSet.AnyFlagsSet(cursorFlags, Cursor3dUniversalFlags.barEleArrowOnEnd))
                 {
 
+                    arrowLength = 0.2;
                     if (arrowLength > length + 0.1)
                     {
                         arrowLength = 0.3 * length;
