@@ -587,9 +587,10 @@ namespace DortaRo.Common.Tools.Roof
             else
             {
               // A surface without a roof crease sends the tool back to step 0 so the user can pick
-              // another surface. The reference plane set above stays in place, though, so a later
-              // click no longer comes back into this branch.
+              // another surface. The reference plane set above is cleared, so a later click comes
+              // back into this branch.
               this._roofVergeToolMode = 0;
+              this.Referenceplane = null;
               return Result.ok;
             }
           }
