@@ -497,8 +497,8 @@ namespace DortaRo.Common.Tools
                             }
                             // When projection is requested, the loop stops at the first edge that
                             // could be converted, and a failed projection returns the unprojected
-                            // edge. When projection is not requested, the loop keeps going, so the
-                            // last edge snap wins.
+                            // edge. When projection is not requested, the loop also stops at the
+                            // first converted edge and returns it unprojected.
                             if (edgeData != null && doProjectToRefPlane)
                             {
                                 Line3 ns = GetEdgeOnPlane(this, edgeData);
@@ -510,6 +510,8 @@ namespace DortaRo.Common.Tools
                                     break;
                                 }
                             }
+                            if (edgeData != null)
+                                break;
                         }
                     }
                 }
@@ -740,9 +742,9 @@ namespace DortaRo.Common.Tools
                                                 Vector3 paraCurrentPoint, Vector3 paraTargetPoint)
         {
             CursorSnap(viewMap, paraSnapInfo, paraCurrentPoint, paraTargetPoint);
-            Vector3 pOld = new Vector3(paraCurrentPoint);
-            UpdateTargetPointOnRefPlane(viewMap, ref paraTargetPoint, snapInfo);
-            paraTargetPoint.CopyValuesFrom(pOld);
+            Vector3 pOld = paraTargetPoint;
+            UpdateTargetPointOnRefPlane(viewMap, ref paraTargetPoint, paraSnapInfo);
+            pOld.CopyValuesFrom(paraTargetPoint);
         }
         /// <summary>
         /// Moves the target point onto the reference plane and updates the roof surface under the
