@@ -177,10 +177,10 @@ namespace DortaRo.Elements.BarElements
 			axisPoints.Add(globalMatrix.MultPointX(0.0));
 			axisPoints.Add(globalMatrix.MultPointX(axisLen));
 
-			// The name is always set to the default bar name here, even when properties.Name is
-			// filled, unlike the other axis and matrix constructors. The beam node is still
-			// created with properties.Name.
-			this.BarProperties.Name = ResourceHelper.GetString("strBar");
+			// An empty name is replaced by the localized default bar name. A null name throws
+			// here.
+			if (properties.Name.Length < 1)
+				this.BarProperties.Name = ResourceHelper.GetString("strBar");
 
 			NcTree t = new NcTree();
 			this.Bough = t.Root.CreateBeamNode(true,
