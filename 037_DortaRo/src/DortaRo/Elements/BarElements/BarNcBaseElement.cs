@@ -821,7 +821,7 @@ namespace DortaRo.Elements.BarElements
                 // Fast path: the first property entry. If no BarNcBaseProperties is found at all,
                 // a default one is created and appended, so this getter never returns null but may
                 // change the property list.
-                BarNcBaseProperties prop = base.Properties[0] as BarNcBaseProperties;
+                BarNcBaseProperties prop = base.Properties.Count > 0 ? base.Properties[0] as BarNcBaseProperties : null;
                 if (prop != null)
                     return prop;
 
