@@ -81,10 +81,10 @@ namespace DortaRo.Elements.BarTools {
 				Vector3 localp1 = ReferenceplaneMatrixInvers.MultPoint(refEdge.p1);
 				Vector3 diff = ReferenceplaneMatrixInvers.MultPoint(refEdge.p2) - localp1;
 				Trace.WriteLine("LocalDir: " + diff.ToString());
-				// Swapping x and y and negating both gives a vector in the plane across the edge:
-				// a local edge direction (3, 1) yields (-1, -3) before normalising. A zero-length
+				// Swapping x and y and negating the new x gives a vector in the plane across the edge:
+				// a local edge direction (3, 1) yields (-1, 3) before normalising. A zero-length
 				// edge makes Normalize fail, which lands in the catch below.
-				Vector3 dirLoc = Vector3.Normalize(new Vector3(-diff.y, -diff.x, 0.0));
+				Vector3 dirLoc = Vector3.Normalize(new Vector3(-diff.y, diff.x, 0.0));
             
 				mPlumbDir = ReferenceplaneMatrix.MultNormalNotNormalize(dirLoc);
 			}
