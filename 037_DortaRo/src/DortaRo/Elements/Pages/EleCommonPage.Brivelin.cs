@@ -44,8 +44,10 @@ namespace DortaRo.Elements.Pages
         String remark = "";
         nc.Bough.Attributes.GetValue("Remark1", ref remark);
         textBoxRemark1.Text = remark;
+        remark = "";
         nc.Bough.Attributes.GetValue("Remark2", ref remark);
         textBoxRemark2.Text = remark;
+        remark = "";
         nc.Bough.Attributes.GetValue("Remark3", ref remark);
         textBoxRemark3.Text = remark;
         result = UpdateDialogDataResult.DialogUpdated;
