@@ -49,11 +49,10 @@ namespace DortaRo.Tools.BarElements
                 {
                     BaseRoofSurface currBaserroofSurface = ((Torvolio.CyRoof.Poly3W)((ToolSelectRoofSurfaces)resultingObject).CurrRoofSurface).Tag as BaseRoofSurface;
                     // crease, section and shape are read before the null check on the surface; a
-                    // null surface or crease throws here and is swallowed below, leaving the
-                    // cleared state.
-                    BaseRoofCrease crease = currBaserroofSurface.FindParent(typeof(BaseRoofCrease)) as BaseRoofCrease;
-                    BaseRoofSection section = crease.FindParent(typeof(BaseRoofSection)) as BaseRoofSection;
-                    BaseRoofShape shape = currBaserroofSurface.FindParent(typeof(BaseRoofShape)) as BaseRoofShape;
+                    // null surface or crease yields null for the later reads.
+                    BaseRoofCrease crease = currBaserroofSurface != null ? currBaserroofSurface.FindParent(typeof(BaseRoofCrease)) as BaseRoofCrease : null;
+                    BaseRoofSection section = crease != null ? crease.FindParent(typeof(BaseRoofSection)) as BaseRoofSection : null;
+                    BaseRoofShape shape = currBaserroofSurface != null ? currBaserroofSurface.FindParent(typeof(BaseRoofShape)) as BaseRoofShape : null;
                     if (currBaserroofSurface != null)
                     {
                         this.currAecElement = currBaserroofSurface;
@@ -146,9 +145,10 @@ namespace DortaRo.Tools.BarElements
 
                 BarBaseElement insertedRafter = base.InsertBar(lenXEditable, propsExList) as BarBaseElement;
 
-                if (insertedRafter != null)
+                if (insertedRafter != null && this.currRoofShape != null)
                 {
-                    // Parents the rafter to the roof shape so it belongs to that roof.
+                    // Parents the rafter to the roof shape so it belongs to that roof; without a
+                    // picked roof (bar from two points) the bar stays at the top level.
                     this.currRoofShape.AddChildElement(insertedRafter, false);
                 }
 
@@ -156,8 +156,10 @@ namespace DortaRo.Tools.BarElements
                 // by this value.
                 return null;
             }
-            catch
+            catch (System.Exception ex)
             {
+                // Logged, not rethrown: the calling TransferPoint must still reset its points.
+                Torvolio.PrilaZo.Logging.Log(this, "InsertBar", ex);
                 return null;
             }
             finally
