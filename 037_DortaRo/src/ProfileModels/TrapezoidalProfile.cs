@@ -161,10 +161,10 @@ namespace ProfileModels
 					// letzter Punkt muss im 'Nullpunkt' der Profilgeometrie liegen, d.h. auf der y-Achse:
 					//
 					double lastPointx = _midd.Points[_midd.Points.Count - 1].x;
-					// The offset starts at one pitch, not at zero. With the example's pitch of
-					// 0.19 and 10 segments, the copies start at x = 0.19, 0.38, … 1.90, and the
-					// right arm is placed at x = 2.09.
-					offset.x = lastPointx;
+					// The offset starts at zero. With the example's pitch of
+					// 0.19 and 10 segments, the copies start at x = 0, 0.19, … 1.71, and the
+					// right arm is placed at x = 1.90.
+					offset.x = 0;
 					// -----------------------------------------------------------------------
 					// Mittelteil: Standardelemente nach unten/unten verschoben!
 					// -----------------------------------------------------------------------
