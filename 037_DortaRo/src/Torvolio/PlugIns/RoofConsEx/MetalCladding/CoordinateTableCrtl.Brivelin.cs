@@ -110,18 +110,21 @@ namespace Torvolio.PlugIns.RoofConsEx.MetalCladding
 			resources.ApplyResources(this.Column1, "Column1");
 			this.Column1.Name = "Column1";
 			this.Column1.ReadOnly = true;
+			this.Column1.SortMode = System.Windows.Forms.DataGridViewColumnSortMode.NotSortable;
 			// 
 			// Column2
 			// 
 			this.Column2.FillWeight = 75F;
 			resources.ApplyResources(this.Column2, "Column2");
 			this.Column2.Name = "Column2";
+			this.Column2.SortMode = System.Windows.Forms.DataGridViewColumnSortMode.NotSortable;
 			// 
 			// Column3
 			// 
 			this.Column3.FillWeight = 75F;
 			resources.ApplyResources(this.Column3, "Column3");
 			this.Column3.Name = "Column3";
+			this.Column3.SortMode = System.Windows.Forms.DataGridViewColumnSortMode.NotSortable;
 			// 
 			// $this
 			// 
