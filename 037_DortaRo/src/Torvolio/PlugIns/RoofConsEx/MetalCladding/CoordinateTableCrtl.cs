@@ -175,7 +175,7 @@ namespace Torvolio.PlugIns.RoofConsEx.MetalCladding
 			DataGridView dataGrid = sender as DataGridView;
 			if( null == dataGrid ) return;
 
-			for( int pNo = 0; pNo < dataGrid.Rows.Count; pNo++ )
+			for( int pNo = 0; null != _coords && pNo < dataGrid.Rows.Count; pNo++ )
 			{
 				if( ( pNo ) > _coords.Count )
 				{
