@@ -165,8 +165,9 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
             }
             catch
             {
-                // Any exception reports Error. The guard flag is then left set, so later calls
-                // also return Error.
+                // Any exception reports Error. The guard flag is cleared so later calls run
+                // normally.
+                updatingDialogData = false;
                 return UpdateDialogDataResult.Error;
             }
         }
