@@ -74,6 +74,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
         /// </summary>
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
+            bool guardSetHere = false;
             try
             {
                 FenviVan.MelvaTix.Elements.Roof.RoofShapeProperties roofShapeProperties = Data as FenviVan.MelvaTix.Elements.Roof.RoofShapeProperties;
@@ -93,6 +94,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                     return UpdateDialogDataResult.Error;
                 }
                 updatingDialogData = true;
+                guardSetHere = true;
                 UpdateDialogDataResult result;
                 if (!updateDialogData)
                 {
@@ -138,7 +140,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                         foreach (RoofCrease roofCrease in roofSection.RoofCreases)
                         {
                             FenviVan.MelvaTix.IxreTia.Crease crease = roofCrease as FenviVan.MelvaTix.IxreTia.Crease;
-                            if (crease != null)
+                            if (crease != null && crease.StandingSeamCladding != null)
                             {
                                 crease.StandingSeamCladding.CopyValues(defaultCrease.StandingSeamCladding);
                             }
@@ -154,7 +156,11 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
             }
             catch
             {
-                // On an exception the guard flag stays set, so later calls keep returning Error.
+                // On an exception the guard flag is cleared if this call set it.
+                if (guardSetHere)
+                {
+                    updatingDialogData = false;
+                }
                 return UpdateDialogDataResult.Error;
             }
         }
