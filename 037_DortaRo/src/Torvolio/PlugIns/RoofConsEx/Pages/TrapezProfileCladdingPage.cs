@@ -122,16 +122,6 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                         if (props2 != null) props2.Create = false;
                         if (props3 != null) props3.Create = false;
                     }
-                    // The copy runs before the edits below are written into props, so every crease
-                    // gets the values the page loaded, not this edit; the crease settings lag one
-                    // apply behind the dialog.
-                    foreach (var section in data.RoofSections)
-                        foreach (var b in section.RoofCreases)
-                        {
-                            var crease2 = b as FenviVan.MelvaTix.IxreTia.Crease;
-                            if (crease2 != null)
-                                crease2.TrapezCladding.CopyValues(crease.TrapezCladding);
-                        }
 
                     props.Name = this.txtLettering.Text;
                     props.SegmentWidth = (this.numSegWidth.Value);
@@ -147,6 +137,16 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                     if (this.prvLineProps.LineProperties != null)
                         props.LineProps.CopyValuesFrom(this.prvLineProps.LineProperties);
 
+                    // The copy runs after the edits above are written into props, so every crease
+                    // gets the values of this edit.
+                    foreach (var section in data.RoofSections)
+                        foreach (var b in section.RoofCreases)
+                        {
+                            var crease2 = b as FenviVan.MelvaTix.IxreTia.Crease;
+                            if (crease2 != null)
+                                crease2.TrapezCladding.CopyValues(crease.TrapezCladding);
+                        }
+
                     res = UpdateDialogDataResult.UiData;
                 }
 
@@ -155,7 +155,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
 
                 // The flag is cleared before the limits are set, so if setting a MaxValue fires a
                 // change event that calls back here, the call is not blocked. Any exception above
-                // leaves the flag set, and every later call then returns NoChange.
+                // is caught below, where the flag is cleared as well.
                 updatingDialogData = false;
                 // The lower width may not exceed one segment, and the top width may not exceed the
                 // lower one; these limits are rebuilt from the current values on every call.
@@ -163,7 +163,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                 numWidthTop.MaxValue = numWidthLower.Value;
                 return res;
             }
-            catch { return UpdateDialogDataResult.NoChange; }
+            catch { updatingDialogData = false; return UpdateDialogDataResult.NoChange; }
         }
 
         private void TrapezProfileCladdingPage_Load(object sender, EventArgs e)
