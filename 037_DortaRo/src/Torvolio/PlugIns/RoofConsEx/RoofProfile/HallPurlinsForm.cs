@@ -402,30 +402,32 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile
         {
             try
             {
-                HallPurlinsForm dlg = new HallPurlinsForm(roofProps, roofSide, creaseIndex);
-                if (dlg.ShowDialog() == DialogResult.OK)
+                using (HallPurlinsForm dlg = new HallPurlinsForm(roofProps, roofSide, creaseIndex))
                 {
-                    Section sec = dlg.ChangedProfil;
-                    Section sec2Change = null;
-                    // roofSide is the caller's value here, so a negative side writes to the
-                    // default section, not to side 0.
-                    if (roofSide < 0)
+                    if (dlg.ShowDialog() == DialogResult.OK)
                     {
-                        sec2Change = roofProps.DefaultSection;
+                        Section sec = dlg.ChangedProfil;
+                        Section sec2Change = null;
+                        // roofSide is the caller's value here, so a negative side writes to the
+                        // default section, not to side 0.
+                        if (roofSide < 0)
+                        {
+                            sec2Change = roofProps.DefaultSection;
+                        }
+                        else
+                        {
+                            sec2Change = roofProps.RoofSections[roofSide] as Section;
+                        }
+                        for (int i = 0; i < sec.RoofCreases.Count; i++)
+                        {
+                            Crease crease = sec.RoofCreases[i] as Crease;
+                            Crease toChangeCreasee = sec2Change.RoofCreases[i] as Crease;
+                            toChangeCreasee.HallPurlins.CopyValues(crease.HallPurlins);
+                        }
+                        return true;
                     }
-                    else
-                    {
-                        sec2Change = roofProps.RoofSections[roofSide] as Section;
-                    }
-                    for (int i = 0; i < sec.RoofCreases.Count; i++)
-                    {
-                        Crease crease = sec.RoofCreases[i] as Crease;
-                        Crease toChangeCreasee = sec2Change.RoofCreases[i] as Crease;
-                        toChangeCreasee.HallPurlins.CopyValues(crease.HallPurlins);
-                    }
-                    return true;
+                    return false;
                 }
-                return false;
             }
             catch
             {
