@@ -205,6 +205,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
         }
 
         LineProperties lp = new LineProperties(LineStyle.Dash, BorderWidth, BorderColor);
+        lp.PenStyle = penStyle;
         HatchFillProperties hp = new HatchFillProperties(FillStyle.FillWithSolidColor, col);
         vPreView.AddPoly(poly, drawingPriority, Filled2DType.PolygonWithBorder, lp, hp);
       }
@@ -302,7 +303,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
       DrawObject(topMark, Color.Red, 1.0f, PenStyle.Dot, false, EDGE_BOLT_PRIO);
 
       middleMark.Points.Add(new Vector2(topRight.x, (topRight.y - bottomRight.y) / 2.0 + 0.5));
-      middleMark.Points.Add(new Vector2(topRight.x, (topRight.y - bottomRight.y) / 2.0 + 0.5));
+      middleMark.Points.Add(new Vector2(topRight.x, (topRight.y - bottomRight.y) / 2.0 - 0.5));
       PreviewGeometry.MirroringHor(sec.Mirroring, sec.MirrorPosition, middleMark);
       DrawObject(middleMark, Color.Red, 1.0f, PenStyle.Dot, false, EDGE_BOLT_PRIO);
 
@@ -426,7 +427,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
             {
               if (!vSectionLeft.RoofCreases[0].IsVerge)
               {
-                double xpos = -vSectionLeft.RoofCreases[0].Overhang - 0.5;
+                double xpos = xOffset - vSectionLeft.RoofCreases[0].Overhang - 0.5;
                 double ypos = vSectionLeft.RoofCreases[0].Height;
                 PreviewGeometry.DrawMeasureHeight(vPreView, new Vector2(xpos, ypos), 0.25, true, false, eMoveDirection.Left);
               }
@@ -592,8 +593,8 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
         tpPoly = tp.CreateTiePiecePoly(sec.MirrorPosition, sec.Mirroring,
           tpDrillHoles, rafDrillHoles, purlinHoles);
 
-        if (tp.Location == eTiePieceLocation.BeforePurlin ||
-          tp.Location == eTiePieceLocation.InterIfFound &&
+        if ((tp.Location == eTiePieceLocation.BeforePurlin ||
+          tp.Location == eTiePieceLocation.InterIfFound) &&
           tp.PurlinIndex > -1)
         {
           TemplatePurlin purlin = null;
@@ -601,8 +602,8 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
           Poly2Ex purlinPoly = null;
           Poly2 busyArea = null;
 
-          // A purlin index of -1 would fail here for a BeforePurlin tie piece. The && binds
-          // tighter than ||, so the index check guards only InterIfFound.
+          // The index check above guards both locations, so a purlin index of -1 does not
+          // reach here.
           purlin = cr.Purlins[tp.PurlinIndex];
           Poly2 pp = cr.GetPurlinPoly(purlin, cr, false);
           PreviewGeometry.MirroringHor(
@@ -1078,6 +1079,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
         wallPoly3.Points.Add(new Vector2(wallWidth, wallHeight ));
         wallPoly3.Points.Add(new Vector2(wallWidth, 0.0));
         wallPoly3.Closed = false;
+        PreviewGeometry.MirroringHor(sec.Mirroring, sec.MirrorPosition, wallPoly3);
         wallPoly3.Translate(0.0, -vWallOffset - wallHeight);
         DrawWall(wallPoly3, transparent, wallWidth);
       }
