@@ -505,7 +505,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile
       if (line1 != null) {
         double x = Util.Cos(m_currCrease.Pitch)*-CurrCrease.Battens.FirstLathingDistance;
         double y = Util.Sin(m_currCrease.Pitch)*-CurrCrease.Battens.FirstLathingDistance;
-        var line5 = new Line2(new Vector2(line1.Points[0].x+ PreviewGeometry.MirroringHor(false, 0, x) , line1.Points[0].y + y), new Vector2(line1.Points[0]));
+        var line5 = new Line2(new Vector2(line1.Points[0].x+ PreviewGeometry.MirroringHor(CurrSection.Mirroring, 0, x) , line1.Points[0].y + y), new Vector2(line1.Points[0]));
         AddMeasure(line5);
       }
     }
@@ -596,10 +596,10 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile
         else {                                          // fixer Lattenabstand
           // With a fixed spacing the count sets the spacing instead: LathingDistance =
           // ComputeDivisionLenght() / NumBricks. Example: 4.2 / 12 = 0.35. The entry is only taken
-          // while the stored NumBricks is above zero. Otherwise the reload below puts the stored
-          // count back into the field.
+          // while the stored NumBricks and the entered count are both above zero. Otherwise the
+          // reload below puts the stored count back into the field.
           if ((long)(numNumBricks.Value - 2) != m_currCrease.Battens.NumBricks)
-            if (m_currCrease.Battens.NumBricks > 0) {
+            if (m_currCrease.Battens.NumBricks > 0 && (long)(numNumBricks.Value - 2) > 0) {
               m_currCrease.Battens.NumBricks = (int)(numNumBricks.Value - 2);
               m_currCrease.Battens.LathingDistance = m_currCrease.Battens.ComputeDivisionLenght() / (double)m_currCrease.Battens.NumBricks;
               // FixLathingDistance and the field get the rounded spacing. LathingDistance keeps
@@ -992,7 +992,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile
       // SectionWidth, are not carried over. Cancel and any exception both return false.
       try
       {
-        var dlg = new RoofBattensForm(currSurface, roofProps, obj_index, crease_index);
+        using (var dlg = new RoofBattensForm(currSurface, roofProps, obj_index, crease_index))
         if (dlg.ShowDialog() == DialogResult.OK) {
           Section changedProfile = dlg.ChangedProfil;
           Section staProfile = null;
@@ -1026,7 +1026,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile
       // Works like the roof version, but the sections are taken from the dormer properties.
       try
       {
-        var dlg = new RoofBattensForm(currSurface, dormerProps, obj_index, crease_index);
+        using (var dlg = new RoofBattensForm(currSurface, dormerProps, obj_index, crease_index))
         if (dlg.ShowDialog() == DialogResult.OK) {
           Section changedProfile = dlg.ChangedProfil;
           Section staProfile = null;
