@@ -103,7 +103,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools {
 
     /// <summary>
     /// Builds the roof and inserts it together with the given walls, if any, with views disabled.
-    /// Any failure is swallowed, so a failed insert leaves the document without the roof.
+    /// Any failure is shown to the user, and a failed insert leaves the document without the roof.
     /// </summary>
     private static void CreateAndInsertRoof(
       Document doc, BFoil foil, Poly3 poly3,
@@ -159,7 +159,9 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools {
 
         #endregion
       }
-      catch { }
+      catch (Exception ex) {
+        System.Windows.Forms.MessageBox.Show(ex.Message, undoText);
+      }
       finally {
         #region Disable-all-ViewMans endet
 
