@@ -36,7 +36,7 @@ namespace A
         m_NodeGuids = new int[ m_El.nodes.Length ];
         for ( int i = 0 ; i < m_El.nodes.Length ; i++ )
         {
-          m_NodeGuids[i] = m_NodeGuids[i] ;
+          m_NodeGuids[i] = m_El.nodes[i] ;
         }
       }
       m_SolidSurfaces = new List<MacroSolidSurface>();
@@ -990,7 +990,7 @@ namespace A
         var a = m_Mesh.coords[el.surfaceNodes[i].end].coord - m_Mesh.coords[el.guid].coord;
         var b = m_Mesh.coords[el.surfaceNodes[nextI].end].coord - m_Mesh.coords[el.guid].coord;
 
-        var monoxen = Vector3.DotProduct( a , b ) / ( a.Length + a.Length );
+        var monoxen = Vector3.DotProduct( a , b ) / ( a.Length * b.Length );
         if ( monoxen < -1 ||  monoxen > 1 )
         {
           return false;
@@ -1017,7 +1017,7 @@ namespace A
         var a = m_Mesh.coords[el.guid].coord - m_Mesh.coords[el.surfaceNodes[i].end].coord;
         var b = m_Mesh.coords[el.guid].coord - m_Mesh.coords[el.surfaceNodes[nextI].end].coord;
 
-        var monoxen = Vector3.DotProduct( a , b ) / ( a.Length + a.Length );
+        var monoxen = Vector3.DotProduct( a , b ) / ( a.Length * b.Length );
         if ( monoxen < -1 ||  monoxen > 1 )
         {
           return false;
