@@ -75,8 +75,15 @@ namespace A
 					return new BBox2();
 				if (polygon.ContourCount == 1)
 					return GetContour(0).GetBBox();
-				// With two or more contours no box is built, so callers get null.
-				return null;
+				// With two or more contours the box is built over the points of every contour.
+				Poly2 all = new Poly2();
+				for (int index = 0; index < polygon.ContourCount; ++index)
+				{
+					Poly2 contour = GetContour(index);
+					for (int point = 0; point < contour.PointCount; ++point)
+						all.Points.Add(contour.Points[point]);
+				}
+				return all.GetBBox();
 			}
 		}
 
@@ -142,11 +149,11 @@ namespace A
 			}
 			else
 			{
-				// A second point replaces the first duplicate; because the third slot still equals
-				// the first, it is written too. Later points are appended.
+				// A second point replaces the first duplicate and a third point the second
+				// duplicate. Later points are appended.
 				if (polygon.Contours[0].Points[0] == polygon.Contours[0].Points[1])
 					polygon.Contours[0].Points[1] = point;
-				if (polygon.Contours[0].Points[0] == polygon.Contours[0].Points[2])
+				else if (polygon.Contours[0].Points[0] == polygon.Contours[0].Points[2])
 				{
 					polygon.Contours[0].Points[2] = point;
 				}
