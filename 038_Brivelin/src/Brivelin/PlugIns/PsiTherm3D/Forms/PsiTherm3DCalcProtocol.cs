@@ -69,11 +69,22 @@ namespace Brivelin.PlugIns.PsiTherm3D.Forms
 		{
 			try
 			{
-				PerformFEMCalculation(e);
+				if(PerformFEMCalculation(e) == false && e.Cancel == false)
+				{
+					if(worker.CancellationPending)
+					{
+						e.Cancel	= true;
+					}
+					else
+					{
+						throw new InvalidOperationException("FEM calculation failed.");
+					}
+				}
 			}
-			catch
+			catch(Exception)
 			{
-				// nothing
+				// passed on to RunWorkerCompleted
+				throw;
 			}
 		}
 
@@ -707,8 +718,9 @@ namespace Brivelin.PlugIns.PsiTherm3D.Forms
 						sr.Dispose();
 					}
 				}
-				catch
+				catch(Exception exBound)
 				{
+					heatConduction3D.Excepion	= exBound;
 					return false;
 				}
 
