@@ -139,7 +139,8 @@ namespace Brivelin.PlugIns.PsiTherm3D.MathTools.VisibleSurfaceDetection
 					// Each plan point is lifted straight up or down onto the plane, so the result
 					// keeps the plan outline.
 					projected = plane.Intersection(projected, projected + Vector3.unitZ);
-					poly.Points.Add(projected);
+					if (projected != null)
+						poly.Points.Add(projected);
 				}
 				poly.Closed = current.Closed;
 				polyEx.Contours.Add(poly);
@@ -248,16 +249,23 @@ namespace Brivelin.PlugIns.PsiTherm3D.MathTools.VisibleSurfaceDetection
 							// subtracted only once.
 							if (occluders.Count > 1)
 								occluders = ZAL.U(occluders);
+							List<Poly2Ex> remaining = new List<Poly2Ex> { current.projection };
 							foreach (Poly2Ex occluder in occluders)
 							{
-								List<Poly2Ex> remaining = ZAL.ady(ZAL.RLL.L, current.projection, occluder);
-								if (remaining != null && remaining.Count > 0)
+								List<Poly2Ex> next = new List<Poly2Ex>();
+								foreach (Poly2Ex piece in remaining)
 								{
-									foreach (Poly2Ex area in remaining)
+									List<Poly2Ex> cut = ZAL.ady(ZAL.RLL.L, piece, occluder);
+									if (cut != null && cut.Count > 0)
 									{
-										current.Owner.visibleAreas.Add(area);
+										next.AddRange(cut);
 									}
 								}
+								remaining = next;
+							}
+							foreach (Poly2Ex area in remaining)
+							{
+								current.Owner.visibleAreas.Add(area);
 							}
 						}
 						else
