@@ -78,7 +78,7 @@ namespace Brivelin.PlugIns.PsiTherm3D.Mesh
         /// <summary>
         /// Returns true when no face needed cleanup, with msol left null. Returns false when fewer
         /// than four faces survive, since four is the minimum for a closed polyhedron. With four or
-        /// more cleaned faces msol is still null when BeginFaces is called.
+        /// more cleaned faces msol is a new solid built from them.
         /// </summary>
         internal virtual bool CleanupSolid(out MacroSolid msol)
         {
@@ -94,6 +94,7 @@ namespace Brivelin.PlugIns.PsiTherm3D.Mesh
             {
                 return false;
             }
+            msol = new MacroSolid(parent);
             msol.BeginFaces();
             for (int i = 0; i < msfaces.Length; i++)
             {
@@ -574,8 +575,7 @@ namespace Brivelin.PlugIns.PsiTherm3D.Mesh
         }
 
         /// <summary>
-        /// Sums the face centers and then divides by the total face size from above, not by the
-        /// number of faces. Zero total size divides by zero.
+        /// Sums the face centers and then divides by the number of faces.
         /// </summary>
         public static Vector3 CalcCenter(MacroMesh mesh, MacroSolidSurface[] faces)
         {
@@ -585,7 +585,7 @@ namespace Brivelin.PlugIns.PsiTherm3D.Mesh
             {
                 center += face.GetCenter(mesh);
             }
-            center /= vol;
+            center /= faces.Length;
             return center;
         }
 
@@ -1174,8 +1174,8 @@ namespace Brivelin.PlugIns.PsiTherm3D.Mesh
 
         /// <summary>
         /// Repeatedly peels tetrahedra off a working copy of faces, for at most 100 rounds. It
-        /// succeeds once fewer than three faces remain. On failure, faceListRest is set to a new
-        /// empty list, so the caller's fallback has no faces to work on.
+        /// succeeds once fewer than three faces remain. On failure, faceListRest holds the faces
+        /// that the caller's fallback still has to split.
         /// </summary>
         protected bool CutUpBaseTetraeder2(MeshSuperElement meshEle, MacroSolidSurface[] faces, ref List<MacroSolidSurface> faceListRest, List<MacroBaseEle> cutUpList)
         {
@@ -1204,10 +1204,11 @@ namespace Brivelin.PlugIns.PsiTherm3D.Mesh
                 else
                 {
                     cutUpList.AddRange(mbel);
-                    faceListRest = new List<MacroSolidSurface>();
+                    faceListRest = fc;
                     return false;
                 }
             }
+            faceListRest = new List<MacroSolidSurface>(faces);
             return false;
         }
 
