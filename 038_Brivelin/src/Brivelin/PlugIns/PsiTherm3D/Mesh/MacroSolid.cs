@@ -414,7 +414,7 @@ namespace Brivelin.PlugIns.PsiTherm3D.Mesh
 			foreach(int ind in indexList)
 			{
 				double d = pl.GetDistanceToPoint(mesh.coords[ind].coord);
-				if (d > 1e-06) return false;
+				if (Math.Abs(d) > 1e-06) return false;
 			}
 			return true;
 		}
