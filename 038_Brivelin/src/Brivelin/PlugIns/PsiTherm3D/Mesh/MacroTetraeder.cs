@@ -297,11 +297,15 @@ namespace Brivelin.PlugIns.PsiTherm3D.Mesh
 			{
 				return false;
 			}
-			// t is not tested, so a hit behind the origin or beyond the end of the segment also
-			// counts.
+			// t is tested against 0 and 1, so a hit behind the origin or beyond the end of the
+			// segment does not count.
 			t = Vector3.DotProduct(e2, qvec);
 			Double fInvDet = 1 / det;
 			t *= fInvDet;
+			if ((t < 0) || (t > 1))
+			{
+				return false;
+			}
 			U *= fInvDet;
 			V *= fInvDet;
 			// The hit point is written into the passed vector i, so the caller receives it through
@@ -399,7 +403,7 @@ namespace Brivelin.PlugIns.PsiTherm3D.Mesh
 			RayXYZ ray = new RayXYZ(true, mesh.coords[this.nodes[n1]].coord, mesh.coords[this.nodes[n2]].coord);
 			Vector3 ip = new Vector3();
 			if (MacroTetraeder.IntersectRayTriangle(v0, v1, v2,
-				ray.Org, ray.Dir, ip))
+				ray.Org, ray.End - ray.Org, ip))
 			{
 				return true;
 			}
@@ -548,14 +552,14 @@ namespace Brivelin.PlugIns.PsiTherm3D.Mesh
 					}
 					// sort
 					Int32 maxIndex = dst.Length;
-					// Shell sort with halving gaps, descending by projection on the edge
+					// Shell sort with halving gaps, ascending by projection on the edge
 					// direction; nodeList is permuted in step with dst so the node indices stay
 					// paired with their distances.
 					for (Int32 gap = maxIndex / 2; gap > 0; gap /= 2)
 					{
 						for (Int32 i = gap; i < maxIndex; ++i)
 						{
-							for (Int32 j = i - gap; j >= 0 && dst[j] < dst[j + gap]; j -= gap)
+							for (Int32 j = i - gap; j >= 0 && dst[j] > dst[j + gap]; j -= gap)
 							{
 								Int32 k = j + gap;
 								Double tmpd = dst[j];
