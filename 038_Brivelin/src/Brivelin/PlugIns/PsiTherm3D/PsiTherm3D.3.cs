@@ -326,7 +326,7 @@ namespace Brivelin.PlugIns.PsiTherm3D
                             ProjectPlannerAdressData Adress = null;
                             Elements3D.PsiDetail3DElement detail = checkForPsiDetail3DElement();
                             // An uncalculated detail shows a message and aborts the printout.
-                            if (!detail.IsCalculated())
+                            if (detail == null || !detail.IsCalculated())
                             {
                                 DialogResult result = MessageBox.Show(ResourceHelper.GetString("$PSITHERM3D_DRAUF_GIBT_ES_KEINE_WAERMEBRUECKENBERECHNUNG"));
                                 return;
