@@ -96,6 +96,8 @@ namespace Brivelin.PlugIns.PsiTherm3D
                       if (psiDetail3DElement != null)
                       {
 
+                          if (bw == null)
+                              CreateInstaceOfHandlerCrtl();
                           bw.SetPsiDetailPropertiesReference(psiDetail3DElement.DetailProps, args.View);
                           Application.MDIParent.ActivateToolboxItem(bw);
                           // The second argument is true only for perspective and section views.
