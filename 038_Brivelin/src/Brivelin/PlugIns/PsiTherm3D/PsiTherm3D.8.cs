@@ -187,14 +187,18 @@ namespace Brivelin.PlugIns.PsiTherm3D
 
 		public static Bitmap LoadBitmap(string name, int size)
 		{
-			Bitmap bitmap = new Bitmap(typeof(PsiTherm3D), "Resources." + name);
-			return new Bitmap(bitmap, size, size);
+			using (Bitmap bitmap = new Bitmap(typeof(PsiTherm3D), "Resources." + name))
+			{
+				return new Bitmap(bitmap, size, size);
+			}
 		}
 
 		public static Bitmap LoadBitmap(string name, int sizeX, int sizeY)
 		{
-			Bitmap bitmap = new Bitmap(typeof(PsiTherm3D), "Resources." + name);
-			return new Bitmap(bitmap, sizeX, sizeY);
+			using (Bitmap bitmap = new Bitmap(typeof(PsiTherm3D), "Resources." + name))
+			{
+				return new Bitmap(bitmap, sizeX, sizeY);
+			}
 		}
 
 		/// <summary>
