@@ -144,7 +144,7 @@ namespace Brivelin.PlugIns.PsiTherm3D.Views
 
 				double length2 = u.Length + width2;
 
-				Matrix34 sm = m * tool.ReferenceplaneMatrix * Matrix34.Translation(P1.x, P1.y, P1.z);
+				Matrix34 sm = m * Matrix34.Translation(P1.x, P1.y, P1.z) * tool.ReferenceplaneMatrix;
 				double z = 0;
 				Poly3 poly1 = new Poly3();
 				{
