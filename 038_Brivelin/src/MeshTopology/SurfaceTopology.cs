@@ -233,13 +233,13 @@ namespace MeshTopology {
 												// plane, perpendicular to the edge. If that point
 												// lies more than 1E-05 from the first face's plane,
 												// the two faces are not coplanar and the edge is
-												// marked folded. The distance is signed, so only one
-												// side counts.
+												// marked folded, whichever side of the plane the
+												// point lies on.
 												Vector3 coord=((List<MeshNode>)this.mesh.coords)[index].coord;
 												Vector3 vec=((List<MeshNode>)this.mesh.coords)[index2].coord-coord;
 												Vector3 v=Vector3.CrossProduct(vec, current2.FacePlane.Normal);
 												Vector3 coord2=coord+v;
-												if(current.FacePlane.GetDistance(coord2)>1E-05) {
+												if(Math.Abs(current.FacePlane.GetDistance(coord2))>1E-05) {
 													edge.IsFolded=true;
 													this.hasFoldedEdges=true;
 												}
