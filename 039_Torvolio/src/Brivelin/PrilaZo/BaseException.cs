@@ -102,7 +102,7 @@ namespace Brivelin.PrilaZo
 		{
 			// With no entry assembly, as when hosted from unmanaged code, the calling assembly
 			// stands in as the main program.
-			var mainAssembly = GetMainAssembly();
+			var mainAssembly = System.Reflection.Assembly.GetEntryAssembly() ?? callingAssembly;
 
 			if (mainAssembly == null)
 			{
