@@ -131,7 +131,7 @@ namespace Brivelin.PrilaZo
             CheckableType other = obj as CheckableType;
             if (other != null)
             {
-                if (other.type.Equals (type) && other.checkedState == checkedState)
+                if (other.type.Equals (type))
                     return true;
                 return false;
             }
@@ -143,7 +143,7 @@ namespace Brivelin.PrilaZo
         /// </summary>
         public override int GetHashCode()
         {
-            return type.GetHashCode() ^ checkedState.GetHashCode();
+            return type.GetHashCode();
         }
     }
 }
