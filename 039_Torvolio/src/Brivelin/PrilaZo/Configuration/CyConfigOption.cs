@@ -185,6 +185,9 @@ namespace Torvolio.PrilaZo.Configuration {
 			try {
 				XmlElement xmlOption = xmlDoc.CreateElement("option");
 				xmlOption.SetAttribute("name", this.ItemName);
+				if (!string.IsNullOrEmpty(this.Category)) {
+					xmlOption.SetAttribute("category", this.Category);
+				}
 				// Hidden and readonly are written only when true; LoadXml leaves the flags
 				// unchanged when the attributes are absent.
 				if (this.Hidden) {
@@ -512,17 +515,23 @@ namespace Torvolio.PrilaZo.Configuration {
 						return TypeDescriptor.GetConverter(typeof(Point)).ConvertFromString(value);
 					}
 				case CyConfigValueType.SystemDrawingPointF: {
+						// the saved format is: a;b, split again
+						string[] split = value.Split(';');
+						if (split.Length == 2) {
+							return new PointF(XmlConvert.ToSingle(split[0]),
+								XmlConvert.ToSingle(split[1]));
+						}
 						// we should fall back to the toString from the converter, so PointF(X, Y),
 						//  we can try to decode that (we cannot assume the locale formatting is XmlConvert's)
 						try {
 							int posX = value.IndexOf("X=");
 							int posY = value.IndexOf("Y=");
 							if (posX >= 0 && posY >= 0) {
-								// Reads the "{X=1.5, Y=2}" style text: the value starts three
-								// characters after "X=" and stops before ", Y=", and the last
+								// Reads the "{X=1.5, Y=2}" style text: the value starts right
+								// after "X=" and stops before ", Y=", and the last
 								// character '}' is dropped from Y.
-								string valueX = value.Substring(posX + 3, posY - 3 - posX);
-								string valueY = value.Substring(posY + 4, (value.Length - 1) - 4 - posY);
+								string valueX = value.Substring(posX + 2, posY - 4 - posX);
+								string valueY = value.Substring(posY + 2, (value.Length - 1) - 2 - posY);
 								// XmlConvert accepts only '.' decimals, so culture-formatted text
 								// lands in the catch and then in the converter.
 								return new PointF(XmlConvert.ToSingle(valueX), XmlConvert.ToSingle(valueY));
@@ -547,6 +556,14 @@ namespace Torvolio.PrilaZo.Configuration {
 						return TypeDescriptor.GetConverter(typeof(Rectangle)).ConvertFromString(value);
 					}
 				case CyConfigValueType.SystemDrawingRectangleF: {
+						// the saved format is: a;b;c;d, split again
+						string[] split = value.Split(';');
+						if (split.Length == 4) {
+							return new RectangleF(XmlConvert.ToSingle(split[0]),
+								XmlConvert.ToSingle(split[1]),
+								XmlConvert.ToSingle(split[2]),
+								XmlConvert.ToSingle(split[3]));
+						}
 						// we should fall back to the toString from the converter, so RectangleF(X, Y, W, H),
 						//  we can try to decode that (we cannot assume the locale formatting is XmlConvert's)
 						try {
@@ -555,12 +572,12 @@ namespace Torvolio.PrilaZo.Configuration {
 							int posWidth = value.IndexOf("Width=");
 							int posHeight = value.IndexOf("Height=");
 							if (posX >= 0 && posY >= 0 && posWidth >= 0 && posHeight >= 0) {
-								// Same layout as PointF, extended to "{X=.., Y=.., Width=..,
-								// Height=..}"; each offset is the label length plus one.
-								string valueX = value.Substring(posX + 3, posY - 3 - posX);
-								string valueY = value.Substring(posY + 3, posWidth - 3 - posY);
-								string valueW = value.Substring(posWidth + 7, posHeight - 7 - posWidth);
-								string valueH = value.Substring(posHeight + 8, (value.Length - 1) - 8 - posHeight);
+								// Reads "{X=..,Y=..,Width=..,Height=..}"; each value starts right
+								// after its label and stops before the next comma.
+								string valueX = value.Substring(posX + 2, posY - 3 - posX);
+								string valueY = value.Substring(posY + 2, posWidth - 3 - posY);
+								string valueW = value.Substring(posWidth + 6, posHeight - 7 - posWidth);
+								string valueH = value.Substring(posHeight + 7, (value.Length - 1) - 7 - posHeight);
 								return new RectangleF(XmlConvert.ToSingle(valueX), XmlConvert.ToSingle(valueY), XmlConvert.ToSingle(valueW), XmlConvert.ToSingle(valueH));
 							}
 						} catch (Exception ex) {
@@ -644,28 +661,28 @@ namespace Torvolio.PrilaZo.Configuration {
 					}
 				case CyConfigValueType.SystemDoubleArray: {
 						string[] segments = value.Split(new char[] { ',' });
-						// String.Split never returns an empty array, so an empty string gives one
-						// empty segment and XmlConvert then throws; null is never returned here.
-						if (segments.Length != 0) {
+						// An empty string, as written for an empty array, reads back as an
+						// empty array.
+						if (value.Length != 0) {
 							double[] ret = new double[segments.Length];
 							for (int i = 0; i < segments.Length; i++) {
 								ret[i] = XmlConvert.ToDouble(segments[i]);
 							}
 							return ret;
 						} else {
-							return null;
+							return new double[0];
 						}
 					}
 				case CyConfigValueType.SystemInt32Array: {
 						string[] segments = value.Split(new char[] { ',' });
-						if (segments.Length != 0) {
+						if (value.Length != 0) {
 							int[] ret = new int[segments.Length];
 							for (int i = 0; i < segments.Length; i++) {
 								ret[i] = XmlConvert.ToInt32(segments[i]);
 							}
 							return ret;
 						} else {
-							return null;
+							return new int[0];
 						}
 					}
 				case CyConfigValueType.CyConfigValueProvider: {
