@@ -49,7 +49,7 @@ namespace Torvolio.PrilaZo.Win32
 
 			public Rectangle ToRectangle()
 			{
-				return new Rectangle(this.Left, this.Top, this.Right, this.Bottom - 1);
+				return new Rectangle(this.Left, this.Top, this.Right - this.Left, this.Bottom - this.Top);
 			}
 		}
 
@@ -88,13 +88,13 @@ namespace Torvolio.PrilaZo.Win32
 		/// </summary>
 		public struct SCROLLINFO
 		{
-			public short cbSize;
-			public short fMask;
-			public short nMin;
-			public short nMax;
-			public short nPage;
-			public short nPos;
-			public short nTrackPos;
+			public int cbSize;
+			public int fMask;
+			public int nMin;
+			public int nMax;
+			public int nPage;
+			public int nPos;
+			public int nTrackPos;
 		}
 
 		public struct TVHITTESTINFO
