@@ -74,8 +74,8 @@ namespace Torvolio.PrilaZo.Collections
         /// <param name="context">streaming context</param>
         protected BaseList(SerializationInfo info, StreamingContext context)
         {
-            // Any failure is swallowed. The list keeps the items read before the failure, and the
-            // data version may stay 0.
+            // On failure, the exception and the serialized data are logged, as the dictionaries do,
+            // and the list keeps the items read so far.
             try
             {
                 _dataVersion = info.GetInt32("dataVersion");
@@ -88,8 +88,10 @@ namespace Torvolio.PrilaZo.Collections
                     base.Add((T)info.GetValue(string.Format(ItemKeyFormat, i), objType));
                 }
             }
-            catch
+            catch (System.Exception e)
             {
+                Logging.Log(this, "Deserialization constructor.", e, LoggingType.ExceptionCaught);
+                Logging.LogSerilizationData(this, info, context);
             }
         }
 
