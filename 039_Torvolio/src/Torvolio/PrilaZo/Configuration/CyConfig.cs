@@ -96,9 +96,9 @@ namespace Torvolio.PrilaZo.Configuration
             : base(config)
         {
             this.fullName = config.Path;
-            // The category collection is shared with config, not copied, and its Changed events
-            // stay wired to the source.
-            this.cateogries = config.Categories;
+            // The Categories setter stores a clone of the source collection and wires its Changed
+            // events to this instance.
+            this.Categories = config.Categories;
         }
 
         public event EventHandler ChangesPersisted;
@@ -248,16 +248,16 @@ namespace Torvolio.PrilaZo.Configuration
         {
             MemoryStream stream = new MemoryStream();
             this.WriteToXml(stream);
-            // ASCII decoding turns any non-ASCII character into '?' in the returned string,
-            // although the document declares UTF-8.
-            string retVal = Encoding.ASCII.GetString(stream.ToArray());
+            // The bytes are decoded as UTF-8, as the document declares, and the byte order mark
+            // is dropped from the returned string.
+            string retVal = Encoding.UTF8.GetString(stream.ToArray()).TrimStart('\uFEFF');
             stream.Close();
             return retVal;
         }
 
         public void TraceCategories()
         {
-            this.TraceCategoryCollection(cateogries);
+            this.TraceCategoryCollection(this.Categories);
         }
 
         internal void TraceCategoryCollection(CyConfigCategoryCollection categories)
@@ -347,8 +347,8 @@ namespace Torvolio.PrilaZo.Configuration
                     // moved to the backup.
                     stream = handler != null ? handler.CreateEncryptorStream(this.Path) : new FileStream(Path, FileMode.Create, FileAccess.Write, FileShare.None);
                     this.WriteToXml(stream);
-                    // WriteToXml logs its own errors, so this flag is cleared even when
-                    // serialization failed.
+                    // WriteToXml logs and rethrows its errors, so this flag is cleared only when
+                    // serialization succeeded.
                     this.HasUnpersistedChanges = false;
                 }
                 return true;
@@ -443,6 +443,7 @@ namespace Torvolio.PrilaZo.Configuration
             catch (Exception ex)
             {
                 Logging.Log(this, "WriteToXml(Stream)", ex.ToString(), LoggingType.ExceptionCaught);
+                throw;
             }
         }
 
