@@ -45,7 +45,9 @@ namespace Torvolio.PrilaZo.Configuration
 		{
 
 			_fileName = source._fileName;
-			_sections = new BaseList<IniFileSection>(source._sections);
+			_sections = new BaseList<IniFileSection>();
+			foreach (IniFileSection sourceSect in source._sections)
+				_sections.Add((IniFileSection)sourceSect.Clone());
 		}
 
 		#endregion
@@ -104,6 +106,7 @@ namespace Torvolio.PrilaZo.Configuration
 			if (destFile._sections.Count != _sections.Count)
 			{
 				destFile._sections.Clear();
+				destFile._lastSection = null;
 
 				foreach (IniFileSection sourceSect in _sections)
 					destFile._sections.Add((IniFileSection)sourceSect.Clone());
@@ -142,6 +145,7 @@ namespace Torvolio.PrilaZo.Configuration
 				return;
 
 			_sections.Clear();
+			_lastSection = null;
 
 			StreamReader reader = null;
 
@@ -158,7 +162,7 @@ namespace Torvolio.PrilaZo.Configuration
 						continue;
 
 					int start = line.IndexOf("[");
-					if (start >= 0)
+					if (start >= 0 && line.TrimStart().StartsWith("["))
 					{
 						start += 1;
 						int end = line.LastIndexOf("]");
@@ -184,6 +188,7 @@ namespace Torvolio.PrilaZo.Configuration
 			catch (Exception ex)
 			{
 				Logging.Log(this,"Read", ex.Message,LoggingType.ExceptionCaught);
+				throw;
 
 			}
 			finally
@@ -225,6 +230,7 @@ namespace Torvolio.PrilaZo.Configuration
 			catch (Exception ex)
 			{
 				Logging.Log(this,"Write", ex.Message,LoggingType.ExceptionCaught);
+				throw;
 
 			}
 			finally
