@@ -51,13 +51,15 @@ namespace Torvolio.PrilaZo.Drawing
         /// </summary>
         public void ClearCache()
 		{
-            // Not locked, unlike GetPen; a concurrent GetPen could change the dictionary while it
-            // is enumerated.
-            foreach (KeyValuePair<int, Pen> kvp in _pens)
+            // Locked, like GetPen, so the dictionary does not change while it is enumerated.
+            lock (_pens)
             {
-                kvp.Value.Dispose();
+                foreach (KeyValuePair<int, Pen> kvp in _pens)
+                {
+                    kvp.Value.Dispose();
+                }
+                _pens.Clear();
             }
-            _pens.Clear();
         } //end of the function  
     } //end of the class
 }
