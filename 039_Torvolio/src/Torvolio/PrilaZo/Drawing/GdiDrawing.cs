@@ -120,7 +120,10 @@ namespace Torvolio.PrilaZo.Drawing
 				SelectObject(m_dc, m_oldObject);
 				DeleteObject(m_hPen);
 				// release the device context
-				m_graphics.ReleaseHdc(m_dc);
+				if (disposing)
+				{
+					m_graphics.ReleaseHdc(m_dc);
+				}
 				m_dc = IntPtr.Zero;
 				m_hPen = IntPtr.Zero;
 				m_oldObject = IntPtr.Zero;
