@@ -21,6 +21,9 @@ namespace Torvolio.PrilaZo.Drawing
 		{
 		}
 
+        [DllImport("gdi32.dll")]
+        private static extern bool DeleteObject(IntPtr hObject);
+
         public enum IconSize
         {
             Small = 0,
@@ -86,8 +89,11 @@ namespace Torvolio.PrilaZo.Drawing
         public static System.Drawing.Image GetFileIconImage(string path, IconSize iconSize, bool selectedState,
             bool openState, bool linkOverlay)
         {
-            return IconToBitmap(GetFileIcon(path, iconSize, selectedState,
-            openState, linkOverlay), iconSize);
+            System.Drawing.Icon fileIcon = GetFileIcon(path, iconSize, selectedState,
+            openState, linkOverlay);
+            System.Drawing.Image bitmapImage = IconToBitmap(fileIcon, iconSize);
+            fileIcon.Dispose();
+            return (bitmapImage);
         }
 
         /// <summary>
@@ -213,8 +219,7 @@ namespace Torvolio.PrilaZo.Drawing
         {
             System.Drawing.Icon folderIcon = GetFolderIcon(path, iconSize, selectedState, openState, linkOverlay);
             System.Drawing.Image bitmapImage = IconToBitmap(folderIcon, iconSize);
-            // The bitmap is a new image, so the icon can be disposed; this GetFileIconImage
-            // overload does not dispose it, unlike the file overload.
+            // The bitmap is a new image, so the icon can be disposed.
             folderIcon.Dispose();
             return (bitmapImage);
         }
@@ -227,8 +232,8 @@ namespace Torvolio.PrilaZo.Drawing
             // FromHbitmap copies the bitmap, so the GDI handles returned by GetIconInfo can be
             // freed right afterwards.
             System.Drawing.Bitmap result = System.Drawing.Image.FromHbitmap(info.hbmColor);
-            User32Api.DestroyIcon(info.hbmColor);
-            User32Api.DestroyIcon(info.hbmMask);
+            DeleteObject(info.hbmColor);
+            DeleteObject(info.hbmMask);
             System.Drawing.Bitmap localResult = null;
 
             // Only 32-bit colour bitmaps can carry alpha; other depths go straight to
@@ -239,11 +244,15 @@ namespace Torvolio.PrilaZo.Drawing
                 System.Drawing.Rectangle	rect = new System.Drawing.Rectangle(0, 0, result.Width, result.Height);
                 bits = result.LockBits(rect, ImageLockMode.ReadOnly, result.PixelFormat);
             
-                // This bitmap wraps the locked memory of result rather than copying it, and result
-                // is unlocked right after.
-                localResult = new System.Drawing.Bitmap(bits.Width, bits.Height, bits.Stride, 
-                    System.Drawing.Imaging.PixelFormat.Format32bppArgb,
-                    bits.Scan0);
+                // The pixels of result are copied into a new bitmap before result is unlocked.
+                localResult = new System.Drawing.Bitmap(bits.Width, bits.Height,
+                    System.Drawing.Imaging.PixelFormat.Format32bppArgb);
+                System.Drawing.Imaging.BitmapData localBits = localResult.LockBits(rect, ImageLockMode.WriteOnly,
+                    System.Drawing.Imaging.PixelFormat.Format32bppArgb);
+                byte[] pixelData = new byte[bits.Stride * bits.Height];
+                Marshal.Copy(bits.Scan0, pixelData, 0, pixelData.Length);
+                Marshal.Copy(pixelData, 0, localBits.Scan0, pixelData.Length);
+                localResult.UnlockBits(localBits);
                 	result.UnlockBits(bits);
 
                 bool autoGenerateAlphaBitmap = false;
@@ -279,6 +288,7 @@ namespace Torvolio.PrilaZo.Drawing
             {
                 localResult = icon.ToBitmap();
             }
+            result.Dispose();
             return (localResult);
         }
 
@@ -322,7 +332,9 @@ namespace Torvolio.PrilaZo.Drawing
 			}
 			if (iconBuf[0] != IntPtr.Zero)
 			{
-                return (System.Drawing.Icon.FromHandle(iconBuf[0]));
+                System.Drawing.Icon icon = (System.Drawing.Icon)System.Drawing.Icon.FromHandle(iconBuf[0]).Clone();
+                User32Api.DestroyIcon(iconBuf[0]);
+                return (icon);
             }
 			return (null);
 		}
@@ -457,6 +469,7 @@ namespace Torvolio.PrilaZo.Drawing
                 graphics.DrawImage(image, 8, 8);
             }
             graphics.Dispose();
+            image.Dispose();
             return bmp;
         } //end of the function
 	}//end of the class
