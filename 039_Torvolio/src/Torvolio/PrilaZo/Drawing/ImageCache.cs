@@ -70,8 +70,11 @@ namespace Torvolio.PrilaZo.Drawing
 		{
             if (cachedImage is cyIcadInternalCachedImage internalImage)
             {
-                // Not locked, unlike GetImageRef, so concurrent changes to the count can race.
-                internalImage.ReferenceCount++;
+                // Locked like GetImageRef so concurrent changes to the count stay consistent.
+                lock (images)
+                {
+                    internalImage.ReferenceCount++;
+                }
             }
             return cachedImage;
 		} //end of the function
@@ -80,12 +83,12 @@ namespace Torvolio.PrilaZo.Drawing
         {
             if (cachedImage is cyIcadInternalCachedImage internalImage)
             {
-                internalImage.ReferenceCount--;
-                // At zero the image is removed and disposed, so any remaining holders of the
-                // reference see a disposed image.
-                if (internalImage.ReferenceCount <= 0)
+                lock (images)
                 {
-                    lock (images)
+                    internalImage.ReferenceCount--;
+                    // At zero the image is removed and disposed, so any remaining holders of the
+                    // reference see a disposed image.
+                    if (internalImage.ReferenceCount <= 0)
                     {
                         images.Remove(cachedImage.FileName);
                         cachedImage.Image.Dispose();
@@ -102,6 +105,8 @@ namespace Torvolio.PrilaZo.Drawing
 				// The layout is: entry count, then per entry a length-prefixed name, an Int32 byte
 				// length and the encoded image bytes.
 				int entryCount = (int)reader.ReadUInt32();
+				lock (images)
+				{
 				for (int i=0; i<entryCount; i++)
 				{
 					string fileName = reader.ReadString();
@@ -133,6 +138,8 @@ namespace Torvolio.PrilaZo.Drawing
                             images.Add(fileName, new cyIcadInternalCachedImage(fileName, imageLocal));
                         }
                     }
+				}
+
 				}
 
 				// Nothing thrown, close chunk
