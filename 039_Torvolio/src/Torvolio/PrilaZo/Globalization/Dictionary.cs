@@ -541,9 +541,14 @@ namespace Torvolio.PrilaZo.Globalization
                 {
                     if (entryGroup != null)
                     {
-                        // This returns the live internal list, not a copy; callers that change it
-                        // change the dictionary, and do so without the mutex.
-                        return entryGroup;
+                        // This returns a copy of the internal list, so callers that change it
+                        // do not change the dictionary.
+                        DictionaryEntryList groupCopy = new DictionaryEntryList();
+                        foreach (DictionaryEntry entry in entryGroup)
+                        {
+                            groupCopy.Add(entry);
+                        }
+                        return groupCopy;
                     }
                     return new DictionaryEntryList();
                 }
