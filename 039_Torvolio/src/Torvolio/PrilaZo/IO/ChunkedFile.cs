@@ -109,7 +109,7 @@ namespace Torvolio.PrilaZo.IO
                 return false;
             }
 
-            this.readChunks.Clear();
+            FileChunkList newChunks = new FileChunkList();
 
             try
             {
@@ -119,11 +119,13 @@ namespace Torvolio.PrilaZo.IO
 
                     if (newChunk.Read(br) == false)
                     {
+                        newChunk.Dispose();
+                        DisposeChunks(newChunks);
                         br.BaseStream.Position = basePosition;
                         return false;
                     }
 
-                    this.readChunks.Add(newChunk);
+                    newChunks.Add(newChunk);
 
                     if (newChunk.ChunkID == TorvolioChunkIDs.CYG_CHUNK_ID_FILETAIL)
                     {
@@ -131,13 +133,30 @@ namespace Torvolio.PrilaZo.IO
                     }
                 }
 
+                DisposeChunks(this.readChunks);
+                this.readChunks.Clear();
+
+                for (int i = 0; i < newChunks.Count; i++)
+                {
+                    this.readChunks.Add(newChunks[i]);
+                }
+
                 return true;
             }
             catch (Exception x)
             {
                 Logging.Log(this, "Read(BinaryReader)", x, LoggingType.ExceptionCaught);
+                DisposeChunks(newChunks);
                 br.BaseStream.Position = basePosition;
                 return false;
+            }
+        }
+
+        private static void DisposeChunks(FileChunkList chunks)
+        {
+            for (int i = 0; i < chunks.Count; i++)
+            {
+                chunks[i].Dispose();
             }
         }
         /// <summary>Reads a file into FileChunks list.</summary>
