@@ -7,14 +7,14 @@ namespace Torvolio.PrilaZo.IO
     /// </summary>
     public sealed class Crc32
     {
-        private static uint[] crc_table;
+        private static volatile uint[] crc_table;
 
         /// <summary>Encodes a byte array to the four bytes CRC32.</summary>
         public static uint Encode(byte[] buf, uint len)
         {
             if (crc_table == null)
             {
-                crc_table = new uint[256];
+                uint[] table = new uint[256];
 
                 for (uint n = 0; n < 256; n++)
                 {
@@ -32,8 +32,10 @@ namespace Torvolio.PrilaZo.IO
                         }
                     }
 
-                    crc_table[n] = c;
+                    table[n] = c;
                 }
+
+                crc_table = table;
             }
 
             uint crc = 0xffffffff;
@@ -51,7 +53,7 @@ namespace Torvolio.PrilaZo.IO
         {
             if (crc_table == null)
             {
-                crc_table = new uint[256];
+                uint[] table = new uint[256];
 
                 for (uint n = 0; n < 256; n++)
                 {
@@ -69,8 +71,10 @@ namespace Torvolio.PrilaZo.IO
                         }
                     }
 
-                    crc_table[n] = c;
+                    table[n] = c;
                 }
+
+                crc_table = table;
             }
 
             uint crc = 0xffffffff;
