@@ -37,7 +37,7 @@ namespace Torvolio.PrilaZo.IO
                 using (System.IO.MemoryStream ms = new System.IO.MemoryStream())
                 {
                     serializer.Serialize(ms, instance);
-                    byte[] buf = ms.GetBuffer();
+                    byte[] buf = ms.ToArray();
 
                     return (null != (base64String = Convert.ToBase64String(buf)));
                 }
