@@ -103,24 +103,24 @@ namespace Torvolio.PrilaZo.IO
         {
             try
             {
-                FileStream stream_file = new FileStream(inputFile, FileMode.Open, FileAccess.Read);
-
-                CryptoStream cs = new CryptoStream(new FileStream(outputFile, FileMode.Create, FileAccess.Write), encryptor, CryptoStreamMode.Write);
-
-                int blockSizeBytes = 4096;
-                byte[] block = new byte[blockSizeBytes];
-                int bytesRead;
-
-                do
+                using (FileStream stream_file = new FileStream(inputFile, FileMode.Open, FileAccess.Read))
+                using (CryptoStream cs = new CryptoStream(new FileStream(outputFile, FileMode.Create, FileAccess.Write), encryptor, CryptoStreamMode.Write))
                 {
-                    bytesRead = stream_file.Read(block, 0, blockSizeBytes);
-                    cs.Write(block, 0, bytesRead);
-                }
-                while (bytesRead != 0);
+                    int blockSizeBytes = 4096;
+                    byte[] block = new byte[blockSizeBytes];
+                    int bytesRead;
 
-                cs.Close();
-                stream_file.Close();
-                return true;
+                    do
+                    {
+                        bytesRead = stream_file.Read(block, 0, blockSizeBytes);
+                        cs.Write(block, 0, bytesRead);
+                    }
+                    while (bytesRead != 0);
+
+                    cs.Close();
+                    stream_file.Close();
+                    return true;
+                }
             }
             catch (System.Exception x)
             {
@@ -140,24 +140,24 @@ namespace Torvolio.PrilaZo.IO
         {
             try
             {
-                FileStream stream_file = new FileStream(inputFile, FileMode.Open, FileAccess.Read);
-
-                CryptoStream cs = new CryptoStream(new FileStream(outputFile, FileMode.Create, FileAccess.Write), decryptor, CryptoStreamMode.Write);
-
-                int blockSizeBytes = 4096;
-                byte[] block = new byte[blockSizeBytes];
-                int bytesRead;
-
-                do
+                using (FileStream stream_file = new FileStream(inputFile, FileMode.Open, FileAccess.Read))
+                using (CryptoStream cs = new CryptoStream(new FileStream(outputFile, FileMode.Create, FileAccess.Write), decryptor, CryptoStreamMode.Write))
                 {
-                    bytesRead = stream_file.Read(block, 0, blockSizeBytes);
-                    cs.Write(block, 0, bytesRead);
-                }
-                while (bytesRead != 0);
+                    int blockSizeBytes = 4096;
+                    byte[] block = new byte[blockSizeBytes];
+                    int bytesRead;
 
-                cs.Close();
-                stream_file.Close();
-                return true;
+                    do
+                    {
+                        bytesRead = stream_file.Read(block, 0, blockSizeBytes);
+                        cs.Write(block, 0, bytesRead);
+                    }
+                    while (bytesRead != 0);
+
+                    cs.Close();
+                    stream_file.Close();
+                    return true;
+                }
             }
             catch (System.Exception x)
             {
