@@ -105,7 +105,7 @@ namespace Torvolio.PrilaZo.IO
 						case ShellSpecialFolderType.Templates						:
 							return System.Environment.GetFolderPath(Environment.SpecialFolder.Templates);
 						case ShellSpecialFolderType.UserProfile						:
-							return System.Environment.GetFolderPath(Environment.SpecialFolder.Personal);
+							return System.Environment.GetFolderPath(Environment.SpecialFolder.UserProfile);
 					}
 					return String.Empty;
 				}
@@ -183,11 +183,16 @@ namespace Torvolio.PrilaZo.IO
 			}
 			else
 			{
+				object specialFolderType	=	specialFolderTypes[folderItem.Name];
+				if (specialFolderType == null)
+				{
+					return;
+				}
 				isVirtual			=	true;
 				physicalPath		=	String.Empty;
 				// isVirtual is already true here, so the setter returns early when the type is
 				// unchanged. The fields set just above keep the state consistent either way.
-				SpecialFolderType	=	(ShellSpecialFolderType)specialFolderTypes[folderItem.Name];
+				SpecialFolderType	=	(ShellSpecialFolderType)specialFolderType;
 			}
 		}
 
@@ -450,7 +455,7 @@ namespace Torvolio.PrilaZo.IO
 					}
 					return true;
 				}
-				return (String.Compare(this.physicalPath, fsFolder.physicalPath, true)==0);
+				return (!fsFolder.isVirtual && String.Compare(this.physicalPath, fsFolder.physicalPath, true)==0);
 			}
 			return	false;
 		}
@@ -458,11 +463,10 @@ namespace Torvolio.PrilaZo.IO
 		
 		public override int GetHashCode()
 		{
-			// Both flags and the type take part in the hash even though Equals ignores some of
-			// them for each kind of folder.
-			return  isVirtual.GetHashCode() 
-				^	physicalPath.GetHashCode() 
-				^	shellSpecialFolderType.GetHashCode();
+			// Only the fields that Equals compares for each kind of folder take part in the hash.
+			return  isVirtual
+				?	shellSpecialFolderType.GetHashCode()
+				:	physicalPath.ToLower().GetHashCode();
 		}
 	}
 }
