@@ -614,6 +614,7 @@ namespace Torvolio.PrilaZo.IO
 				}
 				names.Remove(Application.CurrentCulture.LCID);
 			}
+			aFile.Dispose();
 
 			// If the logical name is empty then we use the filename of the file currently used in the chunk.
 			if (string.IsNullOrEmpty(logicalName))
@@ -772,7 +773,10 @@ namespace Torvolio.PrilaZo.IO
 
 				try
 				{
-					preview = new Bitmap(stream);
+					using (Bitmap decoded = new Bitmap(stream))
+					{
+						preview = new Bitmap(decoded);
+					}
 				}
 				catch (Exception ex)
 				{
@@ -1042,6 +1046,14 @@ namespace Torvolio.PrilaZo.IO
 			catch (Exception ex)
 			{
 				Logging.Log(null, ex);
+
+				if (tChunk != null)
+				{
+					tChunk.Close();
+					tChunk.Dispose();
+				}
+
+				tChunk = null;
 			}
 
 			return tChunk;
