@@ -93,9 +93,9 @@ namespace Torvolio.PrilaZo {
 			get { return this.toolTipImage; }
 			set {
 				// The previous image is disposed when replaced. Callers must not keep using an
-				// image after assigning a new one here, and reassigning the same instance disposes
-				// it.
-				if (this.toolTipImage != null) {
+				// image after assigning a new one here. Reassigning the same instance keeps it
+				// undisposed.
+				if (this.toolTipImage != null && !object.ReferenceEquals(this.toolTipImage, value)) {
 					this.toolTipImage.Dispose();
 				}
 				this.toolTipImage = value;
