@@ -539,7 +539,7 @@ namespace Torvolio.PrilaZo.Serialization
 				{
 					if (enumerator.Name == valueName)
 					{
-						return (TValue)info.GetValue(valueName, defaultValue.GetType());
+						return (TValue)info.GetValue(valueName, defaultValue != null ? defaultValue.GetType() : typeof(TValue));
 					}
 				}
 			}
