@@ -53,7 +53,7 @@ namespace Torvolio.PrilaZo.Threading
                 // CurrentMaximum 200, setting 50 stores (50 / 200) * 100 = 25. A negative value is
                 // stored as 0. Set the maximum before the progress, because the division uses
                 // whatever maximum is current.
-                currentProgress = ((0.0F == tween) ? 0 : (int)((tween / (float)currentMaximum) * 100));
+                currentProgress = ((0.0F == tween) ? 0 : (int)((tween / (float)(currentMaximum <= 0 ? 1 : currentMaximum)) * 100));
                 WriteRelease();
             }
         }
@@ -84,7 +84,7 @@ namespace Torvolio.PrilaZo.Threading
 
                 // Same percentage rule as CurrentProgress. For example, with OverallMaximum 4,
                 // setting 3 stores 75.
-                overallProgress = ((0.0F == tween) ? 0 : (int)((tween / (float)overallMaximum) * 100));
+                overallProgress = ((0.0F == tween) ? 0 : (int)((tween / (float)(overallMaximum <= 0 ? 1 : overallMaximum)) * 100));
                 WriteRelease();
             }
         }
