@@ -176,11 +176,14 @@ namespace Torvolio.PrilaZo.Threading
             {
                 // return true if there are any pairs
                 // currently running
-                foreach (ThreadSinkBase ts in list)
+                lock (list)
                 {
-                    if (ts.LastStatus.IsRunning())
+                    foreach (ThreadSinkBase ts in list)
                     {
-                        return true;
+                        if (ts.LastStatus.IsRunning())
+                        {
+                            return true;
+                        }
                     }
                 }
                 return false;
@@ -191,12 +194,21 @@ namespace Torvolio.PrilaZo.Threading
         {
             // Done detaches, disposes and removes the sink once it reports Stopped.
             threadSink.Done += Done;
-            list.Add(threadSink);
+            lock (list)
+            {
+                list.Add(threadSink);
+            }
         }
 
         public void TerminateAllThreads(int timeout)
         {
-            foreach (ThreadSinkBase ts in list)
+            ThreadSinkBase[] sinks;
+            lock (list)
+            {
+                sinks = new ThreadSinkBase[list.Count];
+                list.CopyTo(sinks, 0);
+            }
+            foreach (ThreadSinkBase ts in sinks)
             {
                 // Each Terminate call can wait up to timeout ms for Stop and again up to timeout
                 // ms for Abort. The sinks are handled one after another, so the total wait grows
@@ -218,7 +230,10 @@ namespace Torvolio.PrilaZo.Threading
             // to this controller.
             sink.Done -= Done;
             sink.Dispose();
-            list.Remove(sink);
+            lock (list)
+            {
+                list.Remove(sink);
+            }
         }
 
         private readonly System.Collections.Generic.IList<ThreadSinkBase> list = new System.Collections.Generic.List<ThreadSinkBase>();
@@ -340,9 +355,9 @@ namespace Torvolio.PrilaZo.Threading
                         // clear out the thread-owner pairing
                         ClearListener();
 
-                        // try to terminate nicely - but if not
-                        // will abort the thread anyway
-                        Terminate(AbortTerminateTimeout);
+                        // request a clean stop without waiting, since this
+                        // runs on the job's own thread
+                        Stop(0);
                     }
                 }
 
@@ -577,8 +592,7 @@ namespace Torvolio.PrilaZo.Threading
         }
 
         /// <summary>
-        /// Milliseconds Terminate is allowed when an aborted progress state is noticed during
-        /// FireStatusTick.
+        /// Milliseconds Terminate may be allowed by callers that use this setting.
         /// </summary>
         protected int abortTerminateTimeout = 1000;
         private ThreadBase baseThread;
@@ -664,9 +678,9 @@ namespace Torvolio.PrilaZo.Threading
                         // clear out all the thread-listener pairings
                         ClearListeners();
 
-                        // try to terminate nicely - but if not
-                        // will abort the thread anyway
-                        Terminate(AbortTerminateTimeout);
+                        // request a clean stop without waiting, since this
+                        // runs on the job's own thread
+                        Stop(0);
                     }
                 }
 
