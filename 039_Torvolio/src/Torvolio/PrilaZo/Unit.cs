@@ -458,10 +458,11 @@ namespace Torvolio.PrilaZo {
 						if (this.presentationDescriptionID == 4 && (Unit.Flags & UnitFlags.CombineFeetInch) == UnitFlags.CombineFeetInch) {
 							// For example, 5.25 ft gives 5 feet and 0.25 × 12 = 3 inches,
 							// formatted as 5'-3''.
-							double feet = Math.Floor(dValue);
-							double inches = (dValue - feet);
+							string sign = dValue < 0 ? "-" : string.Empty;
+							double feet = Math.Floor(Math.Abs(dValue));
+							double inches = (Math.Abs(dValue) - feet);
 							inches *= 12.0d;
-							returnValue = string.Format("{0}'-{1}''", feet, this.FormatNormalValue(inches, maxDecimalPlaces));
+							returnValue = string.Format("{0}{1}'-{2}''", sign, feet, this.FormatNormalValue(inches, maxDecimalPlaces));
 						}
 					}
 				}
@@ -536,6 +537,10 @@ namespace Torvolio.PrilaZo {
 						//wrong fraction
 						inches2++;
 						fraction = 0;
+						if (inches2 >= 12) {
+							feet++;
+							inches2 -= 12;
+						}
 					}
 					result = string.Format("{0}{1}'-{2} {3}''", sign, feet, inches2, CreateFraction(fraction, UseWrongImperialFraction));
 				}
@@ -548,6 +553,9 @@ namespace Torvolio.PrilaZo {
 				if (fraction < MinimumImperialFractionalResolution) {
 					// no inch fraction
 					result = string.Format("{0}{1}{2}", sign, main, this.FindUnitToken(shortendDescription));
+				}
+				else if (CreateFraction(fraction, UseWrongImperialFraction) == "1") {
+					result = string.Format("{0}{1}{2}", sign, main + 1, this.FindUnitToken(shortendDescription));
 				}
 				else {
 					result = string.Format("{0}{1} {2}{3}", sign, main, CreateFraction(fraction, UseWrongImperialFraction), this.FindUnitToken(shortendDescription));
@@ -751,7 +759,7 @@ namespace Torvolio.PrilaZo {
 				return false;
 			}
 
-			// Equality depends only on presentationDescriptionID, as Equals below shows.
+			// Equality depends on type and presentationDescriptionID, as Equals below shows.
 			return unit1.Equals(unit2);
 		}
 
@@ -780,7 +788,7 @@ namespace Torvolio.PrilaZo {
 			Unit p = obj as Unit;
 			if (p != null) {
 				// Return true if the fields match.
-				if (p.presentationDescriptionID == this.presentationDescriptionID) {
+				if (p.type == this.type && p.presentationDescriptionID == this.presentationDescriptionID) {
 					return true;
 				}
 				// Return false if the fields do NOT match.
@@ -800,7 +808,7 @@ namespace Torvolio.PrilaZo {
 		/// A <see cref="Int32"/> hash code for the current <see cref="Unit"/>.
 		/// </returns>
 		public override int GetHashCode() {
-			return this.type.GetHashCode() ^ this.defaultDescriptionID.GetHashCode() ^ this.presentationDescriptionID.GetHashCode();
+			return this.type.GetHashCode() ^ this.presentationDescriptionID.GetHashCode();
 		}
 
 		#endregion // Public methods
