@@ -531,8 +531,7 @@ namespace Torvolio.PrilaZo.Update
                 {
                     ServiceController controller = new ServiceController("BITS");
 
-                    if ((GlobalConfig.LoggingLevel == LoggingLevelType.Verbose) &&
-                        (controller.Status != ServiceControllerStatus.Running))
+                    if (controller.Status != ServiceControllerStatus.Running)
                     {
                         if (GlobalConfig.LoggingLevel == LoggingLevelType.Verbose)
                         {
@@ -619,6 +618,7 @@ namespace Torvolio.PrilaZo.Update
             if ((info == null) || (info.Length == 0))
             {
                 // If file is not present, or its length equals zero, return false.
+                File.Delete(tempFile);
                 return false;
             }
 
@@ -735,6 +735,7 @@ namespace Torvolio.PrilaZo.Update
             if ((info == null) || (info.Length == 0))
             {
                 // If file is not present, or its length equals zero, return false.
+                File.Delete(tempFile);
                 return false;
             }
 
@@ -1227,6 +1228,7 @@ namespace Torvolio.PrilaZo.Update
             while (processes.Length > 0)
             {
                 processes[0].Kill();
+                processes[0].WaitForExit();
                 processes = Process.GetProcessesByName("UpdateTray");
             }
         }
