@@ -1,3 +1,4 @@
+using System;
 using System.Management;
 
 namespace Wmi
@@ -5,7 +6,7 @@ namespace Wmi
     /// <summary>
     /// Provides functionality for performing Windows Management Instrumentation (WMI) queries.
     /// </summary>
-    internal class WmiQuery
+    internal class WmiQuery : IDisposable
     {
         private readonly ManagementClass _mc = null;
         private readonly ManagementObjectCollection _moc = null;
@@ -57,6 +58,22 @@ namespace Wmi
             }
 
             return value;
+        }
+
+        /// <summary>
+        /// Releases the management class and the fetched instance collection.
+        /// </summary>
+        public void Dispose()
+        {
+            if (_moc != null)
+            {
+                _moc.Dispose();
+            }
+
+            if (_mc != null)
+            {
+                _mc.Dispose();
+            }
         }
     }
 }
