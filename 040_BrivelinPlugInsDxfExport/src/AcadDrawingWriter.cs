@@ -360,9 +360,8 @@ namespace Brivelin.PlugIns.DxfExport
 					if (poly.LineProps.LineStyle != LineStyle.None)
 					{
 						lwPline = m_doc.ModelSpace.AddPolyline(Cast(poly.Poly.Contours[i]));
-						// Closed is taken from the first contour for every contour, not from
-						// contour i.
-						lwPline.Closed = poly.Poly.Contours[0].Closed;
+						// Closed is taken from contour i.
+						lwPline.Closed = poly.Poly.Contours[i].Closed;
 						lwPline.Lineweight = (ACAD_LWEIGHT)Cast(poly.LineProps.Width);
 						lwPline.Linetype = Cast(poly.LineProps.PenStyle);
 						lwPline.LinetypeScale = Options.ScaleLineType;
@@ -784,10 +783,10 @@ namespace Brivelin.PlugIns.DxfExport
          {
 				bool hasHigherScript = false;
 
-				// The modified run is located by searching the built string for the plain text, so
-				// modification indices are relative to the text and are shifted by the length of
-				// the font prefix.
-				int index = returnValue.IndexOf(text);
+				// The modified run is located at the text's fixed position before the closing
+				// brace, so modification indices are relative to the text and are shifted by the
+				// length of the font prefix.
+				int index = returnValue.Length - text.Length - 1;
 
 				List<ChangeInfo> changes = new List<ChangeInfo>(1);
 
@@ -798,11 +797,11 @@ namespace Brivelin.PlugIns.DxfExport
 					// EndIndex is inclusive, so a run from 2 to 4 covers three characters.
 					info.length = (mod.EndIndex - mod.StartIndex) + 1;
 
-					// A modification whose start lies past the end of the built string is dropped;
-					// the length is not clamped, so a run that starts inside but ends past the
-					// string still reaches Substring.
-					if (info.startIndex < returnValue.Length)
+					// A modification whose start lies past the end of the text is dropped, and a
+					// run that starts inside but ends past the text is shortened to end with it.
+					if (info.startIndex < index + text.Length)
 					{
+						info.length = Math.Min(info.length, index + text.Length - info.startIndex);
 						info.replaceString = returnValue.Substring(info.startIndex, info.length);
 
 						switch (mod.ModificationType)
