@@ -333,11 +333,11 @@ namespace Brivelin.PlugIns.Converter
 
       treeDrives_Files.Height = (int) ((this.panelTreeAndProp.Height / 3.0) * 2);
 
-      fileHandler.FindDrives(root, strWildcards, drives);
-
       // check for filter-settings
       if ((bool)Converter.Settings["Filter", "Enabled", false])
         strWildcards = (string)Converter.Settings["Filter", "Wildcards", "*.*"];
+
+      fileHandler.FindDrives(root, strWildcards, drives);
 
       try
       {
@@ -1170,9 +1170,10 @@ namespace Brivelin.PlugIns.Converter
 		{
 			if (status.State == ThreadBaseState.Running)
 			{
-				if (loadSink != null)
+				ThreadSink sink = loadSink;
+				if (sink != null)
 				{
-					AsyncIoBase loader = (AsyncIoBase)loadSink.BaseThread;
+					AsyncIoBase loader = (AsyncIoBase)sink.BaseThread;
 					lock (loadingProgressBar)
 					{
 						setProgressValue(loader.Data.CurrentProgress, loadingProgressBar);
@@ -1752,8 +1753,8 @@ namespace Brivelin.PlugIns.Converter
 
         // Get the Filepath where to save  
 				string curPath = sceneGraphTree.SceneNodePropertiesForm.FileName;
-				// FileName is changed before the overwrite question, so it stays on the ".cyg"
-				// name even if the user answers No.
+				// FileName is changed before the overwrite question and set back if the user
+				// answers No.
 				sceneGraphTree.SceneNodePropertiesForm.FileName = 
           curPath.Substring(0, curPath.Length - (curPath.Length - 
           curPath.LastIndexOf(".")));
@@ -1764,7 +1765,10 @@ namespace Brivelin.PlugIns.Converter
 					if (MessageBox.Show(ResourceHelper.GetString("strObjectFileExists"), 
 						ResourceHelper.GetString("strTitleObjectFileExists"), 
 						MessageBoxButtons.YesNo) == DialogResult.No)
+					{
+						sceneGraphTree.SceneNodePropertiesForm.FileName = curPath;
 						return;
+					}
 
         bool	b;
         // Locks the same object as BuildBrivelinPreview, so saving and building a preview do not
@@ -1919,6 +1923,7 @@ namespace Brivelin.PlugIns.Converter
         return;
       }
 
+      brivelinPreview.ClearScene();
       LoaderType loaderType = BuildBrivelinPreview(fileName);
       // Lets the UI repaint and process pending messages before the progress controls are changed.
       // An asynchronous loader may already be ticking at this point.
@@ -1929,11 +1934,9 @@ namespace Brivelin.PlugIns.Converter
       if (loaderType == LoaderType.Error)
         objectLoaded();
 
-      // Only an asynchronous load shows progress. NotAsynchrone also passes this test, but its
-      // bars stay up until the next selection or cancel hides them.
-      if (loaderType != LoaderType.Error && loaderType != LoaderType.None)
+      // Only an asynchronous load shows progress.
+      if (loaderType == LoaderType.Asynchrone)
       {
-        brivelinPreview.ClearScene();
         brivelinPreview.Visible = false;
         loadingProgressBar.Visible = true;
         loadingProgressBarOverall.Visible = true;
@@ -1943,6 +1946,13 @@ namespace Brivelin.PlugIns.Converter
       // No loader for the extension, so no preview is shown.
       if (loaderType == LoaderType.None)
         brivelinPreview.Visible = false;
+
+      // A synchronous load has finished here, so its object is shown at once.
+      if (loaderType == LoaderType.NotAsynchrone)
+      {
+        brivelinPreview.ShowAll();
+        onAfterSceneNodeSelect();
+      }
     }
 		/// <summary>
 		/// Loads an Object for preview into the brivelinPreview. This is a multithreaded operation.
@@ -2031,10 +2041,11 @@ namespace Brivelin.PlugIns.Converter
     {
       try
       {
-        // Only the references are dropped. A step arriving later sees loadSink as null and shows
-        // no progress; objectLoaded sees loadThread as null and does not add the scene.
+        // The status handler is removed and the references are dropped, so the stopped load
+        // reports no further progress or completion here.
         if (loadThread != null)
         {
+          loadThread.eventStatusTick -= new StatusTickHandler(step);
           loadThread = null;
           loadSink = null;
         }
@@ -2304,11 +2315,12 @@ namespace Brivelin.PlugIns.Converter
         CyUtil.IO.IOManager.IORegistry[CyUtil.IO.CyFileType.Image].Loaders.FindLoader("GDI+ Texture Loader");
 
       string theExtens = string.Empty;
-      // The loop below runs once per file-type description. Each time it uses all extensions
-      // collected so far, separated by ";" (for example "*.a;*.b"), and shows its own progress
-      // dialog.
+      // The loop below runs once per file-type description. Each time it uses that
+      // description's extensions, separated by ";" (for example "*.a;*.b"), and shows its own
+      // progress dialog.
       foreach (IFileTypeDescription desc in ((ILoader)texLoader).SupportedFileTypes)
       {
+        theExtens = string.Empty;
         // use all different extensions
         foreach (string extension in desc.Extensions)
         {
@@ -2379,12 +2391,12 @@ namespace Brivelin.PlugIns.Converter
             pg.OverallText = ResourceHelper.GetString("strConvertTexture") + 
               textureFile.Replace(convDialog.sourcePath, "");
             pg.OverallValue++;
-            SceneManager.DisposeMaterial(mat);
           }
         }
         catch (Exception x) {  Logging.Log(this, x.StackTrace, LoggingType.Error); }
         finally { pg.Close(); }
       }
+      SceneManager.DisposeMaterial(mat);
     }
     /// <summary>
     /// Shows the loaded object in the preview after the loading finished.
@@ -2879,11 +2891,11 @@ namespace Brivelin.PlugIns.Converter
       string[] delFiles = new string[1];
 
       // The node text is appended to CurrentDir only when CurrentDir does not already contain it.
-      // Otherwise the node text alone is passed.
+      // Otherwise the full path of the selected node is passed.
       if (CurrentDir.IndexOf(treeDrives_Files.SelectedNode.Text) == -1)
         delFiles[0] = CurrentDir + treeDrives_Files.SelectedNode.Text;
       else
-        delFiles[0] = treeDrives_Files.SelectedNode.Text;
+        delFiles[0] = FileHandler.LogPath(treeDrives_Files.SelectedNode.FullPath);
 
       fileHandler.DeleteFiles(delFiles, true);
       convertFile(false, string.Empty);
@@ -2972,6 +2984,9 @@ namespace Brivelin.PlugIns.Converter
           for ( int i = 0; i < brivelinPreview.Scene.Objects.Count; i++)
             saveData.Scene.AddChild(brivelinPreview.Scene.Objects[i]);
           
+          // Completion of the writer runs objectLoaded through step, which hides the progress.
+          loadThread = curWriter as AsyncIoBase;
+          loadThread.eventStatusTick += new StatusTickHandler(step);
           // Create Sink for the writer, then start it
           saveSink = curWriter.AsyncWrite(saveData);
           saveSink.Start();
