@@ -257,10 +257,10 @@ namespace Torvolio.PlugIns.Converter
 
 			this.treeFiles.Height = (int)(panelTreeAndProp.Height / 3d * 2d);
 
-			fileHandler.FindDrives(rootNode, wildcards, bDrives);
             if( (bool)Converter.Settings["Filter", "Enabled", false] ) { // if Filter exists in the configurator
                 wildcards = (string)Converter.Settings["Filter", "Wildcards", "*.*"]; // Set the Wildcars
             }
+			fileHandler.FindDrives(rootNode, wildcards, bDrives);
             try {
                 // Get last path of SaveFileAsObject
                 lastSaveFileAsPath = (string)Converter.Settings["LastPathes", "SaveAs", ""];
