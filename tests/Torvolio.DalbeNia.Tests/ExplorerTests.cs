@@ -216,5 +216,29 @@ namespace Torvolio.DalbeNia.Tests
                 Assert.All(parts, part => Assert.True(dialog.Contains(part), part + " in " + dialog));
             });
         }
+
+        /// <summary>Two plan views: the explorer's Move up on the second one puts it before the first in the
+        /// document's views too.</summary>
+        [Fact]
+        public void MovingAViewUpMovesItInTheDocument()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
+                Document doc = Application.ActiveDocument;
+                IView[] views = doc.Views.Cast<IView>().ToArray();
+                Assert.True(views.Length >= 2);
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                Click(viewer, doc, views[views.Length - 1], "ViewMoveUp");
+                IView[] moved = views.ToArray();
+                moved[views.Length - 2] = views[views.Length - 1];
+                moved[views.Length - 1] = views[views.Length - 2];
+                Assert.Equal(moved, doc.Views.Cast<IView>());
+            });
+        }
+
     }
 }
