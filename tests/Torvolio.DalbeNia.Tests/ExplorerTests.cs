@@ -240,5 +240,25 @@ namespace Torvolio.DalbeNia.Tests
             });
         }
 
+        /// <summary>The explorer's New view category with a name typed in and the dialog cancelled adds no
+        /// category.</summary>
+        [Fact]
+        public void CancellingANewViewCategoryAddsNone()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                Document doc = Application.ActiveDocument;
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                object views = Below(Tree(viewer).Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc)).First(n => n.Tag is Torvolio.CyCore.Collections.ViewCollList).Tag;
+                int count = doc.ViewCategories.Count;
+                Click(viewer, doc, views, "NewCategory", form =>
+                {
+                    ProgramWindow.AllControls(form).OfType<Infragistics.Win.UltraWinEditors.UltraTextEditor>().Single().Text = "Plans";
+                    return ProgramWindow.AllControls(form).OfType<Button>().First(b => b.Text.Replace("&", "") == "Cancel");
+                });
+                Assert.Equal(count, doc.ViewCategories.Count);
+            });
+        }
     }
 }
