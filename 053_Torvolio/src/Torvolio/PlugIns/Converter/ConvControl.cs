@@ -371,7 +371,7 @@ namespace Torvolio.PlugIns.Converter
 			if(currentDirectory.IndexOf(treeFiles.SelectedNode.Text) == -1)
 				tmpFiles[0] = currentDirectory+treeFiles.SelectedNode.Text;
 			else
-				tmpFiles[0] = treeFiles.SelectedNode.Text;
+				tmpFiles[0] = treeFiles.SelectedNode.Tag != null ? treeFiles.SelectedNode.Name.TrimEnd(Path.DirectorySeparatorChar) : FileHandler.LogPath(treeFiles.SelectedNode.FullPath);
 
 			fileHandler.DeleteFiles( tmpFiles, true );
 			updateListView(false,string.Empty);
@@ -816,6 +816,7 @@ namespace Torvolio.PlugIns.Converter
             {
                 if (ioThread != null)
                 {
+                    ioThread.eventStatusTick -= new StatusTickHandler(ioThread_eventStatusTick);
                     ioThread = null;
                     this.asyncSink = null;
                 }
@@ -889,7 +890,10 @@ namespace Torvolio.PlugIns.Converter
 
 					DialogResult res = MessageBox.Show(ResourceHelper.GetString("strObjectFileExists"), ResourceHelper.GetString("strTitleObjectFileExists"), MessageBoxButtons.YesNo);
                     if (res == DialogResult.No)
+                    {
+                        sceneGraphTree.Editor.FilePath = tmpStr;
                         return;
+                    }
                 }
 
                 // torvolioPreview is also locked while a loader is chosen and started, so saving and
@@ -1094,6 +1098,13 @@ namespace Torvolio.PlugIns.Converter
 			// and the wait label.
 			if (loaderType == LoaderType.Error)
 				ObjectLoaded();
+			// A synchronous load has finished here, so its object is shown at once.
+			if (loaderType == LoaderType.NotAsynchrone)
+			{
+				lblWaitLoading.Visible = false;
+				TorvolioPreview.ShowAll();
+				EnableDisableMaterialUI();
+			}
 		}
 		
 		/// <summary>
