@@ -71,7 +71,10 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 
 		public override Tool.Result OnKeyUp(object sender, System.Windows.Forms.KeyEventArgs e, IViewMapGeo viewMap)
 		{
-			ShiftSelectionActive = false;
+			if (e.KeyCode == Keys.ShiftKey)
+			{
+				ShiftSelectionActive = false;
+			}
 			return base.OnKeyUp(sender, e, viewMap);
 		}
 
