@@ -79,7 +79,9 @@ namespace DortaRo.Elements.BarTools {
 		/// <returns></returns>
 		public override Tool.Result OnKeyUp(object sender, KeyEventArgs e,CyCore.IViewMapGeo viewMap) {
 			// ShiftTaste(Mehrfachselektion)
-			this.ShiftSelectionActive	= false;
+			if(e.KeyCode == Keys.ShiftKey) {
+				this.ShiftSelectionActive	= false;
+			}
 			return base.OnKeyUp( sender, e, viewMap );
 		}
 
