@@ -62,7 +62,7 @@ public class TorvolioToolSelectPlanes : TorvolioToolNestable
 		{
 			return LeaveObject();
 		}
-		// Shift only enables adding when multiple selection is allowed. Any key release clears it
+		// Shift only enables adding when multiple selection is allowed. Releasing Shift clears it
 		// again.
 		if (e.KeyCode == Keys.ShiftKey && !singleSelection)
 		{
@@ -78,7 +78,10 @@ public class TorvolioToolSelectPlanes : TorvolioToolNestable
 
 	public override Result OnKeyUp(object sender, KeyEventArgs e, IViewMapGeo viewMap)
 	{
-		ShiftSelectionActive = false;
+		if (e.KeyCode == Keys.ShiftKey)
+		{
+			ShiftSelectionActive = false;
+		}
 		return base.OnKeyUp(sender, e, viewMap);
 	}
 
