@@ -610,7 +610,7 @@ namespace DortaRo.Common.Tools
              if (this.MultiSelect == true)
              {
                 // Shift enables additive picking only when more than one element may be selected.
-                // Any key release clears it again.
+                // Releasing Shift clears it again.
                 this.ShiftSelectionActive = true;
                 return Result.OK;
              }
@@ -632,7 +632,10 @@ namespace DortaRo.Common.Tools
 
        public override Result OnKeyUp(object sender, KeyEventArgs e, IViewMapGeo viewMap)
        {
-          this.ShiftSelectionActive = false;
+          if (e.KeyCode == Keys.ShiftKey)
+          {
+             this.ShiftSelectionActive = false;
+          }
           return base.OnKeyUp(sender, e, viewMap);
        }
        public override Result OnMouseUp(object sender, MouseEventArgs e, IViewMapGeo viewMap, ContextMenu contextMenu)
