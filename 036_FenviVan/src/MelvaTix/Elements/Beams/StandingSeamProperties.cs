@@ -81,9 +81,8 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 return;
             }
 
-            // A direct cast, so a wrong type throws InvalidCastException before the null check can
-            // run.
-            StandingSeamProperties casted = (StandingSeamProperties)destination;
+            // A wrong type yields null here and is reported by the check below.
+            StandingSeamProperties casted = destination as StandingSeamProperties;
             if (casted == null)
             {
                 throw new BaseArgumentException("Parameter has not type \'TrapezoidaleProperties\'.", "destination");
