@@ -123,9 +123,8 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 return;
             }
 
-            // This is a direct cast, so a destination of another type throws InvalidCastException
-            // here. The null check below cannot be reached through this path.
-            CorrugatedProperties casted = (CorrugatedProperties)destination;
+            // A wrong type yields null here and is reported by the check below.
+            CorrugatedProperties casted = destination as CorrugatedProperties;
             if (casted == null)
             {
                 throw new BaseArgumentException("Parameter has not type \'CorrugatedProperties\'.", "destination");
