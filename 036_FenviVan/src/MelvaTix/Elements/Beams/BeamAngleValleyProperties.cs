@@ -75,9 +75,8 @@ namespace FenviVan.MelvaTix.Elements.Beams
       if(destination == this)
         return;
 
-      // A direct cast throws InvalidCastException on a wrong type before the null check below can
-      // run.
-      BeamAngleValleyProperties destinationAsProps = (BeamAngleValleyProperties)destination;
+      // A wrong type yields null here and is reported by the check below.
+      BeamAngleValleyProperties destinationAsProps = destination as BeamAngleValleyProperties;
 
       if(destinationAsProps == null)
         throw new BaseArgumentException("Parameter has not type 'BeamAngleValleyProperties'.", "destination");
