@@ -289,8 +289,8 @@ namespace FenviVan.MelvaTix.Elements.Beams
         }
 
         /// <summary>
-        /// The plain cast throws on a wrong type before the null check can run, so that check never
-        /// fires here.
+        /// A destination of another type yields null from the as-cast and reaches the explicit
+        /// exception.
         /// </summary>
         public override void CopyValuesTo(CyDialogData destination)
         {
@@ -300,7 +300,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             if (destination == this)
                 return;
 
-            BeamTrimCutProperties destProp = (BeamTrimCutProperties)destination;
+            BeamTrimCutProperties destProp = destination as BeamTrimCutProperties;
             if (destProp == null)
                 throw new BaseArgumentException("Parameter has not type 'RoofDraggingProperties'.", "destination");
 
