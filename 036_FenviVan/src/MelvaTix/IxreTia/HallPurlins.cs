@@ -607,7 +607,7 @@ namespace FenviVan.MelvaTix.IxreTia
 					}
 				}
 				// Pruefen Ende des Balkens
-				if ( dRidge < dRidge - dWidth )
+				if ( dRidge < d1st )
 				{
 					return true ;
 				}
