@@ -318,20 +318,20 @@ namespace FenviVan.MelvaTix.IxreTia
 								++condVersPoly2Index;
 								continue;
 							}
-							CyRoofSurface outSurfaceHole = new CyRoofSurface();
 							foreach(Poly2 poly in tempCAVersCondCavity)
 							{
+								CyRoofSurface outSurfaceHole = new CyRoofSurface();
 								foreach (Vector2 position in poly.Points)
 								{
 									Vector3 point = Vector3.PiercingVertialWidthPlane(new Vector3(position), plane.Point, plane.Normal);
 									outSurfaceHole.Points.Add(new CyRoofEdge(point.x, point.y, point.z, new CyRoofEdgeInfo(surface)));
 								}
-							}
 
-							if(null!=outSurfaceHole && outSurfaceHole.PointCount > 2 && outSurfaceHole.Area>0.0001)
-							{
-								outSurfaceHole[0].Tag = condVersPoly2Index;
-								outSurface.AddHole(outSurfaceHole);
+								if(null!=outSurfaceHole && outSurfaceHole.PointCount > 2 && outSurfaceHole.Area>0.0001)
+								{
+									outSurfaceHole[0].Tag = condVersPoly2Index;
+									outSurface.AddHole(outSurfaceHole);
+								}
 							}
 							++condVersPoly2Index;
 						}
