@@ -33,6 +33,7 @@ public class RoofSurfaceListElements
 		try
 		{
 			ArrayList arrayList = new ArrayList();
+			stories = new List<ValueSurStory>();
 			int num = 0;
 			foreach (IBaseObject item in convListBuff)
 			{
@@ -70,7 +71,7 @@ public class RoofSurfaceListElements
 					stories.Add(valueSurStory);
 				}
 			}
-			// stories is a field, so calling this twice appends the stories again.
+			// stories is a field and is rebuilt at the start of each call.
 			foreach (ValueSurStory story in stories)
 			{
 				foreach (ValueSurRoof item3 in arrayList)
