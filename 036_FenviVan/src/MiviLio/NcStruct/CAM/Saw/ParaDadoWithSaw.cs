@@ -51,7 +51,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Saw
 		}
 		
 		/// <summary>
-		/// Builds the dado tree. Every exception is swallowed and null is returned without logging.
+		/// Builds the dado tree. Every exception is logged and null is returned.
 		/// </summary>
 		public Torvolio.CyNcStruct.NcNode New_CNC()
 		{		
@@ -129,7 +129,8 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Saw
 
 				return csNod0;
 			}
-			catch {
+			catch (System.Exception ex) {
+				Torvolio.PrilaZo.Logging.Log(this, ex);
 				return null;
 			}
 		}
