@@ -15,8 +15,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Profile
 			// devide through the middle, before it is manufactured ...
 			public int iDevide = 0;
 			/// <summary>
-			/// Builds the complex profile node. Every exception is swallowed and null is returned
-			/// without logging.
+			/// Builds the complex profile node. Every exception is logged and null is returned.
 			/// </summary>
 			public Torvolio.CyNcStruct.NcNode New_CNC()
 			{
@@ -62,8 +61,9 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Profile
 					csNod0.Solids.Add(solidComplex);
 					return csNod0;
 				}
-				catch
+				catch (System.Exception ex)
 				{
+					Torvolio.PrilaZo.Logging.Log(this, ex);
 					return null;
 				}
 			}
