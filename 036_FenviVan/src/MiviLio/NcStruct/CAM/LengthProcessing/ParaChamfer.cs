@@ -336,8 +336,9 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 				return oCNC;
 
 			}
-			catch
+			catch (System.Exception ex)
 			{
+				Torvolio.PrilaZo.Logging.Log(this, ex);
 				return null;
 			}
 
