@@ -52,9 +52,10 @@ namespace FenviVan.MiviLio.NcStruct.CAM.MortiseTenon
 
         return l_xNew_CNC;
       }
-      catch
+      catch (System.Exception ex)
       {
-        // Exceptions are dropped without logging, and the result is null.
+        // Exceptions are logged, and the result is null.
+        Torvolio.PrilaZo.Logging.Log(this, ex);
         return null;
       }
     }
