@@ -41,9 +41,10 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Drilling
             cnc.Solids.Add(SolidZ);
             return cnc;
         }
-        catch
+        catch (System.Exception ex)
         {
-            // Any exception is swallowed and null returned, with no logging.
+            // Any exception is logged and null returned.
+            Torvolio.PrilaZo.Logging.Log(this, ex);
             return null; 
         }    
     }
