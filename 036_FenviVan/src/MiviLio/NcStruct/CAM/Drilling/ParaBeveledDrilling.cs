@@ -117,8 +117,9 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Drilling
         cnc.Clients.Add(cnc_Orig);                     // The Objekts .. Node
         return cnc;
         }
-                catch
+                catch (System.Exception ex)
                 {
+                    Torvolio.PrilaZo.Logging.Log(this, ex);
                     return null; 
                 }    
     }
