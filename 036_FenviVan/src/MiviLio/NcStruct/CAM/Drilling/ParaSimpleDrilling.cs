@@ -40,8 +40,9 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Drilling
 
             return cnc;
         }
-        catch 
+        catch (System.Exception ex) 
         {
+            Torvolio.PrilaZo.Logging.Log(this, ex);
             return null; 
         }   
     }
