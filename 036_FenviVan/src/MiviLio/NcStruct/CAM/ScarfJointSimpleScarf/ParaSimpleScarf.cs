@@ -12,8 +12,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.ScarfJointSimpleScarf
 			
 		
 		/// <summary>
-		/// Builds the simple scarf node. Every exception is swallowed and null is returned without
-		/// logging.
+		/// Builds the simple scarf node. Every exception is logged and null is returned.
 		/// </summary>
 		public Torvolio.CyNcStruct.NcNode New_CNC()
     	{
@@ -57,8 +56,9 @@ namespace FenviVan.MiviLio.NcStruct.CAM.ScarfJointSimpleScarf
 				csNode0.Solids.Add(solidScarf);
 				return csNode0;
     		}
-    		catch
+    		catch (System.Exception ex)
     		{
+    			Torvolio.PrilaZo.Logging.Log(this, ex);
     			return null;
     		}
     	}
