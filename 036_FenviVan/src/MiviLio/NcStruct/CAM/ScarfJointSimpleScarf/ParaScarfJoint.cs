@@ -3,8 +3,8 @@ namespace FenviVan.MiviLio.NcStruct.CAM.ScarfJointSimpleScarf
     public class ParaScarfJoint : ParaBaseScarf
     {
     	/// <summary>
-    	/// Builds the scarf joint node, which has no child node. Every exception is swallowed and
-    	/// null is returned without logging.
+    	/// Builds the scarf joint node, which has no child node. Every exception is logged and
+    	/// null is returned.
     	/// </summary>
     	public Torvolio.CyNcStruct.NcNode New_CNC()
     	{
@@ -45,8 +45,9 @@ namespace FenviVan.MiviLio.NcStruct.CAM.ScarfJointSimpleScarf
 				csNode0.Solids.Add(solidScarf);
 				return csNode0;
     		}
-    		catch
+    		catch (System.Exception ex)
     		{
+    			Torvolio.PrilaZo.Logging.Log(this, ex);
     			return null;
     		}
     	}
