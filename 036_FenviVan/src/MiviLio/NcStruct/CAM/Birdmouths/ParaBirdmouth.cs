@@ -45,9 +45,10 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Birdmouths
 
                 return oNC;
             }
-            catch 
+            catch (System.Exception ex) 
             { 
-                // Any exception yields null without logging; callers must check for null.
+                // Any exception is logged and yields null; callers must check for null.
+                Torvolio.PrilaZo.Logging.Log(this, ex);
                 return null;
             }
         }
