@@ -48,8 +48,9 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Birdmouths
             item.Solids.Add(solidBrick1);
             return item;
          }
-         catch
+         catch (System.Exception ex)
          {
+            Torvolio.PrilaZo.Logging.Log(this, ex);
             return null;
          }
       }
