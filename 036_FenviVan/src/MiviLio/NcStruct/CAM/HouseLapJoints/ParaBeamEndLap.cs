@@ -52,8 +52,9 @@ namespace FenviVan.MiviLio.NcStruct.CAM.HouseLapJoints
 
                 return m_CncStruct;
             }
-            catch
+            catch (System.Exception ex)
             {
+                Torvolio.PrilaZo.Logging.Log(this, ex);
                 return null;
             }
         }
