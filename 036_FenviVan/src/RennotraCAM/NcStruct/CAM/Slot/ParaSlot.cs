@@ -42,7 +42,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Slot
         {
             try
             {
-                // A failure anywhere in this method returns null without logging.
+                // A failure anywhere in this method is logged and returns null.
                 NcNode root = Torvolio.CyNcStruct.CAM.CncBase.New_CNC();
                 //------------------------------------------------------------
                 root.Name = "Slot";
@@ -65,7 +65,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Slot
                 //------------------------------------------------------------
                 return root;
             }
-            catch { return null; }
+            catch (System.Exception ex) { Torvolio.PrilaZo.Logging.Log(this, ex); return null; }
         }
         #endregion
     }
