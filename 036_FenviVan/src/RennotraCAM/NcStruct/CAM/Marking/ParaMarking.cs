@@ -82,7 +82,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Marking
 
                 return root;
             }
-            catch { return null; }
+            catch (System.Exception ex) { Torvolio.PrilaZo.Logging.Log(this, ex); return null; }
         }
     }
 
