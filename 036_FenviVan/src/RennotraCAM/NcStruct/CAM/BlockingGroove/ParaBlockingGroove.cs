@@ -107,7 +107,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.BlockingGroove
                 //------------------------------------------------------------
                 return root;
             }
-            catch { return null; }
+            catch (System.Exception ex) { Torvolio.PrilaZo.Logging.Log(this, ex); return null; }
         }
     }
 }
