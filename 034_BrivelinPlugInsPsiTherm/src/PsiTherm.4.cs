@@ -535,7 +535,7 @@ namespace Brivelin.PlugIns.PsiTherm
 
                         // A report needs every calculation result, so an incomplete calculation
                         // stops here with a message.
-                        if (!psiDetailElement.IsCalculated())
+                        if (psiDetailElement == null || !psiDetailElement.IsCalculated())
                         {
                             DialogResult result = MessageBox.Show(ResourceHelper.GetString(csStringResources.STR_PSITHERM_ERROR_REPORT_NOT_POSSIBLE_IF_NOT_ALL_RESULTS_AVAILABLE));
                             return;
