@@ -108,7 +108,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
                 Trace.WriteLine("LocalDir: " + vector.ToString());
                 // Built from the edge direction in plane coordinates with z zero, so the result
                 // stays parallel to the plane.
-                Vector3 n = Vector3.Normalize(new Vector3(-vector.y, -vector.x, 0.0));
+                Vector3 n = Vector3.Normalize(new Vector3(-vector.y, vector.x, 0.0));
                 this.mPlumbDirection = this.referencePlaneMatrix.MultNormalNotNormalize(n);
             }
             catch
