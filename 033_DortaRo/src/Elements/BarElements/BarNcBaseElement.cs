@@ -934,7 +934,7 @@ namespace DortaRo.Elements.BarElements
                 // Index 0 is checked first, then the whole list. If neither gives a match, new
                 // default properties are appended and logged, so this getter never returns null
                 // but can change Properties.
-                BarNcBaseProperties p = Properties[0] as BarNcBaseProperties;
+                BarNcBaseProperties p = Properties.Count > 0 ? Properties[0] as BarNcBaseProperties : null;
                 if (p != null)
                 {
                     return p;
