@@ -495,6 +495,30 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
             });
         }
 
+        /// <summary>Battens of a single surface at a fixed lath distance: a lath count of 2 typed (no gap between the first
+        /// and the last lath) is not taken, so the front surface's battens keep a finite fixed lath distance. (It was
+        /// taken: the division length over 0 gaps gave an infinite fixed lath distance.)</summary>
+        [Fact]
+        public void ALathCountOfTwoTypedForTheBattensKeepsAFiniteLathDistance()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseRoofShape roof = DrawRoof(window);
+                Entry(window, "InsertBattens", "BattensSingleSurfaces");
+                ProgramWindow.Answering(form =>
+                {
+                    ProgramWindow.AllControls(form).OfType<CheckBox>().Single(c => c.Name == "chkWithBattens").Checked = true;
+                    Type(form, "numNumBricks", 2);
+                    // the count is taken when the user leaves the whole field
+                    typeof(Control).GetMethod("OnLeave", BindingFlags.Instance | BindingFlags.NonPublic, null, new[] { typeof(EventArgs) }, null)
+                        .Invoke(ProgramWindow.AllControls(form).First(c => c.Name == "numNumBricks"), new object[] { EventArgs.Empty });
+                    return ProgramWindow.Confirm(form);
+                }, () => ClickAt(5.5, 1.5));
+                var front = (FenviVan.MelvaTix.IxreTia.Crease)((RoofSection)roof.ShapeProps.RoofSections[0]).RoofCreases[0];
+                Assert.False(double.IsInfinity(front.Battens.FixLathingDistance), front.Battens.FixLathingDistance.ToString());
+            });
+        }
+
         /// <summary>Hall purlins of all surfaces: the roof picked and "With hall purlins" ticked, OK puts the hall purlins
         /// of every surface of the roof into the document; Undo takes them away and keeps the roof.</summary>
         [Fact]
