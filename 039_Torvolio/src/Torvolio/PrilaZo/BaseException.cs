@@ -73,7 +73,8 @@ namespace Torvolio.PrilaZo
     }
 
     protected void Initialize(Assembly callingAssembly) {
-      Assembly mainAssembly = GetMainAssembly();
+      // With no entry assembly the calling assembly passed in stands in as the main program.
+      Assembly mainAssembly = Assembly.GetEntryAssembly() ?? callingAssembly;
       if (mainAssembly == null) {
         this.mainAssemblyFullName = String.Empty;
         this.mainAssemblyCodeBase = String.Empty;
