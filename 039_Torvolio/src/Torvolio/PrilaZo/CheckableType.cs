@@ -100,8 +100,8 @@ namespace Torvolio.PrilaZo
     }
 
     /// <summary>
-    /// Equality ignores LocalizedTypeName: entries with the same type and checked state are equal
-    /// even if their display text differs.
+    /// Equality ignores LocalizedTypeName and the checked state: entries with the same type are
+    /// equal even if their display text or check differs.
     /// </summary>
     public override bool Equals (object obj) {
       if (null == obj) {
@@ -110,7 +110,7 @@ namespace Torvolio.PrilaZo
 
       CheckableType type = obj as CheckableType;
       if (null != type) {
-        if (type._type.Equals (this._type) && type._checkedState == this._checkedState)
+        if (type._type.Equals (this._type))
           return true;
         else
           return false;
@@ -119,9 +119,8 @@ namespace Torvolio.PrilaZo
     }
 
     public override int GetHashCode () {
-      // Checked is mutable and part of the hash, so changing it while the entry is in a hashed
-      // collection loses the entry.
-      return this._type.GetHashCode () ^ this._checkedState.GetHashCode ();
+      // Uses the same field as Equals, so equal entries always give equal hashes.
+      return this._type.GetHashCode ();
     }
 
     private readonly System.Type _type;
