@@ -4,7 +4,7 @@ namespace Torvolio.PrilaZo
 	/// Reads one property from the first WMI instance that can supply it. Instances are queried
 	/// once, in the constructor.
 	/// </summary>
-	internal class WmiHelper
+	internal class WmiHelper : System.IDisposable
 	{
 		private readonly System.Management.ManagementClass _mManagementClass;
 		private readonly System.Management.ManagementObjectCollection _mInstances;
@@ -52,6 +52,22 @@ namespace Torvolio.PrilaZo
 			}
 
 			return result;
+		}
+
+		/// <summary>
+		/// Releases the fetched instance collection and the management class.
+		/// </summary>
+		public void Dispose()
+		{
+			if (this._mInstances != null)
+			{
+				this._mInstances.Dispose();
+			}
+
+			if (this._mManagementClass != null)
+			{
+				this._mManagementClass.Dispose();
+			}
 		}
 	}
 
