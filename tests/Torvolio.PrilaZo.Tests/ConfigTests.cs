@@ -1,4 +1,5 @@
 using System;
+using System.Drawing;
 using System.IO;
 using Torvolio.PrilaZo.Configuration;
 using Xunit;
@@ -40,6 +41,25 @@ namespace Torvolio.PrilaZo.Tests
             Assert.Equal(12.5, readFonts.GetValue("Size", 0.0));
             Assert.Equal("Arial", readFonts.GetValue("Name", string.Empty));
             Assert.Equal(3, readFonts.GetValue("Missing", 3));
+        }
+
+        [Fact]
+        public void PointRectangleAndEmptyArrayOptionsReadBackAsSaved()
+        {
+            CyConfig config = new CyConfig(path);
+            CyConfigCategory view = config.Categories["View", true];
+            view.SetValue("Origin", new PointF(1.5f, -2f));
+            view.SetValue("Frame", new RectangleF(0.5f, 1f, 20f, 10.25f));
+            view.SetValue("Distances", new double[0]);
+            view.SetValue("Scale", 50);
+            Assert.True(config.PersistChanges());
+
+            CyConfigCategory read = new CyConfig(path).FindCategory("View");
+            Assert.NotNull(read);
+            Assert.Equal(new PointF(1.5f, -2f), read.GetValue("Origin", PointF.Empty));
+            Assert.Equal(new RectangleF(0.5f, 1f, 20f, 10.25f), read.GetValue("Frame", RectangleF.Empty));
+            Assert.Empty(read.GetValue<double[]>("Distances", null));
+            Assert.Equal(50, read.GetValue("Scale", 0));
         }
     }
 }
