@@ -2378,14 +2378,16 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 BFoil foil = Foil;
                 RoofShapeProperties props = (RoofShapeProperties)Application.BaseProps.FindBaseProperties(
                     typeof(BaseRoofShape), 0);
-                if (props == null)
+                // Properties without a material list are replaced by fresh defaults, which bring
+                // their own materials.
+                if (props == null || props.Materials == null)
                 {
                     props = new RoofShapeProperties();
 
                 }
                 // Empty materials are filled with defaults before the visual materials are
                 // created.
-                if (props.Materials != null && props.Materials.Count <= 0)
+                if (props.Materials.Count <= 0)
                 {
                     props.CreateDefaultMaterials();
                 }
