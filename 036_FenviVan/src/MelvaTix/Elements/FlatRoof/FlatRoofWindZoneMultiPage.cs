@@ -337,6 +337,8 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
 			{
 				if(updatingDialogData==true)
 					return;
+				if(drawPath==null || drawPath.RoofSurface==null)
+					return;
 				FlatRoofWindZoneProperties rod = this.Data as FlatRoofWindZoneProperties;
 				int index = markedContourPt-1;
 				// Stepping back from the first side wraps around to the last side.
