@@ -103,9 +103,8 @@
                     throw new BaseArgumentNullException(nameof(destination));
                 if (ReferenceEquals(destination, this))
                     return;
-                // A direct cast throws on the wrong type, so the null check below only catches a
-                // null reference.
-                var dest = (FlatRoofProperties)destination;
+                // A wrong type gives null here, which the check below rejects.
+                var dest = destination as FlatRoofProperties;
                 if (dest == null)
                     throw new BaseArgumentException($"Parameter has not type '{nameof(FlatRoofProperties)}'.", nameof(destination));
                 // Now copy base class props.
