@@ -150,9 +150,8 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
             if (destination == this)
                 return;
 
-            // A direct cast throws InvalidCastException for a wrong type before the null check,
-            // unlike CopyValuesFrom, which uses as.
-            FlatRoofWindZoneProperties p = (FlatRoofWindZoneProperties)destination;
+            // As in CopyValuesFrom, a wrong type gives null here, which the check below rejects.
+            FlatRoofWindZoneProperties p = destination as FlatRoofWindZoneProperties;
             if (p == null)
                 throw new BaseArgumentException("Parameter has not type 'FlatRoofWindZoneProperties'.", "destination");
 
