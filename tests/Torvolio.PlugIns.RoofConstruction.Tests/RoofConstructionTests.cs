@@ -782,5 +782,39 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                 Assert.Equal(Math.PI / 4, Pitch(hip), 6);
             });
         }
+
+        /// <summary>A roof file of the XML import (SDS) written with a dot as decimal separator, its sections at the corners
+        /// of a 10.5 m x 8 m plan, opened on a machine with German number format: the imported roof lies over 10.5 m, not
+        /// over 105 m.</summary>
+        [Fact]
+        public void AnXmlRoofFileOpenedUnderAGermanNumberFormatKeepsItsDecimals()
+        {
+            string file = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".xml");
+            string crease = "<crease overhang=\"0.5\" pitch=\"45\" height=\"0\"/>";
+            File.WriteAllText(file, "<root><roof>" + string.Join("", new[] { "0\" y=\"0", "10.5\" y=\"0", "10.5\" y=\"8", "0\" y=\"8" }
+                .Select(at => "<section x=\"" + at + "\">" + crease + "</section>")) + "</roof></root>");
+            System.Globalization.CultureInfo culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+            try
+            {
+                ProgramWindow.Run(window =>
+                {
+                    ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                    window.InvokeToolClickEvent("New2DView");
+                    System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
+                    ProgramWindow.ChoosingFile(file, () => PlugIn.GetType().GetMethod("OnXML_Import_Click_SDS", BindingFlags.NonPublic | BindingFlags.Instance)
+                        .Invoke(PlugIn, new object[] { CyApp.ActiveView, null }));
+                    System.Threading.Thread.CurrentThread.CurrentCulture = culture;
+                    BaseRoofShape roof = Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>(false).Cast<BaseRoofShape>());
+                    double right = roof.FindChildren(typeof(BaseRoofSection), false).Cast<BaseRoofSection>()
+                        .Max(s => s.SectionProperties.Data.ReferenceEdge.p1.x);
+                    Assert.Equal(10.5, right, 6);
+                });
+            }
+            finally
+            {
+                System.Threading.Thread.CurrentThread.CurrentCulture = culture;
+                File.Delete(file);
+            }
+        }
     }
 }
