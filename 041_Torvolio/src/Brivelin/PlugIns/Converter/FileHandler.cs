@@ -189,6 +189,10 @@ namespace Brivelin.PlugIns.Converter
             {
                 MessageBox.Show( ResourceHelper.GetString("strExeFailed"), ResourceHelper.GetString("strConvertTitle"), MessageBoxButtons.OK, MessageBoxIcon.Warning );
             }
+            finally
+            {
+                p.Dispose();
+            }
         }
 
         /// <summary>
@@ -611,9 +615,9 @@ namespace Brivelin.PlugIns.Converter
 					{
 						try
 						{
-							// Drive paths look like "C:\"; removing the character at position 2
-							// leaves "C:", the form the WMI deviceid key expects.
-							string sNum =  drives[i].Remove(2, 1);
+							// The node text is the drive without its backslash, for example "C:",
+							// the form the WMI deviceid key expects.
+							string sNum =  selNode.Nodes[i].Text;
 							ManagementObject disk = new ManagementObject("win32_logicaldisk.deviceid=" + '\"' + sNum + '\"');
 							// Get() loads the disk's properties; Size and FreeSpace come back null
 							// when the drive holds no media, and the "not ready" text is shown
@@ -782,6 +786,10 @@ namespace Brivelin.PlugIns.Converter
             {
                 // We need to load all parents of the nonexisting node
                 string[] seperatedPaths = searchPath.Split(Path.DirectorySeparatorChar);
+                if (seperatedPaths.Length < 3)
+                {
+                    return null;
+                }
 				// This needs at least two segments. It loads from the first-level folder under the
 				// drive, for example "C:\Data" for "C:\Data\A\B".
 				string searchDir = AddPathSeperator (seperatedPaths[0]) + seperatedPaths[1];
@@ -791,9 +799,9 @@ namespace Brivelin.PlugIns.Converter
                     GetSubDirs (lastWhoWeNeedHelp, true, "*.*");
                     findDirectory = FindDirectory(rootNode.TreeView.Nodes[0], searchPath);
                     rootNode.TreeView.SelectedNode = findDirectory;
-                    // This keeps loading subfolders until the node exists in a tree. It ends only
-                    // once a node is found.
-                    while(findDirectory == null || findDirectory.TreeView == null)
+                    // This keeps loading subfolders until the node exists in a tree. It ends once
+                    // a node is found or no node is selected to load from.
+                    while((findDirectory == null || findDirectory.TreeView == null) && rootNode.TreeView.SelectedNode != null)
                     {
                         GetSubDirs(rootNode.TreeView.SelectedNode, true, "*.*");
                         findDirectory = FindDirectory(rootNode.TreeView.Nodes[0], searchPath);
