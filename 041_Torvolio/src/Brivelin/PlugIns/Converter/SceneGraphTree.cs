@@ -283,6 +283,10 @@ namespace Brivelin.PlugIns.Converter
 		public void EndInit()
 		{
 			this.isInitializing = false;
+			if (this.visuPreview != null)
+			{
+				this.VisuPreview = this.visuPreview;
+			}
 		}
 		#endregion
 
@@ -350,10 +354,10 @@ namespace Brivelin.PlugIns.Converter
 					newTreeNode.ImageIndex = 3;
 					newTreeNode.SelectedImageIndex = 3;
 					newTreeNode.Tag = child;
-					// The resource prefix is always put in front, so the empty check below only
-					// holds when the prefix and the name are both empty.
+					// The resource prefix is always put in front; an empty material name falls
+					// back to the prefix with the child index.
 					string materialName = ResourceHelper.GetString("strMaterial") + child.Material.Name;
-					if (materialName == string.Empty)
+					if (child.Material.Name == string.Empty)
 					{
 						materialName = ResourceHelper.GetString("strMaterial") + i.ToString();
 					}
@@ -559,7 +563,6 @@ namespace Brivelin.PlugIns.Converter
 						}
 					}
 				}
-				this.visuPreview.Redraw();
 
 				// Highlights are repainted before the scene selection is set, so the tree colours
 				// always follow the list that has just been built.
@@ -570,6 +573,7 @@ namespace Brivelin.PlugIns.Converter
 				{
 					visuNode.Selected = true;
 				}
+				this.visuPreview.Redraw();
 
 				// Event auslösen
 				if (this.d_SelectionChanged != null)
@@ -820,7 +824,7 @@ namespace Brivelin.PlugIns.Converter
 		private void ObjectTreeKeyPress(object sender, System.Windows.Forms.KeyPressEventArgs e)
 		{
 			// Ctrl+A arrives as character 1; it selects all siblings of the current node.
-			if (Control.ModifierKeys == Keys.Control &&e.KeyChar==(char)1 &&this.sceneTree.SelectedNode!=null)
+			if (Control.ModifierKeys == Keys.Control &&e.KeyChar==(char)1 &&this.sceneTree.SelectedNode!=null &&this.sceneTree.SelectedNode.Parent!=null)
 			{
 				this.tvNodesSelected.Clear();
 				foreach(TreeNode node in this.sceneTree.SelectedNode.Parent.Nodes)
@@ -850,6 +854,10 @@ namespace Brivelin.PlugIns.Converter
 			if (e.Node.Parent==null)
 			{
 				e.CancelEdit = true;
+				return;
+			}
+			if (e.Label == null)
+			{
 				return;
 			}
 			// 3DS Objektebene
