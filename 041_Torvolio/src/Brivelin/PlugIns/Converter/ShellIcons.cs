@@ -1,6 +1,7 @@
 using System;
 using System.Drawing;
 using System.IO;
+using System.Runtime.InteropServices;
 using Win32Api=Brivelin.PrilaZo.Win32.Shell32Api;
 using IconUtils=Brivelin.PrilaZo.Drawing.IconUtils;
 
@@ -60,8 +61,8 @@ namespace Brivelin.PlugIns.Converter
 				{
 					// Clone copies the bitmap, so the cached image does not depend on the icon it
 					// came from.
-					this.imagesKleinIcon[i] = (Image) IconUtils.IconToAlphaBitmap(IconFromFile(shell32Dll,IconUtils.IconSize.Small, (int)val)).Clone();
-					this.imagesGrossIcon[i++] = (Image) IconUtils.IconToAlphaBitmap(IconFromFile(shell32Dll,IconUtils.IconSize.Large,(int)val)).Clone();
+					this.imagesKleinIcon[i] = ToCachedImage(IconFromFile(shell32Dll,IconUtils.IconSize.Small, (int)val));
+					this.imagesGrossIcon[i++] = ToCachedImage(IconFromFile(shell32Dll,IconUtils.IconSize.Large,(int)val));
 				}
 			}
 			else
@@ -70,6 +71,27 @@ namespace Brivelin.PlugIns.Converter
 				throw new Exception("Could not access Shell32.dll!");
 			}
 		}
+		[DllImport("user32.dll")]
+		private static extern bool DestroyIcon(IntPtr hIcon);
+
+		private static Image ToCachedImage(Icon icon)
+		{
+			Image bmp = IconUtils.IconToAlphaBitmap(icon);
+			try
+			{
+				return (Image) bmp.Clone();
+			}
+			finally
+			{
+				bmp.Dispose();
+				if (icon != null)
+				{
+					DestroyIcon(icon.Handle);
+					icon.Dispose();
+				}
+			}
+		}
+
 		internal Image GetIconFromShell32(int index, IconUtils.IconSize size)
 		{
 			if(size == IconUtils.IconSize.Small)
