@@ -432,7 +432,7 @@ namespace Torvolio.PlugIns.Converter
             try
             {
                 var replacementHandler = new ReplacementHandler(ReplacementHandler.WorkingMode.Create);
-                var replacementDialog = new ReplacementDialog(replacementHandler);
+                using (var replacementDialog = new ReplacementDialog(replacementHandler))
                 if (replacementDialog.ShowDialog(Application.MDIWindow) == DialogResult.OK)
                 {
                     replacementHandler.HandleReplacementChunks();
@@ -448,7 +448,7 @@ namespace Torvolio.PlugIns.Converter
             try
             {
                 var replacementHandler = new ReplacementHandler(ReplacementHandler.WorkingMode.Remove);
-                var replacementDialog = new ReplacementDialog(replacementHandler);
+                using (var replacementDialog = new ReplacementDialog(replacementHandler))
 
                 if (replacementDialog.ShowDialog(Application.MDIWindow) == DialogResult.OK)
                 {
