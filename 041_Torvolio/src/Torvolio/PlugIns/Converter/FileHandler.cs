@@ -139,10 +139,7 @@ namespace Torvolio.PlugIns.Converter
 			p.StartInfo.FileName = fileName;
 			try
 			{
-				if (!p.Start())
-				{
-					MessageBox.Show(ResourceHelper.GetString("strExeFailed"));
-				}
+				p.Start();
 			}
 			catch
 			{
@@ -381,7 +378,7 @@ namespace Torvolio.PlugIns.Converter
 			rootNode.Expand();
 
 			// The drives field is replaced with only the listed drives, in the same order as the
-			// tree nodes this call adds, because AddFilesToView reads it by child position.
+			// tree nodes this call adds.
 			drives = (string[])names.ToArray(typeof(string));
 			return drives;
 		}
@@ -650,9 +647,8 @@ namespace Torvolio.PlugIns.Converter
 					{
 						try
 						{   
-							// Child i is matched to drives[i] from the last FindDrives, giving
-							// "C:" from "C:\" as the WMI device id.
-							string name = drives[i].Remove(2,1);
+							// The text of child i, for example "C:", serves as the WMI device id.
+							string name = selNode.Nodes[i].Text;
 							//Get drive objects
 							System.Management.ManagementObject objDrv = new System.Management.ManagementObject(@"win32_logicaldisk.deviceid=""" + name + @"""");
 							objDrv.Get();
