@@ -16,14 +16,15 @@ namespace Torvolio.PlugIns.Converter.Online3DObjects
         private Thread thrRedirect;
         private System.Windows.Forms.Timer timer;
         private bool CancelRedirect;
+        private bool closeRaised;
         #endregion
 
         #region Constructors
         public CancelDialog()
         {
             InitializeComponent();
-            // CancelDialog_FormClosed is also wired in InitializeComponent, so CloseRequested
-            // fires twice per close, and a third time on dispose.
+            // CancelDialog_FormClosed is also wired in InitializeComponent; closeRaised keeps
+            // CloseRequested to a single raise per dialog, including dispose.
             FormClosed += CancelDialog_FormClosed;
             base.Closing += CancelDialog_Closing;
             base.Disposed += (s, e) =>
@@ -38,7 +39,9 @@ namespace Torvolio.PlugIns.Converter.Online3DObjects
                         {}
                     }
 
-                    if (CloseRequested != null) { CloseRequested(null, null); }
+                    if (timer != null) { timer.Stop(); timer.Dispose(); }
+
+                    if (!closeRaised && CloseRequested != null) { closeRaised = true; CloseRequested(null, null); }
                 };
         }
 
@@ -92,9 +95,10 @@ namespace Torvolio.PlugIns.Converter.Online3DObjects
             if(target != null)
             {
                 
+                Object3DWebDialog form = null;
                 try
                 {
-                    Object3DWebDialog form = new Object3DWebDialog();
+                    form = new Object3DWebDialog();
                     form.LoadCompleted += form_OnRenderingBegin;
                     form.RenderCompleted += form_OnRenderingEnd;
                     form.TickElapsed += new EventHandler(form_OnInsertBegin);
@@ -119,6 +123,7 @@ namespace Torvolio.PlugIns.Converter.Online3DObjects
                 {
                     // Runs on every path once a target was found, so this dialog always closes
                     // after the browser dialog ends or fails.
+                    if (form != null) { form.Dispose(); }
                     Close();
                 }
             }
@@ -128,6 +133,7 @@ namespace Torvolio.PlugIns.Converter.Online3DObjects
         void form_Closed(object sender, EventArgs e)
         {
             var owner = sender as Object3DWebDialog;
+            if (timer != null) { timer.Stop(); }
             Filename = owner != null && owner.Insert ? owner.SavePath : null;
         }
 
@@ -169,12 +175,13 @@ namespace Torvolio.PlugIns.Converter.Online3DObjects
 
         void form_OnRenderingBegin(object sender, EventArgs e)
         {
-            // The timer is reused, but each call adds another Tick handler; the handler stops the
-            // timer, so extra handlers only repeat Show.
+            // The timer is reused, and its Tick handler is removed before being added again, so
+            // only one handler runs.
             if (timer == null) { timer = new System.Windows.Forms.Timer(); }
             // The loading window appears only if rendering has not ended within 15 seconds (15000
             // ms) of the load completing.
             timer.Interval = 15000;
+            timer.Tick -= timer_Tick;
             timer.Tick += new EventHandler(timer_Tick);
             timer.Start();
         }
@@ -192,7 +199,7 @@ namespace Torvolio.PlugIns.Converter.Online3DObjects
         #region EventHandler
         void CancelDialog_FormClosed(object sender, FormClosedEventArgs e)
         {
-            if (CloseRequested != null) { CloseRequested(null, null); }
+            if (!closeRaised && CloseRequested != null) { closeRaised = true; CloseRequested(null, null); }
         }
 
         void CancelDialog_FormClosing(object sender, FormClosingEventArgs e)
