@@ -53,7 +53,7 @@ namespace Torvolio.PlugIns.Converter.Online3DObjects
             // Throws if no BeforeDownload subscriber is attached, since the delegate is invoked
             // without a null check.
             BeforeDownload(this, null);
-            progressBar.Value = 0;
+            progressBar.Invoke(new Action(() => { progressBar.Value = 0; }));
             progressBar.Invoke(new Action(() => { progressBar.Text = string.Empty; }));
             progressBar.Invoke(new Action(() => { progressBar.Maximum = 100; }));
 
