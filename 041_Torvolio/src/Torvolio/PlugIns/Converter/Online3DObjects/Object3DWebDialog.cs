@@ -398,7 +398,8 @@ namespace Torvolio.PlugIns.Converter.Online3DObjects
                         string extractedDir = Path.Combine(Path.GetDirectoryName(_downloadHandler.TargetPath), Path.GetFileNameWithoutExtension(_downloadHandler.TargetPath));
 
                         string pathTo7z = Path.Combine(Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath), @"System\7z.dll");
-                        ArchiveFile archiveFile = new ArchiveFile(_downloadHandler.TargetPath, pathTo7z);
+                        using (ArchiveFile archiveFile = new ArchiveFile(_downloadHandler.TargetPath, pathTo7z))
+                        {
 
                         // The root gets exactly one trailing separator so the prefix test below
                         // cannot match a sibling folder whose name merely starts the same way (for
@@ -416,6 +417,7 @@ namespace Torvolio.PlugIns.Converter.Online3DObjects
                                 continue;
                             }
                             entry.Extract(entryPath, true);
+                        }
                         }
                         
                         ArrayList filePaths = new ArrayList();
@@ -509,8 +511,11 @@ namespace Torvolio.PlugIns.Converter.Online3DObjects
 
                     if (loader == null)
                     {
-                        pnlProgress.Visible = false;
-                        lblStatusText.Text = ResourceHelper.GetString("strNo3DObject");
+                        this.InvokeOnUiThreadIfRequired(() =>
+                        {
+                            pnlProgress.Visible = false;
+                            lblStatusText.Text = ResourceHelper.GetString("strNo3DObject");
+                        });
                         return;
                     }
 
@@ -542,7 +547,14 @@ namespace Torvolio.PlugIns.Converter.Online3DObjects
                     }
                 }
             }
-            catch { }
+            catch
+            {
+                this.InvokeOnUiThreadIfRequired(() =>
+                {
+                    this.pnlProgress.Visible = false;
+                    this.lblStatusText.Text = ResourceHelper.GetString("strNo3DObject");
+                });
+            }
         }
 
         /// <summary>
@@ -692,7 +704,7 @@ namespace Torvolio.PlugIns.Converter.Online3DObjects
         {
             setCanGoBack(e.CanGoBack);
             setCanGoForward(e.CanGoForward);
-            btnGo.Image = e.IsLoading ? _imgInvalid : _imgValid;
+            this.InvokeOnUiThreadIfRequired(() => btnGo.Image = e.IsLoading ? _imgInvalid : _imgValid);
         }
 
         void OnBrowserTitleChanged(object sender, TitleChangedEventArgs e)
@@ -816,7 +828,7 @@ namespace Torvolio.PlugIns.Converter.Online3DObjects
 
                 if (currentIndex == cboPaths.Items.Count)
                 {
-                    cboPaths.Items.Insert(cboPaths.Items.Count - 2, path);
+                    cboPaths.Items.Insert(cboPaths.Items.Count - 1, path);
                     currentIndex--;
                 }
 
@@ -883,6 +895,10 @@ namespace Torvolio.PlugIns.Converter.Online3DObjects
                         this.cboPaths.SelectedIndex = currentIndex;
                         this.txtFilename.Text = Path.GetFileNameWithoutExtension(this.file);
                         this._suppressEvents = false;
+                    }
+                    else
+                    {
+                        return;
                     }
                 }
                 else if (result == DialogResult.Cancel)
@@ -1063,7 +1079,9 @@ namespace Torvolio.PlugIns.Converter.Online3DObjects
             }
             // Bookmark menu items keep their address in the tooltip text.
             this.browser.Load(e.ClickedItem.ToolTipText);
+            this.chkPopups.CheckedChanged -= this.XtraPopups_CheckedChanged;
             this.chkPopups.Checked = false;
+            this.chkPopups.CheckedChanged += this.XtraPopups_CheckedChanged;
         }
 
         void XtraPopups_CheckedChanged(object sender, EventArgs e)
