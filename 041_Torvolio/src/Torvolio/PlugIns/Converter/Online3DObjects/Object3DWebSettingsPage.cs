@@ -87,9 +87,9 @@ namespace Torvolio.PlugIns.Converter.Online3DObjects
 	        {
 	            // Read data from source structure to dialog
 	            flbLinks.ClearListView();
-	            // The list is filled from the global Converter settings, not from the page's own
+	            // The list is filled from the page's own
 	            // data object.
-	            foreach (PathListItem element in Converter.Web3DSettings.SavedLinks)
+	            foreach (PathListItem element in Settings3D.SavedLinks)
 	            {
                     flbLinks.AddPathItem(element);
 	            }
