@@ -242,7 +242,7 @@ namespace Torvolio.PlugIns.DxfImport
 
             bool[] blockSelected = new bool[m_blockList.Count];
             // m_blockList and m_layerList must be non-null here. After a failed import they are
-            // null and this throws.
+            // empty.
             for (int i=0; i<m_blockList.Count; i++)
             {
                 blockSelected[i] = m_blockList[i].Selected;
@@ -258,7 +258,7 @@ namespace Torvolio.PlugIns.DxfImport
 
             // After a failed or changed import the counts differ. In that case the fresh selection
             // states are kept, only a warning is logged, and no dialog update is fired. If the new
-            // import failed, m_blockList is null and this line throws instead.
+            // import failed, the lists are empty or partly filled.
             if ((blockSelected.Length != m_blockList.Count) || (layerSelected.Length != m_layerList.Count))
             {
                 Logging.Log (this, "ReImport", "Selected states messed up!", LoggingType.Warning);
@@ -343,9 +343,9 @@ namespace Torvolio.PlugIns.DxfImport
                             }
                         }
                     }
-                    // Only references directly in this block are passed with no overall transform.
-                    // Deeper levels get their parent's combined transform.
-                    CreateV2DObjectList (_block.References, _result, _block.Origin, null);
+                    // References directly in this block get the shift by minus the block origin as
+                    // overall transform. Deeper levels get their parent's combined transform.
+                    CreateV2DObjectList (_block.References, _result, _block.Origin, Matrix4.Translation (-_block.Origin));
                 }
             }
 
@@ -519,8 +519,8 @@ namespace Torvolio.PlugIns.DxfImport
         }
 
         /// <summary>
-        /// Discards any previous lists first. If opening or reading fails, both lists stay null, or
-        /// partly filled if the error comes mid-read, and only a message is logged.
+        /// Discards any previous lists first. If opening or reading fails, missing lists are left
+        /// empty, or partly filled if the error comes mid-read, and only a message is logged.
         /// </summary>
         private void ImportAcadFile (IWin32Window parentDialog)
         {
@@ -868,6 +868,14 @@ namespace Torvolio.PlugIns.DxfImport
             }
             finally
             {
+                if (m_layerList == null)
+                {
+                    m_layerList = new AcadImportLayerList();
+                }
+                if (m_blockList == null)
+                {
+                    m_blockList = new AcadImportBlockList();
+                }
                 if (_doc != null)
                 {
                     _doc.Close (Missing.Value, Missing.Value);
