@@ -105,9 +105,12 @@ namespace Torvolio.PlugIns.DxfImport.Controls
       }
       set
       {
-        // Null clears only the displayed items.
+        // Null drops the layer list and clears the displayed items.
         if ( value == null )
+        {
+          layerSelection = null;
           Items.Clear();
+        }
         else
         {
           layerSelection = value;
