@@ -92,7 +92,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
     /// <summary>
     /// Stores the non-scaled text to display.
     /// </summary>
-    private readonly string text;
+    private string text;
 
     /// <summary>
     /// Stores the font to use.
@@ -391,6 +391,10 @@ namespace Torvolio.PlugIns.DxfImport.Entities
       entity.extLineSupressed = extLineSupressed;
       entity.props.CopyValuesFrom( props );
       entity.textData.CopyValuesFrom( textData );
+      entity.text = text;
+      if ( entity.font != null )
+        entity.font.Dispose();
+      entity.font = entity.textData.CreateFont();
       entity.worldHeight = worldHeight;
       entity.worldWidth = worldWidth;
     }
@@ -635,7 +639,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
           break;
         case AcDimArrowheadType.acArrowDot:
         case AcDimArrowheadType.acArrowDotSmall:
-          marginStyle = MarginStyle.BackSlash;
+          marginStyle = MarginStyle.Circle;
           marginFilled = true;
           break;
         case AcDimArrowheadType.acArrowArchTick:
