@@ -200,10 +200,8 @@ namespace Torvolio.PlugIns.DxfImport.Entities
                 switch (acadHatch.PatternName)
                 {
                     case "LINE":
-                        // The test is one-sided: any angle up to pi/4 plus 1E-05, including
-                        // negative angles, passes. For example, an angle of 0 gives 0 - 0.785 <
-                        // 1E-05 and is drawn as a backward diagonal.
-                        if (acadHatch.PatternAngle - Math.PI / 4.0 < 1E-05)
+                        // Only an angle within 1E-05 of pi/4 is drawn as a backward diagonal.
+                        if (Math.Abs(acadHatch.PatternAngle - Math.PI / 4.0) < 1E-05)
                         {
                             this.fillPropsField.HatchStyle = System.Drawing.Drawing2D.HatchStyle.BackwardDiagonal;
                             this.fillPropsField.FillStyle = FillStyle.Pattern;
