@@ -94,8 +94,8 @@ namespace Torvolio.PlugIns.DxfImport.Entities
 
 		/// <summary>
 		/// The copy makes its own font from the cloned text data instead of sharing the source
-		/// font, so disposing one object never disposes the other's font. mLineCount is not copied
-		/// here.
+		/// font, so disposing one object never disposes the other's font. mLineCount is copied
+		/// too.
 		/// </summary>
 		public AcadImportMText(AcadImportMText source)
 			: base(source)
@@ -119,6 +119,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
 			mWorldHeight = source.mWorldHeight;
 			mWorldWidth = source.mWorldWidth;
 			mAngle = source.mAngle;
+			mLineCount = source.mLineCount;
 			if (source.mSwitches != null)
 			{
 				mSwitches = (BaseList<AcadTextSwitch>)source.mSwitches.Copy();
@@ -143,6 +144,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
 		{
 			mPoint = (Vector3)info.GetValue("point", typeof(Vector3));
 			mText = info.GetString("text");
+			mLineCount = CalculateLineCount();
 			mTextData = (TextData)info.GetValue("textData", typeof(TextData));
 			mWorldHeight = info.GetDouble("worldHeight");
 			mWorldWidth = info.GetDouble("worldWidth");
