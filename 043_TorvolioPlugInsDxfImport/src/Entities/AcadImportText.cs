@@ -171,6 +171,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
             acadImportText.pointField.CopyValuesFrom(this.pointField);
             acadImportText.textField = this.textField;
             acadImportText.dataField.CopyValuesFrom(this.dataField);
+            acadImportText.UpdateFont();
             acadImportText.worldHeightField = this.worldHeightField;
             acadImportText.worldWidthField = this.worldWidthField;
             acadImportText.worldAngleField = this.worldAngleField;
