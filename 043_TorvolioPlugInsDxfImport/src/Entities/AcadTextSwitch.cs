@@ -336,7 +336,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
 				else if (hatIndex == this.str.Length - 1)
 				{
 					// "\sabc^def" is equals "abc^\sdef"
-					this.indexEnd = this.indexStart + (this.str.Length - hatIndex - 1);
+					this.indexEnd = this.indexStart + (this.str.Length - "\\s".Length - 2);
 					return str.Substring("\\s".Length, this.str.Length - "\\s".Length - 1);
 				}
 				else
