@@ -294,9 +294,18 @@ namespace Torvolio.PlugIns.DxfImport
 					m_References = new AcadImportEntityList();
 				}
 			}
-			catch
+			catch (Exception ex)
 			{
-				// After a failure while reading the fields, References is still a non-null list.
+				Logging.Log(this, "Deserialization-Constructor", ex, LoggingType.Error);
+				// After a failure while reading the fields, Name, Entities and References are still non-null.
+				if (m_Name == null)
+				{
+					m_Name = String.Empty;
+				}
+				if (m_Entities == null)
+				{
+					m_Entities = new AcadImportEntityList();
+				}
 				m_References = new AcadImportEntityList();
 			}
 			
