@@ -90,7 +90,7 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
 			Graphics g = e.Graphics;
 
 			// Projecting relations
-			System.Drawing.RectangleF bounds = g.VisibleClipBounds;
+			System.Drawing.RectangleF bounds = this.previewPanel.ClientRectangle;
 
 			// The fill and the border are drawn separately, so either may be absent. A null brush
 			// skips the fill only.
@@ -149,13 +149,13 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
 				// The outline is one pixel outside the fill (x+10, ±12, ±34, shaft end minus 1),
 				// so the pen stroke borders the filled shape instead of covering it.
 				System.Drawing.Point[] polyPoints = new System.Drawing.Point[7];
-				polyPoints[0] = new System.Drawing.Point(  x + 10, y + 10 + h/2);
+				polyPoints[0] = new System.Drawing.Point(  x + 10, y + 12 + h/2);
 				polyPoints[1] = new System.Drawing.Point(  x + 10, y - 12 + h/2);
 				polyPoints[2] = new System.Drawing.Point(  x + 3*w/4   - 1, y - 12 + h/2);
 				polyPoints[3] = new System.Drawing.Point(  x + 3*w/4   - 1, y - 34 + h/2);
 				polyPoints[4] = new System.Drawing.Point(  w/8 + x + 3*w/4 , y +  h/2);
 				polyPoints[5] = new System.Drawing.Point(  x + 3*w/4   - 1, y + 34 + h/2);
-				polyPoints[6] = new System.Drawing.Point(  x + 3*w/4   - 1, 10 + y + h/2);
+				polyPoints[6] = new System.Drawing.Point(  x + 3*w/4   - 1, 12 + y + h/2);
 
 
 				g.DrawPolygon(pen, polyPoints);
