@@ -72,7 +72,7 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
             this.UpdateAllViews(ViewUpdateReason.Standard);
 
             // Quit the gomilla if it's an ArrowCursor
-            if (this.cursor is CursorArrow cursor) cursor.Initialize();
+            if (this.cursor is CursorArrowAngled cursor) cursor.Initialize();
 
             // Do a complete redraw
             this.UpdateAllViews(ViewUpdateReason.Complete);
