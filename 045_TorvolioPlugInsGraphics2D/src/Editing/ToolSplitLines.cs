@@ -262,9 +262,9 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 				foreach(Line2 other in allLines)
 				{
 					IntersectionResult res = lineTest.Intersection(other);
-					// Only crossings inside both segments count; the limits are inclusive, so
-					// touching at an endpoint also splits.
-					if(res.IsIntersecting && res.LambdaA >= 0 && res.LambdaA <= 1 && res.LambdaB >= 0 && res.LambdaB <= 1)
+					// Only crossings inside both segments count; a crossing at this line's own
+					// ends is skipped, since it would leave a piece of zero length.
+					if(res.IsIntersecting && res.LambdaA > 0 && res.LambdaA < 1 && res.LambdaB >= 0 && res.LambdaB <= 1)
 					{
 						resultingIntersectionPoints2.Add(res.Intersection2);
 					}
