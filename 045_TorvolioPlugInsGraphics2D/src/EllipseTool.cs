@@ -122,9 +122,9 @@ namespace Torvolio.PlugIns.Graphics2D
 					Vector3 dimension = Points[1].Transformed(viewMan.Transform);
 					Vector3 pt3 = Points[2].Transformed(viewMan.Transform);
 
-					// The rotation angle is taken from the vector between the first and third
+					// The rotation angle is taken from the vector between the first and second
 					// points in world coordinates.
-					double angle = (Points[0] - Points[2]).Angle;
+					double angle = (Points[0] - Points[1]).Angle;
 
 					// The first two points span the X diameter; the third point's distance from
 					// their midpoint gives the Y radius.
