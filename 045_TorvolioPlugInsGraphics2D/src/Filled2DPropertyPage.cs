@@ -103,15 +103,15 @@ namespace Torvolio.PlugIns.Graphics2D {
 					area = btri.Triangle.CreatePolygon().Area;
 				} else if( bell != null ) {
 					if( bell.Props2D.NumSegments < 16 ) {
-						area = bell.Ellipse.Discretize( 128, true ).Area;
+						area = bell.Ellipse.Discretize( bell.Props2D.NumSegments, true ).Area;
 					} else {
 						area = bell.RadiusX * bell.RadiusY * Math.PI;
 					}
 				}
 
-				prvFillProperties.Enabled = ( bpoly == null || bpoly.Polygon.Closed );
-				lblFilling.Enabled = ( bpoly == null || bpoly.Polygon.Closed );
-				lblFilling.Enabled = ( bpoly == null || bpoly.Polygon.Closed );
+				prvFillProperties.Enabled = ( bpoly == null || ( bpoly.Polygon != null && bpoly.Polygon.Closed ) );
+				lblFilling.Enabled = ( bpoly == null || ( bpoly.Polygon != null && bpoly.Polygon.Closed ) );
+				lblFilling.Enabled = ( bpoly == null || ( bpoly.Polygon != null && bpoly.Polygon.Closed ) );
 
 				lblArea.Enabled = !Util.NearEqual( area, 0.0 );
 				numArea.Value = area;
@@ -131,7 +131,7 @@ namespace Torvolio.PlugIns.Graphics2D {
 				if( !numSegments.Enabled ) {
 					if( brect != null ) {
 						numSegments.Value = 4.0;
-					} else if( bpoly != null ) {
+					} else if( bpoly != null && bpoly.Polygon != null ) {
 						numSegments.Value = bpoly.Polygon.EdgeCount;
 					}
 				}
