@@ -71,7 +71,8 @@ namespace Torvolio.PlugIns.Graphics2D
       if (ToolStack.Kind(result) == Tool.Result.Done)
       {
         this.InsertParallelPoly();
-        // Unlike the key and click paths, the points are not cleared here.
+        // As in the key and click paths, the points are cleared so the next polyline starts fresh.
+        this.Poly.Points.Clear();
         result = Tool.Result.Continue;
       }
       return result;
