@@ -66,7 +66,7 @@ namespace Torvolio.PlugIns.Graphics2D
 			BasePropertiesCollList propColl = new BasePropertiesCollList();
 			propColl.Add(filledProps);
 			BasePropertiesCollList rectProps = Torvolio.CyCore.Application.BaseProps.FindBasePropertiesList(typeof(BaseRect), 0);
-			object obj = rectProps.GetTypedObject(typeof(BaseRectRoundedProperties));
+			object obj = rectProps != null ? rectProps.GetTypedObject(typeof(BaseRectRoundedProperties)) : null;
 			BaseRectRoundedProperties rrProps = obj as BaseRectRoundedProperties;
 			if (rrProps != null)
 			{
@@ -76,7 +76,7 @@ namespace Torvolio.PlugIns.Graphics2D
 			{
 				propColl.Add(new BaseRectRoundedProperties(typeof(BaseRect), 0));
 			}
-			return new BaseRect(document, viewSpecific, p1, p2, p3, p4, rectProps, true);
+			return new BaseRect(document, viewSpecific, p1, p2, p3, p4, propColl, true);
 		}
 
 		private void InsertRect()
