@@ -233,23 +233,30 @@ namespace Brivelin.Plugins.Export3D
             FileTypeDescription desc = sender.Description;
             // The file dialog is set up with this entry's writer and file type, so the chosen path
             // matches the format of the clicked entry.
-            CySaveFileDialog dlg = new CySaveFileDialog(CyFileType.Model3D, writer, desc);
-            if (dlg.ShowDialog() != DialogResult.OK)
-                return;
+            string chosenFile;
+            using (CySaveFileDialog dlg = new CySaveFileDialog(CyFileType.Model3D, writer, desc))
+            {
+                if (dlg.ShowDialog() != DialogResult.OK)
+                    return;
+                chosenFile = dlg.ChosenFile;
+            }
             Export3DOptions exportDlg = new Export3DOptions();
             // Stored defaults are loaded before the dialog-specific values below are set, so those
             // values are not replaced by the defaults.
             exportDlg.ReadDefaults(new CyDialogDefaultsEventArgs(exportDlg, false));
-            exportDlg.FileName = dlg.ChosenFile;
+            exportDlg.FileName = chosenFile;
             exportDlg.For3DView = true;
             exportDlg.Description = sender.Description;
             exportDlg.Writer = sender.Writer;
             exportDlg.HasSelection = hasSelection;
             // The logical name is the chosen file name without its extension; for
             // "C:\out\part.obj" it is "part". It later becomes the root node's name.
-            exportDlg.LogicalName = Path.GetFileNameWithoutExtension(dlg.ChosenFile);
+            exportDlg.LogicalName = Path.GetFileNameWithoutExtension(chosenFile);
             if (exportDlg.ShowDialog() != DialogResult.OK)
+            {
+                exportDlg.Dispose();
                 return;
+            }
 
             //opening was ok, now do the work
             try
@@ -307,7 +314,7 @@ namespace Brivelin.Plugins.Export3D
                         {
                             // A lone node is descended through chains of single children, so for A
                             // → B → C (each with one child) the root becomes C. A and B then leave
-                            // the exported tree and do not go through DisposeSceneNode below.
+                            // the exported tree but are still released below through the list.
                             rootNode = exportNodes[0];
                             while (rootNode.ChildCount == 1)
                                 rootNode = rootNode.GetChild(0);
@@ -340,8 +347,12 @@ namespace Brivelin.Plugins.Export3D
                 {
                     // The finally block runs before the catch below, so the cloned tree is
                     // released even when writing fails, and before the message box appears.
-                    if (rootNode != null)
+                    if (rootNode != null && exportNodes.Count > 1)
                         SceneManager.DisposeSceneNode(rootNode);
+                    else
+                        foreach (ISceneNode exportedNode in exportNodes)
+                            SceneManager.DisposeSceneNode(exportedNode);
+                    exportDlg.Dispose();
                 }
             }
             catch
