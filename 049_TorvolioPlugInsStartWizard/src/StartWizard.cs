@@ -289,7 +289,8 @@ namespace Torvolio.PlugIns.StartWizard {
                     FillProjectImageList();
                 }
 
-                StartWizardDialog dialog = new StartWizardDialog(m_buildingImages);
+                // The modal dialog is disposed once its results have been read.
+                StartWizardDialog dialog = new StartWizardDialog(m_buildingImages ?? new Dictionary<Image, string>());
                 dialog.CarouselClicked += new CarouselItemClicked(OnCarouselItemClck);
                 // The dialog is modal. The carousel handler is unsubscribed once it closes, so the
                 // static dialog event does not keep handlers piling up across launches.
@@ -305,6 +306,7 @@ namespace Torvolio.PlugIns.StartWizard {
 
                 // set global config to show again
                 Application.Settings.Message.MessageStates[ShowWizardGCKey] = dialog.ShowAgain;
+                dialog.Dispose();
                 // update config
                 var name = Application.Settings.Message.GetCategoryName(CyConfigCategoryType.Data);
                 CyDialogDefaultsEventArgs args = new CyDialogDefaultsEventArgs();
@@ -339,11 +341,20 @@ namespace Torvolio.PlugIns.StartWizard {
         /// Read image files for project configuration
         /// </summary>
         private static void FillProjectImageList() {
-            m_buildingImages = new Dictionary<Image, string>();
+            m_buildingImages = null;
             string defaultPath = IOManager.IORegistry[CyFileType.Project].DefaultPaths.GetDefaultPath();
 
             // Exclude images witout project file
-            string[] pathNamesJpg = Directory.GetFiles(defaultPath, "*.jpg", SearchOption.AllDirectories);
+            // A missing or unreadable folder leaves the list unset, so the dialog opens without
+            // pictures and the next launch tries again.
+            string[] pathNamesJpg;
+            try {
+                pathNamesJpg = Directory.GetFiles(defaultPath, "*.jpg", SearchOption.AllDirectories);
+            }
+            catch (Exception ex) {
+                Logging.Log(null, ex);
+                return;
+            }
             List<string> pathNamesJpgEnhanced = new List<string>();
             // Only images that have a matching .cyp next to them are kept.
             foreach (string pathJpg in pathNamesJpg) {
@@ -528,7 +539,7 @@ namespace Torvolio.PlugIns.StartWizard {
                                 viewMan.ViewVisibilities.ExcludedFoils.Add(Application.ActiveDocument.FoilShell);
                             }
 
-                            int iNbWindows = bActiveDoc3DView ? 2 : 1;
+                            int iNbWindows = 2;
                             if (iNbWindows == Application.MDIForm.MdiChildren.Length)
                                 Application.MDIForm.LayoutMdi(MdiLayout.TileVertical);
                         }
@@ -594,18 +605,22 @@ namespace Torvolio.PlugIns.StartWizard {
         /// <param name="r">New roof data</param>
         /// <param name="c">Special cladding data</param>
         internal static void CreateFloorPlan(Vector3 center, Poly2 plan, NewPlanData np, NewStoryData ns, NewRoofData r, SpecialCladdingData c) {
+            CyCore.Document doc = null;
+            bool needEnable = false;
+            bool entryOpen = false;
             try {
                 int i;
                 BStory s;
                 ObjectSearchScope sonlyWalls = ObjectSearchScope.AllLayouts | ObjectSearchScope.Recursive;
 
-                CyCore.Document doc = Application.ActiveDocument;
+                doc = Application.ActiveDocument;
                 BEnvironment env = AECManager.GetEnvironment(doc);
                 doc.DocUndoManager.OpenEntry(CyCore.UndoRedo.UndoManager.UndoType.ToolExecute, ResourceHelper.GetString("strUndoInsertPlan"));
+                entryOpen = true;
 
                 // View managers are disabled while many elements are inserted. They are re-enabled
                 // below only if this call actually disabled them.
-                bool needEnable = doc.DisableAllViewMans(ViewManEnableToggleFlags.TriggerUpdate);
+                needEnable = doc.DisableAllViewMans(ViewManEnableToggleFlags.TriggerUpdate);
 
                 // first create and insert building
                 if (m_bLastDocumentWasNew) {
@@ -722,7 +737,7 @@ namespace Torvolio.PlugIns.StartWizard {
                         if (j == ns.StoryData.Count - 1) {
                             BStory lastStory = env.CurrentBuilding.Stories[env.CurrentBuilding.Stories.Count - 1];
                             if (lastStory.Props.Level + lastStory.Height < r.RidgeHeight)
-                                lastStory.Height = r.RidgeHeight - s.Props.Level;
+                                lastStory.Height = r.RidgeHeight - lastStory.Props.Level;
                         }
                     }
                 }
@@ -766,9 +781,11 @@ namespace Torvolio.PlugIns.StartWizard {
                 // The undo entry is closed before clipping is updated and the views come back, so
                 // all inserted elements form one undo step.
                 doc.DocUndoManager.CloseEntry();
+                entryOpen = false;
                 AECManager.UpdateClipping(doc);
                 if (needEnable) {
                     doc.EnableAllViewMans(true);
+                    needEnable = false;
                 }
 
                 // adjust north arrow
@@ -786,6 +803,12 @@ namespace Torvolio.PlugIns.StartWizard {
             }
             catch (Exception ex) {
                 Logging.Log(null, ex);
+                if (entryOpen) {
+                    doc.DocUndoManager.CloseEntry();
+                }
+                if (needEnable) {
+                    doc.EnableAllViewMans(true);
+                }
             }
         }
 
