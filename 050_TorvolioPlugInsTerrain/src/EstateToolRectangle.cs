@@ -119,7 +119,10 @@ namespace Torvolio.Plugins.Terrain
 			Tool.Result res = base.Finish (aborted);
 			if (!aborted)
 			{
-				ConstructRectEstate();
+				if (Points.Count >= 2)
+				{
+					ConstructRectEstate();
+				}
 				return Result.Completed;
 			}
 			return res;
