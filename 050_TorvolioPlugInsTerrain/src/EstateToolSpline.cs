@@ -63,6 +63,10 @@ namespace Torvolio.Plugins.Terrain
 		private void ConstructSplineEstate()
 		{
 			Poly.RemoveDuplicates();
+			if (Poly.Points.Count < 2)
+			{
+				return;
+			}
 
 			var p1		= new Poly3();
 			var p2		= new Poly3();
@@ -71,7 +75,7 @@ namespace Torvolio.Plugins.Terrain
 			// the start phantom is A + (A - B). This step needs at least two points.
 			p1.Points.Add (Poly.Points[0] + (Poly.Points[0] - Poly.Points[1]));
 			p1.Points.AddRange (Poly.Points);
-			p1.Points.Add (Poly.Points[Poly.Points.Count - 1] + (Poly.Points[Poly.Points.Count - 2] - Poly.Points[Poly.Points.Count - 1]));
+			p1.Points.Add (Poly.Points[Poly.Points.Count - 1] + (Poly.Points[Poly.Points.Count - 1] - Poly.Points[Poly.Points.Count - 2]));
 
 			// Each span between two real points yields 8 samples at t = 0, 0.125 ... 0.875. The
 			// end point of a span is not sampled and comes in as the start of the next span.
