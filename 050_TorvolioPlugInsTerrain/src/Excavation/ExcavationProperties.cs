@@ -423,12 +423,13 @@ namespace Torvolio.PlugIns.Terrain.Excavation
             Solid outline2 = new Solid(TerrainSolid);
             TerrainSolid.SubtractSolid(solidsub.GetSubtractionSolid());
             // When a subtraction breaks a solid's integrity test, the body is scaled up by 0.1%
-            // (factor 1.001) and subtracted from outline2, which is never used afterwards.
+            // (factor 1.001) and subtracted from outline2, which then replaces the terrain solid.
             if (!TerrainSolid.IntegrityTest || !intersection.IntegrityTest)
             {
               Solid scaled = solidsub.GetSubtractionSolid();
               scaled.Scale(1.001);
               outline2.SubtractSolid(scaled);
+              TerrainSolid = outline2;
             }
             // The main solid becomes the subtraction body minus the terrain and minus its own
             // underground part.
