@@ -39,8 +39,8 @@ namespace Torvolio.PlugIns.Terrain.Excavation
 
     internal TorvolioPreview preview3d;
     /// <summary>
-    /// Unlike ExcavationProperties, this points to the terrain's own solid, not a copy, so the
-    /// subtractions below change that solid.
+    /// Unlike ExcavationProperties, this starts as the terrain's own solid, not a copy, so the
+    /// subtractions below change that solid until a repaired copy replaces it.
     /// </summary>
     internal Solid TerrainSolid
     {
@@ -278,13 +278,14 @@ namespace Torvolio.PlugIns.Terrain.Excavation
             outline.SubtractSolid(TerrainSolid);
             Solid outline2 = new Solid(TerrainSolid);
             TerrainSolid.SubtractSolid(solidsub.GetSubtractionSolid());
-            // When integrity fails, a body scaled up by 0.1% is subtracted from outline2, which is
-            // not used afterwards.
+            // When integrity fails, a body scaled up by 0.1% is subtracted from outline2, which
+            // then replaces the terrain solid.
             if (!TerrainSolid.IntegrityTest || !intersection.IntegrityTest)
             {
               Solid scaled = solidsub.GetSubtractionSolid();
               scaled.Scale(1.001);
               outline2.SubtractSolid(scaled);
+              TerrainSolid = outline2;
             }
             outline.SubtractSolid(intersection2);
             if (intersection2.Volume() > 0.00001d)
