@@ -136,11 +136,12 @@ namespace Torvolio.PlugIns.Terrain.Excavation
         }
       }
 
-      // Runs even without data, so Nodes[0] must exist; otherwise this throws.
+      // Runs even without data, so Nodes[0] may be missing and is checked first.
       try
       {
         // Suppresses CheckNodes while all nodes are checked initially.
         updatingTree = true;
+        if (treeExcavations.Nodes.Count > 0)
         foreach (TreeNode treeNode in GetNodes(treeExcavations.Nodes[0]))
         {
           treeNode.Checked = true;
