@@ -242,6 +242,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                     cubePoly.Points.Add(firstEdge.p2);
 
                     Solid solid3 = new Solid();
+                    solid3.Sweep(new Torvolio.CyMath.Geo3D.Poly3(m_poly2), cubePoly, 0, 0, 0, 0);
 
                     SolidCollList solidColl = new CySolid.Collections.SolidCollList();
 
@@ -249,10 +250,12 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                     solidColl.Add(solid3);
 
                     solid2.Intersection(new Solid(solid3));
+
+                    m_collCubeList.AddRange(solid2.FacesPolys());
                   }
                 }
 
-                // Only the faces of solid1 reach the 3D preview.
+                // The faces of solid1 reach the 3D preview, after those of the joints.
                 m_collCubeList.AddRange(solid1.FacesPolys());
             }
 
