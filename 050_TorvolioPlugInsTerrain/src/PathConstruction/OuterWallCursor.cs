@@ -133,27 +133,27 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 						last.p1.CopyValuesFrom(sp.FirstPoint);
 						last.p2.CopyValuesFrom(sp.LastPoint);
 
-						// If the previous segment has zero length, the method returns here, and
-						// only the faces of the earlier segments are kept.
-						if (last.Length < 0.00001)
+						// If the previous segment has zero length, the joint handling below is
+						// skipped.
+						if (last.Length >= 0.00001)
 						{
-							return;
+							var xy = last.Length;
+							last.Extend(0, 1);
+							sp = new Poly3();
+							sp.Points.Add(last.p1);
+							sp.Points.Add(last.p2);
+							var sln2 = new Solid();
+							SolidCollList plns = new SolidCollList();
+							plns.Add(lastSln);
+							plns.Add(sln2);
+							lastSln.Intersection(new Solid(sln2));
 						}
-						var xy = last.Length;
-						last.Extend(0, 1);
-						sp = new Poly3();
-						sp.Points.Add(last.p1);
-						sp.Points.Add(last.p2);
-						var sln2 = new Solid();
-						SolidCollList plns = new SolidCollList();
-						plns.Add(lastSln);
-						plns.Add(sln2);
-						lastSln.Intersection(new Solid(sln2));
 					}
 				}
 
-			// Faces are added once per path segment, after any joint handling for that segment.
-			_outerWallFaces.AddRange(sln.FacesPolys());
+			// The body spans the whole path, so its faces are added once, with the first segment.
+			if (i == 0)
+				_outerWallFaces.AddRange(sln.FacesPolys());
             }
 		}
 
@@ -320,7 +320,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 				outerWallTool.AffectedWall = null;
 			}
 
-			var dPen = new Pen(new SolidBrush(Color.DarkViolet));
+			var dPen = new Pen(Color.DarkViolet);
 			// The outer length is drawn only when it differs from the inner one, so equal lengths
 			// get a single label.
 			if (outerLine.Length > 0.00001 && Util.Abs(outerLine.Length - innerLine.Length) > 0.00001)
@@ -346,6 +346,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 				base.DrawArrows2D(viewMap2D, graphics, innerEdge, Brushes.DarkViolet, 12, true, false);
 				DrawMeasureText(viewMap2D, graphics, innerEdge, _measureFont, Brushes.DarkViolet, false, false);
 			}
+			dPen.Dispose();
 
 			// The reported length depends on which side line the cursor lies on. If it lies on
 			// neither, the plain cursor distance is reported. The value is rounded to 6 decimals.
