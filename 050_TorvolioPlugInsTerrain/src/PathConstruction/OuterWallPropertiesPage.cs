@@ -94,7 +94,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             if (preInitialize)
             {
                 this.preInitialized = true;
-                ResourceManager resources = new ResourceManager(typeof(PathConstructionPropertiesPage));
+                ResourceManager resources = new ResourceManager(typeof(OuterWallPropertiesPage));
                 this.preInitSize = (Size) resources.GetObject("$this.Size");
                 this.preInitText = resources.GetString("$this.Text");
             }
@@ -213,7 +213,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             // Runs after both directions so the sketch and the enabled state always match the
             // current data and check boxes.
             this.sketchPad.Profile = this.iOuterWallProps.Face;
-            this.lengthSideEditor.Enabled = true;
+            this.lengthSideEditor.Enabled = this.putSegmentsOnSideCheckBox.Checked;
             this.panel2.Enabled = this.foundationCheckBox.Checked;
             this.panel3.Enabled = this.topPlateCheckBox.Checked;
             // With segments off, the editor always shows 0.5, whatever value was just loaded or
