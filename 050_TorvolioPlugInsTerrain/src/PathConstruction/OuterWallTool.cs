@@ -185,8 +185,9 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                 {
                     if ((num + base.SegmentLength) > line2.Length)
                     {
-                        ViewMap3D.GetTopInterSectionPoint(new Vector3(line2.p2), viewMap, excludedSceneNodes, null, this.nullScene);
-                        this.Poly.Points[this.Poly.PointCount - 1].CopyValuesFrom(line.p2);
+                        Vector3 endPoint = new Vector3(line.p2);
+                        ViewMap3D.GetTopInterSectionPoint(endPoint, viewMap, excludedSceneNodes, null, this.nullScene);
+                        this.Poly.Points[this.Poly.PointCount - 1].CopyValuesFrom(endPoint);
                         break;
                     }
                     num += base.SegmentLength;
