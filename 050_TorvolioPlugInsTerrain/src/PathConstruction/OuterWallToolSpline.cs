@@ -72,6 +72,9 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 			// segments of all earlier walls.
 			outerWallProperties.Path.Clear();
 
+			if (Poly.Points.Count < 2)
+				return;
+
 			Poly3 poly3 = new Poly3();
 			Poly3 splinePoints = new Poly3();
 
@@ -79,10 +82,11 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 			// clicks (0,0),(2,0) give (-2,0). Needs at least two clicked points.
 			poly3.Points.Add(Poly.Points[0] + (Poly.Points[0] - Poly.Points[1]));
 			poly3.Points.AddRange(Poly.Points);
-			poly3.Points.Add(Poly.Points[Poly.Points.Count - 1] + (Poly.Points[Poly.Points.Count - 2] - Poly.Points[Poly.Points.Count - 1]));
+			poly3.Points.Add(Poly.Points[Poly.Points.Count - 1] + (Poly.Points[Poly.Points.Count - 1] - Poly.Points[Poly.Points.Count - 2]));
 
 			// Eight samples per span at t = 0, 0.125 … 0.875; t = 1 is left out because the next
-			// span starts there. Three clicks give two spans, 16 samples.
+			// span starts there, and the last click is added after the loop. Three clicks give two
+			// spans, 17 samples.
 			int num = 8;
 			double t;
 			double num2 = 1.0 / (double)num;
@@ -105,6 +109,8 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 					t += num2;
 				}
 			}
+
+			splinePoints.Points.Add(poly3.Points[poly3.PointCount - 2]);
 
 			SceneNode terrainSceneNode = (SceneNode)AECManager.GetEnvironment(document).Terrain.TerrainObject.GetVisualizationObject();
 
