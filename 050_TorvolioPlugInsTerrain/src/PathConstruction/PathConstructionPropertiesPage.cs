@@ -359,8 +359,8 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 
 		protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
 		{
-			// Writing control values fires their change handlers; this flag makes Rotate, file and
-			// type handlers ignore those calls.
+			// Writing control values fires their change handlers; this flag makes Rotate, file,
+			// size and type handlers ignore those calls.
 			if (updatingDialogData)
 				return UpdateDialogDataResult.None;
 
@@ -384,6 +384,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 				// A stored length near zero (below 0.00001) means no segment length; 0.5 is shown
 				// as the starting value.
 				numSegemtLength.Value = (Util.Abs(properties.SegmentLength) >= 0.00001) ? properties.SegmentLength : 0.5;
+				chkSegmentLength.Checked = Util.Abs(properties.SegmentLength) >= 0.00001;
 
 				result = UpdateDialogDataResult.DataToControls;
 			}
@@ -427,8 +428,10 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 			// 90° becomes 1 × 2.
 			bBox = properties.Face.GetBBox();
 
+			updatingDialogData = true;
 			numHeight.Value = bBox.Height;
 			numWidth.Value = bBox.Width;
+			updatingDialogData = false;
 
 			base.OnDialogPageChanged(this, null);
 		}
@@ -461,8 +464,10 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                     else 
 				        properties.Face.CopyValuesFrom(temp);
                     BBox2 bBox = properties.Face.GetBBox();
+                    updatingDialogData = true;
                     numWidth.Value = bBox.Width;
                     numHeight.Value = bBox.Height;
+                    updatingDialogData = false;
                     base.OnDialogPageChanged(sender, e);
 				}
 			}
@@ -515,6 +520,9 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 
 		private void numWidth_ValueChanged(object sender, EventArgs e)
 		{
+			if (updatingDialogData)
+				return;
+
 			// Factors are new size over stored size: width 2 changed to 3 scales x by 1.5. Width
 			// and height share this handler.
 			double scaleX = numWidth.Value / properties.Width;
