@@ -864,11 +864,10 @@ namespace Torvolio.Plugins.Terrain
 		//
 		private static void OnTerrainFormHeightLineToolPolygon(IView view, Guid sender)
 		{
-			// The height-line tool shares the "TerrainContoursHow1" caption with the height-point
-			// tool.
+			// The height-line tool uses the "TerrainContoursHow2" caption of its own ribbon node.
 			Tool tool = new TerrainFormHeightLineToolPolygon(view.Document,
 																view.ActiveFoil,
-																ResourceHelper.GetString("TerrainContoursHow1"),
+																ResourceHelper.GetString("TerrainContoursHow2"),
 																null,
 																Tool.ExclusiveMode.HIGHLIGHT);
 			view.Document.ToolStack.Push(tool, true);
