@@ -228,6 +228,10 @@ namespace Torvolio.PlugIns.Terrain {
         }
 
         private void at(object e, System.EventArgs x) {
+            if (updatingDialogData) {
+                return;
+            }
+
             // The scale factor is the new editor value over the stored size. Changing the width
             // from 0.2 to 0.4 scales x by 2.
             double  y = d.Value / ah.Width;
