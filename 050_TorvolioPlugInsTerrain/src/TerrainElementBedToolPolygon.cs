@@ -100,9 +100,9 @@ namespace Torvolio.Plugins.Terrain
 		public override Result Finish(bool aborted)
 		{
 			// The base finish runs first so the polygon is complete. A bed is created only when
-			// the tool was not aborted.
+			// the tool was not aborted and the polygon still holds points.
 			var retVal = base.Finish(aborted);
-			if (!aborted)
+			if (!aborted && Poly.Points.Count > 0)
 			{
 				CreateBed();
 				return Result.Finished;
