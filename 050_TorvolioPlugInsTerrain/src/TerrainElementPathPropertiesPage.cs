@@ -252,6 +252,7 @@ namespace Torvolio.Plugins.Terrain
 			this.prvFillProperties.FillProperties = null;
 			resources.ApplyResources(this.prvFillProperties, "prvFillProperties");
 			this.prvFillProperties.Name = "prvFillProperties";
+			this.prvFillProperties.PropertiesChanged += this.prvFillProperties_FillPropertiesChanged;
 			// 
 			// lblFill
 			// 
@@ -268,6 +269,7 @@ namespace Torvolio.Plugins.Terrain
 			this.prvLineProperties.Cursor = System.Windows.Forms.Cursors.Hand;
 			resources.ApplyResources(this.prvLineProperties, "prvLineProperties");
 			this.prvLineProperties.Name = "prvLineProperties";
+			this.prvLineProperties.PropertiesChanged += this.prvLineProperties_LinePropertiesChanged;
 			// 
 			// grpProperties
 			// 
