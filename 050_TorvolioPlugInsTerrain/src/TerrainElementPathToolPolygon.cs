@@ -79,12 +79,12 @@ namespace Torvolio.Plugins.Terrain
             Poly.RemoveDuplicates();
             pathProps.Poly = Poly;
 
-			TerrainElementPath path = new TerrainElementPath(
-				document, pathProps);
-
-            // Called after the element is constructed, so only later paths can see these default
+            // Called before the element is constructed, so the path gets these default
             // materials.
             pathProps.CreateDefaultMaterials();
+
+			TerrainElementPath path = new TerrainElementPath(
+				document, pathProps);
 
             var env = AECManager.GetEnvironment(document);
             // The drawing foil is used only if it belongs to the terrain's foil list; otherwise
@@ -104,7 +104,7 @@ namespace Torvolio.Plugins.Terrain
 		public override Tool.Result Finish(bool aborted)
 		{
 			Tool.Result result = base.Finish(aborted);
-			if (!aborted)
+			if (!aborted && ToolStack.Kind(result) == ToolStack.Kind(Tool.Result.Succeeded))
             {
                 InsertPoly();
 				return Tool.Result.Succeeded;
