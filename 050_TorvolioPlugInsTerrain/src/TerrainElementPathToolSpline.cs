@@ -86,7 +86,7 @@ namespace Torvolio.Plugins.Terrain
             outline.Points.AddRange(Poly.Points);
             // A matching phantom point is added at the end by mirroring the second-to-last point
             // about the last one.
-            outline.Points.Add(Poly.Points[Poly.Points.Count - 1] + (Poly.Points[Poly.Points.Count - 2] - Poly.Points[Poly.Points.Count - 1]));
+            outline.Points.Add(Poly.Points[Poly.Points.Count - 1] + (Poly.Points[Poly.Points.Count - 1] - Poly.Points[Poly.Points.Count - 2]));
 
             // Each segment is split into 8 samples at t = 0, 0.125, up to 0.875.
             int num = 8;
@@ -136,7 +136,8 @@ namespace Torvolio.Plugins.Terrain
 		public override Tool.Result Finish(bool aborted)
 		{
 			Tool.Result result = base.Finish(aborted);
-			if (!aborted)
+			Poly.RemoveDuplicates();
+			if (!aborted && Poly.Points.Count >= 2)
             {
                 InsertPoly();
 				return Tool.Result.Succeeded;
