@@ -108,10 +108,12 @@ namespace Torvolio.Plugins.Terrain
 		public override Tool.Result Finish(bool aborted)
 		{
 			Tool.Result result = base.Finish(aborted);
-            if (!aborted)
+            if (!aborted && ToolStack.Kind(result) == ToolStack.Kind(Tool.Result.Succeeded))
             {
-                InsertPoly();
-                return Tool.Result.Succeeded;
+                Poly.RemoveDuplicates();
+                if (Poly.Points.Count > 1)
+                    InsertPoly();
+                return result;
             }
 
             return result;
