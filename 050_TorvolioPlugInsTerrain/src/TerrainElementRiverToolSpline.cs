@@ -52,7 +52,7 @@ namespace Torvolio.Plugins.Terrain
             // removed.
             splinePoly.Points.Add((Poly.Points[0] + (Poly.Points[0]-Poly.Points[1])));
             splinePoly.Points.AddRange(Poly.Points);
-            splinePoly.Points.Add((Poly.Points[Poly.Points.Count - 1] + (Poly.Points[Poly.Points.Count - 2]-Poly.Points[Poly.Points.Count-1])));
+            splinePoly.Points.Add((Poly.Points[Poly.Points.Count - 1] + (Poly.Points[Poly.Points.Count - 1]-Poly.Points[Poly.Points.Count-2])));
 
             // To increase the level of detail of the overall path, I can up this number here:
             int pointsInBetweenSegments = 8;
@@ -99,12 +99,16 @@ namespace Torvolio.Plugins.Terrain
         {
             var result = base.Finish(aborted);
 
-            // When the tool is finished without aborting, the path is always created and Finish is
-            // returned, whatever the base returned.
+            // When the tool is finished without aborting and at least two distinct points remain,
+            // the path is created and Finish is returned, whatever the base returned.
             if (!aborted)
             {
-                CreateRiverFromPoly();
-                return Result.Finish;
+                Poly.RemoveDuplicates();
+                if (Poly.Points.Count >= 2)
+                {
+                    CreateRiverFromPoly();
+                    return Result.Finish;
+                }
             }
 
             return result;
