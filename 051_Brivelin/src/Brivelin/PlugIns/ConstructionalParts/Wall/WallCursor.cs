@@ -277,6 +277,11 @@ namespace Brivelin.PlugIns.ConstructionalParts.Wall
 					}
 				}
 
+				if (tool.StartPoint == null)
+				{
+					return;
+				}
+
 				// If there is no crossing, this keeps the raw start point and cursor point.
 				_pointFrom = new Vector3(tool.StartPoint);
 				_pointTo = new Vector3(point);
@@ -295,9 +300,8 @@ namespace Brivelin.PlugIns.ConstructionalParts.Wall
 				}
 			}
 
-			// This also returns when _pointFrom is still null from Initialize, through the call on
-			// null; there is no separate null guard.
-			if (_pointFrom.NearEqual(_pointTo))
+			// This also returns when _pointFrom is still null from Initialize.
+			if (_pointFrom == null || _pointFrom.NearEqual(_pointTo))
 			{
 				return;
 			}
