@@ -83,10 +83,9 @@ namespace Brivelin.PlugIns.ConstructionalParts.Wall
 					// カーソルと参照点までの距離を，データに登録しておく
 					if (lir.Hit == true)
 					{
-						// The distance is measured from p4, the point 10 units along the
-						// perpendicular, not from the start point. The stored value is in view
-						// coordinates.
-						tool.DistanceToRefLine = p4.GetDistanceTo(lir.IntersectionPoint);
+						// The distance is measured from p3, the start point. The stored value is
+						// in view coordinates.
+						tool.DistanceToRefLine = p3.GetDistanceTo(lir.IntersectionPoint);
 					}
 
 					Point sp1 = viewMap.WCtoDC(new Vector3(p1));
