@@ -105,9 +105,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 						this.optionsControl = new ToolExtendBuildingOptionsControl(this, false, false, true);
 					}
 					this.UpdateCursor();
-					// The translation starts out holding the reference point itself; the first
-					// call to UpdateTranslation replaces it with a real offset.
-					this.translation.CopyValuesFrom(point);
+					// The translation starts out at zero; the first call to UpdateTranslation
+					// replaces it with a real offset.
+					this.translation.CopyValuesFrom(new Vector3());
 				}
 				if (this.Count == 5)
 				{
