@@ -209,6 +209,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
             for (int i = 0; i < updateList.Count; i++)
             {
+                bool removedFromTopView = false;
                 try
                 {
                     BaseWall selectedWall = updateList[i] as BaseWall;
@@ -221,6 +222,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
                     // The wall leaves the top view before its alignment, layout and thickness
                     // change, and it is reinserted afterwards with the new geometry.
                     doc.ViewManRemove(selectedWall, false, typeof(ViewManTopView));
+                    removedFromTopView = true;
 
                     selectedWall.Props.CenterLineAdjustmentType = changedAdjustmentType;
 
@@ -285,12 +287,16 @@ namespace Torvolio.PlugIns.ConstructionalParts
                         oldPoints[j].Translate(adjustmentMove);
 
                     doc.ViewManInsert(selectedWall, false, typeof(ViewManTopView));
+                    removedFromTopView = false;
 
                     for (int j = 0; j < intersectedWalls.Count; j++)
                         doc.ViewManInsert((BaseWall)intersectedWalls[j], false, typeof(ViewManTopView));
                 }
                 catch (Exception ex)
                 {
+                    if (removedFromTopView)
+                        doc.ViewManInsert((BaseWall)updateList[i], false, typeof(ViewManTopView));
+                    Logging.Log(null, "ApplyCenterlineAdjustment", ex);
                 }
             }
 
@@ -408,12 +414,12 @@ namespace Torvolio.PlugIns.ConstructionalParts
                                                         // copied. Extra layers in the source are ignored,
                                                         // and the remaining target layers keep their
                                                         // hatching.
-                                                        if (j < tmpWall.LayoutProps.Materials.Count)
+                                                        if (j < tmpWall.LayoutProps.Materials.Count && j < editLayoutRepDialog.LayoutProps.Materials.Count)
                                                         { //jumps over different thicknessed layers
                                                             // A missing fill style in the source is never
                                                             // copied, so the target layer keeps its own fill
                                                             // pattern.
-                                                            if (editLayoutRepDialog.LayoutProps.Materials[j]?.FillStyle != null) //Übernahme nur wenn nicht NULL (Übernahme hätte im Grundriss sonst keine FillPattern & Layerdicken mehr!!!)
+                                                            if (editLayoutRepDialog.LayoutProps.Materials[j]?.FillStyle != null && tmpWall.LayoutProps.Materials[j]?.FillStyle != null) //Übernahme nur wenn nicht NULL (Übernahme hätte im Grundriss sonst keine FillPattern & Layerdicken mehr!!!)
                                                                 tmpWall.LayoutProps.Materials[j].FillStyle.CopyValuesFrom(editLayoutRepDialog.LayoutProps.Materials[j].FillStyle);
                                                         }
                                                     }
