@@ -309,9 +309,12 @@ namespace Torvolio.PlugIns.Converter
 				ReplacementHandler replacementHandler = new ReplacementHandler(ReplacementHandler.WorkingMode.Create);
 				// The replacement chunks are processed only when the dialog ends with OK; errors
 				// are only logged, with nothing shown to the user.
-				if (new ReplacementDialog(replacementHandler).ShowDialog(Torvolio.CyCore.Application.MDIWindow) == DialogResult.OK)
+				using (ReplacementDialog dialog = new ReplacementDialog(replacementHandler))
 				{
-					replacementHandler.HandleReplacementChunks();
+					if (dialog.ShowDialog(Torvolio.CyCore.Application.MDIWindow) == DialogResult.OK)
+					{
+						replacementHandler.HandleReplacementChunks();
+					}
 				}
 			}
 			catch (Exception exc)
@@ -325,9 +328,12 @@ namespace Torvolio.PlugIns.Converter
          try
          {
             var replacementHandler = new ReplacementHandler(ReplacementHandler.WorkingMode.Remove);
-            if (new ReplacementDialog(replacementHandler).ShowDialog(Torvolio.CyCore.Application.MDIWindow) == DialogResult.OK)
+            using (var dialog = new ReplacementDialog(replacementHandler))
             {
-               replacementHandler.HandleReplacementChunks();
+               if (dialog.ShowDialog(Torvolio.CyCore.Application.MDIWindow) == DialogResult.OK)
+               {
+                  replacementHandler.HandleReplacementChunks();
+               }
             }
          }
          catch (Exception exc)
