@@ -198,6 +198,10 @@ namespace Torvolio.PlugIns.Converter
 			{
 				MessageBox.Show(ResourceHelper.GetString("strExeFailed"), ResourceHelper.GetString("strConvertTitle"), MessageBoxButtons.OK, MessageBoxIcon.Warning);
 			}
+			finally
+			{
+				executable.Dispose();
+			}
 		}
 
 		/// <summary>
@@ -690,7 +694,7 @@ namespace Torvolio.PlugIns.Converter
 						try
 						{
 							// find drive
-							drv = logicalDrives[i].Remove(2, 1);
+							drv = selNode.Nodes[i].Text;
 							// get drive info
 							ManagementObject disk = new ManagementObject("win32_logicaldisk.deviceid=\"" + drv + "\"");
 							disk.Get();
