@@ -187,24 +187,26 @@ namespace Torvolio.PlugIns.Converter
 
         private void cmnuCustomFilterEdit_Click( object sender, EventArgs e )
         {
-            FilterEditRuleDialog filterEditRuleDialog = new FilterEditRuleDialog();
-            // Nothing is selected when the context menu opens on an empty area, and then there is
-            // nothing to edit.
-            string selectedText = (string) clstCustomFilter.SelectedItem;
-            if ( selectedText == null )
+            using ( FilterEditRuleDialog filterEditRuleDialog = new FilterEditRuleDialog() )
             {
-                return;
-            }
-            // Splits "Name (pattern)" at the first '(' to fill the two fields of the rule dialog.
-            int index = selectedText.IndexOf( "(" );
-            filterEditRuleDialog.RuleName = selectedText.Substring( 0, index ).Trim();
-            filterEditRuleDialog.RuleExtension = selectedText.Substring( index + 1 ).Trim();
-            filterEditRuleDialog.RuleExtension = filterEditRuleDialog.RuleExtension.Replace( ")", "" );
-            filterEditRuleDialog.ShowDialog();
-            if ( filterEditRuleDialog.DialogResult == DialogResult.OK ) 
-            {
-                // Writes the edited line back at the same position and checks it.
-                CheckAndUncheckNewListObject( clstCustomFilter.SelectedIndex, filterEditRuleDialog.RuleName, filterEditRuleDialog.RuleExtension );
+                // Nothing is selected when the context menu opens on an empty area, and then there is
+                // nothing to edit.
+                string selectedText = (string) clstCustomFilter.SelectedItem;
+                if ( selectedText == null )
+                {
+                    return;
+                }
+                // Splits "Name (pattern)" at the first '(' to fill the two fields of the rule dialog.
+                int index = selectedText.IndexOf( "(" );
+                filterEditRuleDialog.RuleName = selectedText.Substring( 0, index ).Trim();
+                filterEditRuleDialog.RuleExtension = selectedText.Substring( index + 1 ).Trim();
+                filterEditRuleDialog.RuleExtension = filterEditRuleDialog.RuleExtension.Replace( ")", "" );
+                filterEditRuleDialog.ShowDialog();
+                if ( filterEditRuleDialog.DialogResult == DialogResult.OK ) 
+                {
+                    // Writes the edited line back at the same position and checks it.
+                    CheckAndUncheckNewListObject( clstCustomFilter.SelectedIndex, filterEditRuleDialog.RuleName, filterEditRuleDialog.RuleExtension );
+                }
             }
         }
 
@@ -379,11 +381,13 @@ namespace Torvolio.PlugIns.Converter
 
         private void btnAddFilterExtension_Click( object sender, EventArgs e )
         {
-            FilterEditRuleDialog filterEditRuleDialog = new FilterEditRuleDialog();
-            filterEditRuleDialog.ShowDialog();
-            if ( filterEditRuleDialog.DialogResult == DialogResult.OK ) 
+            using ( FilterEditRuleDialog filterEditRuleDialog = new FilterEditRuleDialog() )
             {
-                CheckAndUncheckNewListObject( clstCustomFilter.Items.Count, filterEditRuleDialog.RuleName, filterEditRuleDialog.RuleExtension );
+                filterEditRuleDialog.ShowDialog();
+                if ( filterEditRuleDialog.DialogResult == DialogResult.OK ) 
+                {
+                    CheckAndUncheckNewListObject( clstCustomFilter.Items.Count, filterEditRuleDialog.RuleName, filterEditRuleDialog.RuleExtension );
+                }
             }
         }
 
