@@ -113,13 +113,13 @@ namespace Torvolio.PlugIns.Converter
 				if (asyncBase != null) {
 					asyncBase.eventStatusTick -= aSyncListener;
 				}
-				asyncBase = null;
-				cancel = true;
 				if (InvokeRequired) {
 					Invoke(new Converter.VoidDelegate(cancelAsyncOperation));
 				} else {
 					cancelAsyncOperation();
 				}
+				asyncBase = null;
+				cancel = true;
 			}
 		}
 		
@@ -128,8 +128,9 @@ namespace Torvolio.PlugIns.Converter
 			// Any state other than WORKING, or a pending cancel, ends the load. That clears
 			// asyncSink and ends the wait loop in convert.
 			if ((e.State == ThreadBaseState.WORKING) && !cancel) {
-				if (asyncBase != null) {
-					updateProgressBar(((SharedProgressData) (asyncBase.Data)).OverallProgress, progressBarCurrent);
+				AsyncIoBase currentBase = asyncBase;
+				if (currentBase != null) {
+					updateProgressBar(((SharedProgressData) (currentBase.Data)).OverallProgress, progressBarCurrent);
 				}
 			} else {
 				if (InvokeRequired) {
@@ -272,9 +273,9 @@ namespace Torvolio.PlugIns.Converter
 					string targetFile = sourceFile;
 					if (batchFileData.WithStructure) {
 						// This keeps the path below CurrentDirectory. With CurrentDirectory
-						// "C:\in" and source "C:\in\a\b.3ds", the result is "\a\b", with the
-						// leading separator kept.
-						targetFile = targetFile.Remove(0, batchFileData.CurrentDirectory.Length);
+						// "C:\in" and source "C:\in\a\b.3ds", the result is "a\b", with the
+						// leading separator removed.
+						targetFile = targetFile.Remove(0, batchFileData.CurrentDirectory.Length).TrimStart(System.IO.Path.DirectorySeparatorChar, System.IO.Path.AltDirectorySeparatorChar);
 						string extension = System.IO.Path.GetExtension(targetFile);
 						targetFile = targetFile.Remove(targetFile.Length - extension.Length);
 					} else {
@@ -402,6 +403,7 @@ namespace Torvolio.PlugIns.Converter
 				cCounter++;
 				return true;
 			} catch {
+				errorStrings.Add(targetPath);
 				return false;
 			}
 		}
@@ -428,9 +430,11 @@ namespace Torvolio.PlugIns.Converter
 			if (errorStrings.Count == 0) {
 				MessageBox.Show(ResourceHelper.GetString("strDirConverted").Replace("%n", cCounter.ToString()), ResourceHelper.GetString("strConvertTitle"), MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
 			} else {
-				new ConvertErrorDlg{
+				using (ConvertErrorDlg errorDlg = new ConvertErrorDlg{
 					ErrorList = errorStrings
-				}.ShowDialog((IWin32Window) this);
+				}) {
+					errorDlg.ShowDialog((IWin32Window) this);
+				}
 			}
 		}
 		
