@@ -48,8 +48,8 @@ namespace Torvolio.PlugIns.Converter
             // The flag keeps the change events raised while the controls are filled from writing
             // partial values back to the handler.
             updatingDialogData = true;
-            // The overwrite box is not filled here; it starts unchecked, and the handler's value
-            // changes only when the box is clicked.
+            // The overwrite box is filled from the handler, so it shows the value in effect.
+            chkOverwriteExistingChunks.Checked = this.replacementHandler.OverwriteExistingChunks;
             optFile.Checked = this.replacementHandler.SingleFile;
             filePicker.Path = this.replacementHandler.File;
             optFolder.Checked = !this.replacementHandler.SingleFile;
