@@ -345,7 +345,7 @@ namespace Torvolio.PlugIns.Converter
             child.Selected = false;
             // If selected Node
             String sFullPath = ((System.Windows.Forms.TreeNode)this.nodes[i]).FullPath;
-            if (tnTreeNode.FullPath == ((System.Windows.Forms.TreeNode)this.nodes[i]).FullPath) {
+            if (tnTreeNode == (System.Windows.Forms.TreeNode)this.nodes[i]) {
               this.selectedNodes.Add((Torvolio.CyVisu.Public.ISceneNode)this.nodes[i + 1]);
             }
 
@@ -417,7 +417,7 @@ namespace Torvolio.PlugIns.Converter
             tn.Tag = this.torvolioPreview.Scene.Objects[i];
             String sMatName = ((IGeometryNode)this.torvolioPreview.Scene.Objects[i]).Material.Name;
             if (sMatName == String.Empty)
-              sMatName = ResourceHelper.GetString("strMaterial" + i.ToString());
+              sMatName = ResourceHelper.GetString("strMaterial") + i.ToString();
 
             System.Windows.Forms.TreeNode tn1 = tn.Nodes.Add(sMatName);
             tn1.Tag = this.torvolioPreview.Scene.Objects[i].Material;
@@ -509,10 +509,10 @@ namespace Torvolio.PlugIns.Converter
       bool taken = false;
       // Dieses Event kommt auch dann nach dem MouseDown Event
       // welches im Preview abgefangen wird.
-      if (System.Windows.Forms.Control.ModifierKeys == System.Windows.Forms.Keys.Shift && !(this.sceneTree.SelectedNode is IMaterial)) {
+      if (System.Windows.Forms.Control.ModifierKeys == System.Windows.Forms.Keys.Shift && !(this.sceneTree.SelectedNode.Tag is IMaterial)) {
         this.markedNodes.Add(e.Node);
       }
-      if (System.Windows.Forms.Control.ModifierKeys == (System.Windows.Forms.Keys.Shift | System.Windows.Forms.Keys.Control)) {
+      if (System.Windows.Forms.Control.ModifierKeys == (System.Windows.Forms.Keys.Shift | System.Windows.Forms.Keys.Control) && this.markedNodes.Count > 0) {
         // Shift+Ctrl adds the siblings from the first marked node up to the clicked one. It needs
         // at least one marked node and uses the first node's index among the clicked node's
         // siblings.
@@ -523,7 +523,7 @@ namespace Torvolio.PlugIns.Converter
         }
       }
       if (System.Windows.Forms.Control.ModifierKeys == System.Windows.Forms.Keys.Control) {
-        if (!(this.sceneTree.SelectedNode is IMaterial)) {
+        if (!(this.sceneTree.SelectedNode.Tag is IMaterial)) {
           foreach (System.Windows.Forms.TreeNode tn in markedNodes) {
             if (tn == e.Node) {
               this.markedNodes.Remove(tn);
@@ -540,7 +540,7 @@ namespace Torvolio.PlugIns.Converter
         this.markedNodes.Clear();
       }
       // update block
-      if (this.sceneTree.SelectedNode is IMaterial) {
+      if (this.sceneTree.SelectedNode.Tag is IMaterial) {
         bool setNode = false;
         foreach (System.Windows.Forms.TreeNode tn in this.markedNodes) {
           if (tn == e.Node.Parent) {
@@ -552,7 +552,7 @@ namespace Torvolio.PlugIns.Converter
       }
       // Unless Ctrl removed it above, the clicked node is added, so a Ctrl-click on a marked node
       // toggles it off.
-      if (!taken && !(this.sceneTree.SelectedNode is IMaterial)) {
+      if (!taken && !(this.sceneTree.SelectedNode.Tag is IMaterial)) {
         this.markedNodes.Add(e.Node);
       }
 
@@ -646,6 +646,7 @@ namespace Torvolio.PlugIns.Converter
     private void sceneTree_KeyPress(object sender, System.Windows.Forms.KeyPressEventArgs e) {
       if (System.Windows.Forms.Control.ModifierKeys == System.Windows.Forms.Keys.Control
         && e.KeyChar == 0x01 && this.sceneTree.SelectedNode != null && this.sceneTree.SelectedNode.Parent != null) {
+        this.markedNodes2 = (System.Collections.ArrayList)this.markedNodes.Clone();
         this.markedNodes.Clear();
         foreach (System.Windows.Forms.TreeNode tn in this.sceneTree.SelectedNode.Parent.Nodes) {
           this.markedNodes.Add(tn);
@@ -670,6 +671,8 @@ namespace Torvolio.PlugIns.Converter
         e.CancelEdit = true;
         return;
       }
+      if (e.Label == null)
+        return;
       // A direct child of the root renames the object itself; deeper nodes rename the selected
       // scene nodes.
       if (e.Node.Parent.Parent == null) {
