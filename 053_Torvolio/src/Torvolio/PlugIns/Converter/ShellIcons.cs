@@ -63,13 +63,26 @@ namespace Torvolio.PlugIns.Converter
       if (ShellIcons.IconsCount(sShellIconLoc) > 0) {
         int i = 0;
         foreach (Shell32Icons si32 in Enum.GetValues(typeof(Shell32Icons))) {
-          bmShellG[i] = (Image)IconUtils.IconToAlphaBitmap(ShellIcons.IconFromFile(sShellIconLoc, IconUtils.IconSize.Small, (int)si32)).Clone();
-          bmShellK[i++] = (Image)IconUtils.IconToAlphaBitmap(ShellIcons.IconFromFile(sShellIconLoc, IconUtils.IconSize.Large, (int)si32)).Clone();
+          bmShellG[i] = ShellIcons.LoadShellImage(sShellIconLoc, IconUtils.IconSize.Small, (int)si32);
+          bmShellK[i++] = ShellIcons.LoadShellImage(sShellIconLoc, IconUtils.IconSize.Large, (int)si32);
         }
       } else {
         Logging.Log(this, "ShellIcons()", "IconsCount is 0", LoggingType.Fatal);
         // Fails construction rather than leaving the icon arrays empty.
         throw new Exception("Could not access Shell32.dll!");
+      }
+    }
+
+    private static Image LoadShellImage(string fileName, IconUtils.IconSize size, int index) {
+      bool owned = index < ShellIcons.IconsCount(fileName);
+      using (System.Drawing.Icon ico = ShellIcons.IconFromFile(fileName, size, index)) {
+        try {
+          using (var bm = IconUtils.IconToAlphaBitmap(ico)) {
+            return (Image)bm.Clone();
+          }
+        } finally {
+          if (owned && ico != null) User32Api.DestroyIcon(ico.Handle);
+        }
       }
     }
     // ********************************************************************
@@ -92,7 +105,7 @@ namespace Torvolio.PlugIns.Converter
       int count = ShellIcons.IconsCount(fileName);
       // When the index is past the icon count, the generic icon for the file's extension is
       // returned.
-      if (count < index || count == 0) {
+      if (count <= index || count == 0) {
         return IconUtils.GetFileExtensionIcon(System.IO.Path.GetExtension(fileName), size);
       }
       IntPtr[] hIcons = new IntPtr[1];
