@@ -181,6 +181,7 @@ namespace TorvolioObjectScaling {
 			// The fields are strings and a bool, and strings are immutable, so assigning them is
 			// enough to keep source and target independent.
 			targetData.m_withSubDirs = m_withSubDirs;
+			targetData.m_fileHandle = m_fileHandle;
 			targetData.baseDirectory = baseDirectory;
 			targetData.currentDirectory = currentDirectory;
 			targetData.materialFile = materialFile;
