@@ -105,6 +105,7 @@ namespace TorvolioObjectScaling {
 			targetData.currentDirectory = currentDirectory;
 			targetData.materialFile = materialFile;
 			targetData.m_useNormalMap = m_useNormalMap;
+			targetData.m_fileHandle = m_fileHandle;
 		}
 
         /// <summary>
