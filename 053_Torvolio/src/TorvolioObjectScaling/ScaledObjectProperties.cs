@@ -246,6 +246,7 @@ namespace TorvolioObjectScaling
 					if (fileChunk.ChunkID == TorvolioChunkIDs.CYG_CHUNK_ID_PDF)
 					{
 						e.NonVisualChunks.Remove(fileChunk);
+						i--;
 					}
 				}
 			}
@@ -256,11 +257,13 @@ namespace TorvolioObjectScaling
 				FileInfo fileInfo = new FileInfo(n);
 				// The whole file is read into one chunk; the length cast to int limits it to files
 				// under 2 GB. Any read failure returns false.
-				FileStream fileStream = fileInfo.Open(FileMode.Open);
-				BinaryReader binaryReader = new BinaryReader(fileStream);
-				fileChunk2.ChunkData = new byte[fileStream.Length];
-				binaryReader.Read(fileChunk2.ChunkData, 0, (int)fileStream.Length);
-				fileStream.Close();
+				using (FileStream fileStream = fileInfo.Open(FileMode.Open))
+				{
+					BinaryReader binaryReader = new BinaryReader(fileStream);
+					fileChunk2.ChunkData = new byte[fileStream.Length];
+					binaryReader.Read(fileChunk2.ChunkData, 0, (int)fileStream.Length);
+					fileStream.Close();
+				}
 			}
 			catch
 			{
@@ -347,7 +350,7 @@ namespace TorvolioObjectScaling
 
 		/// <summary>
 		/// Material changes are applied to the live node before saving, so they stay in the preview
-		/// even if the save fails. The dirty flag is cleared whatever the save returns.
+		/// even if the save fails. The dirty flag is cleared only when the save succeeds.
 		/// </summary>
 		internal bool ApplyAndSave()
 		{
@@ -377,22 +380,27 @@ namespace TorvolioObjectScaling
 			}
 			bool result = this.preview.SaveObject(this.preview.CurrentObject, this.filePath);
 			Cursor.Current = current;
-			this.isDirty = false;
+			if (result)
+			{
+				this.isDirty = false;
+			}
 			return result;
 		}
 
 		/// <summary>
 		/// When e is true, a non-distorted object is resized from its loaded extents by
 		/// settings.ScaleFactor. The PDF is embedded again only when the document name changed
-		/// since the last call.
+		/// since the last successful embed.
 		/// </summary>
 		private void ApplySettings(bool e)
 		{
 			if (this.lastDocumentName != this.settings.DocumentName)
 			{
-				ScaledObjectProperties.EmbedPdfChunk(this.preview.CurrentObject, this.settings.DocumentName, this.filePath);
+				if (ScaledObjectProperties.EmbedPdfChunk(this.preview.CurrentObject, this.settings.DocumentName, this.filePath))
+				{
+					this.lastDocumentName = this.settings.DocumentName;
+				}
 			}
-			this.lastDocumentName = this.settings.DocumentName;
 			if (!this.scaleDistorted && e)
 			{
 				// Each setter resets and rescales uniformly, so running all three gives the same
