@@ -25,6 +25,7 @@ namespace TorvolioObjectScaling {
     /// </summary>
     internal void ExportScenes(ObjSettings set) {
       ArrayList fileList = GetFilelist(set);
+      _cancel = false;
 
       CyProgressDialog progDlg = new CyProgressDialog();
       progDlg.OverallMaximum = fileList.Count;
@@ -46,6 +47,7 @@ namespace TorvolioObjectScaling {
 
         // Width over height, e.g. 800x400 gives 2.0; a zero-height image yields infinity.
         double aRatio = (double) img.Width / img.Height;
+        img.Dispose();
         String sMaterialName = System.IO.Path.GetFileNameWithoutExtension(s);
 
         progDlg.OverallText = String.Format(ResourceHelper.GetString("strCopyingFiles"),i+1,fileList.Count);
@@ -74,8 +76,7 @@ namespace TorvolioObjectScaling {
         progDlg.OverallValue++;
 
         progDlg.BringToFront();
-        // _cancel is never reset, so after a cancel a later call on this instance stops after its
-        // first file.
+        // _cancel is reset at the start of each call, so a cancel only affects the current export.
         if (_cancel)
           break;
       }
