@@ -219,8 +219,8 @@ namespace Brivelin.CyVisu.Public {
 			info.AddValue( "color", color);
 			info.AddValue( "selColor", selColor);
 			info.AddValue( "selected", selected);
-			// No hasReferencePlane entry is written here, yet the deserialization constructor
-			// requires one, so reading this output back fails on that missing key.
+			// The hasReferencePlane entry tells the deserialization constructor whether a plane entry follows.
+			info.AddValue( "hasReferencePlane", referencePlane != null);
 			if( referencePlane != null) {
 				info.AddValue( "referencePlane", referencePlane);
 			}
