@@ -332,6 +332,20 @@ namespace Torvolio.CyVisu
     		/// a new one.
     		/// </summary>
     		private VertexTriangle3List triangles = new VertexTriangle3List();
+    		/// <summary>
+    		/// Arrays whose addresses are handed to GLU stay pinned until the polygon is finished.
+    		/// </summary>
+    		private System.Collections.Generic.List<GCHandle> pinnedData = new System.Collections.Generic.List<GCHandle>();
+
+    		private static unsafe double Blend(double** TheData, float* TheWeights, int TheIndex)
+    		{
+    			double aSum = 0.0d;
+    			for (int k = 0; k < 4; k++)
+    			{
+    				if (TheData[k] != null) { aSum += TheWeights[k] * TheData[k][TheIndex]; }
+    			}
+    			return aSum;
+    		}
 
 			// Constructor.
 			public GluTesselation()
@@ -366,6 +380,8 @@ namespace Torvolio.CyVisu
         		Glu.gluTessProperty(aTesselator, Glu.GLU_TESS_BOUNDARY_ONLY, 0.0d);
 
         		Glu.gluTessBeginPolygon(aTesselator, IntPtr.Zero);
+        		try
+        		{
 
         		for (int i = 0; i < ThePoly.ContourCount; i++)
         		{
@@ -388,6 +404,8 @@ namespace Torvolio.CyVisu
 					    aData[7] = ThePoly.Contours[i].Points[j].TextureCoordinate.y;
 					    // The same array is passed as coordinates and as vertex data; GLU reads
 					    // the first three doubles as the position.
+					    GCHandle aHandle = GCHandle.Alloc(aData, GCHandleType.Pinned);
+					    pinnedData.Add(aHandle);
 					    Glu.gluTessVertex(aTesselator, aData, aData);
 					}
 					Glu.gluTessEndContour(aTesselator);
@@ -395,9 +413,14 @@ namespace Torvolio.CyVisu
       			// Triangles are collected by the callbacks during this call, so the result list is
       			// complete only after it returns.
       			Glu.gluTessEndPolygon(aTesselator);
-      			// If a callback throws before this line, the native tesselator object is never
-      			// deleted.
+        		}
+        		finally
+        		{
+      			// The native tesselator object is deleted even when a callback throws.
       			Glu.gluDeleteTess(aTesselator);
+      			foreach (GCHandle aPinned in pinnedData) { aPinned.Free(); }
+      			pinnedData.Clear();
+        		}
 
       			return triangles;
         	}
@@ -422,31 +445,32 @@ namespace Torvolio.CyVisu
         		try
         		{
             		double* p1 = (double*)TheCoords;
-            		double* p2 = (double*)TheVertexData;
+            		double** p2 = (double**)TheVertexData;
             		float* w = (float*)TheWeights;
 
     				double[] pData = new double[8];
     				pData[0] = p1[0];
     				pData[1] = p1[1];
     				pData[2] = p1[2];
-    				// Each weight multiplies the same first vertex's data, so the result is that
-    				// vertex's normal scaled by the sum of the weights, not a blend of the
-    				// neighbours. With weights summing to 1 the normal comes back unchanged.
-    				pData[3] = (w[0] * p2[3]) + (w[1] * p2[3]) + (w[2] * p2[3]) + (w[3] * p2[3]);
-    				pData[4] = (w[0] * p2[4]) + (w[1] * p2[4]) + (w[2] * p2[4]) + (w[3] * p2[4]);
-    				pData[5] = (w[0] * p2[5]) + (w[1] * p2[5]) + (w[2] * p2[5]) + (w[3] * p2[5]);
+    				// Each weight multiplies its own neighbouring vertex's data, so the result is a
+    				// blend of the neighbours; absent neighbours are skipped.
+    				pData[3] = Blend(p2, w, 3);
+    				pData[4] = Blend(p2, w, 4);
+    				pData[5] = Blend(p2, w, 5);
 
 					double aNorm = Math.Sqrt((pData[3] * pData[3]) + (pData[4] * pData[4]) + (pData[5] * pData[5]));
 					// Renormalise only when the length is not zero, so a zero normal stays zero
 					// instead of becoming NaN.
 					if (aNorm > double.Epsilon) { pData[3] /= aNorm; pData[4] /= aNorm; pData[5] /= aNorm; }
 
-            		pData[6] = (w[0] * p2[6]) + (w[1] * p2[6]) + (w[2] * p2[6]) + (w[3] * p2[6]);
-            		pData[7] = (w[0] * p2[7]) + (w[1] * p2[7]) + (w[2] * p2[7]) + (w[3] * p2[7]);
+            		pData[6] = Blend(p2, w, 6);
+            		pData[7] = Blend(p2, w, 7);
 
-					// The pointer handed back to GLU points into a managed array that is only
-					// pinned inside this block, and GLU reads it later in OnVertex.
-					fixed (double* pdata = pData) { TheOutData[0] = new IntPtr(pdata); }
+					// The pointer handed back to GLU points into a managed array that stays
+					// pinned until the polygon is finished, as GLU reads it later in OnVertex.
+					GCHandle aHandle = GCHandle.Alloc(pData, GCHandleType.Pinned);
+					pinnedData.Add(aHandle);
+					TheOutData[0] = aHandle.AddrOfPinnedObject();
             	}
 				catch (AccessViolationException E)
 				{
