@@ -597,10 +597,9 @@ namespace Torvolio.CyCore
 					{
 						if (_settingsAppDialog.Unit.Units != null)
 						{
-							// This check allows a one-element array, but index 1 needs at least
-							// two, so a one-element array throws and the exception is logged
+							// Index 1 needs at least two units; shorter arrays use the fallback
 							// below.
-							if (_settingsAppDialog.Unit.Units.Length >= 1)
+							if (_settingsAppDialog.Unit.Units.Length > 1)
 							{
 								return _settingsAppDialog.Unit.Units[1];
 							}
@@ -1040,10 +1039,8 @@ namespace Torvolio.CyCore
 				throw new BaseArgumentNullException("toolType");
 			}
 
-			// The duplicate check looks at the internal type dictionary; a second registration of
-			// the same tool type here depends on what BaseDictionary.Add does with an existing
-			// key.
-			if (_internalDict.ContainsKey(toolType))
+			// A tool type can be registered only once; registering it twice throws.
+			if (_optionsControlTools.ContainsKey(toolType))
 			{
 				throw new BaseArgumentException("Message_IsAlreadyRegistered", "toolType");
 			}
@@ -1813,9 +1810,12 @@ namespace Torvolio.CyCore
 								}
 							}
 							// A line-width change only needs a repaint of the 2D views, so guide
-							// reinsertion is skipped for this document even when the guide setting
+							// reinsertion is skipped for this document unless the guide setting
 							// changed too.
-							continue;
+							if (!showGuides)
+							{
+								continue;
+							}
 						}
 						// Updates are accumulated while the guides are reinserted so the views
 						// redraw once afterwards instead of once per guide.
