@@ -126,6 +126,7 @@ namespace Torvolio.CyCore.Controls
             // ItemCheck fires before the check state is applied, so the new state comes from
             // NewValue, not from the list. An Indeterminate value counts as off.
             item.State = (e.NewValue == CheckState.Checked);
+            this.p_dictMessageStates[item.Key] = item.State;
             this.FireMessageStateChanged(e);
         }
         #endregion // Misc methods
