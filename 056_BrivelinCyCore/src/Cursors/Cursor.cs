@@ -191,13 +191,13 @@ namespace Torvolio.CyCore.Cursors
                             // An endpoint beyond either end of pline moves one end of pline to
                             // that endpoint. The new line is then not added on its own.
                             if (di1 < 0)
-                                pline.p2 = manpp1;
-                            else if (1 < di1)
                                 pline.p1 = manpp1;
+                            else if (1 < di1)
+                                pline.p2 = manpp1;
                             if (di2 < 0)
-                                pline.p2 = manpp2;
-                            else if (1 < di2)
                                 pline.p1 = manpp2;
+                            else if (1 < di2)
+                                pline.p2 = manpp2;
 
                             pixelLine = null;
                             break;
@@ -536,8 +536,12 @@ namespace Torvolio.CyCore.Cursors
                 {
                     if (visuObject != value)
                     {
-                        // destroy old
+                        // destroy old; only the default cursor's own node, which
+                        // CreateDefaultCursor3D locked, is unlocked for it
+                        if (visuFaces != null)
+                            visuObject.LockDispose = false;
                         SceneManager.DisposeSceneNode(visuObject);
+                        visuFaces = null;
                     }
                 }
                 visuObject = value;
@@ -580,8 +584,8 @@ namespace Torvolio.CyCore.Cursors
         /// </summary>		
         public virtual void DrawSnap(System.Drawing.Graphics graphics, IViewMapGeo viewMap, Torvolio.CyMath.Vector3 point)
         {
-            // Without current snap info nothing is drawn, including in the drawOldCursor mode.
-            if (tool.SnapInfo == null)
+            // Without current snap info nothing is drawn, except in the drawOldCursor mode.
+            if (tool.SnapInfo == null && !drawOldCursor)
                 return;
 
             System.Drawing.Point dcPoint = viewMap.WCtoDC(point);
@@ -1120,9 +1124,11 @@ namespace Torvolio.CyCore.Cursors
                 drawOldCursor = false;
                 
                 if (tool != null)
+                {
                     tool.ModifyCursorOnReplace(viewMap);
 
-                Draw3D(viewMap, tool.CurrentPoint);
+                    Draw3D(viewMap, tool.CurrentPoint);
+                }
             }
             else
             {
@@ -1135,10 +1141,12 @@ namespace Torvolio.CyCore.Cursors
                 drawOldCursor = false;
                 
                 if(tool != null)
+                {
                     tool.ModifyCursorOnReplace(viewMap);
 
-                Draw(graphics, viewMap, tool.CurrentPoint);
-                DrawSnap(graphics, viewMap, tool.CurrentPoint);
+                    Draw(graphics, viewMap, tool.CurrentPoint);
+                    DrawSnap(graphics, viewMap, tool.CurrentPoint);
+                }
             }
         }
 
@@ -1238,13 +1246,13 @@ namespace Torvolio.CyCore.Cursors
                                 continue;   // the other line is longer or equal to this and hides it completely, if necessary extended on both end
 
                             if (di1 < 0)
-                                pline.p2 = pp1;
-                            else if (1 < di1)
                                 pline.p1 = pp1;
+                            else if (1 < di1)
+                                pline.p2 = pp1;
                             if (di2 < 0)
-                                pline.p2 = pp2;
-                            else if (1 < di2)
                                 pline.p1 = pp2;
+                            else if (1 < di2)
+                                pline.p2 = pp2;
 
                             pixelLine = null;
                             break;
@@ -1473,6 +1481,7 @@ namespace Torvolio.CyCore.Cursors
 
                 PenNew = CreatePen(FP.PS_SOLID, penWidth, penColorRGB);
                 PenOld = SelectObject(hdc, PenNew);
+                SetROP2(hdc, R2_NOTXORPEN);
                 // The stock null brush (NULL_BRUSH) leaves shapes unfilled, so Ellipse and
                 // Rectangle draw outlines only.
                 BrushNull = GetStockObject(5);
