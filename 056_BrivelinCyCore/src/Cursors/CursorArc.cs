@@ -190,15 +190,15 @@ namespace Torvolio.CyCore.Cursors
                   }
                   else
                   {
-                    // The extents are measured from the midpoint to the cursor, but the ellipse
-                    // itself is still centered on the first point.
+                    // The extents are measured from the midpoint to the cursor, and the ellipse
+                    // itself is centered on that midpoint.
                     Vector3 pt1WC = toolArc.Points[0].MidPoint( point ).Transformed( transformation );
 
                     Vector3 pt2WC = point.Transformed( transformation );
                     double a = Util.Abs( pt2WC.x - pt1WC.x );
                     double b = Util.Abs( pt2WC.y - pt1WC.y );
 
-                    Geo3D.Ellipse3 ellipse = new Geo3D.Ellipse3( toolArc.Points[0] , a , b , transformation.ZAxis );
+                    Geo3D.Ellipse3 ellipse = new Geo3D.Ellipse3( toolArc.Points[0].MidPoint( point ) , a , b , transformation.ZAxis );
 
                     Geo3D.Poly3 poly = ellipse.Discretize();
                     Lines3DAddPoly( poly );
