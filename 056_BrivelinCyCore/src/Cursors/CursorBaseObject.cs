@@ -197,6 +197,10 @@ namespace Torvolio.CyCore.Cursors
         {
           this.visuObject = groupNode;
         }
+        else
+        {
+          SceneManager.DisposeSceneNode( groupNode );
+        }
       }
       if ( this.visuObject != null )
       {
