@@ -186,10 +186,8 @@ namespace Torvolio.CyCore
 			{
 				if (option.Value != null)
 				{
-					// This writes the current user into the option rather than reading it, and
-					// only when the option already holds a value; only the name is taken from
-					// defaults.
-					option.Value = lastEditUser;
+					// The last edit user is read from the option only when it holds a value.
+					lastEditUser = (string)option.Value;
 				}
 			}
 
