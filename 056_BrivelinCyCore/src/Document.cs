@@ -114,6 +114,8 @@ namespace Torvolio.CyCore
 					if (disposing)
 						{
 						// Dispose managed resources here.
+						Application.DocManager.ActiveFoilChanged -= new FoilEventHandler(this.OnActiveFoilChanged);
+
 						foreach (BFoil foil in this.docGroup.BaseObjectList)
 							{
 							foreach (BaseObject baseObject in foil.BaseObjectList)
@@ -435,6 +437,7 @@ namespace Torvolio.CyCore
 		protected bool viewMansEnabled;
 		protected ViewManEnableToggleFlags viewMansToggleBehavior;
 		protected UndoManager docUndoManager;
+		private List<BaseObjectCollList> updateListsWithOwnEntry = new List<BaseObjectCollList>();
 
 		#endregion fields
 
@@ -1507,6 +1510,11 @@ namespace Torvolio.CyCore
 					}
 					}
 
+				foreach (BaseObject baseObject in erroneousObjectList)
+					{
+					transformedObjList.Remove(baseObject);
+					}
+
 				for (int foilIndex = involvedFoils.Count - 1; foilIndex >= 0; foilIndex--)
 					{
 					activeFoil = involvedFoils[foilIndex] as BFoil;
@@ -1518,8 +1526,9 @@ namespace Torvolio.CyCore
 					activeFoil.Modified = true;
 					activeFoil.FinalizeTransform(transformedObjList, BaseObjectEventDescription.ObjectMirrored, 
 						null, activeFoil.Tag as FoilUpdateResult);
-					docUndoManager.CloseEntry();
 					}
+
+				docUndoManager.CloseEntry();
 
 				// Fertigstellung der kopierten Objekte
 				CopyObjectsEventArgs eventArgs = new CopyObjectsEventArgs(transformedObjList);
@@ -2308,6 +2317,7 @@ namespace Torvolio.CyCore
 					{
 					if (eventArgs.CancelEventArgs.Cancel)
 					{
+					FireObjectsRemovedEvent(eventArgsDisClip);
 					return;
 					}
 
@@ -2372,8 +2382,9 @@ namespace Torvolio.CyCore
 
 					FireObjectsRemovedEvent(eventArgs);
 					}
-				catch
+				catch (Exception ex)
 					{
+					Logging.Log(this, ex.Message + Environment.NewLine + ex.StackTrace, LoggingType.Error);
 					}
 
 				FireObjectsRemovedEvent(eventArgsDisClip);
@@ -2885,7 +2896,7 @@ namespace Torvolio.CyCore
 
 		public void InsertExclusively(BaseObjectCollList baseObjectList, IViewMap viewMap, UndoMode undoMode)
 			{
-			this.InsertExclusively(baseObjectList, viewMap, UndoMode.CreateItem, false);
+			this.InsertExclusively(baseObjectList, viewMap, undoMode, false);
 			}
 
 		/// <summary>
@@ -3452,19 +3463,22 @@ namespace Torvolio.CyCore
 
 						FireObjectsInsertedEvent(eventArgs2);
 						}
-					catch
+					catch (Exception ex)
 						{
+						Logging.Log(this, ex.Message + Environment.NewLine + ex.StackTrace, LoggingType.Error);
 						}
 					}
 					}
-				catch
+				catch (Exception ex)
 					{
+					Logging.Log(this, ex.Message + Environment.NewLine + ex.StackTrace, LoggingType.Error);
 					}
 
 				FireObjectsInsertedEvent(eventArgs);
 				}
-			catch
+			catch (Exception ex)
 				{
+				Logging.Log(this, ex.Message + Environment.NewLine + ex.StackTrace, LoggingType.Error);
 				}
 			finally
 				{
@@ -4524,6 +4538,7 @@ namespace Torvolio.CyCore
 			if (this.docUndoManager.CurrentEntry == null)
 				{
 				this.docUndoManager.OpenEntry(UndoManager.UndoType.Changed, undoText, null, addUndoTypeText);
+				this.updateListsWithOwnEntry.Add(involvedFoils);
 				}
 
 			foreach (BaseObject baseObjectInFoil in involvedFoils)
@@ -4557,8 +4572,8 @@ namespace Torvolio.CyCore
 				}
 				}
 
-			// This closes whatever entry is current, including one opened by an outer caller.
-			if (this.docUndoManager.CurrentEntry != null)
+			// Only an entry opened by the matching InitializeUpdate is closed here.
+			if (this.updateListsWithOwnEntry.Remove(initializeResult) && this.docUndoManager.CurrentEntry != null)
 				{
 				this.docUndoManager.CloseEntry();
 				}
