@@ -79,7 +79,7 @@ namespace Torvolio.CyCore.Editing.AssignProperties
 			base.OnActivate();
 
 			// Initially a copy dialog should be shown.
-            this.ShowDialog(this.targetData.GetTargetGraphically);
+            this.ShowDialog(this.targetData != null && this.targetData.GetTargetGraphically);
 		}
 		
 		public override void OnDataReceived(Tool.Result result)
@@ -352,8 +352,8 @@ namespace Torvolio.CyCore.Editing.AssignProperties
 						// Retrieve the referenced source object and its CopyValuesTo() method.
 						object srcObjectValue = info.PropertyInfo.GetValue(source, null);
 						// CopyValuesTo is looked up by reflection on the runtime type; a null
-						// source value throws here.
-						MethodInfo copyValMethod = srcObjectValue.GetType().GetMethod("CopyValuesTo");
+						// source value skips this property.
+						MethodInfo copyValMethod = srcObjectValue != null ? srcObjectValue.GetType().GetMethod("CopyValuesTo") : null;
 						if(copyValMethod != null)
 						{
 							// Call CopyValuesTo() with the referenced source object on
