@@ -182,8 +182,8 @@ namespace Torvolio.CyCore.Export
         }
 
         /// <summary>
-        /// Options are fetched with the create flag, but a value is written only where the option
-        /// already holds a non-null value. The result is whatever persisting the whole
+        /// Options are fetched with the create flag, and each value is written to its option.
+        /// The result is whatever persisting the whole
         /// configuration returns.
         /// </summary>
         public virtual bool WriteDefaults(CyDialogDefaultsEventArgs eventArgs)
@@ -198,30 +198,27 @@ namespace Torvolio.CyCore.Export
             option = cat.Options["TemplateFile", true];
             if (option != null)
             {
-                if (option.Value != null)
-                    option.Value = templateFile;
+                option.Value = templateFile;
             }
 
             option = cat.Options["ExportFile", true];
-            if (option != null && option.Value != null)
+            if (option != null)
                 option.Value = exportFile;
 
             option = cat.Options["DocType", true];
             if (option != null)
             {
-                if (option.Value != null)
-                    option.Value = docType;
+                option.Value = docType;
             }
 
             option = cat.Options["OutputMode", true];
             if (option != null)
             {
-                if (option.Value != null)
-                    option.Value = outputMode;
+                option.Value = outputMode;
             }
 
             option = cat.Options["LaunchApp", true];
-            if (option != null && option.Value != null)
+            if (option != null)
                 option.Value = launchApp;
 
             return cat.Configuration.PersistChanges();
@@ -267,14 +264,14 @@ namespace Torvolio.CyCore.Export
 
         #region Static Methods
         /// <summary>
-        /// The two paths go through their property setters rather than the fields. Setting
-        /// ExportFile can replace the docType copied on the line before, based on the file
-        /// extension.
+        /// The two paths go through their property setters rather than the fields. docType is
+        /// copied after ExportFile, so any extension-based change made by that setter is
+        /// replaced with the source value.
         /// </summary>
         private void CopyProps(ReportData source, ReportData destination)
         {
-            destination.docType = source.docType;
             destination.ExportFile = source.exportFile;
+            destination.docType = source.docType;
             destination.TemplateFile = source.templateFile;
             destination.launchApp = source.launchApp;
             destination.outputMode = source.outputMode;
