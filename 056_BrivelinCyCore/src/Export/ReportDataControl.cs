@@ -98,6 +98,9 @@ namespace Torvolio.CyCore.Export
         /// </summary>
         private void ultraButton1_Click(object sender, EventArgs e)
         {
+            if (this.reportSettings == null)
+                return;
+
             ReportWriter rw = reportSettings.Parent as ReportWriter;
             if (rw != null)
             {
