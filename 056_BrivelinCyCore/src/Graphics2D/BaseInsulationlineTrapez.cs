@@ -288,7 +288,8 @@ namespace Torvolio.CyCore.Graphics2D {
 				case TypeNameCase.LowerCase :
 					return ResourceHelper.GetString("BaseInterlineTypeNameL");
 				case TypeNameCase.CapitalizedCase :
-					return ResourceHelper.GetString("BaseInterlineTypeNameL");
+					string typeName = ResourceHelper.GetString("BaseInterlineTypeNameL");
+					return string.IsNullOrEmpty(typeName) ? typeName : char.ToUpper(typeName[0]) + typeName.Substring(1);
 				default :
 					return base.GetTypeName(nameCase);
 				}
