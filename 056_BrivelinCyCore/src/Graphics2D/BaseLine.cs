@@ -29,8 +29,8 @@ namespace Torvolio.CyCore.Graphics2D
 		public BaseLine(Document doc, bool viewSpecific, Vector3 p1, Vector3 p2, Line2DProperties properties) : base (doc)
 		{
 			ObjectVersion = 1;
-			startPoint = p1;
-			endPoint = p2;
+			startPoint = (Vector3)p1.Clone();
+			endPoint = (Vector3)p2.Clone();
 			// The endpoints are kept in world coordinates, so the transformation only records the
 			// midpoint as its origin and does not carry the geometry.
 			transformation.Move(p1.MidPoint(p2));	
