@@ -293,8 +293,7 @@ namespace Torvolio.CyCore.Graphics2D
 
   /// <summary>
   /// Width over height of the parent symbol's 2D content, e.g. a 40 x 20 box gives 2.0. Falls back
-  /// to 1.0 when there is no parent symbol, no content or an empty box. A zero height with a
-  /// non-empty box is not guarded against.
+  /// to 1.0 when there is no parent symbol, no content, an empty box or a box of zero height.
   /// </summary>
   public double GetSymbolAspectRatio()
   {
@@ -304,7 +303,7 @@ namespace Torvolio.CyCore.Graphics2D
       if( symbol.V2DObjects != null)
       {
         V2D.V2DBoundingBox vbox = symbol.V2DObjects.GetBoundingBox();
-        if( !vbox.IsEmpty)
+        if( !vbox.IsEmpty && vbox.Height != 0.0)
         {
           return vbox.Width / vbox.Height;
         }
@@ -357,10 +356,11 @@ namespace Torvolio.CyCore.Graphics2D
   #region FireDimensionsChanged
   protected void FireDimensionsChanged()
   {
-    // Reads the field once for the test and again for the call, so a handler removed in between on
-    // another thread can leave it null.
-    if( _DimensionsChanged != null)
-      _DimensionsChanged(this, System.EventArgs.Empty);
+    // Reads the field once into a local, so a handler removed meanwhile on another thread cannot
+    // leave the call with null.
+    System.EventHandler handler = _DimensionsChanged;
+    if( handler != null)
+      handler(this, System.EventArgs.Empty);
   }
 
   private void _CopyValuesTo( SymbolProperties dest)
