@@ -696,7 +696,7 @@ namespace Torvolio.CyCore.Graphics3D
 
         public override string GetToolTipInfoObjectText()
         {
-            return String.Format( "BMObjectInfoToolTipInformation", base.GetToolTipInfoObjectText(), Props.ObjectName );
+            return String.Format( ResourceHelper.GetString( "BMObjectInfoToolTipInformation" ), base.GetToolTipInfoObjectText(), Props.ObjectName );
         }
 
 		#region OnDeserializationFinished()
