@@ -2019,8 +2019,8 @@ namespace Torvolio.CyCore.Measurement
 				{
 					if (points.Count > 0)
 					{
-						p1 = points[0];
-						p2 = points[points.Count - 1];
+						p1 = (Vector3)points[0].Clone();
+						p2 = (Vector3)points[points.Count - 1].Clone();
 					}
 				}
 			}
