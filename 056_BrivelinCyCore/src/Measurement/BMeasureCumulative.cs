@@ -220,7 +220,7 @@ namespace Torvolio.CyCore.Measurement
 		}
 		public Vector3 GetAutoPosition(int childTextIndex)
 		{
-			if (linePoints == null)
+			if (linePoints == null || labelPositions == null)
 			{
 				CreateLines();
 			}
@@ -240,6 +240,10 @@ namespace Torvolio.CyCore.Measurement
 		{
 			if (labelValues == null)
 			{
+				if (linePoints == null)
+				{
+					CreateLines();
+				}
 				ComputeLabelValues();
 			}
 			if (labelValues == null)
@@ -469,10 +473,9 @@ namespace Torvolio.CyCore.Measurement
 			while (vector3List.Count > 0)
 			{
 				bool flag = false;
-				// Starting bound is the world-space length of P1 to P2. A point at least that far
-				// from P1 in view coordinates leaves num4 at -1, is never removed, and the loop
-				// does not end.
-				double num3 = P1.GetDistanceTo(P2);
+				// Starting bound is unlimited, so the nearest remaining point is always chosen and
+				// removed on each pass.
+				double num3 = double.MaxValue;
 				int num4 = -1;
 				for (int i = 0; i < vector3List.Count; i++)
 				{
