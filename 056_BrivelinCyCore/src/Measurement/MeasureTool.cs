@@ -307,7 +307,7 @@ namespace Torvolio.CyCore.Measurement
 						// first point of the new target segment (Points[0]); heightPoints sit at
 						// the original placement, so the chosen point is shifted by it before use
 						// as targetHelper.
-						Vector3 offset = Points[0] - measurePoints[0];	// offset for translation
+						Vector3 offset = measurePoints.Count > 0 ? Points[0] - measurePoints[0] : Vector3.zeroVector;	// offset for translation
 						indexHelper = -1;
 						targetHelper = null;
 						// An exact match with CurrentPoint wins at once; otherwise the nearest
@@ -542,8 +542,9 @@ namespace Torvolio.CyCore.Measurement
 						{
 							if (measurePoints[0].NearEqual(currentPoint))
 							{
-								// Unlike the MultiNPoints branch, Count is not decremented here.
+								// As in the MultiNPoints branch, Count is decremented here.
 								Points.RemoveAt(measurePoints.Count);
+								--Count;
 								return Result.GoOn;
 							}
 							Points[measurePoints.Count] = currentPoint;
@@ -847,7 +848,7 @@ namespace Torvolio.CyCore.Measurement
 			int last = type == MeasureType.CumulativeAuto ? 1 : Points.Count-1;
             // offset moves the chain back onto the original placement at measurePoints[0], which
             // is the reverse of the shift applied when the dimension line was moved.
-            Vector3 offset = measurePoints[0] - Points[0];
+            Vector3 offset = measurePoints.Count > 0 ? measurePoints[0] - Points[0] : Vector3.zeroVector;
 			Vector3 trP1 = new Vector3(Points[0]);
 			Vector3 trPLast = new Vector3(Points[last]);
 
@@ -872,6 +873,9 @@ namespace Torvolio.CyCore.Measurement
 			catch (Exception ex)
 			{
 				Logging.Log(this, "LogEntry.MeasureCreation", ex, LoggingType.Error);
+				if ((object)helperConstraint == ToolConstraintStack.Peek())
+					ToolConstraintStack.Pop();
+				helperConstraint = null;
 				helper = null;
 				return;
 			}
