@@ -208,6 +208,7 @@ namespace Torvolio.CyCore.Measuring
 					s * width1, s * height1, textProps1.Angle, textProps1.Color, textProps1.LineCount,
 					V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable);
 			}
+			g.Dispose();
 		} // Insert2DRep
 
 
