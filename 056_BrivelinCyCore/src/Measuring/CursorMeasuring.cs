@@ -140,8 +140,9 @@ namespace Torvolio.CyCore.Measuring
 			int win_left = 0; int win_top = 0;
 			if(mat != null)
 			{
-				win_left = (int)(graphics.Transform.OffsetX);
-				win_top = (int)(graphics.Transform.OffsetY);
+				win_left = (int)(mat.OffsetX);
+				win_top = (int)(mat.OffsetY);
+				mat.Dispose();
 			}
 			try
 			{
@@ -219,18 +220,21 @@ namespace Torvolio.CyCore.Measuring
 				publicEp = viewMap.WCtoViewManG(dpi);
 				mean = a2m.MidPoint(publicEp);
 				double degrees = CyMath.Util.RadiansToDegrees(vploc_cent.Angle);
-				// The angle goes through the length unit's presentation conversion when one
-				// exists.
-				double angle = lengthUnit != null ? lengthUnit.GetPresentationValue(degrees) : degrees;
+				// The angle is shown in degrees without the length unit's presentation
+				// conversion.
+				double angle = degrees;
 				string angleString = string.Format(A.PP.L(16772), angle, A.PP.L(16793));
 
 				pDrawingMean = viewMap.ViewManCtoDC(mean);
 				measuringFormat.LineAlignment = StringAlignment.Near;
 				graphics.DrawString(angleString, coordinatesFont, Brushes.Black, pDrawingMean.X, pDrawingMean.Y, measuringFormat);
+				measuringFormat.Dispose();
 			}
 			finally
 			{
 				graphics.Restore(graphicsState);
+				if(mat != null)
+					mat.Dispose();
 			}
 		} // drawMeasuringTag
 		#endregion
