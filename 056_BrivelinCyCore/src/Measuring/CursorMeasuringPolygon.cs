@@ -136,10 +136,12 @@ namespace Torvolio.CyCore.Measuring {
             graphics.FillPolygon(Brushes.Blue, new Point[] { P0, P1, P2 });
 
             // current offset of the graphics transform in pixel
-            int offsetX = (int)graphics.Transform.OffsetX;
+            Matrix currentTransform = graphics.Transform;
+            int offsetX = (int)currentTransform.OffsetX;
             // The existing transform offset is reapplied after rotating, because assigning
             // graphics.Transform below replaces the whole matrix.
-            int offsetY = (int)graphics.Transform.OffsetY;
+            int offsetY = (int)currentTransform.OffsetY;
+            currentTransform.Dispose();
 
             // measurement text at the last line
             Line3 last = (Line3)lines3D[lines3D.Count - 1];
@@ -195,7 +197,7 @@ namespace Torvolio.CyCore.Measuring {
                 mid = P1v2.MidPoint(P2v2);
                 // The area covers only the committed points; the cursor point is not included.
                 // closedPoly is built but not used in the shown code.
-                val = unit != null ? unit.GetPresentationValue(polyT.Poly.Area) : polyT.Poly.Area;
+                val = polyT.Poly.Area;
                 Poly3 closedPoly = new Poly3(polyT.Poly);
                 closedPoly.Points.Add(point);
                 geoText = string.Format("{0:F1} {1}", val, "m²");
@@ -210,6 +212,8 @@ namespace Torvolio.CyCore.Measuring {
                 sf.LineAlignment = StringAlignment.Near;
                 graphics.DrawString(geoText, font, Brushes.Black, dispCoords.X, dispCoords.Y, sf);
             }
+            sf.Dispose();
+            transform.Dispose();
         }
     }
 }
