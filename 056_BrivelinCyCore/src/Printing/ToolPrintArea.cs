@@ -118,7 +118,7 @@ namespace Torvolio.CyCore.Printing
 		}
 
 		/// <summary>
-		/// Restores any replaced cursor, then prints the whole start view whether or not the tool
+		/// Restores any replaced cursor, then prints the whole start view unless the tool
 		/// was aborted.
 		/// </summary>
 		public override Result Finish(bool aborted)
@@ -131,7 +131,8 @@ namespace Torvolio.CyCore.Printing
 			}
 
 			// Print the view
-			Application.PrintDocument.PrintView(this.startViewMap);
+			if(!aborted)
+				Application.PrintDocument.PrintView(this.startViewMap);
 
 			return Result.Done;
 		}
