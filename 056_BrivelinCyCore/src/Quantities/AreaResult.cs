@@ -190,9 +190,9 @@ namespace Torvolio.CyCore.Quantities
 			// if the overall factor is not 1, it is written as a product with the other factors
 			if (!Util.NearEqual(this.overallContributionFactor, 1.0))
 			{
-				// A factor of e.g. 0.5 is written as "0.5*"; "##0.##" rounds to two decimals, so
+				// A factor of e.g. 0.5 is written as "0.5*("; "##0.##" rounds to two decimals, so
 				// 0.333 shows as "0.33".
-				builder.AppendFormat("{0}{1}", this.overallContributionFactor.ToString("##0.##"), settings.Multiply);
+				builder.AppendFormat("{0}{1}(", this.overallContributionFactor.ToString("##0.##"), settings.Multiply);
 			}
 
 			// check all dissections within the parts of an area
@@ -204,10 +204,15 @@ namespace Torvolio.CyCore.Quantities
 				// if the polygon has no effect on the area, skip it
 				if (polyInfo != null)
 				{
-					// Zero-factor polygons are skipped, but the separator logic at the bottom
-					// still counts them, so a trailing operator can appear.
+					// Zero-factor polygons are skipped; for the last one the separator written
+					// after the previous polygon is taken back, so no trailing operator remains.
 					if (Util.NearZero(polyInfo.ContributionFactor))
 					{
+						string separator = string.Format(" {0} ", settings.Add);
+						if (j == dissectionResult.Count - 1 && builder.ToString().EndsWith(separator, StringComparison.Ordinal))
+						{
+							builder.Length -= separator.Length;
+						}
 						continue;
 					}
 
@@ -216,7 +221,7 @@ namespace Torvolio.CyCore.Quantities
 					{
 						// Writes the factor and the multiply symbol; the matching closing bracket
 						// is appended after the parts of this polygon.
-						builder.AppendFormat("{0}{1}", polyInfo.ContributionFactor.ToString("##0.##"),
+						builder.AppendFormat("{0}{1}(", polyInfo.ContributionFactor.ToString("##0.##"),
 							settings.Multiply);
 					}
 				}
