@@ -253,6 +253,7 @@ namespace Torvolio.CyCore.Quantities
             {
                 Solid  solid = m_dissected_parts[ipart];
                 Double vol   = solid.Volume();
+                Int32  termStart = valueString.Length;
 
                 // Parts smaller than the threshold are dropped with no term and no add symbol.
                 if (vol < settings.VolumeThreshold) continue;
@@ -268,11 +269,11 @@ namespace Torvolio.CyCore.Quantities
 
                     valueString.Append(unitV.FormatValue(vol, false));
 
-                    // The trailing add symbol has to be written here because the continue skips
+                    // The add symbol has to be written here because the continue skips
                     // the shared joiner at the end of the loop.
-                    if (ipart < m_dissected_parts.Count - 1)
+                    if (termStart > 0)
                     {
-                        valueString.AppendFormat(Resources.FORMULA_ADD, settings.Add);
+                        valueString.Insert(termStart, String.Format(Resources.FORMULA_ADD, settings.Add));
                     }
                     continue;
                 }
@@ -605,15 +606,15 @@ namespace Torvolio.CyCore.Quantities
                 }
 
                 // Add string + between solids
-                if (ipart < m_dissected_parts.Count - 1)
+                if ((termStart > 0) && (valueString.Length > termStart))
                 {
                     //closure
-                    valueString.AppendFormat(Resources.FORMULA_ADD, settings.Add);
+                    valueString.Insert(termStart, String.Format(Resources.FORMULA_ADD, settings.Add));
                 }
             }
 
-            // Parts whose face count matches none of the cases above give no term, but still get
-            // an add symbol here.
+            // Parts whose face count matches none of the cases above give no term and no add
+            // symbol.
             m_formula = valueString.ToString();
         }
 
