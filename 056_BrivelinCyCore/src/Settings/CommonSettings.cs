@@ -205,14 +205,14 @@ namespace Torvolio.CyCore.Settings
 		    maxCursorLineCount = category.GetValue("MaxCursorLineCount", 500);
 
             // Reads UsedMat1..UsedMat20; strings of one character or less are skipped.
-            for(int i = 1; i <= 20 ; i++)
+            for(int i = 20; i >= 1 ; i--)
 			{
 				string matName = "UsedMat" + i.ToString();
 				string s = category.GetValue(matName, "");
 				if(s != null)
 				{
 					if(s.Length > 1) 
-						Application.Settings.Common.AddMaterialName(s);
+						AddMaterialName(s);
 				}
 			}
             return true;
