@@ -30,8 +30,8 @@ namespace Torvolio.CyCore.Tools
 		}
 
 		/// <summary>
-		/// Parameterless constructor with no parent tool; the other constructor reads ParentToolNP
-		/// straight away, so this path needs a parent tool to be set for those reads to succeed.
+		/// Parameterless constructor with no parent tool; the other constructor then skips reading
+		/// ParentToolNP, so the editors keep their designer values.
 		/// </summary>
 		public NextPointOptionsControl()
 			: this((INextPointTool)null)
@@ -45,8 +45,11 @@ namespace Torvolio.CyCore.Tools
 			
 			// Seeds the editors from the tool before any value events are relevant, so the panel
 			// opens with the tool's current distance and angle.
-			this.CtlDistance.Value = this.ParentToolNP.CurrentDistance;
-			this.CtlAngle.Value = this.ParentToolNP.CurrentAngle;
+			if (this.ParentToolNP != null)
+			{
+				this.CtlDistance.Value = this.ParentToolNP.CurrentDistance;
+				this.CtlAngle.Value = this.ParentToolNP.CurrentAngle;
+			}
 
             Tool tool = parentTool as Tool;
 
