@@ -1514,9 +1514,14 @@ namespace Torvolio.CyCore.Tools
 		/// </summary>
 		public void RemoveAllTemporaryHowButtons()
 		{
-			// RemoveTemporaryHowButton removes the guid from this same list, so changing it inside
-			// foreach can throw; the exception is not caught here.
+			// RemoveTemporaryHowButton removes the guid from this same list, so a copy of the
+			// guids is iterated instead.
+			System.Collections.Generic.List<Guid> guidsToRemove = new System.Collections.Generic.List<Guid>();
 			foreach (Guid tempGuid in temporaryHowButtonGuidList)
+			{
+				guidsToRemove.Add(tempGuid);
+			}
+			foreach (Guid tempGuid in guidsToRemove)
 			{
 				RemoveTemporaryHowButton(tempGuid);
 			}
@@ -1727,7 +1732,7 @@ namespace Torvolio.CyCore.Tools
 
 			Application.StatusbarText = string.Empty;
 
-			if(optionsControl != null)
+			if(ShouldCloseToolOptionsWindow)
 			{
 				Application.CloseToolOptionsWindow();
 			}
