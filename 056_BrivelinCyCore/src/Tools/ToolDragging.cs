@@ -27,6 +27,7 @@ namespace Torvolio.CyCore.Tools
 			this.dragInfoList = dragInfo.Clone() as ViewMapGeo.DragInformationList;
 			this.restrictToWorkingPlane = false;
 			this.finishOnMouseUp = finishOnMouseUp;
+			this.withReferencePoint = withReferencePoint;
 
             if (startPoint != null)
                 currentPoint.CopyValuesFrom(startPoint);
