@@ -30,6 +30,7 @@ namespace Torvolio.CyCore.Tools
 			: base(doc, foil, null, null, Tool.ExclusiveMode.Exclusive)
 		{
 			this.axis = axis;
+			this.withReferencePoint = withReferencePoint;
 			this.restrictToWorkingPlane = false;
 
 			this.transformableObjects = new BaseObjectCollList();
