@@ -31,16 +31,19 @@ namespace Torvolio.CyCore.Tools
 		}
 		
 		/// <summary>
-		/// The constructor reads ParentToolPO at once, so it needs a ToolPlaceObject parent for
-		/// those reads to succeed.
+		/// The constructor reads ParentToolPO at once when a ToolPlaceObject parent is given;
+		/// without one the editors keep their designer values.
 		/// </summary>
 		public ToolPlaceOptionsControl(ToolPlaceObject parentTool)
 			: base(parentTool, true)
 		{
 			InitializeComponent();
 			
-			this.CtlAngle.Value = this.ParentToolPO.Angle;
-			this.CtlAngleStep.Value = this.ParentToolPO.AngleStep;
+			if (this.ParentToolPO != null)
+			{
+				this.CtlAngle.Value = this.ParentToolPO.Angle;
+				this.CtlAngleStep.Value = this.ParentToolPO.AngleStep;
+			}
 		}
 
 		#region Control value handling
