@@ -104,6 +104,12 @@ namespace Torvolio.CyCore.Update
 		{
 			try
 			{
+				if (disposing)
+				{
+					webClient.DownloadFileCompleted -= OnToolTipDownloadCompleted;
+					ReleaseToolTipResources();
+					webClient.Dispose();
+				}
 				if (disposing && (components != null))
 					components.Dispose();
 			}
@@ -121,9 +127,19 @@ namespace Torvolio.CyCore.Update
 
 			infoListBox.Items.Clear();
 			FillInfoListBox();
-			infoListBox.SelectedIndex = 0;
+			if (infoListBox.Items.Count > 0)
+			{
+				infoListBox.SelectedIndex = 0;
+			}
 
-			updateTimer.Start();
+			// The checkbox scenarios of new components keep the timer off, as set up in
+			// InitDialogController; the status and download views follow the jobs.
+			if ((dialogScenario != DialogScenario.NewUpdatesAvailable) &&
+				(dialogScenario != DialogScenario.NewAddOnsAvailable) &&
+				(dialogScenario != DialogScenario.NewPlugInsAvailable))
+			{
+				updateTimer.Start();
+			}
 		}
 
 		/// <summary>
@@ -166,8 +182,9 @@ namespace Torvolio.CyCore.Update
 					if (installNowInfo != null)
 					{
 						this.installNowId = installNowInfo.UniqueStatusID;
-						// The status is set before the user confirms the exit. Cancelling keeps
-						// the dialog open with the timer still running.
+						UpdateStatusType previousStatus = installNowInfo.Status.UpdateStatus;
+						// The status is set before the user confirms the exit and restored when the
+						// user declines. Cancelling keeps the dialog open with the timer still running.
 						installNowInfo.Status.UpdateStatus = UpdateStatusType.InstallationRequested;
 
 						if (installNowInfo.ShutDownAppToInstall)
@@ -175,6 +192,8 @@ namespace Torvolio.CyCore.Update
 							if (MessageBox.Show(Application.MDIWindow, ResourceHelper.GetString("msgWarningApplicationExit"),
 								ResourceHelper.GetString("strUpdateManager"), MessageBoxButtons.OKCancel, MessageBoxIcon.Question) == DialogResult.Cancel)
 							{
+								installNowInfo.Status.UpdateStatus = previousStatus;
+								this.installNowId = null;
 								// Cancel keeps the dialog open. The WebClient cleanup below is
 								// then skipped, so tool tip downloads keep working.
 								e.Cancel = true;
@@ -404,6 +423,37 @@ namespace Torvolio.CyCore.Update
 			lastToolTipItemIndex = -1;
 		}
 
+		private void ReleaseToolTipResources()
+		{
+			pendingToolTipRequests.Clear();
+			foreach (CommonInfoListBoxItem item in infoListBox.Items)
+			{
+				if (item == null) continue;
+				if (item.ToolTipImage != null)
+				{
+					item.ToolTipImage.Dispose();
+					item.ToolTipImage = null;
+				}
+				DeleteToolTipFile(item);
+			}
+		}
+
+		private static void DeleteToolTipFile(CommonInfoListBoxItem item)
+		{
+			if (String.IsNullOrEmpty(item.ToolTipFile))
+				return;
+			try
+			{
+				File.Delete(item.ToolTipFile);
+			}
+			catch (IOException)
+			{
+			}
+			catch (UnauthorizedAccessException)
+			{
+			}
+		}
+
 		/// <summary>
 		/// True when every UpdateInfo in the list is installable, including an empty list. The
 		/// timer tick checks for the empty case first.
@@ -466,11 +516,16 @@ namespace Torvolio.CyCore.Update
 			if (e.Error != null)
 			{
 				Logging.Log(this, e.Error);
-				return;
 			}
 
 			var item = e.UserState as CommonInfoListBoxItem;
-			if (item != null)
+			if ((item != null) && !infoListBox.Items.Contains(item))
+			{
+				// The list was rebuilt while this download ran, so its file is no longer used.
+				DeleteToolTipFile(item);
+				item = null;
+			}
+			if ((item != null) && (e.Error == null))
 			{
 				try
 				{
@@ -631,6 +686,7 @@ namespace Torvolio.CyCore.Update
 			UpdateManager.WriteUpdateStatus();
 
 			UpdateManager.CancelDownloadJob(contextMenuJob);
+			ReleaseToolTipResources();
 			infoListBox.Items.Clear();
 			FillInfoListBox();
 			// Removing the last entry leaves the list empty. The next timer tick then closes the
@@ -666,9 +722,14 @@ namespace Torvolio.CyCore.Update
 					(job.State == JobState.Transferring))
 				{
 					Double oldProgress = info.Status.DownloadProgress;
+					Double bytesTotal = (Double)job.Progress.BytesTotal;
+					Double bytesTransferred = (Double)job.Progress.BytesTransferred;
 					// Progress is a fraction between 0 and 1. For example, 250 of 1000 bytes gives
-					// 0.25.
-					info.Status.DownloadProgress = (Double)job.Progress.BytesTransferred / (Double)job.Progress.BytesTotal;
+					// 0.25. While the total is not usable yet, the last progress is kept.
+					if ((bytesTotal > 0) && (bytesTransferred <= bytesTotal))
+					{
+						info.Status.DownloadProgress = bytesTransferred / bytesTotal;
+					}
 
 					// Only a row whose progress changed is redrawn, which avoids repainting the
 					// whole list every second.
