@@ -83,7 +83,8 @@ namespace Torvolio.CyCore.V2D
 						Point[]							dcPoly;
 						Torvolio.CyMath.Collections.IPoly2Enumerator enumerator = poly.Contours.GetEnumerator ();
 
-						GraphicsPath graphicsPath = new GraphicsPath();
+						using (GraphicsPath graphicsPath = new GraphicsPath())
+						{
 						List<Point> pointList = new List<Point>();
 						while (enumerator.MoveNext ())
 						{
@@ -109,6 +110,7 @@ namespace Torvolio.CyCore.V2D
 						}
 
 						graphics.FillPath (brush, graphicsPath);
+						}
 					}
 				}
 
@@ -138,12 +140,12 @@ namespace Torvolio.CyCore.V2D
 						while (enumerator.MoveNext ())
 						{
 							polygon = enumerator.Current;
+							if (polygon.PointCount < 2) continue;
 							
 							dcPoly = new Point [polygon.PointCount];
 
 							// Outlines are drawn open; DrawLines does not join the last point back
-							// to the first, and a single-point contour makes it throw, caught
-							// below.
+							// to the first, and contours with fewer than two points are skipped.
 							for (int index = 0; index < polygon.PointCount; index ++) dcPoly [index] = viewMap.ViewManCtoDC (polygon.Points [index]);
 							graphics.DrawLines (linePen, dcPoly);
 						}
