@@ -129,6 +129,7 @@ namespace Torvolio.CyCore.V2D
 					points[i] = linePoints[i];
 				}
 				matrix.TransformPoints(points);
+				matrix.Dispose();
 				
 				// Consecutive shape points become edges, so n points yield n-1 lines; fewer than
 				// two points yield an empty list.
@@ -150,9 +151,13 @@ namespace Torvolio.CyCore.V2D
 		{
 			if (!Infinite)
 			{
-				// Relies on GetLines returning a list; it returns null when hidden or when no 2D
-				// view is active.
-				return new V2DBoundingBox(GetLines().GetBBox());
+				// GetLines returns null when hidden or when no 2D view is active; the base box is
+				// used then.
+				Line2List lines = GetLines();
+				if (lines != null)
+				{
+					return new V2DBoundingBox(lines.GetBBox());
+				}
 			}
 			return base.GetBoundingBox(viewMan, viewMap);
 		}
@@ -257,6 +262,7 @@ namespace Torvolio.CyCore.V2D
 				points[i] = viewMap.ViewManCtoDC(pc);
 			}
 			matrix.TransformPoints(points);
+			matrix.Dispose();
 		}
 		
 		/// <summary>
