@@ -91,7 +91,7 @@ namespace Torvolio.CyCore.V2D
             {
                 return;
             }
-            if (!Visible)
+            if (!Visible && !DrawSelectedOnly)
                 return;
             using (GdiDrawing gdi = new GdiDrawing(graphics, 1, GdiDrawing.RGB((int)color.R, (int)color.G, (int)color.B)))
             {
@@ -146,9 +146,8 @@ namespace Torvolio.CyCore.V2D
                             y -= stepY;
                         }
                         y = origin.y + stepY;
-                        for (int count = 0; y <= max.y && count < 10000; )
+                        for (int count = 0; y <= max.y && count < 10000; count++)
                         {
-                            iterations++;
                             if (y >= min.y)
                             {
                                 Point pt = viewMap.ViewManCtoDC(new Vector2(x, y));
