@@ -36,11 +36,11 @@ namespace Torvolio.CyCore.V2D
 		}
 
 		/// <summary>
-		/// The copy constructor does not call CalcAngle, so a clone draws with angle 0 until the
-		/// angle is computed again.
+		/// The copy constructor does not call CalcAngle; it copies the angle of the source.
 		/// </summary>
 		public V2DImage(V2DImage source) : base(source)
 		{
+			angle = source.angle;
 		}
 
 		//-------------------------------- Serialization --------------------------
@@ -99,7 +99,8 @@ namespace Torvolio.CyCore.V2D
 				{
 					using (brush)
 					{
-						System.Drawing.Drawing2D.GraphicsPath graphicsPath = new System.Drawing.Drawing2D.GraphicsPath();
+						using (System.Drawing.Drawing2D.GraphicsPath graphicsPath = new System.Drawing.Drawing2D.GraphicsPath())
+						{
 						Poly2 onePoly = poly.Contours[0];
 						System.Drawing.Point[] points = null;
 
@@ -136,9 +137,11 @@ namespace Torvolio.CyCore.V2D
 							matrix.Translate((float)points[0].X, (float)points[0].Y, System.Drawing.Drawing2D.MatrixOrder.Append);
 
 							((System.Drawing.TextureBrush)brush).Transform = matrix;
+							matrix.Dispose();
 						}
 
 						graphics.FillPath(brush, graphicsPath);
+						}
 					}
 				}
 
