@@ -45,8 +45,7 @@ namespace Torvolio.CyCore.V2D
 		}
 
 		/// <summary>
-		/// Copies the stored pattern points but not the second edge, so a copy has line2 null and
-		/// GetPoly on it would dereference null.
+		/// Copies the stored pattern points and clones the second edge, if any.
 		/// </summary>
 		public V2DInsulationLine (V2DInsulationLine source)
 			: base (source)
@@ -55,6 +54,7 @@ namespace Torvolio.CyCore.V2D
 			// the source's deviations.
 			deviations.CopyValuesFrom (source.deviations);			
 			linePoints     = new BaseList<PointF> (source.linePoints);
+			if (source.line2 != null) line2 = source.line2.Clone () as Line2;
 		}
 	
 		protected V2DInsulationLine (System.Runtime.Serialization.SerializationInfo info, System.Runtime.Serialization.StreamingContext context)
@@ -199,9 +199,9 @@ namespace Torvolio.CyCore.V2D
 
 		public override V2DBoundingBox GetBoundingBox (ViewMan2D viewMan, ViewMap2D viewMap)
 		{
-			// GetLines may return null (hidden or not a 2D view map), and GetBBox would then throw
-			// here.
-			if (!Infinite) return new V2DBoundingBox (GetLines ().GetBBox ());
+			// GetLines may return null (hidden or not a 2D view map); the base box is used then.
+			Line2List lines = Infinite ? null : GetLines ();
+			if (lines != null) return new V2DBoundingBox (lines.GetBBox ());
 
 			return base.GetBoundingBox (viewMan, viewMap);
 		}
@@ -418,7 +418,8 @@ namespace Torvolio.CyCore.V2D
 				points [index] = viewMap.ViewManCtoDC (tempVector);
 			}
 
-			rotationMatrix.TransformPoints (points);			
+			rotationMatrix.TransformPoints (points);
+			rotationMatrix.Dispose ();
 		}
 
 		public override void Draw (ViewMap2D viewMap, Graphics graphics, V2DObjectDrawingFlags drawingFlags)
