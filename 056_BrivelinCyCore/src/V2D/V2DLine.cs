@@ -646,6 +646,7 @@ namespace Torvolio.CyCore.V2D
         // use this method for drawing a DIN-Entry in LL
         public static System.Drawing.Pen CreateDINPen(ViewMap2D viewMap, System.Drawing.Graphics graphics, LineProperties lineProps, bool ishairline, float[] pattern) 
         {
+            Pen standardPen = null;
             try
             {
                 #region setLineWidth if Hairline
@@ -659,7 +660,7 @@ namespace Torvolio.CyCore.V2D
                 double aktViewScale = CyMath.Util.Max(CyMath.Util.Abs(viewMap.CoordinateTransformation.ScaleX), CyMath.Util.Abs(viewMap.CoordinateTransformation.ScaleY));
                 float lineWidthpuffer = lineProps.Width;
                 #endregion
-                Pen standardPen = new System.Drawing.Pen(Color.Red);
+                standardPen = new System.Drawing.Pen(Color.Red);
                 standardPen.DashStyle = DashStyle.Custom;
                 #region get environment GeometricUnitsPerDrawingUnit and adjust Pen Width
 
@@ -713,6 +714,8 @@ namespace Torvolio.CyCore.V2D
             catch (Exception exc)
             {
                 // Any failure is logged and yields null, so callers must handle a missing pen.
+                if (standardPen != null)
+                    standardPen.Dispose();
                 Logging.Log(null, exc.StackTrace, LoggingType.Error);
                 return null;
             }
