@@ -426,9 +426,9 @@ namespace Torvolio.CyCore.V2D
 							
 						if (Math.Abs(lambda) < minLambda)
 						{
-							// distance takes the lambda value here, the same as in the line
-							// version; this affects the next tie test.
-							distance = lambda;
+							// distance takes the perpendicular distance here; this affects the
+							// next tie test.
+							distance = perDist;
 							minLambda = Math.Abs(lambda);
 							snapPoint.CopyValuesFrom(currPt);
 						}
