@@ -44,14 +44,14 @@ namespace Torvolio.CyCore.V2D
 			BaseObject owner1 = v2dObject1.Owner;
 			BaseObject owner2 = v2dObject2.Owner;
 
-			// Equal priorities return -1, not 0, so the comparison is not symmetric. Owners must
+			// Equal priorities return 0, so the comparison is symmetric. Owners must
 			// be non-null.
 			if (owner1.DrawingPriority < owner2.DrawingPriority)
 				return -1;
 			else if (owner1.DrawingPriority > owner2.DrawingPriority)
 				return 1;
 			else
-				return -1;
+				return 0;
 		}
 	};
 
