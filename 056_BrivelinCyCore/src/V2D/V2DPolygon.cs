@@ -977,8 +977,8 @@ namespace Torvolio.CyCore.V2D
 			if( brush != null )
 			{
 				using( brush )
+				using( GraphicsPath path = new GraphicsPath() )
 				{
-					GraphicsPath path = new GraphicsPath();
 					List<Point> pathPoints = new List<Point>();
 					
 					FillContours( viewMap, path, pathPoints );
@@ -1048,8 +1048,8 @@ namespace Torvolio.CyCore.V2D
 			Brush brush = CreateCutomHatchBrush( viewMap, graphics, out bitmapRect, out offset );
 			
 			using( brush )
+			using( GraphicsPath path = new GraphicsPath() )
 			{
-				GraphicsPath path = new GraphicsPath();
 				List<Point> pathPoints = new List<Point>();
 				
 				FillContours( viewMap, path, pathPoints );
@@ -1199,9 +1199,11 @@ namespace Torvolio.CyCore.V2D
 							if( color.IsEmpty )
 								color = Color.LightGray;
 							
+							g.Dispose();
 							g = Graphics.FromImage( bmp );
 							Brush brushTest = new HatchBrush( HatchStyle.Percent25, color, Color.White );
 							g.FillRectangle( brushTest, rect );
+							brushTest.Dispose();
 						}
 						catch
 						{}
@@ -1223,6 +1225,15 @@ namespace Torvolio.CyCore.V2D
 				// method returns early, fails or finishes normally.
 				if( listList != null )
 				{
+					foreach( List<Object> penList in listList )
+					{
+						foreach( Object entry in penList )
+						{
+							Pen hatchPen = entry is Object[] ? ( (Object[])entry )[0] as Pen : entry as Pen;
+							if( hatchPen != null )
+								hatchPen.Dispose();
+						}
+					}
 					listList.Clear();
 					listList = null;
 				}
