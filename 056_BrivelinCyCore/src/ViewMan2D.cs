@@ -433,6 +433,10 @@ namespace Torvolio.CyCore
 
 			if (v2dObjectList != null)
 			{
+				// The box is taken before the removal as well, so it also covers the removed
+				// shapes.
+				V2DBoundingBox boundingBoxBefore = v2dObjectList.GetDrawingRect(this, null);
+
 				if (tl != null)
 				{
 					V2DObjectList deleteList = new V2DObjectList();
@@ -461,12 +465,11 @@ namespace Torvolio.CyCore
 					v2dObjectList.Clear();
 				}
 				
-				// Here the box is taken after the removal, so it covers only the remaining shapes
-				// of the list.
+				// Here the box is taken before the removal, so it covers the removed and the
+				// remaining shapes of the list.
 				if (accumulateUpdates)
 				{
-					V2DBoundingBox boundingBox = v2dObjectList.GetDrawingRect(
-						this, null); // No view map needed for 3D geometry
+					V2DBoundingBox boundingBox = boundingBoxBefore; // No view map needed for 3D geometry
 
 					int boundingBoxListPos = this.invalidationRects.Add(boundingBox);
 				}
@@ -1264,6 +1267,8 @@ namespace Torvolio.CyCore
 		{
 			// Check for enabled state
 			bool viewManagerEnabled = false;
+			bool accumulateBefore = this.accumulateUpdates;
+			List<BaseObject> meshObjects = new List<BaseObject>();
 			// The view manager is disabled while the representations are rebuilt, so each remove
 			// and insert only queues an invalidation rectangle. It is enabled again afterwards
 			// only if it was enabled before.
@@ -1290,18 +1295,24 @@ namespace Torvolio.CyCore
 					if (!(v2DListEnur.Current is V2DMeshObject))
 						break;
 
-					// The object is removed and inserted again so that Insert2DRep builds its
-					// shapes again under the new representation flags.
-					RemoveBaseObject(baseObject, false);
-					InsertRepresentation(baseObject);
+					// The object is collected here and later removed and inserted again so that
+					// Insert2DRep builds its shapes again under the new representation flags.
+					meshObjects.Add(baseObject);
 					break;
 				}
+			}
+
+			foreach (BaseObject meshObject in meshObjects)
+			{
+				RemoveBaseObject(meshObject, false);
+				InsertRepresentation(meshObject);
 			}
 
 			// Reset enabled state
 			if (viewManagerEnabled)
 			{
 				Enable(true);
+				this.accumulateUpdates = accumulateBefore;
 			}
 		} // AdjustToRepresentationFlags
 
@@ -1962,8 +1973,7 @@ namespace Torvolio.CyCore
 					);
 			
 			// Only the first line decides whether the segment is degenerate. Both lines are then
-			// converted to 2D directly, without the world-to-view transform used for the length
-			// check.
+			// transformed into view coordinates and converted to 2D.
 			if (CyMath.Util.NearZero(line.Length))
 			{
 				if (this is ViewManTopView)
@@ -1973,7 +1983,8 @@ namespace Torvolio.CyCore
 			}
 
 			InsertLineSegmentIntern(baseObject, lineProps, deviationStyle,
-					objectBehaviorFlags, priority, new Line2(line1), new Line2(line2));
+					objectBehaviorFlags, priority, new Line2(WCtoViewManC(line1)),
+					new Line2(WCtoViewManC(line2)));
 		} // InsertInsulationSegment
 
 		
