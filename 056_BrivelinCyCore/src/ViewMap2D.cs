@@ -890,6 +890,8 @@ namespace Torvolio.CyCore
 				// a quick click on that handle.
 				this.lastMouseDownTimeStamp = DateTime.Now;
 			}
+			this.mouseDownSender = null;
+			this.mouseDownEventArgs = null;
 			if(toolStack.IsEmpty && e.Button == MouseButtons.Left)
 			{
 				// Without Shift, a left click on an empty tool stack is held back for the
@@ -1255,18 +1257,20 @@ namespace Torvolio.CyCore
 				bool printingNotCanceled = false;
 				try
 				{
-					CustomPrintPreviewDialog dlg = new CustomPrintPreviewDialog();
-					dlg.Document = Application.MDIParent.PrintDocument;
-					// isPrinting is set while the preview dialog renders, so nested OnPrintPage
-					// calls take the early branch above. It is reset in finally, even if the
-					// dialog throws.
-					this.isPrinting = true;
-					if(dlg.ShowDialog() != DialogResult.OK)
+					using(CustomPrintPreviewDialog dlg = new CustomPrintPreviewDialog())
 					{
-						// Despite its name, this flag is true when the dialog was not confirmed.
-						// The page is then cancelled and not drawn.
-						printingNotCanceled = true;
-						e.Cancel = true;
+						dlg.Document = Application.MDIParent.PrintDocument;
+						// isPrinting is set while the preview dialog renders, so nested OnPrintPage
+						// calls take the early branch above. It is reset in finally, even if the
+						// dialog throws.
+						this.isPrinting = true;
+						if(dlg.ShowDialog() != DialogResult.OK)
+						{
+							// Despite its name, this flag is true when the dialog was not confirmed.
+							// The page is then cancelled and not drawn.
+							printingNotCanceled = true;
+							e.Cancel = true;
+						}
 					}
 				}
 				finally
@@ -1345,7 +1349,6 @@ namespace Torvolio.CyCore
 
 				// scale, then translate to the start position at the bottom
 				Matrix matrix = new Matrix();
-				matrix = new Matrix();
 				matrix.Scale(zoomFactorForPaperSize, zoomFactorForPaperSize, MatrixOrder.Prepend);
 
 				// The text starts 20 mm from the left and sits on the bottom of the visible clip,
@@ -1356,6 +1359,9 @@ namespace Torvolio.CyCore
 				e.Graphics.Transform = matrix;
 				e.Graphics.DrawString(printerVersionInformationString,
 					notePadFont, Brushes.Black, 0.0f, 0.0f, stringFormat);
+				matrix.Dispose();
+				notePadFont.Dispose();
+				stringFormat.Dispose();
 			}
 			catch(Exception ex)
 			{
@@ -1661,7 +1667,7 @@ namespace Torvolio.CyCore
 								// the nearer one replaces the current choice.
 								if(Math.Abs(refD - snapRefD[i]) < resolution)
 								{
-									if(Math.Abs(refSignedD) < snapRefSignedD[i])
+									if(Math.Abs(refSignedD) < Math.Abs(snapRefSignedD[i]))
 									{
 										snapRefSignedD[i] = refSignedD;
 										vIntP[i] = new Vector2(workP);
@@ -2477,6 +2483,7 @@ namespace Torvolio.CyCore
 				using(Graphics g = Graphics.FromImage(image))
 				{
 					g.Clear(Color.White);
+					g.TranslateTransform(-viewRect.X, -viewRect.Y);
 
 					// This renders through OnPaint, which draws into the back buffer and copies
 					// the whole buffer to g. The crop rectangle serves only as the clip.
@@ -2800,7 +2807,7 @@ namespace Torvolio.CyCore
 				// null.
 				V2DLine v2l = v2obj as V2DLine;
 				return this.CreateScaledPen(graphics, lineProps,
-					v2l.Line.Length);
+					v2l != null ? v2l.Line.Length : 0.0);
 			}
 			return this.CreateScaledPen(lineProps, graphics);
 		}
