@@ -1880,11 +1880,14 @@ namespace Torvolio.CyCore
 			// Passes null sender and args. OnSizeChanged reads the size from viewForm, and skips
 			// resizing for a zero width or height.
 			OnSizeChanged(null, null);
-			worldView.ShowAll(world,camera);
-			// This fixed viewpoint is applied after ShowAll and replaces the position and target
-			// ShowAll chose.
-			camera.Position = new Vector3(3.5, -7.0, 6.0);
-			camera.Target = new Vector3(3.0, 3.5, 1.0);
+			// On the first attach only, this default viewpoint sets the viewing direction, and
+			// ShowAll then frames the world from it. Later attaches keep the current camera.
+			if (!isViewInit)
+			{
+				camera.Position = new Vector3(3.5, -7.0, 6.0);
+				camera.Target = new Vector3(3.0, 3.5, 1.0);
+				worldView.ShowAll(world,camera);
+			}
 		}
 
 		public virtual void DetachWorldViewFromHandle()
