@@ -34,7 +34,7 @@ namespace ProjectWizard
             ptContour.Inflate(planData.WallDepth / 2.0);
             solidBase.Sweep(new Poly3(ptContour), new Vector3(0, 0, planData.Height), 0, 0, 0);
             Solid solid = new Solid();
-            solid.Translate(new Vector3(0, 0, -planData.Height/2.0));
+            solidBase.Translate(new Vector3(0, 0, -planData.Height/2.0));
             Solids.Add(solidBase);
 
         }
