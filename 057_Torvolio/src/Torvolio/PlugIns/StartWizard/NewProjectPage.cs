@@ -183,19 +183,19 @@ namespace Torvolio.PlugIns.StartWizard
                 var gridSize = setupData.GridSize;
                 if (gridSize == 0.125f)
                 {
-                    this.optDefaultGridSize.CheckedIndex = 1;
+                    this.optDefaultGridSize.CheckedIndex = 0;
                 }
                 else if (gridSize == 0.25f)
                 {
-                    this.optDefaultGridSize.CheckedIndex = 2;
+                    this.optDefaultGridSize.CheckedIndex = 1;
                 }
                 else if (gridSize == 0.5f)
                 {
-                    this.optDefaultGridSize.CheckedIndex = 3;
+                    this.optDefaultGridSize.CheckedIndex = 2;
                 }
-                else if (gridSize == 1f)
+                else if (gridSize == 0.1f)
                 {
-                    this.optDefaultGridSize.CheckedIndex = 4;
+                    this.optDefaultGridSize.CheckedIndex = 3;
                 }
 
                 this.numEditGridSize.Value = setupData.GridSize;
