@@ -322,7 +322,7 @@ namespace Torvolio.PlugIns.StartWizard
                         // When the section type changed, the section is shifted so that its first
                         // crease returns to the stored roof height. Otherwise it follows the
                         // edited absolute height minus the story sum.
-                        lnDiff = loCurrentSection.RoofCreases[0].Height - loNewRoofData.Height;
+                        lnDiff = loNewRoofData.Height - loCurrentSection.RoofCreases[0].Height;
                     }
                     else
                     {
@@ -350,7 +350,7 @@ namespace Torvolio.PlugIns.StartWizard
                         // lbHeightDirty is cleared first so that the height field becomes editable
                         // again.
                         numSectionHeight.Value = loCurrentSection.RoofCreases[lnCreaseIndex].Height + lnTotalSectionHeight;
-                        numRelativeSectionHeight.Value = loCurrentSection.RoofCreases[lnFaceIndex].Height;
+                        numRelativeSectionHeight.Value = loCurrentSection.RoofCreases[lnCreaseIndex].Height;
                     }
                     else
                     {
@@ -1616,7 +1616,7 @@ namespace Torvolio.PlugIns.StartWizard
                         loPropSection.Type = RoofSectionType.Symmetrical;
                     }
                     if (typeChanged)
-                        numPitch.Value = loNewRoofData.AttikaRoof ? loNewRoofData.AttikaRoofPitch : loNewRoofData.HallPitch;
+                        numPitch.Value = loNewRoofData.AttikaRoof ? loNewRoofData.AttikaRoofPitch : loNewRoofData.Pitch;
                 }
                 loStyleProps.RoofSections[lnMainSectionIndex].Type =
                     RoofSectionType.AsymmetricalDoublePitch;
