@@ -171,9 +171,9 @@ namespace Torvolio.PlugIns.StartWizard
                         m_UpperWidth = crease.TrapezCladding.LedgeWidthTop;
                         m_Height = crease.TrapezCladding.LedgeHeight;
                         m_SegWidth = crease.TrapezCladding.SegmentWidth;
-                        // The lower width is the segment width less both sloped flanks; a 0.4
-                        // segment with 0.06 slopes gives 0.28.
-                        m_LowerWidth = m_SegWidth - (2 * crease.TrapezCladding.LedgeWidthSlope);
+                        // The lower width is the upper width plus both sloped flanks; a 0.2 top
+                        // with 0.06 slopes gives 0.32.
+                        m_LowerWidth = m_UpperWidth + (2 * crease.TrapezCladding.LedgeWidthSlope);
                         m_SegCount = crease.TrapezCladding.CntSegments;
                     }
                     // Standing seam sets only height and segment width; widths and segment count
