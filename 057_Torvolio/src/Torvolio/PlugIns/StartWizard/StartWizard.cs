@@ -317,6 +317,7 @@ namespace Torvolio.PlugIns.StartWizard
 
                 // show dialog next time?
                 Application.Settings.Message.MessageStates[StartWizard.ShowWizardMessageId] = startWizardDialog.ShowAgain;
+                startWizardDialog.Dispose();
 
                 // store new dialog settings
                 MessageSettings messageSettings = Application.Settings.Message;
@@ -382,9 +383,8 @@ namespace Torvolio.PlugIns.StartWizard
                 {
                     foreach (string extension in fileTypeDescription.Extensions)
                     {
-                        // Replace swaps every occurrence of the extension text in the path, not
-                        // only the ending, so a folder name containing ".jpg" changes too.
-                        projectFile = files[j].Replace(Path.GetExtension(files[j]), extension);
+                        // Only the ending of the path is changed; folder names stay as they are.
+                        projectFile = Path.ChangeExtension(files[j], extension);
                         if (File.Exists(projectFile))
                         {
                             fileFound = true;
@@ -611,9 +611,9 @@ namespace Torvolio.PlugIns.StartWizard
                             }
                         }
 
-                        // Because this runs only when no 3D view existed, the count is always 1
-                        // here.
-                        int startupViewCount = (h3DView) ? 2 : 1;
+                        // Because this runs only when no 3D view existed, the plan view and the
+                        // new 3D view give a count of 2 here.
+                        int startupViewCount = 2;
 
                         // Tiling happens only when the open child windows equal the expected
                         // count, so user layouts with more windows are left alone.
@@ -852,10 +852,10 @@ namespace Torvolio.PlugIns.StartWizard
                             BStory lastStory = environment.CurrentBuilding.Stories[environment.CurrentBuilding.Stories.Count - 1];
 
                             // The topmost story is raised only when its top lies below the ridge;
-                            // its height is measured from the first story's level.
+                            // its height is measured from its own level.
                             if (lastStory.Props.Level + lastStory.Height < newRoofData.RidgeHeight)
                             {
-                                lastStory.Height = newRoofData.RidgeHeight - story1.Props.Level;
+                                lastStory.Height = newRoofData.RidgeHeight - lastStory.Props.Level;
                             }
                         }
                     }
