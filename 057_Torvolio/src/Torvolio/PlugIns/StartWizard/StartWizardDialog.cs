@@ -153,7 +153,7 @@ namespace Torvolio.PlugIns.StartWizard
             // MRU entries are numbered subcategories "MRUFile:0", "MRUFile:1" and so on. The first
             // missing number ends the scan, so entries after a gap are never listed.
             var mdiParent = GlobalConfig.Categories["MDIParent", false];
-            for (Int32 i = 0; i < mdiParent.Categories.Count; ++i)
+            for (Int32 i = 0; mdiParent != null && i < mdiParent.Categories.Count; ++i)
             {
                 String name = MruFile + ":" + i.ToString();
                 var fileCat = mdiParent.Categories[name, false];
@@ -236,7 +236,7 @@ namespace Torvolio.PlugIns.StartWizard
         #region Carousel Calbacks
         void CarouselItemPickedCallBack(object sender, CarouselItemClickedEventArgs e)
         {
-            preview.SetToolTip(carousel1, "test");
+            preview.SetToolTip(carousel1, String.Empty);
 
             String fileName;
             // An unknown index leaves fileName null. GetFileNameWithoutExtension then returns
