@@ -82,7 +82,7 @@ namespace Torvolio.PlugIns.StartWizard
             m_ImgMovedProjectButton = VersionResources.ReadValue("imgWizardButtonProjectMover", null as Image) ?? ResourceHelper.LoadBitmap("imgButtonProjectWizardMover");
             m_ImgOrigVideosButton = VersionResources.ReadValue("imgWizardButtonShowVideos", null as Image) ?? btnLaunchVideos.BackgroundImage;
             m_ImgMovedVideosButton = VersionResources.ReadValue("imgWizardButtonShowVideosMover", null as Image) ?? ResourceHelper.LoadBitmap("imgButtonShowVideosMover");
-            m_ImgOrigRoofButton = VersionResources.ReadValue("imgWizardButtonRoofSection", null as Image) ?? btnLaunchVideos.BackgroundImage;
+            m_ImgOrigRoofButton = VersionResources.ReadValue("imgWizardButtonRoofSection", null as Image) ?? btnNewRoofSection.BackgroundImage;
             m_ImgMovedRoofButton = VersionResources.ReadValue("imgWizardButtonRoofSectionMover", null as Image) ?? ResourceHelper.LoadBitmap("imgButtonShowVideosMover");
 
             
