@@ -473,13 +473,13 @@ namespace Brivelin.CaltaRa.Elements.Wall
 							WallIntersector.F(otherSegment2, wallSegment2, otherSegment2.p2);
 							return true;
 						}
-						if (wall.TopViewEdgesIntersected[2].NearEqual(otherWall.TopViewEdgesIntersected[1], WallIntersector.hq) && otherWall.TopViewEdgesIntersected[0].OnLineSegment(wall.TopViewEdgesIntersected[1], wall.TopViewEdgesIntersected[2], false, WallIntersector.hq))
+						if (wall.TopViewEdgesIntersected[2].NearEqual(otherWall.TopViewEdgesIntersected[1], WallIntersector.hq) && otherWall.TopViewEdgesIntersected[2].OnLineSegment(wall.TopViewEdgesIntersected[1], wall.TopViewEdgesIntersected[2], false, WallIntersector.hq))
 						{
 							otherWall.WallSides[1].Segments.Clear();
 							WallSegment wallSegment = WallIntersector.F(wall, 1, true);
 							WallSegment otherSegment = WallIntersector.F(otherWall, 2, true);
 							WallIntersector.F(wallSegment, otherSegment, otherSegment.p1);
-							WallSegment wallSegment2 = WallIntersector.F(wall, 2, false);
+							WallSegment wallSegment2 = WallIntersector.F(wall, 2, true);
 							WallSegment otherSegment2 = WallIntersector.F(otherWall, 0, false);
 							WallIntersector.F(otherSegment2, wallSegment2, otherSegment2.p2);
 							return true;
@@ -621,7 +621,7 @@ namespace Brivelin.CaltaRa.Elements.Wall
 				{
 					otherWall.WallSides[1].Segments.Clear();
 					WallSegment wallSegment = WallIntersector.F(wall, 2, false);
-					WallSegment otherSegment = WallIntersector.F(otherWall, 0, true);
+					WallSegment otherSegment = WallIntersector.F(otherWall, 2, true);
 					WallIntersector.F(wallSegment, otherSegment, wallSegment.p2);
 					WallSegment wallSegment2 = WallIntersector.F(wall, 3, true);
 					WallSegment otherSegment2 = WallIntersector.F(otherWall, 0, true);
