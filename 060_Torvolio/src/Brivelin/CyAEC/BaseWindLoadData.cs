@@ -167,17 +167,27 @@ namespace Torvolio.CaltaRa
 		/// <param name="context">Streaming context</param>
 		protected BaseWindLoadData(SerializationInfo info, StreamingContext context) : base(info, context)
 		{
-			// A missing key is swallowed, leaving the failing field and all after it at zero
-			// values.
-			try
+			// A missing key keeps the default value of its field.
+			_windLoadZone = WindZone.WZ_1;
+			_windLoadCategories = 2;
+			buildingHeight = 10;
+			foreach (SerializationEntry entry in info)
 			{
-				// The zone is read as an enum value here but the snow data stores it as int; the
-				// key type must match GetObjectData.
-				_windLoadZone = (WindZone) info.GetValue("WindLoadZone", typeof (WindZone));
-				_windLoadCategories = info.GetInt32("WindLoadCategories");
-				buildingHeight = info.GetDouble("BuildingHeight");
+				switch (entry.Name)
+				{
+					// The zone is read as an enum value here but the snow data stores it as int; the
+					// key type must match GetObjectData.
+					case "WindLoadZone":
+						_windLoadZone = (WindZone) info.GetValue("WindLoadZone", typeof (WindZone));
+						break;
+					case "WindLoadCategories":
+						_windLoadCategories = info.GetInt32("WindLoadCategories");
+						break;
+					case "BuildingHeight":
+						buildingHeight = info.GetDouble("BuildingHeight");
+						break;
+				}
 			}
-			catch { }
 		}
 
 		#endregion
