@@ -201,7 +201,22 @@ namespace Brivelin.CyAEC.Controls.OpeningConstruction
 					
 				default:
 					if (!(_casement.Filling is Brivelin.CyAEC.Elements.OpeningConstruction.FillingSolid))
+					{
 						_casement.Filling = new Brivelin.CyAEC.Elements.OpeningConstruction.FillingSolid(_casement);
+						try
+						{
+							_bInitializing = true;
+							this.fillingDepthEditor.Value = _casement.Filling.Depth;
+							if (this.insideMaterialComboBox.Enabled && this.insideMaterialComboBox.Items.Count > 0)
+								this.insideMaterialComboBox.SelectedIndex = _casement.Filling.MaterialIndexInside;
+							if (this.outsideMaterialComboBox.Enabled && this.outsideMaterialComboBox.Items.Count > 0)
+								this.outsideMaterialComboBox.SelectedIndex = _casement.Filling.MaterialIndexOutside;
+						}
+						finally
+						{
+							_bInitializing = false;
+						}
+					}
 					break;
 			}
 
