@@ -196,7 +196,7 @@ namespace Brivelin.CyAEC.Elements
         {
             // In 2D the excluded subtype is matched on the base type. Flags[0] hides the selection
             // marker and Flags[1] hides the body. A null type means nothing is excluded.
-            VisibilitySubType type = viewMan.ViewVisibilities.ExcludedSubTypes.Find(types => types.BaseObjectType.BaseType == this.GetType());
+            VisibilitySubType type = viewMan.ViewVisibilities.ExcludedSubTypes.Find(types => types.BaseObjectType == this.GetType());
             if (Parent == null)
                 return;
             if (visualizationObject == null)
@@ -356,7 +356,7 @@ namespace Brivelin.CyAEC.Elements
             //Das erste Material ist immer das Cutmaterial  
             if (visualizationMaterials.Count < index + 2)
                 return;
-            if (visualizationMaterials.Count > 2)
+            if (visualizationMaterials.Count > index + 2)
                 visualizationMaterials.RemoveAt(index + 2);
             visualizationMaterials.Insert(index + 2, newMaterial);
         }
@@ -431,6 +431,12 @@ namespace Brivelin.CyAEC.Elements
         {
             destroyed = true;
             base.Delete(createUndoEntry);
+        }
+
+        protected override void Dispose(bool disposing)
+        {
+            Brivelin.CyCore.Application.DocManager.DocumentWritten -= new DocumentEventHandler(Application_DocumentWritten);
+            base.Dispose(disposing);
         }
 
         #endregion
