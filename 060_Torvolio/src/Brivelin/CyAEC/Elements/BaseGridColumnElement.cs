@@ -256,11 +256,10 @@ namespace Brivelin.CyAEC.Elements
         /// </summary>
         public override void OnDeserializationFinished()
         {
-            if (visualizationMaterials.Count == 0)
-                return;
             // The first material is replaced with the current column marker material. With no
-            // materials, this step and the base call are not reached.
-            visualizationMaterials.RemoveAt(0);
+            // materials, the marker material is added.
+            if (visualizationMaterials.Count > 0)
+                visualizationMaterials.RemoveAt(0);
             visualizationMaterials.Insert(0, AECManager.ColumnMarkerMaterial.VisuMaterial);
             base.OnDeserializationFinished();
         }
