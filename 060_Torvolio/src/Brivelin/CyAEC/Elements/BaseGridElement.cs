@@ -303,7 +303,7 @@ namespace Torvolio.CaltaRa.Elements
                     // Column field lists are cleared while handling the first row and then filled
                     // with references to the row fields. A column is thus rebuilt from the fields
                     // at its index across all rows.
-                    if (i == 0)
+                    if (i == 0 && Columns.Count > j)
                         Columns[j].Column.GridFields.Clear();
                     var field = row.Fields.GridFields[j];
                     if (Columns.Count > j)
@@ -329,18 +329,17 @@ namespace Torvolio.CaltaRa.Elements
         {
             var tempVisu = SceneManager.CreateGroupNode();
 
-            // The column loop is nested inside the row loop, so every column node is added again
-            // once for each row.
+            // Row nodes are added first, then each column node once.
             for (var i = 0; i < _rows.Count; i++)
             {
                 var groupNode = (IGroupNode)_rows[i].GetVisualizationObject();
                 tempVisu.AddChild(groupNode);
+            }
 
-                for (var j = 0; j < _columns.Count; j++)
-                {
-                    groupNode = (IGroupNode)_columns[j].GetVisualizationObject();
-                    tempVisu.AddChild(groupNode);
-                }
+            for (var j = 0; j < _columns.Count; j++)
+            {
+                var groupNode = (IGroupNode)_columns[j].GetVisualizationObject();
+                tempVisu.AddChild(groupNode);
             }
 
             return tempVisu;
@@ -558,7 +557,7 @@ namespace Torvolio.CaltaRa.Elements
                 if (oldProps != null)
                     break;
             }
-            oldProps.SetUpdateState(gridProps);
+            oldProps?.SetUpdateState(gridProps);
             base.OnApplyingData(eventArgs);
         }
 
