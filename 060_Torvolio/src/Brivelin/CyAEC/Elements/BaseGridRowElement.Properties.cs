@@ -193,17 +193,20 @@ namespace Brivelin.CyAEC.Elements
         }
       }
 
-      // The parent grid is removed from the view, rebuilt and inserted again so its visualization
-      // matches the new row data.
-      this.Document.ViewManRemove(parentGrid, true);
+      if (parentGrid != null)
+      {
+        // The parent grid is removed from the view, rebuilt and inserted again so its visualization
+        // matches the new row data.
+        this.Document.ViewManRemove(parentGrid, true);
 
-      parentGrid.CreateVisualizationObject();
+        parentGrid.CreateVisualizationObject();
 
-      // Reassigning the selection refreshes the selection display after the rebuild.
-      if (IsSelected)
-        IsSelected = true;
+        // Reassigning the selection refreshes the selection display after the rebuild.
+        if (IsSelected)
+          IsSelected = true;
 
-      this.Document.ViewManInsert(parentGrid, true);
+        this.Document.ViewManInsert(parentGrid, true);
+      }
       
       // Resize options go back to ResizeAfter after each apply.
       Props.ResizeOptions = GridResizeOptions.ResizeAfter;
