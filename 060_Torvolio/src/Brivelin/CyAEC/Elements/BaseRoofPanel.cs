@@ -825,7 +825,7 @@ namespace Brivelin.CyAEC.Elements
             if (normal.NearEqual(Vector3.zeroVector))
                 return 0;
             else if (normal.NearEqual(Vector3.unitZ) || normal.NearEqual(Vector3.negativeUnitZ))
-                return NumUtil.PI_Half;
+                return 0;
             else
             {
                 Vector3 n = new Vector3(normal.x, normal.y, 0);
@@ -837,7 +837,7 @@ namespace Brivelin.CyAEC.Elements
         /// Berechnet den Z-Winkel der Normale. 0 Grad liegt bei (0;-1;0).
         /// Der Winkel kann zwischen PI und -PI liegen.
         /// Falls die Normale auf der Z-Achse liegt wird 0 Grad zurückgegeben,
-        /// da die XY-Winkel auf die Dachfläche bezogen ist (also xy=90 z=0).
+        /// da die XY-Winkel auf die Dachfläche bezogen ist (also xy=0 z=0).
         /// </summary>
         /// <param name="normal">Die Normale</param>
         /// <returns></returns>
@@ -912,12 +912,14 @@ namespace Brivelin.CyAEC.Elements
                 MemoryStream buffer = new MemoryStream(viewBuffer);
                 res = (BaseRoofPanelContour)Brivelin.PrilaZo.Serialization.Util.DefaultFormatter.Deserialize(buffer);
                 buffer.Close();
-
-                fileChunk.Close();
             }
             catch (Exception e)
             {
                 Logging.Log(null, e);
+            }
+            finally
+            {
+                fileChunk.Close();
             }
             return res;
         }
