@@ -514,10 +514,9 @@ namespace Brivelin.CyAEC.Elements
                   }
                 Vector3 p1 = plane.GetPointInPlane();
                 p1.Translate(transformation.ExtractTranslate());
-                // The second point lies along the plane normal at distance D + 1 from the first,
-                // so rotation is constrained to a line through the plane point in the normal
-                // direction; if D equals -1 both points coincide and the line has no length.
-                Vector3 p2 = p1 + (plane.Normal * (plane.D + 1));
+                // The second point lies one normal length from the first, so rotation is
+                // constrained to a line through the plane point in the normal direction.
+                Vector3 p2 = p1 + plane.Normal;
                 Line3 line = new Line3(p1,p2);
                 return new ToolConstraintLine(line, true);
               }
