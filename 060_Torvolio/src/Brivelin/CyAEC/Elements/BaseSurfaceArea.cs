@@ -196,6 +196,8 @@ namespace Brivelin.CyAEC.Elements
             this._plane = new Plane(source._plane);
             this.parentGuids.AddRange(source.parentGuids);
             this._oldOffset = source._oldOffset;
+            this._oldTextureMatrix = source._oldTextureMatrix;
+            this._texturMatrix = source._texturMatrix != null ? (Vector3[])source._texturMatrix.Clone() : null;
         }
 
         /// <summary>
@@ -537,6 +539,7 @@ namespace Brivelin.CyAEC.Elements
             Vector3 refPoint = new Vector3(transformedOuterPoly.GetCenter());
             var refVector = new Vector3(refPoint.x, refPoint.y, 0);
             bool isUnderZZero = false;
+            bool contoursInLocalFrame = true;
             for (int i = 0; i < this._contours.Count; i++)
             {
                 this._contours[i].Transform(inverseMatrix);
@@ -651,6 +654,8 @@ namespace Brivelin.CyAEC.Elements
                         poly.Transform(this.transformation.Matrix);
                     }
 
+                    contoursInLocalFrame = false;
+
                     this._texturMatrix[0] = this.Contours[0][0].GetPointMin(Util.AxisType.X);
                     this._texturMatrix[0].z = this.Contours[0][0].GetPointMin(Util.AxisType.Z).z;
                     this._texturMatrix[1] = new Vector3(this.Contours[0][0].GetPointMax(Util.AxisType.X));
@@ -668,6 +673,8 @@ namespace Brivelin.CyAEC.Elements
                         poly.Transform(this.transformation.Matrix);
                     }
 
+                    contoursInLocalFrame = false;
+
                     this._texturMatrix[0].Transform(this.transformation.Matrix);
                     this._texturMatrix[1].Transform(this.transformation.Matrix);
                 }
@@ -677,6 +684,14 @@ namespace Brivelin.CyAEC.Elements
             catch (Exception exception)
             {
                 Logging.Log(this, exception.Message);
+                if (contoursInLocalFrame)
+                {
+                    foreach (Poly3Ex contour in this._contours)
+                    {
+                        contour.Translate(refVector);
+                        contour.Transform(inverseMatrix.Inverse());
+                    }
+                }
             }
         }
 
@@ -909,6 +924,8 @@ namespace Brivelin.CyAEC.Elements
                                     {
                                         break;
                                     }
+
+                                    break;
                                 }
 
                                 this.Contours[0].Contours.Add(contour);
@@ -1119,7 +1136,7 @@ namespace Brivelin.CyAEC.Elements
 
                     if (result.Count > 1)
                     {
-                        for (int i = 0; i < result.Count; i++)
+                        for (int i = 1; i < result.Count; i++)
                         {
                             Poly2 poly = result[i];
                             result = Poly2Clipper.Clip(Poly2Clipper.OperationType.Difference, poly, result[0]);
@@ -1294,9 +1311,10 @@ namespace Brivelin.CyAEC.Elements
             try
             {
                 this.objectDocument.ViewManRemove(this, false);
+                int oldContourCount = this.Contours[0].ContourCount;
                 this.UpdateOpenings(false);
 
-                bool update = false;
+                bool update = this.Contours[0].ContourCount != oldContourCount;
                 foreach (Poly3Ex contour in this.Contours)
                 {
                     if (contour.ContourCount > 1)
@@ -1306,7 +1324,7 @@ namespace Brivelin.CyAEC.Elements
                     }
                 }
 
-                // The solid is only rebuilt when there is at least one opening.
+                // The solid is rebuilt when there is at least one opening or the number of contours changed.
                 if (update)
                 {
                     this.ConstructSolidGeometry();
