@@ -77,7 +77,7 @@ namespace Brivelin.CyAEC.Elements {
 				p2 = new CyMath.Vector2(topViewEdges[2]);
 			}
 
-      for (int i = 0; i < LayoutProps.Layers.Count; ++i) {
+      for (int i = 0; LayoutProps != null && i < LayoutProps.Layers.Count; ++i) {
         CyMath.Geo2D.Poly2 poly = ZL(i, p1, p2, layoutLocation);
         if(poly != null) {
           new CyMath.Geo3D.Poly3(poly);
