@@ -97,7 +97,7 @@ namespace Brivelin.CyAEC.Elements
             else if (viewMan is ViewManSection)
             {
                 viewMan.InsertLineSegment(this, refPoint,
-                    new Vector3(refPoint.x, refPoint.y, BeamProps.Height), LineProperties.Default);
+                    new Vector3(refPoint.x, refPoint.y, refPoint.z + BeamProps.Height), LineProperties.Default);
                 InsertSolid2DRep(viewMan, new LineProperties(), HatchFillProperties.Empty);
             }
         }
@@ -281,12 +281,12 @@ namespace Brivelin.CyAEC.Elements
                         beamSolid.Translate(-0.5 * beamProps.Height, -0.5 * beamProps.Depth, 0);
                     }
                     break;
-                // Studs stand upright, with Height along local z. The solid uses the absolute
-                // height, while the hull uses the signed height.
+                // Studs stand upright, with Height along local z. The solid and the hull both use
+                // the absolute height.
                 case TimberFramePartType.Stud:
                     if (hull)
                     {
-                        beamSolid.Box(new Vector3(beamProps.Width, beamProps.Depth, beamProps.Height));
+                        beamSolid.Box(new Vector3(beamProps.Width, beamProps.Depth, Util.Abs(beamProps.Height)));
                         beamSolid.Translate(-0.5 * beamProps.Width, -0.5 * beamProps.Depth, 0);
                     }
                     else
