@@ -236,7 +236,7 @@ namespace Brivelin.CyAEC.Elements
 		{
 			get
 			{
-				return FassadeElement == null ? DisplaySize : FassadeElement.DisplaySize;
+				return FassadeElement == null ? new BBox3() : FassadeElement.DisplaySize;
 			}
 		}
 
@@ -251,7 +251,7 @@ namespace Brivelin.CyAEC.Elements
 		public BaseObject InsertionObject
 		{
 			get { return FassadeElement == null ? (BaseObject) this : (FassadeElement.InsertionObject ?? this); }
-			set { FassadeElement.InsertionObject = value; }
+			set { if (FassadeElement != null) FassadeElement.InsertionObject = value; }
 		}
 
 		/// <summary>
