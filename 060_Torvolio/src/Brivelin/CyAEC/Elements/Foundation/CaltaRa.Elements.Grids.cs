@@ -78,6 +78,17 @@ namespace Brivelin.CyAEC.Elements.Foundation
 
             }
             catch { }
+
+            if (mLineProps == null)
+            {
+                mLineProps = new LineProperties(LineProperties.Default);
+                mLineProps.PenStyle = PenStyle.Solid;
+            }
+            if (mTextureTransform == null)
+            {
+                mTextureTransform = new Transform3D();
+                mTexTransformList.Add(mTextureTransform);
+            }
         }
         #endregion
 		#region Constructors
@@ -215,9 +226,8 @@ namespace Brivelin.CyAEC.Elements.Foundation
 			if (cat != null)
 			{
 				mLevel           = (Double)cat.GetValue("Level", 0.0);
-				// The fallback of 0.8 is the standard foundation thickness, even when this
-				// instance is a base plate.
-				mThickness       = (Double)cat.GetValue("Thickness", 0.8);
+				// The fallback is the default thickness for this instance's type, as in the constructor.
+				mThickness       = (Double)cat.GetValue("Thickness", mFoundationType == FoundationType.BasePlate ? thicknessBasePlate : thicknessFoundation);
 
 				mTextureTransform.Matrix = (Matrix4)cat.GetValue<Matrix4>("TexTransform", Matrix4.identityMatrix);
 				mUseMaterialFillProperties = (Boolean)cat.GetValue<Boolean>("UseMaterialFillProps", false);
@@ -255,10 +265,9 @@ namespace Brivelin.CyAEC.Elements.Foundation
                 cat.SetValue("Level", mLevel);
 				cat.SetValue("Thickness", mThickness);
 
-                // These calls read the stored values and do not write them, so the texture
-                // transform and the fill flag are not saved here.
-                Object m = cat.GetValue<Matrix4>("TexTransform", mTextureTransform.Matrix);
-                Object u = cat.GetValue<Boolean>("UseMaterialFillProps", mUseMaterialFillProperties);
+                // The texture transform and the fill flag are stored as well.
+                cat.SetValue("TexTransform", mTextureTransform.Matrix);
+                cat.SetValue("UseMaterialFillProps", mUseMaterialFillProperties);
 
 				// The user's default material is written right away, before the configuration
 				// changes are persisted.
