@@ -208,6 +208,7 @@ namespace Brivelin.CyAEC.Elements.Grids
                 borders = (double[])info.GetValue("borders", typeof(double[]));
                 m_bNoElements = info.GetBoolean("noElements");
                 this.m_bIgnoreOpenings = info.GetBoolean("ignoreOpenings");
+                this.m_EqualHeights = info.GetBoolean("equalHeights");
             }
             catch
             {
@@ -391,7 +392,7 @@ namespace Brivelin.CyAEC.Elements.Grids
             info.AddValue("height", this.m_Height);
             info.AddValue("width", this.m_Width);
             info.AddValue("fixDimensions", this.m_FixDimensions);
-            // Written here but never read back by the deserialising constructor.
+            // Read back last by the deserialising constructor.
             info.AddValue("equalHeights", this.m_EqualHeights);
             info.AddValue("createProfiles", this.m_CreateProfiles);
             info.AddValue("drawHelpElement", this.m_DrawHelpElement);
@@ -425,6 +426,8 @@ namespace Brivelin.CyAEC.Elements.Grids
             destination.m_Height = this.m_Height;
             destination.m_Width = this.m_Width;
             destination.m_ResizeOptions = this.m_ResizeOptions;
+            destination.m_FixDimensions = this.m_FixDimensions == null ? null : new List<double>(this.m_FixDimensions);
+            destination.m_EqualHeights = this.m_EqualHeights;
             // Copies the raw relative paths directly, so they are not resolved again through the
             // property setters.
             destination.m_ProfileFileH = this.m_ProfileFileH;
