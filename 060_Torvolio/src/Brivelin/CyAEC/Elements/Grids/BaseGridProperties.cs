@@ -132,6 +132,8 @@ namespace Brivelin.CyAEC.Elements.Grids
 				throw new BaseArgumentException("Parameter has not type 'SurfaceProperties'.", "destination");
 
 			base.CopyValuesTo(destination);
+			elementLineProps.CopyValuesTo(dest.elementLineProps);
+			elementFillProps.CopyValuesTo(dest.elementFillProps);
 
 			_copyGridValuesTo(dest);
 		}
@@ -1236,7 +1238,7 @@ namespace Brivelin.CyAEC.Elements.Grids
 									var gf = AddField(tempDif2 <= ElementWidthTotal ? tempDif2 : ElementWidthTotal, ros.Props.Height, center, ros.Fields.Index, ros.Fields.GridFields.Count);
 									ros.Fields.GridFields.Add(gf);
 									gf.GrossWidth = grid.Props.ElementWidth;
-									var tempDif3 = tempDif2 > elementWidth ? elementWidth : tempDif2;
+									var tempDif3 = tempDif2 > ElementWidthTotal ? ElementWidthTotal : tempDif2;
 									tempDif2 -= tempDif3;
 								}
 							}
@@ -1291,7 +1293,7 @@ namespace Brivelin.CyAEC.Elements.Grids
 											var gf = AddField(tempDif <= ElementWidthTotal ? tempDif : ElementWidthTotal, ros.Props.Height, center, ros.Fields.Index, ros.Fields.GridFields.Count);
 											ros.Fields.GridFields.Add(gf);
 											gf.GrossWidth = grid.Props.ElementWidth;
-											var tempDif3 = tempDif > elementWidth ? elementWidth : tempDif;
+											var tempDif3 = tempDif > ElementWidthTotal ? ElementWidthTotal : tempDif;
 											tempDif -= tempDif3;
 
 										}
@@ -1361,7 +1363,7 @@ namespace Brivelin.CyAEC.Elements.Grids
 				lastGfCenter.x = left + width / 2;
 				left += width;
 
-				var lastColElement = AddField(width, row.Props.Height, lastGfCenter, lastRow.Index, i);
+				var lastColElement = AddField(width, row.Props.Height, lastGfCenter, row.Fields.Index, i);
 
 				lastColElement.Height = height;
 				row.Fields.GridFields.Add(lastColElement);
@@ -1424,6 +1426,7 @@ namespace Brivelin.CyAEC.Elements.Grids
 						var currentRect = new Rectangle(0, 0, cols, rows);
 						var correspondingRect = new Rectangle(offsetX, offsetY, cols, rows);
 						g.DrawImage(img, currentRect, correspondingRect, GraphicsUnit.Pixel);
+						g.Dispose();
 					}
 				}
 			}
