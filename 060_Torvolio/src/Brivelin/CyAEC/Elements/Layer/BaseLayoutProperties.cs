@@ -483,6 +483,7 @@ namespace Brivelin.CyAEC.Elements.Layer
             bool rval = true;
 
             BaseLayerList tempLayers = new BaseLayerList();
+            System.Collections.Generic.List<AECMaterial> tempMaterials = new System.Collections.Generic.List<AECMaterial>();
 
             CyConfigCategory category = eventArgs.ConfigCategory;
             if (category != null)
@@ -522,7 +523,7 @@ namespace Brivelin.CyAEC.Elements.Layer
                 {
                     t = (WallType)parentWallType;
                 }
-                if (t < 0 || t > Enum.GetValues(typeof(WallType)).GetUpperBound(0))
+                if ((int)t < 0 || (int)t > Enum.GetValues(typeof(WallType)).GetUpperBound(0))
                 {
                     t = WallType.Outer;
                 }
@@ -596,8 +597,8 @@ namespace Brivelin.CyAEC.Elements.Layer
                     eventArgs.PrefixIndex = layerIndex;
                     bool rv = layer.Separator.ReadDefaults(eventArgs);
 
-                    // Materials are added to the existing list, not replacing it, so Materials can
-                    // end up with more entries than Layers.
+                    // Materials are collected beside the layers and replace the existing list
+                    // together with them, so the two stay aligned.
                     AECMaterial mat = AECManager.UserMaterials[this.UniqueTypeDescription, this.BaseObjectSubType, layerIndex];
 
                     if (mat == null)
@@ -608,7 +609,7 @@ namespace Brivelin.CyAEC.Elements.Layer
 
                     if (moreLayers)
                     {
-                        this.Materials.Add(mat);
+                        tempMaterials.Add(mat);
                         int item = tempLayers.Add(layer);
                     }
 
@@ -623,6 +624,11 @@ namespace Brivelin.CyAEC.Elements.Layer
             {
                 this.layers.Clear();
                 this.layers.AddRange(tempLayers);
+                DisposeAndClearMaterials();
+                foreach (AECMaterial m in tempMaterials)
+                {
+                    this.Materials.Add(m);
+                }
             }
 
             // Fills any layers that still have no material after reading, e.g. when no defaults
@@ -637,8 +643,7 @@ namespace Brivelin.CyAEC.Elements.Layer
 
 		/// <summary>
 		/// Rewrites the category from scratch, so options for layers that have since been removed
-		/// do not remain. Each layer's material goes into UserMaterials under the wall type if that
-		/// is valid, otherwise under the sub type.
+		/// do not remain. Each layer's material goes into UserMaterials under the sub type.
 		/// </summary>
 		public bool WriteDefaults(CyDialogDefaultsEventArgs eventArgs)
 		{
@@ -679,7 +684,7 @@ namespace Brivelin.CyAEC.Elements.Layer
                     parentWallType <= Enum.GetValues(typeof(WallType)).GetUpperBound(0))
                 {
                     AECManager.UserMaterials.Add(new AECMaterialContainerElement(
-                        this.UniqueTypeDescription, parentWallType,
+                        this.UniqueTypeDescription, this.BaseObjectSubType,
                         i, this.Materials[i] as AECMaterial));
                 }
                 else
