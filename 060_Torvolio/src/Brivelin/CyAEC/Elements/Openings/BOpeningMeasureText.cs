@@ -192,9 +192,11 @@ namespace Brivelin.CyAEC.Elements.Openings {
 			// Aber nur, wenn der andere auch Automatische Masslinienplatzierung hat! KLP 3663/220
 			BOpeningMeasureText twin = GetTwinBOpeningMeasureText();
 			if (twin != null && twin.ChildTextProps.AutoPlace) {
-				twin.TextProps.UpdateWorldDimensions(viewMan.View, ref rectHeight, ref rectWidth);
+				double twinRectHeight = rectHeight;
+				double twinRectWidth = rectWidth;
+				twin.TextProps.UpdateWorldDimensions(viewMan.View, ref twinRectHeight, ref twinRectWidth);
 
-				double twinTextHeight = viewMan.Scale * rectWidth;
+				double twinTextHeight = viewMan.Scale * twinRectWidth;
 				double maxLineLength = measureTextHeight < twinTextHeight ? twinTextHeight : measureTextHeight;
 				if (!openingProps.AutoMeasureLineLength && measureLine.Length > Const.geometryPrecision && measureLine.Length < maxLineLength) 
 					measureLine.Extend(0, maxLineLength - measureLine.Length/2);
