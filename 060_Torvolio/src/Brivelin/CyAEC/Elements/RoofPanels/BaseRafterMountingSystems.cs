@@ -148,6 +148,9 @@ namespace Brivelin.CyAEC.Elements.RoofPanels {
 						// the panel width comes closest to railDistanceRatio. For example, with
 						// width 1.0, gap 0.6 and ratio 1.0, n=1 gives 0.6 and n=2 gives 1.2.
 						// Because |1.0-0.6|=0.4 is not below 1.2-1.0=0.2, n stays 2.
+						if(moduleDepthForAlignment < UtilDefines.EPSILON) {
+							continue;
+						}
 						int   numberUnitsOnPanel = 1;
 						double countRailHoriSub = moduleDepthForAlignment / panelProps.Width;
 						while(countRailHoriSub < railDistanceRatio) {
@@ -178,13 +181,13 @@ namespace Brivelin.CyAEC.Elements.RoofPanels {
 						bool thereIsUpperField = (plantProps.CountY > j + 1 && plantProps.GridFieldHasModule(i, j + 1));
 						double yMaxModule = plantProps.GetGridFieldCenter(panelProps, i, j).y + panelProps.Height / 2;
 
-						if(rafterPositions.Count >= numberUnitsOnPanel) {
+						if(rafterPositions.Count > numberUnitsOnPanel) {
 							int index = 0;
 							double xMinAxis = rafterPositions[index];
 							// With more than two rafters, a rafter left of the module is skipped
 							// and the next one becomes the left axis, so paired rafters at an edge
 							// count once.
-							if(rafterPositions.Count > 2 && rafterPositions[index] < xMinModule) {
+							if(rafterPositions.Count > 2 && rafterPositions.Count > numberUnitsOnPanel + 1 && rafterPositions[index] < xMinModule) {
 								xMinAxis = rafterPositions[++index]; //next system (in case we have double rafters standing/ together at the end)
 							}
 							xMinModule = xMinAxis - zTemp;
@@ -192,8 +195,7 @@ namespace Brivelin.CyAEC.Elements.RoofPanels {
 							var xMaxModule      = (xMinModule + panelProps.Width);
 							var xMinAxisForAnchor = (mountingData.IsProfileTopAligned) ? xMinModule : xMinModule + zTemp;
 							// The right axis is the rafter numberUnitsOnPanel places after the
-							// left one. The Count check above keeps this index in range only when
-							// no rafter was skipped.
+							// left one. The Count checks above keep this index in range.
 							var xMaxAxisForAnchor = rafterPositions[index + numberUnitsOnPanel];
 
 							// Only the bottom row of a column gets the lower overhang. Upper ends
@@ -356,11 +358,11 @@ namespace Brivelin.CyAEC.Elements.RoofPanels {
 									horiYMax + plantProps.DistanceY, zAnchors));
 						}
 						// && binds tighter than ||, so this runs for every field without a right
-						// neighbour, virtual or not. Each pass overwrites IsVirtual, so the last
-						// axis decides.
+						// neighbour, virtual or not. Any invalid axis marks the field virtual, and
+						// the flag stays set.
 						if(!currentField.IsVirtual && !thereIsLeftField || !thereIsRightField) {
 							foreach(var line in currentField.Axes) {
-								currentField.IsVirtual = FindInvalidAxis(line, x, y, false);
+								currentField.IsVirtual |= FindInvalidAxis(line, x, y, false);
 							}
 						}
 					}
@@ -511,6 +513,7 @@ namespace Brivelin.CyAEC.Elements.RoofPanels {
 					mountingResult.AnchorPositions.Add(new Vector3(axis.p1.x,
 						axis.p2.y - tempExtensionVertMaximum,
 						zAnchor));
+					anchorPositions.Add(mountingResult.AnchorPositions[mountingResult.AnchorPositions.Count - 1].y);
 				} else {
 					for(int v = 0; v < anchorPositions.Count; ++ v) {
 						mountingResult.AnchorPositions.Add(new Vector3(axis.p1.x, anchorPositions[v],zAnchor));
@@ -861,8 +864,8 @@ namespace Brivelin.CyAEC.Elements.RoofPanels {
 									new Vector3(profile.p1.x, yMinModule, z, -Math.HalfPi));
 							}
 						}
-						if(j == plantProps.CountY - 1 ||
-							!plantProps.GridFieldHasModule(i, j + 1)) {
+						if(plantProps.GridFieldHasModule(i, j) && (j == plantProps.CountY - 1 ||
+							!plantProps.GridFieldHasModule(i, j + 1))) {
 							mountingResult.EndClampPositions.Add(
 								new Vector3(profile.p1.x, yMaxModule, z, Math.HalfPi));
 						}
