@@ -126,7 +126,7 @@ namespace Torvolio.PlugIns.Converter
 			{
 				if (System.Windows.Forms.Control.ModifierKeys == Keys.Shift)
 				{
-					if (e.SubNode != null)
+					if (e.SubNode != null && !e.SubNode.Selected)
 					{
 						e.SubNode.Selected = true;
 						selectedSceneNodes.Add( e.SubNode );
@@ -732,6 +732,12 @@ namespace Torvolio.PlugIns.Converter
 
                         if (!res)
                             throw new BaseInvalidOperationException("'ISceneNodeWriter.Write' failed.");
+                    }
+                    catch (Exception error)
+                    {
+                        Logging.Log(this, "ConvertAndSaveObject", error.Message, LoggingType.Error);
+                        System.Windows.Forms.MessageBox.Show(ResourceHelper.GetString("strConversionFailed"), ResourceHelper.GetString("strConvertTitle"),
+                            MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
                     }
                     finally
                     {
