@@ -178,8 +178,8 @@ namespace Torvolio.PlugIns.Converter
 
 		/// <summary>
 		/// Opens the file through a Process that has only its file name set, so launching goes
-		/// through the file's registered handler. A false return and a thrown exception both end in
-		/// the same failure text, with the title and icon only on the exception path.
+		/// through the file's registered handler. Only a thrown exception shows the failure text; a
+		/// false return means the file went to a handler that was already running.
 		/// </summary>
 		public void LaunchRegisteredFile(string fileName)
 		{
@@ -189,10 +189,7 @@ namespace Torvolio.PlugIns.Converter
 			executable.StartInfo.FileName = fileName;
 			try
 			{
-				if (executable.Start() == false)
-				{
-					MessageBox.Show(ResourceHelper.GetString("strExeFailed"));
-				}
+				executable.Start();
 			}
 			catch
 			{
