@@ -180,10 +180,7 @@ namespace Brivelin.PlugIns.Converter
             p.StartInfo.FileName = fileName;
             try
             {
-                if ( !p.Start() )
-                {
-                    MessageBox.Show( ResourceHelper.GetString("strExeFailed") );
-                }
+                p.Start();
             }
             catch
             {
