@@ -147,6 +147,10 @@ namespace Torvolio.PlugIns.Converter
 					MessageBoxButtons.OK, MessageBoxIcon.Warning );
 			
 			}
+			finally
+			{
+				p.Dispose();
+			}
 		}
 
 		public void DeleteFiles(string[] fileNames, bool withMessage)
