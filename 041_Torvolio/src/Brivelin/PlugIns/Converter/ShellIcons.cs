@@ -118,7 +118,7 @@ namespace Brivelin.PlugIns.Converter
 
 			// File doesn't contain enough icons or simply doesn't
 			// contain icons
-			if(count < index || count == 0)
+			if(count <= index || count == 0)
 			{
 				return CyUtil.Drawing.IconUtils.GetFileExtensionIcon(Path.GetExtension(fileName), size);
 			}
