@@ -341,7 +341,7 @@ namespace Torvolio.PlugIns.Converter
           foreach (System.Windows.Forms.TreeNode tnTreeNode in markedNodes) {
             Torvolio.CyVisu.Public.ISceneNode child = (Torvolio.CyVisu.Public.ISceneNode)this.nodes[i + 1];
             // Every scene node is deselected here; the nodes that stay selected are set again
-            // after the redraw below.
+            // below, before the redraw.
             child.Selected = false;
             // If selected Node
             String sFullPath = ((System.Windows.Forms.TreeNode)this.nodes[i]).FullPath;
@@ -352,13 +352,13 @@ namespace Torvolio.PlugIns.Converter
           }
         }
 
-        torvolioPreview.Redraw();
         this.SelectNodes();
 
-        // Selected is set only after Redraw and the highlight update.
+        // Selected is set after the highlight update and before Redraw, so the preview shows it.
         foreach (Torvolio.CyVisu.Public.ISceneNode node in this.selectedNodes) {
           node.Selected = true;
         }
+        torvolioPreview.Redraw();
 
         if (SelectionChanged != null)
           SelectionChanged(this.selectedNodes);
