@@ -1506,7 +1506,7 @@ namespace Brivelin.PlugIns.Converter
 			else
 			{
         if (Control.ModifierKeys == Keys.Shift && 
-          eventArgs.SubNode != null)
+          eventArgs.SubNode != null && !eventArgs.SubNode.Selected)
 				{
 					eventArgs.SubNode.Selected = true;
 					selSceneNodes.Add(eventArgs.SubNode);
