@@ -35,6 +35,7 @@ namespace TorvolioObjectScaling {
     /// </summary>
     internal void ExportMaterials(MatSettings set) {
       ArrayList fileList = GetFilelist(set);
+      _cancel = false;
       IMaterial template = File.Exists(set.MaterialFile) ? SceneManager.LoadMaterial(set.MaterialFile) : null;
 
       CyProgressDialog progDlg = new CyProgressDialog();
