@@ -69,6 +69,30 @@ namespace Torvolio.PlugIns.Converter.Tests
             }
         }
 
+        /// <summary>Embedding a document replaces every document chunk the object holds, two adjacent ones too.</summary>
+        [Fact]
+        public void EmbeddedDocumentReplacesBothOldDocumentChunks()
+        {
+            SceneManager.StartupInitialize();
+            IGroupNode root = SceneManager.CreateGroupNode();
+            root.NonVisualChunks.Add(new FileChunk(TorvolioChunkIDs.CYG_CHUNK_ID_PDF, new byte[] { 1 }));
+            root.NonVisualChunks.Add(new FileChunk(TorvolioChunkIDs.CYG_CHUNK_ID_PDF, new byte[] { 2 }));
+            string pdf = Path.GetTempFileName();
+            File.WriteAllBytes(pdf, new byte[] { 3, 4 });
+            try
+            {
+                MethodInfo embed = typeof(Converter).Assembly.GetType("TorvolioObjectScaling.ScaledObjectProperties")
+                    .GetMethod("EmbedPdfChunk", BindingFlags.NonPublic | BindingFlags.Static);
+                Assert.True((bool)embed.Invoke(null, new object[] { root, pdf, pdf + ".cyg" }));
+                Assert.Equal(1, root.NonVisualChunks.Count);
+                Assert.Equal(new byte[] { 3, 4 }, root.NonVisualChunks[0].ChunkData);
+            }
+            finally
+            {
+                File.Delete(pdf);
+            }
+        }
+
         /// <summary>The converter's browser, opened from the plug-in object the host created (its host check refuses
         /// this application; its settings are registered as its start-up registers them behind that check): the
         /// user's objects folder lists an object file, which is picked, shown and converted with the "Convert file"
