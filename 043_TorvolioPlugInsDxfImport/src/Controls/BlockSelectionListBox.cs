@@ -105,9 +105,12 @@ namespace Torvolio.PlugIns.DxfImport.Controls
       }
       set
       {
-        // Null clears only the displayed items.
+        // Null drops the block list and clears the displayed items.
         if ( value == null )
+        {
+          blockSelection = null;
           Items.Clear();
+        }
         else
         {
           blockSelection = value;
