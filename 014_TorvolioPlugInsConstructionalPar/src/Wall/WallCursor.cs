@@ -172,8 +172,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             double d = tool.WallProps.Thickness / 2.0;
             double z = point.z;
             double storyHeight = tool.StoryHeight;
-            // The start point comes from tool.StartPoint in every branch, so Vector3 is
-            // constructed from it even on the paths where it is tested as null.
+            // The start point comes from tool.StartPoint; with none placed yet, nothing more is
+            // drawn than the snap line.
             if (tool.StartPoint != (Vector3)null)
             {
                 this.fromPoint = new Vector3(tool.StartPoint);
@@ -215,6 +215,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                             return;
                         }
                     }
+                    if (tool.StartPoint == (Vector3)null)
+                        return;
                     this.fromPoint = new Vector3(tool.StartPoint);
                     this.toPoint = new Vector3(point);
                     Vector2 point2 = new Vector2(viewMan2D.WCtoViewManC(tool.StartPoint));
@@ -233,7 +235,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             }
             // This guards against a zero-length direction below. It also means no dimensions are
             // drawn for a degenerate wall.
-            if (this.fromPoint.NearEqual(this.toPoint))
+            if (this.fromPoint == (Vector3)null || this.fromPoint.NearEqual(this.toPoint))
                 return;
             Vector2 vector2_4_1 = new Vector2(this.fromPoint);
             Vector2 p1_1 = new Vector2(this.toPoint);
