@@ -140,9 +140,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                         }
 
                         UpdateCursor();
-                        // The translation starts as the reference point itself; UpdateTranslation
-                        // replaces it with a delta on the next mouse move.
-                        translation.CopyValuesFrom(point);
+                        // The translation starts at zero; UpdateTranslation replaces it with a
+                        // delta on the next mouse move.
+                        translation.CopyValuesFrom(new Vector3());
                     }
 
                     var flag6 = Count == 5;
