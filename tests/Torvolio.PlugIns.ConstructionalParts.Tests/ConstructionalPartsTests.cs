@@ -1340,6 +1340,35 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>"Extend building": a rectangle round the end of a wall, then a reference point confirmed where it
+        /// stands, without a mouse move in between: the wall keeps its end (it was moved by the reference point's
+        /// coordinates).</summary>
+        [Fact]
+        public void ExtendBuildingConfirmedAtItsReferencePointMovesNothing()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseWall wall = Assert.Single(Inserted<BaseWall>(view));
+                Vector3 start = new Vector3(wall.CenterLine.p1), end = new Vector3(wall.CenterLine.p2);
+
+                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                PopupMenuTool categories = (PopupMenuTool)bars.Toolbars["Modification"].Tools["ModificationCategories"];
+                ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Edit building")).Checked = true;
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("EditBuildingHow7").ToString());
+                Assert.IsType<Building.ExtendBuildingTool>(CyApp.ActiveDocument.ToolStack.Peek());
+                foreach (Vector3 p in new[] { new Vector3(5, -1, 0), new Vector3(7, -1, 0), new Vector3(7, 1, 0), new Vector3(3, 2, 0), new Vector3(3, 2, 0) })
+                    ProgramWindow.Point(p.x, p.y);
+
+                AssertNear(start, wall.CenterLine.p1);
+                AssertNear(end, wall.CenterLine.p2);
+            });
+        }
+
         /// <summary>One wall of a room, clicked and moved with the window's move command (reference point, target), is
         /// joined to its neighbours again and takes its window along.</summary>
         [Fact]
