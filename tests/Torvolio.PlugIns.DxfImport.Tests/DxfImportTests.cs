@@ -106,6 +106,22 @@ namespace Torvolio.PlugIns.DxfImport.Tests
             Assert.Equal(0.25, drawing.V2DObjects.OfType<V2DText>().Single().GetBoundingBox(null, null).Height, 3);
         }
 
+        /// <summary>A dimension whose arrows are dots ($DIMBLK DOT) comes in with a circle at each end of its line
+        /// (they came in as ticks).</summary>
+        [Fact]
+        public void DotArrowsOfADimensionComeInAsCircles()
+        {
+            BAcadDrawing drawing = Import(
+                "0", "SECTION", "2", "HEADER", "9", "$DIMBLK", "1", "DOT", "0", "ENDSEC",
+                "0", "SECTION", "2", "ENTITIES",
+                "0", "DIMENSION", "8", "0", "70", "0", "10", "4.0", "20", "1.0", "30", "0.0", "11", "2.0", "21", "1.0", "31", "0.0",
+                "13", "0.0", "23", "0.0", "33", "0.0", "14", "4.0", "24", "0.0", "34", "0.0",
+                "0", "ENDSEC", "0", "EOF");
+            V2DDimLine dimension = Assert.Single(drawing.V2DObjects.OfType<V2DDimLine>());
+            // the dimension line, its two extension lines and a circle of 16 sides at each end
+            Assert.Equal(3 + 2 * 16, dimension.Lines.Count);
+        }
+
         private static BAcadDrawing Import(params string[] lines)
         {
             return Import(null, lines);
