@@ -184,9 +184,9 @@ namespace Torvolio.PlugIns.Graphics2D {
 			}
 			Graphics g = e.Graphics;
 			// The fill is inset 11 px and the border 10 px, so the fill sits just inside the
-			// border. For a 200 x 100 clip the fill rectangle is (11, 11, 178, 78) and the border
+			// border. For a 200 x 100 panel the fill rectangle is (11, 11, 178, 78) and the border
 			// (10, 10, 180, 80).
-			RectangleF rect = g.VisibleClipBounds;
+			RectangleF rect = previewPanel.ClientRectangle;
 			Brush brush = prvFillProperties.FillProperties.CreateBrush();
 			if( brush != null ) {
 				// Transformable brushes are fitted to the same inset rectangle the fill uses.
