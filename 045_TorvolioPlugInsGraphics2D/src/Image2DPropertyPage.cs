@@ -215,7 +215,7 @@ namespace Torvolio.PlugIns.Graphics2D
 				return;
 			}
 			Graphics g = e.Graphics;
-			RectangleF bounds = g.VisibleClipBounds;
+			RectangleF bounds = this.previewPanel.ClientRectangle;
 			// The fill uses an 11 pixel inset and the outline a 10 pixel inset, so the fill sits
 			// one pixel inside the border. With bounds 100 wide, the fill is 78 and the outline
 			// 80.
