@@ -426,6 +426,15 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                 BaseEllipse ellipse = Assert.Single(Drawn<BaseEllipse>(view));
                 Assert.Equal(0.3, ellipse.RadiusX, 9);
                 Assert.Equal(0.2, ellipse.RadiusY, 9);
+                // by three points: a diameter, then a point beside its middle; the ellipse lies along the diameter
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("EllipseHow3").ToString());
+                ProgramWindow.Mouse(view, "MouseMove", free.X, free.Y, MouseButtons.None);
+                ProgramWindow.Point(1, 1);
+                ProgramWindow.Point(1, 2);
+                ProgramWindow.Point(1.2, 1.5);
+                BaseEllipse byDiameter = Drawn<BaseEllipse>(view).Single(e => e != ellipse);
+                Assert.Equal(0.5, byDiameter.RadiusX, 9);
+                Assert.Equal(1.0, byDiameter.Polygon.Points[0].x, 9);
 
                 StartTool(window, "Arc");
                 window.InvokeToolClickEvent(ResourceHelper.GetGuid("ArcHow2").ToString());
