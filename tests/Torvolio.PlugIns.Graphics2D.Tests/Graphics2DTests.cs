@@ -631,6 +631,34 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
             });
         }
 
+        /// <summary>The split tool cuts a line where another crosses it; a line that only touches its end makes no
+        /// piece there (it made one of no length, which the line itself became).</summary>
+        [Fact]
+        public void SplittingALineThatTouchesAnotherAtItsEnd()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocumentWithTool(window, "Line");
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                foreach (Vector3 point in new[] { new Vector3(0, 0, 0), new Vector3(2, 0, 0), new Vector3(1, -1, 0), new Vector3(1, 1, 0), new Vector3(0, 0, 0), new Vector3(0, 1, 0) })
+                    ProgramWindow.Point(point.x, point.y);
+                while (!CyApp.ActiveDocument.ToolStack.IsEmpty)
+                    ProgramWindow.Key(view, Keys.Escape);
+                BaseLine line = Drawn<BaseLine>(view).Single(l => l.EndPoint.x == 2);
+                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                PopupMenuTool categories = (PopupMenuTool)bars.Toolbars["Modification"].Tools["ModificationCategories"];
+                ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == ResourceHelper.GetString("strEditTools"))).Checked = true;
+
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("ToolSplitLines").ToString());
+                ClickAt(view, map.WCtoDC(new Vector3(0.5, 0, 0)));
+                ClickAt(view, map.WCtoDC(new Vector3(1.5, 0, 0)));
+                Assert.True(CyApp.ActiveDocument.ToolStack.IsEmpty);
+                AssertNear(new Vector3(0, 0, 0), line.StartPoint);
+                AssertNear(new Vector3(1, 0, 0), line.EndPoint);
+                Assert.Equal(3, Drawn<BaseLine>(view).Count);
+            });
+        }
+
         /// <summary>The trim tool of the 2D graphics' editing tools cuts a polyline at a line: the polyline chosen, a click
         /// beside every line finds no cutting line and changes nothing, a click on the line takes it (also where a dynamic
         /// reference line crosses it and the click snaps as an intersection: that took none), and a click on one side takes
