@@ -83,6 +83,8 @@ namespace Torvolio.CyVisu.Geometry
       Glu.gluTessProperty(lTess, Glu.GLU_TESS_BOUNDARY_ONLY, 0.0);
 
       Glu.gluTessBeginPolygon(lTess, IntPtr.Zero);
+      try
+        {
       for (int lC = 0; lC < ThePoly.ContourCount; lC++)
         {
           Glu.gluTessBeginContour(lTess);
@@ -120,12 +122,16 @@ namespace Torvolio.CyVisu.Geometry
           Glu.gluTessEndContour(lTess);
         } // for C
       // Every callback, including privOnEnd filling the result, runs before gluTessEndPolygon
-      // returns, and the tessellator is deleted only afterwards.
+      // returns, and the tessellator is deleted only afterwards, also when a callback throws.
       Glu.gluTessEndPolygon(lTess);
+        }
+      finally
+        {
       Glu.gluDeleteTess(lTess);
       foreach (GCHandle lH in this.mPinned)
         lH.Free();
       this.mPinned.Clear();
+        }
     }
 
     /// <summary>
