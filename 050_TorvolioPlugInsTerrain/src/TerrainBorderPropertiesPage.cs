@@ -149,8 +149,10 @@ namespace Torvolio.PlugIns.Terrain {
             BBox2 x = ah.Face.GetBBox();
             ah.Face.Rotate(x.GetCenter(), e);
             x = ah.Face.GetBBox();
+            updatingDialogData = true;
             f.Value = x.Height;
             d.Value = x.Width;
+            updatingDialogData = false;
             OnDialogPageChanged(this, null);
         }
 
@@ -182,8 +184,10 @@ namespace Torvolio.PlugIns.Terrain {
                         }
 
                         BBox2 bf = ah.Face.GetBBox();
+                        updatingDialogData = true;
                         d.Value = bf.Width;
                         f.Value = bf.Height;
+                        updatingDialogData = false;
                         OnDialogPageChanged(e, x);
                     }
                 }
