@@ -445,7 +445,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			splineContour.Points.AddRange(controlPoints);
 			// The same mirroring after the last point supplies the fourth point for the final
 			// span.
-			splineContour.Points.Add(controlPoints[controlPoints.Count - 1] + (controlPoints[controlPoints.Count - 2] - controlPoints[controlPoints.Count - 1]));
+			splineContour.Points.Add(controlPoints[controlPoints.Count - 1] + (controlPoints[controlPoints.Count - 1] - controlPoints[controlPoints.Count - 2]));
 
 			//Providing a minimum segment length of 50cm
 			var segLength = Max(Props.SegmentLength, 0.5);
