@@ -94,7 +94,7 @@ namespace Torvolio.Plugins.Terrain
             double deltaT = 1.0 / num;
 
             // One pass per original segment. With n clicked points the outline holds n + 2 points,
-            // giving n - 1 segments and 8 * (n - 1) samples.
+            // giving n - 1 segments and 8 * (n - 1) samples, and the last clicked point ends them.
             for (int i = 1; i < outline.PointCount - 2; ++i)
             {
                 Vector3 p0 = outline.Points[i - 1];
@@ -106,12 +106,13 @@ namespace Torvolio.Plugins.Terrain
                 for (int j = 0; j < num; ++j)
                 {
                     // t never reaches 1, so each segment's end point is left to the next segment's
-                    // start. The very last clicked point is therefore never added.
+                    // start. The very last clicked point is added after the loop.
                     Vector3 inter = TerrainMath.CatmullRoomInterpolate(p0, p1, p2, p3, t);
                     poly.Points.Add(inter);
                     t += deltaT;
                 }
             }
+            poly.Points.Add(new Vector3(outline.Points[outline.PointCount - 2]));
 
             pathProps.Poly = poly;
 			TerrainElementPath path = new TerrainElementPath(
