@@ -72,7 +72,7 @@ namespace Torvolio.Plugins.Terrain
                 t = 0;
                 // t takes the values 0 up to 7/8 and never reaches 1, so the end of one segment is
                 // not repeated as the start of the next. With 3 drawn points this gives 2 × 8 = 16
-                // points. The last drawn point is never added.
+                // points; the last drawn point is added after the loop.
                 for (int j = 0; j < pointsInBetweenSegments;j++)
                 {
                     var p = TerrainMath.CatmullRoomInterpolate(p1, p2, p3, p4, t);
@@ -80,6 +80,7 @@ namespace Torvolio.Plugins.Terrain
                     t += dt;
                 }
             }
+            newPoly.Points.Add(new Torvolio.CyMath.Vector3(splinePoly.Points[splinePoly.PointCount - 2]));
 
             _props.Poly = newPoly;
             _props.Style = TerrainElementWater.Style.River;
