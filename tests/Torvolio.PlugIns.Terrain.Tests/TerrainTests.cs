@@ -338,6 +338,28 @@ namespace Torvolio.PlugIns.Terrain.Tests
             });
         }
 
+        /// <summary>The path polygon button, one point clicked and a double-click on the plan: no path is made and the
+        /// tool ends (a path of the one point was built and threw out of the double-click); two points clicked and a
+        /// double-click give the path.</summary>
+        [Fact]
+        public void ADoubleClickFinishesAPathOnlyWithTwoPoints()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                foreach (int count in new[] { 1, 2 })
+                {
+                    window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("TerrainElementPathToolPolygon").ToString());
+                    foreach (Vector2 point in new[] { new Vector2(10, 10), new Vector2(30, 10) }.Take(count))
+                        ProgramWindow.Point(point.x, point.y);
+                    typeof(Control).GetMethod("OnDoubleClick", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)
+                        .Invoke((Control)CyApp.ActiveView, new object[] { EventArgs.Empty });
+                    Assert.Null(doc.ToolStack.Peek());
+                    Assert.Equal(count - 1, doc.FindBaseObjectsByType<TerrainElementPath>(false).Count);
+                }
+            });
+        }
+
         /// <summary>A path drawn with the path polygon button: the points clicked, the mouse moved over the plan and
         /// Enter pressed.</summary>
         static void DrawPath(MDIParent window, params Vector2[] points)
