@@ -507,6 +507,25 @@ namespace Torvolio.PlugIns.Terrain.Tests
             });
         }
 
+        /// <summary>An estate drawn with the estate rectangle button from (0, 0) to (20, 15), then the tool's Done: the
+        /// tool ends and the one estate stays (Done read the second corner of the cleared points, threw, and the tool
+        /// stayed).</summary>
+        [Fact]
+        public void DoneAfterAnEstateRectangleEndsTheTool()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("EstateHowRectangle").ToString());
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(20, 15);
+                doc.ToolStack.Peek().Menu_DoneClick(null, EventArgs.Empty);
+
+                Assert.Null(doc.ToolStack.Peek());
+                Assert.Single(doc.FindBaseObjectsByType<BEstate>(true));
+            });
+        }
+
         /// <summary>An estate drawn with the estate rectangle button from (0, 0) to (20, 15), selected and Edit/Properties:
         /// its dialog opens with its border page and shows the estate's area of 300 m² and its perimeter of 70 m.</summary>
         [Fact]
