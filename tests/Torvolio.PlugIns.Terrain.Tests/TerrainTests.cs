@@ -360,6 +360,27 @@ namespace Torvolio.PlugIns.Terrain.Tests
             });
         }
 
+        /// <summary>The outer wall spline button, three points clicked and a double-click on the plan: the wall's path
+        /// runs from the first click to the last one (it stopped an eighth of the last span short of it).</summary>
+        [Fact]
+        public void ASplineOuterWallReachesItsLastPoint()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("OuterWallSpline").ToString());
+                ProgramWindow.Point(10, 10);
+                ProgramWindow.Point(30, 10);
+                ProgramWindow.Point(30, 30);
+                typeof(Control).GetMethod("OnDoubleClick", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)
+                    .Invoke((Control)CyApp.ActiveView, new object[] { EventArgs.Empty });
+
+                var path = doc.FindBaseObjectsByType<OuterWall>(true).Single().OuterWallProps.Path;
+                Assert.Equal(new Vector2(10, 10), new Vector2(path[0].p1));
+                Assert.Equal(new Vector2(30, 30), new Vector2(path[path.Count - 1].p2));
+            });
+        }
+
         /// <summary>A path drawn with the path polygon button: the points clicked, the mouse moved over the plan and
         /// Enter pressed.</summary>
         static void DrawPath(MDIParent window, params Vector2[] points)
