@@ -26,4 +26,21 @@ public class MeasuringTests
             Assert.Equal(text, foil.BaseObjectList.OfType<BText>().Single().TextProps.Text);
         });
     }
+
+    /// <summary>The cumulative measure along a line is placed by the window's command with four clicks (its two
+    /// points, the position of its line, the point of the chain).</summary>
+    [Fact]
+    public void CumulativeMeasureAlongALineIsPlaced()
+    {
+        ProgramWindow.Run(window =>
+        {
+            Document doc = Docs.New(window, out BFoil foil);
+            window.InvokeToolClickEvent("CumulativeMeasurementHow1");
+            ProgramWindow.Point(0, 0);
+            ProgramWindow.Point(4, 0);
+            ProgramWindow.Point(0, 1);
+            ProgramWindow.Point(4, 1);
+            Assert.Single(doc.DocumentGroup.BaseObjectList.Cast<BFoil>().SelectMany(f => f.BaseObjectList.OfType<Measurement.BMeasureCumulative>()));
+        });
+    }
 }
