@@ -43,4 +43,31 @@ public class MeasuringTests
             Assert.Single(doc.DocumentGroup.BaseObjectList.Cast<BFoil>().SelectMany(f => f.BaseObjectList.OfType<Measurement.BMeasureCumulative>()));
         });
     }
+
+    /// <summary>A measure through picked points split by its task into single measures: Undo takes back the removal
+    /// of the measure first, then the single measures.</summary>
+    [Fact]
+    public void SplitMeasureIsUndoneStepByStep()
+    {
+        ProgramWindow.Run(window =>
+        {
+            Document doc = Docs.New(window, out BFoil foil);
+            window.InvokeToolClickEvent("MultiMeasurementHow2");
+            ProgramWindow.Point(0, 0);
+            ProgramWindow.Point(2, 0);
+            ProgramWindow.Point(5, 0);
+            ProgramWindow.Key((System.Windows.Forms.Control)window.ActiveMdiChild, System.Windows.Forms.Keys.Return);
+            ProgramWindow.Point(0, 1);
+            Func<Measurement.BMeasure[]> measures = () => doc.DocumentGroup.BaseObjectList.Cast<BFoil>().SelectMany(f => f.BaseObjectList.OfType<Measurement.BMeasure>()).ToArray();
+            Measurement.BMeasure multi = Assert.Single(measures());
+            var tasks = new Collections.CustomTaskList();
+            Assert.True(multi.AddCustomTasks(tasks));
+            ((CustomTask)tasks[0]).OnClick(multi, EventArgs.Empty);
+            Assert.Equal(2, measures().Count(m => m.Type == Measurement.MeasureType.Single));
+            window.InvokeToolClickEvent("Undo");
+            Assert.Equal(3, measures().Length);
+            window.InvokeToolClickEvent("Undo");
+            Assert.Same(multi, Assert.Single(measures()));
+        });
+    }
 }
