@@ -347,10 +347,9 @@ namespace Torvolio.CyCore.V2D
 								
 								if (Math.Abs(lambda) < minLambda)
 								{
-									// In the tie case distance is set to the lambda value, not the
-									// perpendicular distance; later comparisons against distance
-									// use that value.
-									distance = lambda;
+									// In the tie case distance takes the perpendicular distance too;
+									// later comparisons against distance use that value.
+									distance = perDist;
 									minLambda = Math.Abs(lambda);
 									snapPoint.CopyValuesFrom(currPts[i]);
 								}
