@@ -415,7 +415,7 @@ namespace Torvolio.PlugIns.SolarPlants
 						if (currentField.Axes.Count == 0 || remainingHeight > 0)
 						{
 							double tempValue = remainingHeight > anchorOffset / 2 ? (topPos - anchorStartOffset)
-                                : (topPos - mountingData.MinExtensionHori);
+                                : (topPos - mountingData.MinExtensionVert);
 							bool usedOtherField = false;
 							double tempPos = tempValue;
 							// Reuses the last line of the linked field when it sits at or above
@@ -433,7 +433,7 @@ namespace Torvolio.PlugIns.SolarPlants
 									if (x + k > indexXend)
 										break;
 
-									if (plantProps.GridFieldHasModule(x + 1, y + 1))
+									if (plantProps.GridFieldHasModule(x + k, y + 1))
 									{
 										usedOtherField = true;
 										tempPos = tempAnchorPos + anchorOffset;
