@@ -376,7 +376,7 @@ namespace Torvolio.PlugIns.SolarPlants
 						if (field.Axes.Count == 0 || maxY_ > 0)
 						{
 							
-							double newY = maxY_ > maxDist / 2 ? pos2 - distY : pos2 - mountingData.MinExtensionHori;
+							double newY = maxY_ > maxDist / 2 ? pos2 - distY : pos2 - mountingData.MinExtensionVert;
 							bool addUp = false;
 							double newY_ = newY;
 							// The small negative tolerance treats the neighbouring rail as level
