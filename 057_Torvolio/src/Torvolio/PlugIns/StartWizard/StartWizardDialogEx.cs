@@ -145,7 +145,7 @@ namespace Torvolio.PlugIns.StartWizard
 
         private void ItemPicked(object sender, CarouselItemClickedEventArgs e)
         {
-            m_ToolTip.SetToolTip(carousel1, "test");
+            m_ToolTip.SetToolTip(carousel1, string.Empty);
             string filePath;
             dictProjectPath.TryGetValue(e.Index, out filePath);
             carousel1.ToolTipText = ResourceHelper.GetString("strLoadProject") + Path.GetFileNameWithoutExtension(filePath);
