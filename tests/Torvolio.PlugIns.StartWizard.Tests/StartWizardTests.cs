@@ -65,6 +65,34 @@ namespace Torvolio.PlugIns.StartWizard.Tests
         }
 
         /// <summary>
+        /// Two stories of 2.5 under a ridge at 8: the top story, at level 2.5, is raised up to the ridge, 5.5 high (it
+        /// was 8 high, measured from the ground story's level, and stood far above the ridge).
+        /// </summary>
+        [Fact]
+        public void TheTopStoryIsRaisedUpToTheRidge()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                NewPlanData plan = new NewPlanData();
+                plan.RoomType = RoomType.Rectangle;
+                plan.Height = 2.5;
+                NewStoryData stories = new NewStoryData();
+                stories.StoryData[0].Height = plan.Height;
+                stories.StoryData.Add(new StoryInfo("2", plan.Height));
+                NewRoofData roof = new NewRoofData();
+                roof.RoofType = RoofWizardType.Flat;
+                roof.RidgeHeight = 8;
+
+                StartWizard.InsertPlan(new Vector3(), plan.BuildOutline(true), plan, stories, roof, null);
+
+                BBuilding building = AECManager.GetEnvironment(Application.ActiveDocument).CurrentBuilding;
+                Assert.Equal(2, building.Stories.Count);
+                Assert.Equal(8 - 2.5, building.Stories[1].Height, 6);
+            });
+        }
+
+        /// <summary>
         /// Start > New project with the L-shape (left) of lengths 10, 4, 5 and 6 and walls 0.3 thick under the roof
         /// step's hipped roof: the ground floor's room and its floor slab have the inside outline's area, 9.4 x 3.4 +
         /// 5.4 x 5. (The roof's planes held over the whole outline: those of the inner corner's walls reached on under
