@@ -132,6 +132,38 @@ namespace Torvolio.PlugIns.StartWizard.Tests
         }
 
         /// <summary>
+        /// Start > New project with the pitch roof chosen on the roof step of a plain (no hall) building: the roof's
+        /// pitched side gets the normal pitch of 45 degrees (the field loaded the hall pitch, 15 degrees).
+        /// </summary>
+        [Fact]
+        public void APitchRoofGetsTheNormalPitch()
+        {
+            ProgramWindow.Run(window =>
+            {
+                while (Application.ActiveDocument != null)
+                    ProgramWindow.Answering("No", () => window.InvokeToolClickEvent("Close"));
+                ProgramWindow.Answering(form =>
+                {
+                    CyWizard wizard = form as CyWizard;
+                    if (wizard == null)
+                        return ProgramWindow.Confirm(form);
+                    List<Control> controls = ProgramWindow.AllControls(wizard).ToList();
+                    controls.OfType<CheckBox>().Where(c => c.Name == "chk3DView").ToList().ForEach(c => c.Checked = false);
+                    controls.OfType<RadioButton>().Where(c => c.Name == "optPitchRoof").ToList().ForEach(c => c.Checked = true);
+                    return wizard.btnNext;
+                }, () => window.InvokeToolClickEvent(ResourceHelper.GetGuid("PlugInMenuLoadProject").ToString()));
+
+                Assert.Equal(Tool.Result.Finish, ProgramWindow.Point(0, 0));
+                BEnvironment environment = AECManager.GetEnvironment(Application.ActiveDocument);
+                BaseRoofShape roof = (BaseRoofShape)Assert.Single(environment.GetObjects(ObjectSearchScope.GivenObject, environment.CurrentBuilding.Stories[1], typeof(BaseRoofShape), true));
+                List<RoofSection> sections = roof.FindChildren(typeof(BaseRoofSection), false).Cast<BaseRoofSection>().Select(s => (RoofSection)s.SectionProperties.Data).ToList();
+                // the other sides stand upright
+                RoofSection pitched = Assert.Single(sections, s => s.RoofCreases[0].Pitch < Math.PI / 2 - 1e-6);
+                Assert.Equal(Math.PI / 4, pitched.RoofCreases[0].Pitch, 6);
+            });
+        }
+
+        /// <summary>
         /// "Don't show again" ticked in the start dialog (Start > Select project) is what the settings read at the
         /// next start.
         /// </summary>
