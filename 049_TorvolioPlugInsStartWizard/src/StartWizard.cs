@@ -384,7 +384,7 @@ namespace Torvolio.PlugIns.StartWizard {
                 // paired with the image.
                 foreach (var ftd in IOManager.IORegistry[CyFileType.Project].LoadableFileTypes) {
                     foreach (string ext in ftd.Extensions) {
-                        pathProject = pathNamesJpg[i].Replace(Path.GetExtension(pathNamesJpg[i]), ext);
+                        pathProject = Path.ChangeExtension(pathNamesJpg[i], ext);
                         if (File.Exists(pathProject)) {
                             loadable = true;
                             break;
