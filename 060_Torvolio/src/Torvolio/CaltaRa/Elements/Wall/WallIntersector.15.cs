@@ -448,13 +448,13 @@ namespace Torvolio.CaltaRa.Elements.Wall
                             WallIntersector.addWallSegmentMatch(otherSegment2, wallSegment2, otherSegment2.p2);
                             return true;
                         }
-                        if (wall.TopViewEdgesIntersected[2].NearEqual(otherWall.TopViewEdgesIntersected[1], WallIntersector.dlz) && otherWall.TopViewEdgesIntersected[0].OnLineSegment(wall.TopViewEdgesIntersected[1], wall.TopViewEdgesIntersected[2], false, WallIntersector.dlz))
+                        if (wall.TopViewEdgesIntersected[2].NearEqual(otherWall.TopViewEdgesIntersected[1], WallIntersector.dlz) && otherWall.TopViewEdgesIntersected[2].OnLineSegment(wall.TopViewEdgesIntersected[1], wall.TopViewEdgesIntersected[2], false, WallIntersector.dlz))
                         {
                             otherWall.WallSides[1].Segments.Clear();
                             WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 1, true);
                             WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 2, true);
                             WallIntersector.addWallSegmentMatch(wallSegment, otherSegment, otherSegment.p1);
-                            WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 2, false);
+                            WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 2, true);
                             WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 0, false);
                             WallIntersector.addWallSegmentMatch(otherSegment2, wallSegment2, otherSegment2.p2);
                             return true;
@@ -596,7 +596,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 {
                     otherWall.WallSides[1].Segments.Clear();
                     WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 2, false);
-                    WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 0, true);
+                    WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 2, true);
                     WallIntersector.addWallSegmentMatch(wallSegment, otherSegment, wallSegment.p2);
                     WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 3, true);
                     WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 0, true);
