@@ -243,7 +243,7 @@ namespace Torvolio.CaltaRa.Elements
 
 		public override void Insert2DRep( ViewMan2D viewMan )
 		{
-			VisibilitySubType vst = viewMan.ViewVisibilities.ExcludedSubTypes.Find( types => types.BaseObjectType.BaseType == this.GetType() );
+			VisibilitySubType vst = viewMan.ViewVisibilities.ExcludedSubTypes.Find( types => types.BaseObjectType == this.GetType() );
 
 			if ( visualizationObject == null )
 			{
@@ -473,7 +473,7 @@ namespace Torvolio.CaltaRa.Elements
 				return;
 			}
 
-			if ( visualizationMaterials.Count > 2 )
+			if ( visualizationMaterials.Count > index + 2 )
 			{
 				visualizationMaterials.RemoveAt( index + 2 );
 			}
@@ -576,6 +576,12 @@ namespace Torvolio.CaltaRa.Elements
 			deleted = true;
 
 			base.Delete( createUndoEntry );
+		}
+
+		protected override void Dispose( bool disposing )
+		{
+			Application.DocManager.DocumentWritten -= new DocumentEventHandler( BaseGridArrayElement_DocumentWritten );
+			base.Dispose( disposing );
 		}
 
 		public override bool IsMutableBy( Modifications modification )
