@@ -365,7 +365,7 @@ namespace Torvolio.CaltaRa.Elements {
 				wallCenter.Translate(transformation.ExtractTranslate());
 				// The constraint runs along the plane normal from the center, so a vertical or
 				// resize drag only shifts the cut plane perpendicular to itself.
-				Vector3 boundaryEndPoint = wallCenter + (subtractionPlane.Normal * (subtractionPlane.D + 1));
+				Vector3 boundaryEndPoint = wallCenter + subtractionPlane.Normal;
 				Line3 boundaryLine = new Line3(wallCenter, boundaryEndPoint);
 				return new ToolConstraintLine(boundaryLine, true);
 			}
