@@ -154,6 +154,8 @@ namespace Torvolio.CaltaRa.Elements
             this.surfacePlane = new Plane(source.surfacePlane);
             this.parentGuids.AddRange(source.parentGuids);
             this.oldOffset = source.oldOffset;
+            this.oldTextureMatrix = source.oldTextureMatrix;
+            this.textureMatrixPoints = source.textureMatrixPoints != null ? (Vector3[])source.textureMatrixPoints.Clone() : null;
         }
 
         /// <summary>
@@ -441,6 +443,7 @@ namespace Torvolio.CaltaRa.Elements
             // ApplyOffset applied along the normal still in place.
             Vector3 vector2 = new Vector3(vector.x, vector.y, 0.0);
             bool flag = false;
+            bool contoursInLocalFrame = true;
             for (int i = 0; i < this.contours.Count; i++)
             {
                 this.contours[i].Transform(inverse);
@@ -524,6 +527,7 @@ namespace Torvolio.CaltaRa.Elements
                     {
                         ex2.Transform(this.transformation.Matrix);
                     }
+                    contoursInLocalFrame = false;
                     this.textureMatrixPoints[0] = this.Contours[0][0].GetPointMin(AxisType.X);
                     this.textureMatrixPoints[0].z = this.Contours[0][0].GetPointMin(AxisType.Z).z;
                     this.textureMatrixPoints[1] = new Vector3(this.Contours[0][0].GetPointMax(AxisType.X));
@@ -540,6 +544,7 @@ namespace Torvolio.CaltaRa.Elements
                     {
                         ex3.Transform(this.transformation.Matrix);
                     }
+                    contoursInLocalFrame = false;
                     this.textureMatrixPoints[0].Transform(this.transformation.Matrix);
                     this.textureMatrixPoints[1].Transform(this.transformation.Matrix);
                 }
@@ -550,6 +555,14 @@ namespace Torvolio.CaltaRa.Elements
             catch (Exception exception)
             {
                 Logging.Log(this, exception.Message);
+                if (contoursInLocalFrame)
+                {
+                    foreach (Poly3Ex ex4 in this.contours)
+                    {
+                        ex4.Translate(vector2);
+                        ex4.Transform(inverse.Inverse());
+                    }
+                }
             }
         }
 
@@ -779,7 +792,7 @@ namespace Torvolio.CaltaRa.Elements
                         poly2.Transform(matrix3);
                         // A hole is taken when any outline vertex lies inside it. When no vertex
                         // is inside, the hole is still taken if any of its own points falls inside
-                        // the outline. If neither holds, it is taken anyway after the last vertex.
+                        // the outline. If neither holds, it lies outside and is not taken.
                         for (int j = 0; j < this.Contours[0][0].PointCount; j++)
                         {
                             bool flag = false;
@@ -805,6 +818,7 @@ namespace Torvolio.CaltaRa.Elements
                                 {
                                     break;
                                 }
+                                break;
                             }
                             this.Contours[0].Contours.Add(poly2);
                             this.AddSurfaceContour(area.Props.Contours[i].RefGuid, previousContours);
@@ -1143,7 +1157,8 @@ namespace Torvolio.CaltaRa.Elements
         /// <summary>
         /// Rebuilds the holes with view updates switched off and the panel taken out of the views,
         /// then puts it back. The views are switched on again only if this call switched them off.
-        /// The solid is rebuilt only when some contour list has holes. Group members are skipped.
+        /// The solid is rebuilt when some contour list has holes or the number of contours changed.
+        /// Group members are skipped.
         /// </summary>
         private void OnUpdateOpenings(object sender, EventArgs e)
         {
@@ -1153,8 +1168,9 @@ namespace Torvolio.CaltaRa.Elements
                 try
                 {
                     this.objectDocument.ViewManRemove(this, false);
+                    int oldContourCount = this.Contours[0].ContourCount;
                     this.UpdateOpenings(false);
-                    bool flag2 = false;
+                    bool flag2 = this.Contours[0].ContourCount != oldContourCount;
                     foreach (Poly3Ex ex in this.Contours)
                     {
                         if (ex.ContourCount > 1)
