@@ -904,12 +904,14 @@ namespace Torvolio.CaltaRa.Elements
 				MemoryStream serializationStream = new MemoryStream(binaryReader.ReadBytes(num));
 				contour = (BaseRoofPanelContour)Torvolio.PrilaZo.Serialization.Util.DefaultFormatter.Deserialize(serializationStream);
 				serializationStream.Close();
-				//
-				fileChunk.Close();
 			}
 			catch (Exception exception)
 			{
 				Logging.Log(null, exception);
+			}
+			finally
+			{
+				fileChunk.Close();
 			}
 			return contour;
 		}
