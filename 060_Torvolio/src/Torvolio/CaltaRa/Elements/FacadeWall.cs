@@ -227,9 +227,8 @@ namespace Torvolio.CaltaRa.Elements
                 return FassadeElement.InsertionObject ?? this;
             }
             set {
-                // There is no null guard here, unlike the getter, so setting it requires a
-                // front-view child.
-                FassadeElement.InsertionObject = value;
+                if (FassadeElement != null)
+                    FassadeElement.InsertionObject = value;
             }
         }
 
