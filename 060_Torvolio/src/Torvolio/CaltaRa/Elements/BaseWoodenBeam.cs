@@ -120,10 +120,9 @@ namespace Torvolio.CaltaRa.Elements {
 			    InsertSolid2DRep(viewMan, new LineProperties(), BeamProps.Material.FillStyle);
 			}
 
-            // In section view a vertical line runs from the insertion point up to z = Height. Note
-            // that it uses the absolute height, not the position's z plus Height.
+            // In section view a vertical line runs from the insertion point up by Height.
             if (viewMan is ViewManSection) {
-                viewMan.InsertLineSegment(this, position, new Vector3(position.x, position.y, BeamProps.Height), LineProperties.Default,
+                viewMan.InsertLineSegment(this, position, new Vector3(position.x, position.y, position.z + BeamProps.Height), LineProperties.Default,
                     V2DObjectBehaviorFlags.Default);
                 InsertSolid2DRep(viewMan, new LineProperties(), HatchFillProperties.Empty);
             }
@@ -342,11 +341,11 @@ namespace Torvolio.CaltaRa.Elements {
                         solid.Translate(-0.5 * beamProp.Height, -0.5 * beamProp.Depth, 0);
                         }
                     break;
-                // Studs stand upright, with Height along z. The material solid uses |Height| so a
-                // negative height still builds a box, but the hull uses the signed value.
+                // Studs stand upright, with Height along z. The material solid and the hull both
+                // use |Height|, so a negative height still builds matching boxes.
                 case TimberFramePartType.Stud:
                     if (hull) {
-                        solid.Box(new Vector3(beamProp.Width, beamProp.Depth, beamProp.Height));
+                        solid.Box(new Vector3(beamProp.Width, beamProp.Depth, beamProp.Height.Abs()));
                         solid.Translate(-0.5 * beamProp.Width, -0.5 * beamProp.Depth, 0);
                         }
                     else {
