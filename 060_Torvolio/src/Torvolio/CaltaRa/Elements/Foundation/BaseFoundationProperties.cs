@@ -111,6 +111,17 @@ namespace Torvolio.CaltaRa.Elements.Foundation
             {
                 // OK; for upwards compatiblity
             }
+
+            if (linePropertiesBPoly == null)
+            {
+                linePropertiesBPoly = new LineProperties(LineProperties.Default);
+                linePropertiesBPoly.PenStyle = PenStyle.Dotted;
+            }
+            if (texTransform == null)
+            {
+                texTransform = new Transform3D();
+                this.visuMatList.Add(this.texTransform);
+            }
         }
 
         public override void CopyValuesTo(CyDialogData destination)
@@ -155,10 +166,9 @@ namespace Torvolio.CaltaRa.Elements.Foundation
             CyConfigCategory config = eventArgs.ConfigCategory;
             if (config != null)
             {
-                // These defaults match the constructor for a non-base-plate type: level 0 and
-                // thickness 0.8.
+                // These defaults match the constructor: level 0 and the thickness of this type.
                 this.level = config.GetValue("Level", 0.0);
-                this.thickness = config.GetValue("Thickness", 0.8);
+                this.thickness = config.GetValue("Thickness", foundationType == FoundationType.BasePlate ? BASEPLATE_THICKNESS : FOUNDATION_THICKNESS);
                 this.texTransform.Matrix = config.GetValue<Matrix4>("TexTransform", Matrix4.identityMatrix);
                 this.useMaterialFillProps = config.GetValue<bool>("UseMaterialFillProps", false);
                 this.linePropertiesBPoly.ReadDefaults(eventArgs);
