@@ -493,6 +493,8 @@ namespace Torvolio.CaltaRa.Elements.Grids
 				throw new BaseArgumentException("Parameter has not type 'SurfaceProperties'.", "destination");
 			}
 			base.CopyValuesTo(destination);
+			((CyDialogData)this.elementLineProps).CopyValuesTo((CyDialogData)baseGridProperties.elementLineProps);
+			((CyDialogData)this.elementFillProps).CopyValuesTo((CyDialogData)baseGridProperties.elementFillProps);
 			this.CopyGridValuesTo(baseGridProperties);
 		}
 
@@ -1679,7 +1681,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
 								GridField gridField2 = this.AddField((missingWidth <= this.ElementWidthTotal) ? missingWidth : this.ElementWidthTotal, baseGridRowElement3.Props.Height, fieldCenter, baseGridRowElement3.Fields.Index, baseGridRowElement3.Fields.GridFields.Count);
 								baseGridRowElement3.Fields.GridFields.Add(gridField2);
 								gridField2.GrossWidth = ((BaseGridProperties)baseGridElement.Props).ElementWidth;
-								double step = (missingWidth > this.elementWidth) ? this.elementWidth : missingWidth;
+								double step = (missingWidth > this.ElementWidthTotal) ? this.ElementWidthTotal : missingWidth;
 								missingWidth -= step;
 							}
 						}
@@ -1746,7 +1748,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
 										GridField gridField4 = this.AddField((missingWidth <= this.ElementWidthTotal) ? missingWidth : this.ElementWidthTotal, baseGridRowElement4.Props.Height, fieldCenter2, baseGridRowElement4.Fields.Index, baseGridRowElement4.Fields.GridFields.Count);
 										baseGridRowElement4.Fields.GridFields.Add(gridField4);
 										gridField4.GrossWidth = ((BaseGridProperties)baseGridElement.Props).ElementWidth;
-										double step = (missingWidth > this.elementWidth) ? this.elementWidth : missingWidth;
+										double step = (missingWidth > this.ElementWidthTotal) ? this.ElementWidthTotal : missingWidth;
 										missingWidth -= step;
 									}
 								}
@@ -1825,7 +1827,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
 				double width = gridRowBase.GridFields[i].Width;
 				fieldCenter.x = leftX + width / 2.0;
 				leftX += width;
-				GridField gridField = this.AddField(width, baseGridRowElement.Props.Height, fieldCenter, gridRowBase.Index, i);
+				GridField gridField = this.AddField(width, baseGridRowElement.Props.Height, fieldCenter, baseGridRowElement.Fields.Index, i);
 				gridField.Height = height;
 				baseGridRowElement.Fields.GridFields.Add(gridField);
 			}
@@ -1900,7 +1902,10 @@ namespace Torvolio.CaltaRa.Elements.Grids
 							}
 						}
 						int srcY = (int)System.Math.Round(offsetY * (double)scale);
-						Graphics.FromImage(gridField.FieldTexture).DrawImage(bitmap, new Rectangle(0, 0, width, height), new Rectangle(srcX, srcY, width, height), GraphicsUnit.Pixel);
+						using (Graphics graphics = Graphics.FromImage(gridField.FieldTexture))
+						{
+							graphics.DrawImage(bitmap, new Rectangle(0, 0, width, height), new Rectangle(srcX, srcY, width, height), GraphicsUnit.Pixel);
+						}
 					}
 				}
 			}
