@@ -294,6 +294,24 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 					if (!(casement.Filling is Torvolio.CaltaRa.Elements.OpeningConstruction.FillingSolid))
 					{
 						casement.Filling = new Torvolio.CaltaRa.Elements.OpeningConstruction.FillingSolid(casement);
+						// The controls show the new filling's depth and materials.
+						this.updatingContent = true;
+						try
+						{
+							this.numDepth.Value = casement.Filling.Depth;
+							if (cboMatInside.Enabled && cboMatInside.Items.Count > 0)
+							{
+								cboMatInside.SelectedIndex = casement.Filling.MaterialIndexInside;
+							}
+							if (cboMatOutside.Enabled && cboMatOutside.Items.Count > 0)
+							{
+								cboMatOutside.SelectedIndex = casement.Filling.MaterialIndexOutside;
+							}
+						}
+						finally
+						{
+							this.updatingContent = false;
+						}
 					}
 					break;
 			}
