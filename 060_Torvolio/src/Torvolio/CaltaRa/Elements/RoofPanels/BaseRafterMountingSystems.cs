@@ -209,6 +209,10 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
                     var anchorPositions = GetRafterPositions(
                         xMin, xMin + panelProps.Width + plantProps.DistanceX, mountingData.MaxExtensionHori, out rafterDistanceMin);
 
+                    // Without a rafter distance the ratio never grows; such a field gets no profiles.
+                    if (rafterDistanceMin < 1E-05)
+                        continue;
+
                     int countAnchorPerModule = 1;
                     // Increase the anchors per module until the covered span, as a fraction of
                     // panel width, reaches the requested ratio. For example, with a rafter
@@ -243,7 +247,7 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
 
                     double yMax = plantProps.GetGridFieldCenter(panelProps, ix, iy).y + panelProps.Height / 2;
 
-                    if (anchorPositions.Count >= countAnchorPerModule)
+                    if (anchorPositions.Count > countAnchorPerModule)
                     {
                         #region Standard module profile
 
@@ -252,7 +256,7 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
 
                         // With more than two candidates, a rafter left of the module edge is
                         // skipped, and the profile starts at the next rafter.
-                        if (anchorPositions.Count > 2 && anchorPositions[xOffset] < xMin)
+                        if (anchorPositions.Count > 2 && anchorPositions.Count > countAnchorPerModule + 1 && anchorPositions[xOffset] < xMin)
                             firstAnchorPos = anchorPositions[++xOffset];
 
                         xMin = firstAnchorPos - dx;
@@ -478,7 +482,7 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
                     {
                         foreach (var axis in currentField.Axes)
                         {
-                            currentField.IsVirtual = FindInvalidAxis(axis, ix, iy, false);
+                            currentField.IsVirtual |= FindInvalidAxis(axis, ix, iy, false);
                         }
                     }
                 }
@@ -641,6 +645,7 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
                         }
                     }
                     mountingResult.AnchorPositions.Add(new Vector3(axis.p1.x, axis.p2.y - offset, zAnchor));
+                    anchorPositionsY.Add(mountingResult.AnchorPositions[mountingResult.AnchorPositions.Count-1].y);
                 }
                 else
                 {
@@ -1034,7 +1039,7 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
                                 mountingResult.EndClampPositions.Add(new Vector3(axis.p1.x, minY, z, -Math.PI/2));
                         }
                             
-                        if(iy == plantProps.CountY - 1 || !plantProps.GridFieldHasModule(ix, iy + 1))
+                        if(plantProps.GridFieldHasModule(ix, iy) && (iy == plantProps.CountY - 1 || !plantProps.GridFieldHasModule(ix, iy + 1)))
                             mountingResult.EndClampPositions.Add(new Vector3(axis.p1.x, maxY, z, Math.PI/2));
                     }
                 }
