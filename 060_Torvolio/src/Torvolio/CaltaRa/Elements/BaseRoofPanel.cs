@@ -841,7 +841,7 @@ namespace Torvolio.CaltaRa.Elements
 				return 0.0;
 			//
 			if (normal.NearEqual(Vector3.unitZ) || normal.NearEqual(Vector3.negativeUnitZ))
-				return Math.PI / 2;
+				return 0.0;
 			//
 			var a = new Vector3(normal.x, normal.y, 0);
 			return normal.GetAngleTo(a) - Math.PI / 2;
