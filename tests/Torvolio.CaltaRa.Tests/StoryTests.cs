@@ -1,3 +1,6 @@
+using System;
+using System.Reflection;
+using System.Runtime.Serialization;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyMath;
 using Torvolio.Tests;
@@ -52,6 +55,26 @@ namespace Torvolio.CaltaRa.Tests
                 story.Height = 2.8;
                 Assert.Equal(expected, story.LevelAtPos(new Vector2(1, 1), type, relative), 9);
             });
+        }
+
+        /// <summary>Wind load data stored without its zone (an older file) keeps the default zone and still reads
+        /// the terrain category and building height stored beside it.</summary>
+        [Fact]
+        public void WindLoadDataWithoutAZoneReadsTheRest()
+        {
+            var stored = new BaseWindLoadData { WindLoadZone = BaseWindLoadData.WindZone.WZ_3, WindLoadCategories = 4, BuildingHeight = 25 };
+            var context = new StreamingContext(StreamingContextStates.File);
+            var full = new SerializationInfo(typeof(BaseWindLoadData), new FormatterConverter());
+            stored.GetObjectData(full, context);
+            var info = new SerializationInfo(typeof(BaseWindLoadData), new FormatterConverter());
+            foreach (SerializationEntry entry in full)
+                if (entry.Name != "WindLoadZone")
+                    info.AddValue(entry.Name, entry.Value, entry.ObjectType);
+            var read = (BaseWindLoadData)Activator.CreateInstance(typeof(BaseWindLoadData), BindingFlags.NonPublic | BindingFlags.Instance,
+                null, new object[] { info, context }, null);
+            Assert.Equal(BaseWindLoadData.WindZone.WZ_1, read.WindLoadZone);
+            Assert.Equal(4, read.WindLoadCategories);
+            Assert.Equal(25, read.BuildingHeight);
         }
     }
 }
