@@ -6,7 +6,9 @@ using Torvolio.CaltaRa.Materials;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyMath;
+using Torvolio.CyGUI.Base;
 using Torvolio.CyMath.Geo2D;
+using Torvolio.PrilaZo.Configuration;
 using Torvolio.Tests;
 using Xunit;
 
@@ -91,6 +93,16 @@ namespace Torvolio.CaltaRa.Tests
                 Assert.Equal(15 * thickness, slab.GetVolume(), 6);
                 Assert.Equal(15, slab.GetArea(), 6);
             });
+        }
+
+        /// <summary>Defaults without a stored thickness (none saved yet) leave a base plate at its own 0.4.</summary>
+        [Fact]
+        public void ABasePlateReadsItsOwnThicknessWhenNoneIsStored()
+        {
+            Model.Start();
+            var plate = new BaseFoundationProperties(FoundationType.BasePlate, true);
+            plate.ReadDefaults(new CyDialogDefaultsEventArgs { ConfigCategory = new CyConfigCategory("Empty") });
+            Assert.Equal(0.4, plate.Thickness, 9);
         }
     }
 }
