@@ -172,15 +172,18 @@ namespace Torvolio.CaltaRa.Elements
 	    
 	 }
 
-	    Document.ViewManRemove(parentElement, true);
-	 parentElement.CreateVisualizationObject();
-	 if (IsSelected)
+	 if (parentElement != null)
 	 {
-	    // Setting the selection again after the parent visualization is rebuilt refreshes the
-	    // selection state on the new nodes.
-	    IsSelected = IsSelected;
+	    Document.ViewManRemove(parentElement, true);
+	    parentElement.CreateVisualizationObject();
+	    if (IsSelected)
+	    {
+	       // Setting the selection again after the parent visualization is rebuilt refreshes the
+	       // selection state on the new nodes.
+	       IsSelected = IsSelected;
+	    }
+	    Document.ViewManInsert(parentElement, true);
 	 }
-        Document.ViewManInsert(parentElement, true);
 	 // The resize option is reset after each apply, so the next height change resizes after this
 	 // row again.
 	 Props.ResizeOptions = GridResizeOptions.ResizeAfter;
