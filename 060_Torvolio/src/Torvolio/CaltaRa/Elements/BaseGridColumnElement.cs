@@ -233,12 +233,11 @@ namespace Torvolio.CaltaRa.Elements {
         #region Deserialization Finished
 
         public override void OnDeserializationFinished() {
-            if (visualizationMaterials.Count == 0) {
-                return;
-            }
             // The stored marker material in slot 0 is replaced with the current shared one. An
-            // empty list skips this step and the base call too.
-            visualizationMaterials.RemoveAt(0);
+            // empty list gets the marker material added.
+            if (visualizationMaterials.Count > 0) {
+                visualizationMaterials.RemoveAt(0);
+            }
             visualizationMaterials.Insert(0, AECManager.ColumnMarkerMaterial.VisuMaterial);
             base.OnDeserializationFinished();
         }
