@@ -1,8 +1,8 @@
 using System;
 using System.Drawing;
 using System.IO;
-using System.Runtime.InteropServices;
 using Win32Api=Brivelin.PrilaZo.Win32.Shell32Api;
+using User32Api=Brivelin.PrilaZo.Win32.User32Api;
 using IconUtils=Brivelin.PrilaZo.Drawing.IconUtils;
 
 namespace Brivelin.PlugIns.Converter
@@ -71,9 +71,6 @@ namespace Brivelin.PlugIns.Converter
 				throw new Exception("Could not access Shell32.dll!");
 			}
 		}
-		[DllImport("user32.dll")]
-		private static extern bool DestroyIcon(IntPtr hIcon);
-
 		private static Image ToCachedImage(Icon icon)
 		{
 			Image bmp = IconUtils.IconToAlphaBitmap(icon);
@@ -86,7 +83,7 @@ namespace Brivelin.PlugIns.Converter
 				bmp.Dispose();
 				if (icon != null)
 				{
-					DestroyIcon(icon.Handle);
+					User32Api.DestroyIcon(icon.Handle);
 					icon.Dispose();
 				}
 			}
