@@ -835,8 +835,8 @@ namespace Brivelin.CyAEC.Elements.RoofPanels
             Vector2 offset = useOffset ? new Vector2(_offset) : new Vector2();
             // Rejects points outside the whole grid before the per-field search. Points on a
             // shared boundary are assigned to the lower index.
-            if (posX + offset.x < -0.5 * plantWidth || posX + offset.x > 0.5 * plantWidth ||
-                posY + offset.y < -0.5 * plantHeight || posY + offset.y > 0.5 * plantHeight)
+            if (posX - offset.x < -0.5 * plantWidth || posX - offset.x > 0.5 * plantWidth ||
+                posY - offset.y < -0.5 * plantHeight || posY - offset.y > 0.5 * plantHeight)
             {
                 return false;
             }
@@ -1028,9 +1028,9 @@ namespace Brivelin.CyAEC.Elements.RoofPanels
                                 }
                             }
 
-                            if (rafterAxesLocal.Count > 0 && localMinX < rafterAxesLocal[0].p1.x && Util.Abs(axesStart - rafterAxesLocal[0].p1.x) > 0.00001 && solarPlant.PlantProps.MaxModules)
+                            if (rafterAxesLocal.Count > _firstRafterIndex && localMinX < rafterAxesLocal[_firstRafterIndex].p1.x && Util.Abs(axesStart - rafterAxesLocal[_firstRafterIndex].p1.x) > 0.00001 && solarPlant.PlantProps.MaxModules)
                             {
-                                double bla = rafterAxesLocal[0].p1.x - solarPlant.PlantProps.MountingData.MaxExtensionHori;
+                                double bla = rafterAxesLocal[_firstRafterIndex].p1.x - solarPlant.PlantProps.MountingData.MaxExtensionHori;
                                 optOffsetY = Math.Abs(localMinX - bla);
                             }
                         }
@@ -1100,7 +1100,7 @@ namespace Brivelin.CyAEC.Elements.RoofPanels
                             {
                                 // For right start edges, the same overhang rule applies from the
                                 // rightmost face point to the last rafter, moving left.
-                                double diff = plantAreaLocal2.GetPointMax(AxisType.Y).x - rafterAxesLocal[rafterAxesLocal.Count - 1].p1.x;
+                                double diff = plantAreaLocal2.GetPointMax(AxisType.X).x - rafterAxesLocal[rafterAxesLocal.Count - 1].p1.x;
                                 if (diff > _mountingData.MaxExtensionHori)
                                 {
                                     _offset.x -= diff - _mountingData.MaxExtensionHori;
@@ -1158,8 +1158,8 @@ namespace Brivelin.CyAEC.Elements.RoofPanels
 
                 Poly2 rect2 = Poly2.CreateShapeRectangular(areaWidth, areaHeight);
 
-                // Holes are only replaced when excluded fields exist. Otherwise the previous
-                // _mountingHoles stay as they are.
+                // Holes are only set when excluded fields exist. Otherwise _mountingHoles is
+                // cleared.
                 if (elementHoles != null && elementHoles.Count > 0)
                 {
                     _mountingAreas = new Poly2List(1) { rect2 };
@@ -1169,6 +1169,7 @@ namespace Brivelin.CyAEC.Elements.RoofPanels
                 {
                     _mountingAreas = new Poly2List(1);
                     _mountingAreas.Add(rect2);
+                    _mountingHoles = null;
                 }
             }
             catch (Exception ex)
