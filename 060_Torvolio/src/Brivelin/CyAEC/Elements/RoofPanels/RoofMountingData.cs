@@ -203,10 +203,10 @@ namespace Brivelin.CyAEC.Elements.RoofPanels
 				_customParams = null;
 				// The default hook rotation is a quarter turn about the z-axis.
 				_roofHookRotation = Math.PI / 2;
-				// Only the local copy gets the WithProfiles flag, and it is never written back to
-				// _mountingFlags. So the default set keeps exactly defaultMountingFlags.
+				// The default set uses defaultMountingFlags plus the WithProfiles flag.
 				int mountingFlags = (int) _mountingFlags;
 				FlagSet.SetFlag(ref mountingFlags, (int) SolarMountingFlags.WithProfiles);
+				_mountingFlags = (SolarMountingFlags) mountingFlags;
 			}
 		}
 
@@ -1098,13 +1098,13 @@ namespace Brivelin.CyAEC.Elements.RoofPanels
 				_profileGemini = null;
 
 			// Sizes are reset so that a missing file leaves zero height and width, not stale
-			// values. _profileWidthHLower is not reset here, so it keeps its old value when the
-			// lower profile disappears.
+			// values.
 			_profileHeightH = 0;
 			_profileHeightHLower = 0;
 			_profileHeightV = 0;
 
 			_profileWidthH = 0;
+			_profileWidthHLower = 0;
 			_profileWidthV = 0;
 			if (_profileHebel != null)
 			{
@@ -1243,12 +1243,16 @@ namespace Brivelin.CyAEC.Elements.RoofPanels
 		/// <summary>	Combines the hash codes of identifier, name and file names. </summary>
 		public override int GetHashCode()
 		{
-			// Each string's own hash is case sensitive, while Equals ignores case. Any null name
-			// makes this call throw.
-			return Identifier.GetHashCode() ^ _name.GetHashCode() ^ _profileNameH.GetHashCode() ^
-			       _profileNameV.GetHashCode() ^ _endClampNameH.GetHashCode() ^ _midClampNameH.GetHashCode() ^
-			       _edgeClampNameH.GetHashCode() ^ _roofHookName.GetHashCode() ^ _shimName.GetHashCode() ^
-			       _shimName.GetHashCode() ^ _profileNameHLower.GetHashCode();
+			// Each string's hash ignores case, like Equals. A null name contributes zero.
+			return HashOf(Identifier) ^ HashOf(_name) ^ HashOf(_profileNameH) ^
+			       HashOf(_profileNameV) ^ HashOf(_endClampNameH) ^ HashOf(_midClampNameH) ^
+			       HashOf(_edgeClampNameH) ^ HashOf(_roofHookName) ^ HashOf(_shimName) ^
+			       HashOf(_shimName) ^ HashOf(_profileNameHLower);
+		}
+
+		private static int HashOf(string value)
+		{
+			return value == null ? 0 : StringComparer.OrdinalIgnoreCase.GetHashCode(value);
 		}
 
 		#endregion
@@ -1297,10 +1301,8 @@ namespace Brivelin.CyAEC.Elements.RoofPanels
 		#region Implementation
 
 		/// <summary>
-		/// Profile offsets and the shim offset are copied by reference, so source and destination
-		/// share those Vector3 instances. The clamp and hook offsets go through the property
-		/// setters, which copy values into the destination's own vectors. Profile data objects are
-		/// not copied.
+		/// All offsets go through the property setters, which copy values into the destination's
+		/// own vectors. Profile data objects are not copied.
 		/// </summary>
 		private void CopyValues(RoofMountingData dest)
 		{
@@ -1316,13 +1318,13 @@ namespace Brivelin.CyAEC.Elements.RoofPanels
 			dest._edgeClampNameH = _edgeClampNameH;
 			dest._roofHookName = _roofHookName;
 			dest._shimName = _shimName;
-			dest._profileOffsetH = _profileOffsetH;
-			dest._profileOffsetV = _profileOffsetV;
+			dest.ProfileOffsetH = _profileOffsetH;
+			dest.ProfileOffsetV = _profileOffsetV;
 			dest.EndClampOffset = _endClampOffset;
 			dest.MidClampOffset = _midClampOffset;
 			dest.RailClampOffset = _edgeClampOffset;
 			dest.RoofHookOffset = _roofHookOffset;
-			dest._shimOffset = _shimOffset;
+			dest.ShimOffset = _shimOffset;
 			dest._distanceRatioHori = _distanceRatioHori;
 			dest._distancVert = _distancVert;
 			dest._minExtensionHori = _minExtensionHori;
