@@ -183,8 +183,8 @@ namespace Brivelin.CyAEC.Elements.RoofPanels
             set
             {
                 // The setter takes ownership of the new image and disposes the old one. Assigning
-                // the same instance again disposes the image it then keeps.
-                if (_icon != null)
+                // the same instance again keeps it undisposed.
+                if (_icon != null && !ReferenceEquals( _icon, value ))
                     _icon.Dispose();
                 
                 _icon = value;
@@ -196,7 +196,7 @@ namespace Brivelin.CyAEC.Elements.RoofPanels
             get => _image;
             set
             {
-                if (_image != null)
+                if (_image != null && !ReferenceEquals( _image, value ))
                     _image.Dispose();
                 
                 _image = value;
@@ -270,9 +270,10 @@ namespace Brivelin.CyAEC.Elements.RoofPanels
 
         public override int GetHashCode()
         {
-            // This hash is case-sensitive while Equals ignores case, so profiles differing only in
-            // case compare equal but may hash differently. A null name throws here.
-            return Identifier.GetHashCode() ^ _name.GetHashCode();
+            // This hash ignores case like Equals, so profiles differing only in case hash alike.
+            // A null name hashes as 0.
+            return StringComparer.CurrentCultureIgnoreCase.GetHashCode( Identifier ) ^
+                   ( _name is null ? 0 : StringComparer.CurrentCultureIgnoreCase.GetHashCode( _name ) );
         }
 
         #endregion //Public Methods
