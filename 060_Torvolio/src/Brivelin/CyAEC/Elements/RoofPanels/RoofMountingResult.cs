@@ -1177,8 +1177,8 @@ namespace Brivelin.CyAEC.Elements.RoofPanels
                 else if (currentAxis != null)
                 {
                     // x is the left edge of the current field, one gap past the previous module,
-                    // so the run ends including that gap.
-                    currentAxis.p2.x = x;
+                    // so the run ends one gap before it, at the previous module's right edge.
+                    currentAxis.p2.x = x - plantProps.DistanceX;
 
                     if (axisPositions == null)
                         axisPositions = new Line3List();
@@ -1252,7 +1252,7 @@ namespace Brivelin.CyAEC.Elements.RoofPanels
                 for (int i = 0; i < pos.Count; ++i)
                 {
                     // The first and last anchors give the overhang to whichever end is nearer.
-                    // Each interior anchor gives the span to the next anchor. For example, length
+                    // Each anchor but the last gives the span to the next anchor. For example, length
                     // 4 with anchors at 0.1, 0.5 and 0.9 gives overhang 0.4 and span 1.6. A single
                     // anchor gives an overhang only.
                     if (i == 0 || i >= pos.Count - 1)
@@ -1265,7 +1265,7 @@ namespace Brivelin.CyAEC.Elements.RoofPanels
                         maxOverhang = Util.Max(
                             maxOverhang, ov);
                     }
-                    else
+                    if (i < pos.Count - 1)
                     {
                         double span = (pos[i + 1] - pos[i]) * axisLength;
                         maxSpan = Util.Max(maxSpan, span);
@@ -1346,7 +1346,7 @@ namespace Brivelin.CyAEC.Elements.RoofPanels
                         maxOverhang = Util.Max(
                             maxOverhang, ov);
                     }
-                    else
+                    if (i < pos.Count - 1)
                     {
                         double span = (pos[i + 1] - pos[i]) * axisLength;
                         maxSpan = Util.Max(maxSpan, span);
