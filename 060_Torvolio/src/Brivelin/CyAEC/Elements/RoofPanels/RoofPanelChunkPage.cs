@@ -145,8 +145,9 @@ namespace Brivelin.CyAEC.Elements.RoofPanels
                 // Inserts before the selected point; with no selection or a stale index the point
                 // goes to the end.
                 int idx = _contourPointList.SelectedIndex;
-                // This dereferences _panelPolygon without a null check, so it relies on a polygon
-                // having been read or derived already.
+                // A missing polygon is created here, so the first point can be added.
+                if (_panelPolygon == null)
+                    _panelPolygon = new Poly2();
                 if (idx >= 0 && idx < _panelPolygon.PointCount)
                     _panelPolygon.Points.Insert(idx, newPoint);
                 else
