@@ -69,13 +69,14 @@ namespace Brivelin.CyAEC.Elements.RoofPanels
             lineProps = (LineProperties) info.GetValue("lineProps", typeof(LineProperties));
 
             // Streams up to version 10 stored a plain FillProperties, which is wrapped in a hatch
-            // fill here. Since CLASS_VERSION is 10, this class's own writes also take the else
-            // branch.
-            if (DataVersion > 10)
-                fillProps = (HatchFillProperties) info.GetValue("fillProps", typeof(HatchFillProperties));
+            // fill here. This class's own writes are stamped 10 but hold a hatch fill, which is
+            // used as it is.
+            object fillValue = info.GetValue("fillProps", typeof(object));
+            if (DataVersion > 10 || fillValue is HatchFillProperties)
+                fillProps = (HatchFillProperties) fillValue;
             else
             {
-                fillProps = new HatchFillProperties((FillProperties) info.GetValue("fillProps", typeof(FillProperties)));
+                fillProps = new HatchFillProperties((FillProperties) fillValue);
             }
         }
         #endregion
@@ -156,8 +157,8 @@ namespace Brivelin.CyAEC.Elements.RoofPanels
 
             base.GetObjectData(info, context);
             info.AddValue("lineProps", lineProps);
-            // Writes the hatch fill object itself under "fillProps". On read, a stream stamped 10
-            // is taken as a plain fill.
+            // Writes the hatch fill object itself under "fillProps". On read, it is recognised by
+            // its type.
             info.AddValue("fillProps", fillProps);
         }
 
