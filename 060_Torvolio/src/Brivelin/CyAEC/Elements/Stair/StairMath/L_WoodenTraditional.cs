@@ -27,11 +27,11 @@ namespace Brivelin.CyAEC.Elements.Stair.StairMath
         /// <returns></returns>
         public override SolidCollList CreateSolids()
         {
+            SolidCollList solids = new SolidCollList();
             try
             {
                 base.CreateSolids();
 
-                SolidCollList solids = new SolidCollList();
 
                 #region Create Stair (AEC-Elements)
                 CurveBaseEleCollection curve_list = this.CurveWalkingLine.Elements;
@@ -102,9 +102,9 @@ namespace Brivelin.CyAEC.Elements.Stair.StairMath
             }
             catch (Exception ex)
             {
-                // Only the stack trace is logged; callers receive null instead of a partial list.
-                Logging.Log(this, ex.StackTrace, LoggingType.Error);
-                return null;
+                // The full exception is logged; callers receive the solids built so far.
+                Logging.Log(this, ex.ToString(), LoggingType.Error);
+                return solids;
             }
         }
     }
