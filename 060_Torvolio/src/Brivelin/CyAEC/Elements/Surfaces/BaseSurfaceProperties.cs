@@ -70,9 +70,14 @@ namespace Brivelin.CyAEC.Elements.Surfaces
         public BaseSurfaceProperties(Type type, int subType, String material, Boolean ignoreMaterials = false) : base(type, subType)
 		{
 			defaultMaterial = material;
+            this.ignoreMaterials = ignoreMaterials;
             if (ignoreMaterials == false)
             {
                 CreateDefaultMaterials();
+            }
+            else
+            {
+                transformList.Add(this.texTransform);
             }
 			// A default thickness of 0.01 with zero width and height.
 			dimensions = new Vector3(0, 0, 0.01);
@@ -90,6 +95,7 @@ namespace Brivelin.CyAEC.Elements.Surfaces
         {
             // Copy may only use texTransform and lineProperties after the field initializers have
             // created them.
+            defaultMaterial = source.defaultMaterial;
             source.Copy(this);
             transformList.Add(this.texTransform);
         }
@@ -308,10 +314,9 @@ namespace Brivelin.CyAEC.Elements.Surfaces
             {
                 materials.DisposeVisuMaterials();
 				materials.Clear();
-                // The transform list is cleared only when materials existed; otherwise an earlier
-                // transform may stay in the list alongside the new one.
-                transformList.Clear();
 			}
+            // The transform list is always cleared so the new transform is its only entry.
+            transformList.Clear();
 			AECMaterial mat = AECManager.MaterialDatabase.CreateMaterial(defaultMaterial, false, true);
 		    // The new transform replaces the old one, so any transform reference held elsewhere no
 		    // longer follows this instance.
