@@ -383,11 +383,12 @@ namespace Brivelin.CyAEC.Elements.TimberConstruction
     /// <summary>
     /// Top plate clip instruction
     /// </summary>
+    [Serializable]
     public class TopPlateClipInstruction
     {
         /// <summary>
         /// Instruction for clipping a beam at a top plate: an index, the side of a vector, and
-        /// whether the beam is the higher one. It is not marked serializable, yet it is stored in
+        /// whether the beam is the higher one. It is marked serializable, as it is stored in
         /// GetObjectData.
         /// </summary>
         public TopPlateClipInstruction(int index, VectorSide vectorSide, bool isHigher)
