@@ -125,7 +125,8 @@ namespace Brivelin.CyAEC.Elements.Wall.FacadeGrid
 			// the reference wall as belonging.
 			GetWallsInPlane(wallsInPlane, doc, polys[0].GetPolygonPlane(), typeof(FacadeWall), true, facadeWall);
 
-			facadeItems.Add(wallsInPlane);
+			if (wallsInPlane.Count > 0)
+				facadeItems.Add(wallsInPlane);
 		}
 
 		private static void BuildGridElement(Poly3ExList contours, List<WallSideData> facadeItems, Document doc, bool onlyCreated)
