@@ -251,7 +251,7 @@ namespace Brivelin.CyAEC.Elements.Wall.FacadeGrid
                     }
                     // Hides the child at index 0, or at Rows*Columns when a textured facade is
                     // shown, so only the field nodes display.
-                    if (visualizationObject.ChildCount > ((!string.IsNullOrEmpty(this.FacadeProps.Texture) && File.Exists(this.FacadeProps.Texture)) ? (this.Rows.Count * this.Columns.Count - 1) : 0))
+                    if (visualizationObject.ChildCount > ((!string.IsNullOrEmpty(this.FacadeProps.Texture) && File.Exists(this.FacadeProps.Texture)) ? (this.Rows.Count * this.Columns.Count) : 0))
                     {
                         visualizationObject.GetChild((!string.IsNullOrEmpty(this.FacadeProps.Texture) && File.Exists(this.FacadeProps.Texture)) ? (this.Rows.Count * this.Columns.Count) : 0).Visible = false;
                     }
