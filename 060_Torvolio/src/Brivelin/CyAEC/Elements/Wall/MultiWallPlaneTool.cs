@@ -130,15 +130,14 @@ namespace Brivelin.CyAEC.Elements.Wall
             polyList = FacadeManager.CreateWallsInPlanePolys(selectedWalls, 0);
             List<Guid> relevantWallsGuids = new List<Guid>();
 
-            // Wall GUIDs are only kept when the combined outline has area; otherwise the result
-            // holds no walls.
+            // Wall GUIDs are only kept when the combined outline has area; otherwise no result
+            // is made.
             if (polyList.Area > 0)
             {
                 relevantWallsGuids.AddRange(selectedWalls.Select(b => b.Wall.ObjectGuid));
             }
-            // A result object is always made here, so callers treat this as success even when it
-            // is empty.
-            ResultingObject = new ResultingWallData(polyList, relevantWallsGuids);
+            // A result object is only made when walls were found, so callers keep waiting otherwise.
+            ResultingObject = polyList.Area > 0 ? new ResultingWallData(polyList, relevantWallsGuids) : null;
             // Runs after the result is built because it empties the list the GUIDs were read from.
             ClearHighlights();
         }
