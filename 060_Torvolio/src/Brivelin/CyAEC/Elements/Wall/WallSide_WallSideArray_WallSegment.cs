@@ -233,9 +233,16 @@ namespace Brivelin.CyAEC.Elements.Wall
         /// <returns>A 32-bit hashcode.</returns>
         public override int GetHashCode()
         {
-            // Based on the array's reference, so two instances that Equals calls equal can still
-            // hash differently.
-            return wallSides.GetHashCode();
+            // Based on every ID of every side in order, so instances that Equals calls equal
+            // hash alike.
+            int hash = 17;
+            for (int i = 0; i < wallSides.Length; i++)
+            {
+                hash = unchecked(hash * 31 + wallSides[i].Count);
+                foreach (int id in wallSides[i])
+                    hash = unchecked(hash * 31 + id);
+            }
+            return hash;
         }
 
         /// <summary>
