@@ -731,8 +731,11 @@ namespace Brivelin.CyAEC.Elements.Wiring
 				// three points, which the guard ensures.
 				Vector3 p1 = wire.Poly[ wire.Poly.PointCount - 2 ];
 				Vector3 p2 = wire.Poly[ wire.Poly.PointCount - 3 ];
-				Line3 lineSource = new Line3( targetPos, targetPos + xAxis );
-				Line3 lineTarget = new Line3( p2, p2 + yAxis );
+				// The segments alternate X and Y from the source, so the last one runs along Y
+				// when the point count is odd and along X when it is even.
+				bool lastAlongY = wire.Poly.PointCount % 2 == 1;
+				Line3 lineSource = new Line3( targetPos, targetPos + ( lastAlongY ? yAxis : xAxis ) );
+				Line3 lineTarget = new Line3( p2, p2 + ( lastAlongY ? xAxis : yAxis ) );
 				IntersectionResult result = lineSource.Intersection( lineTarget );
 				if ( result != null && result.IsIntersecting )
 					p1.CopyValuesFrom( result.Intersection3 );
