@@ -205,7 +205,10 @@ namespace Brivelin.CyAEC.Materials
         {
             try
             {
-                DialogResult res = new CheckMaterialsDialog(this.uTree).ShowDialog(CyApplication.MDIWindow);
+                using (CheckMaterialsDialog checkDialog = new CheckMaterialsDialog(this.uTree))
+                {
+                    DialogResult res = checkDialog.ShowDialog(CyApplication.MDIWindow);
+                }
             }
             catch (System.Exception ex)
             {
@@ -308,7 +311,7 @@ namespace Brivelin.CyAEC.Materials
                 int index2;
                 if (PrepareCutMaterial(out movePrev, out index1, out index2, false))
                 {
-                    MoveMaterialTo(movePrev, index1, index2, true);
+                    MoveMaterialTo(movePrev, index1, index2, false);
                 }
             }
             catch (System.Exception ex)
@@ -664,31 +667,30 @@ namespace Brivelin.CyAEC.Materials
             }
             else
             {
-                // The moved material is renamed with the prefix before it is removed. The new node
-                // is then built from the prefixed name.
-                string newName = AECMaterialDatabase.AddPrefix(mat1.Name, this.m_isUser);
+                // The moved material keeps its prefixed name. The new node is built from that
+                // name as key, and shows the bare name.
+                string newName = AECMaterialDatabase.AddPrefix(AECMaterialDatabase.StripPrefix(mat1.Name), this.m_isUser);
 
-                mat1.Name = newName;
-
-                cat1.Materials.Remove(mat1);
+                // The old node is removed first, because the new node uses the same key.
+                parameter[index1].ParentCatNode.Nodes.Remove(parameter[index1].Node);
 
                 // setActive puts the material at the top of the target category; otherwise it goes
-                // at the end. Both callers pass true.
-                if (setActive)
-                    cat2.Materials.Insert(0, mat1);
-                else
-                    cat2.Materials.Add(mat1);
-
-                UltraTreeNode node = new UltraTreeNode(newName, mat1.Name);
+                // at the end. Moving down passes true, moving up passes false.
+                UltraTreeNode node = new UltraTreeNode(newName, AECMaterialDatabase.StripPrefix(newName));
                 node.Tag = mat1;
                 if (setActive)
                     parameter[index2].ParentCatNode.Nodes.Insert(0, node);
                 else
                     parameter[index2].ParentCatNode.Nodes.Add(node);
 
-                // The old node is removed only after the new node is in place, so
-                // parameter[index1] still refers to a live node up to this point.
-                parameter[index1].ParentCatNode.Nodes.Remove(parameter[index1].Node);
+                mat1.Name = newName;
+
+                cat1.Materials.Remove(mat1);
+
+                if (setActive)
+                    cat2.Materials.Insert(0, mat1);
+                else
+                    cat2.Materials.Add(mat1);
 
                 active = node;
             }
@@ -1120,23 +1122,25 @@ namespace Brivelin.CyAEC.Materials
                   );
 
             DialogResult result = editControl.ShowDialog(CyApplication.MDIWindow);
+            string currentValue = editControl.CurrentValue;
+            editControl.Dispose();
 
             if (result == DialogResult.OK)
             {
-                string key = AECMaterialDatabase.AddPrefix(editControl.CurrentValue, this.m_isUser);
+                string key = AECMaterialDatabase.AddPrefix(currentValue, this.m_isUser);
 
                 if ((UltraTreeNode)this.uTree.GetNodeByKey(key) != null)
                 {
                     ShowMessageDialog(ResourceHelper.GetString("Messages.DialogQuestion.CatNameExists"), ResourceHelper.GetString("Messages.Captions.Error"));
 
-                    this.EditCategory(node, editControl.CurrentValue);
+                    this.EditCategory(node, currentValue);
                     return;
                 }
 
                 AECMaterialCategory parentCategory = node.Tag as AECMaterialCategory;
 
-                UltraTreeNode newNode = new UltraTreeNode(key, editControl.CurrentValue);
-                AECMaterialCategory newCategory = new AECMaterialCategory(newNode.Text, this.m_isUser);
+                UltraTreeNode newNode = new UltraTreeNode(key, currentValue);
+                AECMaterialCategory newCategory = new AECMaterialCategory(key, this.m_isUser);
 
                 //set link...
                 newNode.Tag = newCategory;
@@ -1170,29 +1174,31 @@ namespace Brivelin.CyAEC.Materials
                   );
 
             DialogResult result = editControl.ShowDialog(CyApplication.MDIWindow);
+            string currentValue = editControl.CurrentValue;
+            editControl.Dispose();
 
             if (result == DialogResult.OK)
             {
                 // prüfe ob der Titel gleich geblieben ist (Groß- Kleinschreibung sind egal),
                 // wenn ja, dann nichts mehr tun...
-                if (editControl.CurrentValue.ToLower().Equals(nodeName.ToLower()))
+                if (currentValue.ToLower().Equals(nodeName.ToLower()))
                     return;
 
 
-                string key = AECMaterialDatabase.AddPrefix(editControl.CurrentValue, this.m_isUser);
+                string key = AECMaterialDatabase.AddPrefix(currentValue, this.m_isUser);
 
                 if ((UltraTreeNode)this.uTree.GetNodeByKey(key) != null)
                 {
                     ShowMessageDialog(ResourceHelper.GetString("Messages.DialogQuestion.CatNameExists"), ResourceHelper.GetString("Messages.Captions.Error"));
 
-                    this.RenameCategory(node, editControl.CurrentValue);
+                    this.RenameCategory(node, currentValue);
                     return;
                 }
 
                 AECMaterialCategory parentCategory = node.Parent.Tag as AECMaterialCategory;
 
 
-                node.Text = editControl.CurrentValue;
+                node.Text = currentValue;
                 node.Key = key;
 
                 // Locates the category through the parent's list so the stored name becomes the
@@ -1265,9 +1271,13 @@ namespace Brivelin.CyAEC.Materials
                 ResourceHelper.GetString("Messages.Administration.AdminPasswordMessage"),
                 defaultValue);
 
-            if (remember_me.ShowDialog(CyApplication.MDIWindow) == DialogResult.OK)
+            DialogResult result = remember_me.ShowDialog(CyApplication.MDIWindow);
+            string currentValue = remember_me.CurrentValue;
+            remember_me.Dispose();
+
+            if (result == DialogResult.OK)
             {
-                if (remember_me.CurrentValue.Equals(messageAdminPassword))
+                if (currentValue.Equals(messageAdminPassword))
                 {
                     isAdmin = true;
                     this.m_AdminButton.Click -= new System.EventHandler(this.OnAdminClicked);
@@ -1281,7 +1291,7 @@ namespace Brivelin.CyAEC.Materials
                     string error = ResourceHelper.GetString("Messages.Administration.Error.WrongPassword");
                     ShowMessageDialog(error, caption);
 
-                    this.ShowAdminDialog(remember_me.CurrentValue);
+                    this.ShowAdminDialog(currentValue);
                 }
             }
         }
@@ -1324,7 +1334,7 @@ namespace Brivelin.CyAEC.Materials
                 this.m_MoveDownMenuItem.Enabled = isCatUser;
                 this.m_DeleteVisumaterialMenuItem.Enabled = isCatUser;
                 this.m_AdoptVisumaterialMenuItem.Enabled = isCatUser;
-                this.m_CopyMaterialMenuItem.Enabled = this.m_AllowMaterialCopyCommand ? true : isCatUser;
+                this.m_CopyMaterialMenuItem.Enabled = this.m_AllowMaterialCopyCommand;
                 this.m_PasteMaterialMenuItem.Enabled = false;
                 this.m_AddCategoryMenuItem.Enabled = false;
                 this.m_DeleteCategoryMenuItem.Enabled = false;
@@ -1360,13 +1370,13 @@ namespace Brivelin.CyAEC.Materials
             { // is Material
                 this.m_DeleteCategoryButton.Enabled = false;
                 this.m_RenameCategoryButton.Enabled = false;
-                this.m_AddCategoryButton.Enabled = isCatUser;
+                this.m_AddCategoryButton.Enabled = false;
                 this.m_AddMaterialButton.Enabled = false;
                 this.m_DeleteMaterialButton.Enabled = isCatUser;
                 this.m_EditMaterialButton.Enabled = isCatUser;
                 this.m_MoveDownButton.Enabled = isCatUser;
                 this.m_MoveUpButton.Enabled = isCatUser;
-                this.m_CopyMaterialButton.Enabled = this.m_AllowMaterialCopyCommand ? true : isCatUser;
+                this.m_CopyMaterialButton.Enabled = this.m_AllowMaterialCopyCommand;
                 this.m_PasteMaterialButton.Enabled = false;
                 this.m_AdoptVisumaterialButton.Enabled = isCatUser;
                 this.m_DeleteVisumaterialButton.Enabled = isCatUser;
