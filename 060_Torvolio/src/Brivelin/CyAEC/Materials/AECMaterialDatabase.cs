@@ -275,7 +275,19 @@ namespace Brivelin.CyAEC.Materials
                     configDefault = new CyConfig(ResourceHelper.GetString(CyAEC.Resources.Strings.strMaterialConfigDefaultFile), false, storageType);
                 }
 
-                configUser = new CyConfig(ResourceHelper.GetString(CyAEC.Resources.Strings.strMaterialConfigUserFile), true);
+                string configFileUser = string.Empty;
+                if (!string.IsNullOrEmpty(GlobalConfig.UserMaterialPath) && Directory.Exists(GlobalConfig.UserMaterialPath))
+                {
+                    configFileUser = Path.Combine(GlobalConfig.UserMaterialPath, ResourceHelper.GetString(CyAEC.Resources.Strings.strMaterialConfigUserFile) + CyConfig.DefaultConfigExtension);
+                }
+                if (File.Exists(configFileUser))
+                {
+                    configUser = new CyConfig(configFileUser);
+                }
+                else
+                {
+                    configUser = new CyConfig(ResourceHelper.GetString(CyAEC.Resources.Strings.strMaterialConfigUserFile), true);
+                }
             }
             catch (System.Exception e)
             {
@@ -802,7 +814,7 @@ namespace Brivelin.CyAEC.Materials
             foreach (IAECMaterial tst in loadedCategory.Materials)
             {
                 // Check for existing material in the already loaded materials
-                if (loadedMaterials.Contains(tst.Name))
+                if (loadedMaterials.Contains(tst.Name) || loadedMaterials.Contains(StripPrefix(tst.Name)))
                 {
                     // Add Conflicted materials to the conflict dictionary, if not already added.
                     if (!Conflicts.ContainsKey(tst.Name))
