@@ -107,6 +107,7 @@ namespace Brivelin.CyAEC.Materials
 			}
 			this.aecMaterialList = aecMaterialList;
 			this.aecMaterialIndex = aecMaterialIndex;
+			oldSelectedNode = null;
 			base.Text = Material.Name;
 		}
 
