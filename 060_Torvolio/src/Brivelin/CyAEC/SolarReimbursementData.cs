@@ -99,9 +99,10 @@ namespace Brivelin.CyAEC
 
 			// Import boundaries			
 			_boundaries = new List<double>(count);
-			// Boundaries are read from keys offset by 4 from their index; with levelCount 3,
-			// levels use Level00 to Level02 and boundaries Level04 to Level06.
-			for (int boundary = 4 /* overflow */; boundary < count + 4; boundary++)
+			// Boundaries are read from keys offset by 4, or by levelCount when larger, from their
+			// index; with levelCount 3, levels use Level00 to Level02 and boundaries Level04 to Level06.
+			int boundaryOffset = Math.Max(4 /* overflow */, count);
+			for (int boundary = boundaryOffset; boundary < count + boundaryOffset; boundary++)
 			{
 				_boundaries.Add(info.GetDouble(string.Format(_LevelNodeFormatString, boundary)));
 			}
@@ -131,9 +132,10 @@ namespace Brivelin.CyAEC
 			}
 
 			// Export boundaries
-			for(int boundary = 4 /* overflow */; boundary < _levels.Count + 4; boundary++)
+			int boundaryOffset = Math.Max(4 /* overflow */, _levels.Count);
+			for(int boundary = boundaryOffset; boundary < _levels.Count + boundaryOffset; boundary++)
 			{
-				info.AddValue(string.Format(_LevelNodeFormatString, boundary), _boundaries[boundary - 4]);
+				info.AddValue(string.Format(_LevelNodeFormatString, boundary), _boundaries[boundary - boundaryOffset]);
 			}
 		}
 
@@ -274,15 +276,15 @@ namespace Brivelin.CyAEC
 				}
 
 				// Find current item
-				CyConfigCategory item = category.Categories["General"];
+				CyConfigCategory item = category.Categories[Identifier];
 				if (item == null)
 				{
-					Logging.Log(null, string.Format("No general data found in 'solarConfig' for locale '{0}'", Locale));
+					Logging.Log(null, string.Format("No reimbursement item '{1}' found in 'solarConfig' for locale '{0}'", Locale, Identifier));
 					return false;
 				}
 				
-				// Only indices present in the lists are written; entries with higher indices left
-				// from a longer earlier list stay in the configuration.
+				// Only indices present in the lists are written, followed by a zero so entries with
+				// higher indices left from a longer earlier list are not read back.
 				writeValues(item, _levels, "Level");
 				writeValues(item, _boundaries, "Boundary");
 				// The result reports whether persisting succeeded; a failure here is returned as
@@ -523,6 +525,8 @@ namespace Brivelin.CyAEC
 				// keys.
 				category.SetValue(string.Format("{0}{1}", nodeName, i), values[i]);
 			}
+			if (values.Count < _MaximumLevels)
+				category.SetValue(string.Format("{0}{1}", nodeName, values.Count), 0.0);
 		}
 	}
 }
