@@ -755,11 +755,13 @@ namespace Torvolio.CaltaRa
                         baseList.Add((BaseObject)baseObject);
                     }
                 }
-                var foilFillPropertiesDialog = new FoilFillPropertiesDialog();
-                foilFillPropertiesDialog.Initialize(bfoilAEC, tpvm, baseList);
-                if (foilFillPropertiesDialog.ShowDialog() == DialogResult.OK)
+                using (var foilFillPropertiesDialog = new FoilFillPropertiesDialog())
                 {
-                    tpvm.ViewManDoc.UpdateAllViews(ViewUpdateReason.Undefined, null);
+                    foilFillPropertiesDialog.Initialize(bfoilAEC, tpvm, baseList);
+                    if (foilFillPropertiesDialog.ShowDialog() == DialogResult.OK)
+                    {
+                        tpvm.ViewManDoc.UpdateAllViews(ViewUpdateReason.Undefined, null);
+                    }
                 }
             }
         }
