@@ -131,7 +131,7 @@ public sealed partial class AECManager
             foreach (IBaseObject item in objects)
             {
                 var baseSurfaceArea=item as BaseSurfaceArea;
-                if (baseSurfaceArea!=null)
+                if (baseSurfaceArea!=null&&baseSurfaceArea.ReferencedGuids!=null)
                 {
                     // Every reference whose guid matches a mapped original is pointed at that
                     // original's copy. References with no mapping are left as they are.
@@ -737,8 +737,8 @@ public sealed partial class AECManager
                 storyFromFoil.BuildRoomsFromWallSides(wall, clipSides, false, checkSlabsRoofs);
             }
         }
-        // The layout intersector uses the current story's foil, not the foil passed in.
-        WallLayoutIntersector.RemoveOneWall(wall, environment.CurrentBuilding.CurrentStory.CurrentFoil, false, false, objectsEx);
+        // The layout intersector uses the current foil of the wall's own story.
+        WallLayoutIntersector.RemoveOneWall(wall, storyFromFoil.CurrentFoil, false, false, objectsEx);
         storyFromFoil.UpdateCeiling();
         foreach (IBaseObject wallObject in objectsEx)
         {
