@@ -260,7 +260,7 @@ namespace Torvolio.CaltaRa
 					{
 						foreach (BaseWall adjacentWall in adjacentWalls)
 						{
-							BaseStripFoundation adjacent = (BaseStripFoundation)adjacentWall;
+							BaseWall adjacent = adjacentWall;
 							foreach (BaseOpening opening in adjacent.Openings)
 							{
 								// Openings of walls on the adjacent story are cut into this
@@ -356,7 +356,7 @@ namespace Torvolio.CaltaRa
 			WallIntersector.RemoveOneWallEx(foundation, story.CurrentFoil, story, true, affected);
 			// The freed sides of neighbours take back the segments computed by RemoveOneWallEx.
 			fj(wallSides, affected);
-			WallLayoutIntersector.RemoveOneWall(foundation, environment.CurrentBuilding.CurrentStory.CurrentFoil, false, false, affected);
+			WallLayoutIntersector.RemoveOneWall(foundation, foil, false, false, affected);
 			story.UpdateCeiling();
 			foreach (IBaseObject item in affected)
 			{
