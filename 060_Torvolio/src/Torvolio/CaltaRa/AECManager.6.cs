@@ -553,6 +553,8 @@ namespace Torvolio.CaltaRa
                                 {
                                     s.SubtractSolids(oplist);
                                 }
+
+                                oplist.ClearAndDispose();
                             }
                         }
                     }
