@@ -83,7 +83,7 @@ public sealed partial class AECManager
     // The floor step runs before the room step.
     AECManager.UpdateCeilingIntersection(args, floors, (BaseObjectCollList) null, parentObject, (BaseObjectCollList) null, (BaseObjectCollList) null, false, true);
     AECManager.PrivUpdateCeilingIntersections(args, ceilings, (BaseObjectCollList) null, (BaseObjectCollList) null, parentObject, false);
-    AECManager.ClipRoom(args, clippedRooms, null, null, null, parentObject, true);
+    AECManager.ClipRoom(args, clippedRooms, null, null, null, parentObject, false);
     BaseObjectCollList claddings = AECManager.GetInternalCladdings(environment, clippedRooms);
     AECManager.ClipInternalCladding(args, claddings, (BaseObjectCollList) null, (BaseObjectCollList) null, parentObject, (BaseObjectCollList) null, (BaseObjectCollList) null, false);
   }
@@ -458,8 +458,8 @@ public sealed partial class AECManager
         {
           for (int index = 0; index < baseInternalCladding.Solids.Count; ++index)
             solidCollList4.Add(new Torvolio.CySolid.Solid(baseInternalCladding.Solids[index]));
-          // Subtraction failures are swallowed, and the copies are then used with whatever
-          // subtraction they reached.
+          // Subtraction failures are logged, and the copies are then discarded so that no partly
+          // subtracted copy is used.
           try
           {
             for (int index = 0; index < solidCollList4.Count; ++index)
@@ -468,12 +468,10 @@ public sealed partial class AECManager
                 solidCollList4[index].SubtractSolid(solid);
             }
           }
-          catch (Exception)
+          catch (Exception ex)
           {
-          }
-          finally
-          {
-            solidCollList3.ClearAndDispose();
+            Logging.Log((object) null, ex);
+            solidCollList4.ClearAndDispose();
           }
         }
         Torvolio.CySolid.Collections.SolidCollList solidCollList6 = (Torvolio.CySolid.Collections.SolidCollList) null;
@@ -500,7 +498,11 @@ public sealed partial class AECManager
               // Copies left with almost no area are removed. Decrementing the index after removal
               // keeps the next element from being skipped.
               if (solidCollList4[index].Area() < 1E-05)
-                solidCollList4.Remove(solidCollList4[index--]);
+              {
+                Torvolio.CySolid.Solid emptySolid = solidCollList4[index--];
+                solidCollList4.Remove(emptySolid);
+                emptySolid.Dispose();
+              }
             }
             // The copies are disposed after clipping. Clipping against them is all they are used
             // for.
