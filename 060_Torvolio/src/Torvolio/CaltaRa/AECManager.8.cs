@@ -738,6 +738,11 @@ namespace Torvolio.CaltaRa
                     args.Document.ViewManInsert(floor, false);
                 }
             }
+
+            if (chimneySolids != null)
+            {
+                chimneySolids.ClearAndDispose();
+            }
         }
 
         /// <summary>
