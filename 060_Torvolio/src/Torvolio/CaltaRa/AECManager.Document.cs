@@ -115,7 +115,7 @@ namespace Torvolio.CaltaRa
                         else
                         {
                             if (aecElement.Parent != null &&
-                                !notToRebuildElements.Contains(elem2) &&
+                                !notToRebuildElements.Contains(aecElement.Parent) &&
                                 !elementsToRebuild.Contains(aecElement.Parent))
                             {
                                 elementsToRebuild.Add(aecElement.Parent);
