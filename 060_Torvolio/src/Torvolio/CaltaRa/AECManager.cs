@@ -272,10 +272,8 @@ public sealed partial class AECManager
 			IOManager.IOCategories.Add(aECCategory11);
 			Catalog.FileTypeCategoryFolders.Add(aECCategory11.DefaultPaths.GetDefaultPath(), aECCategory11);
 			AECCategory aECCategory12 = new AECCategory(AECCategoryType.PowerSymbols, CyFileType.CustomData, AECManager.DocumentHandling.CustomPowerSymbolfileTypeID);
-			// The value read for "Catalog-SubPathGraphics2D" is used here as the name of another
-			// config key, and "Elektro" is the fallback. This is not the same path that was built
-			// for the symbol registration above.
-			aECCategory12.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue(GlobalConfig.GetExeConfigValue("Catalog-SubPathGraphics2D", "Elektro"), "Elektro"), PathFlags.Folder);
+			// This is the same path that was built for the symbol registration above.
+			aECCategory12.DefaultPaths.AddSplittedPath(GlobalConfig.CatalogPath, Path.Combine(GlobalConfig.GetExeConfigValue("Catalog-SubPathGraphics2D", "Elektro"), Path.Combine("Elektro", System.Windows.Forms.Application.CurrentCulture.Name)), PathFlags.Folder);
 			aECCategory12.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory12);
 			Catalog.FileTypeCategoryFolders.Add(aECCategory12.DefaultPaths.GetDefaultPath(), aECCategory12);
