@@ -100,7 +100,7 @@ namespace Torvolio.CaltaRa
 			try
 			{
 				this._snowLoadZone = (BaseSnowLoadData.SnowZone)info.GetInt32("SnowLoadZone");
-				this.altitude = info.GetInt32("Altitude");
+				this.altitude = info.GetDouble("Altitude");
 		        this._snowLoadDefault = info.GetDouble("SnowLoadDefault");
 				this._roofPitch = info.GetDouble("RoofPitch");
 		        this.northGermanPlain = info.GetBoolean("NorthGermanPlain");
