@@ -71,11 +71,11 @@ namespace Torvolio.CaltaRa.Collections
             // finishes before any copy, so a rejected batch leaves the list unchanged.
             if (_data.IsUnique)
             {
-                // This walks the whole array, not just the first arrayCount items, so for a list
-                // source it also checks the unused null slots past its Count.
-                foreach (var value in array)
+                // This walks only the first arrayCount items, so for a list source the unused
+                // slots past its Count are not checked.
+                for (var i = 0; i < arrayCount; ++i)
                 {
-                    EnsureUniqueCore(value);
+                    EnsureUniqueCore(array [i]);
                 }
             }
 
