@@ -354,6 +354,11 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 				return; // No changes required
 			}
 
+			if (Util.NearZero(data.BarArrangement.RefWidth) || Util.NearZero(data.BarArrangement.RefHeight))
+			{
+				return; // No reference size to scale from
+			}
+
 			if (MessageBox.Show(ResourceHelper.GetString("msgConfirmAdjustBars"), Text, MessageBoxButtons.OKCancel, MessageBoxIcon.Asterisk) == DialogResult.Cancel)
 			{
 				return;
@@ -546,7 +551,7 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 				// dlg.Value is used as a fraction of the box height or width. Example: 0.25 on a
 				// box from y -1.0 with height 2.0 puts a horizontal bar at y = -0.5, spanning the
 				// full width.
-				BarPositionDialog dlg = new BarPositionDialog(horizontal);
+				using (BarPositionDialog dlg = new BarPositionDialog(horizontal))
 				if (dlg.ShowDialog(this) == DialogResult.OK)
 				{
 					BarBase newBar;
