@@ -42,6 +42,10 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 				{
 					this.components.Dispose();
 				}
+				if (this.filling != null)
+				{
+					this.filling.Dispose();
+				}
 			}
 			base.Dispose( disposing );
 		}
