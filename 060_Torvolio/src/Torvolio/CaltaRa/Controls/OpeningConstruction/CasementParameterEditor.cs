@@ -40,6 +40,13 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
     /// unmanaged (<see langword="true"/>) freigegeben werden soll(en).</para></param>
     protected override void Dispose(bool disposing)
     {
+      if (disposing && (this.parameterControl != null))
+      {
+        this.parameterControl.KeyDown -= new System.Windows.Forms.KeyEventHandler(this.parameterControl_KeyDown);
+        this.parameterControl.ParameterChanged -= new System.EventHandler(parameterControl_ParameterChanged);
+        this.parameterControl.Dispose();
+        this.parameterControl = null;
+      }
       if (disposing && (components != null))
       {
         components.Dispose();
