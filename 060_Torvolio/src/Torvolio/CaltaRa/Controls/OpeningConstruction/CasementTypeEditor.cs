@@ -44,6 +44,10 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
       if (disposing && components!=null) {
         components.Dispose();
       }
+      if (disposing && casementTypeControl!=null) {
+        casementTypeControl.Dispose();
+        casementTypeControl=null;
+      }
       base.Dispose(disposing);
     }
     #endregion
