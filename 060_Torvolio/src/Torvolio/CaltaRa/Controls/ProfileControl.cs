@@ -217,7 +217,7 @@ namespace Torvolio.CaltaRa.Controls
 
                             Object3DChanged?.Invoke(this, null);
                         }
-                        this.torvolioPreview1.CurrentObject = this.torvolioPreview1.AddObject(profileProvider.ObjectFile);
+                        this.torvolioPreview1.CurrentObject = this.torvolioPreview1.AddObject(profileProvider?.ObjectFile ?? object3DCurrentFilePath);
                       
                         this.torvolioPreview1.ShowAll();
                         break;
@@ -227,11 +227,10 @@ namespace Torvolio.CaltaRa.Controls
 
             // The Object3D option is hidden when the provider does not allow 3D objects, when
             // there is neither a provider nor a current file path, or when the provider's object
-            // file is empty. With no provider, profileProvider?.ObjectFile is null, so the last
-            // condition also hides the option in that case.
+            // file is empty. The last condition applies only when there is a provider.
             if ((profileProvider != null && !profileProvider.Allow3DObject) || (profileProvider==null && 
                                         String.IsNullOrEmpty(object3DCurrentFilePath)) ||
-                                        String.IsNullOrEmpty(profileProvider?.ObjectFile))
+                                        (profileProvider != null && String.IsNullOrEmpty(profileProvider.ObjectFile)))
                 this.optObject3D.Visible = false;
             else
             {
@@ -336,13 +335,17 @@ namespace Torvolio.CaltaRa.Controls
         /// </summary>
         private void UpdateProfileSizes(object sender, EventArgs e)
         {
+            if (this.loading)
+                return;
             BBox2 oldBox = this.profile.GetBBox();
             double scaleX = this.numWidth.Value / oldBox.Width;
             double scaleY = this.numHeight.Value / oldBox.Height;
 
             // The node size is read before it is changed below, so the 3D preview can be scaled by
             // the ratio of new size to old size.
-            var nodeSize = profileProvider?.NodeSize;
+            double? oldNodeSizeX = profileProvider?.NodeSize?.x;
+            double? oldNodeSizeY = profileProvider?.NodeSize?.y;
+            double? oldNodeSizeZ = profileProvider?.NodeSize?.z;
             if (profileProvider != null && profileType != ProfileType.Object3D)
             {
                 // In the X plane, the width editor holds the profile's height and the height
@@ -392,10 +395,10 @@ namespace Torvolio.CaltaRa.Controls
                     // ChangeFile is false because only the size changed, not the object file.
                     // Listeners are notified before the preview is rescaled.
                     this.ChangeFile = false;
-                    this.Object3DChanged(this, e);
-                    torvolioPreview1.CurrentObject.TransformControl.ScaleBy(profileProvider.NodeSize.x/ nodeSize.x,
-                        profileProvider.NodeSize.y / nodeSize.y,
-                        profileProvider.NodeSize.z / nodeSize.z);
+                    this.Object3DChanged?.Invoke(this, e);
+                    torvolioPreview1.CurrentObject.TransformControl.ScaleBy(profileProvider.NodeSize.x/ oldNodeSizeX.Value,
+                        profileProvider.NodeSize.y / oldNodeSizeY.Value,
+                        profileProvider.NodeSize.z / oldNodeSizeZ.Value);
                     torvolioPreview1.ShowAll();
                 }
             }
@@ -602,9 +605,10 @@ namespace Torvolio.CaltaRa.Controls
                         this.profileProvider.ObjectFile = dlg.ChosenFile;
                     }
                     Object3DChanged?.Invoke(this, e);
-                    // The width is taken from the node's y size, or from the preview object's
-                    // world extent in y when there is no provider.
-                    this.numWidth.Value = profileProvider?.NodeSize?.y ?? torvolioPreview1.CurrentObject.GetWorldExtends().y;
+                    // Without a provider, the width is taken from the preview object's world
+                    // extent in y; with one, SetNumericProfileValues sets the editors below.
+                    if (profileProvider == null)
+                        this.numWidth.Value = torvolioPreview1.CurrentObject.GetWorldExtends().y;
                 }
                 SetNumericProfileValues();
             }
