@@ -205,10 +205,9 @@ namespace Torvolio.CaltaRa.Controls
             }
             catch 
             { 
+                throw;
             }
 
-            // Reached even when setup above threw partway, because the catch discards the
-            // exception.
             InitializeERC();
         }
 
@@ -234,6 +233,10 @@ namespace Torvolio.CaltaRa.Controls
             SetStyle(ControlStyles.UserPaint | ControlStyles.Opaque | ControlStyles.AllPaintingInWmPaint, true);
             UpdateStyles();
             DragEnter += new DragEventHandler(UserControl2DERC_DragEnter);
+            DragDrop += new DragEventHandler(UserControl2DERC_DragDrop);
+            DragOver += new DragEventHandler(UserControl2DERC_DragOver);
+            DragLeave += new EventHandler(UserControl2DERC_DragLeave);
+            Resize += new EventHandler(ConstructionView2D_Resize);
             Paint += new PaintEventHandler(UserControl2DERC_Paint);
             KeyUp += new KeyEventHandler(EditorView2D_PreviewKeyUp);
             KeyDown += new KeyEventHandler(EditorView2D_KeyDown);
@@ -254,7 +257,7 @@ namespace Torvolio.CaltaRa.Controls
             Refresh();
         }
 
-        public Guid ViewGuid => formID;
+        public Guid ViewGuid => viewGuid;
 
         public bool IsGraphicView
         {
@@ -361,6 +364,8 @@ namespace Torvolio.CaltaRa.Controls
 
         private void ConstructionView2D_Resize(object sender, System.EventArgs e)
         {
+            if (dummyView != null)
+                dummyView.ClientSize = ClientSize;
             viewMap?.OnSizeChanged(sender, e);
         }
 
@@ -554,6 +559,11 @@ namespace Torvolio.CaltaRa.Controls
             if (disposing && components != null)
             {
                 components.Dispose();
+            }
+            if (disposing)
+            {
+                zoomTimer?.Dispose();
+                dummyView?.Dispose();
             }
             base.Dispose(disposing);
         }
