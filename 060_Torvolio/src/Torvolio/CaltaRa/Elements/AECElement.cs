@@ -1611,14 +1611,14 @@ namespace Torvolio.CaltaRa.Elements
 
         if (opening.OpeningSolid != null)
         {
+          Solid clonedOpeningSolid = null;
           try
           {
             // The clone is cut instead of the opening's own solid, so the opening stays whole for
             // the next solid. ValidateDifferenceSolid takes a tolerance of 0.05.
-            Solid clonedOpeningSolid = (Solid)opening.OpeningSolid.Clone();
+            clonedOpeningSolid = (Solid)opening.OpeningSolid.Clone();
             clonedOpeningSolid.ValidateDifferenceSolid(solid, 0.05);
             solid.Difference(clonedOpeningSolid);
-            clonedOpeningSolid.Dispose();
           }
           catch (BaseException)
           {
@@ -1634,6 +1634,8 @@ namespace Torvolio.CaltaRa.Elements
           {
             // The visualization is discarded after every attempt, so the next draw reflects
             // whatever the solid became.
+            if (clonedOpeningSolid != null)
+              clonedOpeningSolid.Dispose();
             this.DisposeVisualizationObject(false);
           }
         }
@@ -1957,7 +1959,7 @@ namespace Torvolio.CaltaRa.Elements
     {
       // This returns the nearest element, starting with this one, whose type equals sysType or
       // derives from it. It returns null when none is found or a parent is not an AECElement.
-      if (this.ConvertibleToType(sysType))
+      if (sysType == null || this.ConvertibleToType(sysType))
         return this;
 
       if (this.parent == null)
@@ -2585,6 +2587,7 @@ namespace Torvolio.CaltaRa.Elements
       {
         for(int fontSize = 4; fontSize < 24; fontSize++)
         {
+          font.Dispose();
           font = new Font("Arial", (float)fontSize);
 
           Torvolio.CyCore.V2D.V2DText.GetTextBoxDIN(g, font, valueString, ref textHeight, ref textWidth, false);
@@ -2593,6 +2596,7 @@ namespace Torvolio.CaltaRa.Elements
             break;
         }
       }
+      g.Dispose();
 
       // zugabe is the overshoot trimmed from each end of the dimension line, 0.125 model units by
       // default. measureLineLength is what is left between the ends and two arrow heights each
