@@ -77,6 +77,12 @@ namespace Torvolio.CaltaRa.Elements
 			}
 			catch
 			{ }
+
+			if (materials == null)
+			{
+				materials = new AECMaterialList ();
+				materials.IsUnique = true;
+			}
 		}
 
 		/// <summary>
