@@ -1057,6 +1057,7 @@ namespace Torvolio.CaltaRa.Elements
             if (this.clipSolid != null)
             {
                 this.clipSolid.Dispose();
+                this.clipSolid = null;
             }
 
             if (this.contour.IsValid == false)
@@ -1072,7 +1073,7 @@ namespace Torvolio.CaltaRa.Elements
             this.clipSolid = new Solid();
             // The clip solid rises from the slab origin by Thickness plus 10 units, so it reaches
             // well above the slab. When the contour is invalid or has no positive area, the
-            // previous solid is disposed but the field is not cleared.
+            // previous solid is disposed and the field is cleared.
             Vector3 extrusionVector = new Vector3(0, 0, this.Thickness + 10);
             Poly3 NOpenPoly = new Poly3(this.contour, this.transformation.Matrix.Origin.z);
             NOpenPoly.RemoveUnnecessaryPoints();
