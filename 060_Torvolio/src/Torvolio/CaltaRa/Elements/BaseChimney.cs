@@ -258,15 +258,17 @@ namespace Torvolio.CaltaRa.Elements
             // Default material?
             if (props.DefaultMaterialStoryID > -1)
             {
-                // The loop stops before the last slot, so the last material is never replaced
-                // here.
-                for (int i = 0; i < props.Materials.Count - 1; i++)
+                // DefaultMaterialStoryID is a story index; story i uses slot i + 1 (slot 0 is the
+                // outside material), clamped to the last slot as the dialog shows it. Every story
+                // slot other than the default one is replaced, including the last.
+                int defaultSlot = Math.Min(props.DefaultMaterialStoryID + 1, props.Materials.Count - 1);
+                for (int i = 1; i < props.Materials.Count; i++)
                 {
-                    if (i != props.DefaultMaterialStoryID)
+                    if (i != defaultSlot)
                     {
                         // The replaced material is disposed before the clone takes its place.
                         props.Materials[i].Dispose();
-                        var newmat = (AECMaterial)props.Materials[props.DefaultMaterialStoryID].Clone();
+                        var newmat = (AECMaterial)props.Materials[defaultSlot].Clone();
                         newmat.LoadVisuMaterial();
                         props.Materials[i] = newmat;
                     }
@@ -639,9 +641,9 @@ namespace Torvolio.CaltaRa.Elements
                     h = assignedStory.Building.Stories[j].Props.Height;
 
                 // Stop once the heights already built exceed the chimney height, so no segment
-                // starts above the top. A segment may still start exactly at the top (offs ==
-                // Height), which gives a zero-height box.
-                if (!(offs <= props.Height))
+                // starts above the top. After the first segment, a segment starting at the top
+                // (offs == Height) is not built either.
+                if (!(offs <= props.Height) || (j > startIndex && Util.NearZero(props.Height - offs)))
                     break;
 
                 // The last story takes whatever height remains, so the stack ends exactly at
@@ -712,9 +714,8 @@ namespace Torvolio.CaltaRa.Elements
                     flue.Box(new Vector3(props.VentilationWidth, props.FlueDimension, h), j + 1, j + 1, j + 1);
                     flue.Translate(x, y, DefaultOpeningExtrudeFaces);
                     resultBuilding = Solid.Difference(resultBuilding, flue);
-                    // Flues following the shaft start at 2 × chimBoundary + 0.1. This start does
-                    // not depend on VentilationWidth.
-                    x = 2.0 * chimBoundary + 0.1;
+                    // Flues following the shaft start at 2 × chimBoundary + VentilationWidth.
+                    x = 2.0 * chimBoundary + props.VentilationWidth;
                 }
 
                 // Each flue is cut in turn. After each one, x advances by one wall thickness plus
@@ -1435,7 +1436,7 @@ namespace Torvolio.CaltaRa.Elements
             if (ownedChimney == null)
                 return;
 
-            if (Document != null)
+            if (Document != null && AECManager.GetEnvironment(Document) != null)
             {
                 // storyGuids mirrors every story of the current building, in building order. It is
                 // the input to UpdateMaterials.
