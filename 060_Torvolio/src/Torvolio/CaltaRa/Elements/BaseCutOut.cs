@@ -277,9 +277,9 @@ namespace Torvolio.CaltaRa.Elements
 		{
 			if (viewMan is ViewManTopView)
 			{
-				// The inner edge is drawn along the wall's near face across the full width.
-				V2DLine openingDepth = V2DLine.CreateFromLine(new Line2(new Vector2(-0.5 * Width, -0.5 * parentDepth),
-																		new Vector2(0.5 * Width, -0.5 * parentDepth)),
+				// The inner edge is drawn at the cut-out depth across the full width.
+				V2DLine openingDepth = V2DLine.CreateFromLine(new Line2(new Vector2(-0.5 * Width, -0.5 * parentDepth + Depth),
+																		new Vector2(0.5 * Width, -0.5 * parentDepth + Depth)),
 															  representationProps.InnerEdgeLineProps,
 															  V2DObjectBehaviorFlags.Selectable |
 															  V2DObjectBehaviorFlags.Visible);
@@ -396,6 +396,13 @@ namespace Torvolio.CaltaRa.Elements
 
 				if (theProps.AutoHeight)
 				{
+					double offset = parentHeight - Height;
+
+					if (!Torvolio.CyMath.Util.NearZero(offset))
+					{
+						transformation.Move(0, 0, 0.5 * offset);
+					}
+
 					Height = parentHeight;
 				}
 
