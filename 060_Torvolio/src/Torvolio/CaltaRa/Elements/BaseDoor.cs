@@ -161,6 +161,8 @@ namespace Torvolio.CaltaRa.Elements
             else
                 _doorDoor = null;
 
+            _wasOpenedInPreviousConstruction = source._wasOpenedInPreviousConstruction;
+
             // clone the materials
             _loadedDoorMaterials = new MaterialList();
             // The materials are taken from the cloned node and not from the source list, so the
@@ -406,10 +408,11 @@ namespace Torvolio.CaltaRa.Elements
 
             DoorRepresentationProperties dorep = DoorRepresentationProps;
 
-            _doorDoor.TransformControl.Rotate(openingPoint, Vector3.unitZ, rotateBack ? -dorep.OpeningAngle : dorep.OpeningAngle);
+            _doorDoor.TransformControl.Rotate(openingPoint, Vector3.unitZ, (rotateBack == open) ? -dorep.OpeningAngle : dorep.OpeningAngle);
             // The rotation is baked into the geometry. Opening the door again therefore rotates it
             // further unless the model was reloaded first.
             _doorDoor.ApplyTransformToGeometry();
+            _wasOpenedInPreviousConstruction = open;
         } // OpenOrCloseDoor (1)
 
         /// <summary>
@@ -812,6 +815,7 @@ namespace Torvolio.CaltaRa.Elements
                 // when the contour is outside.
                 _loadedObjectHeight = _doorDoor.GetWorldExtends().y;
                 latestObjectFile = objFile;
+                _wasOpenedInPreviousConstruction = false;
 
                 // The contour and symbol come from the file just loaded. objectReverted is reset
                 // because a fresh model has unreversed faces.
@@ -863,7 +867,7 @@ namespace Torvolio.CaltaRa.Elements
             DoorRepresentationProperties dorep = DoorRepresentationProps;
             // The leaf is opened after loading, on the fresh geometry, and before the solids and
             // transform are set.
-            if (dorep.Open3D)
+            if (dorep.Open3D && _doorDoor != null && !_wasOpenedInPreviousConstruction)
                 OpenOrCloseDoor(true);
 
             // update solids, if demanded
