@@ -890,7 +890,9 @@ namespace Torvolio.CaltaRa.Elements
 					{
 						bool flag1 = bs.InitializeUpdate();
 						bs.Document.ViewManRemove(bs, false);
+						Poly2 savedContour = new Poly2(bs.Contour);
 						FloorProps.CopyValuesTo(bs.FloorProps);
+						bs.Contour.CopyValuesFrom(savedContour);
 						bs.FloorProps.Materials.UpdateVisuMaterials(bs.visualizationMaterials);
 						bs.FinalizeUpdate(flag1);
 						bs.Document.ViewManInsert(bs, false);
