@@ -185,11 +185,11 @@ namespace Torvolio.CaltaRa.Elements
             }
             else
             {
-                this.Contour = poly;
+                this.Contour = new Poly2(poly);
                 this.Contour.Winding = WindingRule.Positive;
                 // The footprint is shifted so its first point lies at the origin. The preview then
                 // does not depend on where the polygon was drawn.
-                this.Contour.Translate(-poly.Points[0].x, -poly.Points[0].y);
+                this.Contour.Translate(-this.Contour.Points[0].x, -this.Contour.Points[0].y);
             }
 
             this.FoundationProps.Material.UpdateVisuMaterials(this.visualizationMaterials);
