@@ -52,7 +52,7 @@ namespace Torvolio.CaltaRa.Elements
 				}
 			}
 			// If the parent node is not a room, room stays null and nothing is referenced.
-			// ConstructSolidGeometry dereferences room, so it needs one.
+			// Without a room, ConstructSolidGeometry builds no solid.
 			room = parentNode as Torvolio.CaltaRa.Model.BRoom;
 			if (room != null)
 			{
@@ -93,7 +93,10 @@ namespace Torvolio.CaltaRa.Elements
 			{
 				ConstructSolidGeometry();
 				visualizationObject = CreateVisualizationObject();
-				room.Story.Props.CladdingThicknessPreset = Thickness;
+				if (room != null && room.Story != null)
+				{
+					room.Story.Props.CladdingThicknessPreset = Thickness;
+				}
 				AECManager.ChangeElement(this, false);
 				return;
 			}
@@ -294,6 +297,10 @@ namespace Torvolio.CaltaRa.Elements
 				DisposeVisualizationObject(disposeBase: false);
 			}
 			ClearSolidGeometry();
+			if (room == null)
+			{
+				return;
+			}
 			// The solid uses the first material's index, so Materials must hold at least one
 			// entry.
 			int visuMaterialIndex = CladdingProps.Materials[0].VisuMaterialIndex;
@@ -494,6 +501,7 @@ namespace Torvolio.CaltaRa.Elements
 			// The line properties are cloned, so the caller keeps ownership of its instance.
 			separator = (Torvolio.CyGUI.Drawing.LineProperties)lineProperties.Clone();
 			visible = true;
+			layerGuid = System.Guid.NewGuid();
 			materialIndex = -1;
 			layoutProperties = null;
 		}
