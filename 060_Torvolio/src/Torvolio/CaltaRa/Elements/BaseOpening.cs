@@ -1948,7 +1948,7 @@ namespace Torvolio.CaltaRa.Elements
 				foreach (Line2 line in adjustedRightLines)
 				{
 					bool isNew = true;
-					foreach (Line2 segment in leftSegments)
+					foreach (Line2 segment in rightSegments)
 					{
 						if (Equals(line, segment))
 						{
@@ -3146,7 +3146,7 @@ namespace Torvolio.CaltaRa.Elements
 				{
 					measureTexts = new BOpeningMeasureText[2];
 					measureTexts[0] = new BOpeningMeasureText(Document, this, Application.ActiveView, heightTextProps, 1);
-					measureTexts[1] = new BOpeningMeasureText(Document, this, Application.ActiveView, new TextProperties(heightTextProps), 2);
+					measureTexts[1] = new BOpeningMeasureText(Document, this, Application.ActiveView, widthTextProps, 2);
 					return;
 				}
 
@@ -3235,12 +3235,19 @@ namespace Torvolio.CaltaRa.Elements
 			try
 			{
 				BinaryReader reader = fileChunk.OpenRead();
-				reader.ReadString();
-				int length = reader.ReadInt32();
-				MemoryStream stream = new MemoryStream(reader.ReadBytes(length));
-				contourList = (BaseOpeningContourList) Torvolio.PrilaZo.Serialization.Util.DefaultFormatter.Deserialize(stream);
-				stream.Close();
-				fileChunk.Close();
+				try
+				{
+					reader.ReadString();
+					int length = reader.ReadInt32();
+					using (MemoryStream stream = new MemoryStream(reader.ReadBytes(length)))
+					{
+						contourList = (BaseOpeningContourList) Torvolio.PrilaZo.Serialization.Util.DefaultFormatter.Deserialize(stream);
+					}
+				}
+				finally
+				{
+					fileChunk.Close();
+				}
 			}
 			catch (Exception e)
 			{
@@ -3314,12 +3321,19 @@ namespace Torvolio.CaltaRa.Elements
 			try
 			{
 				BinaryReader reader = fileChunk.OpenRead();
-				reader.ReadString();
-				int length = reader.ReadInt32();
-				MemoryStream stream = new MemoryStream(reader.ReadBytes(length));
-				contour = (BaseOpeningElementContour) Torvolio.PrilaZo.Serialization.Util.DefaultFormatter.Deserialize(stream);
-				stream.Close();
-				fileChunk.Close();
+				try
+				{
+					reader.ReadString();
+					int length = reader.ReadInt32();
+					using (MemoryStream stream = new MemoryStream(reader.ReadBytes(length)))
+					{
+						contour = (BaseOpeningElementContour) Torvolio.PrilaZo.Serialization.Util.DefaultFormatter.Deserialize(stream);
+					}
+				}
+				finally
+				{
+					fileChunk.Close();
+				}
 			}
 			catch (Exception e)
 			{
@@ -3412,6 +3426,15 @@ namespace Torvolio.CaltaRa.Elements
 					{
 						replacements.Add(windowConstruction);
 					}
+					else
+					{
+						// The cancelled window leaves the wall, and the door goes back into it.
+						AECElement wall = (AECElement) door.Parent;
+						wall.RemoveChildElement(windowConstruction, false);
+						wall.ReAttachChildElement(door);
+						wall.AddChildElement(door, true);
+						replacements.Add(door);
+					}
 				}
 				else if (srcOpening is BaseWindowConstruction || srcOpening is BaseWindow)
 				{
@@ -3423,6 +3446,10 @@ namespace Torvolio.CaltaRa.Elements
 
 			doc.Insert(replacements, environment.CurrentBuilding.CurrentStory.CurrentFoil, Torvolio.CyCore.Document.UndoMode.None);
 			doc.EnableAllViewMans(true);
+			if (srcOpening != null)
+			{
+				doc.DocUndoManager.CloseEntry();
+			}
 		}
 
 		private static BaseDoor CreateDoor(BaseWall wall, Vector3 position, double height, double width)
@@ -3469,7 +3496,6 @@ namespace Torvolio.CaltaRa.Elements
 			Transform3D windowTransform = new Transform3D();
 			windowTransform.Rotate(Vector3.zeroVector, Vector3.unitZ, Util.DegreesToRadians(90d) - wall.WallSides[3].Direction.Angle);
 			windowTransform.MoveTo(position);
-			windowTransform.Move(0d, 0d, windowProps.Height/2d);
 			if (width != 0d)
 			{
 				windowProps.Width = width;
@@ -3478,6 +3504,7 @@ namespace Torvolio.CaltaRa.Elements
 			{
 				windowProps.Height = height;
 			}
+			windowTransform.Move(0d, 0d, windowProps.Height/2d);
 
 			BaseWindowConstruction windowConstruction = new BaseWindowConstruction(wall.Document, wall, windowTransform, new Vector3(), propsList, false);
 			if (wall.WallSides[WallSideType.Left].IsOutside())
