@@ -370,7 +370,7 @@ namespace Torvolio.CaltaRa.Elements
                 if (props.Path?.Count > 0 && Foil != null)
                 {
                     // "Height to Level" wurde nachträglich geändert. PlanPoint des Foil Fragen, mit dem izg geladen wurde.
-                    double heightToPlanPoints = props.DistanceToLevel - Foil.WorkingPlane.PlanePoint.z;
+                    double heightToPlanPoints = props.DistanceToLevel + Foil.WorkingPlane.PlanePoint.z;
                     heightToPlanPoints = heightToPlanPoints - props.Path[0].p1.z;
 
                     if (Util.Abs(heightToPlanPoints) > 0.00001)      // Differenz entstand nach Fangfenster-Überprüfung.
@@ -1853,6 +1853,8 @@ namespace Torvolio.CaltaRa.Elements
         {
             RailingProps.InputPoly.Transform(matrix);
             RailingProps.Path.Transform(matrix);
+            foreach (Poly3 p in RailingProps.SegmentedPath)
+                p.Transform(matrix);
             base.Transform(matrix, createUndoEntry);
         }
         #region ICustomTaskProvider-Member
@@ -1968,7 +1970,7 @@ namespace Torvolio.CaltaRa.Elements
                         {
                             if (RailingProps.ObjFile.Length < 10)
                                 break;
-                            RailingProps.ObjFile.Remove(0);
+                            RailingProps.ObjFile = RailingProps.ObjFile.Remove(0, "objects".Length);
                         }
 
                         if (RailingProps.ObjFile.ToLower().StartsWith("objects"))
