@@ -316,7 +316,7 @@ namespace Torvolio.CaltaRa.Elements
 						foreach (BaseOpening opening in Openings)
 						{
 							BaseRoofWindow rwindow = opening as BaseRoofWindow;
-							if (rwindow != null)
+							if (rwindow != null && rwindow.ParentRoofCrease != null)
 							{
 								rwindow.ParentRoofCrease.PlaceRoofWindow (rwindow);
 							}
@@ -628,10 +628,9 @@ namespace Torvolio.CaltaRa.Elements
             roofLayerProperties.claddingLayer = true;
             roofLayerProperties.withWallDistances = false;
 
-            // The section count is read from the field, not the property, so this throws if roof
-            // is still null; the RebuildSurfaces(false) call only refills sections of a roof that
-            // already exists.
-            if (this.roof.GetSectionCount() < 1)
+            // The section count is read through the property, so a missing roof is created empty
+            // and then filled by the RebuildSurfaces(false) call.
+            if (this.Roof.GetSectionCount() < 1)
             {
                 this.RebuildSurfaces(false);
             }
