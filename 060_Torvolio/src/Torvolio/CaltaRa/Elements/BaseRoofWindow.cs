@@ -620,10 +620,12 @@ namespace Torvolio.CaltaRa.Elements
 		public override void InitDelegates(TreeMutationReason reason)
 		{
 			AECRoofElement parentRoofElement = this.Parent as AECRoofElement;
-			// With no roof parent the base delegates are used; parentRoofElement is still null
-			// below for any reason other than Inserted.
+			// With no roof parent the base delegates are used.
 			if (parentRoofElement == null)
+			{
 				base.InitDelegates(reason);
+				return;
+			}
 
 			if (reason == TreeMutationReason.Inserted)
 			{
@@ -688,7 +690,10 @@ namespace Torvolio.CaltaRa.Elements
 					}
 
 					if (this.parentRoofCrease != newParentRoofCrease)
+					{
 						constructSolidGeometry = true;
+						this.SetParentRoofCrease(newParentRoofCrease);
+					}
 				}
 			}
 
@@ -820,7 +825,9 @@ namespace Torvolio.CaltaRa.Elements
 
 				// Pushes the model inward along the reference normal so it sits in the roof layer,
 				// corrected by the contour's depth, half its thickness and the rabbet depth.
-				double depth = 0.5 * this.parentDepth + this.solidDeeperOutside - (this.elementContour.DepthCorrection + 0.5 * this.elementContour.ElementThickness);
+				double depth = 0.5 * this.parentDepth + this.solidDeeperOutside;
+				if (this.elementContour != null)
+					depth -= this.elementContour.DepthCorrection + 0.5 * this.elementContour.ElementThickness;
 				if (openingProps != null)
 					depth -= openingProps.RabbetDepth;
 
