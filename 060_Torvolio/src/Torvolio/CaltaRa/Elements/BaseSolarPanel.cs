@@ -251,8 +251,9 @@ namespace Torvolio.CaltaRa.Elements
                                 // The image is cloned before the info is disposed, since disposing
                                 // the info may release its image.
                                 toolTipInfo.ToolTipImage = (Image) info.ToolTipImage.Clone(); // copy the image
-                                info.Dispose();
                             }
+
+                            info.Dispose();
                         }
                     }
                 }
@@ -608,12 +609,12 @@ namespace Torvolio.CaltaRa.Elements
         /// <param name="reason">The mutation reason.</param>
         public override void InitDelegates(TreeMutationReason reason)
         {
-            // Without a roof parent the base delegates are set first; the code below then still
-            // runs and hands a null parent to the update and rebuild delegates.
+            // Without a roof parent only the base delegates are set.
             AECRoofElement parentElem = Parent as AECRoofElement;
 
             if (parentElem == null) {
                 base.InitDelegates(reason);
+                return;
             }
 
             // Transform mutations keep the base delegates; all other reasons route updates and
