@@ -236,9 +236,12 @@ namespace Torvolio.CaltaRa.Elements
 			Matrix4 inverseTransformation = finalTransformation.Inverse();
 			if (viewMan is ViewManCustom)
 			{
-				Poly3 area = new Poly3(plantArea);
-				area.Transform(inverseTransformation);
-				viewMan.InsertPoly3(this, area, plantProps.AreaLineProps, plantProps.AreaFillProps, V2DObjectBehaviorFlags.Default);
+				if (plantArea != null)
+				{
+					Poly3 area = new Poly3(plantArea);
+					area.Transform(inverseTransformation);
+					viewMan.InsertPoly3(this, area, plantProps.AreaLineProps, plantProps.AreaFillProps, V2DObjectBehaviorFlags.Default);
+				}
 				foreach (Poly3 hole in plantHoles)
 				{
 					Poly3 holePoly = new Poly3(hole);
@@ -530,13 +533,12 @@ namespace Torvolio.CaltaRa.Elements
 		public override void InitDelegates(TreeMutationReason reason)
 		{
 			AECRoofElement parent = Parent as AECRoofElement;
-			// Without a roof parent the base delegates are set; with a non-default reason they are
-			// then overwritten below with a null parent.
+			// Without a roof parent only the base delegates are set, whatever the reason.
 			if (parent == null)
 			{
 				base.InitDelegates(reason);
 			}
-			if (reason == default(TreeMutationReason))
+			else if (reason == default(TreeMutationReason))
 			{
 				base.InitDelegates(reason);
 			}
@@ -1067,8 +1069,9 @@ namespace Torvolio.CaltaRa.Elements
 			catch(Exception ex)
 			{
 				Logging.Log(this, ex);
+				return false;
 			}
-			// True is also returned when an exception was logged.
+			// True is returned only when the cell was toggled.
 			return true;
 		}
 
@@ -1448,6 +1451,7 @@ namespace Torvolio.CaltaRa.Elements
 					// The lock is removed first; otherwise the locked node would not be released.
 					sceneNode.LockDispose = false;
 					SceneManager.DisposeSceneNode(sceneNode);
+					sceneNode = null;
 				}
 				sceneNode = SceneManager.LoadSceneNode(fileName);
 				// Loaded nodes are centred, and the placement code depends on that: clamps add
