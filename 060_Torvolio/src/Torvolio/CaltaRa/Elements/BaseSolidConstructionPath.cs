@@ -91,7 +91,8 @@ namespace Torvolio.CaltaRa.Elements
             props.SegmentedPath.Add(ViewMap3D.CreateSegments(null, line, Document, props.SegmentLength, null, false, null , true, true, true));
 
          // for full dynamic rotation purpose during edit on face or direction
-         props.SegmentedPath[props.CurrentSegment.PathIndex].RemoveDuplicates();
+         if (props.CurrentSegment != null)
+            props.SegmentedPath[props.CurrentSegment.PathIndex].RemoveDuplicates();
 
          // Sweeps are built from the segmented path, not the raw path, so they follow the segment
          // length.
@@ -298,7 +299,7 @@ namespace Torvolio.CaltaRa.Elements
             }
 
 
-            Measures.Measure3DObject.Draw3DMeasureObject(line3, this, props.CurrentSegment.HoriAngle, props.FlatSegmentWidth ? 0 : props.CurrentSegment.VertAngle, viewMap);
+            Measures.Measure3DObject?.Draw3DMeasureObject(line3, this, props.CurrentSegment.HoriAngle, props.FlatSegmentWidth ? 0 : props.CurrentSegment.VertAngle, viewMap);
          }
       }
       // dummy
@@ -317,13 +318,15 @@ namespace Torvolio.CaltaRa.Elements
             for (int ii = 0; ii < solids.Count; ii++)
             {
                ISceneNode s_3 = solids[ii].VisualizationObject(VisualizationMaterials);
-               // Every segment takes the GUID of the most recently created solid node, so after
-               // the loop all of them point to the last solid.
+               // Each solid node's GUID goes to the segment at the same position, in path and edge
+               // order.
+               int segIndex = 0;
                foreach (var ss2 in pathProps.Segments)
                {
                   foreach (var ss in ss2)
                   {
-                     ss.Guid = s_3.GUID;
+                     if (segIndex++ == ii)
+                        ss.Guid = s_3.GUID;
                   }
                }
                group.AddChild(s_3);
