@@ -168,11 +168,11 @@ namespace Torvolio.CaltaRa.Elements
 
         public override void Rotate(Vector3 center, Vector3 axis, double angle, bool createUndoEntry)
         {
-            // The input polygon is rotated and rebuilt first. Then the base class rotates the
-            // element.
+            // The base class rotates the element first. Then the input polygon is rotated and
+            // rebuilt.
             Matrix4 t = Matrix4.Rotation(center, axis, angle);
-            this.TransformInputPolygon(t);
             base.Rotate(center, axis, angle, createUndoEntry);
+            this.TransformInputPolygon(t);
         }
 
         public override void Mirror(Vector3 center, Vector3 axis, bool createUndoEntry)
@@ -211,7 +211,7 @@ namespace Torvolio.CaltaRa.Elements
 
         public override void Transform(Matrix4 matrix, bool createUndoEntry)
         {
-            // Unlike Rotate, the base class transforms first here, and the input polygon follows
+            // As in Rotate, the base class transforms first here, and the input polygon follows
             // afterwards.
             base.Transform(matrix, createUndoEntry);
             this.TransformInputPolygon(matrix);
@@ -476,7 +476,7 @@ namespace Torvolio.CaltaRa.Elements
                     case BaseObjectEventDescription.Added:
                         // An opening added from outside is adopted only when the stair has neither
                         // a hole nor the flag set. The ceiling under it is then refreshed.
-                        if (this._aperture == null && !Props.StairAperture)
+                        if (this._aperture == null && !Props.StairAperture && aecElement is BaseOpening)
                         {
                             this._aperture = aecElement as BaseOpening;
                             Props.StairAperture = true;
