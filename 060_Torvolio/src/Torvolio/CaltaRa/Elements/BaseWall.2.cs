@@ -53,6 +53,8 @@ namespace Torvolio.CaltaRa.Elements
                 string text = Torvolio.CyMath.Util.Round(centerLine.Length, 2).ToString("0.00");
                 Graphics graphics = viewMap.ViewForm.CreateGraphics();
                 V2DText.GetTextBoxDIN(graphics, font, text, ref boxHeight, ref boxWidth, false);
+                graphics.Dispose();
+                font.Dispose();
                 double arrowLength = arrowSize;
                 // On a short wall the arrow is shortened so it and the text box still fit on the
                 // centre line; e.g. length 1.0 and box width 0.5 give an arrow of 1.0 - 0.25 =
