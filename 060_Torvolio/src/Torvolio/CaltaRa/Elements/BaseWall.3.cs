@@ -220,7 +220,7 @@ namespace Torvolio.CaltaRa.Elements
 			Torvolio.CyMath.Vector2 collinear_pt = (bothSegments || z_offset == 0) ? wallLine.p1 :
 				wallLine.CreateCollinearPoint(z_offset);
 			Torvolio.CyMath.Geo2D.Line2 line1 = new Torvolio.CyMath.Geo2D.Line2(collinear_pt,
-				wallLine.p1.AddedToPoint(1.0, wallLine.GetDirection().Perpendiculared()));
+				collinear_pt.AddedToPoint(1.0, wallLine.GetDirection().Perpendiculared()));
 			line1.Extend(1000, 1000);
 			Torvolio.CyMath.Vector2 isp = new Torvolio.CyMath.Vector2();
 			Torvolio.CyMath.Geo2D.Line2.IntersectLineResult ilr = line1.IntersectLine(thisWallLine, isp);
@@ -301,7 +301,7 @@ namespace Torvolio.CaltaRa.Elements
 							if(lineResult == Torvolio.CyMath.Geo2D.Line2.IntersectLineResult.Intersection)
 							{
 								_d = line.p1.GetDistanceTo(intSec_B);
-								if(_d < dd)
+								if(dd == 0 || _d < dd)
 								{
 									dd = _d;
 									intSec = intSec_B;
