@@ -167,8 +167,8 @@ namespace Torvolio.CaltaRa.Elements
       if( line == null )
         return false;
 
-      // The side offset is halfThickness / 2, a quarter of the thickness. With Thickness 200, each
-      // side sits 50 from the line, so the cursor box is 100 wide, half the wall thickness.
+      // The side offset is halfThickness, half of the thickness. With Thickness 200, each
+      // side sits 100 from the line, so the cursor box is 200 wide, the full wall thickness.
       double halfThickness = this.Thickness / 2;
       double baseLevel = this.LowerLevel;
       double height = this.UpperLevel - this.LowerLevel;
@@ -181,10 +181,10 @@ namespace Torvolio.CaltaRa.Elements
       Vector2 end = new Vector2( line.p2 );
       Vector2 leftNormal = direction.Perpendiculared();
       Vector2 rightNormal = direction.PerpendicularedRight();
-      Vector2 startRight = start.AddedToPoint( halfThickness / 2, rightNormal );
-      Vector2 endRight = end.AddedToPoint( halfThickness / 2, rightNormal );
-      Vector2 endLeft = end.AddedToPoint( halfThickness / 2, leftNormal );
-      Vector2 startLeft = start.AddedToPoint( halfThickness / 2, leftNormal );
+      Vector2 startRight = start.AddedToPoint( halfThickness, rightNormal );
+      Vector2 endRight = end.AddedToPoint( halfThickness, rightNormal );
+      Vector2 endLeft = end.AddedToPoint( halfThickness, leftNormal );
+      Vector2 startLeft = start.AddedToPoint( halfThickness, leftNormal );
       visObject.AddVertex( startRight.x, startRight.y, baseLevel, texCoord.x, texCoord.y );
       visObject.AddVertex( endRight.x, endRight.y, baseLevel, texCoord.x, texCoord.y );
       visObject.AddVertex( endRight.x, endRight.y, baseLevel + height, texCoord.x, texCoord.y );
