@@ -898,6 +898,7 @@ namespace Torvolio.CaltaRa.Elements
 				try
 				{
 					var segmentList = new WallSegmentList();
+					segmentList.Add(segment);
 					WallSegment wallSegment;
 					for (wallSegment = segment.Next; (wallSegment != null && wallSegment != segment); wallSegment = wallSegment.Next)
 					{
