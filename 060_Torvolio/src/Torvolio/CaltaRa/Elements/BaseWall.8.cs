@@ -180,13 +180,13 @@ public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureInter
         }
 
         // The four wall sides are indexed 0 to 3, and mirroring swaps each side with the one two
-        // positions further on. Example: side 1 becomes 3, and side 3 becomes 5, which wraps to 0.
+        // positions further on. Example: side 1 becomes 3, and side 3 becomes 5, which wraps to 1.
         selectedBearingSide += 2;
-        // Only the value 4 or more is reset, and it is reset to 0 rather than wrapped modulo 4. So
-        // 2 becomes 4 and then 0, and 3 becomes 5 and then 0 instead of 1.
+        // A value of 4 or more is wrapped modulo 4. So 2 becomes 4 and then 0, and 3 becomes 5
+        // and then 1.
         if (selectedBearingSide >= 4)
         {
-            selectedBearingSide = 0;
+            selectedBearingSide -= 4;
         }
     }
 
@@ -198,12 +198,12 @@ public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureInter
     public override void Mirror(Plane plane, bool createUndoEntry)
     {
         base.Mirror(plane, createUndoEntry);
-        // This gives the same swap of bearing side, with the same reset to 0, as the other Mirror
-        // overload.
+        // This gives the same swap of bearing side, with the same wrap modulo 4, as the other
+        // Mirror overload.
         selectedBearingSide += 2;
         if (selectedBearingSide >= 4)
         {
-            selectedBearingSide = 0;
+            selectedBearingSide -= 4;
         }
     }
 
@@ -292,7 +292,8 @@ public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureInter
             // There may be cases where the materialcatalog contains
             // an older version of a layout/material and there may be
             // references reaching out of visualization material list.
-            if (props.Materials[i].VisuMaterialIndex >= props.Materials.Count)
+            if (props.Materials[i].VisuMaterialIndex >= visualizationMaterials.Count &&
+                visualizationMaterials.Count > i)
             {
                 aecMaterial.VisuMaterial = visualizationMaterials[i];
                 visuMatsFilled = true;
