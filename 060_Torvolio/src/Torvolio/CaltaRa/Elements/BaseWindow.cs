@@ -636,6 +636,9 @@ namespace Torvolio.CaltaRa.Elements
                     if (this.loadedShutterMaterials == null)
                         this.loadedShutterMaterials = new MaterialList();
 
+                    this.loadedMaterials.Clear();
+                    this.loadedShutterMaterials.Clear();
+
                     // Extract loaded materials, sort for shutter materials
                     for (int i = 0; i < this.visualizationMaterials.Count; i++)
                     {
@@ -873,6 +876,8 @@ namespace Torvolio.CaltaRa.Elements
                     this.visualizationMaterials[this.outsideMatID].LockDispose = true;
                 if (this.foldMatID >= 0 && this.foldMatID < this.visualizationMaterials.Count)
                     this.visualizationMaterials[this.foldMatID].LockDispose = true;
+                if (this.shutterMatID >= 0 && this.shutterMatID < this.visualizationMaterials.Count)
+                    this.visualizationMaterials[this.shutterMatID].LockDispose = true;
                 
                 this.binderSceneNode.LockDispose = false;
                 SceneManager.DisposeSceneNode(this.binderSceneNode);
