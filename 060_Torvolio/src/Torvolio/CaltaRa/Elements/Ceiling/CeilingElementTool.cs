@@ -152,9 +152,9 @@ namespace Torvolio.CaltaRa.Elements.Ceiling
 
 			if (viewValid)
 			{
-				UpdateAllViews(ViewUpdateReason.TOGGLE_INPUT);
+				UpdateAllViews(ViewUpdateReason.INVALIDATE_ALL);
 				UpdateCursor();
-				UpdateAllViews(ViewUpdateReason.TOGGLE_INPUT);
+				UpdateAllViews(ViewUpdateReason.INSERT_CURRENT);
 			}
 
 			return Result.CONTINUE;
@@ -277,6 +277,9 @@ namespace Torvolio.CaltaRa.Elements.Ceiling
 				currentPoint.x += bboxCeiling.min.x - bboxOpening.min.x;
 				bboxOpening.Translate(bboxCeiling.min.x - bboxOpening.min.x, 0);
 			}
+
+			Vector2 ceilingOffset = new Vector2(insertionCeiling.Transformation.ExtractTranslate());
+			bboxOpening.Translate(-ceilingOffset.x, -ceilingOffset.y);
 
 			Vector2 p0 = new Vector2(bboxOpening.min.x, bboxOpening.max.y);
 			Vector2 p1 = new Vector2(bboxOpening.max.x, bboxOpening.max.y);
