@@ -152,10 +152,15 @@ namespace Torvolio.CaltaRa.Elements.Chimney
 				this.strSymbolFile = string.Empty;
 			this.lineProps = (LineProperties)info.GetValue("LineProps", typeof(LineProperties));
 			this.listTextureTransform = (Transform3DList)info.GetValue("TextureTransform", typeof(Transform3DList));
-			// Version 0 data has no "StoriesGuids"; the field then stays null, and CopyValue and
-			// UpdateMaterials would fail on it.
+			// Version 0 data has no "StoriesGuids"; the field then starts with a single Guid.Empty
+			// entry, as in the default constructor.
 			if (this.DataVersion >= 1) // support for Data Version 1 
 				this.listStoriesGuids = (GuidCollList)info.GetValue("StoriesGuids", typeof(GuidCollList));
+			else
+			{
+				this.listStoriesGuids = new GuidCollList();
+				this.listStoriesGuids.Add(Guid.Empty);
+			}
 			// Not serialized; always restarts at -1 after loading.
 			this.intDefaultMaterialStoryID = -1;
 		}
@@ -403,8 +408,7 @@ namespace Torvolio.CaltaRa.Elements.Chimney
 				destination.listTextureTransform = new Transform3DList(source.listTextureTransform);
 			else
 				destination.listTextureTransform.CopyValuesFrom(source.listTextureTransform);
-			// Clone is called unguarded; this throws if the source list is null, as it is after
-			// loading version 0 data.
+			// Clone is called unguarded; the source list is always set by every constructor.
 			destination.listStoriesGuids = (GuidCollList)source.listStoriesGuids.Clone();
 			destination.intDefaultMaterialStoryID = source.intDefaultMaterialStoryID;
 		}
