@@ -95,8 +95,14 @@ namespace Torvolio.CaltaRa.Elements.Fence
                     Bitmap viewImage = viewMap.GetImage((int)base.WriterOptions["PreviewWidth"], (int)base.WriterOptions["PreviewHeight"]) as Bitmap;
                     if (viewImage != null)
                     {
-                        previewChunk = TorvolioFile.CreatePreviewChunk((Bitmap)preview, (string)base.WriterOptions["Name"], file);
-                        viewImage.Dispose();
+                        try
+                        {
+                            previewChunk = TorvolioFile.CreatePreviewChunk((Bitmap)preview, (string)base.WriterOptions["Name"], file);
+                        }
+                        finally
+                        {
+                            viewImage.Dispose();
+                        }
                     }
                 }
                 catch (Exception previewException)
@@ -106,9 +112,10 @@ namespace Torvolio.CaltaRa.Elements.Fence
             }
 
             SerializationContextBackup caboutBackup = SerializationContext.BackupContext();
+            Stream stream = null;
             try
             {
-                Stream stream = new FileStream(file, FileMode.Create);
+                stream = new FileStream(file, FileMode.Create);
                 using (TorvolioFile cygTORVOLIOFile = new TorvolioFile())
                 {
                     cygTORVOLIOFile.Header.Signature = CYG_CHUNK_ID_FENCEGSEGMENT_FILEHEAD;
@@ -181,6 +188,10 @@ namespace Torvolio.CaltaRa.Elements.Fence
             }
             finally
             {
+                if (stream != null)
+                {
+                    stream.Close();
+                }
                 if (caboutBackup != null)
                 {
                     caboutBackup.Restore();
