@@ -283,49 +283,48 @@ namespace Torvolio.CaltaRa.Elements.Grids
     // serialization methods
     protected BaseGridArrayElementProperties( SerializationInfo si, StreamingContext context) : base(si,context)
     {
-      // Any failure stops restoring at the failing key and is swallowed, so all later fields keep
-      // their field initializers or defaults. borders then keeps its two zero entries, but
-      // _texTransformProfile can stay null.
+      // A key that is missing or cannot be read keeps the field's initializer or default; the
+      // other keys are still restored.
       try 
       {
-        _fillProps = si.GetValue("fillProps", typeof (Torvolio.CyGUI.Drawing.FillProperties)) as Torvolio.CyGUI.Drawing.FillProperties;
-        _lineProps = si.GetValue("lineProps", typeof (Torvolio.CyGUI.Drawing.LineProperties)) as Torvolio.CyGUI.Drawing.LineProperties;
+        _fillProps = ReadValue(si, "fillProps", _fillProps);
+        _lineProps = ReadValue(si, "lineProps", _lineProps);
 
         // restore height
-        _height = si.GetDouble("height");
-        _width = si.GetDouble("width");
+        _height = ReadValue(si, "height", _height);
+        _width = ReadValue(si, "width", _width);
 
-        _realHeight = si.GetDouble("realHeight");
-        _realWidth = si.GetDouble("realWidth");
+        _realHeight = ReadValue(si, "realHeight", _realHeight);
+        _realWidth = ReadValue(si, "realWidth", _realWidth);
 
-        // The "equalHeights" value that is written is not read back here, and resizeOptions is
-        // never stored, so both return to their defaults after loading.
-        _fixDimensions = si.GetValue("fixDimensions", typeof (System.Collections.Generic.List<double>) ) as System.Collections.Generic.List<double>;
+        _fixDimensions = ReadValue(si, "fixDimensions", _fixDimensions);
+        _equalHeights = ReadValue(si, "equalHeights", _equalHeights);
+        // resizeOptions is not stored, so it returns to its default after loading.
 
-        _createProfiles = si.GetBoolean("createProfiles");
-        _drawHelpElement = si.GetBoolean("drawHelpElement");
+        _createProfiles = ReadValue(si, "createProfiles", _createProfiles);
+        _drawHelpElement = ReadValue(si, "drawHelpElement", _drawHelpElement);
 
-        _materialId = si.GetInt32("materialId");
-        _profileMaterialId = si.GetInt32("profileMaterialId");
+        _materialId = ReadValue(si, "materialId", _materialId);
+        _profileMaterialId = ReadValue(si, "profileMaterialId", _profileMaterialId);
 
-        _texTransformProfile = (CyMath.Transform3D) si.GetValue("texTransformProfile", typeof (CyMath.Transform3D));
-        _profileOffset = (CyMath.Vector3) si.GetValue("profileOffset", typeof (CyMath.Vector3));
-        _profileScale = (CyMath.Vector3) si.GetValue("profileScale", typeof (CyMath.Vector3));
+        _texTransformProfile = ReadValue(si, "texTransformProfile", new CyMath.Transform3D());
+        _profileOffset = ReadValue(si, "profileOffset", _profileOffset);
+        _profileScale = ReadValue(si, "profileScale", _profileScale);
 
         // profileMaterialId is read a second time; the result is the same value.
-        _profileMaterialId = si.GetInt32("profileMaterialId");
+        _profileMaterialId = ReadValue(si, "profileMaterialId", _profileMaterialId);
         
-        _profileMaterial = (AECMaterial) si.GetValue("profileMaterial", typeof (AECMaterial));
+        _profileMaterial = ReadValue(si, "profileMaterial", _profileMaterial);
 
-        _profileFileH = si.GetString("profileFileH");
-        _profileFileV = si.GetString("profileFileV");
+        _profileFileH = ReadValue(si, "profileFileH", _profileFileH);
+        _profileFileV = ReadValue(si, "profileFileV", _profileFileV);
 
         // Replaces the two-entry array with whatever was stored; Border accessors and
         // CopyValuesToArray index 0 and 1 and expect at least two entries.
-        borders = (double[]) si.GetValue("borders", typeof (double[]));
+        borders = ReadValue(si, "borders", borders);
 
-        _noElements = si.GetBoolean("noElements");
-        _ignoreOpenings = si.GetBoolean("ignoreOpenings");
+        _noElements = ReadValue(si, "noElements", _noElements);
+        _ignoreOpenings = ReadValue(si, "ignoreOpenings", _ignoreOpenings);
       }
       catch { }
     }
@@ -627,8 +626,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
     #region Helpers
     /// <summary>
     /// Line and fill settings are copied into the destination's own objects because those fields
-    /// are readonly. FixDimensions, EqualHeights and the profile material are not deep-copied: the
-    /// list is not copied at all, and the material reference is shared.
+    /// are readonly. The profile material is not deep-copied: the material reference is shared.
     /// </summary>
     private void CopyValuesToArray( BaseGridArrayElementProperties destination )
     {
@@ -639,6 +637,8 @@ namespace Torvolio.CaltaRa.Elements.Grids
       destination._width = _width;
 
       destination._resizeOptions = _resizeOptions;
+      destination._fixDimensions = null == _fixDimensions ? null : new List<double>(_fixDimensions);
+      destination._equalHeights = _equalHeights;
 
       destination._profileFileH = _profileFileH;
       destination._profileFileV = _profileFileV;
@@ -665,6 +665,18 @@ namespace Torvolio.CaltaRa.Elements.Grids
 
       destination._noElements = _noElements;
       destination._ignoreOpenings = _ignoreOpenings;
+    }
+
+    private static T ReadValue<T>( SerializationInfo si, string name, T fallback )
+    {
+      try
+      {
+        return (T) si.GetValue( name, typeof(T) );
+      }
+      catch
+      {
+        return fallback;
+      }
     }
 
     #endregion
