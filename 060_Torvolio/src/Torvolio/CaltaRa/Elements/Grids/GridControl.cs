@@ -128,8 +128,9 @@ namespace Torvolio.CaltaRa.Elements.Grids
         }
         else 
         {
-          // The distance editors are not written back here, so a changed distance does not reach
-          // Props.
+          // Only index 1 of the distance arrays is written back, matching the load path.
+          Props.ElementDistanceX[ 1 ] = numDistanceX.Value;
+          Props.ElementDistanceY[ 1 ] = numDistanceY.Value;
           Props.ElementWidth = numElementWidth.Value;
           Props.ElementHeight = numElementHeight.Value;
 
@@ -152,8 +153,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
 
 
     /// <summary>
-    /// Shared ValueChanged handler of the editors and optAlignmentX; optFixedHeight is not wired to
-    /// it, so a change there is stored only with the next change of another editor.
+    /// Shared ValueChanged handler of the editors, optAlignmentX and optFixedHeight.
     /// </summary>
     void UpdateDialogHandler( object sender, EventArgs e )
     {
@@ -374,6 +374,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
       this.optFixedHeight.Name = "optFixedHeight";
       this.optFixedHeight.Size = new System.Drawing.Size(143, 28);
       this.optFixedHeight.TabIndex = 15;
+      this.optFixedHeight.ValueChanged += new System.EventHandler(this.UpdateDialogHandler);
       // 
       // GridControl
       // 
