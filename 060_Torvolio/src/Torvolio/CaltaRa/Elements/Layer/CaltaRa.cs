@@ -202,10 +202,10 @@ namespace Torvolio.CaltaRa.Elements.Layer
 		{
 			for (int i = 0; i < layers.Count; i++)
 			{
-				if (materials.Count <= i)
+				if (materials.Count <= i || materials[i] == null)
 				{
 					AECMaterial aECMaterial;
-					if (base.BaseObjectType == typeof(BaseWall))
+					if (base.BaseObjectType == typeof(BaseWall) || base.BaseObjectType == typeof(BaseStripFoundation))
 					{
 						if (base.BaseObjectType == typeof(BaseStripFoundation))
 						{
@@ -255,7 +255,14 @@ namespace Torvolio.CaltaRa.Elements.Layer
 							((FillProperties)aECMaterial.FillStyle).FillStyle = FillStyle.PureColorFill;
 						}
 
-						materials.Add(aECMaterial);
+						if (materials.Count <= i)
+						{
+							materials.Add(aECMaterial);
+						}
+						else
+						{
+							materials[i] = aECMaterial;
+						}
 					}
 				}
 			}
@@ -619,6 +626,7 @@ namespace Torvolio.CaltaRa.Elements.Layer
 		public bool ReadDefaults(CyDialogDefaultsEventArgs eventArgs)
 		{
 			bool result = true;
+			bool missingMaterial = false;
 			BaseLayerList baseLayerList = new BaseLayerList(this, 3);
 			CyConfigCategory configCategory = eventArgs.ConfigCategory;
 			if (configCategory != null)
@@ -644,8 +652,8 @@ namespace Torvolio.CaltaRa.Elements.Layer
 				}
 
 				// Materials are cleared before the loop, which then fills them per index from the
-				// user materials. When a user material is missing, the default is created for the
-				// missing tail instead.
+				// user materials. When a user material is missing, a default is created for that
+				// index after the loop instead.
 				materials.Clear();
 				int num = 0;
 				while (true)
@@ -694,7 +702,8 @@ namespace Torvolio.CaltaRa.Elements.Layer
 					AECMaterial aECMaterial = AECManager.UserMaterials[UniqueTypeDescription, base.BaseObjectSubType, num];
 					if (aECMaterial == null)
 					{
-						CreateDefaultMaterials();
+						materials.Add(null);
+						missingMaterial = true;
 					}
 					else
 					{
@@ -720,7 +729,7 @@ namespace Torvolio.CaltaRa.Elements.Layer
 
 			// This tops up the materials so every layer still has one, whether the read succeeded
 			// or failed.
-			if (materials.Count < layers.Count)
+			if (materials.Count < layers.Count || missingMaterial)
 			{
 				CreateDefaultMaterials();
 			}
