@@ -181,7 +181,9 @@ namespace Torvolio.CaltaRa.Elements.Layer
 
                 return loadedLayoutProps;
             }
-            catch {
+            catch(Exception e) {
+                Logging.Log(this, "Load", e.ToString(), LoggingType.Error);
+
                 if(fileStream != null) {
                     fileStream.Close();
                 }
@@ -328,9 +330,10 @@ namespace Torvolio.CaltaRa.Elements.Layer
 
             string validFileName = ValidateFileExtension(fileName);
             SerializationContextBackup backup = SerializationContext.BackupContext();
+            Stream fileStream = null;
 
             try {
-                Stream fileStream = new FileStream(validFileName, FileMode.Create);
+                fileStream = new FileStream(validFileName, FileMode.Create);
 
                 using(TorvolioFile layoutFile = new TorvolioFile()) {
                     layoutFile.Header.Signature = CYG_CHUNK_ID_LAYOUT_FILEHEAD;
@@ -417,6 +420,10 @@ namespace Torvolio.CaltaRa.Elements.Layer
             }
             catch(Exception e) {
                 Logging.Log(this, "Write", e.ToString(), LoggingType.Error);
+
+                if(fileStream != null) {
+                    fileStream.Close();
+                }
 
                 return false;
             }
