@@ -369,7 +369,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
 				return;
 
 			profile = source.profile;
-			if (source.profile == null)
+			if (source.profile == null || parent == null || parent.Parent == null || parent.Parent.Parent == null)
 				profileIndex = source.profileIndex;
 			else
 				profileIndex = parent.Parent.Parent.Profiles.IndexOfReference(profile);
@@ -540,7 +540,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
 			destination.depthOffset = depthOffset;
 
 			destination.profile = this.profile;
-			if (this.profile == null)
+			if (this.profile == null || destination.parent == null || destination.parent.Parent == null || destination.parent.Parent.Parent == null)
 				destination.profileIndex = profileIndex;
 			else
 				destination.profileIndex = destination.parent.Parent.Parent.Profiles.IndexOfReference(destination.profile);
