@@ -117,10 +117,11 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
 
 			// Backup the current serialization context and restore it when done
 			SerializationContextBackup backup = SerializationContext.BackupContext();
+			System.IO.Stream strm = null;
 			try
 			{
 				// Open writer
-				System.IO.Stream strm = new FileStream(file, System.IO.FileMode.Create);
+				strm = new FileStream(file, System.IO.FileMode.Create);
 
 				// Construct file manager and write data
 				using (TorvolioFile torvolioFile = new TorvolioFile())
@@ -143,8 +144,9 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
 
 					// First, write the bar arrangement chunk
 					FileChunk barArrangementChunk = CreateBarArrangementChunk(barArrangement);
-					if (barArrangementChunk != null)
-						torvolioFile.Chunks.Add(barArrangementChunk);
+					if (barArrangementChunk == null)
+						return false;
+					torvolioFile.Chunks.Add(barArrangementChunk);
 
 					// Write the preview only if available
 					if (chunk_preview != null)
@@ -164,6 +166,8 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
 			}
 			finally
 			{
+				if (strm != null)
+					strm.Close();
 				if (backup != null)
 					backup.Restore();
 			}
