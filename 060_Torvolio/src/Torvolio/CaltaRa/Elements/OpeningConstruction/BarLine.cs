@@ -224,10 +224,10 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
 			else
 				destination.axis = new Line2(axis);
 
-			destination.directional = false;
-			destination.angle = 0.0;
-			destination.length = 0.0;
-			destination.infiniteLength = false;
+			destination.directional = directional;
+			destination.angle = angle;
+			destination.length = length;
+			destination.infiniteLength = infiniteLength;
 		}
 		#endregion
 
