@@ -54,9 +54,10 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
             // The shared serialization context is changed below. The finally block restores it
             // whether the write succeeds or throws.
             SerializationContextBackup backup = SerializationContext.BackupContext();
+            System.IO.Stream stream = null;
             try
             {
-                System.IO.Stream stream = new System.IO.FileStream(validFileName, System.IO.FileMode.Create);
+                stream = new System.IO.FileStream(validFileName, System.IO.FileMode.Create);
                 using (TorvolioFile vectorFile = new TorvolioFile())
                 {
                     vectorFile.Header.Signature = CYG_CHUNK_ID_OPENINGCONSTRUCTION_FILEHEAD;
@@ -98,6 +99,8 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
             }
             finally
             {
+                if (stream != null)
+                    stream.Close();
                 if (backup != null)
                     backup.Restore();
             }
