@@ -89,7 +89,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
             Poly3 outer = contour.Raise(Util.AxisType.Y, Plane.planeXZ);
 
             // create solid
-            double casementZ = parent.DepthOffset + 0.5 * parent.Profile.Depth - 0.5 * this.depth;
+            double casementZ = parent.DepthOffset + 0.5 * parent.Profile.Depth - 0.5 * this.depth + this.DepthOffset;
             // Differing materials produce two half-depth solids stacked along Y, the inside first
             // and the outside offset by half the depth.
             if (matIndexInside != matIndexOutside)
