@@ -510,11 +510,11 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction {
         Int32 diffOrg = orgList[orgIdx] - orgList[i];
         if (diffRes == 1 && diffOrg > 1 || diffRes > 1 && diffOrg == 1) {
           orgList.RemoveAt(i);
-          break;
+          return;
         }
       }
-      // One more index is always removed next to the end, so each call shrinks the longer list by
-      // one or two entries.
+      // Without a detected removal one index is removed next to the end, so each call shrinks the
+      // longer list by exactly one entry.
       orgList.RemoveAt(orgList.Count - 2);
     }
     #endregion methods
