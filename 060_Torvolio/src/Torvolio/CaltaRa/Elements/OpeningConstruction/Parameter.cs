@@ -627,8 +627,9 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
 				throw new BaseArgumentException("Parameter has not type 'ParameterFrame'.", "source");
 			}
 
-			// Only framePos is taken from the source; refSize stays as it was.
+			// Both framePos and refSize are taken from the source.
 			framePos.CopyValuesFrom(frameSource.framePos);
+			refSize.CopyValuesFrom(frameSource.refSize);
 		}
 
 		/// <summary>
@@ -712,24 +713,24 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
 		public Vector2 GetFramePosChanged()
 		{
 			// The frame end is placed at node0 plus or minus length along the parameter axis, with
-			// the sign taken from which side of node0 the stored framePos lies. With node0.x=10,
+			// the sign taken from which side of node0 the scaled framePos lies. With node0.x=10,
 			// length=30 and framePos.x=5, the result is x=-20.
 			if (this.parent != null)
 			{
 				Vector2 node0Pos = parent.Raster.GetRasterPoint(node0);
+				Vector2 framePosScaled = GetFramePosScaled();
 
 				if (this.IsHorizontal)
 				{
-					// This compares against the unscaled framePos, while IsHorizontal uses the
-					// scaled one.
-					if (framePos.x < node0Pos.x)
+					// This compares against the scaled framePos, as IsHorizontal does.
+					if (framePosScaled.x < node0Pos.x)
 						node0Pos.x -= this.length;
 					else
 						node0Pos.x += this.length;
 				}
 				else
 				{
-					if (framePos.y < node0Pos.y)
+					if (framePosScaled.y < node0Pos.y)
 						node0Pos.y -= this.length;
 					else
 						node0Pos.y += this.length;
