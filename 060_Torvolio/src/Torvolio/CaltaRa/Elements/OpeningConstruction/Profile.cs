@@ -243,10 +243,9 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction {
 		}
 
 		public override int GetHashCode() {
-			// The name's hash depends on case and width and depth are hashed exactly, yet Equals
-			// ignores case and uses a tolerance, so equal profiles can hash differently. A null
-			// name throws here.
-			return (this.name.GetHashCode() ^ this.width.GetHashCode() ^ this.depth.GetHashCode());
+			// The name is hashed without regard to case, as Equals compares it; width and depth
+			// are compared with a tolerance and so take no part in the hash.
+			return (this.name == null ? 0 : StringComparer.CurrentCultureIgnoreCase.GetHashCode(this.name));
 		}
 
 		void SetValuesAt(Profile destination) {
