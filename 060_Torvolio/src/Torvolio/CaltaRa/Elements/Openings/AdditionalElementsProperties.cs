@@ -307,9 +307,10 @@ namespace Torvolio.CaltaRa.Elements.Openings
             b.scaleShutterObject = this.scaleShutterObject;
             this.foldProps.CopyValuesTo(b.foldProps);
             // The fold material is taken from slot 1 of b's materials, which holds the fold
-            // material when CreateDefaultMaterials has run. It throws if b has fewer than two
-            // materials.
-            b.foldProps.Material = (AECMaterial)b.Materials[1];
+            // material when CreateDefaultMaterials has run. If b has fewer than two materials,
+            // the copied fold material is kept.
+            if (b.Materials.Count > 1)
+                b.foldProps.Material = (AECMaterial)b.Materials[1];
         }
 
         public override void GetObjectData(SerializationInfo info, StreamingContext context)
