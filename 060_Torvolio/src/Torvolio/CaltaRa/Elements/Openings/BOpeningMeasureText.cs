@@ -239,11 +239,11 @@ namespace Torvolio.CaltaRa.Elements.Openings
             {
                 double otherHeight = 0, otherWidth = 0;
                 other.TextProps.UpdateWorldDimensions(viewMan.View, ref otherHeight, ref otherWidth);
-                double otherWidthPixels = viewMan.Scale * otherWidth;
+                double otherWidthPixels = props.MeasureTextProps.TextData.Scaled ? otherWidth : viewMan.Scale * otherWidth;
                 double minLength = width < otherWidthPixels ? otherWidthPixels : width;
                 if (!props.AutoMeasureLineLength && measureLine.Length > 1E-5 &&
                     measureLine.Length < minLength)
-                    measureLine.Extend(0, (minLength - measureLine.Length / 2));
+                    measureLine.Extend(0, minLength - measureLine.Length);
             }
 
             // Only child index 1 draws the measure line, so two texts on one opening share a
