@@ -82,7 +82,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
         depth = value;
       }
     }
-    [AssignableProperty(typeof(ResourceHelper), "strAutoHeight", AssignablePropertyType.Double)]
+    [AssignableProperty(typeof(ResourceHelper), "strAutoHeight", AssignablePropertyType.Boolean)]
     public bool AutoHeight
     {
       get
