@@ -107,8 +107,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
       if (configCategory == null)
       {
         // Without a category no user material can be looked up, so a door that has no material
-        // still gets the built-in frame material. FrameMaterial and WriteDefaults both expect
-        // index 0 to exist.
+        // still gets the built-in frame material. FrameMaterial expects index 0 to exist.
         if (materials.Count == 0)
         {
           CreateDefaultMaterials();
@@ -165,7 +164,10 @@ namespace Torvolio.CaltaRa.Elements.Openings
         {
           material = AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatDoorFrame"), false, true);
         }
-        materials.Add(material);
+        if (material != null)
+        {
+          materials.Add(material);
+        }
       }
       return true;
     }
@@ -214,10 +216,13 @@ namespace Torvolio.CaltaRa.Elements.Openings
       {
         cyConfigOption.Value = frameTexTransform.Matrix;
       }
-      // Assumes materials[0] exists. The user material store is written to disk on its own, apart
-      // from the config persistence.
-      AECManager.UserMaterials.Add(new AECMaterialContainerElement(base.UniqueTypeDescription, subType, 0, materials[0] as AECMaterial));
-      AECManager.UserMaterials.Write();
+      // The user material store is written to disk on its own, apart from the config
+      // persistence; without a frame material nothing is stored there.
+      if (materials.Count > 0)
+      {
+        AECManager.UserMaterials.Add(new AECMaterialContainerElement(base.UniqueTypeDescription, subType, 0, materials[0] as AECMaterial));
+        AECManager.UserMaterials.Write();
+      }
       return configCategory.Configuration.PersistChanges();
     }
     public TorvolioPreview Preview3D
