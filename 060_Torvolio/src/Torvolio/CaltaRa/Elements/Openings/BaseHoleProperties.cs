@@ -163,9 +163,8 @@ namespace Torvolio.CaltaRa.Elements.Openings
       {
         return false;
       }
-      // Reads the key HoleType, but WriteDefaults stores the type under Type, so a saved hole type
-      // is not read back through this key.
-      CyConfigOption configOption = configCategory.Options["HoleType"];
+      // Reads the key Type, the same key WriteDefaults stores the hole type under.
+      CyConfigOption configOption = configCategory.Options["Type"];
       if ((object)configOption != null && configOption.Value != null)
       {
         // The value is written as an int. Unboxing it straight to the enum works only when the
