@@ -104,6 +104,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
 	                    // view transform.
 	                    Matrix4 worldToViewMatrix = viewMan.Transform.Inverse();
 	                    ISceneNode visualizationObject = GetVisualizationObject();
+	                    if( visualizationObject == null ) break;
                         V2DMeshObject meshObject = new V2DMeshObject( visualizationObject, 
 	                        visualizationObject.GetWorldPosition(), worldToViewMatrix, 
 	                        representationProps.TopViewLineProps, 
