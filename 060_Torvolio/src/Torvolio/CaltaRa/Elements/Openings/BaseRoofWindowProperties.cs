@@ -361,11 +361,11 @@ namespace Torvolio.CaltaRa.Elements.Openings
 					double parapet = this.CalculateParapetHeight(parentOpening, refPoint, workingPlaneLevel, invertedNormalPitched, invertedNormal);
 					
 					// zu hoch, dann absenken bis zum effektiven Dachniveau
-					if (!Util.NearEqual(parapetHeight, parapet))
+					if (!Util.NearEqual(parapetHeight, parapet) && !Util.NearEqual(refNormalPitched.z, 0d))
 					{
 						// The height error divided by the z of the slope vector is the distance
-						// along the slope that removes it; a zero pitch makes z zero and the
-						// division unbounded.
+						// along the slope that removes it; a zero pitch makes z zero, so no move
+						// is made then.
 						double y = (parapetHeight - parapet) / refNormalPitched.z;
 						currentPosition = currentPosition + refNormalPitched * y;  // on intersection line
 						// refPoint follows the moved position so the clearance height below is
@@ -378,7 +378,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
 					break;
 				case HeightPositionType.FixedClearance:
 					double clearance = this.CalculateClearanceHeight(parentOpening, refPoint, workingPlaneLevel, refNormalPitched, refNormal);
-					if (!Util.NearEqual(this.clearanceHeight, clearance))
+					if (!Util.NearEqual(this.clearanceHeight, clearance) && !Util.NearEqual(refNormalPitched.z, 0d))
 					{
 						double t = (this.clearanceHeight - clearance) / refNormalPitched.z;
 						currentPosition = currentPosition + refNormalPitched * t;  // on intersection line
