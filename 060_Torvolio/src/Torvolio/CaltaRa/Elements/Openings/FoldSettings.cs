@@ -70,6 +70,9 @@ namespace Torvolio.CaltaRa.Elements.Openings
                     case "Create":
                         Create = info.GetBoolean("Create");
                         break;
+                    case "OpeningPoly":
+                        OpeningPoly = (Poly3)info.GetValue("OpeningPoly", typeof(Poly3));
+                        break;
                     case "TextureTransform":
                         TextureTransform = (Transform3D)info.GetValue("TextureTransform", typeof(Transform3D));
                         break;
@@ -127,18 +130,19 @@ namespace Torvolio.CaltaRa.Elements.Openings
             var csgSweepNode = csgTree.Root as CySolid.Csg.CsgNodeSweep;
             csgSweepNode.ValidatePath();
 
-            // This transforms OpeningPoly itself into its plane's frame; the solid and node are
+            // This transforms a copy of OpeningPoly into its plane's frame; the solid and node are
             // later mapped back with the inverse of this matrix.
             var inverse = OpeningPoly.GetPolygonPlane().CreateInverseMatrix();
-            OpeningPoly.Transform(inverse);
+            var opening = new Poly3(OpeningPoly);
+            opening.Transform(inverse);
 
             if (isDoor)
             {
                 // Doors turn the outline half a turn about its centre before sweeping.
-                OpeningPoly.Rotate(OpeningPoly.GetCenter(), Vector3.unitZ, Math.PI);
+                opening.Rotate(opening.GetCenter(), Vector3.unitZ, Math.PI);
             }
 
-            var poly = new Poly2(OpeningPoly, Util.AxisType.Z);
+            var poly = new Poly2(opening, Util.AxisType.Z);
 
             poly.Closed = IsRotating;
 
