@@ -92,9 +92,13 @@ namespace Torvolio.CaltaRa.Elements.Openings
             {
                 return;
             }
+            // If nothing was read from the chunk and no contour was created, poly is null here,
+            // so a new contour is started.
+            if (poly == null)
+            {
+                poly = new Poly2();
+            }
             int selectedIndex = contourPointList.SelectedIndex;
-            // If nothing was read from the chunk and no contour was created, poly is null here.
-            // Edit and Delete check for null, but this handler does not.
             if (selectedIndex >= 0 && selectedIndex < poly.PointCount)
             {
                 poly.Points.Insert(selectedIndex, value);
