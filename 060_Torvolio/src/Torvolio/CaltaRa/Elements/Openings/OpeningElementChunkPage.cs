@@ -182,6 +182,12 @@ namespace Torvolio.CaltaRa.Elements.Openings
 
         private void BtnNew_Click(object sender, EventArgs e)
         {
+            // A page whose chunk had no contour starts a new point list.
+            if (polygon == null)
+            {
+                polygon = new Poly2();
+            }
+
             Vector2 vector = new Vector2();
             EditPointDialog editPointDialog = new EditPointDialog(vector)
             {
@@ -299,6 +305,11 @@ namespace Torvolio.CaltaRa.Elements.Openings
 
         private void BtnRoundValues_Click(object sender, EventArgs e)
         {
+            if (polygon == null)
+            {
+                return;
+            }
+
             foreach (Vector2 point in polygon.Points)
             {
                 // Each point is rounded in place to four decimal places, so 0.123456 becomes
@@ -401,6 +412,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
                 if (contour != null)
                 {
                     numFrameThickness.Value = contour.ElementThickness;
+                    chkThickness.Checked = contour.UseThickness;
                     numDepthCorrection.Value = contour.DepthCorrection;
                     chkOutsideWall.Checked = contour.IsOutside;
                     chkSidePartLeft.Checked = contour.SidePartLeft;
