@@ -74,8 +74,8 @@ namespace Torvolio.CaltaRa.Elements.PathConstruction
 
         /// <summary>
         /// Loads a saved instance. Any read failure is swallowed, so the fields that were not read
-        /// keep their initial values. The face and segments are then rebuilt in the finally block
-        /// in every case.
+        /// keep their initial values. The face is then rebuilt and the segments refreshed in the
+        /// finally block in every case.
         /// </summary>
         public PathConstructionProperties(SerializationInfo info, StreamingContext context) : base(info, context)
         {
@@ -116,10 +116,10 @@ namespace Torvolio.CaltaRa.Elements.PathConstruction
             catch { }
             finally
             {
-                // CreateSegments(true) clears the segment lists read above and rebuilds them from
-                // segmentedPath. So the loaded list only lasts until this call.
+                // The segment lists read above are kept and only get their geometry from
+                // segmentedPath. They are rebuilt only when their count does not match it.
                 CreateFace(true);
-                CreateSegments(true);
+                CreateSegments(segments.Count != segmentedPath.Count);
             }
         }
         #endregion
@@ -270,8 +270,8 @@ namespace Torvolio.CaltaRa.Elements.PathConstruction
         }
 
         /// <summary>
-        /// True when the flag is set. Otherwise, with segments on, the first polyline's list is
-        /// checked for a segment changed by the user, and the result comes from that list.
+        /// True when the flag is set. Otherwise, with segments on, every polyline's list is
+        /// checked for a segment changed by the user.
         /// </summary>
         public bool UserChanged
         {
@@ -293,8 +293,6 @@ namespace Torvolio.CaltaRa.Elements.PathConstruction
                                 return true;
                             }
                         }
-
-                        return false;
                     }
                 }
 
@@ -574,13 +572,18 @@ namespace Torvolio.CaltaRa.Elements.PathConstruction
                                     // previous polyline and its polyline point are moved instead,
                                     // so both polylines still meet.
                                     segments[CurrentSegment.PathIndex - 1][segments[CurrentSegment.PathIndex - 1].Count - 1].SegmentLine.p2.CopyValuesFrom(CurrentSegment.SegmentLine.p1);
-                                    segmentedPath[CurrentSegment.PathIndex - 1].Points[segments[CurrentSegment.PathIndex - 1].Count - 1].CopyValuesFrom(CurrentSegment.SegmentLine.p1);
+                                    segmentedPath[CurrentSegment.PathIndex - 1].Points[segments[CurrentSegment.PathIndex - 1].Count].CopyValuesFrom(CurrentSegment.SegmentLine.p1);
                                     segments[CurrentSegment.PathIndex - 1][segments[CurrentSegment.PathIndex - 1].Count - 1].UpdateLength(-diff);
                                 }
 
                                 // Keeps the polyline point in step with the segment start, so a
                                 // later CreateSegments(false) reproduces the edit.
                                 segmentedPath[CurrentSegment.PathIndex].Points[CurrentSegment.Index].CopyValuesFrom(CurrentSegment.SegmentLine.p1);
+                            }
+                            else
+                            {
+                                CurrentSegment.FlattenLine.Extend(-diff, 0);
+                                return false;
                             }
                         }
                     }
@@ -615,7 +618,7 @@ namespace Torvolio.CaltaRa.Elements.PathConstruction
                                                 "Geländersabschnitts die ursprüngliche Länge. Länge beibehalten und nur letztes Segment löschen?",
                                                 "Geländerlänge", MessageBoxButtons.YesNo) == DialogResult.Yes)
                                             {
-                                                next.FlattenLine.Extend(0, -diff);
+                                                CurrentSegment.FlattenLine.Extend(0, -diff);
                                                 CurrentSegment.SegmentLine.p2.CopyValuesFrom(paths[CurrentSegment.PathIndex].p2);
                                             }
                                         }
@@ -633,16 +636,15 @@ namespace Torvolio.CaltaRa.Elements.PathConstruction
                                 {
                                     if (CurrentSegment.PathIndex < Segments.Count - 1)
                                     {
-                                        Segments[CurrentSegment.PathIndex + 1][0].SegmentLine.p1.CopyValuesFrom(CurrentSegment.SegmentLine.p1);
+                                        Segments[CurrentSegment.PathIndex + 1][0].SegmentLine.p1.CopyValuesFrom(CurrentSegment.SegmentLine.p2);
                                         Segments[CurrentSegment.PathIndex + 1][0].UpdateLength(-diff);
                                     }
                                 }
                             }
                             else
                             {
-                                // Without an intersection, the edit is rolled back and the method
+                                // Without an intersection, nothing has been changed and the method
                                 // reports failure without setting userChanged.
-                                CurrentSegment.FlattenLine.Extend(0, -diff);
                                 return false;
                             }
                         }
@@ -651,14 +653,17 @@ namespace Torvolio.CaltaRa.Elements.PathConstruction
                         // first segment and first point are linked to this segment.
                         if (CurrentSegment.Index == segments[CurrentSegment.PathIndex].Count - 1 && CurrentSegment.PathIndex < segments.Count - 1) //last
                         {
-                            segments[CurrentSegment.PathIndex + 1][0].SegmentLine.p2.CopyValuesFrom(CurrentSegment.SegmentLine.p1);
+                            segments[CurrentSegment.PathIndex + 1][0].SegmentLine.p1.CopyValuesFrom(CurrentSegment.SegmentLine.p2);
                             segmentedPath[CurrentSegment.PathIndex + 1].Points[0].CopyValuesFrom(CurrentSegment.SegmentLine.p2);
                         }
                         segmentedPath[CurrentSegment.PathIndex].Points[CurrentSegment.Index + 1].CopyValuesFrom(CurrentSegment.SegmentLine.p2);
                     }
 
-                    retVal = true;
-                    userChanged = true;
+                    if (flatPathWidth)
+                    {
+                        retVal = true;
+                        userChanged = true;
+                    }
                 }
             }
             return retVal;
