@@ -78,7 +78,7 @@ public class ProfileWriter : Writer, ITorvolioWriter
 		SerializationContextBackup serializationContextBackup = SerializationContext.BackupContext();
 		try
 		{
-			FileStream fileStream = new FileStream(fileName2, FileMode.Create);
+			using FileStream fileStream = new FileStream(fileName2, FileMode.Create);
 			using (TorvolioFile torvolioFile = new TorvolioFile())
 			{
 				torvolioFile.Header.Signature = CYG_CHUNK_ID_PROFILE_FILEHEAD;
