@@ -85,31 +85,29 @@ namespace Torvolio.CaltaRa.Elements.Railing
 
         protected BaseRailingProperties(SerializationInfo info, StreamingContext c) : base(info, c)
         {
-            // One missing or mistyped key aborts the whole block. Every later entry keeps its
-            // initialiser value even when it is present, so the order of these reads decides what
-            // survives from partial data.
+            // A missing or mistyped key leaves only that entry at its initialiser value; the
+            // other entries are still read.
             try
             {
                 lineProps_ = (LineProperties)info.GetValue("lineProps", typeof(LineProperties));
-                depth = info.GetDouble("depth");
-                withFill_ = info.GetBoolean("withFillings");
-                poleOptions_ = (PoleSettings)info.GetInt32("poleOptions");
-                withHandrail_ = info.GetBoolean("withHandrail");
-                defaultSegment_ = (RailingSegment)info.GetValue("defaultSegment", typeof(RailingSegment));
-                
-                texTransformList_ = (Transform3DList)info.GetValue("texTransformList", typeof(Transform3DList));
-                useSegmentObject3D_ = info.GetBoolean("useSegmentObject3D");
-                distance_ = info.GetDouble("distance");
-                distanceToLevel_ = info.GetDouble("distanceToLevel");
-                poleBaseIsOuter_ = info.GetBoolean("poleBaseIsOuter");
-                inputPoly_ = (Poly3)info.GetValue("inputPoly", typeof(Poly3));
-                finalFile = info.GetString("finalFile");
-                objFile = info.GetString("objFile");
             }
             catch
             {
 
             }
+            TryRead(() => depth = info.GetDouble("depth"));
+            TryRead(() => withFill_ = info.GetBoolean("withFillings"));
+            TryRead(() => poleOptions_ = (PoleSettings)info.GetInt32("poleOptions"));
+            TryRead(() => withHandrail_ = info.GetBoolean("withHandrail"));
+            TryRead(() => defaultSegment_ = (RailingSegment)info.GetValue("defaultSegment", typeof(RailingSegment)));
+            TryRead(() => texTransformList_ = (Transform3DList)info.GetValue("texTransformList", typeof(Transform3DList)));
+            TryRead(() => useSegmentObject3D_ = info.GetBoolean("useSegmentObject3D"));
+            TryRead(() => distance_ = info.GetDouble("distance"));
+            TryRead(() => distanceToLevel_ = info.GetDouble("distanceToLevel"));
+            TryRead(() => poleBaseIsOuter_ = info.GetBoolean("poleBaseIsOuter"));
+            TryRead(() => inputPoly_ = (Poly3)info.GetValue("inputPoly", typeof(Poly3)));
+            TryRead(() => finalFile = info.GetString("finalFile"));
+            TryRead(() => objFile = info.GetString("objFile"));
             // Without a stored polyline, one is rebuilt from the path and shifted by half the
             // railing depth. For example, a depth of 0.1 shifts it by 0.05.
             if (inputPoly_ == null || inputPoly_.PointCount == 0)
@@ -217,8 +215,13 @@ namespace Torvolio.CaltaRa.Elements.Railing
             CyConfigCategory cwc = eventArgs.ConfigCategory;
             if (cwc != null)
             {
+                base.ReadDefaults(eventArgs);
                 // Line properties read their defaults from the same event arguments.
                 lineProps_.ReadDefaults(eventArgs);
+                defaultSegment_.ReadDefaults(eventArgs);
+                useSegmentObject3D_ = cwc.GetValue<bool>("useSegmentObject3D", false);
+                objFile = cwc.GetValue<string>("objFile", DefaultObjFile);
+                finalFile = cwc.GetValue<string>("finalFile", DefaultFinalFile);
 
                 texTransformPole_.Matrix = cwc.GetValue<Matrix4>("texTransformPole", Matrix4.identityMatrix);
                 texTransformCrossbar_.Matrix = cwc.GetValue<Matrix4>("texTransformCrossbar", Matrix4.identityMatrix);
@@ -227,9 +230,9 @@ namespace Torvolio.CaltaRa.Elements.Railing
                 withFill_ = cwc.GetValue<bool>("withFillings", true);
                 withHandrail_ = cwc.GetValue<bool>("withHandrail", true);
                 poleOptions_ = cwc.GetValue("poleOptions", PoleSettings.WithPoles | PoleSettings.AtBeginning | PoleSettings.AtEnd);
-                // Distance values are read back as int, with 0 as the fallback.
-                distance_ = cwc.GetValue<int>("distance", 0);
-                distanceToLevel_ = cwc.GetValue<int>("distanceToLevel", 0);
+                // Distance values are read back as double, with 0 as the fallback.
+                distance_ = cwc.GetValue<double>("distance", 0.0);
+                distanceToLevel_ = cwc.GetValue<double>("distanceToLevel", 0.0);
                 // Materials are appended in SegmentMaterials order, so a list index equals the
                 // enum value. A stored user material for this type at sub index 0 wins; otherwise
                 // the database default for that part is used. The list is not cleared first, so
@@ -705,7 +708,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
             {
                 // When the stored name does not resolve through the default search paths, an
                 // existing file path is returned as it is. Otherwise the stored name falls back to
-                // DefaultFinalFile.
+                // DefaultObjFile.
                 if (IOManager.IORegistry[CyFileType.CyAsciiFile].DefaultPaths.GetAbsolutePath(objFile) == null)
                 {
                     try
@@ -719,7 +722,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
                     {
 
                     }
-                    objFile = DefaultFinalFile;
+                    objFile = DefaultObjFile;
                 }
                 return IOManager.IORegistry[CyFileType.CyAsciiFile].DefaultPaths.GetAbsolutePath(objFile);
             }
@@ -814,7 +817,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
                         {
                             break;
                         }
-                        finalFile.Remove(0);
+                        finalFile = finalFile.Remove(0, "objects".Length);
                     }
                     if (finalFile.ToLower().StartsWith("objects"))
                     {
@@ -872,6 +875,18 @@ namespace Torvolio.CaltaRa.Elements.Railing
             // Values go into the target's existing polyline, so references to it stay valid.
             target.InputPoly.CopyValuesFrom((IGeo3D)inputPoly_);
             CopyDefaultSegment(target);
+        }
+
+        private static void TryRead(Action read)
+        {
+            try
+            {
+                read();
+            }
+            catch
+            {
+
+            }
         }
 
         protected virtual void CopyDefaultSegment(BaseRailingProperties target)
