@@ -182,9 +182,9 @@ namespace Torvolio.CaltaRa.Elements.Railing
       get { return size.z + RealOffsetZ; }
       set
       {
-        // The setter subtracts the given value from size.z instead of assigning it, so reading the
-        // height back does not return the value that was set.
-        size.z -= value;
+        // The setter stores the given value minus the connector offset in size.z, so reading the
+        // height back returns the value that was set.
+        size.z = value - RealOffsetZ;
       }
     }
 
