@@ -169,6 +169,14 @@ namespace Torvolio.CaltaRa.Elements.Railing
                             break;
                         }
 
+                    case "frameSize":
+                        {
+                            frameSize =
+                                (Vector2)info
+                                    .GetValue(enumerator.Name, typeof(Vector2));
+                            break;
+                        }
+
                     case "frameLayout":
                         {
                             frameLayout = (FrameType)info.GetInt32(enumerator.Name);
@@ -941,6 +949,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
             railingBarGrid.fastenerHeight = fastenerHeight;
             railingBarGrid.nodeSize.CopyValuesFrom(nodeSize);
             railingBarGrid.defaultLength = defaultLength;
+            railingBarGrid.fixedOffsetBottom = fixedOffsetBottom;
             railingBarGrid.bottomCrossbarFollowTerrain = bottomCrossbarFollowTerrain;
             railingBarGrid.fullPoleSize = fullPoleSize;
             railingBarGrid.poleSize = poleSize;
@@ -1038,7 +1047,10 @@ namespace Torvolio.CaltaRa.Elements.Railing
             if (objectNode == null || ReloadObject)
             {
                 ReloadObject = false;
-                LoadAndScaleObject3D(changeScale, copyOfLine, additionalHeight, stabNode);
+                if (!LoadAndScaleObject3D(changeScale, copyOfLine, additionalHeight, stabNode) && objectNode == null)
+                {
+                    return nodes;
+                }
                 RebuildBars();
             }
             else
@@ -1405,8 +1417,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
                 }
             }
 
-            // Returns null when the two end cuts would overlap; callers check for null, apart from
-            // the bar section of BuildVerticalBars.
+            // Returns null when the two end cuts would overlap; callers check for null.
             if (offset2 + offset1 > line.Length)
             {
                 return null;
@@ -1475,7 +1486,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
             destination.frameSize.CopyValuesFrom(frameSize);
             destination.frameLayout = frameLayout;
             destination.withOffsetX = withOffsetX;
-            destination.withOffsetX = withOffsetX;
+            destination.withOffsetY = withOffsetY;
             destination.withFastener = withFastener;
             destination.fastenerHeight = fastenerHeight;
             destination.RebuildBars();
@@ -1670,6 +1681,10 @@ namespace Torvolio.CaltaRa.Elements.Railing
 
             var sweepPath = GetHorizontalSweepPath(centerLine, props.PoleOffset > 0.0, false, segPos,
                 props.PlaneType == PathPlaneType.Horizontal);
+            if (sweepPath == null)
+            {
+                return solids;
+            }
 
             if (filling.FillingType == FillingType.Grid || filling.FillingType == FillingType.Vertical)
             {
