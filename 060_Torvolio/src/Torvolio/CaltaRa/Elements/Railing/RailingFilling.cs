@@ -308,6 +308,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
       profile.AddPoint(new Vector2(initWidth, -initHeight));
       profile.AddPoint(new Vector2(initWidth, initHeight));
       profile.AddPoint(new Vector2(-initWidth, initHeight));
+      this.profile = new Profile2(profile);
     }
 
     public void UpdateLength(double difference)
@@ -317,6 +318,8 @@ namespace Torvolio.CaltaRa.Elements.Railing
       mo_verticalGrid.RebuildBars();
       mo_horizontalGrid.Size.x += difference;
       mo_horizontalGrid.RebuildBars();
+      if (mo_solidFilling != null)
+        mo_solidFilling.Size.x += difference;
     }
   }
 }
