@@ -259,7 +259,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
         curNodeExt.z = Size.z + (FixedAtWall ? PoleDistanceBottom : 0);
       }
 
-      ObjectNode.TransformControl.ScaleBy(NodeSize.x / curNodeExt.x,  NodeSize.y / curNodeExt.y, (curNodeExt.z / NodeSize.z));
+      ObjectNode.TransformControl.ScaleBy(curNodeExt.x / NodeSize.x,  curNodeExt.y / NodeSize.y, (curNodeExt.z / NodeSize.z));
 
       ISceneNode result = ObjectNode.Clone(false, false);
 
