@@ -99,7 +99,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
                     _railing = new Handrail(parentProps.DefaultSegment._railing);
             }
             else
-                _railing = new Handrail(parentProps.DefaultSegment._railing);
+                _railing = new Handrail(_size);
 
             // The handrail takes height off the top only when the railing has a handrail. With a
             // connector its full Height is removed, otherwise only its z size. For example, a
@@ -239,7 +239,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
             _pole = new RailingPole(_size.z - (props.WithHandrail ? _railing.Height : 0));
 
             if (props.PoleOptions.HasFlag(PoleSettings.WithPoles))
-                _size.y = _pole.WithBase && _pole.Depth < _pole.BaseSize.y ? _pole.BaseSize.y : _pole.Depth;
+                _size.y = System.Math.Max(_size.y, _pole.WithBase && _pole.Depth < _pole.BaseSize.y ? _pole.BaseSize.y : _pole.Depth);
 
             _fillings = new List<RailingFilling>();
 
@@ -353,7 +353,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
                 {
                     // The expression reduces to value - handrail height. The ?? covers only a
                     // missing handrail, where it yields 0.
-                    Filling.Size.z = Filling.Size.z + (value - Filling.Size.z) - _railing?.Height  ?? default;
+                    Filling.Size.z = Filling.Size.z + (value - Filling.Size.z) - (_railing?.Height ?? default);
                     Filling.CreateOrUpdateGrid();
                 }
             }
