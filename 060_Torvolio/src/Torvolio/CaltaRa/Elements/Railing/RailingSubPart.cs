@@ -58,6 +58,8 @@ namespace Torvolio.CaltaRa.Elements.Railing
                         _objectFileName = info.GetString(infoEnum.Name); break;
                     case "position":
                         position = (Vector3)info.GetValue(infoEnum.Name, typeof(Vector3)); break;
+                    case "NodeSize":
+                        NodeSize = (Vector3)info.GetValue(infoEnum.Name, typeof(Vector3)); break;
                     case "profileType":
                         // profileType has been stored as an int and, in other data, as the enum
                         // itself. If reading it as an int fails, it is read as the enum.
@@ -165,8 +167,8 @@ namespace Torvolio.CaltaRa.Elements.Railing
         public virtual double Height
         {
             get { return size.z; }
-            // The setter subtracts the value from the current height instead of assigning it.
-            set { size.z -= value; }
+            // The setter assigns the value as the new height.
+            set { size.z = value; }
         }
 
         /// <summary>
