@@ -118,10 +118,11 @@ namespace Torvolio.CaltaRa.Elements.Railing
             // The serialization context is changed below for this file's version, so it is backed
             // up first and restored in the finally block whether writing succeeds, fails or
             // throws.
+            Stream output = null;
             var contextBackup = SerializationContext.BackupContext();
             try
             {
-                Stream output = new FileStream(tmpFileName, FileMode.Create);
+                output = new FileStream(tmpFileName, FileMode.Create);
 
                 using (var destinationFile = new TorvolioFile())
                 {
@@ -145,11 +146,11 @@ namespace Torvolio.CaltaRa.Elements.Railing
                     }
 
                     // A null chunk means serializing the railing failed and was logged; the file
-                    // is still written, just without a railing chunk, and the method still returns
-                    // true.
+                    // content is not written and the method returns false.
                     var railingChunk = CreateRailingChunk(railing);
-                    if (railingChunk != null)
-                        destinationFile.Chunks.Add(railingChunk);
+                    if (railingChunk == null)
+                        return false;
+                    destinationFile.Chunks.Add(railingChunk);
 
                     //serialize all materials and their dictionary entries
                     var dictionaryEntries = new DictionaryEntryList();
@@ -202,8 +203,8 @@ namespace Torvolio.CaltaRa.Elements.Railing
                     ((ChunkedFile)destinationFile).Write(output);
                 }
 
-                // If an exception is thrown before this line the stream is not closed here, and
-                // the catch block only logs and returns false.
+                // If an exception is thrown before this line the stream is closed in the finally
+                // block, and the catch block logs and returns false.
                 output.Close();
 
                 return true;
@@ -217,6 +218,8 @@ namespace Torvolio.CaltaRa.Elements.Railing
             {
                 if (contextBackup != null)
                     contextBackup.Restore();
+                if (output != null)
+                    output.Close();
             }
         }
 
