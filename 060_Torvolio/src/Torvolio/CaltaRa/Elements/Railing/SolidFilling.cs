@@ -736,9 +736,8 @@ namespace Torvolio.CaltaRa.Elements.Railing
                 file = category.GetValue<string>("file", string.Empty);
                 fillingType = category.GetValue<SolidFillingType>("fillingType", SolidFillingType.Rectangle);
                 offset = category.GetValue<Vector3>("offset", new Vector3());
-                // The key has a trailing space, so it only matches a value stored under exactly
-                // that name.
-                frameLayout = category.GetValue<FrameType>("frameLayout ", FrameType.Default);
+                // Read under the same key name as the field, like the other values.
+                frameLayout = category.GetValue<FrameType>("frameLayout", FrameType.Default);
                 frameOffset = category.GetValue<Vector3>("frameOffset", new Vector3());
                 withFastener = category.GetValue<bool>("withFastener", false);
                 fastenerLayout = category.GetValue<FastenerType>("fastenerLayout", FastenerType.Vertical);
