@@ -39,12 +39,13 @@ namespace Torvolio.CaltaRa.Elements.Roof
 			// Edges shorter than 0.001 are skipped as degenerate.
 			double minLength = 0.001;
 			RayXYZArray edgeRays = new RayXYZArray();
-			for (int i = 0; i < count; i++) {
+			int otherCount = ((Poly3)other).Points.Count;
+			for (int i = 0; i < otherCount; i++) {
 				int next = i + 1;
-				if (next >= count) {
+				if (next >= otherCount) {
 					next = 0;
 				}
-				RayXYZ edgeRay = new RayXYZ(true, ((Poly3)surface).Points[i], ((Poly3)surface).Points[next]);
+				RayXYZ edgeRay = new RayXYZ(true, ((Poly3)other).Points[i], ((Poly3)other).Points[next]);
 				if (edgeRay.Dir.Length > minLength) {
 					edgeRays.Add(edgeRay);
 				}
@@ -181,7 +182,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 				// are turned over.
 				textureMatrix = Matrix34.Translation(0.0 - origin.x, 0.0 - origin.y, 0.0 - origin.z);
 				if (normal.z < -1E-12) {
-					Matrix34 rotation = Matrix34.RotationX(1.0, 0.0);
+					Matrix34 rotation = Matrix34.RotationX(-1.0, 0.0);
 					textureMatrix *= rotation;
 				}
 			}
@@ -367,7 +368,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 		{
 			try {
 				Poly3List faces = new Poly3List();
-				Matrix34 creaseMatrix = crease.GetMatrix();
+				Matrix34 creaseMatrix = (crease != null) ? crease.GetMatrix() : new Matrix34();
 				Matrix34 inverseMatrix = Matrix34.Invert(creaseMatrix);
 				// The cladding is never thinner than 0.001.
 				double thickness = Util.Max(0.001, roofElement.RoofProps.CladdingProps.CladdingThickness);
@@ -379,7 +380,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 					reversed.Points.Reverse();
 					AECRoofElement.AddFacePoly(faces, reversed);
 					flatSolid.Construct(faces, materialId);
-					flatSolid.Tag = new SolidObj(creaseMatrix, null, flatSolid, crease.ParentSection);
+					flatSolid.Tag = new SolidObj(creaseMatrix, null, flatSolid, null);
 					flatSolid.TextureMatrixInverted = new Matrix34(inverseMatrix);
 					AECRoofElement.DiffHoleSolids(surface, materialId, ref flatSolid);
 					return flatSolid;
@@ -508,7 +509,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 		{
 			try {
 				RoofCrease crease = RoofCrease.GetCreaseDataRef(polygon);
-				Matrix34 creaseMatrix = crease.GetMatrix();
+				Matrix34 creaseMatrix = (crease != null) ? crease.GetMatrix() : new Matrix34();
 				Matrix34 inverseMatrix = Matrix34.Invert(creaseMatrix);
 				Vector3 topNormal = creaseMatrix.MultNormalNotNormalize(new Vector3(0.0, 0.0, 1.0));
 				Vector3 bottomNormal = topNormal * -1.0;
@@ -521,7 +522,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 					reversed.Points.Reverse();
 					faces.Add(ToVertexPoly(reversed, bottomNormal, inverseMatrix));
 					flatSolid.ConstructEx(faces, materialId);
-					flatSolid.Tag = new SolidObj(creaseMatrix, null, flatSolid, crease.ParentSection);
+					flatSolid.Tag = new SolidObj(creaseMatrix, null, flatSolid, null);
 					AECRoofElement.AddSolid(roofElement.Solids, flatSolid);
 					AECRoofElement.AddSolid(claddingSolids, flatSolid);
 					return true;
@@ -1126,7 +1127,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 				double topOffset = (0.0 - roofElement.RoofProps.CladdingProps.ValleyFlushingOffset);
 				// Both offsets are measured from the roof planes at the shared high point; the top
 				// offset is the downward flashing offset.
-				double bottomOffset = roofElement.RoofProps.CladdingProps.ValleyFlushingThickness - roofElement.RoofProps.CladdingProps.ValleyFlushingThickness;
+				double bottomOffset = topOffset - roofElement.RoofProps.CladdingProps.ValleyFlushingThickness;
 				// When the top and bottom offsets coincide, the flashing has no thickness to join,
 				// so no planes are produced and the caller falls back to plain vertical cuts.
 				if (Util.Abs(bottomOffset - topOffset) < 1E-08) {
