@@ -465,9 +465,10 @@ namespace Torvolio.CaltaRa.Elements.Roof
 
                     if ((ncTree != null) && (ncTree.CreateSolids() != null))
                     {
-                        FormTimberPartsListExample form = new FormTimberPartsListExample(ncTree);
-
-                        form.ShowDialog();
+                        using (FormTimberPartsListExample form = new FormTimberPartsListExample(ncTree))
+                        {
+                            form.ShowDialog();
+                        }
                     }
                 }
             }
@@ -597,9 +598,8 @@ namespace Torvolio.CaltaRa.Elements.Roof
                 CyRoofSurface crs = (CyRoofSurface)crease.GetSurface(j);
                 RoofCrease roofCrease = crs.Crease.CreaseDataReference as RoofCrease;
                 {
-                    // Note that the section check uses the crease passed in, while the owner check
-                    // uses the surface's crease data.
-                    if (roofCrease != null && crease.ParentSection != null && this.Equals(roofCrease.ParentSection.ParentObject))
+                    // Both the section check and the owner check use the surface's crease data.
+                    if (roofCrease != null && roofCrease.ParentSection != null && this.Equals(roofCrease.ParentSection.ParentObject))
                     {
                         list.Add(crs);
                     }
@@ -1626,12 +1626,14 @@ namespace Torvolio.CaltaRa.Elements.Roof
             if (complete.IntegrityTest == false || hasError == true)
             {
                 complete.Dispose();
-                complete = (Solid)completeBackup.Clone();
+                complete = completeBackup;
                 solidSection.Dispose();
+                solidSectionBackup.Dispose();
                 return false;
             }
             completeBackup.Dispose();
             solidSectionBackup.Dispose();
+            solidSection.Dispose();
             return true;
         }
 
