@@ -143,8 +143,8 @@ namespace Torvolio.CaltaRa.Elements.Roof
 				else
 				{
 					// A vertical normal: no heading exists, so the matrix is identity or a single
-					// 180° flip about X. The flip is decided by the parity of the sign tests on
-					// the plumb parameter and on z.
+					// 180° flip about X. The flip is made when the sign tests on the plumb
+					// parameter and on z find the normal pointing down.
 					Vector3 up = new Vector3(0.0, 0.0, 1.0);
 					double lambdaPlumb = Vector3.GetLambdaPlumb(new Vector3(), up, normal);
 					int flips = 1;
@@ -156,7 +156,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 					{
 						flips++;
 					}
-					if (flips % 2 != 0)
+					if (flips > 1)
 					{
 						Matrix34 flip = Matrix34.RotationX(-1.0, 0.0);
 						matrix *= flip;
