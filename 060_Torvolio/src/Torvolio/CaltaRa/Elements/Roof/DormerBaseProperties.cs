@@ -180,6 +180,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 		private static void CopyDormerValues(DormerBaseProperties dormerProps, DormerBaseProperties source)
 		{
 			dormerProps.dormerType = source.dormerType;
+			dormerProps.CreateDormerShape();
 			dormerProps.width = source.width;
 			dormerProps.withWidthTop = source.withWidthTop;
 			dormerProps.widthTop = source.widthTop;
@@ -320,6 +321,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 				{
 					dormerType = eDormerTypes.Shed;
 				}
+				CreateDormerShape();
 				cyConfigOption = configCategory.Options["Width"];
 				if (cyConfigOption != null && cyConfigOption.Value != null)
 				{
@@ -707,6 +709,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 			set
 			{
 				dormerType = value;
+				CreateDormerShape();
 			}
 		}
 
