@@ -525,6 +525,10 @@ namespace Torvolio.CaltaRa.Elements.Roof
         {
             try
             {
+                if (this.mCurrentSection == null)
+                {
+                    return Result.Continue;
+                }
                 Line3 sectionLine = this.mCurrentSection.ReferenceEdge;
                 Vector3 secDirVect = sectionLine.p2 - sectionLine.p1;
 
@@ -573,6 +577,10 @@ namespace Torvolio.CaltaRa.Elements.Roof
                                 // The surface buffer is rebuilt after insertion so that surfaces
                                 // of the changed roof can be picked.
                                 CreateSufaceBuffer();
+                            }
+                            else
+                            {
+                                bd.Dispose();
                             }
                         }
                         finally
@@ -750,6 +758,9 @@ namespace Torvolio.CaltaRa.Elements.Roof
 
                 option = cc.Options["distance_a", true];
                 if (option != null && option.Value != null) option.Value = Distance_a;
+
+                option = cc.Options["distKerf", true];
+                if (option != null && option.Value != null) option.Value = DistKerf_r;
 
                 option = cc.Options["VariableValue", true];
                 if (option != null && option.Value != null) option.Value = (int)variableValue;
