@@ -105,11 +105,10 @@ namespace Torvolio.CaltaRa.Elements.Roof
             bool bOK = true;
             CyConfigCategory c = eventArgs.ConfigCategory;
             if (c != null) {
-                // The second indexer argument is passed as true, but the value is written only
-                // when the option exists and already holds a value, so a first save stores nothing
-                // for this key.
+                // The second indexer argument is passed as true, and the value is written whenever
+                // the option exists, including a first save where it holds no value yet.
                 CyConfigOption o = c.Options["JambWallDistance", true];
-                if (o != null && o.Value != null) {
+                if (o != null) {
                     o.Value = jambWallDistance;
                 }
                 // Changes are persisted here, so the result reports the persist outcome rather
@@ -179,7 +178,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                 double eavesHeight = height - overhang * System.Math.Tan(pitch);
                 return eavesHeight;
             } catch {
-                return this.parentCrease.Height;
+                return -1.0;
             }
         }
         /// <summary>
@@ -208,10 +207,14 @@ namespace Torvolio.CaltaRa.Elements.Roof
         /// unchanged.
         /// </summary>
         public double SetEavesHeight(double eavesHeight) {
-            double pitch = this.parentCrease.Pitch;
-            if (Util.Cos(pitch) > 0.0002) {
-                return eavesHeight + this.parentCrease.Overhang * Util.Tan(pitch);
-            } else {
+            try {
+                double pitch = this.parentCrease.Pitch;
+                if (Util.Cos(pitch) > 0.0002) {
+                    return eavesHeight + this.parentCrease.Overhang * Util.Tan(pitch);
+                } else {
+                    return eavesHeight;
+                }
+            } catch {
                 return eavesHeight;
             }
         }
