@@ -241,7 +241,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                     {
                         vergeOverhang = ((cyConfigOption.Value != null) ? ((double)cyConfigOption.Value) : 0.1);
                     }
-                    cyConfigOption = cyConfigCategory.Options["WithGuttering"];
+                    cyConfigOption = cyConfigCategory.Options["WithGutter"];
                     if (cyConfigOption == null)
                     {
                         result = false;
@@ -406,95 +406,94 @@ namespace Torvolio.CaltaRa.Elements.Roof
                     configCategory.Categories.Add(cyConfigCategory);
                 }
                 CyConfigOption cyConfigOption = cyConfigCategory.Options["CladdingThickness", true];
-                // Only options that already hold a value are overwritten. An option whose value is
-                // null stays null and keeps its fallback behaviour in ReadDefaults.
-                if (cyConfigOption != null && cyConfigOption.Value != null)
+                // Every option that exists or was just created receives the current value.
+                if (cyConfigOption != null)
                 {
                     cyConfigOption.Value = claddingThickness;
                 }
                 cyConfigOption = cyConfigCategory.Options["GutterOverhang", true];
-                if (cyConfigOption != null && cyConfigOption.Value != null)
+                if (cyConfigOption != null)
                 {
                     cyConfigOption.Value = gutterOverhang;
                 }
                 cyConfigOption = cyConfigCategory.Options["VergeOverhang", true];
-                if (cyConfigOption != null && cyConfigOption.Value != null)
+                if (cyConfigOption != null)
                 {
                     cyConfigOption.Value = vergeOverhang;
                 }
-                // Written under "WithGutter", while ReadDefaults reads "WithGuttering".
+                // Written under "WithGutter", the key that ReadDefaults reads.
                 cyConfigOption = cyConfigCategory.Options["WithGutter", true];
-                if (cyConfigOption != null && cyConfigOption.Value != null)
+                if (cyConfigOption != null)
                 {
                     cyConfigOption.Value = withGuttering;
                 }
                 cyConfigOption = cyConfigCategory.Options["GutterDiameter", true];
-                if (cyConfigOption != null && cyConfigOption.Value != null)
+                if (cyConfigOption != null)
                 {
                     cyConfigOption.Value = gutterDiameter;
                 }
                 cyConfigOption = cyConfigCategory.Options["GutterOffset", true];
-                if (cyConfigOption != null && cyConfigOption.Value != null)
+                if (cyConfigOption != null)
                 {
                     cyConfigOption.Value = gutterOffset;
                 }
                 cyConfigOption = cyConfigCategory.Options["WithVergeTiles", true];
-                if (cyConfigOption != null && cyConfigOption.Value != null)
+                if (cyConfigOption != null)
                 {
                     cyConfigOption.Value = withVergeTiles;
                 }
                 cyConfigOption = cyConfigCategory.Options["VergeTilesWidth", true];
-                if (cyConfigOption != null && cyConfigOption.Value != null)
+                if (cyConfigOption != null)
                 {
                     cyConfigOption.Value = vergeTilesWidth;
                 }
                 cyConfigOption = cyConfigCategory.Options["VergeTilesHeight", true];
-                if (cyConfigOption != null && cyConfigOption.Value != null)
+                if (cyConfigOption != null)
                 {
                     cyConfigOption.Value = vergeTilesHeight;
                 }
                 cyConfigOption = cyConfigCategory.Options["WithRidgeTiles", true];
-                if (cyConfigOption != null && cyConfigOption.Value != null)
+                if (cyConfigOption != null)
                 {
                     cyConfigOption.Value = withRidgeTiles;
                 }
                 cyConfigOption = cyConfigCategory.Options["RidgeTilesDiameter", true];
-                if (cyConfigOption != null && cyConfigOption.Value != null)
+                if (cyConfigOption != null)
                 {
                     cyConfigOption.Value = ridgeTilesDiameter;
                 }
                 cyConfigOption = cyConfigCategory.Options["WithValleyFlashing", true];
-                if (cyConfigOption != null && cyConfigOption.Value != null)
+                if (cyConfigOption != null)
                 {
                     cyConfigOption.Value = withValleyFlashing;
                 }
                 cyConfigOption = cyConfigCategory.Options["ValleyFlushingWidth", true];
-                if (cyConfigOption != null && cyConfigOption.Value != null)
+                if (cyConfigOption != null)
                 {
                     cyConfigOption.Value = valleyFlushingWidth;
                 }
                 cyConfigOption = cyConfigCategory.Options["ValleyFlushingOffset", true];
-                if (cyConfigOption != null && cyConfigOption.Value != null)
+                if (cyConfigOption != null)
                 {
                     cyConfigOption.Value = valleyFlushingOffset;
                 }
                 cyConfigOption = cyConfigCategory.Options["ValleyFlushingThickness", true];
-                if (cyConfigOption != null && cyConfigOption.Value != null)
+                if (cyConfigOption != null)
                 {
                     cyConfigOption.Value = valleyFlushingThickness;
                 }
                 cyConfigOption = cyConfigCategory.Options["WithInternal", true];
-                if (cyConfigOption != null && cyConfigOption.Value != null)
+                if (cyConfigOption != null)
                 {
                     cyConfigOption.Value = withInternal;
                 }
                 cyConfigOption = cyConfigCategory.Options["InternalDistance", true];
-                if (cyConfigOption != null && cyConfigOption.Value != null)
+                if (cyConfigOption != null)
                 {
                     cyConfigOption.Value = internalDistance;
                 }
                 cyConfigOption = cyConfigCategory.Options["InternalThickness", true];
-                if (cyConfigOption != null && cyConfigOption.Value != null)
+                if (cyConfigOption != null)
                 {
                     cyConfigOption.Value = internalThickness;
                 }
