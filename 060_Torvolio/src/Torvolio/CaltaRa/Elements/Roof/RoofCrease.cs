@@ -375,6 +375,12 @@ namespace Torvolio.CaltaRa.Elements.Roof
                         this.rafterRidgeType = eRafterRidgeType.eLapJoint;
                     }
 
+                    cyConfigOption = cyConfigCategory.Options["roofCladdingThickness"];
+                    if (cyConfigOption != null && cyConfigOption.Value != null)
+                    {
+                        this.roofCladdingThickness = ((double)cyConfigOption.Value);
+                    }
+
                     cornice.ReadDefaults(eventArgs);
                 }
             }
@@ -1653,7 +1659,8 @@ namespace Torvolio.CaltaRa.Elements.Roof
 
         public override int GetHashCode()
         {
-            return typ.GetHashCode() ^ height.GetHashCode() ^ pitch.GetHashCode() ^ overhang.GetHashCode();
+            // Only the type is hashed, because height, pitch and overhang are compared with tolerance.
+            return typ.GetHashCode();
         }
 
         #endregion
@@ -1879,7 +1886,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                 return;
             }
             CopyValues(this, destination);
-            UpdateParentReferences();
+            destination.UpdateParentReferences();
         }
 
         /// <summary>
