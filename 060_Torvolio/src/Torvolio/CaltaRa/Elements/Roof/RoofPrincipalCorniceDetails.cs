@@ -281,8 +281,8 @@ namespace Torvolio.CaltaRa.Elements.Roof
                     case ePrincipalCorniceType.Typ3:
                         {
                             Line3 line = new Line3(edge, edge.P2);
-                            // The vertical board frame runs 0.0201 past both ends of the edge, but
-                            // the board length stays at the edge length.
+                            // The vertical board frame runs 0.0201 past both ends of the edge, and
+                            // the board length covers the extended line.
                             line.Extend(0.0201, 0.0201);
                             Matrix34 matExtended = Matrix34.FromTwoPoints(line.p1, line.p2);
 
@@ -311,7 +311,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                                 "VERTBOARD",
                                 mtx,
                                 eAxisPosture.POSTURE_PLATE_3_FF,
-                                length,
+                                length + 2 * 0.0201,
                                 property.BoardWidth,
                                 property.Height,
                                 RoofElement.matPrincipalCornice);
