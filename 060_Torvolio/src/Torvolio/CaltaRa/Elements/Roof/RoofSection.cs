@@ -662,8 +662,8 @@ namespace Torvolio.CaltaRa.Elements.Roof
                 styleProps = new RoofStyleProperties();
             styleProps.RoofSections.Add(clonedSection);
 
-            // parentRoof is used here even when the section has no BaseRoof parent.
-            clonedSection.ParentObject = (parentRoof.NewRoof(styleProps, false)) as BaseRoof;
+            // Without a BaseRoof parent no new roof is created and the clone keeps no parent.
+            clonedSection.ParentObject = (parentRoof != null) ? (parentRoof.NewRoof(styleProps, false)) as BaseRoof : null;
             return clonedSection;
         }
 
@@ -825,6 +825,10 @@ namespace Torvolio.CaltaRa.Elements.Roof
             if (null != source.wallInfo)
             {
                 destination.wallInfo = new RoofSectionWallInfo(source.wallInfo);
+            }
+            else
+            {
+                destination.wallInfo = null;
             }
         }
 
