@@ -375,12 +375,16 @@ namespace Torvolio.CaltaRa.Elements.Roof
         //==============================================
         public void AdaptRoofSections(int currentSectionIndex, int[] indexList)
         {
-            // indexList may include currentSectionIndex itself. In that case the reference
-            // section's creases are cleared before they are cloned, leaving it empty.
+            // indexList may include currentSectionIndex itself. That entry is skipped, since the
+            // reference section already holds the values being applied.
             RoofSection refSection = RoofSections[currentSectionIndex];
 
             for (int i = 0; i < indexList.Length; i++)
             {
+                if (indexList[i] == currentSectionIndex)
+                {
+                    continue;
+                }
                 RoofSection roofSection = RoofSections[indexList[i]];
                 roofSection.Type = refSection.Type;
                 roofSection.RoofCreases.Clear();
