@@ -217,27 +217,26 @@ namespace Torvolio.CaltaRa.Elements.Roof
 				// and write values
 
 				CyConfigOption optionVisibleLength = categoryVerge.Options["VisibleLength", true];
-				// Only options that already hold a value are overwritten. A freshly created option
-				// with a null value stays empty.
-				if (optionVisibleLength != null && optionVisibleLength.Value != null)
+				// Every option found or created receives the current value.
+				if (optionVisibleLength != null)
 				{
 					optionVisibleLength.Value = mVisibleLength;
 				}
 
 				optionVisibleLength = categoryVerge.Options["DistanceRafterWall", true];
-				if (optionVisibleLength != null && optionVisibleLength.Value != null)
+				if (optionVisibleLength != null)
 				{
 					optionVisibleLength.Value = mDistanceRafterWall;
 				}
 
 				optionVisibleLength = categoryVerge.Options["DistanceRafterVergeLine", true];
-				if (optionVisibleLength != null && optionVisibleLength.Value != null)
+				if (optionVisibleLength != null)
 				{
 					optionVisibleLength.Value = mDistanceRafterVergeLine;
 				}
 
 				optionVisibleLength = categoryVerge.Options["HeadType", true];
-				if (optionVisibleLength != null && optionVisibleLength.Value != null)
+				if (optionVisibleLength != null)
 				{
 					// Written as int, while ReadDefaults casts the stored object back to
 					// PurlinHeadType.
