@@ -606,6 +606,7 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
             // Null is replaced by a new default mounting data, so the field is never set null
             // here.
             mountingData = value ?? new RoofMountingData( true );
+            mountingResult.devSetMountingData( mountingData );
          }
       }
 
@@ -944,9 +945,9 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
       public double GetRealPlantWidth( BaseSolarPanelProperties panelProps, out double firstLeft )
       {
          double totalWidth = 0.0;
-         // Starts at the smallest double so the first left border found always replaces it; the
-         // greatest first-module left border over all rows is kept.
-         firstLeft = double.MinValue;
+         // Starts at the largest double so the first left border found always replaces it; the
+         // smallest first-module left border over all rows is kept.
+         firstLeft = double.MaxValue;
 
          for( int y = 0; y <= countY; ++y )
          {
@@ -962,7 +963,7 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
                      double center = GetGridFieldCenter( panelProps, x, y ).x;
                      double left = center - ( panelProps.Width / 2.0 );
 
-                     if( firstLeft < left )
+                     if( left < firstLeft )
                         firstLeft = left;
                   }
 
@@ -1048,10 +1049,10 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
          double plantHeight = GetPlantHeight( panelProps, false );
          Vector2 offset = useOffset ? new Vector2( plantOffset ) : new Vector2();
 
-         // The quick test adds the offset to the position, but the field bounds below add it to
-         // the field, so the two agree only when the offset is zero.
-         if( ( posX + offset.x < -0.5 * plantWidth ) || ( posX + offset.x > 0.5 * plantWidth ) ||
-             ( posY + offset.y < -0.5 * plantHeight ) || ( posY + offset.y > 0.5 * plantHeight ) )
+         // The quick test subtracts the offset from the position, matching the field bounds
+         // below, which add it to the field.
+         if( ( posX - offset.x < -0.5 * plantWidth ) || ( posX - offset.x > 0.5 * plantWidth ) ||
+             ( posY - offset.y < -0.5 * plantHeight ) || ( posY - offset.y > 0.5 * plantHeight ) )
             return false;
 
          double panelWidth = panelProps.Width;
@@ -1256,10 +1257,10 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
                      // transformed first axis differs from the value taken before trimming by more
                      // than 1E-5 is a right-hand offset worked out, so that the first rail's
                      // extension reaches no further than the maximum horizontal extension.
-                     if( ( plantAxes.Count > 0 ) && ( leftBorder < plantAxes[0].p1.x ) && ( Util.Abs( firstAxisX - plantAxes[0].p1.x ) > 1E-5 ) && plant.PlantProps.MaxModules )
+                     if( ( plantAxes.Count > firstRafterIndex ) && ( leftBorder < plantAxes[firstRafterIndex].p1.x ) && ( Util.Abs( firstAxisX - plantAxes[firstRafterIndex].p1.x ) > 1E-5 ) && plant.PlantProps.MaxModules )
                      {
                         // calcualte the fitting offset
-                        double toGo = plantAxes[0].p1.x - plant.PlantProps.MountingData.MaxExtensionHori;
+                        double toGo = plantAxes[firstRafterIndex].p1.x - plant.PlantProps.MountingData.MaxExtensionHori;
                         offsetRight = Math.Abs( leftBorder - toGo );
                      }
                   }
@@ -1323,7 +1324,7 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
                      }
                      else //attach to the right side....
                      {
-                        double extension = plantArea2.GetPointMax( Util.AxisType.Z ).x - plantAxes[plantAxes.Count - 1].p1.x;
+                        double extension = plantArea2.GetPointMax( Util.AxisType.X ).x - plantAxes[plantAxes.Count - 1].p1.x;
                         if( extension > mountingData.MaxExtensionHori )
                         {
                            plantOffset.x -= extension - mountingData.MaxExtensionHori;
