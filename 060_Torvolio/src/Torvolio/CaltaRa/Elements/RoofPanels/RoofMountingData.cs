@@ -1369,7 +1369,7 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
                 if (this.IsProfileHorizontalTop) {
                     // A horizontal profile on top sits on the full vertical profile, so its centre
                     // is the vertical height plus half its own height.
-                    _z0 += (this.pHeightV + 0.5*this.pHeightH);
+                    _z0 += (this.pHeightV + 0.5*(lowerProfile ? this.pHeightHLower : this.pHeightH));
                 } else {
                     // The lower horizontal profile uses its own height, so a lower rail of a
                     // different size is centred on its own half height.
@@ -1410,13 +1410,13 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
             destination.fileRoofHook = this.fileRoofHook;
             destination.fileShim = this.fileShim;
             // Copy offsets.
-            destination.offsetH = this.offsetH; 
-            destination.offsetV = this.offsetV; 
+            destination.ProfileOffsetH = this.offsetH; 
+            destination.ProfileOffsetV = this.offsetV; 
             destination.EndClampOffset = this.ecOffset;
             destination.MidClampOffset = this.mcOffset;
             destination.RailClampOffset = this.rcOffset;
             destination.RoofHookOffset = this.roOffset;
-            destination.shimOffset = this.shimOffset;
+            destination.ShimOffset = this.shimOffset;
             // Copy mounting control values.
             destination.drH = this.drH;
             destination.drV = this.drV;
@@ -1532,11 +1532,21 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
         /// <returns></returns>
         public override int GetHashCode()
         {
-            // Identifier, name and every file must be non-null, otherwise this throws. The default
+            // Strings are hashed ignoring case, as in Equals, and a null string hashes as zero. The default
             // instance leaves fileHLower null, and the empty instance leaves every file null.
-            return (this.Identifier.GetHashCode() ^ this.name.GetHashCode() ^ this.fileH.GetHashCode() ^ this.fileV.GetHashCode() ^
-                this.fileEndClamp.GetHashCode() ^ this.fileMidClamp.GetHashCode() ^ this.fileRailClamp.GetHashCode() ^ this.fileShim.GetHashCode() ^ 
-                this.fileShim.GetHashCode() ^ this.fileRoofHook.GetHashCode() ^ this.fileHLower.GetHashCode());
+            return (hashIgnoreCase(this.Identifier) ^ hashIgnoreCase(this.name) ^ hashIgnoreCase(this.fileH) ^ hashIgnoreCase(this.fileV) ^
+                hashIgnoreCase(this.fileEndClamp) ^ hashIgnoreCase(this.fileMidClamp) ^ hashIgnoreCase(this.fileRailClamp) ^ hashIgnoreCase(this.fileShim) ^ 
+                hashIgnoreCase(this.fileShim) ^ hashIgnoreCase(this.fileRoofHook) ^ hashIgnoreCase(this.fileHLower));
+        }
+
+        /// <summary>
+        /// Returns the case-insensitive hash code of the given string, or zero for null.
+        /// </summary>
+        /// <param name="value"></param>
+        /// <returns></returns>
+        private static int hashIgnoreCase(string value)
+        {
+            return value == null ? 0 : StringComparer.OrdinalIgnoreCase.GetHashCode(value);
         }
 
         /// <summary>
