@@ -140,7 +140,11 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
 			{
 				// Inserts before the selected point. With no selection the point is appended.
 				int itemIndex = contourPointList.SelectedIndex;
-				// moContourPoly is not null-checked here, unlike in the edit and delete handlers.
+				// A missing polygon is created here, so the first point can be added.
+				if (moContourPoly == null)
+				{
+					moContourPoly = new Poly2();
+				}
 				if (itemIndex >= 0 && itemIndex < moContourPoly.PointCount)
 				{
 					moContourPoly.Points.Insert(itemIndex, newPoint);
@@ -243,7 +247,10 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
 		{
 			if (mbInitializing) return;
 
-			if (moBaseContour != null)
+			if (moBaseContour == null)
+			{
+				moBaseContour = new BaseRoofPanelContour();
+			}
 			{
 				// The casts rely on the item order set up in the constructor.
 				moBaseContour.PositionType	= (BaseRoofPanelProperties.RoofPanelPositionType)cboPositionType.SelectedIndex;
