@@ -80,16 +80,17 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
             : base(info, context)
         {
             m_lineProps = (LineProperties)info.GetValue("lineProps", typeof(LineProperties));
-            // Data at version 10 or lower stores plain fill properties, which are wrapped into
-            // hatch fill properties; data saved by this class itself is stamped 10, so it takes
-            // this branch too.
-            if (this.DataVersion > 10)
+            // Older data stores plain fill properties, which are wrapped into hatch fill
+            // properties; data saved by this class itself is stamped 10 but stores hatch fill
+            // properties, which are used as they are.
+            object fillValue = info.GetValue("fillProps", typeof(object));
+            if (this.DataVersion > 10 || fillValue is HatchFillProperties)
             {
-                m_fillProps = (HatchFillProperties)info.GetValue("fillProps", typeof(HatchFillProperties));
+                m_fillProps = (HatchFillProperties)fillValue;
             }
             else
             {
-                m_fillProps = new HatchFillProperties((FillProperties)info.GetValue("fillProps", typeof(FillProperties)));
+                m_fillProps = new HatchFillProperties((FillProperties)fillValue);
             }
         }
 
