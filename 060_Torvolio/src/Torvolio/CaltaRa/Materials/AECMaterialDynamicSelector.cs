@@ -353,6 +353,7 @@ namespace Torvolio.CaltaRa.Materials
 			// or appending entries.
 			this.aecMaterials = aecMaterialList;
 			this.aecMaterialIndex = aecMaterialIndex;
+			this.currentMaterial = null;
 			this.Text = Material.Name;
 		}
 
