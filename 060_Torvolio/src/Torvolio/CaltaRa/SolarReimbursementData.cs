@@ -75,10 +75,11 @@ namespace Torvolio.CaltaRa
 
             // Boundaries
             boundaries = new List<double>(count);
-            // Boundaries use the same key pattern, starting at index MaxLevelValues / 4 = 4. With
-            // a count of 3, levels come from Level00 to Level02 and boundaries from Level04 to
-            // Level06.
-            for (int i = MaxLevelValues / 4; i < count + MaxLevelValues / 4; ++i)
+            // Boundaries use the same key pattern, starting at index MaxLevelValues / 4 = 4, or at
+            // the count when larger. With a count of 3, levels come from Level00 to Level02 and
+            // boundaries from Level04 to Level06.
+            int offset = Math.Max(MaxLevelValues / 4, count);
+            for (int i = offset; i < count + offset; ++i)
             {
                 boundaries.Add(info.GetDouble(string.Format(LevelName, i)));
             }
@@ -105,9 +106,10 @@ namespace Torvolio.CaltaRa
             }
 
             // Boundaries
-            for (int i = MaxLevelValues / 4; i < levels.Count + MaxLevelValues / 4; ++i)
+            int offset = Math.Max(MaxLevelValues / 4, levels.Count);
+            for (int i = offset; i < levels.Count + offset; ++i)
             {
-                info.AddValue(string.Format(LevelName, i), boundaries[i - MaxLevelValues / 4]);
+                info.AddValue(string.Format(LevelName, i), boundaries[i - offset]);
             }
 		}
 		
@@ -267,8 +269,8 @@ namespace Torvolio.CaltaRa
         }
 
 	    /// <summary>
-	    /// Always writes to the "General" entry under the locale's "Reimbursement" category,
-	    /// whatever this object's identifier. Name and comment are not written.
+	    /// Writes to this object's own entry, named by its identifier, under the locale's
+	    /// "Reimbursement" category. Name and comment are not written.
 	    /// </summary>
 	    public bool WriteToConfig()
 	    {
@@ -289,10 +291,10 @@ namespace Torvolio.CaltaRa
                     return false;
 	            }
 
-                CyConfigCategory reimbursementCategory = reimbursementParentCategory.Categories["General"];
+                CyConfigCategory reimbursementCategory = reimbursementParentCategory.Categories[Identifier];
                 if (reimbursementCategory == null)
 	            {
-                    PrilaZo.Logging.Log(null, "No general data found in 'solarConfig' for locale '" + Locale + "'");
+                    PrilaZo.Logging.Log(null, "No reimbursement item '" + Identifier + "' found in 'solarConfig' for locale '" + Locale + "'");
                     return false;
 	            }
 
@@ -486,8 +488,8 @@ namespace Torvolio.CaltaRa
 	    }
 
 	    /// <summary>
-	    /// Sets only the keys 0 to Count - 1. Entries with higher indices already in the
-	    /// configuration are left as they are.
+	    /// Sets the keys 0 to Count - 1, then a zero at Count, so entries with higher indices
+	    /// already in the configuration are not read back.
 	    /// </summary>
 	    private static void Write(CyConfigCategory configCategory, List<double> values, string appendix)
 	    {
@@ -495,6 +497,8 @@ namespace Torvolio.CaltaRa
 	        {
 	            configCategory.SetValue(string.Format("{0}{1}", appendix, i), values[i]);
 	        }
+	        if (values.Count < MaxLevelValues)
+	            configCategory.SetValue(string.Format("{0}{1}", appendix, values.Count), 0.0);
 	    }
 
 	    #endregion
