@@ -53,6 +53,10 @@ namespace Brivelin.CyAEC.Controls.OpeningConstruction
 				{
 					components.Dispose();
 				}
+				if(_fillingControl != null)
+				{
+					_fillingControl.Dispose();
+				}
 			}
 			base.Dispose( disposing );
 		}
