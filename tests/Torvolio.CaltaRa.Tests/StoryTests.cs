@@ -76,5 +76,18 @@ namespace Torvolio.CaltaRa.Tests
             Assert.Equal(4, read.WindLoadCategories);
             Assert.Equal(25, read.BuildingHeight);
         }
+
+        /// <summary>Snow load data stored with an altitude of 116.5 m reads it back as stored, not rounded.</summary>
+        [Fact]
+        public void SnowLoadDataKeepsItsAltitude()
+        {
+            var stored = new BaseSnowLoadData { Altitude = 116.5 };
+            var context = new StreamingContext(StreamingContextStates.File);
+            var info = new SerializationInfo(typeof(BaseSnowLoadData), new FormatterConverter());
+            stored.GetObjectData(info, context);
+            var read = (BaseSnowLoadData)Activator.CreateInstance(typeof(BaseSnowLoadData), BindingFlags.NonPublic | BindingFlags.Instance,
+                null, new object[] { info, context }, null);
+            Assert.Equal(116.5, read.Altitude);
+        }
     }
 }
