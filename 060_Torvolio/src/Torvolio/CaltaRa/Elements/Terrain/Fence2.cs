@@ -117,7 +117,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 					// Compares the wanted height above the working plane with the current height
 					// of the first path point. A non-zero result means the level distance or the
 					// plane has changed since the segments were built.
-					double push = fenceProps.DistanceToLevel - Foil.WorkingPlane.PlanePoint.z;
+					double push = fenceProps.DistanceToLevel + Foil.WorkingPlane.PlanePoint.z;
 					push = push - fenceProps.Path[0].p1.z;
 					// prevDistToLvl is set in OnApplyingData when DistanceToLevel changes. It must
 					// be consumed here even when push is zero, or a pending level shift would be
@@ -897,7 +897,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 						{
 							if (fenceProps.ObjFile.Length >= 10)
 							{
-								fenceProps.ObjFile = fenceProps.ObjFile.Remove(0);
+								fenceProps.ObjFile = fenceProps.ObjFile.Remove(0, "objects".Length);
 								continue;
 							}
 							break;
@@ -978,6 +978,10 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 		{
 			FenceProps.InputPoly.Transform(matrix);
 			FenceProps.Path.Transform(matrix);
+			foreach (Poly3 segmentPoly in FenceProps.SegmentedPath)
+			{
+				segmentPoly.Transform(matrix);
+			}
 			base.Transform(matrix, createUndoEntry);
 		}
 
