@@ -374,7 +374,7 @@ namespace Torvolio.CaltaRa.Elements
 				updatingObject = true;
 
 				// Rebuilds only elements still registered in the document under their guid.
-				if (objectDocument.FindBaseObjectByGuid(objectGuid) != null)
+				if (objectDocument != null && objectDocument.FindBaseObjectByGuid(objectGuid) != null)
 				{
 					Document.DisableAllViewMans( ViewManUpdateFlags );
 					objectDocument.ViewManRemove( this, false );
@@ -684,7 +684,7 @@ namespace Torvolio.CaltaRa.Elements
 		{
 			// Reports whether the marker is currently attached as a child of the visualization
 			// object.
-			get => visualizationObject.FindChild( arrayMarker ) > -1 ? true : false;
+			get => visualizationObject != null && visualizationObject.FindChild( arrayMarker ) > -1 ? true : false;
 			set
 			{
 				if ( visualizationObject == null )
