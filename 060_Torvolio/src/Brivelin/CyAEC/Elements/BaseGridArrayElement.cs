@@ -279,7 +279,7 @@ namespace Brivelin.CyAEC.Elements
                 // cannot leave it set.
                 updatingObject = true;
 
-                BaseObject baseObject = objectDocument.FindBaseObjectByGuid(objectGuid);
+                BaseObject baseObject = objectDocument != null ? objectDocument.FindBaseObjectByGuid(objectGuid) : null;
                 if (baseObject != null)
                 {
                     // The view managers are disabled and the element removed from them before the
