@@ -259,6 +259,47 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>A door's "Change to window" (its context menu) whose window dialog is cancelled leaves the plan as it
+        /// was: the door in its wall and the document, its hole cut as before, no undo step left open (the door was taken
+        /// out before the dialog and was lost, the window stayed in the wall).</summary>
+        [Fact]
+        public void ADoorChangedToAWindowWithTheDialogCancelledStays()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 0);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseWall wall = Assert.Single(Inserted<BaseWall>(view));
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(6, 0, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                ClickPlugInTool(window, view, "DoorToolDefault", "DoorHowFree");
+                Click(view, map.WCtoDC(new Vector3(3, 0, 0)));
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseDoor door = Assert.IsType<BaseDoor>(Assert.Single(wall.Openings.Cast<BaseOpening>()));
+                double cut = wall.GetVolume();
+                List<object> plan = view.ActiveFoil.BaseObjectList.Cast<object>().ToList();
+
+                var tasks = new Torvolio.CyCore.Collections.CustomTaskList();
+                Assert.True(door.AddCustomTasks(tasks));
+                CustomTask change = tasks.Cast<CustomTask>().Single(t => t.Text == "Change to window");
+                // The change sets the door's size into the window defaults: they are given back for the tests after this one.
+                WindowConstructionProperties defaults = (WindowConstructionProperties)CyApp.BaseProps
+                    .FindBasePropertiesList(typeof(BaseWindowConstruction), 0).GetTypedObject(typeof(WindowConstructionProperties));
+                double width = defaults.Width, height = defaults.Height;
+                try { Assert.NotEmpty(ProgramWindow.Answering("Cancel", () => change.OnClick(door, EventArgs.Empty))); }
+                finally { defaults.Width = width; defaults.Height = height; }
+                Assert.True(new HashSet<object>(plan).SetEquals(view.ActiveFoil.BaseObjectList.Cast<object>()), "the plan's objects changed");
+                Assert.Same(door, Assert.Single(Inserted<BaseOpening>(view)));
+                Assert.Same(door, Assert.Single(wall.Openings.Cast<BaseOpening>()));
+                Assert.Equal(cut, wall.GetVolume(), 6);
+                Assert.Null(CyApp.ActiveDocument.DocUndoManager.CurrentEntry);
+            });
+        }
+
         /// <summary>The page titles of an opening's properties dialog, the labels of its top view and section pages and
         /// of their measurement group (with " cut" after a text too wide for its control, beside the box of a check box or
         /// option), the top view page's tabs, lists and the units of its lengths, and the tabs of its construction page.</summary>
