@@ -68,6 +68,43 @@ namespace Torvolio.CaltaRa.Tests
             });
         }
 
+        /// <summary>A chimney in the ground story of a two-story building, its top story's inside material set to another
+        /// one: its dialog's "all stories" with the top story chosen gives both stories the top story's inside material
+        /// and keeps the outside material (story i's material is slot i + 1, slot 0 the outside one; the top story kept its
+        /// old material and the outside one was overwritten).</summary>
+        [Fact]
+        public void AChimneysStoryMaterialChosenForAllStoriesGoesToEveryStory()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BStory ground = Model.NewDocument(window);
+                Document doc = ground.Document;
+                BBuilding building = ground.Building;
+                building.AddStory(ground, new BStory(doc, building, ground.Props, 2.8, true), true);
+                BasePropertiesCollList props = Application.BaseProps.FindBasePropertiesList(typeof(BaseChimney), 0);
+                if (props.GetTypedObject(typeof(Elements.Chimney.BaseChimneyProperties)) == null)
+                    props.Add(new Elements.Chimney.BaseChimneyProperties(true));
+                BaseChimney chimney = new BaseChimney(doc, new Vector3(1, 1, 0), props, ground);
+                doc.Insert(chimney, ground.CurrentFoil, "Chimney");
+                Collections.AECMaterialList materials = chimney.Props.Materials;
+                Assert.Equal(3, materials.Count);
+                string outside = materials[0].Name, top = "Top story material";
+                materials[2] = AECManager.MaterialDatabase.CreateMaterial(top, true, true);
+                materials[2].Name = top;
+
+                doc.SelectObject(chimney, true);
+                Assert.Single(ProgramWindow.Answering(form =>
+                {
+                    System.Collections.Generic.List<System.Windows.Forms.Control> all = ProgramWindow.AllControls(form).ToList();
+                    ((System.Windows.Forms.ComboBox)all.Single(c => c.Name == "cboStories")).SelectedIndex = 1;
+                    ((System.Windows.Forms.CheckBox)all.Single(c => c.Name == "chkAllStories")).Checked = true;
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("EditProperties")));
+                materials = Assert.Single(doc.FindBaseObjectsByType<BaseChimney>(false, null)).Props.Materials;
+                Assert.Equal(new[] { outside, top, top }, materials.Cast<Materials.AECMaterial>().Select(m => m.Name));
+            });
+        }
+
         /// <summary>The stair tool's step rule: a straight 3.5 m flight over 2.8 m takes the step count whose
         /// 2 * rise + going lies nearest 0.63 (15 steps of 0.1867 on goings of 0.25); a height under
         /// one 0.1 riser gives no stair.</summary>
