@@ -138,7 +138,9 @@ namespace Torvolio.CaltaRa.Elements {
 				}
 				// Lines3D is cleared even when nothing is selected, so deselecting removes the old
 				// box outline.
-				visualizationObject.Lines3D.Clear();
+				if (visualizationObject != null) {
+					visualizationObject.Lines3D.Clear();
+				}
 				if (solidProps.SelectedNode != null) {
 					ShowNodeBounds(solidProps.SelectedNode);
 				}
