@@ -209,7 +209,10 @@ namespace Brivelin.CyAEC.Elements
                         {
                           visualizationObject = GetVisualizationObject();
                         }
-                      visualizationObject.Lines3D.Clear();
+                      if( visualizationObject!=null )
+                        {
+                          visualizationObject.Lines3D.Clear();
+                        }
                       if( subtractionProps.SelectedNode!=null )
                         {
                           DisplaySelection(subtractionProps.SelectedNode);
