@@ -200,7 +200,8 @@ namespace Torvolio.CaltaRa.Elements
                         this.visualizationObject = this.GetVisualizationObject();
                     // Earlier bounding box lines are dropped, so only the newly selected node is
                     // outlined.
-                    this.visualizationObject.Lines3D.Clear();
+                    if (this.visualizationObject != null)
+                        this.visualizationObject.Lines3D.Clear();
                     if (solidProps.SelectedNode != null)
                         this.ShowTreeNodeSolidInfo(solidProps.SelectedNode);
                     break;
