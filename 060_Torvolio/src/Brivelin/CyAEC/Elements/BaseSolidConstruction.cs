@@ -263,7 +263,9 @@ namespace Brivelin.CyAEC.Elements
 				if( visualizationObject == null ) {
 					visualizationObject = GetVisualizationObject();
 				}
-				visualizationObject.Lines3D.Clear();
+				if( visualizationObject != null ) {
+					visualizationObject.Lines3D.Clear();
+				}
 				if( myProps.SelectedNode != null ) {
 					InsertSelectedTreeNode( myProps.SelectedNode );
 				}
