@@ -91,13 +91,13 @@ namespace Torvolio.CaltaRa.Elements
                     double z = (obj3 != null) ? obj3.Foil.WorkingPlane.PlanePoint.z : global::Torvolio.CyCore.Application.ActiveFoil.WorkingPlane.PlanePoint.z;
                     if (obj3 != null)
                     {
-                        // This loop compares the first parent only, so z stays that parent's level
-                        // when it was found.
+                        // This loop takes the lowest level among the parents that can be found.
                         for (int j = 1; j < parentGuids.Count; j++)
                         {
-                            if (obj3.Foil.WorkingPlane.PlanePoint.z < z)
+                            BaseObject parent = doc.FindBaseObjectByGuid(parentGuids[j]) as BaseObject;
+                            if (parent != null && parent.Foil.WorkingPlane.PlanePoint.z < z)
                             {
-                                z = obj3.Foil.WorkingPlane.PlanePoint.z;
+                                z = parent.Foil.WorkingPlane.PlanePoint.z;
                             }
                         }
                     }
@@ -352,6 +352,7 @@ namespace Torvolio.CaltaRa.Elements
             {
                 ex.Rotate(center, axis, angle);
             }
+            this.surfacePlane = this.contours[0].GetPolygonPlane();
             this.OnUpdateOpenings(null, null);
         }
 
@@ -745,6 +746,7 @@ namespace Torvolio.CaltaRa.Elements
             foreach (System.Guid guid in this.parentGuids)
             {
                 BaseSurfaceArea area = this.Document.FindBaseObjectByGuid(guid) as BaseSurfaceArea;
+                if (guid == this.parentGuids[0])
                 foreach (BaseDormer dormer in this.Document.FindBaseObjectsByType<BaseDormer>(true, global::Torvolio.CyCore.Application.ActiveFoil, true))
                 {
                     if (dormer.ParentRoof == host)
