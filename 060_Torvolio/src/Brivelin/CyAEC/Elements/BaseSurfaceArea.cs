@@ -426,6 +426,7 @@ namespace Brivelin.CyAEC.Elements
                 poly.Rotate(center, axis, angle);
             }
 
+            this._plane = this._contours[0].GetPolygonPlane();
             this.UpdateOpenings_EventHandler(null, null);
         }
 
