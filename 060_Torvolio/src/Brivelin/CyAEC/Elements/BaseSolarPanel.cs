@@ -291,8 +291,8 @@ namespace Brivelin.CyAEC.Elements
 								// The image is cloned before the decoded info is disposed, so the
 								// tooltip keeps a valid image.
 								info.ToolTipImage = (System.Drawing.Image)fileInfo.ToolTipImage.Clone();
-								fileInfo.Dispose();
 							}
+							fileInfo.Dispose();
 						}
 					}
 				}
