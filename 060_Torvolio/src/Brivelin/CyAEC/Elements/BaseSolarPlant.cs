@@ -228,9 +228,12 @@ namespace Brivelin.CyAEC.Elements
 			Matrix4 viewManMatrix = worldMatrix.Inverse();
 			if(viewMan is ViewManCustom)
 			{
-				Poly3 poly = new Poly3(plantArea);
-				poly.Transform(viewManMatrix);
-				viewMan.InsertPoly3(this, poly, plantProps.AreaLineProps, plantProps.AreaFillProps, ObjBehaviorFlags.Default);
+				if(plantArea != null)
+				{
+					Poly3 poly = new Poly3(plantArea);
+					poly.Transform(viewManMatrix);
+					viewMan.InsertPoly3(this, poly, plantProps.AreaLineProps, plantProps.AreaFillProps, ObjBehaviorFlags.Default);
+				}
 				foreach(Poly3 hole in plantHoles)
 				{
 					Poly3 dup = new Poly3(hole);
@@ -1188,6 +1191,7 @@ namespace Brivelin.CyAEC.Elements
 			catch(Exception exc)
 			{
 				Logging.Log(this, exc);
+				return false;
 			}
 			return true;
 		}
@@ -1579,6 +1583,7 @@ namespace Brivelin.CyAEC.Elements
 					// dispose would be refused.
 					node.LockDispose = false;	// needed because originaly loaded with LockDispose true
 					SceneManager.DisposeSceneNode(node);
+					node = null;
 				}
 				node = SceneManager.LoadSceneNode(filePath);
 				node.HardCenterObject();
