@@ -833,6 +833,8 @@ namespace Torvolio.CaltaRa.Elements
                         _loadedDoorMaterials = new MaterialList();
                     if (loadedShutterMaterials == null)
                         loadedShutterMaterials = new MaterialList();
+                    _loadedDoorMaterials.Clear();
+                    loadedShutterMaterials.Clear();
                     // The materials saved in visualizationMaterials are split up again. Indices
                     // recorded in LoadedShutterMaterialIds go back to the shutter list, and the
                     // rest, other than those the door properties own, go back to the model. This
