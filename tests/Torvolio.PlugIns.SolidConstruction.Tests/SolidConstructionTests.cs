@@ -324,6 +324,30 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
             });
         }
 
+        /// <summary>The free solid tool given the path (0,0), (3,0), (3,3) in the plan (its segment dialog answered with
+        /// Cancel) and ended with Enter places a solid along the path, one solid per leg. (A new path solid has no current
+        /// segment, which its rebuild read, so the tool failed and placed nothing.)</summary>
+        [Fact]
+        public void TheFreeToolPlacesASolidAlongItsPath()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                View2D view = (View2D)window.ActiveMdiChild;
+                Click(window, "Free solid along a path");
+                ProgramWindow.Answering(form => ProgramWindow.AllControls(form).OfType<System.Windows.Forms.Button>().FirstOrDefault(b => b.Text.Replace("&", "") == "Cancel"), () =>
+                {
+                    foreach (Vector3 point in new[] { new Vector3(0, 0, 0), new Vector3(3, 0, 0), new Vector3(3, 3, 0) })
+                        ClickAt(view, point, System.Windows.Forms.MouseButtons.Left);
+                    ProgramWindow.Key(view, System.Windows.Forms.Keys.Enter);
+                });
+
+                BaseSolidConstructionPath path = Application.ActiveFoil.BaseObjectList.OfType<BaseSolidConstructionPath>().Single();
+                Assert.Equal(2, path.Solids.Count);
+            });
+        }
+
         /// <summary>Escape at the sweep tool's plane step leaves the tool drawing its path in the plan: Enter places the
         /// sweep, each point of its path on the plan's plane.</summary>
         [Fact]
