@@ -487,7 +487,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
 			{
 				return;
 			}
-			BaseGridProperties baseGridProperties =  (BaseGridProperties)destination;
+			BaseGridProperties baseGridProperties = destination as BaseGridProperties;
 			if (baseGridProperties == null)
 			{
 				throw new BaseArgumentException("Parameter has not type 'SurfaceProperties'.", "destination");
@@ -786,7 +786,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
 					{
 						poly2List5.Add(new Poly2(current4));
 					}
-					for (int l = 0; l < transformedExContours.Count; l++)
+					for (int l = 0; l < transformedExContours.Count && poly2List5 != null; l++)
 					{
 						// Contour 0 is the outer ring, so the openings start at index 1.
 						for (int m = 1; m < transformedExContours[l].Contours.Count; m++)
@@ -835,7 +835,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
 							}
 						}
 					}
-					foreach (Poly2 current7 in poly2List5)
+					foreach (Poly2 current7 in poly2List5 ?? new Poly2List())
 					{
 						Poly2 surface = new Poly2(current7);
 						if (surface.IsValid)
@@ -890,6 +890,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
 							if (updateColumnHeight)
 							{
 								parentElement.Columns[j].Props.Borders[1] = this.elementDistanceX[1];
+								parentElement.Columns[j].Props.Height = 0.0;
 								this.UpdateColumnElement(parentElement.Columns[j]);
 							}
 							parentElement.Columns[j].Column.GridFields.Clear();
