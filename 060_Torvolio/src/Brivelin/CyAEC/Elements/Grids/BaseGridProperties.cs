@@ -511,7 +511,7 @@ namespace Brivelin.CyAEC.Elements.Grids
 					foreach (Poly2 pl in polyList)
 						contourList2.Add(new Poly2(pl));
 
-					for (int r = 0; r < contourList.Count; r++) {
+					for (int r = 0; r < contourList.Count && contourList2 != null; r++) {
 						for (int m = 1; m < contourList[r].Contours.Count; m++) {
 							var result2 = new Poly2Ex();
 							foreach (var pl in contourList2)
@@ -546,7 +546,7 @@ namespace Brivelin.CyAEC.Elements.Grids
 							}
 						}
 					}
-					foreach (var pt in contourList2) {
+					foreach (var pt in contourList2 ?? new Poly2List()) {
 						var tempPl = new Poly2(pt);
 						if (tempPl.IsValid) {
 							tempPl.Winding = polyList[0].Winding;
@@ -585,6 +585,7 @@ namespace Brivelin.CyAEC.Elements.Grids
 							grid.Columns[j].Props.Width = fields[j].Width;
 							if (updateField) {
 								grid.Columns[j].Props.Borders[1] = elementDistanceX[1];
+								grid.Columns[j].Props.Height = 0.0;
 								UpdateColumnElement(grid.Columns[j]);
 							}
 							grid.Columns[j].Column.GridFields.Clear();
