@@ -76,8 +76,8 @@ namespace Brivelin.CyAEC.Elements.Grids
                 }
                 else
                 {
-                    // The spacing editors are only read into the dialog and never written back
-                    // here.
+                    this.Props.ElementDistanceX[1] = this.numDistanceX.Value;
+                    this.Props.ElementDistanceY[1] = this.numDistanceY.Value;
                     this.Props.ElementWidth = this.numElementWidth.Value;
                     this.Props.ElementHeight = this.numElementHeight.Value;
                     this.Props.AverageGridY = this.optFixedHeight.CheckedIndex == 1;
