@@ -198,6 +198,7 @@ namespace Brivelin.CyAEC.Elements.Grids
 			this.optFixedHeight.Name = "optFixedHeight";
 			this.optFixedHeight.Size = new System.Drawing.Size(143, 28);
 			this.optFixedHeight.TabIndex = 15;
+			this.optFixedHeight.ValueChanged += new System.EventHandler(this.dataChanged);
 			// 
 			// GridControl
 			// 
