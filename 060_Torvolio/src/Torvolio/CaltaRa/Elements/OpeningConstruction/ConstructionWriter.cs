@@ -77,11 +77,11 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
                     }
 
                     // The construction chunk goes first and the preview second. If the
-                    // construction chunk fails it is left out, so the file may then hold only the
-                    // preview.
+                    // construction chunk fails the write fails.
                     FileChunk bsChunk = CreateConstructionChunk(construction);
-                    if (bsChunk != null)
-                        vectorFile.Chunks.Add(bsChunk);
+                    if (bsChunk == null)
+                        return false;
+                    vectorFile.Chunks.Add(bsChunk);
                     if (previewChunk != null)
                         vectorFile.Chunks.Add(previewChunk);
 
