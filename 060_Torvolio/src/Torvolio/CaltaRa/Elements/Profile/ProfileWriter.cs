@@ -93,13 +93,13 @@ public class ProfileWriter : Writer, ITorvolioWriter
 					serializationContext.FileVersionHigh = torvolioFile.Header.VersionHigh;
 					serializationContext.FileVersionLow = torvolioFile.Header.VersionLow;
 				}
-				// A null chunk is skipped, which can leave a file with only the preview, or with
-				// neither chunk.
+				// A profile that cannot be encoded fails the write.
 				FileChunk fileChunk2 = TorvolioFile.EncodeSystemObjectChunk(profile2);
-				if (fileChunk2 != null)
+				if (fileChunk2 == null)
 				{
-					torvolioFile.Chunks.Add(fileChunk2);
+					return false;
 				}
+				torvolioFile.Chunks.Add(fileChunk2);
 				// The preview chunk is added after the profile chunk.
 				if (fileChunk != null)
 				{
