@@ -354,9 +354,13 @@ namespace Torvolio.CaltaRa.Elements.Layer
 
                     layoutChunk = CreateBasePropertiesChunk(layoutProps);
 
-                    if(layoutChunk != null) {
-                        layoutFile.Chunks.Add(layoutChunk);
+                    if(layoutChunk == null) {
+                        fileStream.Close();
+
+                        return false;
                     }
+
+                    layoutFile.Chunks.Add(layoutChunk);
 
                     foreach(var material in layoutProps.Materials) {
                         ((CaltaRa.Materials.AECMaterial)material).CollectItems(writtenMaterials, writtenTextures, stringTable);
