@@ -2125,5 +2125,31 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 Assert.Equal(8, support.AnchorPoints.Count);
             });
         }
+
+        /// <summary>"Facade wall", point by point (0,0), (5,0), its grid dialog confirmed: the facade grid is built
+        /// along the wall when the tool ends. Built again, as applying its properties does, each column is as high as
+        /// its fields together, as it was after the first build.</summary>
+        [Fact]
+        public void AFacadeGridBuiltAgainKeepsItsColumnHeights()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ProgramWindow.Answering("OK", () =>
+                {
+                    ClickPlugInTool(window, view, "WallFacade", "WallHow1");
+                    ProgramWindow.Point(0, 0);
+                    ProgramWindow.Point(5, 0);
+                    ProgramWindow.Key(view, Keys.Escape);
+                    ProgramWindow.Key(view, Keys.Escape);
+                });
+                var grid = Assert.Single(Inserted<Torvolio.CaltaRa.Elements.Wall.FacadeGrid.FacadeWallGridElement>(view));
+                Assert.NotEmpty(grid.Columns);
+                Assert.All(grid.Columns, c => Assert.Equal(c.Column.GridFields.Sum(f => f.Height), c.Props.Height, 6));
+
+                ((Torvolio.CaltaRa.Elements.Grids.BaseGridProperties)grid.Props).BuildCrossGrid();
+                Assert.All(grid.Columns, c => Assert.Equal(c.Column.GridFields.Sum(f => f.Height), c.Props.Height, 6));
+            });
+        }
     }
 }
