@@ -40,9 +40,12 @@ namespace Torvolio.CaltaRa.Elements.Surfaces
 		{
             // Texture data
             this._Material = material;
+            this.ignoreMaterials = ignoreMaterials;
 
             if (!ignoreMaterials)
                 CreateDefaultMaterials();
+            else
+                _TextureTransformList.Add( _TexTransform );
 
             // Width and height start at 0, and thickness at 0.01.
             this._Dimensions = new Vector3(0.0, 0.0, 0.01);
@@ -54,6 +57,7 @@ namespace Torvolio.CaltaRa.Elements.Surfaces
         {
 			// The private CopyValuesTo copies into the transform this object already has, so the
 			// list can reference it directly.
+			this._Material = source._Material;
 			source.CopyValuesTo( this );
             _TextureTransformList.Add( _TexTransform );
         }
@@ -131,8 +135,8 @@ namespace Torvolio.CaltaRa.Elements.Surfaces
             {
                 materials.DisposeVisuMaterials();
                 materials.Clear();
-                _TextureTransformList.Clear();
             }
+            _TextureTransformList.Clear();
             AECMaterial mat = AECManager.MaterialDatabase.CreateMaterial(this._Material, false, true);
             _TexTransform = new Transform3D();
             if (mat != null)
