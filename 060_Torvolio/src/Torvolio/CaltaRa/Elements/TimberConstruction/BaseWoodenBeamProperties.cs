@@ -460,6 +460,7 @@ namespace Torvolio.CaltaRa.Elements.TimberConstruction
     /// <summary>
     /// This defines a closing of the Top Plate by which the size of the roof structure is changed.  
     /// </summary>
+    [Serializable]
     public class TopPlateClipInstruction
     {
         /// <summary>
