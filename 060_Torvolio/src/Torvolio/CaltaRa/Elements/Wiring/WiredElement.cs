@@ -536,8 +536,11 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 				Vector3 pos1 = wire.Poly[wire.Poly.PointCount - 2];
 				Vector3 pos2 = wire.Poly[wire.Poly.PointCount - 3];
  
-				Line3 line1 = new Line3(targetPos, targetPos+dirX);
-				Line3 line2 = new Line3(pos2, pos2+dirY);
+				// The segments alternate X and Y from the source, so the last one runs along Y
+				// when the point count is odd and along X when it is even.
+				bool lastAlongY = wire.Poly.PointCount % 2 == 1;
+				Line3 line1 = new Line3(targetPos, targetPos+(lastAlongY ? dirY : dirX));
+				Line3 line2 = new Line3(pos2, pos2+(lastAlongY ? dirX : dirY));
 				IntersectionResult insecResult = line1.Intersection(line2);
 
 				if (insecResult != null && insecResult.IsIntersecting)
