@@ -196,10 +196,10 @@ namespace Brivelin.CyAEC.Elements.Openings {
 				double twinRectWidth = rectWidth;
 				twin.TextProps.UpdateWorldDimensions(viewMan.View, ref twinRectHeight, ref twinRectWidth);
 
-				double twinTextHeight = viewMan.Scale * twinRectWidth;
+				double twinTextHeight = openingProps.MeasureTextProps.TextData.Scaled ? twinRectWidth : viewMan.Scale * twinRectWidth;
 				double maxLineLength = measureTextHeight < twinTextHeight ? twinTextHeight : measureTextHeight;
 				if (!openingProps.AutoMeasureLineLength && measureLine.Length > Const.geometryPrecision && measureLine.Length < maxLineLength) 
-					measureLine.Extend(0, maxLineLength - measureLine.Length/2);
+					measureLine.Extend(0, maxLineLength - measureLine.Length);
 			}
 
 			// Create and insert lines and text:
