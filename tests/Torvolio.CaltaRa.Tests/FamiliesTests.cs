@@ -1,6 +1,7 @@
 using System;
 using System.Linq;
 using System.Reflection;
+using System.Runtime.Serialization;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Layer;
 using Torvolio.CaltaRa.Elements.Openings;
@@ -9,6 +10,7 @@ using Torvolio.CaltaRa.Elements.Stair;
 using Torvolio.CaltaRa.Elements.Stair.StairMath;
 using Torvolio.CaltaRa.Elements.Terrain;
 using Torvolio.CaltaRa.Elements.Wall;
+using Torvolio.CaltaRa.Materials;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
@@ -159,6 +161,53 @@ namespace Torvolio.CaltaRa.Tests
             Poly3List surfaces = roof.GetRoofPolygons(RoofLayerType.RoofConstruction, false);
             Assert.Equal(new[] { 3, 3, 4, 4 }, surfaces.Cast<Poly3>().Select(s => s.PointCount).OrderBy(n => n));
             Assert.Equal(11 * 9 / Math.Cos(Math.PI / 4), surfaces.Cast<Poly3>().Sum(s => s.Area), 6);
+        }
+
+        /// <summary>A window's fold round a 1 x 1.2 opening in an upright wall plane, as the window sets it up
+        /// (BaseOpening puts the opening outline into the fold settings, BaseWindow builds the fold).</summary>
+        static FoldSettings WindowFold()
+        {
+            var fold = new FoldSettings { Create = true, Overlap = 0.01 };
+            fold.OpeningPoly.Points.AddRange(new[] { new Vector3(0, 0, 0), new Vector3(1, 0, 0), new Vector3(1, 0, 1.2), new Vector3(0, 0, 1.2) });
+            fold.OpeningPoly.Closed = true;
+            fold.Material = AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatShutter"), false, true);
+            return fold;
+        }
+
+        static string FoldOutline(FoldSettings fold) =>
+            string.Join(" ", fold.FoldRep2D.SelectMany(p => p.Contours.Cast<Poly2>()).SelectMany(c => c.Points.Cast<Vector2>()).Select(v => $"{v.x:f6},{v.y:f6}"));
+
+        /// <summary>A fold built again (the window rebuilt) lies where it was built the first time.</summary>
+        [Fact]
+        public void AFoldBuiltAgainLiesWhereItWasBuiltFirst()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Model.NewDocument(window);
+                FoldSettings fold = WindowFold();
+                fold.BuildFold(0.15, 0);
+                string first = FoldOutline(fold);
+                fold.BuildFold(0.15, 0);
+                Assert.Equal(first, FoldOutline(fold));
+            });
+        }
+
+        /// <summary>A fold's settings saved with the window and read back build the fold the saved ones built.</summary>
+        [Fact]
+        public void AFoldReadBackFromAFileIsBuiltAsBefore()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Model.NewDocument(window);
+                FoldSettings fold = WindowFold();
+                var context = new StreamingContext(StreamingContextStates.File);
+                var info = new SerializationInfo(typeof(FoldSettings), new FormatterConverter());
+                fold.GetObjectData(info, context);
+                var read = new FoldSettings(info, context) { Material = fold.Material };
+                fold.BuildFold(0.15, 0);
+                read.BuildFold(0.15, 0);
+                Assert.Equal(FoldOutline(fold), FoldOutline(read));
+            });
         }
     }
 }
