@@ -99,7 +99,8 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
             {
                 var wallsInPlane = new List<WallSideData>();
                 GetWallsInPlane(wallsInPlane, doc, sidePolys[0].GetPolygonPlane(), typeof(FacadeWall), true, facadeWall);
-                facadeItems.Add(wallsInPlane);
+                if (wallsInPlane.Count > 0)
+                    facadeItems.Add(wallsInPlane);
             }
         }
 
