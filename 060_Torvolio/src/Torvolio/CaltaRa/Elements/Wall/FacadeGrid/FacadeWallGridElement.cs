@@ -240,7 +240,7 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
                         scheme.Material = (props.Materials[0].VisuMaterial);
                     }
 
-                    if (node.ChildCount > ((string.IsNullOrEmpty(FacadeProps.Texture) || !System.IO.File.Exists(FacadeProps.Texture)) ? 0 : (Rows.Count * Columns.Count - 1)))
+                    if (node.ChildCount > ((string.IsNullOrEmpty(FacadeProps.Texture) || !System.IO.File.Exists(FacadeProps.Texture)) ? 0 : (Rows.Count * Columns.Count)))
                     {
                         // The child at index 0, or at rows times columns when a texture is
                         // present, is hidden here.
