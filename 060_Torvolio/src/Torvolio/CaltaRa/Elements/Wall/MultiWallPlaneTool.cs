@@ -139,14 +139,14 @@ namespace Torvolio.CaltaRa.Elements.Wall
 
             List<Guid> wallGuids = new List<Guid>();
             // Wall guids are returned only when the outlines enclose some area. An empty result
-            // still yields an object, just with no walls.
+            // yields no object, so the tool keeps waiting.
             if(this.polyList.Area > 0)
             {
                 wallGuids.AddRange(this.wallSideData.Select(wallSide => 
                                                     wallSide.Wall.ObjectGuid));
             }
 
-            this.ResultingObject = new ResultingWallData(this.polyList, wallGuids, true);
+            this.ResultingObject = this.polyList.Area > 0 ? new ResultingWallData(this.polyList, wallGuids, true) : null;
 
             // The highlight is cleared after the result has been built from the list.
             this.ClearWallSideData();
