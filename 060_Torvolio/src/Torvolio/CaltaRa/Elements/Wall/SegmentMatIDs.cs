@@ -162,7 +162,15 @@ namespace Torvolio.CaltaRa.Elements.Wall
 
         public override Int32 GetHashCode()
         {
-            return wallSides.GetHashCode();
+            // Built from every id of every side in order, so instances that Equals calls equal
+            // hash alike.
+            Int32 hash = 17;
+            for(Int32 widx = 0; widx < wallSides.Length; widx++) {
+                hash = unchecked(hash * 31 + wallSides[widx].Count);
+                foreach(Int32 id in wallSides[widx])
+                    hash = unchecked(hash * 31 + id);
+            }
+            return hash;
         }
 
         public override String ToString()
