@@ -751,19 +751,18 @@ namespace Torvolio.CaltaRa.Elements.Roof
                     restoreKey.Categories.Add(cc);
                 }
 
-                // Options are created if missing. A value is written only into an option that
-                // already holds a value.
+                // Options are created if missing, and every option receives the current value.
                 CyConfigOption option = cc.Options["supportHeight_h", true];
-                if (option != null && option.Value != null) option.Value = SupportHeight_h;
+                if (option != null) option.Value = SupportHeight_h;
 
                 option = cc.Options["distance_a", true];
-                if (option != null && option.Value != null) option.Value = Distance_a;
+                if (option != null) option.Value = Distance_a;
 
                 option = cc.Options["distKerf", true];
-                if (option != null && option.Value != null) option.Value = DistKerf_r;
+                if (option != null) option.Value = DistKerf_r;
 
                 option = cc.Options["VariableValue", true];
-                if (option != null && option.Value != null) option.Value = (int)variableValue;
+                if (option != null) option.Value = (int)variableValue;
 
                 prlin.CatName = "InfPurlin";
                 prlin.WriteDefaults(eventArgs);
