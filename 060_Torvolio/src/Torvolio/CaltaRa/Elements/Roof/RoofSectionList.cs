@@ -919,8 +919,8 @@ namespace Torvolio.CaltaRa.Elements.Roof
       // Each new element is checked only against the elements already in the list. The check runs
       // before any element is copied.
       if (_data.IsUnique) {
-        foreach (var e in array) {
-          ValidateElement(e);
+        for (int index = 0; index < count; ++index) {
+          ValidateElement(array[index]);
         }
       }
       // EnsureCapacity takes the larger of double the current size and the size needed. For
