@@ -2717,8 +2717,10 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 NcTree tree = CreateRoofStructureTree();
                 if (tree != null && tree.CreateSolids(null) != null)
                 {
-                    FormTimberPartsListExample form = new FormTimberPartsListExample(tree);
-                    form.ShowDialog();
+                    using (FormTimberPartsListExample form = new FormTimberPartsListExample(tree))
+                    {
+                        form.ShowDialog();
+                    }
                 }
             }
             catch (Exception ex)
