@@ -2,12 +2,14 @@ using System;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Foundation;
 using Torvolio.CaltaRa.Elements.Layer;
+using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CaltaRa.Materials;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyMath;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Geo3D;
 using Torvolio.PrilaZo.Configuration;
 using Torvolio.Tests;
 using Xunit;
@@ -103,6 +105,35 @@ namespace Torvolio.CaltaRa.Tests
             var plate = new BaseFoundationProperties(FoundationType.BasePlate, true);
             plate.ReadDefaults(new CyDialogDefaultsEventArgs { ConfigCategory = new CyConfigCategory("Empty") });
             Assert.Equal(0.4, plate.Thickness, 9);
+        }
+
+        /// <summary>A roof cladding saved as default without gutters reads back without gutters.</summary>
+        [Fact]
+        public void ACladdingSavedWithoutGuttersIsReadBackWithoutGutters()
+        {
+            Model.Start();
+            var written = new RoofCladdingProperties { WithGuttering = false };
+            var args = new CyDialogDefaultsEventArgs(written, true);
+            Assert.True(written.WriteDefaults(args));
+
+            var read = new RoofCladdingProperties();
+            Assert.True(read.ReadDefaults(args));
+            Assert.False(read.WithGuttering);
+        }
+
+        /// <summary>A crease's roof cladding thickness saved as default is read back by another crease.</summary>
+        [Fact]
+        public void ACreasesCladdingThicknessSavedAsDefaultIsReadBack()
+        {
+            Model.Start();
+            var args = new CyDialogDefaultsEventArgs { ConfigCategory = new CyConfigCategory("RoofDefaults") };
+            RoofCrease written = new RoofSection(new Line3(0, 0, 0, 5, 0, 0)).RoofCreases[0];
+            written.RoofCladdingThickness = 0.05;
+            Assert.True(written.WriteDefaults(args));
+
+            RoofCrease read = new RoofSection(new Line3(0, 0, 0, 5, 0, 0)).RoofCreases[0];
+            read.ReadDefaults(args);
+            Assert.Equal(0.05, read.RoofCladdingThickness, 9);
         }
     }
 }
