@@ -437,12 +437,12 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
                         }
                     }
 
-                    if (!hasRightNeighbourX && currentPos.Count > 1)
+                    if (!hasRightNeighbourX && currentPos.Count > 0)
                     {
                         // At the row's right end, the rail extends past the last rafter only if
                         // the second-to-last rafter would leave too much overhang. It is invalid
                         // if even the last rafter leaves too much.
-                        if (xMax - currentPos[currentPos.Count - 2] >
+                        if (currentPos.Count < 2 || xMax - currentPos[currentPos.Count - 2] >
                             mountingData.MaxExtensionHori + 1e-05)
                         {
                             lastAxisX = currentPos[currentPos.Count - 1] + mountingData.MinExtensionHori;
@@ -559,7 +559,7 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
                         {
                             var newAnchor = new Vector3(currentValidX[ix - 1], axis.p1.y, zAnchor);
                             mountingResult.AnchorPositions.Add(newAnchor);
-                            anchorPositionsX.Add(posX);
+                            anchorPositionsX.Add(currentValidX[ix - 1]);
                         }
                     }
                 }
@@ -1136,7 +1136,7 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
         }
 
         /// <summary>
-        /// Axes on the same x where one contains the other are dropped. Axes whose ends meet are
+        /// Axes on the same x where one contains the other collapse to the longer one. Axes whose ends meet are
         /// joined by extending the existing axis in place.
         /// </summary>
         protected static Line3List MergeProfileAxes(List<List<PlantGridField>> allAxisV)
@@ -1157,6 +1157,10 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
                                 if ((existingAxis.p1.y >= axis.p1.y && existingAxis.p2.y <= axis.p2.y) ||
                                     (axis.p1.y >= existingAxis.p1.y && axis.p2.y <= existingAxis.p2.y))
                                 {
+                                    if (axis.p1.y < existingAxis.p1.y)
+                                        existingAxis.p1 = new Vector3(axis.p1);
+                                    if (axis.p2.y > existingAxis.p2.y)
+                                        existingAxis.p2 = new Vector3(axis.p2);
                                     merged = true;
                                     break;
                                 }
@@ -1220,7 +1224,7 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
                     if (i == 0)
                     {
                         AddInvalidField(new[] { xField, yField });
-                        return true;
+                        return false;
                     }
 
                     foreach (var axis in axes)
@@ -1322,13 +1326,10 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
         {
             foreach (var axis in profileAxes)
             {
-                foreach (var rafter in rafters)
+                if (!rafters.Any(rafter => Util.Abs(rafter - axis.p1.x) <= 1e-05))
                 {
-                    if (Util.Abs(rafter - axis.p1.x) > 1e-05)
-                    {
-                        AddInvalidField(new[] { xField, yField });
-                        return false;
-                    }
+                    AddInvalidField(new[] { xField, yField });
+                    return false;
                 }
             }
             return true;
