@@ -325,11 +325,11 @@ namespace Brivelin.CyAEC.Elements.RoofPanels {
 							}
 						}
 
-						if(thereIsRightField == false && currentRaftersOnField.Count > 1) {
+						if(thereIsRightField == false && currentRaftersOnField.Count > 0) {
 							// The overhang is measured from the second-last rafter. If it is too
 							// long, the rail is extended to the last rafter, and the field is
 							// invalid only if the module still sticks out past the limit.
-							if(xMaxModule - currentRaftersOnField[currentRaftersOnField.Count - 2] > mountingData.MaxExtensionHori + UtilDefines.EPSILON) {
+							if(currentRaftersOnField.Count < 2 || xMaxModule - currentRaftersOnField[currentRaftersOnField.Count - 2] > mountingData.MaxExtensionHori + UtilDefines.EPSILON) {
 								horiXMax = currentRaftersOnField[currentRaftersOnField.Count - 1] + mountingData.MinExtensionHori;
 								if(xMaxModule > horiXMax) {
 									if(xMaxModule - horiXMax > mountingData.MaxExtensionHori + UtilDefines.EPSILON) {
@@ -423,7 +423,7 @@ namespace Brivelin.CyAEC.Elements.RoofPanels {
 						xPositions.Add(rafterPosition);
 						line.p2.x = rafterPosition + mountingData.MinExtensionHori; //change end of profile axes to fit last anchor
 					} else if(steps != 1) {	//case 2 anchors only: first && last handled at first to rafter collision
-						// This anchor sits on the previous rafter but records the current x in
+						// This anchor sits on the previous rafter, and its x is recorded in
 						// xPositions. It is kept for display only.
 						if(xPositions.Count == 0 || (rafterIndex > 0 && xPositions.Count < 2)
 								|| (line.p2.x - xPositions[xPositions.Count - 1]) > maxAllowedExtend)
@@ -431,7 +431,7 @@ namespace Brivelin.CyAEC.Elements.RoofPanels {
 							// Add invalid anchor that is not used, but displayed for info:
 							var lastAnchorPosition = new Vector3(distinctRafterPositionsX[rafterIndex - 1], line.p1.y, zAnchor);
 							mountingResult.AnchorPositions.Add(lastAnchorPosition); //new anchor position found
-							xPositions.Add(rafterPosition);
+							xPositions.Add(distinctRafterPositionsX[rafterIndex - 1]);
 						}
 					}
 				}
@@ -958,12 +958,18 @@ namespace Brivelin.CyAEC.Elements.RoofPanels {
 					foreach(var rawAxis in axis[i].Axes) {
 						bool unique = false;
 						// An axis at the same x that contains, or is contained by, an existing one
-						// is dropped. An axis touching an existing end extends that axis in place,
+						// collapses to the longer one. An axis touching an existing end extends that axis in place,
 						// so entries of the input fields are modified.
 						foreach(var tempMergeAxis in vertexAttachAxesV) {
 							if(Math.Abs(tempMergeAxis.p1.x - rawAxis.p1.x) < UtilDefines.EPSILON) {
 								if((tempMergeAxis.p1.y >= rawAxis.p1.y && tempMergeAxis.p2.y <= rawAxis.p2.y) ||
 									(rawAxis.p1.y >= tempMergeAxis.p1.y && rawAxis.p2.y <= tempMergeAxis.p2.y)) { //this axis is already there
+									if(rawAxis.p1.y < tempMergeAxis.p1.y) {
+										tempMergeAxis.p1 = new Vector3(rawAxis.p1);
+									}
+									if(rawAxis.p2.y > tempMergeAxis.p2.y) {
+										tempMergeAxis.p2 = new Vector3(rawAxis.p2);
+									}
 									unique = true;
 									break;
 								}
@@ -1027,7 +1033,7 @@ namespace Brivelin.CyAEC.Elements.RoofPanels {
 
 					if(i == 0) {
 						AddInvalidField(new[] { xField, yField });
-						return true;
+						return false;
 					}
 					foreach(var axis in axes) { //add foundRafter last possible position
 						axis.p1.x = rafter[i - 1].p1.x - mountingData.MinExtensionHori;
@@ -1106,11 +1112,9 @@ namespace Brivelin.CyAEC.Elements.RoofPanels {
 
 		protected bool CheckVerticalRafterAndAxis(Line3List profileAxes, int xField, int yField, List<double> rafters) {
 			foreach(var axis in profileAxes) {
-				foreach(var rafter in rafters) {
-					if(Math.Abs(rafter - axis.p1.x) > UtilDefines.EPSILON) {
-						AddInvalidField(new[] { xField, yField });
-						return false;
-					}
+				if(!rafters.Any(rafter => Math.Abs(rafter - axis.p1.x) <= UtilDefines.EPSILON)) {
+					AddInvalidField(new[] { xField, yField });
+					return false;
 				}
 			}
 			return true;
