@@ -1391,7 +1391,10 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
                   mountingAreas.Add( area );
             }
             else
+            {
                mountingAreas = new Poly2List( 1 ) { area };
+               mountingHoles = null;
+            }
          }
          catch( Exception ex )
          {
