@@ -478,6 +478,7 @@ namespace Brivelin.CyAEC.Elements.RoofPanels
                 // A null value is replaced by fresh default mounting data, so the property never
                 // returns null after being set.
                 _mountingData = value ?? new RoofMountingData(true);
+                _mountingResult.SetParentRoofMountingData(_mountingData);
             }
         }
 
@@ -742,13 +743,13 @@ namespace Brivelin.CyAEC.Elements.RoofPanels
         }
 
         /// <summary>
-        /// firstLeft ends as the largest left edge among the first modules of each row. It stays
-        /// double.MinValue when no field has a module.
+        /// firstLeft ends as the smallest left edge among the first modules of each row. It stays
+        /// double.MaxValue when no field has a module.
         /// </summary>
         public double GetRealPlantWidth(BaseSolarPanelProperties panelProps, out double firstLeft)
         {
             double width = 0;
-            firstLeft = double.MinValue;
+            firstLeft = double.MaxValue;
 
             for (int indexY = 0; indexY <= _countY; ++indexY)
             {
@@ -761,7 +762,7 @@ namespace Brivelin.CyAEC.Elements.RoofPanels
                         if (!first)
                         {
                             double tempLeft = GetGridFieldCenter(panelProps, indexX, indexY).x - panelProps.Width / 2d;
-                            if (firstLeft < tempLeft)
+                            if (tempLeft < firstLeft)
                             {
                                 firstLeft = tempLeft;
                             }
