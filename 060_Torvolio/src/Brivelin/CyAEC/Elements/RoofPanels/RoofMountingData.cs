@@ -1189,10 +1189,10 @@ namespace Brivelin.CyAEC.Elements.RoofPanels
 			else
 			{
 				// This mirrors the vertical case: a top horizontal rail rests on the vertical
-				// rail. The bottom case uses the lower profile's height when the lower profile is
+				// rail. Both cases use the lower profile's height when the lower profile is
 				// requested.
 				if (IsProfileHorizontalTop)
-					axisZ += _profileHeightV + 0.5 * _profileHeightH;
+					axisZ += _profileHeightV + 0.5 * (lowerProfile ? _profileHeightHLower : _profileHeightH);
 				else
 					axisZ += 0.5 * (lowerProfile ? ProfileHeightHLower : ProfileHeightH);
 			}
