@@ -174,8 +174,8 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
 			{
 				// The setter takes ownership of the new image and disposes the old one, so a
 				// caller must not keep using an image it got from the getter after assigning a
-				// replacement.
-				if (_icon != null)
+				// replacement. Assigning the same instance again keeps it undisposed.
+				if (_icon != null && !ReferenceEquals(_icon, value))
 				{
 					_icon.Dispose();
 				}
@@ -190,7 +190,7 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
 			get { return _image; }
 			set
 			{
-				if (_image != null)
+				if (_image != null && !ReferenceEquals(_image, value))
 				{
 					_image.Dispose();
 				}
