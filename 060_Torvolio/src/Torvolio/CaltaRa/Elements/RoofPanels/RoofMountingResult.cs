@@ -821,8 +821,9 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
 				{
 					if (currentProfile != null)
 					{
-						// The run closes at the running x of the first field that breaks it.
-						currentProfile.p2.x = curX;
+						// The run closes one gap before the first field that breaks it, at the
+						// previous module's right edge.
+						currentProfile.p2.x = curX - plantProps.DistanceX;
 						if (result == null)
 						{
 							result = new Line3List();
@@ -887,8 +888,8 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
 				for (int i = 0; i < anchorLambdas.Count; i++)
 				{
 					// The first and last anchors give the overhang to the nearer profile end.
-					// Inner anchors give spans to the next anchor. Example: length 4, lambdas 0.1,
-					// 0.4, 0.7, 0.95 gives overhangs 0.4 and 0.2, spans 1.2 and 1.0, so the
+					// Each anchor but the last gives the span to the next. Example: length 4, lambdas 0.1,
+					// 0.4, 0.7, 0.95 gives overhangs 0.4 and 0.2, spans 1.2, 1.2 and 1.0, so the
 					// maximum span is 1.2.
 					if (i == 0 || i >= anchorLambdas.Count - 1)
 					{
@@ -902,11 +903,13 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
 							distance = (1 - anchorLambdas[i]) * profileLength;
 						}
 						maxOverhang = Util.Max(maxOverhang, distance);
-						continue;
 					}
 
-					double curMidLen = (anchorLambdas[i + 1] - anchorLambdas[i]) * profileLength;
-					maxMidSpan = Util.Max(maxMidSpan, curMidLen);
+					if (i < anchorLambdas.Count - 1)
+					{
+						double curMidLen = (anchorLambdas[i + 1] - anchorLambdas[i]) * profileLength;
+						maxMidSpan = Util.Max(maxMidSpan, curMidLen);
+					}
 				}
 			}
 		}
@@ -966,11 +969,13 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
 							distance = (1 - ipLambdas[i]) * profileLength;
 						}
 						maxOverhang = Util.Max(maxOverhang, distance);
-						continue;
 					}
 
-					double curMidLen = (ipLambdas[i + 1] - ipLambdas[i]) * profileLength;
-					maxMidSpan = Util.Max(maxMidSpan, curMidLen);
+					if (i < ipLambdas.Count - 1)
+					{
+						double curMidLen = (ipLambdas[i + 1] - ipLambdas[i]) * profileLength;
+						maxMidSpan = Util.Max(maxMidSpan, curMidLen);
+					}
 				}
 			}
 		}
