@@ -259,7 +259,9 @@ namespace Brivelin.CyAEC.Elements.RoofPanels
             if (_isInitializing)
                 return;
 
-            if (_basePanel != null)
+            if (_basePanel == null)
+                _basePanel = new BaseRoofPanelContour();
+
             {
                 // The selected index is cast directly to the enum, which relies on the item order
                 // set up in the constructor.
