@@ -193,6 +193,40 @@ namespace Torvolio.CyCatalog.Tests
             });
         }
 
+        /// <summary>The shipped object, which has no roof panel data, in the objects tab: on the roof panel page of its
+        /// data dialog (the context menu's Edit data...) the user adds the first contour point (New, the point dialog confirmed); the
+        /// point list shows it. The page had no contour yet, and the point was lost (NullReferenceException).</summary>
+        [Fact]
+        public void TheFirstContourPointOfARoofPanelIsAdded()
+        {
+            ProgramWindow.Run(window =>
+            {
+                CatalogListView list = ShowCategory(window, "Objects");
+                list.CurrentPath = Path.Combine(Root, "Objects", "Basics");
+                list.Items.Cast<CatalogListViewItem>().Single(item => !item.IsDirUp && !item.IsDir && Path.GetFileName(item.FileName) == "Box.cyg").Selected = true;
+                bool added = false;
+                string[] points = null;
+                ProgramWindow.Answering(form =>
+                {
+                    if (!(form is ChunkEditDialog))
+                        return ProgramWindow.Confirm(form);
+                    // the dialog waits while the point dialog is open
+                    if (System.Windows.Forms.Application.OpenForms.Cast<Form>().Count(f => f.Modal && f.Visible) > 1)
+                        return null;
+                    if (!added)
+                    {
+                        ComboBox types = ProgramWindow.AllControls(form).OfType<ComboBox>().Single(c => c.Name == "cboChunkType");
+                        types.SelectedIndex = types.Items.Cast<ChunkData.ChunkDataComboBoxItem>().ToList().FindIndex(item => item.Text == "Roof panel");
+                        added = true;
+                        return ProgramWindow.AllControls(form).OfType<Button>().Single(b => b.Name == "btnNew");
+                    }
+                    points = ProgramWindow.AllControls(form).OfType<ListBox>().Single(c => c.Name == "contourPointList").Items.Cast<string>().ToArray();
+                    return (Button)form.CancelButton;
+                }, ContextMenuItem(window, "Edit data...").PerformClick);
+                Assert.Equal(new[] { string.Format("{0}, {1}", 0.0.ToString("f16"), 0.0.ToString("f16")) }, points);
+            });
+        }
+
         /// <summary>A file of no kind the plan takes is refused: the drag over the plan shows no drop, and nothing
         /// is started or added.</summary>
         [Fact]
