@@ -57,9 +57,10 @@ namespace Torvolio.CaltaRa.Elements
 		public RoomSolid(RoomSolid source)
 			: base(source)
 		{
-			// Only the material id is copied here; internalSolid and parentRoom are left unset in
+			// The material id and parent room are copied here; internalSolid is left unset in
 			// the copy, and InternalSolid rebuilds the solid on first access.
 			matID = source.matID;
+			parentRoom = source.parentRoom;
 		}
 
 		/// <summary>
@@ -360,7 +361,7 @@ namespace Torvolio.CaltaRa.Elements
 			info.AddValue("MatID", matID);
 
 			// To save the parent reference when serializing use the objectGuid of the parent room.
-			info.AddValue("ParentRoom", parentRoom.ObjectGuid);
+			info.AddValue("ParentRoom", parentRoom != null ? parentRoom.ObjectGuid : Guid.Empty);
 
 
 		}
@@ -421,8 +422,7 @@ namespace Torvolio.CaltaRa.Elements
 		{
 			get
 			{
-				// Building the solid lazily requires parentRoom to be set; a copy-constructed
-				// instance reaches this point with parentRoom unset.
+				// Building the solid lazily requires parentRoom to be set.
 				if (internalSolid == null)
 					ConstructSolid();
 				return internalSolid;
