@@ -136,12 +136,12 @@ namespace Torvolio.CaltaRa.Elements.SolidConstruction
 			// The shared serialization context is changed below; the backup is restored in finally
 			// whatever the outcome.
 			SerializationContextBackup backup = SerializationContext.BackupContext();
+			Stream stream = null;
 			
 			try 
 			{
-				// The stream is closed only on success; an exception after this point leaves it to
-				// the garbage collector.
-				Stream stream = new FileStream(wfn, FileMode.Create);
+				// The stream is closed in finally whatever the outcome.
+				stream = new FileStream(wfn, FileMode.Create);
 		
 				// create new TorvolioFile
 				using (TorvolioFile cygFile = new TorvolioFile())
@@ -239,6 +239,8 @@ namespace Torvolio.CaltaRa.Elements.SolidConstruction
 			}
 			finally
 			{
+				if (stream != null)
+					stream.Close();
 				if (backup != null)
 					backup.Restore();
 			}
