@@ -291,10 +291,12 @@ namespace Torvolio.CaltaRa.Elements.SolidConstruction
                 // Scopes are stored as int; a stored number outside the enum is cast through
                 // unchecked and kept as it is.
                 elementScope = (ObjectScopeType)category.GetValue<int>("ElementScope", (int)ObjectScopeType.Self);
+                elementFoils.Tag = elementScope;
 
                 // Read values for objects.
                 objectSubtraction = category.GetValue<bool>("ObjectSubtraction", true);
                 objectScope = (ObjectScopeType)category.GetValue<int>("ObjectScope", (int)ObjectScopeType.Self);
+                objectFoils.Tag = objectScope;
             }
 
             // We need at least one material in any case:
@@ -568,6 +570,11 @@ namespace Torvolio.CaltaRa.Elements.SolidConstruction
             {
                 // The own list is refilled instead of replaced because the field is readonly and
                 // others may hold it; null just empties the list.
+                if (ReferenceEquals(value, elementFoils))
+                {
+                    value = (BaseObjectCollList)elementFoils.Clone();
+                    value.Tag = elementFoils.Tag;
+                }
                 elementFoils.Clear();
                 if (value != null)
                 {
@@ -628,6 +635,11 @@ namespace Torvolio.CaltaRa.Elements.SolidConstruction
             get { return objectFoils; }
             set
             {
+                if (ReferenceEquals(value, objectFoils))
+                {
+                    value = (BaseObjectCollList)objectFoils.Clone();
+                    value.Tag = objectFoils.Tag;
+                }
                 objectFoils.Clear();
                 if (value != null)
                 {
