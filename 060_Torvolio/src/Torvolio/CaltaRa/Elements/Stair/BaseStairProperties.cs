@@ -385,6 +385,10 @@ namespace Torvolio.CaltaRa.Elements.Stair
 
             // The second indexer argument asks for the option to be supplied when absent; the null
             // check still guards the write.
+            option = category.Options["StairType", true];
+            if (option != null)
+                option.Value = this.m_stairType;
+
             option = category.Options["StairHeight", true];
             if (option != null)
                 option.Value = this.m_stairHeight;
