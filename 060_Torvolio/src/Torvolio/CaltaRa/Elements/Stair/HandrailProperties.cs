@@ -396,6 +396,11 @@ namespace Torvolio.CaltaRa.Elements.Stair
             thisObj._stavesWidth = source._stavesWidth;
             thisObj._stavesThickness = source._stavesThickness;
             thisObj._stavesDiameter = source._stavesDiameter;
+            thisObj._woodenHandrail = source._woodenHandrail;
+            thisObj._displacement = source._displacement;
+            thisObj._newelDisplacement = source._newelDisplacement;
+            thisObj._stavesDistance = source._stavesDistance;
+            thisObj._stavesDisplacement = source._stavesDisplacement;
         }
 
         /// <summary>
