@@ -312,6 +312,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 
 			// liste steps
 			mStepCoords = null;
+			mStepCoordCount = b.mStepCoordCount;
 			if (b.mStepCoords != null)
 				if (b.mStepCoords.Length > 0)
 				{
