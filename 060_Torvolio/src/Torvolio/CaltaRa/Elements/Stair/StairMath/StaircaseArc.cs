@@ -81,7 +81,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 			}
 			catch
 			{
-				return null;
+				throw;
 			}
 		}
 
