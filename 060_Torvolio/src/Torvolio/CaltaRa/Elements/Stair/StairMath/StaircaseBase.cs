@@ -320,7 +320,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 								else if (num6 < num5)
 								{
 									curveWalkingLine.GetElementStart(i + 2, ref num4);
-									num4 += curveWalkingLine.GetElementLength(i);
+									num4 += curveWalkingLine.GetElementLength(i + 2);
 									num2 = 2;
 									// If the joined arc is again followed by an opposite arc, the
 									// loop goes on and the zone grows.
@@ -575,6 +575,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 						// Maps the unrolled curve position (x along the element, y up) back into
 						// plan and height. Translation by -StartX makes x local to this element.
 						Matrix34 matrix = Matrix34.Translation(-curveBaseEle.StartX, 0.0, 0.0) * Matrix34.RotationX(0.0, -1.0) * Matrix34.FromTwoPoints(new Vector3(vector), new Vector3(vector2));
+						ncTree = new NcTree();
 						NcNode ncNode = ncTree.Root.CreateLogicalNode("ELE");
 						ncNode.TransformCoordinates(true, matrix);
 						double num4 = 0.005;
@@ -1226,7 +1227,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 					{
 						// An angled end shifts the offset corner by Distance * tan(angle). If that
 						// is longer than the segment, the segment would turn inside out.
-						double num = -Distance * Util.Tan(Util.RadiansToDegrees(this.mProps.AngleOnStarting));
+						double num = -Distance * Util.Tan(Util.DegreesToRadians(this.mProps.AngleOnStarting));
 						double distanceTo = vector2List[0].GetDistanceTo(vector2List[1]);
 						if (Math.Abs(num) > distanceTo)
 						{
@@ -1235,7 +1236,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 					}
 					if (Math.Abs(this.mProps.AngleOnEnd) > 0.0017 && Math.Abs(this.mProps.AngleOnEnd - 90.0) > 0.0017)
 					{
-						double num2 = -Distance * Util.Tan(Util.RadiansToDegrees(this.mProps.AngleOnEnd));
+						double num2 = -Distance * Util.Tan(Util.DegreesToRadians(this.mProps.AngleOnEnd));
 						int index = vector2List.Count - 1;
 						double distanceTo2 = vector2List[index].GetDistanceTo(vector2List[index - 1]);
 						if (Math.Abs(num2) > distanceTo2)
@@ -2415,6 +2416,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 				Solid solid = new Solid();
 				this.mAboveStair = aboveStair;
 				this.mAddHeight = addHeight;
+				this.mComputeBaseLevel = true;
 				double offset2 = offset;
 				Vector2List vector2List = this.CurveBorderLeft.CreateSpline(offset2, false);
 				Vector2List vector2List2 = this.CurveBorderRight.CreateSpline(offset2, false);
