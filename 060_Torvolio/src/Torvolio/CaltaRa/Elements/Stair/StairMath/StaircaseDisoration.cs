@@ -133,6 +133,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath {
                     // (0.13+0.05)/0.26 ≈ 0.69.
                     fT = (eL / 2.0 + T2) / eL; // Bugfix Steigleitung
                     eV = 1.0 - fT; // Bugfix Steigleitung
+                    eP = eL * (iCenter + fT);
                 }
                 /* -------------------------------------------------------------- */
                 jL = iCenter - D;
@@ -275,7 +276,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath {
                         }
                         else {
                             d -= dL;
-                            pSL[k].mGoing = d - dL;
+                            pSL[k].mGoing = d;
                             v = pSL[k].mDistance + pSL[k].mGoing;
                         }
                         i++;
@@ -478,8 +479,8 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath {
                 // A center fewer than two steps from a limit is moved to, or widened against, that
                 // limit so the winders still fit.
                 if ((mCenterStepNum - mFirstStepNumBottom) < 2) {
-                    mCenterStepNum = mFirstStepNumBottom;
                     mCntDisorationPlus = mCenterStepNum - mFirstStepNumBottom + 1;
+                    mCenterStepNum = mFirstStepNumBottom;
                 }
                 else if ((mLastStepNumTop - mCenterStepNum) < 2) {
                     mCntDisorationPlus = mLastStepNumTop - mCenterStepNum + 1;
