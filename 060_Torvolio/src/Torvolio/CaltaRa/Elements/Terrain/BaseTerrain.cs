@@ -390,8 +390,8 @@ using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
 
         var env = Document != null ? AECManager.GetEnvironment(Document) : null;
 
-        // env is not checked for null here, so this loop needs a document whose environment can be
-        // resolved.
+        // Without a resolvable environment there are no terrain elements to update.
+        if (env != null)
         foreach (BaseTerrainElement element in env.Terrain.TerrainElements)
         {
           if (element is ITerrainAreaAndVolumeProvider)
@@ -661,10 +661,9 @@ using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
       #endregion
 
       VertexTriangle3List triangleList = TerrainMath.DelauneyTriangulate(points);
-      // If triangulation fails no solids are returned; AddRange in ConstructSolidGeometry then
-      // receives null.
+      // If triangulation fails an empty list is returned, so no solids are added.
       if (triangleList == null)
-        return null;
+        return new SolidCollList();
 
       #region TerrainRep
 
@@ -798,19 +797,19 @@ using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
 
         VertexPoly3 p = new VertexPoly3();
 
-        p.Points.Add(new Vertex3(startX2, startY2, minZ, startX2, minZ, -1, 0, 0));
-        p.Points.Add(new Vertex3(startX2, startY2, maxZ, startX2, maxZ, -1, 0, 0));
-        p.Points.Add(new Vertex3(startX2, endY2, maxZ, endX2, maxZ, -1, 0, 0));
-        p.Points.Add(new Vertex3(startX2, endY2, minZ, endX2, minZ, -1, 0, 0));
+        p.Points.Add(new Vertex3(startX2, startY2, minZ, startY2, minZ, -1, 0, 0));
+        p.Points.Add(new Vertex3(startX2, startY2, maxZ, startY2, maxZ, -1, 0, 0));
+        p.Points.Add(new Vertex3(startX2, endY2, maxZ, endY2, maxZ, -1, 0, 0));
+        p.Points.Add(new Vertex3(startX2, endY2, minZ, endY2, minZ, -1, 0, 0));
 
         p.Closed = true;
         polys.Add(p);
 
         p = new VertexPoly3();
-        p.Points.Add(new Vertex3(endX2, endY2, minZ, endX2, minZ, 1, 0, 0));
-        p.Points.Add(new Vertex3(endX2, endY2, maxZ, endX2, maxZ, 1, 0, 0));
-        p.Points.Add(new Vertex3(endX2, startY2, maxZ, startX2, maxZ, 1, 0, 0));
-        p.Points.Add(new Vertex3(endX2, startY2, minZ, startX2, minZ, 1, 0, 0));
+        p.Points.Add(new Vertex3(endX2, endY2, minZ, endY2, minZ, 1, 0, 0));
+        p.Points.Add(new Vertex3(endX2, endY2, maxZ, endY2, maxZ, 1, 0, 0));
+        p.Points.Add(new Vertex3(endX2, startY2, maxZ, startY2, maxZ, 1, 0, 0));
+        p.Points.Add(new Vertex3(endX2, startY2, minZ, startY2, minZ, 1, 0, 0));
 
         p.Closed = true;
         polys.Add(p);
@@ -866,8 +865,7 @@ using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
       {
         foreach (BaseTerrainElement element in terrain.TerrainElements)
         {
-          // Estate solids are not disposed in this first pass, but the loop below disposes every
-          // element's solids anyway.
+          // Estate solids are not disposed in this first pass, and the loop below only clears them.
           if (element is BEstate)
             // Special case: Do not dispose any solids from collection!
             continue;
@@ -878,7 +876,10 @@ using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
         for (int i = 0; i < terrain.TerrainElements.Count; i++)
         {
           BaseTerrainElement element = terrain.TerrainElements[i];
-          element.Solids.ClearAndDispose();
+          if (element is BEstate)
+            element.Solids.Clear();
+          else
+            element.Solids.ClearAndDispose();
           AECProperties elementProps = null;
           foreach (BaseProperties b in element.Properties)
           {
@@ -964,6 +965,7 @@ using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
                   // above the ground part of an excavation pit.
                   Solid pRest = Solid.Difference(toRemove, rep);
                   targaTerrainEle.VolumeAboveGround = pRest.Volume();
+                  pRest.Dispose();
 
                   // For pits the next lift uses the negative height above ground plus 1e-06, so
                   // the base shape is cut from just under the surface.
@@ -988,11 +990,13 @@ using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
                   double sc = (b.BoxHeight + targaTerrainEle.Height) / b.BoxHeight;
                   curElementSolid.Scale(sc);
                 }
+                curElementSolid.Dispose();
 
 
                 if (targaTerrainEle != null)
                 {
                   rep.Difference(overTerrain);  // terrain with excavation pit for the given element
+                  overTerrain.Dispose();
                 }
               }
               else // estate
@@ -1019,13 +1023,14 @@ using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
             if (shape != null)
             {
               shape.SetMaterialID(baseMat);
-              // A copy is kept because a failed difference is replaced by the previous solid.
-              Solid backup = new Solid(rep);
+              // The previous solid is kept because a failed difference is replaced by it.
+              Solid backup = rep;
               rep = Solid.Difference(rep, shape);
               // clipping against one building may result in an invalid solid,
               // we restore the previous solid then to avoid undefined behavior
               if (!rep.IsComputable)
               {
+                rep.Dispose();
                 rep = backup;
               }
               else
@@ -1056,10 +1061,6 @@ using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
           rep.TextureMatrixInverted = new Matrix34(polys[0].Points[0].Position, polys[0].Points[1].Position, true);
         }
         catch { }
-        // rep is added to the list here, so the foundation clipping below reassigns rep without
-        // changing the solid that was returned.
-        solids.Add(rep);
-
         #endregion
 
         #region Clip against foundations
@@ -1135,6 +1136,9 @@ using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
             }
           }
         }
+        // rep is added to the list after the foundation clipping, so the returned solid includes
+        // the foundation cuts.
+        solids.Add(rep);
         #endregion
       }
       else
@@ -1239,6 +1243,7 @@ using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
       var env = Document != null ? AECManager.GetEnvironment(Document) : null;
       // Terrain elements are removed and inserted again afterwards so their views show the rebuilt
       // cutouts.
+      if (env != null)
       foreach (BaseTerrainElement bte in env.Terrain.TerrainElements)
       {
         Document.ViewManRemove(bte, false);
@@ -1351,6 +1356,8 @@ using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
       else
       {
         tmp = GetSolidForTerrain(false);
+        if (tmp.Count == 0)
+          return null;
       }
 
       Solid res = new Solid(tmp[0]);
