@@ -102,8 +102,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 				geo.Translate(translation);
 
 			// Rebuilding the terrain is costly, so negligible moves of 1e-5 or less skip it. The
-			// same threshold applies to the angle in Rotate; negative angles never trigger the
-			// rebuild.
+			// same threshold applies to the magnitude of the angle in Rotate.
 			if (translation.Length > 0.00001)
 			{
 				BEnvironment env = AECManager.GetEnvironment(Document);
@@ -118,7 +117,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			{
 				ElementPolygon.Rotate(center, axis, angle);
 			}
-			if (angle > 0.00001)
+			if (Math.Abs(angle) > 0.00001)
 			{
 				BEnvironment env = AECManager.GetEnvironment(Document);
 				env.Terrain.TerrainObject.Rebuild(false);
@@ -388,7 +387,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 				// CreateSolid runs before the material is assigned because BorderSolid is produced
 				// by that call.
 				BorderProps.CreateSolid((Poly3)GeometricData);
-				if(VisualizationMaterials.Count > 0)
+				if(VisualizationMaterials.Count > 0 && BorderProps.BorderSolid != null)
 					BorderProps.BorderSolid.MaterialInfo = VisualizationMaterials[VisualizationMaterials.Count - 1];
 				if (BorderProps.BorderSolid != null)
 					Solids.Add(BorderProps.BorderSolid);
