@@ -113,8 +113,8 @@ namespace Torvolio.CaltaRa.Elements.Terrain
       : base(info, context)
     {
       // Any missing or mistyped entry stops reading at that point and is swallowed. Fields after
-      // it keep their defaults (the two readonly transforms stay null) and the texture list may
-      // stay empty.
+      // it keep their defaults; the transforms and line properties are then created fresh and the
+      // texture list is always filled.
       try
       {
         autoHeight = (bool)info.GetValue("AutoHeight", typeof(bool));
@@ -130,10 +130,18 @@ namespace Torvolio.CaltaRa.Elements.Terrain
         // Guards against older or damaged data holding zero or negative segments.
         if (segments < 1)
           segments = 1;
-        textureTransformList.Add(textureTransformBase);
-        textureTransformList.Add(textureTransformTop);
       }
-      catch { }
+      catch
+      {
+        if (textureTransformBase == null)
+          textureTransformBase = new Transform3D();
+        if (textureTransformTop == null)
+          textureTransformTop = new Transform3D();
+        if (lineProps == null)
+          lineProps = new LineProperties(LineProperties.Default);
+      }
+      textureTransformList.Add(textureTransformBase);
+      textureTransformList.Add(textureTransformTop);
     }
 
     /// <summary>
@@ -148,7 +156,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
         return;
 
       // Cast the destination 
-      BaseTerrainProperties eDestination = (BaseTerrainProperties)destination;
+      BaseTerrainProperties eDestination = destination as BaseTerrainProperties;
 
       // If destination is of different type
       if (eDestination == null)
@@ -255,6 +263,12 @@ namespace Torvolio.CaltaRa.Elements.Terrain
         // (1).
         if (segments < 1)
           segments = kDefaultSegments;
+
+        if (materials.Count > 0)
+        {
+          materials.DisposeVisuMaterials();
+          materials.Clear();
+        }
 
         // Base material.
         AECMaterial material = AECManager.UserMaterials[UniqueTypeDescription, 0, 0];
