@@ -119,7 +119,11 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
       // If moved => rebuild terrain outline if not zero or a small value.
       if (translation.Length > 1E-5)
-        AECManager.GetEnvironment(Document).Terrain.TerrainObject.Rebuild(false);
+      {
+        BEnvironment env = AECManager.GetEnvironment(Document);
+        if (env != null)
+          env.Terrain.TerrainObject.Rebuild(false);
+      }
     }
 
     /// <summary>
