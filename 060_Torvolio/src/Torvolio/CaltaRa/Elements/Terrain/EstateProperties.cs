@@ -241,20 +241,25 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 				cat.GetValue("texTransformGround", texTransformGround.Matrix);
 				lineProps.ReadDefaults(eventArgs);
 				fillProps.ReadDefaults(eventArgs);
-				// A user material saved for this type takes priority; otherwise the database
-				// default for terrain bed is used.
+				// User materials saved for this type take priority; otherwise the database
+				// defaults are used.
 				AECMaterial mat = AECManager.UserMaterials[UniqueTypeDescription, 0, 0];
 				if(mat == null)
 					mat = AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatTerrainElementBed"), false, true);
+				if(mat != null)
+					materials.Add(mat);
+				mat = AECManager.UserMaterials[UniqueTypeDescription, 0, 1];
+				if(mat == null)
+					mat = AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatTerrainTop"), false, true);
 				if(mat != null)
 					materials.Add(mat);
 			}
 			else
 				value = false;
 
-			// If still no material exists, the built-in defaults are created whether or not a
+			// If fewer than two materials exist, the built-in defaults are created whether or not a
 			// config category was present.
-			if(materials.Count == 0)
+			if(materials.Count < 2)
 				CreateDefaultMaterials();
 
 			return value;
