@@ -371,7 +371,6 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 						col.Add(solid);
 						col.Add(solidCut);
 
-						solidCut = new Solid();
 						solidCut.Dispose();
 					}
 
@@ -744,6 +743,12 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
 				if (highLightNode == value)
 					return;
+
+				if (value == null)
+				{
+					highLightNode = null;
+					return;
+				}
 
 				// The scene node's parent GUID identifies the segment group assigned in
 				// GetVisualizationObject.
