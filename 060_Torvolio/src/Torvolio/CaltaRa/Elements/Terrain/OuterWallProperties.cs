@@ -266,11 +266,11 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 				}
 				catch
 				{
-					// In the fallback, the list built by the initializer is kept and gets three
-					// more entries, so it ends with four, and entry 0 stays the transform from the
-					// initializer, not the one just read.
+					// In the fallback, a fresh list of three entries is built, and entry 0 is the
+					// transform just read.
 					textureTransform = (Transform3D)info.GetValue("TexTransformBase", typeof(Transform3D));
-					textureTransformList.Add(new Transform3D());
+					textureTransformList = new Transform3DList(3);
+					textureTransformList.Add(textureTransform);
 					textureTransformList.Add(new Transform3D());
 					textureTransformList.Add(new Transform3D());
 				}
