@@ -86,8 +86,8 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 		public TerrainBorderProperties(SerializationInfo info, 
 		                                  StreamingContext context) : base(info, context)
 		{
-			// A failure leaves textureTransformList null if it happens before line 1147; the
-			// TextureTransformList getter then returns null.
+			// A missing or bad texture transform is replaced by a new default transform, which the
+			// list then holds.
 			try
 			{
 				create = info.GetBoolean("create");
@@ -97,6 +97,12 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			}
 			catch
 			{
+			}
+
+			if (textureTransform == null)
+			{
+				textureTransform = new Transform3D();
+				textureTransformList = new Transform3DList { textureTransform };
 			}
 		}
 
@@ -204,10 +210,13 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 						                               true);
 				}
 
-				materials.Add(material);
+				if (material != null)
+				{
+					materials.Add(material);
+				}
 			}
 
-			// Covers the case where the added material was null and the list is still empty.
+			// Covers the case where no material could be added and the list is still empty.
 			if (materials.Count == 0)
 			{
 				CreateDefaultMaterials();
