@@ -312,7 +312,7 @@ namespace  Torvolio.CaltaRa.Elements.Terrain
 				{
 					// The outline is flattened to XY and closed, so height data in the points does
 					// not reach area and volume use.
-					Poly2 poly = new Poly2(this.polyPoint, AxisType.XY);
+					Poly2 poly = new Poly2(this.ElementPolygon, AxisType.XY);
 					poly.Closed = true;
 					Poly3 poly3 = new Poly3(poly);
 					return poly3;
