@@ -124,7 +124,8 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 			poly			= (Poly3) info.GetValue("Poly", typeof(Poly3));
 			lineProps		= (LineProperties) info.GetValue("LineProps", typeof(LineProperties));
 			texTransform	= (Transform3D) info.GetValue("TexTransform", typeof(Transform3D));
-			// On load the transform is added only once, unlike the other constructors.
+			// On load the transform is added twice, as in the other constructors.
+			textureTransformList.Add(texTransform);
 			textureTransformList.Add(texTransform);
 
 			try {
@@ -257,7 +258,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 				AECMaterial	 userDefFloorMat = AECManager.UserMaterials[this.UniqueTypeDescription, 0, 0];
 				
 				if(userDefFloorMat == null) {
-					userDefFloorMat = AECManager.MaterialDatabase.CreateMaterial( AECManager.MaterialDatabase.GetDefaultMaterialName("TerrainElementTerraceMat"),  false,  true );
+					userDefFloorMat = AECManager.MaterialDatabase.CreateMaterial( AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatTerrainElementTerrace"),  false,  true );
 				}
 
 				if(userDefFloorMat != null) {
