@@ -239,14 +239,21 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 				lineProps.ReadDefaults( eventArgs);
 				((FillProperties)fillProps).ReadDefaults( eventArgs);
 
-				// A user-saved material is preferred over the database default; the material is
-				// appended to whatever is already in the list.
+				// A user-saved material is preferred over the database default; the material
+				// replaces whatever is already in the list.
 				AECMaterial defMat = AECManager.UserMaterials[this.UniqueTypeDescription , 0 , 0] as AECMaterial;
 				if( defMat == null)
 					defMat = AECManager.MaterialDatabase.CreateMaterial( AECManager.MaterialDatabase.GetDefaultMaterialName( "TerrainElementWaterMat"), false, true);
 
 				if( defMat != null)
+				{
+					if( materials.Count > 0)
+					{
+						this.materials.DisposeVisuMaterials();
+						this.materials.Clear();
+					}
 					this.materials.Add( defMat);
+				}
 			}
 			else
 				res = false;
