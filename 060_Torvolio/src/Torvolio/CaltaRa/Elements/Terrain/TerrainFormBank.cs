@@ -296,8 +296,8 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			double inc = slope / props.Segments;
 			for( int i = 0; i < props.Segments; i++)
 			{
-				// Segments of 1 divides by zero here, giving a non-finite f.
-				double f = (double)i / (double)(props.Segments - 1);
+				// With a single segment the divisor is kept at one, so f stays finite.
+				double f = (double)i / (double)Math.Max( 1 , props.Segments - 1);
 				x[n] = start + i * inc;
 				// The first half of the profile raises the height from 0 to the crest.
 				v[n] = TerrainMath.LagrangeInterpolate( pointList , f * 0.5);
@@ -317,7 +317,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			inc = slope / props.Segments;
 			for( int i = 0; i < props.Segments; i++)
 			{
-				double f = (double)i / (double)(props.Segments - 1);
+				double f = (double)i / (double)Math.Max( 1 , props.Segments - 1);
 				x[n] = start + i * inc;
 				v[n] = TerrainMath.LagrangeInterpolate( pointList , f * 0.5 + 0.5);
 				n++;
