@@ -93,10 +93,15 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 			slope = (double)info.GetValue("Slope", typeof(Double));
 			lineProps = (LineProperties)info.GetValue("LineProps", typeof(LineProperties));
 			try {
-				// Data version below 11 stored the fill as plain FillProperties, which is wrapped
+				// Data version below 11 may hold the fill as plain FillProperties, which is wrapped
 				// into a HatchFillProperties here.
 				if (DataVersion < 11) {
-					fillProps = new HatchFillProperties((FillProperties)info.GetValue("FillProps", typeof(FillProperties)));
+					object storedFill = info.GetValue("FillProps", typeof(object));
+					if (storedFill is HatchFillProperties) {
+						fillProps = (HatchFillProperties)storedFill;
+					} else {
+						fillProps = new HatchFillProperties((FillProperties)storedFill);
+					}
 				} else {
 					fillProps = (HatchFillProperties)info.GetValue("FillProps", typeof(HatchFillProperties));
 				}
