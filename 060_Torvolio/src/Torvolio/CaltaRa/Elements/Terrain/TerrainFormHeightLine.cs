@@ -101,7 +101,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
                 pDummy.Points.AddRange(controlPoints);
                 // The same mirroring at the other end: for last two points (4,0) and (5,0) the
                 // dummy is (6,0).
-                pDummy.Points.Add(controlPoints[controlPoints.Count - 1] + (controlPoints[controlPoints.Count - 2] - controlPoints[controlPoints.Count - 1]));
+                pDummy.Points.Add(controlPoints[controlPoints.Count - 1] + (controlPoints[controlPoints.Count - 1] - controlPoints[controlPoints.Count - 2]));
 
                 // Generate interpolated line.
                 int segPerSpan = 16;
@@ -298,7 +298,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 				// add dummy at both ends
 				cp.Points.Add(controlPoints[0] + (controlPoints[0] - controlPoints[1]));
 				cp.Points.AddRange(controlPoints);
-				cp.Points.Add(controlPoints[controlPoints.Count - 1] + (controlPoints[controlPoints.Count - 2] - controlPoints[controlPoints.Count - 1]));
+				cp.Points.Add(controlPoints[controlPoints.Count - 1] + (controlPoints[controlPoints.Count - 1] - controlPoints[controlPoints.Count - 2]));
 
 				// Generate interpolated line.
 				int segPerSpan = polyLineProps.Segments;
