@@ -257,7 +257,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
     public Vector3  GetAutoPosition(int childTextIndex)
     {
       Vector3	position = new Vector3(this.Props.Point);
-      // The label sits one cross half-arm below the point. It is bottom-aligned and centered, so
+      // The label sits one cross half-arm below the point. It is top-aligned and centered, so
       // it stays clear of the cross.
       position.y -= this.dyv;
       return position;
@@ -285,7 +285,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
     public Torvolio.CyGUI.Drawing.VAlignment  GetAutoVAlign(int childTextIndex)
     {
-      return Torvolio.CyGUI.Drawing.VAlignment.Bottom;
+      return Torvolio.CyGUI.Drawing.VAlignment.Top;
     }
 
     public override bool PrepareForCopying(bool notifyDereferencedObjects, Torvolio.CyCore.Collections.BaseObjectCollList origs, Torvolio.CyCore.Collections.BaseObjectCollList copies)
