@@ -66,7 +66,7 @@ namespace Torvolio.PlugIns.Terrain.Tests
         /// <summary>The six terrain shapers started with their buttons and fed their points (hill, hollow and plateau a
         /// rectangle, bank and drain a line, slope a rectangle and its direction): each dialog opens with no error logged and
         /// its page's labels and fields lie whole within the page; 3 typed as the 20 x 20 m hill's height raises the new
-        /// terrain's volume from 5000 to 5251.433. (The pages had no design size in their resources: each dialog logged a
+        /// terrain's volume from 5000 to 5299.226, the hill covering its whole rectangle. (The pages had no design size in their resources: each dialog logged a
         /// MissingManifestResourceException on opening and its page stayed 192 x 150, Height read "3.0", Segments "12" and
         /// "Combine with terrain" "Ad".)</summary>
         [Fact]
@@ -106,7 +106,7 @@ namespace Torvolio.PlugIns.Terrain.Tests
                 Assert.DoesNotContain("OnThreadException", System.IO.File.Exists(log) ? System.IO.File.ReadAllText(log).Substring(logged) : "");
                 Assert.Empty(cut);
                 Assert.Equal(5000, volumes[0], 3);
-                Assert.Equal(5251.433, volumes[1], 3);
+                Assert.Equal(5299.226, volumes[1], 3);
             });
         }
 

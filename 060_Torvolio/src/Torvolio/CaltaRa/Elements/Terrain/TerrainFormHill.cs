@@ -262,11 +262,11 @@ namespace Torvolio.CaltaRa.Elements.Terrain
       }
 
       this.geomPoints = new Vertex3List(dimension*dimension);
-      // The step divides by dimension, not dimension-1, so the last row stops one step short of
-      // the rectangle's right and top edges. For example, width 10 with 5 segments gives x =
-      // 0,2,4,6,8.
-      double	stepX = props.Rect.Width / dimension;
-      double	stepY = props.Rect.Height / dimension;
+      // The step divides by dimension-1, so the last row reaches the rectangle's right and top
+      // edges. For example, width 10 with 5 segments gives x =
+      // 0,2.5,5,7.5,10.
+      double	stepX = props.Rect.Width / (dimension-1);
+      double	stepY = props.Rect.Height / (dimension-1);
       for(int index1 = 0; index1<dimension; ++index1)
         for(int index2 = 0; index2<dimension; ++index2)
         {
