@@ -397,11 +397,10 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			}
 
 			this.points = new Vertex3List(segments * segments);
-			// The spacing divides by segments, but only segments - 1 steps are taken, so the grid
-			// reaches (segments-1)/segments of the rectangle: 12/13 of 6 m, about 5.54 m, for 13
-			// segments.
-			double segwidth = props.Rect.Width / segments;
-			double segheight = props.Rect.Height / segments;
+			// The spacing divides by segments - 1, matching the segments - 1 steps taken, so the
+			// grid spans the whole rectangle.
+			double segwidth = props.Rect.Width / (segments - 1);
+			double segheight = props.Rect.Height / (segments - 1);
 			for (int i = 0; i < segments; i++)
 			{
 				for (int j = 0; j < segments; j++)
