@@ -191,7 +191,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
         if ((object)cy != null && ((object)cy.Value != null))
           segments = (int)cy.Value;
         else
-          segments = 12;
+          segments = 13;
 
         // Rect and EditInDialog are not part of the stored defaults.
         lineProps.ReadDefaults(eventArgs);
