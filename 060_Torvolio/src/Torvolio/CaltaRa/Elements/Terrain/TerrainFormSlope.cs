@@ -321,11 +321,10 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
             // the height points and height normals
             heightPoints = new Vertex3List(segs * segs);
-            // Steps divide by segs, not segs-1, so the last grid line stops one step short of the
-            // rectangle's far edge; e.g. width 6 with 11 segments gives steps of about 0.545 and a
-            // last x at left + 5.45.
+            // Steps divide by segs-1, so the last grid line lies on the rectangle's far edge;
+            // e.g. width 6 with 11 segments gives steps of 0.6 and a last x at left + 6.
             double rectLeft = tProps.Rect.leftBottom.x, rectDown = tProps.Rect.leftBottom.y,
-                rectUStep = tProps.Rect.Width / (double)(segs), rectVStep = tProps.Rect.Height / (double)(segs);
+                rectUStep = tProps.Rect.Width / (double)(segs - 1), rectVStep = tProps.Rect.Height / (double)(segs - 1);
             for (int v = 0; v < segs; v++)
             {
                 for (int u = 0; u < segs; u++)
