@@ -41,7 +41,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 		public TerrainFormSlopeProperties() : base( typeof( TerrainFormSlope ), 0 )
 		{
 			height = 1;
-			rect = new Rect2( -3, 3, 6, 6 );
+			rect = new Rect2( -3, -3, 6, 6 );
 			segments = 20;
 			direction = new Vector2( 1, 0 );
 			preview = null;
