@@ -648,22 +648,31 @@ namespace Torvolio.CaltaRa.Elements.Wall
         if(userMat == null)
           userMat = AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName(fWallType == WallType.StripFoundation ? "aecMatFoundationCommon" : "aecMatWallTop"), false, true) as AECMaterial;
         
-        userMat.MaterialFlags |= MaterialFlags.NoDialogPage2D;
-				materials.Add(userMat);
+        if(userMat != null)
+        {
+          userMat.MaterialFlags |= MaterialFlags.NoDialogPage2D;
+				  materials.Add(userMat);
+        }
 
 				userMat = AECManager.UserMaterials[UniqueTypeDescription, (int)fWallType, 1] as AECMaterial;
         if(userMat == null)
           userMat = AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName(fWallType == WallType.StripFoundation ? "aecMatFoundationCommon" : "aecMatWallBottom"), false, true) as AECMaterial;
         
-        userMat.MaterialFlags |= MaterialFlags.NoDialogPage2D;
-        materials.Add(userMat);
+        if(userMat != null)
+        {
+          userMat.MaterialFlags |= MaterialFlags.NoDialogPage2D;
+          materials.Add(userMat);
+        }
 
 				userMat = AECManager.UserMaterials[UniqueTypeDescription, (int)fWallType, 2] as AECMaterial;
 				if(userMat == null)
 					userMat = AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName(fWallType == WallType.StripFoundation ? "aecMatFoundationCommon" : "aecMatWallLateral"), false, true) as AECMaterial;
 
-				userMat.MaterialFlags |= MaterialFlags.NoDialogPage2D;
-				materials.Add(userMat);
+				if(userMat != null)
+				{
+					userMat.MaterialFlags |= MaterialFlags.NoDialogPage2D;
+					materials.Add(userMat);
+				}
 			}
 
       // The material block above always adds three when it runs, so this only applies if materials
