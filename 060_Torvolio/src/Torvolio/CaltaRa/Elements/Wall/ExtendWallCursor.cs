@@ -85,7 +85,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 		public override void Draw3D(IViewMapGeo viewMap, Vector3 point)
 		{
 			ExtendWallTool wallTool = Tool as ExtendWallTool;
-			if (wallTool != null)
+			if (wallTool != null && wallTool.Wall != null)
 			{
 				Vector2 v2Dummy = new Vector2(moWorldPoint1);
 				Vector2 v2Dummy2 = new Vector2(moWorldPoint2);
@@ -124,6 +124,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 			Line3 cursorLine = new Line3(moWorldPoint1, v3Dummy);
 			Lines3D.Clear();
 			Poly3ExList polys = wallTool.Wall.CursorPolys(cursorLine, viewMap);
+			if (polys == null) return null;
 			Poly2ExList polys2d = new Poly2ExList();
 			foreach (Poly3Ex poly3 in polys)
 			{
