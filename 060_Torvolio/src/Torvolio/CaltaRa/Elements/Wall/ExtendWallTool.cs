@@ -277,6 +277,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                     }
 
                     // Here P1 stays fixed and the wall grows past P2.
+                    this.startAtP1 = false;
                     this.wallStartPoint = new Vector3(this.wall.CenterLine.p1);
                     this.wallPoint2 = tp;
                     this.wallDirection = new Vector2(this.wall.Direction);
