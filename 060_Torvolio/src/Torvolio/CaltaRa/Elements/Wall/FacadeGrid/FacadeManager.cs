@@ -161,6 +161,12 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
                     // element's own contours.
                     bge.Contours.Add(new Poly3Ex(facadepoly));
                 }
+
+                foreach (var w in data)
+                {
+                    FacadeWall gw = (FacadeWall) w.Wall;
+                    gw.GridGuid = bge.ObjectGuid;
+                }
             }
 
             InsertToDocument(bge, wall, doc);
@@ -184,7 +190,7 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
             foreach (IntersectionWall intersection in facadeWall.intersectedWalls)
             {
                 BaseWall intersectedWall =
-                    Torvolio.CyCore.Application.ActiveDocument.FindBaseObjectByGuid(intersection.WallGuid) as BaseWall;
+                    doc.FindBaseObjectByGuid(intersection.WallGuid) as BaseWall;
                 var otherLine = GetWallCenterLine(intersectedWall,facadeProps.ElementDepth);
                 var diff = GetParrellelLineExpandData(facadeLine, otherLine);
 
@@ -196,10 +202,10 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
 
                     
                     // Borders are extended only where the meeting wall is neither parallel nor
-                    // reversed (its angle minus pi equals the facade angle), because parallel
+                    // reversed (its angle differs from the facade angle by pi), because parallel
                     // centre lines give no usable intersection.
                     if (!intersectingBaseWall.Direction.NearEqual(facadeWall.Direction) &&
-                        Math.Abs(intersectingBaseWall.Direction.Angle - (Math.PI) - facadeWall.Direction.Angle) > 0.00001)
+                        Math.Abs(Math.Abs(intersectingBaseWall.Direction.Angle - facadeWall.Direction.Angle) - Math.PI) > 0.00001)
                     {
                         foreach (var poly in contours)
                         {
@@ -224,7 +230,7 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
                     BaseWall intersectingBaseWall =
                         (BaseWall) doc.FindBaseObjectByGuid(intersection.WallGuid);
                     if (!intersectingBaseWall.Direction.NearEqual(facadeWall.Direction) &&
-                        Math.Abs(intersectingBaseWall.Direction.Angle - (Math.PI) - facadeWall.Direction.Angle) > 0.00001)
+                        Math.Abs(Math.Abs(intersectingBaseWall.Direction.Angle - facadeWall.Direction.Angle) - Math.PI) > 0.00001)
                     {
                         foreach (var poly in contours)
                         {
