@@ -30,9 +30,9 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
 		public FacadeWallRowElementProperties(FacadeWallRowElementProperties source)
 			: base(source)
 		{
-			// A new transform is created here rather than sharing the source's, so the copy never
+			// The source's transform is deep-copied here rather than shared, so the copy never
 			// aliases the source's transform object.
-			this.texTransformProfile = new Transform3D();
+			this.texTransformProfile = source.texTransformProfile != null ? new Transform3D(source.texTransformProfile) : new Transform3D();
 
 			// Called on the source with this as target, so the row-specific copy step runs after
 			// the base copy constructor has copied the inherited values.
