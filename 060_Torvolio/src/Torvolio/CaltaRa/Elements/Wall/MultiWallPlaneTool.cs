@@ -100,6 +100,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                                                             typeof(BaseWall),
                                                                             false,
                                                                             wall);
+                            wallNotHit = false;
                             break;
                         }
                     }
