@@ -232,8 +232,8 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 if ((mitreLeftAllowed && mitreInfo != null)
                 || (mitreRightAllowed && mitreInfo2 != null))
                 {
-                    double mitreLengthLeft = mitreLeftAllowed ? GetNewElementPosByMitreInfos(true, refNormalDirPosLeftSide, baseOpeningProperties, mitreInfo, baseOpening.Depth) : 0;
-                    double mitreLengthRight = mitreRightAllowed ? GetNewElementPosByMitreInfos(false, refNormalDirPosLeftSide, baseOpeningProperties, mitreInfo2, baseOpening.Depth) : 0;
+                    double mitreLengthLeft = mitreLeftAllowed && mitreInfo != null ? GetNewElementPosByMitreInfos(true, refNormalDirPosLeftSide, baseOpeningProperties, mitreInfo, baseOpening.Depth) : 0;
+                    double mitreLengthRight = mitreRightAllowed && mitreInfo2 != null ? GetNewElementPosByMitreInfos(false, refNormalDirPosLeftSide, baseOpeningProperties, mitreInfo2, baseOpening.Depth) : 0;
                     Line3 line2 = new Line3(line);
                     // Extends both ends by the mitre lengths. The element is centred on the
                     // extended line and takes its full length as its new width. For example, a 1.0
@@ -263,6 +263,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                     point.y = p.y;
                     validPosition = false;
 
+                    point = point - tool.ToggleOffset;
                     return true;
                 } 
             }
