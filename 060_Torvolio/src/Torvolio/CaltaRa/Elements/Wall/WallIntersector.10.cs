@@ -53,10 +53,10 @@ public sealed partial class WallIntersector {
 						}
 				case IntersectionLocation.End: {
 							if (secondLocation == IntersectionLocation.Beginning) {
-								// For mixed ends, the first wall must have corner 0 or 3 on
-								// endLine and the second wall must have corner 1 or 2 on it. If
+								// For mixed ends, the first wall must have corner 1 or 2 on
+								// endLine and the second wall must have corner 0 or 3 on it. If
 								// either wall has no such corner, the junction is rejected.
-								if ((!firstWall.TopViewEdgesIntersected[0].OnLineSegment(endLine.p1, endLine.p2, false) && !firstWall.TopViewEdgesIntersected[3].OnLineSegment(endLine.p1, endLine.p2, false)) || (!secondWall.TopViewEdgesIntersected[1].OnLineSegment(endLine.p1, endLine.p2, false) && !secondWall.TopViewEdgesIntersected[2].OnLineSegment(endLine.p1, endLine.p2, false))) {
+								if ((!firstWall.TopViewEdgesIntersected[1].OnLineSegment(endLine.p1, endLine.p2, false) && !firstWall.TopViewEdgesIntersected[2].OnLineSegment(endLine.p1, endLine.p2, false)) || (!secondWall.TopViewEdgesIntersected[0].OnLineSegment(endLine.p1, endLine.p2, false) && !secondWall.TopViewEdgesIntersected[3].OnLineSegment(endLine.p1, endLine.p2, false))) {
 									break;
 								}
 								result = true;
