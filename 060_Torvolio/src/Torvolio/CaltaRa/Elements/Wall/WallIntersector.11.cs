@@ -267,7 +267,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                 }
 
                                 WallSegment leftSide2 = GetWallSide(c, 2, isBegin: false);
-                                WallSegment rightSide2 = GetWallSide(c, 2, isBegin: true);
+                                WallSegment rightSide2 = GetWallSide(c, 0, isBegin: true);
                                 leftSide1.p1.CopyValuesFrom(leftSide2.p2);
                                 Join(leftSide2, leftSide1);
                                 rightSide1.p2.CopyValuesFrom(rightSide2.p1);
