@@ -513,12 +513,12 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                          wallIntersected.TopViewEdgesIntersected[2]))
                                 {
                                     // The joint lies inside the end cap. Turned left, side 1
-                                    // restarts at the dividing wall's side-0 run. Passing true
-                                    // explicitly asks for side 0's first segment, the same as the
-                                    // default used elsewhere.
+                                    // restarts at the dividing wall's side-0 run. Passing false
+                                    // asks for side 0's last segment, the one that meets the end
+                                    // cap.
                                     if(currentDirection.NearEqual(intersectedDirection.Perpendiculared()))
                                     {
-                                        first = GetSegment(wallIntersected, 0, true);
+                                        first = GetSegment(wallIntersected, 0, false);
                                         check1 = GetSegment(wallIntersected, 1);
                                         if(first != null && check1 != null)
                                         {
