@@ -49,6 +49,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                     // point is taken from an existing segment endpoint instead of
                                     // from a line intersection.
                                     seg4 = dmm(wall1, 3, true);
+                                    seg8 = dmm(wall2, 2, false);
                                     dmp(seg8, seg4, seg4.p1);
                                     seg2 = dmm(wall1, 1, false);
                                     seg5 = dmm(wall2, 0, true);
@@ -98,12 +99,11 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                 seg1 = dmm(wall1, 0, true);
                                 tb1 = true;
                             }
-                            seg1 = dmm(wall1, 0, true);
                             seg4 = dml(wall2, 2, false);
                             if (seg4 == null)
                             {
                                 seg4 = dmm(wall2, 2, false);
-                                tb1 = true;
+                                tb2 = true;
                             }
                             // The intersection is of the infinite lines through the two segments,
                             // so the corner can lie beyond either segment; that is what lets a
@@ -135,7 +135,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                             rst = Intersection2.IntersectionTwoLines(seg3, seg5);
                             if (rst.Hit) { dmp(seg3, seg5, rst.IntersectionPoint); }
                             if (tb1) { dmj(seg3, wall1, 2, false); }
-                            if (tb1) { dmj(seg5, wall2, 0, true); }
+                            if (tb2) { dmj(seg5, wall2, 0, true); }
                             // 清除剩餘
                             wall1.WallSides[3].Segments.Clear();
                             wall2.WallSides[3].Segments.Clear();
@@ -188,7 +188,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                             // 正常形式處理
                             tb1 = false;
                             tb2 = false;
-                            seg1 = dmm(wall1, 0, true);
+                            seg1 = dml(wall1, 0, true);
                             if (seg1 == null)
                             {
                                 seg1 = dmm(wall1, 0, true);
@@ -203,7 +203,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                             rst = Intersection2.IntersectionTwoLines(seg1, seg5);
                             if (rst.Hit) { dmp(seg5, seg1, rst.IntersectionPoint); }
                             if (tb1) { dmj(seg1, wall1, 0, true); }
-                            if (tb1) { dmj(seg5, wall2, 0, false); }
+                            if (tb2) { dmj(seg5, wall2, 0, false); }
                             tb1 = false;
                             tb2 = false;
                             seg3 = dml(wall1, 2, false);
