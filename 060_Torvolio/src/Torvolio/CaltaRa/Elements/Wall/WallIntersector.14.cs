@@ -200,11 +200,11 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                 {
                                     other.WallSides[1].Segments.Clear();
                                     r2 = dmm(wall, 2, false);
-                                    d1 = dmm(other, 0, true);
-                                    dmp(r2, d1, r2.p2);
+                                    d3 = dmm(other, 2, true);
+                                    dmp(r2, d3, r2.p2);
                                     r3 = dmm(wall, 3, true);
-                                    d1 = dmm(other, 0, true);
-                                    dmp(d1, r3, d1.p2);
+                                    d4 = dmm(other, 0, false);
+                                    dmp(d4, r3, d4.p2);
                                     return true;
                                 }
                             }
@@ -367,7 +367,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                     dmp(d4, r3, d4.p2);
                                     return true;
                                 }
-                                else if (other.TopViewEdgesIntersected[0].OnLineSegment(
+                                else if (other.TopViewEdgesIntersected[2].OnLineSegment(
                                     wall.TopViewEdgesIntersected[1],
                                     wall.TopViewEdgesIntersected[2], false, dlz))
                                 {
@@ -375,7 +375,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                     r2 = dmm(wall, 1, true);
                                     d3 = dmm(other, 2, true);
                                     dmp(r2, d3, d3.p1);
-                                    r3 = dmm(wall, 2, false);
+                                    r3 = dmm(wall, 2, true);
                                     d4 = dmm(other, 0, false);
                                     dmp(d4, r3, d4.p2);
                                     return true;
