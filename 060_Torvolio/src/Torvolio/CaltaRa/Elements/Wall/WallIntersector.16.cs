@@ -68,6 +68,21 @@ namespace Torvolio.CaltaRa.Elements.Wall
                         // that distance.
                         if (rightSegment0 != null && rightSegment2 != null)
                         {
+                            // When left side 2 misses a right side, its crossing is found by
+                            // extending the lines, as in the single-hit cases below.
+                            if (rightSegment1 == null)
+                            {
+                                Intersection2.LineIntersectionResult lr1 = Intersection2.IntersectionTwoLines(leftSegmentEnd, rightSegment0);
+                                if (!lr1.Hit) return false;
+                                interPt1 = lr1.IntersectionPoint;
+                            }
+                            if (rightSegment3 == null)
+                            {
+                                Intersection2.LineIntersectionResult lr3 = Intersection2.IntersectionTwoLines(leftSegmentEnd, rightSegment2);
+                                if (!lr3.Hit) return false;
+                                interPt3 = lr3.IntersectionPoint;
+                            }
+
                             // Side 3 is cleared when the beginning of the left wall meets, because
                             // the right wall's segments take the place of this end.
                             left.WallSides[3].Segments.Clear();
@@ -275,6 +290,19 @@ namespace Torvolio.CaltaRa.Elements.Wall
                     {
                         if (rightSegment0 != null && rightSegment2 != null)
                         {
+                            if (rightSegment1 == null)
+                            {
+                                Intersection2.LineIntersectionResult lr1 = Intersection2.IntersectionTwoLines(leftSegmentBeginning, rightSegment0);
+                                if (!lr1.Hit) return false;
+                                interPt1 = lr1.IntersectionPoint;
+                            }
+                            if (rightSegment3 == null)
+                            {
+                                Intersection2.LineIntersectionResult lr3 = Intersection2.IntersectionTwoLines(leftSegmentBeginning, rightSegment2);
+                                if (!lr3.Hit) return false;
+                                interPt3 = lr3.IntersectionPoint;
+                            }
+
                             // Side 1 is cleared when the end of the left wall meets, just as side
                             // 3 is cleared at the beginning.
                             left.WallSides[1].Segments.Clear();
