@@ -404,12 +404,12 @@ namespace Torvolio.CaltaRa.Elements.Wall
                     switch (wallLocation)
                     {
                         case IntersectionLocation.Beginning:
-                            // Wall ends inside other. Unlike the End branch, the Beginning branch
-                            // has no left-side test before falling back to the top side.
+                            // Wall ends inside other. As in the End branch, a left-side test
+                            // decides whether to fall back to the top side.
                             referenceSegment = dml(wall, (int)tagWallLocation.Top, false);
                             otherSegment = dpf(other, (int)tagWallLocation.Bottom, referenceSegment);
 
-                            if (otherSegment == null)
+                            if (otherSegment == null || otherSegment.OnLeftSide(referenceSegment.p1))
                                 otherSegment = dpf(other, (int)tagWallLocation.Top, referenceSegment);
 
                             if (otherSegment == null)
