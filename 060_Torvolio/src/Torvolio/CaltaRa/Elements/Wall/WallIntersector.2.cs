@@ -684,11 +684,12 @@ namespace Torvolio.CaltaRa.Elements.Wall
 
         /// <summary>
         /// Replaces every segment on the face with one segment p1–p2, keeping the outer links of
-        /// the former first segment so the chain around the wall is preserved.
+        /// the former first and last segments so the chain around the wall is preserved.
         /// </summary>
         private static WallSegment CreateSameWallSegment(BaseWall wall, int side, Vector2 p1, Vector2 p2)
         {
             WallSegment srcSeg = WallIntersector.GetFirstWallSegment(wall, side, true);
+            WallSegment lastSeg = WallIntersector.GetFirstWallSegment(wall, side, false);
             WallIntersector.ClearWallSegments(wall, side);
 
             WallSegment retSeg = null;
@@ -697,7 +698,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 retSeg = new WallSegment(srcSeg.WallSide, p1, p2);
                 wall.WallSides[side].Segments.Add(retSeg);
                 WallIntersector.DoubleLinkWallSegments(srcSeg.Previous, retSeg);
-                WallIntersector.DoubleLinkWallSegments(retSeg, srcSeg.Next);
+                WallIntersector.DoubleLinkWallSegments(retSeg, lastSeg.Next);
             }
             else
             {
@@ -725,8 +726,8 @@ namespace Torvolio.CaltaRa.Elements.Wall
 
         /// <summary>
         /// wall is added temporarily so it is compared with the others, then removed on exit.
-        /// touchInner and touchOuter are never reset inside the side loop, so once both are set
-        /// every later segment of baseWall against later walls is removed too.
+        /// touchInner and touchOuter are reset for each segment, so only a segment lying inside
+        /// both outlines of another wall is removed.
         /// </summary>
         private static void CalcWallSegmentArea(BaseObjectCollList wallList, BaseWall wall)
         {
@@ -749,6 +750,8 @@ namespace Torvolio.CaltaRa.Elements.Wall
 
                         foreach (WallSegment ownSeg in baseWall.WallSides[s].Segments)
                         {
+                            touchInner = false;
+                            touchOuter = false;
                             if (otherWall.TopViewEdges.IsPointInside(ownSeg.p1, true, true) &&
                                 otherWall.TopViewEdges.IsPointInside(ownSeg.p2, true, true))
                                 touchInner = true;
@@ -967,6 +970,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
             bool exist = false;
             bool touchInner = false;
             bool touchOuter = false;
+            int remaining = segments.Count;
 
             foreach (WallSegment seg in segments)
             {
@@ -997,10 +1001,11 @@ namespace Torvolio.CaltaRa.Elements.Wall
                     }
                     else
                     {
-                        if (segments.Count > 1)
+                        if (remaining > 1)
                         {
                             seg.Divided = true;
                             exist = true;
+                            remaining--;
                         }
                     }
                 }
@@ -1118,6 +1123,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 if (iw.Location != location) continue;
 
                 BaseWall wall = w.Document.FindBaseObjectByGuid(iw.WallGuid) as BaseWall;
+                if (wall == null) continue;
                 bool exist = false;
 
                 IntersectionLocation referLocation = IntersectionLocation.None;
