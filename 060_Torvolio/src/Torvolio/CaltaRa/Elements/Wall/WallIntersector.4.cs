@@ -490,15 +490,15 @@ namespace Torvolio.CaltaRa.Elements.Wall
                         return true;
                     }
                 }
-                result = Intersection2.IntersectionTwoLines(w2.TopViewEdges[1],
-                    w2.TopViewEdgesIntersected[2], w1.TopViewEdgesIntersected[1], w1.TopViewEdges[2]);
+                result = Intersection2.IntersectionTwoLines(w2.TopViewEdgesIntersected[1],
+                    w2.TopViewEdgesIntersected[2], w1.TopViewEdges[1], w1.TopViewEdges[2]);
                 if (result.Hit && result.Type == LineIntersectionType.OverLap)
                 {
                     return true;
                 }
 
-                result = Intersection2.IntersectionTwoLines(w2.TopViewEdges[2],
-                    w2.TopViewEdgesIntersected[3], w1.TopViewEdgesIntersected[1], w1.TopViewEdges[2]);
+                result = Intersection2.IntersectionTwoLines(w2.TopViewEdgesIntersected[2],
+                    w2.TopViewEdgesIntersected[3], w1.TopViewEdges[1], w1.TopViewEdges[2]);
                 if (result.Hit && result.Type == LineIntersectionType.OverLap)
                 {
                     if (w1.TopViewEdges.IsPointInside(w2.TopViewEdgesIntersected[2]) ||
@@ -508,8 +508,8 @@ namespace Torvolio.CaltaRa.Elements.Wall
                     }
                 }
 
-                result = Intersection2.IntersectionTwoLines(w2.TopViewEdges[3],
-                    w2.TopViewEdgesIntersected[0], w1.TopViewEdgesIntersected[1], w1.TopViewEdges[2]);
+                result = Intersection2.IntersectionTwoLines(w2.TopViewEdgesIntersected[3],
+                    w2.TopViewEdgesIntersected[0], w1.TopViewEdgesIntersected[1], w1.TopViewEdgesIntersected[2]);
                 if (result.Hit && result.Type == LineIntersectionType.OverLap)
                 {
                     return true;
