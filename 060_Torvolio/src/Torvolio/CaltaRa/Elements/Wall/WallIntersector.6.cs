@@ -700,7 +700,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 // a corner joint.
                 if (l.p1.OnLineSegment(c.TopViewEdgesIntersected[1], c.TopViewEdgesIntersected[2], true, dlz) || l.p1.NearEqual(c.TopViewEdgesIntersected[1], dlz))
                 {
-                    if (!l.p2.NearEqual(c.TopViewEdgesIntersected[1], dlz) && !l.p1.NearEqual(c.TopViewEdgesIntersected[1], dlz))
+                    if (!l.p2.NearEqual(c.TopViewEdgesIntersected[1], dlz) && !l.p1.NearEqual(c.TopViewEdgesIntersected[2], dlz))
                     {
                         // dml on c assumes c still has segments on sides 0 and 2, since the
                         // results are used without a null check.
