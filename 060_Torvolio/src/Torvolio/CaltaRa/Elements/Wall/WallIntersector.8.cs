@@ -231,11 +231,11 @@ namespace Torvolio.CaltaRa.Elements.Wall
 
             if (wall.WallSides[1].Segments.Count > 0)
             {
-                // Both points of end side 1 are inserted at index 2, between corners 1 and 2. p2
-                // is inserted last, so it ends up ahead of p1 in the polygon.
+                // Both points of end side 1 are inserted at index 2, between corners 1 and 2. p1
+                // is inserted last, so it ends up ahead of p2 in the polygon.
                 var t3 = GetWallSegment(wall, 1, true);
-                if (!t3.p1.NearEqual(wall.TopViewEdgesIntersected[1])) wall.InnerPoly.Points.Insert(2, new Torvolio.CyMath.Vector2(t3.p1));
                 if (!t3.p2.NearEqual(wall.TopViewEdgesIntersected[2])) wall.InnerPoly.Points.Insert(2, new Torvolio.CyMath.Vector2(t3.p2));
+                if (!t3.p1.NearEqual(wall.TopViewEdgesIntersected[1])) wall.InnerPoly.Points.Insert(2, new Torvolio.CyMath.Vector2(t3.p1));
             }
             if (wall.WallSides[3].Segments.Count > 0)
             {
@@ -261,8 +261,8 @@ namespace Torvolio.CaltaRa.Elements.Wall
                     if (wwall.WallSides[1].Segments.Count > 0)
                     {
                         var t3 = GetWallSegment(wwall, 1, true);
-                        if (!t3.p1.NearEqual(wwall.TopViewEdgesIntersected[1])) wwall.InnerPoly.Points.Insert(2, new Torvolio.CyMath.Vector2(t3.p1));
                         if (!t3.p2.NearEqual(wwall.TopViewEdgesIntersected[2])) wwall.InnerPoly.Points.Insert(2, new Torvolio.CyMath.Vector2(t3.p2));
+                        if (!t3.p1.NearEqual(wwall.TopViewEdgesIntersected[1])) wwall.InnerPoly.Points.Insert(2, new Torvolio.CyMath.Vector2(t3.p1));
                     }
                     if (wwall.WallSides[3].Segments.Count > 0)
                     {
@@ -832,6 +832,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                     // sides.
                     wall.WallSides[3].Segments.Clear();
                     WallSegment beginningSegment = new WallSegment(wall.WallSides[3], wall.TopViewEdges[3], wall.TopViewEdges[0]);
+                    wall.WallSides[3].Segments.Add(beginningSegment);
                     ConnectWallSegments(last, beginningSegment);
                     ConnectWallSegments(beginningSegment, first);
                     break;
@@ -870,6 +871,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 
                     wall.WallSides[1].Segments.Clear();
                     WallSegment endSegment = new WallSegment(wall.WallSides[1], wall.TopViewEdges[1], wall.TopViewEdges[2]);
+                    wall.WallSides[1].Segments.Add(endSegment);
                     ConnectWallSegments(first, endSegment);
                     ConnectWallSegments(endSegment, last);
                     break;
@@ -905,6 +907,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 // both sides afterwards.
                 previous = wall.WallSides[0].Segments[0].Previous;
                 WallSegment first = wall.WallSides[0].Segments[0];
+                WallSegment firstBefore = first;
                 first.p1.CopyValuesFrom(wall.TopViewEdges[0]);
 
                 Torvolio.CyMath.Vector2 direction = first.p2.SubtractNormalized(first.p1);
@@ -924,13 +927,14 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 {
                     // The neighbour's forward link is cleared only when it still points at this
                     // segment, so a neighbour already relinked elsewhere is left alone.
-                    if (ReferenceEquals(previous.Next, first))
+                    if (ReferenceEquals(previous.Next, first) || ReferenceEquals(previous.Next, firstBefore))
                         previous.Next = null;
 
                     wall.WallSides[0].Segments[0].Previous = null;
                 }
 
                 WallSegment last = wall.WallSides[2].Segments[wall.WallSides[2].Segments.Count - 1];
+                WallSegment lastBefore = last;
                 last.p2.CopyValuesFrom(wall.TopViewEdges[3]);
                 next = wall.WallSides[2].Segments[wall.WallSides[2].Segments.Count - 1].Next;
 
@@ -947,7 +951,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 
                 if (next != null)
                 {
-                    if (ReferenceEquals(next.Previous, last))
+                    if (ReferenceEquals(next.Previous, last) || ReferenceEquals(next.Previous, lastBefore))
                         next.Previous = null;
 
                     wall.WallSides[2].Segments[wall.WallSides[2].Segments.Count - 1].Next = null;
@@ -976,6 +980,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 // The End case mirrors Beginning: side 0 is trimmed at its tail and side 2 at its
                 // head.
                 WallSegment last = wall.WallSides[0].Segments[wall.WallSides[0].Segments.Count - 1];
+                WallSegment lastBefore = last;
                 last.p2.CopyValuesFrom(wall.TopViewEdges[1]);
                 next = wall.WallSides[0].Segments[wall.WallSides[0].Segments.Count - 1].Next;
 
@@ -992,7 +997,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 
                 if (next != null)
                 {
-                    if (ReferenceEquals(next.Previous, last))
+                    if (ReferenceEquals(next.Previous, last) || ReferenceEquals(next.Previous, lastBefore))
                         next.Previous = null;
 
                     wall.WallSides[0].Segments[wall.WallSides[0].Segments.Count - 1].Next = null;
@@ -1000,6 +1005,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 
                 previous = wall.WallSides[2].Segments[0].Previous;
                 WallSegment first = wall.WallSides[2].Segments[0];
+                WallSegment firstBefore = first;
                 first.p1.CopyValuesFrom(wall.TopViewEdges[2]);
 
                 direction = first.p2.SubtractNormalized(first.p1);
@@ -1015,7 +1021,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 
                 if (previous != null)
                 {
-                    if (ReferenceEquals(previous.Next, first))
+                    if (ReferenceEquals(previous.Next, first) || ReferenceEquals(previous.Next, firstBefore))
                         previous.Next = null;
 
                     wall.WallSides[2].Segments[0].Previous = null;
