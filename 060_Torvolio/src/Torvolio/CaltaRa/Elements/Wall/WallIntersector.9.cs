@@ -284,8 +284,8 @@ public sealed partial class WallIntersector
 				}
 				if (lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesIntersectAtOnePoint)
 				{
-					double num2 = wall.TopViewEdgesIntersected[2].GetDistanceTo(wall.TopViewEdgesIntersected[3]) / 2.0;
-					double distanceTo2 = wall.TopViewEdgesIntersected[2].GetDistanceTo(intersectionPoint);
+					double num2 = wall.TopViewEdgesIntersected[0].GetDistanceTo(wall.TopViewEdgesIntersected[1]) / 2.0;
+					double distanceTo2 = wall.TopViewEdgesIntersected[0].GetDistanceTo(intersectionPoint);
 					if (distanceTo2 <= num2)
 					{
 						return IntersectionLocation.Beginning;
