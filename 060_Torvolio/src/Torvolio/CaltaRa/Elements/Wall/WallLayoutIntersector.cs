@@ -2030,7 +2030,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
         /// </summary>
         private static void IntersectAtLocation(BaseWall baseWall, BaseObjectCollList walls, IntersectionLocation location)
         {
-            if (walls.Count <= 1)
+            if (walls.Count < 1)
                 return;
 
             if (location == IntersectionLocation.Between)
@@ -2301,8 +2301,8 @@ namespace Torvolio.CaltaRa.Elements.Wall
             if (foil == null)
                 return;
 
-            // Runs only when the caller already passes at least two walls.
-            if (affectedWalls == null || affectedWalls.Count <= 1)
+            // Runs only when the caller passes a collection to receive the changed walls.
+            if (affectedWalls == null)
                 return;
 
             try
