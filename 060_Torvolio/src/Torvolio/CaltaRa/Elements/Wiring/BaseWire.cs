@@ -266,7 +266,7 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 							{
 								if (poly2DTarget.ClipLine(lastLine))
 								{
-									poly2D.LastPoint.CopyValuesFrom(lastLine.p2);
+									poly2D.LastPoint.CopyValuesFrom(lastLine.p1);
 								}
 							}
 						}
