@@ -257,9 +257,9 @@ namespace Torvolio.CaltaRa
             // with 3 layers and 6 polygons gives two runs, each reading Materials[0..2].
             for (int i = 0; i < list.Count; )
             {
-              // With num equal to zero the step i += num never advances, so this check alone does
-              // not end the loop in that case.
-              if (list.Count <= i) break;
+              // With num equal to zero the step i += num never advances, so that case also ends the
+              // loop here.
+              if (list.Count <= i || num <= 0) break;
               for (int j = i; j < i + num; j++)
               {
                 if (j >= list.Count) break;
@@ -462,7 +462,7 @@ namespace Torvolio.CaltaRa
             if (v2dObj.FillProps != null)
             {
               v2dObj.FillProps = new HatchFillProperties(v2dObj.FillProps);
-              v2dObj.FillProps.FillStyle = SelectedFillStyle;
+              v2dObj.FillProps.FillStyle = item.FillStyle;
               v2dObj.FillProps.FillColor = item.FillColor;
               v2dObj.FillProps.HatchStyle = item.HatchStyle;
             }
@@ -618,8 +618,9 @@ namespace Torvolio.CaltaRa
 
         // The controls are loaded only from elements that already have custom settings, so
         // selecting a plain element keeps the current control values for the next check.
-        if (this.customItems.Find(item => item.Bo == this.currentObject) != null)
-          this.SyncSettings(this.highlightedObject, true);
+        ObjectRenderStyle selectedItem = this.customItems.Find(item => item.Bo == this.currentObject);
+        if (selectedItem != null)
+          this.SyncSettings(selectedItem, true);
       }
       else
         this.highlightedObject = null;
@@ -785,7 +786,7 @@ namespace Torvolio.CaltaRa
           if (e.Node.Checked)
             e.Node.Parent.Checked = true;
           else
-            if (e.Node.Parent?.Parent != null)
+            if (e.Node.Parent != null)
           {
             bool ncheck = false;
             foreach (TreeNode node0 in e.Node.Parent.Nodes)
@@ -796,7 +797,7 @@ namespace Torvolio.CaltaRa
                 break;
               }
             }
-            e.Node.Checked = ncheck;
+            e.Node.Parent.Checked = ncheck;
           }
 
           this.isUpdatingControls = false;
@@ -916,7 +917,9 @@ namespace Torvolio.CaltaRa
             }
             // A category stays checked when at least one of its children is checked after the
             // inversion.
+            this.suppressCheckEvents = true;
             treeNode0.Checked = nCheck;
+            this.suppressCheckEvents = false;
           }
         }
         else
