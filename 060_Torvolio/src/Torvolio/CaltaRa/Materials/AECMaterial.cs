@@ -448,7 +448,7 @@ namespace Torvolio.CaltaRa.Materials
 
 			// Data list layout: index 0 is always the material data, index 1 the fill style unless
 			// hidden, then the media pages; ApplyDataToObject relies on this order.
-			int dataEntries = hide2D == false ? 2 : 1 + (mediaData != null ? mediaData.Count : 0);
+			int dataEntries = (hide2D == false ? 2 : 1) + (mediaData != null ? mediaData.Count : 0);
 
 			CyDialogDataList dataForDialog = new CyDialogDataList(this, dataEntries);
 			// Without deep copy the dialog edits the live objects directly.
@@ -826,10 +826,9 @@ namespace Torvolio.CaltaRa.Materials
 
 		public override int GetHashCode()
 		{
-			// Includes the fill style and the visualization material instance, which Equals does
-			// not compare, so equal materials can produce different hash codes.
-			int hash = this.materialGuid.GetHashCode() ^ this.materialData.GetHashCode() ^ this.fillStyle.GetHashCode();
-			int materialHash = this.visuMaterial != null ? this.visuMaterial.GetHashCode() : 0;
+			// Uses only the values that Equals compares, so equal materials produce equal hash codes.
+			int hash = this.materialGuid.GetHashCode() ^ this.materialData.GetHashCode();
+			int materialHash = this.visuMaterial != null ? this.visuMaterial.GUID.GetHashCode() : 0;
 
 			return hash ^ materialHash;
 		}
