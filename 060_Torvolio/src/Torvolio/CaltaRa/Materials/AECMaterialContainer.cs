@@ -320,8 +320,7 @@ namespace Torvolio.CaltaRa.Materials
 					}
 				}
 
-				// The stream is closed explicitly, but only on success. On an exception it is left
-				// to the garbage collector.
+				// The stream is closed explicitly here, and again in the finally block on failure.
 				fileStream.Close();
 
 				// Do post-processing
@@ -351,6 +350,11 @@ namespace Torvolio.CaltaRa.Materials
 				{
 					serCtxBackp.Restore();
 				}
+
+				if(fileStream != null)
+				{
+					fileStream.Close();
+				}
 			}
 		}
 
@@ -366,6 +370,7 @@ namespace Torvolio.CaltaRa.Materials
 		
 			// Create backup-file.
 
+			bool backedUp = false;
 			if(!String.IsNullOrEmpty(_fileName) && File.Exists(_fileName))
 			{
 				// The backup is the data file name plus the configured backup extension, for
@@ -375,8 +380,9 @@ namespace Torvolio.CaltaRa.Materials
 				// target exists, so the old backup must be removed first.
 				File.Delete(bakFile);
 				// After the move, the data file no longer exists until the new file is written. If
-				// the write fails, the previous contents survive only in the backup.
+				// the write fails, the catch block copies the backup back to the data file.
 				File.Move(_fileName, bakFile);
+				backedUp = true;
 			}
 
 			SerializationContextBackup serCtxBackp = SerializationContext.BackupContext();
@@ -499,8 +505,8 @@ namespace Torvolio.CaltaRa.Materials
 						}
 					}
 
-					// All chunks are written in one call at the end, so an exception before this
-					// point leaves no data file, only the backup.
+					// All chunks are written in one call at the end. On an exception the catch
+					// block puts the backup back in place of the new file.
 					torvolioFile.Write(fileStream);
 				}
 
@@ -510,12 +516,26 @@ namespace Torvolio.CaltaRa.Materials
 			{
 				// Errors are logged and not rethrown, the same as in Read.
 				Logging.Log(this, ex);
+
+				if(backedUp)
+				{
+					if(fileStream != null)
+					{
+						fileStream.Close();
+					}
+					File.Copy(_fileName + CyConfig.DefaultBackupExtension, _fileName, true);
+				}
 			}
 			finally
 			{
 				if(serCtxBackp != null)
 				{
 					serCtxBackp.Restore();
+				}
+
+				if(fileStream != null)
+				{
+					fileStream.Close();
 				}
 			}
 		}
