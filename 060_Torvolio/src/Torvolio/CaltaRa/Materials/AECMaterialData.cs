@@ -1112,28 +1112,10 @@ namespace Torvolio.CaltaRa.Materials
 		/// <returns>A 32-bit signed integer hash code.</returns>
 		public override int GetHashCode()
 		{
-			// Every field is included. A null name or token throws here.
+			// Only the name and token are included, because Equals compares the doubles with a
+			// tolerance. A null name or token throws here.
 			return this._name.GetHashCode()										^
-				this._token.GetHashCode()										^
-
-				this._rawDensity.GetHashCode()									^
-				this._weightDensity.GetHashCode()								^
-
-				this._thermalConductivity.GetHashCode()							^
-				this._specificThermalCapacity.GetHashCode()						^
-
-				this._diffusionResistanzMin.GetHashCode()						^
-				this._diffusionResistanzMax.GetHashCode()						^
-
-				this._compressiveStrength.GetHashCode()							^
-				this._tensileStrength.GetHashCode()								^
-				this._yieldPoint.GetHashCode()									^
-
-				this._elasticModulus.GetHashCode()								^
-				this._shearModulus.GetHashCode()								^
-				this._poissonRatio.GetHashCode()								^
-
-				this._temperatureStrainRatio.GetHashCode();
+				this._token.GetHashCode();
 		}
 
 		#endregion
