@@ -138,9 +138,10 @@ namespace Torvolio.CaltaRa.Materials
             if (databaseConfig == null || databaseConfig.Categories.Count < 1)
                 return;
 
-            // Children are cleared, but root.Materials is not. Materials stored directly under the
-            // root are therefore kept across reloads.
+            // Children and root.Materials are both cleared, so the tree is rebuilt from the
+            // config alone on every reload.
             root.Children.Clear();
+            root.Materials.Clear();
             // The config's top-level categories become the root's children. A config category with
             // options is a material, and one without options is a subcategory.
             ReadCategories(databaseConfig.Categories, root);
