@@ -591,7 +591,7 @@ namespace Torvolio.CaltaRa.Model
                     outline.Winding = Torvolio.CyMath.Util.WindingRule.CCW;
                     Poly3 planeCont = new Poly3(outline, (i == 0) ? story.Level - _heightOffset : story.Level);
                     Solid ext = new Solid();
-                    ext.Sweep(planeCont, new Vector3(0.0d, 0.0d, (i == _stories.Count - 1) ? story.Height + _heightOffset : story.Height));
+                    ext.Sweep(planeCont, new Vector3(0.0d, 0.0d, story.Height + ((i == 0) ? _heightOffset : 0.0d) + ((i == _stories.Count - 1) ? _heightOffset : 0.0d)));
                     ret.Add(ext);
                 } // end foreach outline
             }
@@ -1116,6 +1116,7 @@ namespace Torvolio.CaltaRa.Model
 
                     GuidCollList oldGuids = new GuidCollList();
                     GuidCollList newGuids = new GuidCollList();
+                    int firstRoomIndex = newStory.Rooms.Count;
 
                     foreach (IBaseObject baseObj in sourceFoil.BaseObjectList)
                     {
@@ -1191,8 +1192,7 @@ namespace Torvolio.CaltaRa.Model
                         } // end of copying rooms
                     }
                     // The story is put into the list only once, on the first foil that resolves.
-                    // If no foil resolves, the story is never added to the list, but it is still
-                    // inserted into the document further down.
+                    // If no foil resolves, the story is added to the list after the loop.
                     if (cntFoils == 0)
                     {
                         // No floor-/ceiling-plates so far --> Profiles of the new
@@ -1259,7 +1259,7 @@ namespace Torvolio.CaltaRa.Model
                     // anyone of the _current viewmaps.
                     newStory.AddFoil(newFoil);
 
-                    for(int n = 0; n < newStory.Rooms.Count; n++)
+                    for(int n = firstRoomIndex; n < newStory.Rooms.Count; n++)
                     {
                         try
                         {
@@ -1284,6 +1284,11 @@ namespace Torvolio.CaltaRa.Model
                             Logging.Log(this, ex);
                         }
                     }
+                }
+
+                if (cntFoils == 0)
+                {
+                    AddStory(transferProps.SourceStory, newStory, transferProps.Above);
                 }
 
                 BaseObjectEventArgs eventArgs = new BaseObjectEventArgs(this, BaseObjectEventDescription.obedModified, null, false);
@@ -1391,6 +1396,7 @@ namespace Torvolio.CaltaRa.Model
                 }
 
                 Document.DocUndoManager.RemoveOneEntry();
+                return false;
             }
             finally
             {
@@ -1400,8 +1406,7 @@ namespace Torvolio.CaltaRa.Model
                 }
             }
 
-            // This returns true even when the catch block ran, so callers cannot tell whether the
-            // insertion failed.
+            // The catch block returns false, so callers can tell whether the insertion failed.
             return true;
         }
 
