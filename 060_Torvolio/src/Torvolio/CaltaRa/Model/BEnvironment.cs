@@ -83,7 +83,7 @@ namespace Torvolio.CaltaRa.Model
 			this.buildingGuids = new GuidCollList(this.buildings.Count);
 			
 			//clone terrain
-			this.terrain = (BTerrain)source.terrain.Clone();
+			this.terrain = source.terrain != null ? (BTerrain)source.terrain.Clone() : null;
 		}//BEnvironment(source)
 
 		/// <summary>
