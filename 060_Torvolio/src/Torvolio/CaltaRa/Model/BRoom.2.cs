@@ -394,9 +394,11 @@ namespace Torvolio.CaltaRa.Model
         // unset.
         return UpdateDialogDataResult.Failure;
       }
-      // The flag must be reset on every path after this point. An exception before the reset
-      // leaves the page stuck returning Updating.
+      // The flag must be reset on every path after this point. The finally block below resets it
+      // even when an exception is thrown.
       updatingDialogData = true;
+      try
+      {
 
       var pRoom = data.Parent as BRoom;
       var pBuilding = pRoom != null ? pRoom.Building : null;
@@ -424,8 +426,8 @@ namespace Torvolio.CaltaRa.Model
         {
           cboApartments.Enabled = true;
           // Items are appended without clearing. Loading twice lists each apartment again. Save
-          // maps SelectedIndex - 1 to Apartments, which assumes index 0 is a "none" entry coming
-          // from the resources.
+          // maps SelectedIndex - 1 to Apartments, because index 0 is the "none" entry added here.
+          cboApartments.Items.Add(ResourceHelper.GetString("strNoApartment"));
           foreach (BApartment apt in pBuilding.Apartments)
           {
             cboApartments.Items.Add(apt.Props.ObjectName);
@@ -435,6 +437,10 @@ namespace Torvolio.CaltaRa.Model
             // Selection is by name. With duplicate apartment names the first match is selected.
             cboApartments.SelectedItem = data.Apartment.Props.ObjectName;
             lblApartmentName.Text = data.Apartment.Props.ObjectName;
+          }
+          else
+          {
+            cboApartments.SelectedIndex = 0;
           }
         }
         // setup the statistics panel  
@@ -461,7 +467,7 @@ namespace Torvolio.CaltaRa.Model
         {
           // Index 0 means no apartment. The room is detached from the old apartment's room list
           // before the reference is cleared, which keeps both sides consistent.
-          if (cboApartments.SelectedIndex == 0)
+          if (cboApartments.SelectedIndex <= 0)
           {
             // make sure room is removed from apartment list first
             if (data.Apartment != null && data.Parent != null &&
@@ -477,26 +483,36 @@ namespace Torvolio.CaltaRa.Model
           }
           else
           {
+            BApartment newApartment = pBuilding.Apartments[cboApartments.SelectedIndex - 1];
+            // remove room from the previous apartment's list
+            if (data.Apartment != null && data.Apartment != newApartment && data.Parent != null &&
+                data.Apartment.Props.Rooms.Contains((BRoom)data.Parent))
+            {
+              data.Apartment.Props.Rooms.Remove((BRoom)data.Parent);
+            }
             // assign apartment reference
-            data.Apartment = pBuilding.Apartments[cboApartments.SelectedIndex - 1];
+            data.Apartment = newApartment;
             // add to rooms list
             if (data.Parent != null && !data.Apartment.Props.Rooms.Contains((BRoom)data.Parent))
             {
               // The Contains check prevents adding the same room twice. Moving to another
-              // apartment does not remove it from the previous apartment's list.
+              // apartment removes it from the previous apartment's list above.
               data.Apartment.Props.Rooms.Add((BRoom)data.Parent);
             }
-            // Example: SelectedIndex 2 maps to Apartments[1]. With no selection, SelectedIndex is
-            // -1, which gives index -2 and fails.
+            // Example: SelectedIndex 2 maps to Apartments[1].
             lblApartmentName.Text = pBuilding.Apartments[cboApartments.SelectedIndex - 1].Props.ObjectName;
           }
         }
         // Success is only reported from the save branch.
         result = UpdateDialogDataResult.Success;
       }
-      // Resetting here re-enables later calls from outside the UI refresh.
-      updatingDialogData = false;
       return result;
+      }
+      finally
+      {
+        // Resetting here re-enables later calls from outside the UI refresh.
+        updatingDialogData = false;
+      }
     }
 
     /// <summary>
