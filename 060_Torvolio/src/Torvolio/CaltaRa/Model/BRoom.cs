@@ -260,6 +260,7 @@ namespace Torvolio.CaltaRa.Model
 			ceilingCladding = source.ceilingCladding;
 			contourPoly = (Poly2) source.contourPoly.Clone ();
 			volumeSolid = (Solid) source.volumeSolid.Clone ();
+			roomNumber = source.roomNumber;
 		}
 
 		/// <summary>
@@ -1042,6 +1043,11 @@ namespace Torvolio.CaltaRa.Model
 				hull = Poly2.ConvexHull (edges);
 			}
 			catch
+			{
+				return false;
+			}
+
+			if (Floor == null)
 			{
 				return false;
 			}
@@ -2209,7 +2215,9 @@ namespace Torvolio.CaltaRa.Model
 			SubtractObstacles (areaType, roomVolumeSolid, obstacles, roofOps);
 
 			// return result
-			return CreateAreaFaces (areaType, roomVolumeSolid, z);
+			Poly3ExList areaFaces = CreateAreaFaces (areaType, roomVolumeSolid, z);
+			roomVolumeSolid.Dispose ();
+			return areaFaces;
 		}
 
 		private Poly2List CollectObstaclePolygons (AreaType areaType, BaseObjectCollList obstacles, ViewMan2D viewMan)
@@ -2442,6 +2450,7 @@ namespace Torvolio.CaltaRa.Model
 					// Each niche is joined to the room solid, so the living area reaches into deep
 					// floor-level openings.
 					roomSolid.Union (niche);
+					niche.Dispose ();
 				}
 			}
 		}
@@ -2560,6 +2569,10 @@ namespace Torvolio.CaltaRa.Model
 
 							replacementSolid.Dispose ();
 						}
+						else if (replacementSolid != null)
+						{
+							replacementSolid.Dispose ();
+						}
 					}
 				}
 			}
@@ -2631,6 +2644,8 @@ namespace Torvolio.CaltaRa.Model
 					// area, so it is removed from the lower floor faces to avoid counting it
 					// twice.
 					SubtractOverlaps (floorFaces, roofFaces);
+					sideH1.Dispose ();
+					sideH2.Dispose ();
 
 					if ((areaType == AreaType.Din277NetAreaLower) || (areaType == AreaType.Din277NetAreaSum))
 					{
@@ -2671,6 +2686,10 @@ namespace Torvolio.CaltaRa.Model
 					// above 1 m of which 6 sqm is above 2 m gives 4 sqm at 0.5 and 6 sqm at 1.0,
 					// which is 8 sqm.
 					SubtractOverlaps (polys, polylist);
+					side1.Dispose ();
+					side2.Dispose ();
+					side3.Dispose ();
+					side4.Dispose ();
 					result.AddRange (polys);
 					result.AddRange (polylist);
 					break;
