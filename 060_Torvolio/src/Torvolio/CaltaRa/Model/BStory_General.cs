@@ -1776,7 +1776,7 @@ namespace Torvolio.CaltaRa.Model
                             BRoom roomToCheck = wallSegment.Reference as BRoom;
                             if (roomToCheck != null)
                             {
-                                if (roomToCheck.Foil != wallSide.Owner.Foil && (roomToCheck.Foil.IgnoreOtherFoils == true || wallSide.Owner.Foil.IgnoreOtherFoils == false))
+                                if (roomToCheck.Foil != wallSide.Owner.Foil && (roomToCheck.Foil.IgnoreOtherFoils == true || wallSide.Owner.Foil.IgnoreOtherFoils == true))
                                 {
                                     continue;
                                 }
