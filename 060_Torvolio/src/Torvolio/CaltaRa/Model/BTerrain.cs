@@ -75,7 +75,7 @@ namespace Torvolio.CaltaRa.Model
 			this.estates = source.estates.Copy ();
 			this.terrainElements = source.terrainElements.Copy ();
 			this.terrainShapers = source.terrainShapers.Copy ();
-			this.terrainObject = source.terrainObject.Clone() as BaseTerrain;
+			this.terrainObject = source.terrainObject == null ? null : source.terrainObject.Clone() as BaseTerrain;
 			this.terrainAreas = source.terrainAreas.Copy ();
 		}
 
