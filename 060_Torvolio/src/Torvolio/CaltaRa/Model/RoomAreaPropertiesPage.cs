@@ -74,8 +74,9 @@ namespace Torvolio.CaltaRa.Model
             : this(false)
         {
             // The chained constructor already ran PostInitialize, which calls InitializeComponent,
-            // so this second call builds the controls again.
-            InitializeComponent();
+            // so the controls are only built here if that has not happened.
+            if (this.grpWoFlV == null)
+                InitializeComponent();
         }
 
 
