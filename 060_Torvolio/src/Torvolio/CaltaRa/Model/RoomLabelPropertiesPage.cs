@@ -31,8 +31,7 @@ namespace Torvolio.CaltaRa.Model
         public RoomLabelPropertiesPage()
             : this(false)
         {
-            InitializeComponent();
-            this.HookComponentEvents();
+            // PostInitialize, called by this(false), builds the components and hooks their events.
         }
 
 
@@ -259,7 +258,7 @@ namespace Torvolio.CaltaRa.Model
             // comboListViewControl
             // 
             resources.ApplyResources(this.comboListViewControl, "comboListViewControl");
-            this.comboListViewControl.CheckBoxes = false;
+            this.comboListViewControl.CheckBoxes = true;
             this.comboListViewControl.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDown;
             this.comboListViewControl.Name = "comboListViewControl";
             // 
