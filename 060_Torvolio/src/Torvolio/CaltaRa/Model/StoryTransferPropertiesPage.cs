@@ -38,7 +38,7 @@ namespace Torvolio.CaltaRa.Model
 				// that will be fully initialized.
 				preInitialized = true;
 
-				ResourceManager resources = new ResourceManager(typeof(StoryPropertiesPage));
+				ResourceManager resources = new ResourceManager(typeof(StoryTransferPropertiesPage));
 				// Only the size and caption are loaded here and no controls are created, so
 				// control fields such as cboSourceStory stay null in a pre-initialized instance.
 				this.preInitSize = (System.Drawing.Size)resources.GetObject("$this.Size");
