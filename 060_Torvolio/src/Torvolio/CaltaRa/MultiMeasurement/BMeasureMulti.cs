@@ -49,9 +49,9 @@ namespace Torvolio.CaltaRa.MultiMeasurement
         {
             Document document = view.ViewMap.ViewMan.ViewManDoc;
             BStory currentStory = AECManager.GetEnvironment(document).CurrentBuilding?.CurrentStory;
-            // Contour mode needs a current storey with rooms. A given baseWall bypasses this
-            // check, but currentStory is still dereferenced further down.
-            if (baseWall == null && (currentStory == null || currentStory.Rooms.Count == 0))
+            // Contour mode needs a current storey with rooms. A given baseWall skips the room
+            // check, but a current storey is still required, as it is dereferenced further down.
+            if (currentStory == null || (baseWall == null && currentStory.Rooms.Count == 0))
             {
                 MessageBox.Show(Strings.msgNoBuildingContour);
                 return;
