@@ -50,6 +50,7 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 			if (textProps == null)
 			{
 				textProps = new CyCore.Measurement.MeasureProperties(CyCore.Measurement.MeasureType.Thickness);
+				Properties.Add(textProps);
 			}
 			measures = new List<CyCore.Measurement.BMeasure>(4);
 
