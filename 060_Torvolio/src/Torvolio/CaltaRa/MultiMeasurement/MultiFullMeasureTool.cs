@@ -32,6 +32,7 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 
 				if (wall == null)
 				{
+					clicks = 0;
 					return Result.Failed;
 				}
 
