@@ -116,7 +116,7 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 
 			// The inner pass must run second, because it appends the already ordered
 			// WallMeasurePoints.
-			FillMeasurePoints(viewMan, foil, referenceLine, WallMeasurePoints, OpeningMeasurePoints);
+			FillMeasurePoints(viewMan, foil, origLine, WallMeasurePoints, OpeningMeasurePoints);
 			FillMeasurePoints(viewMan, foil, origInnerLine, InnerWallMeasurePoints, InnerOpeningMeasurePoints);
 		}
 
@@ -187,7 +187,10 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 				}
 			}
 
-			Order(openingPoints);
+			List<Vector3> orderedOpeningPoints = Order(openingPoints);
+
+			openingPoints.Clear();
+			openingPoints.AddRange(orderedOpeningPoints);
 
 			// The inner points take the outer wall points as well, but only when at least one
 			// inner point was found.
@@ -207,8 +210,8 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 
 		/// <summary>
 		/// Removes NaN points and near-duplicates, then sorts by x along the measure line
-		/// direction. For a vertical line all x values match, so the order is effectively left as
-		/// it was.
+		/// direction. For a vertical line all x values match, so the points are sorted by y
+		/// instead.
 		/// </summary>
 		List<Vector3> Order(List<Vector3> points)
 		{
@@ -235,13 +238,26 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 					if (points[i].NearEqual(points[j]))
 					{
 						// The earlier copy of a duplicate is removed and the later one is kept; i
-						// does not step back.
+						// steps back so the element that shifted into this slot is compared again.
 						points.Remove(points[i]);
+						i--;
 						break;
 					}
 				}
 			}
 
+			if (Util.Abs(MeasureLine.Slope) > 10000)
+			{
+				if (MeasureLine.GetDirection().IsNegative())
+				{
+					points = new System.Collections.Generic.List<Vector3>(points.OrderByDescending(p => p.y));
+				}
+				else
+				{
+					points = new System.Collections.Generic.List<Vector3>(points.OrderBy(p => p.y));
+				}
+			}
+			else
 			if (MeasureLine.p1.x > MeasureLine.p2.x || (Util.Abs(MeasureLine.Slope) > 10000 && MeasureLine.GetDirection().IsNegative()))
 			{
 				points = new System.Collections.Generic.List<Vector3>(points.OrderByDescending(p => p.x));
