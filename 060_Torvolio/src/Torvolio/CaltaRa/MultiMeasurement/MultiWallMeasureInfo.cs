@@ -218,7 +218,7 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 			// at p1.
 			if (!_isMeasureRefLine)
 			{
-				if (RefLine.Slope > 1000) // Vertical Line
+				if (line.Slope > 10000) // Vertical Line
 				{
 					list = new Vector2List(pointList.OrderBy(p => p.y).ToArray());
 				}
@@ -228,7 +228,7 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 				}
 			}
 			else
-		  if (RefLine.Slope > 1000) // Vertical Line
+		  if (line.Slope > 10000) // Vertical Line
 			{
 				if (_refLine.GetDirection().IsNegative())
 				{
