@@ -152,7 +152,7 @@ namespace Torvolio.CaltaRa.Printing
 				LoadFoil(viewMap.ViewMan2D.ViewManDoc.FoilShell);
 				foreach(IBaseObject item in viewMap.ViewMan2D.ViewManDoc.FoilShell.BaseObjectList)
 				{
-					if (item is BFoilSubShell)
+					if (item is BFoilSubShell && item != Application.ActiveFoil)
 					{
 						LoadFoil((BFoilSubShell)item);
 					}
@@ -270,7 +270,7 @@ namespace Torvolio.CaltaRa.Printing
 
 			BFoilAEC foilaec =foil as BFoilAEC;
 
-			if (foilaec!=null)
+			if (foilaec!=null && foilaec.Story!=null)
 			{
 				// AEC foils show their story and building names in the second and third columns;
 				// sub-shells show the shell name in the second.
@@ -377,13 +377,12 @@ namespace Torvolio.CaltaRa.Printing
 									containerList.Add(obj);
 								}
 							}
-							// A pair holding containers is rebuilt from the original objects with
-							// the containers flattened into transformed copies of their contents,
-							// but that list is not added to allObjs; only pairs without containers
-							// reach the preview.
+							// A pair holding containers is rebuilt from the copied objects with
+							// the containers flattened into transformed copies of their contents
+							// before it is added to allObjs.
 							if (containerList != null)
 							{
-								objCopy = new V2DObjectCollList((V2DObjectCollList)pair.Value);
+								objCopy = new V2DObjectCollList(objCopy);
 								foreach (V2DObject obj in containerList)
 								{
 									IV2DObjectContainer container = obj as IV2DObjectContainer;
@@ -395,6 +394,7 @@ namespace Torvolio.CaltaRa.Printing
 										objCopy.AddRange(containedObjCopy);
 									}
 								}
+								allObjs.AddRange(objCopy);
 							}
 							else
 							{
