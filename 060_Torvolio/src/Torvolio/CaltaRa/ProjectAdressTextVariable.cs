@@ -143,7 +143,7 @@ namespace Torvolio.CaltaRa
                     return projectPlannerAddress.Town;
                 }
             }
-            else if (string.Compare(internalKey, "[$ProjectPlannerPostaLCode]") == 0)
+            else if (string.Compare(internalKey, "[$ProjectPlannerPostalCode]") == 0 || string.Compare(internalKey, "[$ProjectPlannerPostaLCode]") == 0)
             {
                 if (projectPlannerAddress != null)
                 {
