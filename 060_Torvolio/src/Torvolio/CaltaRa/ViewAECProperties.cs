@@ -109,6 +109,8 @@ namespace Torvolio.CaltaRa
             // null here, so InitSetData builds new property objects instead of sharing the
             // source's.
             source.InitSetData(this);
+
+            this.AppliedToObject += UpdateViewObject;
         }
 
         #endregion ViewAECProperties Constructors
@@ -160,10 +162,14 @@ namespace Torvolio.CaltaRa
                     catch (Exception ex)
                     {
                         Logging.Log(this, ex);
-                        // If either fill cannot be read, the error is logged and only the roof
-                        // surface fill is replaced with a fresh default. Reading then goes on with
-                        // the remaining fields.
+                        // If either fill cannot be read, the error is logged, the roof surface fill
+                        // is replaced with a fresh default, and so is the walls fill if it was not
+                        // read. Reading then goes on with the remaining fields.
                         this.roofSurfaceFillProps = new HatchFillProperties();
+                        if (this.wallsUnderRoofFillProps == null)
+                        {
+                            this.wallsUnderRoofFillProps = new HatchFillProperties();
+                        }
                     }
                     this.withLinesInRoofPitch = info.GetBoolean("withLinesInRoofPitch");
                     this.roofPitchLineProps = (LineProperties)info.GetValue("lineInRoofPitchProps", typeof(LineProperties));
