@@ -509,6 +509,8 @@ namespace ab
                         // so points on the extension beyond j2 are removed too.
                         if (Math.Abs(GetDistanePointLine(DP[i1], DP[j2], DP[ii1])) > dEpsUnnecessaryPoints)
                         {
+                            if (it2 < 0)
+                                resDP.Add(new CyMath.Vector2(DP[j2]));
                             i1 = j2;
                             j2 = ii1;
                             it2 = ii1;
