@@ -461,7 +461,7 @@ namespace ad
                                 try
                                 {
                                     Vector3 point = lowerEdge.P2;
-                                    if (point.z < lowerEdge.z)
+                                    if (point.z > lowerEdge.z)
                                     {
                                         point = lowerEdge;
                                     }
@@ -1004,7 +1004,7 @@ namespace ad
                 Matrix34 parentMatrix = (parentSurface.Crease.CreaseDataReference as RoofCrease).GetMatrix();
                 RayXYZ localAxis = RayXYZ.TransCoordinates(axis, neighbourInverse);
                 Matrix34 beamMatrix = Matrix34.FromTwoPoints(localAxis.Org, localAxis.End) * neighbourMatrix;
-                NcNode ncNode = parent.CreateBeamNode(addToTree: true, ResourceHelper.GetString("strValleyBoard"), beamMatrix, axisPosture, localAxis.Dir.Length, boardSize.x, boardSize.y, roofElement.MatRafter);
+                NcNode ncNode = parent.CreateBeamNode(addToTree: true, ResourceHelper.GetString("strValleyBoard"), beamMatrix, axisPosture, localAxis.Dir.Length, boardSize.x, boardSize.y, roofElement.MatValleyBoard);
                 if (ncNode == null)
                 {
                     return null;
