@@ -117,7 +117,11 @@ namespace ae
 			double len = ep - sp;
 			// Fields shorter than 1 yield only the fixed start beam.
 			if( len < 1.0 )
+			{
+				mCntSep = 0;
+				mCntBeams = axisCol.Count;
 				return axisCol;
+			}
 
 			// Anzahl Lücken/Zwischenpunkte
 			int cnt = (int) mCntSep;
@@ -135,7 +139,7 @@ namespace ae
 				if( mFixEnd ) cnt--;
 			}
 			else
-				cnt = (int) (len / mAboutAxisMeasure) + 1;
+				cnt = (int) System.Math.Ceiling( len / mAboutAxisMeasure );
 
 			if( cnt > 1 )
 			{
