@@ -55,8 +55,8 @@ namespace ae
 				Vector3 r2 = Vector3.PiercingVertialWidthPlane( q2, plane2.Point, plane2.Normal );
 				if ( r1 != null && r2 != null )
 				{
-					// If the offset points miss the surfaces, the second attempt uses the same
-					// offsets, so the result equals the first projection.
+					// If the offset points miss the surfaces, the second attempt uses the offsets
+					// on the opposite side of the edge.
 					if( ((Poly3) info.ParentSurface ).IsPointInside( r1 ) && ((Poly3) info.NeighbourSurface) .IsPointInside( r2 ) )
 					{
 						plane1.Point = r1;
@@ -64,8 +64,8 @@ namespace ae
 					}
 					else
 					{
-						q1 = middle + normal * 2;
-						q2 = middle + normal2 * 2;
+						q1 = middle + normal2 * 2;
+						q2 = middle + normal * 2;
 						plane1.Point = Vector3.PiercingVertialWidthPlane( q1, plane1.Point, plane1.Normal );
 						plane2.Point = Vector3.PiercingVertialWidthPlane( q2, plane2.Point, plane2.Normal );
 					}
