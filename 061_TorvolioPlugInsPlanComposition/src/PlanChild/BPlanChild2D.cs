@@ -81,7 +81,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
             // before InitByViewMap reads it.
             planProps2D.PlanChild = this;
             this.objectProps.Add(planProps2D);
-            if (refViewMap != null)
+            if (refViewMap != null && refViewMap.ViewFoil != null)
                 this.refViewName = refViewMap.ViewFoil.ViewName;
 
             // set obj two
@@ -952,6 +952,8 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
             //
             ViewMap2D.CoordTrans coordTrans = new ViewMap2D.CoordTrans();
             // retrieve child's viewman's viewport "in viewman coords"
+            this.viewPortMin = new Vector3(viewPortMin);
+            this.viewPortMax = new Vector3(viewPortMax);
             Vector3 viewManCPMin = viewMan2DChild.WCtoViewManC(viewPortMin);
             Vector3 viewManCPMax = viewMan2DChild.WCtoViewManC(viewPortMax);
             coordTrans.Construct(childRect, viewManCPMin, viewManCPMax);
