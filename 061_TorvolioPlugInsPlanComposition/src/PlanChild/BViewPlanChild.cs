@@ -245,6 +245,10 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild {
 				return;
 			}
 
+			// Originals and their clones, kept at matching positions.
+			System.Collections.Generic.List<IBaseObject> orgObjects = new System.Collections.Generic.List<IBaseObject>();
+			System.Collections.Generic.List<IBaseObject> clonedObjects = new System.Collections.Generic.List<IBaseObject>();
+
 			// first, copy view specific stuff into bview
 			foreach (IBaseObject childObj in planview.BaseObjectList) {
 				// A non-BaseObject entry makes this cast throw. Null entries are skipped by the
@@ -258,6 +262,8 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild {
 						BaseObject clonedObj = (BaseObject)obj.Clone();
 						if (clonedObj != null) {
 							AddBaseObject(clonedObj);
+							orgObjects.Add(obj);
+							clonedObjects.Add(clonedObj);
 
 							// Check special reference problems: dependent on ... section text, text parent, ...
 							BChildText clonedChild = clonedObj as BChildText;
@@ -284,11 +290,11 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild {
 				if (bst != null) {
 					BaseObject orgParent = bst.Parent;
 
-					int idx = planview.BaseObjectList.IndexOf(orgParent);
-					// When the original parent is not in the plan view's list, the clone keeps its
+					int idx = orgObjects.IndexOf(orgParent);
+					// When the original parent was not copied into this view, the clone keeps its
 					// old parent reference.
 					if (idx >= 0) {
-						bst.Parent = (BaseObject)BaseObjectList[idx];
+						bst.Parent = (BaseObject)clonedObjects[idx];
 					}
 				}
 				else {
@@ -296,9 +302,9 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild {
 					BMeasureLine bml = bo as BMeasureLine;
 					if (bml != null) {
 						BaseObject orgParent = bml.Parent as BaseObject;
-						int idx = planview.BaseObjectList.IndexOf(orgParent);
+						int idx = orgObjects.IndexOf(orgParent);
 						if (idx >= 0) {
-							BMeasure meas = BaseObjectList[idx] as BMeasure;
+							BMeasure meas = clonedObjects[idx] as BMeasure;
 							if (meas != null) {
 								// The measure line is both given its new parent and added to that
 								// measure's Lines, so the link holds in both directions.
@@ -312,9 +318,9 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild {
 						BMeasureText bmt = bo as BMeasureText;
 						if (bmt != null) {
 							BaseObject orgParent = bmt.Parent;
-							int idx = planview.BaseObjectList.IndexOf(orgParent);
+							int idx = orgObjects.IndexOf(orgParent);
 							if (idx >= 0) {
-								bmt.Parent = (BaseObject)BaseObjectList[idx];
+								bmt.Parent = (BaseObject)clonedObjects[idx];
 							}
 						} // if measure text
 					} // if measure
