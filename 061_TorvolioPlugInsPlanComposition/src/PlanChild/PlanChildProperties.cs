@@ -41,8 +41,10 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild {
 		/// <param name="source">Source of cloning.</param>
 		public PlanChildProperties(PlanChildProperties source) :
 			base(source) {
-			// The copy gets its own LineProperties object and its own name string, so no reference
+			// The copy gets its own points, LineProperties object and name string, so none
 			// is shared with the source.
+			p1 = source.p1 == null ? null : new Vector3(source.p1);
+			p2 = source.p2 == null ? null : new Vector3(source.p2);
 			lineProps = new LineProperties(source.lineProps);
 			showFrame = source.showFrame;
 			name = string.Copy(source.name);
