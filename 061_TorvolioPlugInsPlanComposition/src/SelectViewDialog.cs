@@ -207,7 +207,7 @@ namespace Torvolio.PlugIns.PlanComposition
               if (deviceRect.Height > height)
               {
                 deviceRect.Height = height;
-                deviceRect.Width = (int)(height / clientRatio);
+                deviceRect.Width = (int)(height * clientRatio);
               }
             }
             else if (clientRatio < 1)
@@ -217,7 +217,7 @@ namespace Torvolio.PlugIns.PlanComposition
               if (deviceRect.Width > width)
               {
                 deviceRect.Width = width;
-                deviceRect.Height = (int)(width * clientRatio);
+                deviceRect.Height = (int)(width / clientRatio);
               }
             }
             else
