@@ -232,12 +232,17 @@ namespace Torvolio.PlugIns.PlanComposition {
       }
 
       /// <summary>
-      /// Unlike the single-axis pans, this one leaves vpMin and vpMax unchanged.
+      /// Like the single-axis pans, this one resyncs vpMin and vpMax from the new transform.
       /// </summary>
       public override void PanStepXY(int PanStepX, int PanStepY) {
          UpdateView(ViewUpdateReason.Wait, this);
          coordTrans.PanStepX(PanStepX);
          coordTrans.PanStepY(PanStepY);
+         Vector2 min;
+         Vector2 max;
+         ViewPortViewManC(out min, out max);
+         vpMin.CopyValuesFrom(ViewMan2D.ViewManCtoWC(new Vector3(min)));
+         vpMax.CopyValuesFrom(ViewMan2D.ViewManCtoWC(new Vector3(max)));
 
          viewForm.Invalidate(drawRect);                                   
          viewForm.Update();
@@ -318,7 +323,8 @@ namespace Torvolio.PlugIns.PlanComposition {
 
                   // The background is cleared first so that areas the content leaves empty do not
                   // show earlier pixels.
-                  graphics.FillRectangle(new System.Drawing.SolidBrush( backColor), r);
+                  using (System.Drawing.SolidBrush backBrush = new System.Drawing.SolidBrush( backColor))
+                     graphics.FillRectangle(backBrush, r);
                   graphics.DrawImageUnscaled( b, r.Left, r.Top);
 
                   g.Dispose();
