@@ -254,6 +254,12 @@ namespace Torvolio.PlugIns.PlanComposition
         components.Dispose();
       }
 
+      if (disposing && (null != this.view))
+      {
+        view.Dispose();
+        view = null;
+      }
+
       base.Dispose(disposing);
     }
     #endregion
@@ -372,8 +378,8 @@ namespace Torvolio.PlugIns.PlanComposition
       public IViewMap ViewMap
       {
         get { return view.viewMap; }
-        // Only a ViewMap2D is kept here. Any other value writes null into the shared field.
-        set { view.viewMap = value as ViewMap2D; }
+        // Only a ViewMapGeo is kept here. Any other value writes null into the shared field.
+        set { view.viewMap = value as ViewMapGeo; }
       }
 
       /// <summary>
