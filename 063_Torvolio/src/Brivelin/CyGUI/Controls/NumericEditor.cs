@@ -133,7 +133,7 @@ namespace Brivelin.CyGUI.Controls
 		/// <summary>
 		/// The numeric value represented by this control. Unit of value is always the default unit.
 		/// </summary>
-		[Category("Numeric Value"), DefaultValue(0.0), 
+		[Category("Numeric Value"), DefaultValue(1.0), 
 		Description("The numeric value represented by this control. Unit of value is always the default unit."),
 		Browsable(true)]
 		public double Value
@@ -309,10 +309,10 @@ namespace Brivelin.CyGUI.Controls
 		{
 			get
 			{
-				// The result is the font's cell ascent in design units plus three, with 16 when
+				// The result is the font's cell ascent in pixels plus three, with 16 when
 				// there is no editor or font.
 				if ((textEditor == null) || (textEditor.Font == null)) return 16;
-				else return textEditor.Font.FontFamily.GetCellAscent(textEditor.Font.Style) + 1 + 2;
+				else return textEditor.Font.Height * textEditor.Font.FontFamily.GetCellAscent(textEditor.Font.Style) / textEditor.Font.FontFamily.GetLineSpacing(textEditor.Font.Style) + 1 + 2;
 			}
 		}
 
@@ -473,16 +473,16 @@ namespace Brivelin.CyGUI.Controls
 					newValue = TextCalculator.Calculate(textEditor.Text, ref result);
 					if (result != TextCalculatorResult.Success)
 					{
-						// A failed calculation leaves the previous value, which is already in the
-						// default unit, yet it still passes through GetDefaultValue below.
-						newValue = value;
+						// A failed calculation leaves the previous value, converted back to the
+						// presentation unit because it still passes through GetDefaultValue below.
+						newValue = unit.GetPresentationValue(value);
 					}
 				}
 			}
 			catch (Exception ex)
 			{
 				Logging.Log(this, "Failed to evaluate the entered value.", ex.ToString(), LoggingType.Error);
-				newValue = value;
+				newValue = unit.GetPresentationValue(value);
 			}
 
 			// Clamping happens after conversion because MinValue and MaxValue are in the default
