@@ -50,13 +50,14 @@ namespace Brivelin.CyGUI.Controls
             format.Alignment = StringAlignment.Near;
             format.LineAlignment = StringAlignment.Center;
 
-            // Text is laid out in the clip rectangle, so a partial repaint lays it out in that
-            // smaller rectangle.
+            // Text is laid out in the client rectangle, so a partial repaint lays it out in the
+            // same place as a full repaint.
             e.Graphics.DrawString(this.Text, Font,
-                foregroundBrush, e.ClipRectangle, format);
+                foregroundBrush, this.ClientRectangle, format);
 
             backgroundBrush.Dispose();
             foregroundBrush.Dispose();
+            format.Dispose();
         }
 
         #endregion
