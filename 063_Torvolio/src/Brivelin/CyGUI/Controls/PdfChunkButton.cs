@@ -78,9 +78,9 @@ namespace Brivelin.CyGUI.Controls
             {
                 byte[] chunkData = fileChunk.ChunkData;
 
-                // Every click writes to the same file in the temp folder and overwrites the
-                // previous report.
-                FileInfo fileInfo = new FileInfo(System.IO.Path.Combine(System.IO.Path.GetTempPath(), "Report.pdf"));
+                // Every click writes to a new file in the temp folder, so a previous report that
+                // is still open does not block it.
+                FileInfo fileInfo = new FileInfo(System.IO.Path.Combine(System.IO.Path.GetTempPath(), "Report_" + Guid.NewGuid().ToString("N") + ".pdf"));
 
                 try
                 {
@@ -106,6 +106,7 @@ namespace Brivelin.CyGUI.Controls
                     {
                         DialogResult result = MessageBox.Show(e2.Message);
                     }
+                    process.Dispose();
                 }
                 catch (Exception ee)
                 {
