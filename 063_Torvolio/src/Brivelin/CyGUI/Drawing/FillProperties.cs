@@ -305,11 +305,11 @@ namespace Brivelin.CyGUI.Drawing
 				case FillStyle.CustomHatch:
 					if (rect.IsEmpty)
 						return new SolidBrush(FillColor);
-					// The Image property is assigned the temporary bitmap, so any texture image
-					// held before is replaced and the field is null once this case returns.
-					using (Image = new Bitmap(rect.Width, rect.Height))
+					// The hatch is drawn into a temporary bitmap; any texture image held by this
+					// instance is left untouched.
+					using (Bitmap hatchImage = new Bitmap(rect.Width, rect.Height))
 					{
-						Bitmap bitmap = Image as Bitmap;
+						Bitmap bitmap = hatchImage;
 						if (bitmap != null)
 						{
 							CHatch.DrawCustomHatch(bitmap, null);
@@ -317,7 +317,7 @@ namespace Brivelin.CyGUI.Drawing
 						// The brush is built from the bitmap before it is disposed; TextureBrush
 						// keeps its own copy of the image, so disposing afterwards leaves the
 						// brush usable.
-						TextureBrush hatchBrush = (Image == null)? null: new TextureBrush(Image, rect);
+						TextureBrush hatchBrush = (hatchImage == null)? null: new TextureBrush(hatchImage, new Rectangle(0, 0, rect.Width, rect.Height));
 						if (hatchBrush != null)
 						{
 							if (Transform != null)
@@ -325,8 +325,6 @@ namespace Brivelin.CyGUI.Drawing
 								hatchBrush.Transform = Transform;
 							}
 						}
-						Image.Dispose();
-						Image = null;
 						return hatchBrush;
 					}
 				default:
@@ -401,9 +399,12 @@ namespace Brivelin.CyGUI.Drawing
 				Matrix matrix = new Matrix();
 				// The image is stretched to cover the drawing area once. Example: a 50 by 25 image
 				// on a 200 by 100 area scales by 4 in both directions.
-				float scaleY = (float)Brivelin.CyMath.Util.Max(1, drawingRect.Height)/textureBrush.Image.Height;
-				float scaleX = (float)Brivelin.CyMath.Util.Max(1, drawingRect.Width)/textureBrush.Image.Width;
-				matrix.Scale(scaleX, scaleY, MatrixOrder.Append);
+				using (Image brushImage = textureBrush.Image)
+				{
+					float scaleY = (float)Brivelin.CyMath.Util.Max(1, drawingRect.Height)/brushImage.Height;
+					float scaleX = (float)Brivelin.CyMath.Util.Max(1, drawingRect.Width)/brushImage.Width;
+					matrix.Scale(scaleX, scaleY, MatrixOrder.Append);
+				}
 				matrix.Translate(drawingRect.Left, drawingRect.Top, MatrixOrder.Append);
 				textureBrush.Transform = matrix;
 			}
@@ -452,6 +453,8 @@ namespace Brivelin.CyGUI.Drawing
 				}
 				switch (fillProps.fillStyle)
 				{
+					case FillStyle.Empty:
+						return true;
 					case FillStyle.Solid:
 						return this.fillColor == fillProps.fillColor;
 					case FillStyle.Texture:
@@ -490,9 +493,9 @@ namespace Brivelin.CyGUI.Drawing
 				case FillStyle.Solid:
 					return this.FillStyle.GetHashCode() ^ this.FillColor.GetHashCode();
 				case FillStyle.Texture:
-					// This hash includes fields that Equals may skip (path or image, whichever the
-					// flag excludes), so instances equal under Equals can hash differently.
-					return this.FillStyle.GetHashCode() ^ this.storeImagePath.GetHashCode() ^ ((Image != null)? Image.GetHashCode(): 0) ^ ((imagePath != null)? imagePath.GetHashCode(): 0) ^ ((Transform != null)? Transform.GetHashCode(): 0) ^ this.WrapMode.GetHashCode();
+					// This hash covers the path or the image, whichever the flag makes Equals
+					// compare.
+					return this.FillStyle.GetHashCode() ^ this.storeImagePath.GetHashCode() ^ ((storeImagePath)? ((imagePath != null)? StringComparer.CurrentCultureIgnoreCase.GetHashCode(imagePath): 0): ((Image != null)? Image.GetHashCode(): 0)) ^ ((Transform != null)? Transform.GetHashCode(): 0) ^ this.WrapMode.GetHashCode();
 				case FillStyle.Hatch:
 					return this.FillStyle.GetHashCode() ^ this.FillColor.GetHashCode() ^ this.HatchStyle.GetHashCode() ^ this.BackColor.GetHashCode();
 				case FillStyle.LinearGradient:
@@ -694,6 +697,11 @@ namespace Brivelin.CyGUI.Drawing
 						if (System.IO.File.Exists(absolutePath))
 						{
 							// Image.FromFile keeps the file locked while the image is alive.
+							if (image != null)
+							{
+								image.Dispose();
+								image = null;
+							}
 							image = Image.FromFile(absolutePath);
 						}
 					}
@@ -859,8 +867,8 @@ namespace Brivelin.CyGUI.Drawing
         public override void OnDeserialization(object sender)
         {
 			base.OnDeserialization(sender);
-			// Only texture fills reload their image from the stored path; a missing file makes the
-			// Bitmap constructor throw here.
+			// Only texture fills reload their image from the stored path; a missing file leaves the
+			// image empty.
 			if (fillStyle == FillStyle.Texture)
 			{
 				if (storeImagePath)
@@ -872,7 +880,7 @@ namespace Brivelin.CyGUI.Drawing
 							if (imagePath.Length > 0)
 							{
 								string absolutePath = IOManager.IORegistry[CyFileType.TextureData].DefaultPaths.GetAbsolutePath(imagePath);
-								if (absolutePath != null)
+								if (absolutePath != null && System.IO.File.Exists(absolutePath))
 								{
 									image = new Bitmap(absolutePath);
 								}
