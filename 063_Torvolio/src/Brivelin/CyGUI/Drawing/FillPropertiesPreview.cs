@@ -50,14 +50,14 @@ namespace Torvolio.CyCore.Graphics2D
             {
                 // Without fill data a fixed gradient is painted so the control never appears
                 // blank.
-                using (LinearGradientBrush fill = new LinearGradientBrush(e.ClipRectangle, Color.AliceBlue, Color.YellowGreen, LinearGradientMode.ForwardDiagonal))
+                using (LinearGradientBrush fill = new LinearGradientBrush(ClientRectangle, Color.AliceBlue, Color.YellowGreen, LinearGradientMode.ForwardDiagonal))
                 {
                     e.Graphics.FillRectangle(fill, e.ClipRectangle);
                 }
             } 
             else 
             {
-                using (Brush fill = props.CreateBrush(e.ClipRectangle))
+                using (Brush fill = props.CreateBrush(ClientRectangle))
                 {
                     // CreateBrush may return null, in which case nothing is drawn.
                     if(fill != null) e.Graphics.FillRectangle(fill, e.ClipRectangle);
@@ -69,12 +69,13 @@ namespace Torvolio.CyCore.Graphics2D
 
         private void OnPreviewClick(Object sender, EventArgs e)
 		{
-			FillPropertiesDialog dlg = new FillPropertiesDialog();
-		
-			// The dialog edits data in place; listeners are notified only on OK, but the preview
-			// is repainted either way.
-			if(dlg.ShowDialog(this, data) == DialogResult.OK)
-				base.OnPropertiesChanged(new PropertiesPreviewEventArgs(data));
+			using (FillPropertiesDialog dlg = new FillPropertiesDialog())
+			{
+				// The dialog edits data in place; listeners are notified only on OK, but the preview
+				// is repainted either way.
+				if(dlg.ShowDialog(this, data) == DialogResult.OK)
+					base.OnPropertiesChanged(new PropertiesPreviewEventArgs(data));
+			}
 
 			Invalidate();
 		}
