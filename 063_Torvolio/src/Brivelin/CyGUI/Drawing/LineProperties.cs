@@ -267,8 +267,8 @@ namespace Brivelin.CyGUI.Drawing
 				if(lineStyle != obj2.lineStyle)
 					return false;
 
-				// Empty and any other line style never compare equal, even to an identical
-				// instance, so x.Equals(x) is false for them.
+				// Line styles other than Empty, Solid and Filled never compare equal, even to an
+				// identical instance, so x.Equals(x) is false for them.
 				switch (obj2.lineStyle)
 				{
 
@@ -288,6 +288,8 @@ namespace Brivelin.CyGUI.Drawing
 						return true;
 
 					return false;
+				case LineStyle.Empty:
+					return true;
 				default:
 					return false;
 
@@ -298,8 +300,7 @@ namespace Brivelin.CyGUI.Drawing
 		}
 
 		/// <summary>
-		/// Solid hashes ignore width and Filled hashes use the exact float width, while Equals
-		/// compares width with a tolerance.
+		/// Solid and Filled hashes ignore width, since Equals compares width with a tolerance.
 		/// </summary>
 		public override int GetHashCode()
 		{
@@ -312,7 +313,7 @@ namespace Brivelin.CyGUI.Drawing
 		            return LineStyle.GetHashCode() ^ LineColor.GetHashCode() ^ PenStyle.GetHashCode();
 
 		        case LineStyle.Filled:
-		            return LineStyle.GetHashCode() ^ Width.GetHashCode() ^ PenStyle.GetHashCode() ^ (FillProperties != null ? FillProperties.GetHashCode() : 0);
+		            return LineStyle.GetHashCode() ^ PenStyle.GetHashCode() ^ (FillProperties != null ? FillProperties.GetHashCode() : 0);
 
 		        default:
 		            return LineStyle.GetHashCode();
@@ -590,6 +591,8 @@ namespace Brivelin.CyGUI.Drawing
                     if(brush != null)
                     {
                         pen = new Pen(brush, width);
+                        if(brush != Brushes.Transparent)
+                            brush.Dispose();
                     }
                     else
                     {
