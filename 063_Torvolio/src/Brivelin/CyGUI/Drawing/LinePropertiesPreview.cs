@@ -79,10 +79,10 @@ namespace Brivelin.CyGUI.Drawing
 				e.Graphics.PageUnit = GraphicsUnit.Millimeter;
 				e.Graphics.PageScale = 1;
 				
-				// Converts the clip size from pixels to millimetres; for example 96 px at 96 dpi
+				// Converts the control size from pixels to millimetres; for example 96 px at 96 dpi
 				// gives about 25.4 mm.
-				float width  = e.ClipRectangle.Width  / (float)e.Graphics.DpiX * 25.3998f;
-				float height = e.ClipRectangle.Height / (float)e.Graphics.DpiY * 25.3998f;
+				float width  = ClientRectangle.Width  / (float)e.Graphics.DpiX * 25.3998f;
+				float height = ClientRectangle.Height / (float)e.Graphics.DpiY * 25.3998f;
 
 				LineProperties props = data as LineProperties;
 				
@@ -174,15 +174,16 @@ namespace Brivelin.CyGUI.Drawing
 
 		private void OnPreviewClick(Object sender, EventArgs e)
 		{
-			LinePropertiesDialog linePropDlg = new LinePropertiesDialog();
-			
-			if(enableFreeSamples)
-				linePropDlg.EnableFreeSamples();
-			
-			// The dialog edits data in place; OK raises the change event, and the repaint always
-			// happens.
-			if(linePropDlg.ShowDialog(this, data) == DialogResult.OK)
-				OnPropertiesChanged(new PropertiesPreviewEventArgs(data));
+			using (LinePropertiesDialog linePropDlg = new LinePropertiesDialog())
+			{
+				if(enableFreeSamples)
+					linePropDlg.EnableFreeSamples();
+				
+				// The dialog edits data in place; OK raises the change event, and the repaint always
+				// happens.
+				if(linePropDlg.ShowDialog(this, data) == DialogResult.OK)
+					OnPropertiesChanged(new PropertiesPreviewEventArgs(data));
+			}
 
 			Invalidate();
 		}
