@@ -29,8 +29,8 @@ namespace Brivelin.CyGUI.Sketches
         #region Fields
 
         /// <summary>
-        /// Same instance for the control's lifetime; values are copied in, so the first entry of
-        /// spotPositions keeps tracking the current hot spot.
+        /// Same instance for the control's lifetime; values are copied in, and the first entry of
+        /// spotPositions is a copy taken when the positions are rebuilt.
         /// </summary>
         readonly Vector2 bHotSpot = new Vector2();
         readonly CyMath.Collections.Vector2List spotPositions = new CyMath.Collections.Vector2List();
@@ -270,9 +270,9 @@ namespace Brivelin.CyGUI.Sketches
                 return;
             }
             
-            // Adds the shared hot-spot instance, not a copy, so it always matches whatever is
-            // selected.
-            spotPositions.Add(bHotSpot);
+            // Adds a copy of the hot spot, so the spot selected at rebuild time stays
+            // selectable.
+            spotPositions.Add(new Vector2(bHotSpot.x, bHotSpot.y));
 
             // Add bbox a center point and bounding corners.
             Vector2 bboxCenter = bbox.GetCenter();
