@@ -82,6 +82,8 @@ namespace CatalogThumbnailLoading
             {
                 if (disposing == true)
                 {
+                    AbortListLoading();
+
                     _upFolderImage = null;
 
                     if (_upFolderBrush != null)
@@ -337,7 +339,7 @@ namespace CatalogThumbnailLoading
                         }
 
                         // Create the folder preview image.
-                        if (largeItems == true && item.HasChildren == true)
+                        if (largeItems == true && item.HasChildren == true && _upFolderBrush != null)
                         {
                             // The overlay goes at the bottom-left corner: a 16-pixel overlay on a
                             // 48-pixel thumbnail starts at y 32.
