@@ -68,6 +68,8 @@ namespace CatalogThumbnailLoading
             {
                 if (disposing)
                 {
+                    AbortThread();
+
                     // Free any other managed objects here.
                     thumbBackground = null;
                     if (thumbBackgroundBrush != null)
@@ -212,8 +214,14 @@ namespace CatalogThumbnailLoading
                     stopThread = true;
 
                     // In case the thread does not honor this flag,
-                    // wait for a while.
-                    thread.Join(TIMEOUT);
+                    // wait for a while. Pending calls marshalled from the
+                    // worker are processed meanwhile so it can finish them.
+                    int deadline = Environment.TickCount + TIMEOUT;
+                    while (thread.IsAlive && Environment.TickCount - deadline < 0)
+                    {
+                        Application.DoEvents();
+                        thread.Join(1);
+                    }
 
                     // If it's still doesn't die, kill it.
                     if (thread.IsAlive)
@@ -283,11 +291,20 @@ namespace CatalogThumbnailLoading
 
                         if (isInLargeView)
                         {
-                            Graphics gfx = Graphics.FromImage(image);
-                            // Draws the background image over the thumbnail, 2 pixels down from
-                            // the top.
-                            gfx.FillRectangle(thumbBackgroundBrush, 0, 2, thumbBackground.Width, thumbBackground.Height);
-                            gfx.Dispose();
+                            try
+                            {
+                                using (Graphics gfx = Graphics.FromImage(image))
+                                {
+                                    // Draws the background image over the thumbnail, 2 pixels down from
+                                    // the top.
+                                    gfx.FillRectangle(thumbBackgroundBrush, 0, 2, thumbBackground.Width, thumbBackground.Height);
+                                }
+                            }
+                            catch
+                            {
+                                image.Dispose();
+                                throw;
+                            }
                         }
 
                         if (ThreadShouldBeAborted())
