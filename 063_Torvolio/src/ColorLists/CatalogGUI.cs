@@ -916,11 +916,12 @@ namespace Torvolio.CyGUI.Controls.CatalogTreeView
         #endregion
         #region Construction
         /// <summary>
-        /// This constructor does not run InitializeComponent. imageList is still null here, so the
-        /// double-click hookup, Sorted and the images all come only from the container constructor.
+        /// This constructor runs InitializeComponent, so the double-click hookup, Sorted and the
+        /// images are set up here as well as in the container constructor.
         /// </summary>
         public CatalogTreeView()
         {
+            this.InitializeComponent();
             this.ImageList = this.imageList;
         }
 
