@@ -122,6 +122,8 @@ namespace Torvolio.CyGUI.Base
 		{
 			if (disposing && (components != null))
 				components.Dispose();
+			if (disposing)
+				tooltips.Dispose();
 			base.Dispose(disposing);
 		}
 		#endregion
