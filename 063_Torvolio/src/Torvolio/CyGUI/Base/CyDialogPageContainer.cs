@@ -298,7 +298,7 @@ protected Control GetBoundaryControl(CyDialogPage page, bool front)
 					// Scale is screen DPI over design DPI; for example a 400 px width designed at
 					// 96 DPI on a 144 DPI screen gives 144 / 96 * 400 = 600.
 					float cXScale = SystemConfig.ScreenDpiX / n.DialogPage.DesignTimeDpi.Width;
-					float cYScale = SystemConfig.ScreenDpiX / n.DialogPage.DesignTimeDpi.Height;
+					float cYScale = SystemConfig.ScreenDpi.Height / n.DialogPage.DesignTimeDpi.Height;
 					width = CyMath.Util.RoundToInt(cXScale * cSz.Width);
 					height = CyMath.Util.RoundToInt(cYScale * cSz.Height);
 				}
@@ -319,7 +319,7 @@ protected Control GetBoundaryControl(CyDialogPage page, bool front)
 				if(!CyMath.Util.NearEqual(SystemConfig.ScreenDpi, n.DialogPage.DesignTimeDpi) && !n.isPreInitialized)
 				{
 					float cXScale = SystemConfig.ScreenDpiX / n.DialogPage.DesignTimeDpi.Width;
-					float cYScale = SystemConfig.ScreenDpiX / n.DialogPage.DesignTimeDpi.Height;
+					float cYScale = SystemConfig.ScreenDpi.Height / n.DialogPage.DesignTimeDpi.Height;
 					width = CyMath.Util.RoundToInt(cXScale * n.DialogPage.Width);
 					height = CyMath.Util.RoundToInt(cYScale * n.DialogPage.Height);
 				}
