@@ -375,7 +375,7 @@ namespace Torvolio.CyGUI.Base {
 					// Finalize updating the dialog object..........
 					dialogObject.FinalizeUpdate(updateSuspended);
 				}
-
+			} finally {
 				// Tell all player pages to fluch dialog........
 				this.OnFinishedDialog();
 
@@ -388,7 +388,6 @@ namespace Torvolio.CyGUI.Base {
 					// Dispose all copied data objects!
 					if(data != null)
 						data.Dispose();
-			} catch {
 			}
 			return dlgResult;
 		}
@@ -605,13 +604,13 @@ namespace Torvolio.CyGUI.Base {
 					// Dispose all copied data objects!
 					if(data != null)
 						data.Dispose();
-				foreach(IList fellowData in fellowDialogData)
-					if(fellowData != null)
-						foreach(CyDialogData data in fellowData)
-							// Dispose all copied fellow data objects!
-							if(data != null)
-								data.Dispose();
 			}
+			foreach(IList fellowData in fellowDialogData)
+				if(fellowData != null)
+					foreach(CyDialogData data in fellowData)
+						// Dispose all copied fellow data objects!
+						if(data != null)
+							data.Dispose();
 			return dlgResult;
 		}
 
@@ -1422,9 +1421,10 @@ namespace Torvolio.CyGUI.Base {
 						data.DialogRequest += new CyDialogRequestEventHandler(this.OnAddOrRemoveDialogPage);
 			if(e.DataLists != null)
 				foreach(IList dataList in e.DataLists)
-					foreach(CyDialogData data in dataList)
-						if(data != null)
-							data.DialogRequest += new CyDialogRequestEventHandler(this.OnAddOrRemoveDialogPage);
+					if(dataList != null)
+						foreach(CyDialogData data in dataList)
+							if(data != null)
+								data.DialogRequest += new CyDialogRequestEventHandler(this.OnAddOrRemoveDialogPage);
 		}
 		private void RemoveDialogRequestEventHandler(CyFinishDialogEventArgs e) {
 			if(e.Data != null)
@@ -1435,9 +1435,10 @@ namespace Torvolio.CyGUI.Base {
 						data.DialogRequest -= new CyDialogRequestEventHandler(this.OnAddOrRemoveDialogPage);
 			if(e.DataLists != null)
 				foreach(IList dataList in e.DataLists)
-					foreach(CyDialogData data in dataList)
-						if(data != null)
-							data.DialogRequest -= new CyDialogRequestEventHandler(this.OnAddOrRemoveDialogPage);
+					if(dataList != null)
+						foreach(CyDialogData data in dataList)
+							if(data != null)
+								data.DialogRequest -= new CyDialogRequestEventHandler(this.OnAddOrRemoveDialogPage);
 		}
 
 		/// <summary>
