@@ -570,8 +570,8 @@ namespace Torvolio.CyGUI.Base
         protected override bool ProcessCmdKey(ref Message msg, Keys keyData)
         {
             // With AvoidCancelOnEsc set, Escape is swallowed so it does not fire the cancel
-            // button. While BlockClosing is set, Escape is passed on as usual.
-            if (keyData == Keys.Escape && AvoidCancelOnEsc && !this.BlockClosing)
+            // button.
+            if (keyData == Keys.Escape && AvoidCancelOnEsc)
                 return true;
             return base.ProcessCmdKey(ref msg, keyData);
         }
