@@ -157,7 +157,7 @@ namespace Torvolio.CyGUI.Controls
         /// </summary>
         public int EllipticFactor
         {
-            get { return (int) (Math.PI / 10 * elementDistance); }
+            get { return (int) Math.Round(elementDistance / (Math.PI / 21)); }
             set
             {
                 elementDistance = value;
@@ -237,9 +237,11 @@ namespace Torvolio.CyGUI.Controls
         /// </summary>
         public void CreateCarouselItems(List<String> images, double distance)
         {
+            singleItem = images.Count < 2;
             System.Drawing.Image img = System.Drawing.Image.FromFile(images[0]);
             double imageWidth = img.Width / 100d; // 100
             objectHeight = img.Height / 100d;
+            img.Dispose();
 
             if (distance < 0) distance = imageWidth * 1.2;
 
@@ -249,6 +251,11 @@ namespace Torvolio.CyGUI.Controls
             {
                 IGeometryNode floating = (IGeometryNode)items.Points[i].Tag;
                 if (floating == null) return;
+                if (i >= images.Count)
+                {
+                    floating.Visible = false;
+                    continue;
+                }
                 floating.Material.BaseTexture = SceneManager.CreateBaseTexture();
                  floating.Material.BaseTexture = SceneManager.LoadTexture(images[i]);
                     AddMirror(floating);
@@ -577,6 +584,12 @@ namespace Torvolio.CyGUI.Controls
             if (disposing && (components != null))
             {
                 components.Dispose();
+            }
+            if (disposing)
+            {
+                rotationTimer.Stop();
+                rotationTimer.Dispose();
+                tooltip.Dispose();
             }
             base.Dispose(disposing);
         }
