@@ -58,6 +58,18 @@ namespace Torvolio.CyGUI.Controls
             this.textFormatFlags = TextFormatFlags.EndEllipsis;
         }
 
+        /// <summary>
+        /// Releases the tooltip owned by this instance. The shared images are left alone.
+        /// </summary>
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing)
+            {
+                this.toolTip.Dispose();
+            }
+            base.Dispose(disposing);
+        }
+
         #endregion // Ctor and Dispose
 
         #region Overrides
