@@ -271,7 +271,7 @@ namespace Torvolio.CyGUI.Controls
 		{
 			get
 			{
-				return this.fToolbarStateImageList;
+				return this.fToolbarSmallImageList;
 			}
 		}
 
@@ -496,9 +496,10 @@ namespace Torvolio.CyGUI.Controls
 					if(fImageDatabase == null)
 					{
 						imageDatabase = new ImageDatabaseFile(folerPath);
-						// The database is cloned so the in-memory copy is separate from the file
-						// object that gets written.
+						// The database is cloned, and the file object that gets written wraps the
+						// in-memory copy.
 						fImageDatabase = (ImageDatabase) imageDatabase.ImageDatabase.Clone();
+						imageDatabase = new ImageDatabaseFile(fImageDatabase);
 					}
 					else
 					{
