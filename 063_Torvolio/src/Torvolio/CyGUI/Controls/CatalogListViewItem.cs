@@ -60,11 +60,15 @@ namespace Torvolio.CyGUI.Controls
 
             Text = folderItem.Name;
 
-            // A modify date in 1970 or earlier is treated as no date, and no date sub item is
+            // A modify date in 1970 or earlier is treated as no date, and an empty date sub item is
             // added.
             if (folderItem.ModifyDate.Year > 1970)
             {
                 SubItems.Add(new ListViewItem.ListViewSubItem(this, folderItem.ModifyDate.ToShortDateString() + "  " + folderItem.ModifyDate.ToShortTimeString()));
+            }
+            else
+            {
+                SubItems.Add(new ListViewItem.ListViewSubItem(this, ""));
             }
 
             string sizeAsString = string.Empty;
