@@ -23,6 +23,13 @@ namespace Torvolio.CyGUI.Controls
             base.LinkClicked += OnLinkClicked;
         }
 
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing)
+                toolTip.Dispose();
+            base.Dispose(disposing);
+        }
+
 
         /// <summary>
         /// Sets the new link for the current Label.Text.
