@@ -57,11 +57,14 @@ namespace Torvolio.CyGUI.Controls
         
         private void FillItems()
         {
-            // Enum.GetValues can return one value more than once when names share a value, so such
-            // a style may show up as duplicate entries.
+            // Enum.GetValues can return one value more than once when names share a value, so
+            // values already in the list are skipped.
             foreach (HatchStyle hs in Enum.GetValues(typeof(HatchStyle)))
             {
-                this.Items.Add(hs);
+                if (!this.Items.Contains(hs))
+                {
+                    this.Items.Add(hs);
+                }
             }
         }
 
@@ -140,9 +143,9 @@ namespace Torvolio.CyGUI.Controls
 
                 if (brush != null)
                 {
-                    // The brush is not disposed after filling, so each repaint leaves a GDI brush
-                    // to the finalizer.
+                    // The brush is disposed right after filling, so no GDI brush is left per repaint.
                     e.Graphics.FillRectangle(brush, e.Bounds);
+                    brush.Dispose();
                 }
             }
 
