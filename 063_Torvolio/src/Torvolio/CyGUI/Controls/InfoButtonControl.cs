@@ -26,8 +26,8 @@ namespace Torvolio.CyGUI.Controls
             // This call is required by the Windows.Forms Designer.
             InitializeComponent();
 
-            // The tooltip is created outside the designer container, so Dispose does not release
-            // it.
+            // The tooltip is created outside the designer container, so Dispose releases it
+            // separately.
             toolTip       = new ToolTip();
             // An AutomaticDelay of 0 shows the tooltip right away when the pointer rests over the
             // hover image.
@@ -131,6 +131,10 @@ namespace Torvolio.CyGUI.Controls
                 if (components != null)
                 {
                     components.Dispose();
+                }
+                if (toolTip != null)
+                {
+                    toolTip.Dispose();
                 }
             }
             base.Dispose(disposing);
