@@ -37,10 +37,11 @@ namespace Torvolio.CyGUI.Controls
 			format.Alignment = StringAlignment.Near;
 			format.LineAlignment = StringAlignment.Center;
 
-			e.Graphics.DrawString(Text, Font, foreground, e.ClipRectangle, format);
+			e.Graphics.DrawString(Text, Font, foreground, ClientRectangle, format);
 
 			background.Dispose();
 			foreground.Dispose();
+			format.Dispose();
 		}
 	}
 }
