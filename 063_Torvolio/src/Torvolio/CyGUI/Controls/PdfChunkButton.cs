@@ -87,9 +87,11 @@ namespace Torvolio.CyGUI.Controls
 					// The temp name gets a .pdf extension so the shell opens it with the viewer
 					// registered for PDF.
 					string filename = Path.ChangeExtension(Path.GetTempFileName(), ".pdf");
-					FileStream fout = new FileStream(filename, FileMode.Create);
-					fout.Write(pdfChunk.ChunkData, 0, pdfChunk.ChunkData.Length);
-					fout.Close();
+					using (FileStream fout = new FileStream(filename, FileMode.Create))
+					{
+						fout.Write(pdfChunk.ChunkData, 0, pdfChunk.ChunkData.Length);
+						fout.Close();
+					}
 
 					try
 					{
