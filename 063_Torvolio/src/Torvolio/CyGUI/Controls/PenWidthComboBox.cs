@@ -216,6 +216,19 @@ namespace Torvolio.CyGUI.Controls
       }
     }
 
+    /// <summary>
+    /// Suppresses typed characters other than digits and separators, e.g. a symbol typed with Shift.
+    /// </summary>
+    protected override void OnKeyPress(KeyPressEventArgs e)
+    {
+      base.OnKeyPress(e);
+
+      if ((e.KeyChar < '0' || e.KeyChar > '9') && e.KeyChar != '.' && e.KeyChar != ',' && !char.IsControl(e.KeyChar))
+      {
+        e.Handled = true;
+      }
+    }
+
     // This function checks whether an entered key is valid or not (numeric, decimal separator, home, end, left, right, del or backspace).
     private static bool IsValidKey(Keys keyVal)
     {
