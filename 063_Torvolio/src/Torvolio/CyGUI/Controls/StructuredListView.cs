@@ -52,7 +52,7 @@ namespace Torvolio.CyGUI.Controls
 
 		public StructuredListView( IContainer container )
 		{
-			// Painting is buffered and background erasing is filtered in OnNotifyMessage to reduce
+			// Painting is buffered and background erasing is filtered in WndProc to reduce
 			// flicker on rebuild.
 			SetStyle( ControlStyles.AllPaintingInWmPaint | ControlStyles.OptimizedDoubleBuffer, true );
 			SetStyle( ControlStyles.EnableNotifyMessage, true );
@@ -93,11 +93,25 @@ namespace Torvolio.CyGUI.Controls
 		/// </summary>
 		protected override void OnNotifyMessage(Message m)
 		{
-			// Filter out the WM_ERASEBKGND messages
+			// Notification only; WM_ERASEBKGND messages are filtered out in WndProc
 			if (m.Msg != 0x14)
 			{
 				base.OnNotifyMessage(m);
 			}
+		}
+
+		/// <summary>
+		/// see <see cref="System.Windows.Forms.Control.WndProc(ref Message)"/>.
+		/// </summary>
+		protected override void WndProc( ref Message m )
+		{
+			// Filter out the WM_ERASEBKGND messages
+			if ( m.Msg == 0x14 )
+			{
+				return;
+			}
+
+			base.WndProc( ref m );
 		}
 
 		#endregion
@@ -598,8 +612,9 @@ namespace Torvolio.CyGUI.Controls
 		{
 			foreach ( StructuredListViewItem itemLoop in Items )
 			{
-				// Items match by reference; level up items are never selected.
-				if ( !itemLoop.IsLevelUp && ( itemToSelect == itemLoop ) )
+				// Items match by reference or by shared item data; level up items are never selected.
+				if ( !itemLoop.IsLevelUp && ( ( itemToSelect == itemLoop ) ||
+					( ( itemToSelect != null ) && ( itemToSelect.ItemData != null ) && ( itemToSelect.ItemData == itemLoop.ItemData ) ) ) )
 				{
 					itemLoop.Selected				= true;
 					EnsureVisible( itemLoop.Index );
