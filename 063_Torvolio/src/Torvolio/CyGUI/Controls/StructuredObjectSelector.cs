@@ -58,8 +58,8 @@ namespace Torvolio.CyGUI.Controls
 				this.m_dropDownTreeView.BorderStyle			= BorderStyle.FixedSingle;
 				this.m_dropDownTreeView.Height				= 480;
 				this.m_dropDownTreeView.Width				= 200;
-				// The root is read only here; setting RootItem after the first open does not reach
-				// the list.
+				// The root is first handed over here; setting RootItem after the first open passes it
+				// on to the list.
 				this.m_dropDownTreeView.RootItem			= this.m_RootItem;
 				
 				this.m_dropDownTreeView.KeyDown				+= new KeyEventHandler( m_listView_KeyDown );
@@ -171,7 +171,14 @@ namespace Torvolio.CyGUI.Controls
 		public StructuredListViewItem RootItem
 		{
 			get{ return this.m_RootItem; }
-			set{ this.m_RootItem = value; }
+			set
+			{
+				this.m_RootItem = value;
+				if ( this.m_dropDownTreeView != null )
+				{
+					this.m_dropDownTreeView.RootItem	= value;
+				}
+			}
 		}
 
 		#endregion
