@@ -73,6 +73,8 @@ namespace Torvolio.CyGUI.Controls
         //
         protected override void OnTextChanged(EventArgs e)
         {
+            base.OnTextChanged(e);
+
             if ( setup_mode )
                 return;
 
