@@ -42,7 +42,7 @@ namespace Torvolio.CyGUI.Controls
           {
             // Items that are not IUniqueObject are skipped; with no matching item the selection is
             // cleared.
-            if (((T) value).Equals(obj.Identifier))
+            if (value != null && ((T) value).Equals(obj.Identifier))
             {
               this.SelectedItem = obj;
               return;
