@@ -127,6 +127,8 @@ namespace Torvolio.WelneRel.Controls
             {
                 components.Dispose();
             }
+            if (disposing && (intervalTimer != null))
+                intervalTimer.Dispose();
             base.Dispose(disposing);
         }
 
