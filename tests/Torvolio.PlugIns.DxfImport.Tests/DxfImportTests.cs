@@ -157,7 +157,7 @@ namespace Torvolio.PlugIns.DxfImport.Tests
                             inDialog?.Invoke(form);
                             return ProgramWindow.Confirm(form);
                         }
-                        ProgramWindow.AllControls(form).Single(c => c.Name == "cboFile").Text = file;
+                        ProgramWindow.AllControls(form).Single(c => c.Name == "cboFile").Text = Path.GetFullPath(file);
                         return ProgramWindow.AllControls(form).OfType<Button>().Single(b => b.Name == "btnOk");
                     }, () => command.Invoke(data.PlugIn, new object[] { Application.ActiveView, null }));
                     ProgramWindow.Point(1, 1);

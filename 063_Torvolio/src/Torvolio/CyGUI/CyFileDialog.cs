@@ -228,15 +228,25 @@ namespace Torvolio.CyGUI
 				return;
 			}
 			
-			// Text naming an existing file is used as is, whether it is a full path or relative to
-			// the working directory. Any other text is taken relative to the folder being shown.
-			if (File.Exists(fqn))
+			// Text naming an existing file by a full path is used as is. Any other text is taken
+			// relative to the folder being shown.
+			if (Path.IsPathRooted(fqn) && File.Exists(fqn))
 			{
 				chosenFile = fqn;
 			}
 			else
 			{
 				chosenFile = Path.Combine(fileListView.CurrentPath, fqn);
+			}
+			
+			if (this is CySaveFileDialog)
+			{
+				string ext = Path.GetExtension(chosenFile);
+				IFileTypeDescription ft = fileListView.Filter;
+				if (String.IsNullOrEmpty(ext) || (ft != null && !ft.IncludesExtension(ext)))
+				{
+					chosenFile = AddDefaultExtension(chosenFile);
+				}
 			}
 			
 			if (this is CyOpenFileDialog && !File.Exists(chosenFile))
