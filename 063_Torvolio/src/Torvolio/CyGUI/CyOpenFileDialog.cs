@@ -39,7 +39,7 @@ namespace Torvolio.CyGUI
         /// Initializes a new instance of CyOpenFileDialog
         /// </summary>
         public CyOpenFileDialog(FileTypeDescriptionList fileTypeDescriptionList)
-			: this(CyFileType.Common, -1, null, IOManager.IORegistry[CyFileType.Common].Loaders, fileTypeDescriptionList)
+			: this(CyFileType.Common, -1, null, null, fileTypeDescriptionList)
 		{
 		}
 
