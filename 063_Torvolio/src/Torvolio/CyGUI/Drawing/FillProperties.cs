@@ -589,6 +589,8 @@ namespace Torvolio.CyGUI.Drawing
 				// still returns true for the same reference.
 				switch (fillProps.fillingStyle)
 				{
+					case FillStyle.Empty:
+						return true;
 					case FillStyle.Solid:
 						return this.fillingColorStart == fillProps.fillingColorStart;
 					case FillStyle.Texture:
@@ -638,8 +640,8 @@ namespace Torvolio.CyGUI.Drawing
 					return FillStyle.GetHashCode () ^ FillColor.GetHashCode ();
 				case FillStyle.Texture:
 					return FillStyle.GetHashCode () ^ storeImagePath.GetHashCode ()
-						^ (Image != null ? Image.GetHashCode() : 0)
-						^ (imagePath != null ? imagePath.GetHashCode () : 0)
+						^ (!storeImagePath && Image != null ? Image.GetHashCode() : 0)
+						^ (storeImagePath && imagePath != null ? StringComparer.CurrentCultureIgnoreCase.GetHashCode (imagePath) : 0)
 						^ (Transform != null ? Transform.GetHashCode () : 0)
 						^ WrapMode.GetHashCode ();
 				case FillStyle.Hatch:
@@ -844,8 +846,13 @@ namespace Torvolio.CyGUI.Drawing
 				try
 				{
 					// The path is marked as stored before the lookup, so it stays set even if the
-					// lookup fails. Any cache reference held before is not released at this point.
+					// lookup fails. Any cache reference held before is released first.
 					storeImagePath = true;
+					if (this.cachedImage != null)
+					{
+						Singleton<ImageCache>.Instance.ReleaseImageRef (this.cachedImage);
+						this.cachedImage = null;
+					}
 					this.cachedImage = Singleton<ImageCache>.Instance.GetImageRef (this.imagePath);
 				}
 				catch (Exception exc)
@@ -1060,6 +1067,11 @@ namespace Torvolio.CyGUI.Drawing
 			{
 				// The destination's own image is disposed unless it is the very instance being
 				// copied. The copy is then always a fresh clone, never a shared reference.
+				if (dest.cachedImage != null)
+				{
+					Singleton<ImageCache>.Instance.ReleaseImageRef (dest.cachedImage);
+					dest.cachedImage = null;
+				}
 				if (this.image == null || !ReferenceEquals (dest.image, this.image))
 					dest.DisposeImage ();
 				if (this.image != null)
