@@ -697,8 +697,8 @@ namespace Torvolio.CyGUI.Drawing
         /// </returns>
         public override int GetHashCode()
         {
-            // Per style this hashes the fields that Equals uses, except that Solid leaves out
-            // Width, which Equals compares with a tolerance. Filled includes Width.
+            // Per style this hashes the fields that Equals uses, except that Width is left out,
+            // because Equals compares it with a tolerance.
             switch (this.LineStyle)
             {
                 case LineStyle.Empty:
@@ -711,7 +711,6 @@ namespace Torvolio.CyGUI.Drawing
 
                 case LineStyle.Filled:
                     return this.LineStyle.GetHashCode() ^
-                                            this.Width.GetHashCode() ^
                                             this.PenStyle.GetHashCode() ^
                                             (this.FillProperties != null ? this.FillProperties.GetHashCode() : 0);
             }
@@ -1133,8 +1132,11 @@ namespace Torvolio.CyGUI.Drawing
                     Pen p;
                     if (brush != null)
                     {
-                        // The brush is created only for this pen and is not disposed here.
+                        // The brush is created only for this pen. The pen keeps its own copy,
+                        // so the brush is disposed here, unless it is the shared system brush.
                         p = new Pen(brush, penWidth);
+                        if (brush != Brushes.Transparent)
+                            brush.Dispose();
                     }
                     else
                     {
