@@ -402,7 +402,7 @@ public class LinePropertiesDialog : CyDialog
 
   private void btnNewLineType_Click(object? sender, EventArgs e)
   {
-    UserPenTypeDialog dialog = new(-1, false);
+    using UserPenTypeDialog dialog = new(-1, false);
     if (dialog.ShowDialog(this) != DialogResult.OK)
       return;
 
@@ -456,7 +456,7 @@ public class LinePropertiesDialog : CyDialog
     }
     if (foo < 0)
       return;
-    UserPenTypeDialog dialog = new(foo, false);
+    using UserPenTypeDialog dialog = new(foo, false);
     if (dialog.ShowDialog(this) != DialogResult.OK)
       return;
 
