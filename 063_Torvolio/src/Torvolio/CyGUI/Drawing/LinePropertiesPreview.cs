@@ -62,7 +62,7 @@ namespace Torvolio.CyGUI.Drawing
         {
             // Background
             using (LinearGradientBrush txtBrush = new LinearGradientBrush(
-                    e.ClipRectangle,
+                    ClientRectangle,
                     SystemColors.ControlLightLight,
                     SystemColors.Control,
                     System.Drawing.Drawing2D.LinearGradientMode.ForwardDiagonal))
@@ -75,9 +75,9 @@ namespace Torvolio.CyGUI.Drawing
             e.Graphics.PageScale = 1;
 
             // Calc page dimensions
-            var width = e.ClipRectangle.Width / e.Graphics.DpiX * 25.4F;
+            var width = ClientRectangle.Width / e.Graphics.DpiX * 25.4F;
             // Converts pixels to millimetres: 96 pixels at 96 dpi gives 96 / 96 * 25.4 = 25.4 mm.
-            var height = e.ClipRectangle.Height / e.Graphics.DpiY * 25.4F;
+            var height = ClientRectangle.Height / e.Graphics.DpiY * 25.4F;
 
             using (var pen = data == null ?
                 new Pen(Color.Black, 1) : ((LineProperties)data).CreatePen(e.Graphics))
@@ -102,6 +102,7 @@ namespace Torvolio.CyGUI.Drawing
             {
                 OnPropertiesChanged(new PropertiesPreviewEventArgs(data));
             }
+            linePropertiesDialog.Dispose();
             // Repaints even after Cancel so the sample always shows the current state of the data.
             Invalidate();
         }
