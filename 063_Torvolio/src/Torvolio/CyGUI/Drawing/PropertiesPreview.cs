@@ -125,9 +125,9 @@ public abstract class PropertiesPreview : System.Windows.Forms.Control
   /// <param name="e">A <see cref="PaintEventArgs"/> that contains the point data.</param>
   protected override void OnPaint(System.Windows.Forms.PaintEventArgs e)
   {
-    // The border is drawn around the clip rectangle, which may be only part of the control during
-    // a partial repaint.
-    System.Windows.Forms.ControlPaint.DrawBorder3D(e.Graphics, e.ClipRectangle, borderStyle);
+    // The border is drawn around the whole client area, even during a partial repaint.
+    System.Windows.Forms.ControlPaint.DrawBorder3D(e.Graphics, ClientRectangle, borderStyle);
+    base.OnPaint(e);
   }
   #endregion
 }
