@@ -90,12 +90,14 @@ namespace Torvolio.CyGUI.Drawing
         private void OnClick(object sender, EventArgs e)
         {
             AutoSize = true;
-            FillPropertiesDialog fillPropertiesDialog = new FillPropertiesDialog();
-            // On OK the edited data object itself is reported, so listeners receive the same
-            // reference that was changed.
-            if (fillPropertiesDialog.ShowDialog(this, data) == DialogResult.OK)
+            using (FillPropertiesDialog fillPropertiesDialog = new FillPropertiesDialog())
             {
-                OnPropertiesChanged(new PropertiesPreviewEventArgs(data));
+                // On OK the edited data object itself is reported, so listeners receive the same
+                // reference that was changed.
+                if (fillPropertiesDialog.ShowDialog(this, data) == DialogResult.OK)
+                {
+                    OnPropertiesChanged(new PropertiesPreviewEventArgs(data));
+                }
             }
             // Repaints after every click, including Cancel, so the preview matches the current
             // fill data.
