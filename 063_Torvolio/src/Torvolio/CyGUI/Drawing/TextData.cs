@@ -459,11 +459,10 @@ namespace Torvolio.CyGUI.Drawing
 		/// <returns>A hash code.</returns>
 		public override int GetHashCode()
 		{
-			// This must follow the same rule as Equals and hash only the height of the active
-			// mode. Hashing both heights would give equal objects different codes. The family name
-			// is hashed with case sensitivity while Equals ignores case, so "arial" and "Arial"
-			// compare equal but can hash differently.
-			return _familyName.GetHashCode() ^ _color.GetHashCode() ^ _style.GetHashCode() ^ (_scaled ? _worldHeight.GetHashCode() : _height.GetHashCode()) ^
+			// This must follow the same rule as Equals. Heights are compared with a tolerance, so
+			// they are left out of the hash. The family name is hashed without regard to case,
+			// as Equals compares it.
+			return StringComparer.CurrentCultureIgnoreCase.GetHashCode(_familyName) ^ _color.GetHashCode() ^ _style.GetHashCode() ^ _scaled.GetHashCode() ^
 			       _hAlign.GetHashCode() ^ _vAlign.GetHashCode();
 		}
 
