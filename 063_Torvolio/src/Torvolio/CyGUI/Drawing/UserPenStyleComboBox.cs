@@ -79,7 +79,7 @@ namespace Torvolio.CyGUI.Drawing
             itemsHeight = this.ItemHeight * this.Items.Count;
             // Uses the full item height when it fits and the remaining room otherwise. The
             // remaining room can be zero or negative when the control sits near the bottom edge.
-            this.DropDownHeight = itemsHeight < restricted ? itemsHeight : restricted;
+            this.DropDownHeight = Math.Max(1, itemsHeight < restricted ? itemsHeight : restricted);
         }      
         public int DefaultPenStylesCount
         {
