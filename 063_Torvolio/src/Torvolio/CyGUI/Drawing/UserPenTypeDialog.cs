@@ -325,12 +325,12 @@ namespace Torvolio.CyGUI.Drawing
         {
             if (listViewSegments.CheckedItems.Count == 0) return;
             ListViewItem item = listViewSegments.CheckedItems[0];
-            if (_lineData.FixedLength)
+            if (chkFixedSementLength.Checked)
             {
                 // The fixed-length values are read from Name, which holds mm, and converted back
                 // to stored units by dividing by 1000.
-                Int32.TryParse(item.SubItems[1].Name, out int dis);           
-                Int32.TryParse(item.SubItems[2].Name, out int bnd);
+                double.TryParse(item.SubItems[1].Name, out double dis);           
+                double.TryParse(item.SubItems[2].Name, out double bnd);
                 SegmentDistanceDialog dlg = new SegmentDistanceDialog();
                 dlg.Length = dis / 1000.0;
                 dlg.Distance = bnd / 1000.0;
@@ -371,15 +371,15 @@ namespace Torvolio.CyGUI.Drawing
             {
                 listViewSegments.Items.Remove(listViewSegments.CheckedItems[0]);
             }
-            if (_lineData.FixedLength)
+            if (chkFixedSementLength.Checked)
             {             
                 double[] newArray = _lineData.UserFixedLinePattern;
                 Array.Resize(ref newArray, listViewSegments.Items.Count * 2);
                 int listPosition = 0;
                 foreach (ListViewItem item in listViewSegments.Items)
                 {                  
-                    newArray[listPosition++] = int.Parse(item.SubItems[1].Name) / 1000.0;
-                    newArray[listPosition++] = int.Parse(item.SubItems[2].Name) / 1000.0;                 
+                    newArray[listPosition++] = double.Parse(item.SubItems[1].Name) / 1000.0;
+                    newArray[listPosition++] = double.Parse(item.SubItems[2].Name) / 1000.0;                 
                 }
                 _lineData.UserFixedLinePattern = newArray;
                 DrawFixedLength();
