@@ -27,9 +27,9 @@ namespace Torvolio.CyGUI.Sketches
 			sketchedControl = control;
 			labelText = text;
 			labelPosition = new Vector2(position);
-			// The font is copied from the control's family and size only, so style is not carried
-			// over; this class owns and disposes the copy.
-			labelFont = new Font(control.Font.FontFamily, control.Font.Size);
+			// The font is copied from the control, style included; this class owns and disposes the
+			// copy.
+			labelFont = (Font)control.Font.Clone();
 		}
 
 		public SketchControl(ISketchDynamic parentSketch, Control control, string text, Point position)
