@@ -33,10 +33,12 @@ namespace Torvolio.CyGUI.Sketches
         #region Constructor
         /// <summary>
         /// This constructor also runs the base constructor, which already wires the same mouse
-        /// handlers, so each event fires the handlers twice.
+        /// handlers, so they are detached before being wired again.
         /// </summary>
         public SketchDetails()
         {
+            this.MouseMove -= new MouseEventHandler(Sketch_MouseMove);
+            this.MouseDown -= new MouseEventHandler(Sketch_MouseDown);
             this.MouseMove += new MouseEventHandler(Sketch_MouseMove);
             this.MouseDown += new MouseEventHandler(Sketch_MouseDown);
             this.BackColor = Color.White;
