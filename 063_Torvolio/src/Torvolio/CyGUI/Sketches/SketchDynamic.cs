@@ -80,6 +80,9 @@ namespace Torvolio.CyGUI.Sketches
                     if (components != null)
                         components.Dispose();
 
+                    if (sketchBuffer != null)
+                        sketchBuffer.Dispose();
+
                     // Only the elements are disposed; controls belong to their own forms and are
                     // left alone.
                     foreach (SketchItem item in sketchItemList)
@@ -138,11 +141,10 @@ namespace Torvolio.CyGUI.Sketches
         /// <returns> true, if item exists </returns>
         public bool RemovePrimitive(int index)
         {
-            // An item without an element is reported as removed, yet it stays in the list.
+            // Any existing item is removed, whether or not it has an element.
             if (index >= 0 && index < sketchItemList.Count)
             {
-                if (sketchItemList[index].Element != null)
-                    sketchItemList.Remove(sketchItemList[index]);
+                sketchItemList.Remove(sketchItemList[index]);
 
                 Invalidate();
                 return true;
@@ -213,8 +215,8 @@ namespace Torvolio.CyGUI.Sketches
             Vector2 max = new Vector2(-1e+99, -1e+99);
             foreach (SketchItem si in this.ItemList)
             {
-                // Every item must have an element, otherwise this throws.
-                BBox2 bbox = si.Element.GetBox();
+                // Items without an element have no box and are skipped.
+                BBox2 bbox = si.Element != null ? si.Element.GetBox() : null;
                 if (bbox != null)
                 {
                     min.x = Math.Min(min.x, bbox.min.x);
@@ -245,7 +247,7 @@ namespace Torvolio.CyGUI.Sketches
             Vector2 max = new Vector2(-1e+99, -1e+99);
             foreach (SketchItem si in this.ItemList)
             {
-                BBox2 bbox = si.Element.GetBox();
+                BBox2 bbox = si.Element != null ? si.Element.GetBox() : null;
                 if (bbox != null)
                 {
                     min.x = Math.Min(min.x, bbox.min.x);
@@ -285,7 +287,7 @@ namespace Torvolio.CyGUI.Sketches
             Vector2 position = new Vector2(x, y);
 
             foreach (SketchItem skI in sketchItemList)
-                if (skI.Element.SelectPoly != null)
+                if (skI.Element != null && skI.Element.SelectPoly != null)
                     if (skI.Element.SelectPoly.PointCount > 0)
                         if (skI.Element.SelectPoly.IsPointInside(position, true, true))
                         {
@@ -323,15 +325,16 @@ namespace Torvolio.CyGUI.Sketches
 
             initPending = false;
 
-            // A placeholder base polygon; Recalc replaces it once a world size or origin is set.
+            // A placeholder base polygon; Recalc then replaces it with the configured world extent.
             Vector2List coordinates = new Vector2List(4);
             coordinates.Add(new Vector2(0, 0));
             coordinates.Add(new Vector2(0, 1));
             coordinates.Add(new Vector2(1, 1));
-            coordinates.Add(new Vector2(0, 1));
+            coordinates.Add(new Vector2(1, 0));
             Poly2 poly = new Poly2(coordinates);
 
             BaseSketch = new SketchPolygon(this, poly);
+            Recalc();
             base.InitLayout();
         }
         #region Protected methods
@@ -363,8 +366,8 @@ namespace Torvolio.CyGUI.Sketches
             sketchItemList.Add(item);
 
             Invalidate();
-            // Returns the list capacity, not the new item's index.
-            return sketchItemList.Capacity;
+            // Returns the new item's index.
+            return sketchItemList.Count - 1;
         }
         /// <summary>
         ///  Buffers the whole sketch
@@ -434,6 +437,7 @@ namespace Torvolio.CyGUI.Sketches
                         item.Size = new Vector2(size.Width, size.Height);
                     }
             }
+            g.Dispose();
         }
         private void Recalc()
         {
