@@ -22,7 +22,7 @@ namespace Torvolio.CyGUI.Sketches
         private string itemText;
         private Color itemColor = Color.Transparent;
         /// <summary>
-        /// Default font; the control constructors replace it without disposing it.
+        /// Default font; the control and copy constructors dispose it before replacing it.
         /// </summary>
         private Font itemFont     = new Font(Torvolio.CyGUI.ResourceHelper.GetString("strSketchItemFontDefault"),10,FontStyle.Bold);
         
@@ -31,8 +31,9 @@ namespace Torvolio.CyGUI.Sketches
             itemControl = control;
             itemPosition = position;
             itemText = text;
-            // Shares the control's font object, so setting Font later disposes the control's own
-            // font.
+            // Shares the control's font object; setting Font later leaves the control's own font
+            // undisposed.
+            itemFont.Dispose();
             itemFont = control.Font;
         }
         public SketchItem(Control control, Vector2 position, string text, float fontSize) : this(control, position, text)
@@ -75,6 +76,7 @@ namespace Torvolio.CyGUI.Sketches
             itemPosition = (Vector2)sourceItem.Position.Clone();
             itemSize = (Vector2)sourceItem.Size.Clone();
             itemText = sourceItem.Text;
+            itemFont.Dispose();
             itemFont = (Font)sourceItem.Font.Clone();
             itemColor = sourceItem.Color;
 		}
@@ -118,9 +120,9 @@ namespace Torvolio.CyGUI.Sketches
         { 
             set 
             { 
-                // The old font is disposed when a new one is set, including a font shared with a
-                // control.
-                if (itemFont != null) 
+                // The old font is disposed when a new one is set, unless it is the font shared
+                // with the control.
+                if (itemFont != null && (itemControl == null || itemFont != itemControl.Font)) 
                     itemFont.Dispose(); 
                 itemFont = value; 
             }
@@ -151,9 +153,8 @@ namespace Torvolio.CyGUI.Sketches
             }
             set
             {
-                // Only a value equal to the control's current text is taken; anything else is
-                // dropped, and a null control throws.
-                if (value == itemControl.Text)
+                // Only a value differing from the current text is taken.
+                if (value != itemText)
                     itemText = value;
             }
         }
