@@ -573,8 +573,12 @@ public class SketchItemList : ISketchItemList, ISketchItemCollection, IList, ICo
 
 	public SketchItemList Copy()
 	{
-		// Returns a new empty list that only has matching capacity, not the items.
-		return new SketchItemList(data.Count);
+		// Returns a new list holding the same items and uniqueness flag.
+		SketchItemList sketchItemList = new SketchItemList(data.Count);
+		Array.Copy(data.Items, 0, sketchItemList.data.Items, 0, data.Count);
+		sketchItemList.data.Count = data.Count;
+		sketchItemList.data.IsUnique = data.IsUnique;
+		return sketchItemList;
 	}
 
 	public void CopyTo(SketchItem[] array)
