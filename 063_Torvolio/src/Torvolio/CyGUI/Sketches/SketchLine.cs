@@ -66,13 +66,18 @@ public class SketchLine : SketchPrimitive
 		array[0] = trans.ViewManCtoDC(line.p1);
 		array[1] = trans.ViewManCtoDC(line.p2);
 		g.DrawLine(pen, array[0], array[1]);
-		// Rebuilds the hit area as a band 3 pixels above and below the drawn segment. It is
+		// Rebuilds the hit area as a band 3 pixels either side of the drawn segment. It is
 		// refreshed on every draw, so it follows the current view transform.
 		selectPoly.Points.Clear();
-		selectPoly.Points.Add(new Vector2(array[0].X, array[0].Y + 3));
-		selectPoly.Points.Add(new Vector2(array[1].X, array[1].Y + 3));
-		selectPoly.Points.Add(new Vector2(array[1].X, array[1].Y - 3));
-		selectPoly.Points.Add(new Vector2(array[0].X, array[0].Y - 3));
+		double dx = array[1].X - array[0].X;
+		double dy = array[1].Y - array[0].Y;
+		double len = Math.Sqrt(dx * dx + dy * dy);
+		double ox = len > 0 ? -dy / len * 3 : 0;
+		double oy = len > 0 ? dx / len * 3 : 3;
+		selectPoly.Points.Add(new Vector2(array[0].X + ox, array[0].Y + oy));
+		selectPoly.Points.Add(new Vector2(array[1].X + ox, array[1].Y + oy));
+		selectPoly.Points.Add(new Vector2(array[1].X - ox, array[1].Y - oy));
+		selectPoly.Points.Add(new Vector2(array[0].X - ox, array[0].Y - oy));
 		pen.Dispose();
 	}
 }
