@@ -131,6 +131,8 @@ public class SketchMeasureAngle : SketchMeasureLength
 			g.DrawArc(pen, num2, num3, num * 2, num * 2, 0 - (int)angle - 10 * num4, (int)angle + 15 * num4);
 		}
 		g.Transform = transform;
+		transform.Dispose();
+		matrix.Dispose();
 		// The label shows the absolute value in degrees, but in radians it keeps the sign.
 		double num5 = Util.Abs(Util.Round(angle, angleUnit.PresentationDescription.DecimalPlaces));
 		string text;
@@ -212,5 +214,6 @@ public class SketchMeasureAngle : SketchMeasureLength
 		sketchMeasureAngle.angle = angle;
 		sketchMeasureAngle.rotation = rotation;
 		sketchMeasureAngle.lineLength = lineLength;
+		sketchMeasureAngle.offset = (Vector2)offset.Clone();
 	}
 }
