@@ -104,7 +104,7 @@ namespace Torvolio.CyGUI.Sketches
         public override object Clone()
         {
             // The pixel distance is passed through the int constructor, so it is not rescaled
-            // again; but a Left direction would be lost here, because the stored distance is
+            // again; the direction is taken over by CopyValues, because the stored distance is
             // already non-negative.
             SketchMeasureLength clone = new SketchMeasureLength(this.parent, this.line, this.distance);
             CopyValues(clone);
@@ -305,7 +305,7 @@ namespace Torvolio.CyGUI.Sketches
             // * rotated 
             // * moved back to position that is
             // the mark-measurement is always in a correct position rotate.
-            Matrix state = g.Transform.Clone();
+            Matrix state = g.Transform;
 
             Matrix mx = new Matrix();
 
@@ -379,6 +379,7 @@ namespace Torvolio.CyGUI.Sketches
 
                 // The text gets its own rotation about its already rotated anchor, using fontAngle
                 // so it always reads left to right.
+                mx.Dispose();
                 mx = new Matrix();
                 mx.Translate(-dpx, -dpy, MatrixOrder.Append);
                 mx.Rotate((float)fontAngle, MatrixOrder.Append);
@@ -398,6 +399,8 @@ namespace Torvolio.CyGUI.Sketches
             // The original transform must be restored before returning, or every later item would
             // be drawn rotated.
             g.Transform = state;
+            state.Dispose();
+            mx.Dispose();
 
             // The scaled font is created on each draw and belongs to this call only; the member
             // font is left alone.
@@ -419,8 +422,8 @@ namespace Torvolio.CyGUI.Sketches
 
         #region File IO
         /// <summary>
-        /// Copies only the settings the constructor does not take; font, brush, direction, text
-        /// flags and label flag are not copied.
+        /// Copies the settings the constructor does not take, including font, brush, direction,
+        /// text flags and label flag.
         /// </summary>
         protected override void CopyValues(SketchPrimitive clone)
         {
@@ -435,6 +438,12 @@ namespace Torvolio.CyGUI.Sketches
             c.m_borderLength = m_borderLength;
             c.resizeText = resizeText;
             c.adjustDistance = adjustDistance;
+            c.direction = direction;
+            c.drawText = drawText;
+            c.m_drawLabel = m_drawLabel;
+            c.brush = brush;
+            c.font.Dispose();
+            c.font = (Font)font.Clone();
         }
 
         #endregion
