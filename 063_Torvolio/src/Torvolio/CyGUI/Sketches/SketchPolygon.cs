@@ -245,6 +245,8 @@ namespace Torvolio.CyGUI.Sketches
                 }
 
                 g.Restore(gs);
+                clipRegion.Dispose();
+                rotation.Dispose();
             }
             else if (brush != null)
             {
