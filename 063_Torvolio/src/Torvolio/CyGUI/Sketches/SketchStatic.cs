@@ -52,10 +52,13 @@ namespace Torvolio.CyGUI.Sketches
 			{
 				// Edges are inclusive, and the first matching item in list order wins when labels
 				// overlap.
-				if( x >= item.Position.x
-					&& x <= item.Position.x + item.Size.x
-					&& y >= item.Position.y
-					&& y <= item.Position.y + item.Size.y )
+				bool centred = item.Text.IndexOf( "#ELLIPSE#" ) >= 0;
+				double left = item.Position.x - ( centred ? (int)item.Size.x / 2 : 0 );
+				double top = item.Position.y - ( centred ? (int)item.Size.y / 2 : 0 );
+				if( x >= left
+					&& x <= left + item.Size.x
+					&& y >= top
+					&& y <= top + item.Size.y )
 				{
 					return item;
 				}
@@ -203,10 +206,12 @@ namespace Torvolio.CyGUI.Sketches
 					ellipse.Width = (int)item.Size.x;
 					ellipse.Height = (int)item.Size.y;
 
-					Pen pen = new Pen( item.Color );
-
-					e.Graphics.FillEllipse( new SolidBrush( Color.White ), ellipse );
-					e.Graphics.DrawEllipse( pen, ellipse );
+					using( Pen pen = new Pen( item.Color ) )
+					using( SolidBrush fillBrush = new SolidBrush( Color.White ) )
+					{
+						e.Graphics.FillEllipse( fillBrush, ellipse );
+						e.Graphics.DrawEllipse( pen, ellipse );
+					}
 				}
 				else
 				{
@@ -224,14 +229,16 @@ namespace Torvolio.CyGUI.Sketches
 					if( item.Color != Color.Transparent )
 					{
 						// Text is written in control color
-						SolidBrush colorBrush = new SolidBrush( item.Color );
-						e.Graphics.DrawString(
-							item.Text,
-							item.Font,
-							colorBrush,
-							x,
-							y
-							);
+						using( SolidBrush colorBrush = new SolidBrush( item.Color ) )
+						{
+							e.Graphics.DrawString(
+								item.Text,
+								item.Font,
+								colorBrush,
+								x,
+								y
+								);
+						}
 					}
 					else
 					{
