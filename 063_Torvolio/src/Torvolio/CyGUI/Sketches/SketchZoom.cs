@@ -66,13 +66,13 @@ namespace Torvolio.CyGUI.Sketches
 		/// </summary>
 		public override object Clone()
 		{
-			// The int constructor subtracts radius from x and y again, so the clone sits one
-			// radius up and left of the original.
+			// The int constructor subtracts radius from x and y, so it is added back here to
+			// keep the clone at the original's position.
 			SketchZoom clone =
 				new SketchZoom(
 					this.parent,
-					this.x,
-                    this.y,
+					this.x + this.radius,
+                    this.y + this.radius,
 					this.radius
 				);
 			CopyValues( clone );
@@ -185,11 +185,11 @@ namespace Torvolio.CyGUI.Sketches
 			{
 				for (int j = 0; j < radius; j++)
 				{
-					// Pixels outside the source, and those on row or column zero, are left as
+					// Pixels outside the source are left as
 					// Color.Empty.
 					if ((sourceBitmap.Size.Width > i + x)
 						&& (sourceBitmap.Size.Height > j + y)
-						&& (j + y > 0) && (i + x > 0))
+						&& (j + y >= 0) && (i + x >= 0))
 					{
 						bitmap.SetPixel(i, j,
 							sourceBitmap.GetPixel(i + x, j + y));
