@@ -47,12 +47,18 @@ namespace Torvolio.WelneRel.Controls
             {
                 if (!disposed)
                 {
-                    // The font is released only on an explicit dispose; the flag keeps a second
-                    // call from touching it again.
+                    // The font, tooltip and string format are released only on an explicit dispose;
+                    // the flag keeps a second call from touching them again.
                     if (disposing && courierNew != null)
                     {
                         this.courierNew.Dispose();
                         this.courierNew = null;
+                    }
+
+                    if (disposing)
+                    {
+                        this.toolTip.Dispose();
+                        this.stringFormat.Dispose();
                     }
 
                     this.disposed = true;
