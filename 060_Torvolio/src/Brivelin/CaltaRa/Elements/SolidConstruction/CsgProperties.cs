@@ -465,8 +465,10 @@ public bool ReadDefaults(CyDialogDefaultsEventArgs eventArgs)
         this.elementSubtraction = category.GetValue<bool>("ElementSubtraction", true);
         // A missing key yields 0, which is cast to ObjectScopeType without a range check.
         this.elementScope = (ObjectScopeType)category.GetValue<int>("ElementScope", 0);
+        this.elementFoils.Tag = this.elementScope;
         this.objectSubtraction = category.GetValue<bool>("ObjectSubtraction", true);
         this.objectScope = (ObjectScopeType)category.GetValue<int>("ObjectScope", 0);
+        this.objectFoils.Tag = this.objectScope;
     }
     // The materials are filled in a fixed order: the stored user material for this type and
     // subtype first, then the built-in default if none exists. Existing materials are never
@@ -719,6 +721,8 @@ public BaseObjectCollList ElementFoils
     set
     {
         // The list is always cleared first, so setting null empties the foils.
+        if (ReferenceEquals(value, this.elementFoils))
+            value = (BaseObjectCollList)this.elementFoils.Clone();
         this.elementFoils.Clear();
         if (value != null)
         {
@@ -782,6 +786,8 @@ public BaseObjectCollList ObjectFoils
     get { return this.objectFoils; }
     set
     {
+        if (ReferenceEquals(value, this.objectFoils))
+            value = (BaseObjectCollList)this.objectFoils.Clone();
         this.objectFoils.Clear();
         if (value != null)
         {
