@@ -172,6 +172,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                             wall = null;
                             return Result.InProgress;
                         }
+                        startAtP1 = false;
                         wallStartPoint = new Vector3(wall.CenterLine.p1);
                         wallPoint2 = perpPoint;
                         wallDirection = new Vector2(wall.Direction);
