@@ -187,6 +187,11 @@ namespace Brivelin.CyAEC.Elements.Wall.FacadeGrid
 					// grid.
 					gridElem.Contours.Add(new Poly3Ex(contour));
 				}
+
+				foreach (WallSideData wallSideData in facadeItems)
+				{
+					((FacadeWall)wallSideData.Wall).GridGuid = gridElem.ObjectGuid;
+				}
 			}
 
 			InsertToDocument(gridElem, facadeWall, doc);
@@ -213,9 +218,7 @@ namespace Brivelin.CyAEC.Elements.Wall.FacadeGrid
 			//get all intersected walls, move it to its height (which is usually its height) if it is outside
 			foreach (IntersectionWall ie in facadeWall.intersectedWalls)
 			{
-				// This lookup uses the active document while the checks below use doc; both should
-				// be the same document.
-				Line2 ieWallCenterLine = outsideAndBottomWallBBoxLine(Application.ActiveDocument.FindBaseObjectByGuid(ie.WallGuid) as BaseWall, facadeProps.ElementDepth);
+				Line2 ieWallCenterLine = outsideAndBottomWallBBoxLine(doc.FindBaseObjectByGuid(ie.WallGuid) as BaseWall, facadeProps.ElementDepth);
 				double divish = getEndPointDifference(wallCenterLine, ieWallCenterLine);
 
 				if (ie.Location == IntersectionLocation.Beginning)
@@ -224,7 +227,7 @@ namespace Brivelin.CyAEC.Elements.Wall.FacadeGrid
 					// Walls parallel or antiparallel to the facade form no corner, so their ends
 					// are not moved.
 					if (!(intersectingWall.Direction.NearEqual(facadeWall.Direction) ||
-						Math.Abs(intersectingWall.Direction.Angle - Math.PI - facadeWall.Direction.Angle) <= 1e-05))
+						Math.Abs(Math.Abs(intersectingWall.Direction.Angle - facadeWall.Direction.Angle) - Math.PI) <= 1e-05))
 					{
 						foreach (var poly in contours)
 						{
@@ -247,7 +250,7 @@ namespace Brivelin.CyAEC.Elements.Wall.FacadeGrid
 					BaseWall intersectingWall = (BaseWall)doc.FindBaseObjectByGuid(ie.WallGuid);
 
 					if (!(intersectingWall.Direction.NearEqual(facadeWall.Direction) ||
-						Math.Abs(intersectingWall.Direction.Angle - Math.PI - facadeWall.Direction.Angle) <= 1e-05))
+						Math.Abs(Math.Abs(intersectingWall.Direction.Angle - facadeWall.Direction.Angle) - Math.PI) <= 1e-05))
 					{
 						foreach (var poly in contours)
 						{
