@@ -27,8 +27,8 @@ namespace Brivelin.CyAEC.Elements.Wall.FacadeGrid
     public class FacadeWallRowElementProperties : BaseGridRowElementProperties
     {
         /// <summary>
-        /// Texture transform for the profile. It is serialized, but the copy constructor replaces
-        /// it with a new identity transform and Copy does not carry it over.
+        /// Texture transform for the profile. It is serialized and deep-copied by the copy
+        /// constructor, but Copy does not carry it over.
         /// </summary>
         private Transform3D texTransformProfile;
 
@@ -40,7 +40,7 @@ namespace Brivelin.CyAEC.Elements.Wall.FacadeGrid
             base(source)
         {
             // Created before Copy so the destination never holds a null transform.
-            this.texTransformProfile = new Transform3D();
+            this.texTransformProfile = source.texTransformProfile != null ? new Transform3D(source.texTransformProfile) : new Transform3D();
             source.Copy(this);
         }
 
