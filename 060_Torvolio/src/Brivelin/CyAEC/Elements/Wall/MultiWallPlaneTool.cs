@@ -91,6 +91,7 @@ namespace Brivelin.CyAEC.Elements.Wall
                             // Refills selectedWalls with every wall sharing this plane, seeded
                             // from the snapped wall.
                             FacadeManager.GetWallsInPlane(selectedWalls, document, plane, typeof(BaseWall), false, sideWall);
+                            restore = false;
                             break;
                         }
                     }
