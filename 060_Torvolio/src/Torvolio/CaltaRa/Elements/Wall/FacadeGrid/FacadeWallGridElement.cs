@@ -343,7 +343,7 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
         {
             get
             {
-                return objectProps.Cast<FacadeWallGridProperties>().Where(prop => prop != null).Cast<BaseSurfaceProperties>().First();
+                return objectProps.OfType<FacadeWallGridProperties>().Where(prop => prop != null).Cast<BaseSurfaceProperties>().First();
             }
         }
 
