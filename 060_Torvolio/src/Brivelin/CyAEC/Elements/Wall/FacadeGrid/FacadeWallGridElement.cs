@@ -67,7 +67,7 @@ namespace Brivelin.CyAEC.Elements.Wall.FacadeGrid
             {
                 // Yields the first facade properties object typed as the surface base; null
                 // entries are skipped, and an empty match throws.
-                return (from FacadeWallGridProperties props in objectProps where props != null select props).Cast<BaseSurfaceProperties>().First();
+                return (from props in objectProps.OfType<FacadeWallGridProperties>() where props != null select props).Cast<BaseSurfaceProperties>().First();
             }
         }
 
