@@ -624,7 +624,7 @@ namespace Brivelin.CaltaRa.Elements.Wall
 					WallSegment otherSegment = WallIntersector.F(otherWall, 2, true);
 					WallIntersector.F(wallSegment, otherSegment, wallSegment.p2);
 					WallSegment wallSegment2 = WallIntersector.F(wall, 3, true);
-					WallSegment otherSegment2 = WallIntersector.F(otherWall, 0, true);
+					WallSegment otherSegment2 = WallIntersector.F(otherWall, 0, false);
 					WallIntersector.F(otherSegment2, wallSegment2, otherSegment2.p2);
 					return true;
 				}
