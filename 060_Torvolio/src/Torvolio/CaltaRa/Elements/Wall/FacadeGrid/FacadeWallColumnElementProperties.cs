@@ -23,8 +23,8 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
         public FacadeWallColumnElementProperties(FacadeWallColumnElementProperties source)
             : base(source)
         {
-            // The transform is created new here, not copied from the source.
-            texTransformProfile = new Transform3D();
+            // The source's transform is deep-copied here, not shared.
+            texTransformProfile = source.texTransformProfile != null ? new Transform3D(source.texTransformProfile) : new Transform3D();
             source.CopyValuesToFacadeWallColumnElementProperties(this);
         }
 
