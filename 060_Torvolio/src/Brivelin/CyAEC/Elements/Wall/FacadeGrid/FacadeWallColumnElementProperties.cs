@@ -30,7 +30,7 @@ namespace Brivelin.CyAEC.Elements.Wall.FacadeGrid
 
         public FacadeWallColumnElementProperties(FacadeWallColumnElementProperties source) : base(source)
 		{
-			textureTransformProfile = new Transform3D();
+			textureTransformProfile = source.textureTransformProfile != null ? new Transform3D(source.textureTransformProfile) : new Transform3D();
 			source.CopyOwnValuesTo(this);
 		}
 
