@@ -217,6 +217,36 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>Outer walls drawn "point by point" (0,0), (6,0), (6,4.5) meet at a corner. Deleting either of them
+        /// leaves the other closed at the corner: it gets back its own end face there, one segment across its thickness
+        /// (its end face was left empty).</summary>
+        [Fact]
+        public void ADeletedCornerWallLeavesTheOtherWallClosedAtTheCorner()
+        {
+            ProgramWindow.Run(window =>
+            {
+                foreach (bool deleteFirst in new[] { true, false })
+                {
+                    View2D view = NewDocument(window);
+                    ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                    ProgramWindow.Point(0, 0);
+                    ProgramWindow.Point(6, 0);
+                    ProgramWindow.Point(6, 4.5);
+                    ProgramWindow.Key(view, Keys.Escape);
+                    BaseWall first = Inserted<BaseWall>(view).Single(w => w.CenterLine.p2.y == 0);
+                    BaseWall second = Inserted<BaseWall>(view).Single(w => w != first);
+                    BaseWall kept = deleteFirst ? second : first;
+                    CyApp.ActiveDocument.SelectObject(deleteFirst ? first : second, true);
+                    view.Focus();
+                    window.InvokeToolClickEvent("Delete");
+                    Assert.Same(kept, Assert.Single(Inserted<BaseWall>(view)));
+                    // the corner is the second wall's beginning (end face 3) and the first wall's end (end face 1)
+                    var face = Assert.Single(kept.WallSides[deleteFirst ? 3 : 1].Segments.Cast<Torvolio.CaltaRa.Elements.Wall.WallSegment>());
+                    Assert.Equal(kept.Thickness, face.Length, 6);
+                }
+            });
+        }
+
         /// <summary>A door placed "free" by a click on a wall cuts its hole through the wall, where it stands. Its dialog
         /// (Edit/Properties) lists its Top view and Section pages, the top view page's labels read Line properties and Fill
         /// properties (they read "Door rep top view", "Door rep section", "Top view line props" and "Top view fill props"), its
