@@ -187,6 +187,7 @@ namespace Brivelin.CyAEC.Materials
             // The tree is rebuilt from scratch on every read, so reading twice does not duplicate
             // categories. The user categories must go in first (see below).
             rootCategory.Children.Clear();
+            rootCategory.Materials.Clear();
             if (configUser != null)
             {
                 // Add the user material to the root of the tree
