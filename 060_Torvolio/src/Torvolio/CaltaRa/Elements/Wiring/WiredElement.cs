@@ -39,8 +39,17 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 		protected WiredElement(WiredElement source) : base(source)
 		{
 			m_wires = new List<BaseWire>(source.m_wires.Count);
-			// Shallow copy: the copy shares the same wire objects as the source.
-			m_wires.AddRange(source.m_wires);
+			// The copy starts without wires of its own; they are created when it is linked.
+		}
+
+		/// <summary>
+		/// The undo copy keeps the source's wires, so the element restored by undo owns them again.
+		/// </summary>
+		public override object CloneUndo()
+		{
+			WiredElement clone = (WiredElement)base.CloneUndo();
+			clone.m_wires.AddRange(m_wires);
+			return clone;
 		}
 
 		/// <summary>
