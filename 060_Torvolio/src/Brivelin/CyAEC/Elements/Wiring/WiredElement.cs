@@ -80,11 +80,20 @@ namespace Brivelin.CyAEC.Elements.Wiring
 		protected WiredElement( WiredElement source )
 			: base( source )
 		{
-			// The copy shares the source's wire objects rather than cloning them. Its
+			// The copy starts without wires of its own; they are created when it is linked. Its
 			// wired-element list starts empty.
 			objectWires = new List<BaseWire>( source.objectWires.Count );
-			objectWires.AddRange( source.objectWires );
 		} // constructor
+
+		/// <summary>
+		/// The undo copy keeps the source's wires, so the element restored by undo owns them again.
+		/// </summary>
+		public override object CloneUndo()
+		{
+			WiredElement clone = ( WiredElement )base.CloneUndo();
+			clone.objectWires.AddRange( objectWires );
+			return clone;
+		}
 
 		/// <summary>
 		/// Initializes a new instance of the <c>WiredElement</c> object.
