@@ -263,7 +263,7 @@ namespace Brivelin.CyAEC.Elements.Wiring
 							{
 								if (clip.ClipLine(edge))
 								{
-									poly2.LastPoint.CopyValuesFrom(edge.p2);
+									poly2.LastPoint.CopyValuesFrom(edge.p1);
 								}
 							}
 						}
