@@ -1,4 +1,5 @@
 using System;
+using System.Linq;
 using System.Reflection;
 using System.Runtime.Serialization;
 using Torvolio.CaltaRa.Model;
@@ -38,6 +39,24 @@ namespace Torvolio.CaltaRa.Tests
                 Assert.Equal(5.3, top.GetLowestLevel(), 9);
                 Assert.Same(middle, building.GetAdjacentStory(top, false));
                 Assert.Equal(8.1, building.GetHeight(), 9);
+            });
+        }
+
+        /// <summary>A new story added above with no layer chosen to take over (all cleared in the new-story dialog)
+        /// still becomes one of the building's stories.</summary>
+        [Fact]
+        public void ANewStoryWithoutLayersToTakeOverIsOneOfTheBuildingsStories()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BStory ground = Model.NewDocument(window);
+                BBuilding building = ground.Building;
+                var transfer = new StoryTransferProperties(ground);
+                transfer.FoilTransferGuids.Clear();
+                Assert.True(building.AddStory(transfer));
+                Assert.Equal(2, building.Stories.Count);
+                Assert.Contains(building.CurrentStory, building.Stories.Cast<BStory>());
+                Assert.Same(building.CurrentStory, building.GetAdjacentStory(ground, true));
             });
         }
 
