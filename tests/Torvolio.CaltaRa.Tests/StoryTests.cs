@@ -60,6 +60,19 @@ namespace Torvolio.CaltaRa.Tests
             });
         }
 
+        /// <summary>An environment without a terrain, as a new one is, can be copied for undo.</summary>
+        [Fact]
+        public void AnEnvironmentWithoutTerrainIsCopiedForUndo()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BStory ground = Model.NewDocument(window);
+                var environment = new BEnvironment(ground.Document);
+                var copy = (BEnvironment)environment.CloneUndo();
+                Assert.Null(copy.Terrain);
+            });
+        }
+
         /// <summary>Levels at a plan position with no room or ceiling there.</summary>
         [Theory]
         [InlineData(StoryLevelType.UnfinishedFloor, false, 0.0)]
