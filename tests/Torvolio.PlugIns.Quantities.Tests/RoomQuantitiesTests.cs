@@ -55,6 +55,20 @@ namespace Torvolio.PlugIns.Quantities.Tests
             });
         }
 
+        /// <summary>A closed 5 m x 4 m room drawn with the wall tool: its copy for undo (and its plain copy) keeps the room's
+        /// number, so an undo does not bring the room back as number 0.</summary>
+        [Fact]
+        public void ARoomsCopyKeepsItsNumber()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BRoom room = DrawRoom(window, new Vector2(0, 0), new Vector2(5, 0), new Vector2(5, 4), new Vector2(0, 4));
+                Assert.NotEqual(0, room.Number);
+                Assert.Equal(room.Number, ((BRoom)room.CloneUndo()).Number);
+                Assert.Equal(room.Number, ((BRoom)room.Clone()).Number);
+            });
+        }
+
         /// <summary>Six walls drawn round an L of 8 m x 7 m (legs 3 m and 4 m wide on their centre lines), the quantities
         /// panel docked in the window as the plug-in's start-up docks it (each of its controls in its place: its list of
         /// quantities ran off the pane over the Settings button), "Show dissected volumes" ticked in the dialog that its
