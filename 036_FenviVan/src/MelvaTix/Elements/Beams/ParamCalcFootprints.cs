@@ -758,9 +758,9 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             else
             {
-                // Example: span 3.0 with requested spacing 0.75 gives 5 gaps, an actual spacing of
-                // 0.6, and 4 inner axes.
-                i_Cnt = (int)(maxLen / mAboutAxisMeasure) + 1;
+                // Example: span 3.0 with requested spacing 0.75 gives 4 gaps, an actual spacing of
+                // 0.75, and 3 inner axes.
+                i_Cnt = (int)System.Math.Ceiling(maxLen / mAboutAxisMeasure);
             }
             if (i_Cnt >= 1)
             {
