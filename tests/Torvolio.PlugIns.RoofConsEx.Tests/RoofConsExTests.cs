@@ -519,6 +519,18 @@ namespace Torvolio.PlugIns.RoofConsEx.Tests
             });
         }
 
+        /// <summary>Beams spread evenly over a field at an approximate spacing: a field whose beam axes lie 3 m apart (beams
+        /// 0.5 m wide, fixed at both ends, from 0 to 3.5) at a spacing of 0.75 m gets its five beams 0.75 m apart. (It got
+        /// six beams 0.6 m apart: a field that is an exact multiple of the spacing got one gap too many.)</summary>
+        [Fact]
+        public void BeamsSpreadAtASpacingThatFitsTheFieldExactlyLieThatSpacingApart()
+        {
+            var divider = new ParamDivideVariable { mStartPos = 0, mEndPos = 3.5, mBeamWidth = 0.5, mBeamWidthLeft = 0.5, mBeamWidthRight = 0.5, mAboutAxisMeasure = 0.75 };
+            List<double> axes = divider.GetAxisDists().Select(axis => axis.Value).ToList();
+            Assert.Equal(new[] { 0.25, 1.0, 1.75, 2.5, 3.25 }, axes.Select(axis => Math.Round(axis, 9)));
+            Assert.Equal(0.75, divider.AxisMeasure, 9);
+        }
+
         /// <summary>Hall purlins of all surfaces: the roof picked and "With hall purlins" ticked, OK puts the hall purlins
         /// of every surface of the roof into the document; Undo takes them away and keeps the roof.</summary>
         [Fact]
