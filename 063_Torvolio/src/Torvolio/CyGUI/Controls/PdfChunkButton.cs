@@ -97,7 +97,7 @@ namespace Torvolio.CyGUI.Controls
 					{
 						// A file path opens in its associated application. A failure here is shown
 						// to the user, while a failure writing the file is only logged.
-						Process.Start(filename);
+						using (Process.Start(filename)) { }
 					}
 					catch (Exception ex)
 					{
