@@ -84,11 +84,10 @@ namespace Brivelin.CyGUI.Controls
 
                 try
                 {
-                    FileStream chunkFileStream = fileInfo.Open(FileMode.Create);
-
-                    chunkFileStream.Write(fileChunk.ChunkData, 0, fileChunk.ChunkData.Length);
-
-                    chunkFileStream.Close();
+                    using (FileStream chunkFileStream = fileInfo.Open(FileMode.Create))
+                    {
+                        chunkFileStream.Write(fileChunk.ChunkData, 0, fileChunk.ChunkData.Length);
+                    }
 
                     // With no executable set, starting the file path lets the shell open it in the
                     // program registered for .pdf.
