@@ -44,6 +44,15 @@ namespace Torvolio.CyGUI.Controls
 			this.textFormatFlags					= TextFormatFlags.EndEllipsis;
 		}
 
+		protected override void Dispose( bool disposing )
+		{
+			if ( disposing )
+			{
+				this.m_ToolTip.Dispose();
+			}
+			base.Dispose( disposing );
+		}
+
 		#endregion
 
 		#region Overridden Methods
