@@ -1201,6 +1201,8 @@ namespace Torvolio.CyGUI.Drawing
                     if (brush != null)
                     {
                         p = new Pen(brush, penWidth);
+                        if (brush != Brushes.Transparent)
+                            brush.Dispose();
                     }
                     else
                     {
