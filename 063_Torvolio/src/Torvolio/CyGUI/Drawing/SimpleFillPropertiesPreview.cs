@@ -66,7 +66,7 @@ namespace Torvolio.CyGUI.Drawing
             {
                 // Without fill data a neutral gradient is painted so the control is never blank.
                 using (LinearGradientBrush txtBrush = new LinearGradientBrush(
-                        e.ClipRectangle,
+                        ClientRectangle,
                         Color.AliceBlue,
                         Color.YellowGreen,
                         System.Drawing.Drawing2D.LinearGradientMode.ForwardDiagonal))
@@ -74,7 +74,7 @@ namespace Torvolio.CyGUI.Drawing
             }
             else
             {
-                using (Brush txtBrush = props.CreateBrush(e.ClipRectangle))
+                using (Brush txtBrush = props.CreateBrush(ClientRectangle))
                 {
                     // CreateBrush may yield no brush, in which case the background is left
                     // unpainted.
