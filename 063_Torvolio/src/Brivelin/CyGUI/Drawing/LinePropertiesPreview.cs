@@ -63,7 +63,7 @@ namespace Brivelin.CyGUI.Drawing
 
 				//Draw background
 				using (LinearGradientBrush gradientBrush=new LinearGradientBrush(
-					   e.ClipRectangle, 
+					   ClientRectangle, 
 					   SystemColors.ControlLightLight, 
 					   SystemColors.Control,
 					   LinearGradientMode.ForwardDiagonal))
