@@ -109,8 +109,8 @@ namespace Torvolio.CyGUI.Sketches
             {
                 if (value != null)
                 {
-                    // Values are copied into the fixed instance, which is also the first entry of
-                    // hotSpots, so that entry changes with the selection.
+                    // Values are copied into the fixed instance; the first entry of hotSpots is a
+                    // copy taken when the hot spots are rebuilt.
                     this.hotSpot.CopyValuesFrom(value);
                 }
             }
@@ -243,7 +243,7 @@ namespace Torvolio.CyGUI.Sketches
                 return;
             }
 
-            this.hotSpots.Add(this.hotSpot);
+            this.hotSpots.Add(new Vector2(this.hotSpot.x, this.hotSpot.y));
             Vector2 center = box.GetCenter();
             this.hotSpots.Add(center);
 
