@@ -219,6 +219,7 @@ namespace Torvolio.WelneRel.Controls
                 {
                     components.Dispose();
                 }
+                nameFormat.Dispose();
             }
             base.Dispose( disposing );
         }
