@@ -199,14 +199,18 @@ namespace CatalogThumbnailLoading
 
         private void AbortListLoading()
         {
-            // Asks the worker to stop, waits up to Timeout, then calls Thread.Abort. When this
-            // runs on the UI thread while the worker waits inside Invoke, the worker cannot finish
-            // before the wait ends, so Abort ends it.
+            // Asks the worker to stop, waits up to Timeout, then calls Thread.Abort. Pending calls
+            // marshalled from the worker are processed meanwhile so it can finish them.
             if (_loadePreviewsThread != null && _loadePreviewsThread.IsAlive)
             {
                 _abort = true;
 
-                _loadePreviewsThread.Join(Timeout);
+                int deadline = Environment.TickCount + Timeout;
+                while (_loadePreviewsThread.IsAlive && Environment.TickCount - deadline < 0)
+                {
+                    System.Windows.Forms.Application.DoEvents();
+                    _loadePreviewsThread.Join(1);
+                }
 
                 if (_loadePreviewsThread.IsAlive)
                     _loadePreviewsThread.Abort();
