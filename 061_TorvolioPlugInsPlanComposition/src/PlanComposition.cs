@@ -30,8 +30,10 @@ namespace Torvolio.PlugIns.PlanComposition
 		#region Static Methods
 		public static Bitmap LoadBitmap(string name)
 		{
-            Image img = (Image)(myImages.GetObject(name));
-            return new Bitmap(img);
+            using (Image img = (Image)(myImages.GetObject(name)))
+            {
+                return new Bitmap(img);
+            }
 		}
 
         /// <summary>
