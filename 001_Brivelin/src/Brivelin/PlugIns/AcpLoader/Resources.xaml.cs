@@ -44,7 +44,10 @@ namespace Brivelin.PlugIns.AcpLoader
 				Logging.Log(null, "ResourceHelper.LoadBitmap", string.Format("Image '{0}' not found.", name), LoggingType.Warning);
 				return null;
 			}
-			return new System.Drawing.Bitmap(image);
+			using (image)
+			{
+				return new System.Drawing.Bitmap(image);
+			}
 		}
 
 		#endregion
