@@ -109,7 +109,7 @@ namespace Torvolio.CyGUI.Sketches
 
             // Items whose select polygon has not been built yet by a draw are skipped.
             foreach (SketchItem skI in sketchItemList)
-                if (skI.Element.SelectPoly != null)
+                if (skI.Element != null && skI.Element.SelectPoly != null)
                     if (skI.Element.SelectPoly.PointCount > 0)
                         if (skI.Element.SelectPoly.IsPointInside(position, true, true))
                             return skI;
