@@ -504,6 +504,30 @@ namespace Torvolio.CyCatalog.Tests
             });
         }
 
+        /// <summary>The producer found by the search, double-clicked in the producer tree, opens below it with its
+        /// entries, as a double click on it in the producer list does.</summary>
+        [Fact]
+        public void ADoubleClickOnAFoundProducerInTheTreeOpensIt()
+        {
+            ProgramWindow.Run(window =>
+            {
+                window.ShowCatalogPage();
+                Catalog catalog = ProgramWindow.AllControls(window).OfType<Catalog>().Single();
+                Click(catalog, "ShowProducer");
+                Click(catalog, "btnSearchProducer");
+                Form search = window.OwnedForms.Single(form => form.GetType().Name == "ProducerSearchForm");
+                ProgramWindow.AllControls(search).Single(c => c.Name == "edtSearchFor").Text = "Example";
+                ProgramWindow.AllControls(search).OfType<Button>().Single(button => button.Name == "btnStartSearch").PerformClick();
+                search.Close();
+                TreeView producers = ProgramWindow.AllControls(catalog).OfType<Torvolio.CyGUI.Controls.CatalogTreeView.CatalogTreeView>().Single(tree => tree.Visible);
+                TreeNode producer = producers.Nodes.Cast<TreeNode>().Single();
+                typeof(TreeView).GetMethod("OnNodeMouseDoubleClick", BindingFlags.Instance | BindingFlags.NonPublic)
+                    .Invoke(producers, new object[] { new TreeNodeMouseClickEventArgs(producer, MouseButtons.Left, 2, producer.Bounds.X + 1, producer.Bounds.Y + 1) });
+                Assert.Contains("Cupboards", producer.Nodes.Cast<TreeNode>().Select(node => node.Text));
+                Click(catalog, "Catalog");
+            });
+        }
+
         /// <summary>The catalog root: the test folder (App.config), to which the shipped folders are copied.</summary>
         static string Root
         {
