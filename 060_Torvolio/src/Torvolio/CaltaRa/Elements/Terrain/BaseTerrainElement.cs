@@ -106,7 +106,8 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			if (translation.Length > 0.00001)
 			{
 				BEnvironment env = AECManager.GetEnvironment(Document);
-				env.Terrain.TerrainObject.Rebuild(false);
+				if (env != null)
+					env.Terrain.TerrainObject.Rebuild(false);
 			}
 		}
 
@@ -120,7 +121,8 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			if (Math.Abs(angle) > 0.00001)
 			{
 				BEnvironment env = AECManager.GetEnvironment(Document);
-				env.Terrain.TerrainObject.Rebuild(false);
+				if (env != null)
+					env.Terrain.TerrainObject.Rebuild(false);
 			}
 		}
 
