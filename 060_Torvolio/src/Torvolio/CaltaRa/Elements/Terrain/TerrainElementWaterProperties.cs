@@ -243,7 +243,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 				// replaces whatever is already in the list.
 				AECMaterial defMat = AECManager.UserMaterials[this.UniqueTypeDescription , 0 , 0] as AECMaterial;
 				if( defMat == null)
-					defMat = AECManager.MaterialDatabase.CreateMaterial( AECManager.MaterialDatabase.GetDefaultMaterialName( "TerrainElementWaterMat"), false, true);
+					defMat = AECManager.MaterialDatabase.CreateMaterial( AECManager.MaterialDatabase.GetDefaultMaterialName( "aecMatTerrainElementWater"), false, true);
 
 				if( defMat != null)
 				{
