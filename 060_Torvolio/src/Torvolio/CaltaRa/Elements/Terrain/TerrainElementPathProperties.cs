@@ -247,7 +247,7 @@ namespace  Torvolio.CaltaRa.Elements.Terrain
 				AECMaterial mat = AECManager.UserMaterials[this.UniqueTypeDescription, 0, 0];
 				if(mat == null)
 				{
-					mat = AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("TerrainElementPathMat"), false, true);
+					mat = AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatTerrainElementPath"), false, true);
 				}
                 if (mat != null)
                 {
