@@ -45,8 +45,8 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 
 			height = 1.0;
 			line = new Line2(-2.5, 0, 2.5, 0);
-			// The constructor starts with 13 segments, while ReadDefaults falls back to 12 when
-			// the stored option is missing.
+			// The constructor starts with 13 segments, as ReadDefaults does when the stored option
+			// is missing.
 			segments = 13;
 			// Slope is held in radians; PI / 3 is 60 degrees.
 			slope = Math.PI / 3.0;
@@ -181,7 +181,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 				if (opt != null && opt.Value != null) {
 					segments = (int)opt.Value;
 				} else {
-					segments = 12;
+					segments = 13;
 				}
 				opt = configCategory.Options["Slope"];
 				if (opt != null && opt.Value != null) {
