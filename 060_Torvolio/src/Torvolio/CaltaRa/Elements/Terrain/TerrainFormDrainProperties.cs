@@ -49,8 +49,8 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 		public TerrainFormDrainProperties():
 		base( typeof(TerrainFormDrain), 0)
 		{
-			// Defaults used when no stored defaults are read; ReadDefaults applies its own
-			// fallbacks, which differ for Segments (12 there, 13 here).
+			// Defaults used when no stored defaults are read; ReadDefaults falls back to the same
+			// 13 Segments.
 			this.height					= 1.0;
 			// A 5-unit line centred on the origin along the x axis, from (-2.5, 0) to (2.5, 0).
 			this.line					= new Line2( -2.5, 0.0, 2.5, 0.0 );
@@ -220,7 +220,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
                 if (opt != null && opt.Value != null)
                     this.segments = (int)opt.Value;
                 else
-                    this.segments = 12;
+                    this.segments = 13;
 
 				opt = key.Options["Slope"];
                 if (opt != null && opt.Value != null)
