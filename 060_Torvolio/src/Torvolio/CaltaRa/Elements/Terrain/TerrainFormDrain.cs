@@ -366,9 +366,9 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 			double xx = -length;
 			double dx = length / p.Segments;
 			// The entry ramp samples the first half of the profile, rising from 0 to the peak;
-			// Segments must be at least 2 or fx divides by zero.
+			// with a single segment the divisor is kept at one, so fx stays finite.
 			for (int j = 0; j < p.Segments; j++) {
-				double fx = (double)j / (p.Segments - 1);
+				double fx = (double)j / Math.Max(1, p.Segments - 1);
 				xt[i] = xx + j * dx;
 				zt[i] = TerrainMath.LagrangeInterpolate(profile, fx * 0.5);
 				++i;
@@ -386,7 +386,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 			// The exit ramp samples the second half of the profile, falling back from the peak to
 			// 0.
 			for (int j = 0; j < p.Segments; j++) {
-				double fx = (double)j / (p.Segments - 1);
+				double fx = (double)j / Math.Max(1, p.Segments - 1);
 				xt[i] = xx + j * dx;
 				zt[i] = TerrainMath.LagrangeInterpolate(profile, fx * 0.5 + 0.5);
 				++i;
