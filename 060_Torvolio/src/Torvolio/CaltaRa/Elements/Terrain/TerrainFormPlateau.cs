@@ -303,8 +303,8 @@ namespace Torvolio.CaltaRa.Elements.Terrain
           double inc_y = l / p.Segments;
           for (int i = 0; i < p.Segments; i++)
           {
-            // If Segments is 1, this divides 0 by 0 and t becomes NaN.
-            double t = i / (double)(p.Segments - 1);
+            // With a single segment the divisor is kept at one, so t stays finite.
+            double t = i / (double)System.Math.Max(1, p.Segments - 1);
 
             x_a[offset] = x + i * inc;
             y_a[offset] = y + i * inc_y;
@@ -335,7 +335,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
           double inc_y = l / p.Segments;
           for (int i = 0; i < p.Segments; i++)
           {
-            double t = i / (double)(p.Segments - 1);
+            double t = i / (double)System.Math.Max(1, p.Segments - 1);
             x_a[offset] = x + i * inc;
             y_a[offset] = y + i * inc_y;
             z_a[offset] = TerrainMath.LagrangeInterpolate(shape, t * 0.5 + 0.5);
