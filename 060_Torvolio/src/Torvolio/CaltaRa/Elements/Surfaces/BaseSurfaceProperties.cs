@@ -359,13 +359,16 @@ namespace Torvolio.CaltaRa.Elements.Surfaces
 			if( configOpt != null )
 				configOpt.Value = _TexTransform.Matrix;
 
-            // This needs a material at index 0, and each call adds another user material entry.
-            AECManager.UserMaterials.Add(
-                new AECMaterialContainerElement(
-                    this.UniqueTypeDescription, 0, 0, this.materials[ 0 ] as AECMaterial
-                )
-            );
-            AECManager.UserMaterials.Write();
+            // Only the first material is stored, as a user material for this type.
+            if (this.materials.Count > 0)
+            {
+                AECManager.UserMaterials.Add(
+                    new AECMaterialContainerElement(
+                        this.UniqueTypeDescription, 0, 0, this.materials[ 0 ] as AECMaterial
+                    )
+                );
+                AECManager.UserMaterials.Write();
+            }
 
 
             // Make the changes persistent
