@@ -80,6 +80,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			// The contour is deep-cloned so an undo snapshot made by CloneUndo does not share
 			// points with the live element.
 			contour = (Poly3)source.contour.Clone();
+			splineContour = (Poly3)source.splineContour?.Clone();
 		}
 
 		/// <summary>
@@ -428,7 +429,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
 		private void ComputeSplineContour()
 		{
-			Vector3List controlPoints = contour.Points;
+			Vector3List controlPoints = contour?.Points;
 			// Fewer than two control points cannot form a segment, so the previous spline outline
 			// is kept.
 			if (controlPoints == null || controlPoints.Count < 2)
@@ -456,11 +457,11 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			{
 
 				// Each span gets a number of samples equal to its length divided by the segment
-				// length, rounded. For example, a 2.3 m span at 0.5 m gives 5 samples.
-				var segmentCount = RoundToInt(new Line3(splineContour.Points[s], splineContour.Points[s + 1 ]).Length / segLength);
+				// length, rounded, but at least one. For example, a 2.3 m span at 0.5 m gives 5 samples.
+				var segmentCount = Max(1, RoundToInt(new Line3(splineContour.Points[s], splineContour.Points[s + 1 ]).Length / segLength));
 				double ip;
-				// If a span is shorter than half the segment length, segmentCount rounds to zero;
-				// the division then gives infinity and the inner loop adds no points.
+				// A span shorter than half the segment length still gets one sample, its start
+				// point.
 				var ipStep = 1.0 / segmentCount;
 
 				var p0 = splineContour.Points[s - 1];
@@ -471,13 +472,15 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 				for (int i = 0; i < segmentCount; i++)
 				{
 					// Samples run from t=0 up to but not including 1, so each span's end point
-					// appears once, as the start of the next span.
+					// appears once, as the start of the next span; the last control point is
+					// added after the loop.
 					var point = TerrainMath.CatmullRoomInterpolate(p0, p1, p2, p3, ip);
 					sLines.Points.Add(point);
 					ip += ipStep;
 				}
 			}
 
+			sLines.Points.Add(controlPoints[controlPoints.Count - 1]);
 			splineContour = sLines;
 			// The sampled outline is always closed, even though the mirrored end points treat the
 			// contour as an open path.
@@ -511,7 +514,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			{
 				// The outline is rebuilt on demand when the contour is missing or the spline has
 				// fewer than three points, which is too few for a closed area.
-				if(contour == null || (Props.IsSpline && splineContour?.Points.Count < 3))
+				if(contour == null || (Props.IsSpline && (splineContour == null || splineContour.Points.Count < 3)))
 					ConstructSolidGeometry();
 
 				if (!Props.IsSpline)
