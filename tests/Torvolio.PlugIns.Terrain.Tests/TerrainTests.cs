@@ -139,6 +139,36 @@ namespace Torvolio.PlugIns.Terrain.Tests
             });
         }
 
+        /// <summary>The bank button and a line from (20, 20) to (40, 40), 1 typed as the bank's segments in its dialog and
+        /// OK: every height point of the bank's mesh has a height that is a number (with one segment its profile was
+        /// sampled at 0 / 0 and its flank heights were not numbers).</summary>
+        [Fact]
+        public void ABankOfOneSegmentHasItsHeights()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                ProgramWindow.Answering(dialog =>
+                {
+                    var segments = ProgramWindow.AllControls(dialog).OfType<TerrainFormBankPropertiesPage>().Single()
+                        .Controls.OfType<CyGUI.Controls.NumericEditor>().ElementAt(1);
+                    ProgramWindow.AllControls(segments).OfType<TextBoxBase>().First().Text = "1";
+                    return ProgramWindow.Confirm(dialog);
+                }, () =>
+                {
+                    window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("TerrainFormBankToolLine").ToString());
+                    ProgramWindow.Point(20, 20);
+                    ProgramWindow.Point(40, 40);
+                });
+                doc.ToolStack.AbortAllTools();
+
+                TerrainFormBank bank = doc.FindBaseObjectsByType<TerrainFormBank>(false).Single();
+                Assert.Equal(1, bank.Props.Segments);
+                Assert.NotEmpty(bank.HeightPoints);
+                Assert.All(bank.HeightPoints, point => Assert.False(double.IsNaN(point.Position.z) || double.IsInfinity(point.Position.z), "height: " + point.Position.z));
+            });
+        }
+
         /// <summary>The terrain selected and its properties dialog opened with Edit/Properties: its page shows the
         /// terrain's foil's level above sea; the user types a sea level of 245 and a width of 50 and confirms with
         /// OK, and the terrain and its foil take them.</summary>
