@@ -78,7 +78,8 @@ namespace Torvolio.Plugins.Terrain
 			p1.Points.Add (Poly.Points[Poly.Points.Count - 1] + (Poly.Points[Poly.Points.Count - 1] - Poly.Points[Poly.Points.Count - 2]));
 
 			// Each span between two real points yields 8 samples at t = 0, 0.125 ... 0.875. The
-			// end point of a span is not sampled and comes in as the start of the next span.
+			// end point of a span is not sampled and comes in as the start of the next span; the
+			// last point is added after the loop.
 			int tesselation	= 8;
 			double t;
 			double td		= 1.0 / tesselation;
@@ -98,6 +99,7 @@ namespace Torvolio.Plugins.Terrain
 					t += td;
 				}
 			}
+			p2.Points.Add (Poly.Points[Poly.Points.Count - 1]);
 			// The sampled curve is stored only on the shared properties. The estate itself is
 			// built from the control points and flagged as a spline.
 			estateProps.Poly = p2;
