@@ -607,6 +607,29 @@ namespace Torvolio.PlugIns.Terrain.Tests
             });
         }
 
+        /// <summary>An estate drawn with the estate spline button through (0, 0), (20, 0), (20, 15) and (0, 15), ended with
+        /// Enter: its outline runs through every picked point, the last one too (the outline stopped short of the last
+        /// point and cut its corner).</summary>
+        [Fact]
+        public void ASplineEstateReachesItsLastPoint()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("EstateToolSpline").ToString());
+                var corners = new[] { new Vector2(0, 0), new Vector2(20, 0), new Vector2(20, 15), new Vector2(0, 15) };
+                foreach (Vector2 corner in corners)
+                    ProgramWindow.Point(corner.x, corner.y);
+                ProgramWindow.Mouse((Control)CyApp.ActiveView, "MouseMove", 200, 200, MouseButtons.None);
+                ProgramWindow.Key((Control)CyApp.ActiveView, Keys.Enter);
+
+                BEstate estate = doc.FindBaseObjectsByType<BEstate>(true).Single();
+                Assert.True(estate.Props.IsSpline);
+                foreach (Vector2 corner in corners)
+                    Assert.Contains(estate.ElementPolygon.Points, p => Math.Abs(p.x - corner.x) < 1e-6 && Math.Abs(p.y - corner.y) < 1e-6);
+            });
+        }
+
         /// <summary>A height point placed with the height point button gets its cross in the plan at the size of its
         /// text on paper times the plan's scale (in a plan view opened with its button): well under a metre across.</summary>
         [Fact]
