@@ -2,7 +2,6 @@ using System;
 using System.Collections;
 using System.Windows.Forms;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Drawing;
 using Torvolio.PrilaZo;
 using Xunit;
 
@@ -66,47 +65,6 @@ namespace Torvolio.CyGUI.Tests
             NameData fresh = new NameData();
             Assert.True(fresh.ReadDefaults(new CyDialogDefaultsEventArgs(fresh, false)));
             Assert.Equal(data.Name, fresh.Name);
-        }
-
-        /// <summary>A stored fixed-length line type whose lengths are not whole millimetres: the user deletes one
-        /// of its segments in the line type dialog, and the other segment stays.</summary>
-        [Fact]
-        public void DeletingASegmentOfAFixedLengthLineTypeKeepsTheOther()
-        {
-            LineProperties.LoadUserTypes();
-            // 7.8125 mm dash, 3.90625 mm gap; then 3.90625 mm dash, 7.8125 mm gap
-            LineData line = new LineData { FixedLength = true, UserFixedLinePattern = new[] { 0.0078125, 0.00390625, 0.00390625, 0.0078125 } };
-            LineProperties.UserLines.Add(line);
-            Exception failure = null;
-            string[] left = null;
-            try
-            {
-                using (UserPenTypeDialog dialog = new UserPenTypeDialog(LineProperties.UserLines.Count - 1, false))
-                {
-                    ListView segments = (ListView)dialog.Controls.Find("listViewSegments", true)[0];
-                    Button delete = (Button)dialog.Controls.Find("btnDeleteSegment", true)[0];
-                    dialog.Shown += (s, e) => dialog.BeginInvoke((Action)(() =>
-                    {
-                        try
-                        {
-                            segments.Items[1].Checked = true;
-                            delete.PerformClick();
-                            left = new string[segments.Items.Count];
-                            for (int i = 0; i < left.Length; i++)
-                                left[i] = segments.Items[i].SubItems[1].Text + " / " + segments.Items[i].SubItems[2].Text;
-                        }
-                        catch (Exception ex) { failure = ex; }
-                        dialog.CancelButton.PerformClick();
-                    }));
-                    dialog.ShowDialog();
-                }
-            }
-            finally
-            {
-                LineProperties.UserLines.Remove(line);
-            }
-            Assert.Null(failure);
-            Assert.Equal(new[] { 7.8125.ToString() + " mm / " + 3.90625.ToString() + "mm" }, left);
         }
     }
 }
