@@ -90,9 +90,10 @@ namespace Torvolio.WelneRel.Controls
             nameFormat.Alignment = StringAlignment.Near;
             nameFormat.LineAlignment = StringAlignment.Center;
 
-            // Goes through the property so the toolbar is updated; if the flags equal the default
-            // field value of zero, UpdateToolbar is skipped.
-            this.ToolbarFlags = toolbarFlags;
+            // Sets the field and updates the toolbar directly, so the update also runs when the
+            // flags equal the default field value of zero.
+            this.toolbarFlags = toolbarFlags;
+            this.UpdateToolbar();
         }
 #endregion
 
@@ -279,8 +280,8 @@ namespace Torvolio.WelneRel.Controls
             {
                 PathListItem pi = i.Tag as PathListItem;
                 // Paths are compared case-insensitively, so the same folder in other casing counts
-                // as a duplicate; this check runs whatever AllowDuplicates says.
-                if (pi != null && pi.Path.ToLower() == item.Path.ToLower())
+                // as a duplicate; this check runs only when AllowDuplicates is false.
+                if (!this.duplicateFoldersAllowed && pi != null && pi.Path.ToLower() == item.Path.ToLower())
                 {
                     return false;
                 }
@@ -302,6 +303,7 @@ namespace Torvolio.WelneRel.Controls
             lvItem.SubItems.Add(nameItem);
 
             this.foldersListView.Items.Add(lvItem);
+            this.UpdateToolbar();
 
             return true;
         }
@@ -362,6 +364,7 @@ namespace Torvolio.WelneRel.Controls
                 this.foldersListView.Items.Remove(item);
                 int newIndex = (e.Button == this.tbUp) ? oldIndex - 1 : oldIndex + 1;
                 this.foldersListView.Items.Insert(newIndex,item);
+                this.FirePathListChanged(new FolderListBoxEventArgs(FolderListBoxAction.ItemMoved, item.Tag as PathListItem));
             }
             else if (e.Button == this.tbPath)
             {
@@ -370,8 +373,8 @@ namespace Torvolio.WelneRel.Controls
             }
             else if (e.Button == this.tbAddWebLink)
             {
-                CyAddWebLinkDialog doAdd = new CyAddWebLinkDialog();
-
+                using (CyAddWebLinkDialog doAdd = new CyAddWebLinkDialog())
+                {
                 if(doAdd.ShowDialog() == DialogResult.OK)
                 { 
                     if (!this.AddPathItem(doAdd.WebLink))
@@ -381,6 +384,7 @@ namespace Torvolio.WelneRel.Controls
                     }
 
                     this.FirePathListChanged(new FolderListBoxEventArgs(FolderListBoxAction.ItemAdded,doAdd.WebLink));
+                }
                 }
             }
         }
@@ -416,13 +420,15 @@ namespace Torvolio.WelneRel.Controls
                 this.foldersListView.LabelEdit = !item.IsReadOnly;
                 ListViewItem.ListViewSubItem subItem = this.foldersListView.SelectedItems[0].SubItems[1];
 
-                EdiCatalogItemNameDialog dia = new EdiCatalogItemNameDialog();
+                using (EdiCatalogItemNameDialog dia = new EdiCatalogItemNameDialog())
+                {
                 dia.Description = subItem.Text;
                 if (dia.ShowDialog(this) == DialogResult.OK)
                 {
                     subItem.Text = dia.Description;
                     item.UserName = subItem.Text;
                     this.FirePathListChanged(new FolderListBoxEventArgs(FolderListBoxAction.ItemChanged,item));
+                }
                 }
             }
         }
