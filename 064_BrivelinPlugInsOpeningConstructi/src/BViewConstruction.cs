@@ -200,9 +200,9 @@ namespace Brivelin.PlugIns.OpeningConstruction
 		public override void GetObjectData(SerializationInfo info, StreamingContext context)
 		{
 			base.GetObjectData(info, context);
-			// Read from the construction rather than the isDoor field, so a construction must be
-			// set before serializing or this throws.
-			info.AddValue("isDoor", construction.IsDoor);
+			// Read from the isDoor field, which is kept in step with the construction and is
+			// also set while the construction is still null.
+			info.AddValue("isDoor", this.isDoor);
 		}
 
 
@@ -691,7 +691,7 @@ namespace Brivelin.PlugIns.OpeningConstruction
 		///	</summary>
 		private void MnuEditConstruction(object sender, EventArgs e)
 		{
-      ConstructionProperties dialog = new ConstructionProperties(this.construction);
+      using (ConstructionProperties dialog = new ConstructionProperties(this.construction))
 			if (dialog.ShowDialog(Torvolio.CyCore.Application.MDIWindow) == DialogResult.OK)
 			{
 				// InitializeUpdate and FinalizeUpdate bracket the changes; FinalizeUpdate is
