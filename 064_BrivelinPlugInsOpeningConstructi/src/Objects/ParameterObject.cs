@@ -272,8 +272,8 @@ namespace Brivelin.PlugIns.OpeningConstruction.Objects
 			d.Translate(position);
 			
 			viewMan.InsertLineSegment(this, a, b, lineDimension, V2DObjectBehaviorFlags.Thickenable | V2DObjectBehaviorFlags.Angulable);
-			viewMan.InsertLineSegment(this, position, c, lineDimension, V2DObjectBehaviorFlags.Thickenable | V2DObjectBehaviorFlags.Angulable);
-			viewMan.InsertLineSegment(this, position, d, lineDimension, V2DObjectBehaviorFlags.Thickenable | V2DObjectBehaviorFlags.Angulable);
+			viewMan.InsertLineSegment(this, a, c, lineDimension, V2DObjectBehaviorFlags.Thickenable | V2DObjectBehaviorFlags.Angulable);
+			viewMan.InsertLineSegment(this, b, d, lineDimension, V2DObjectBehaviorFlags.Thickenable | V2DObjectBehaviorFlags.Angulable);
 			
 		}
 
