@@ -14,15 +14,15 @@ public class ConstructionRasterToolConstraint : ToolConstraint {
   readonly Vector3List _soundPoints;
 
   /// <summary>
-  /// Builds the snap points from the first grid object only; the loop stops at the first object
-  /// that is not a grid.
+  /// Builds the snap points from the first grid object only; objects that are not grids
+  /// are skipped.
   /// </summary>
   public ConstructionRasterToolConstraint (BViewConstruction viewFoil) {
     if (viewFoil == null)
       throw new BaseArgumentNullException ("viewFoil");
     foreach (IBaseObject obj in viewFoil.BaseObjectList) {
       if (obj is not RasterObject rasterObject)
-        break;
+        continue;
       int countX = rasterObject.RasterReference.FieldsX.Count;
       int countY = rasterObject.RasterReference.FieldsY.Count;
       // Capacity is the full node count, e.g. 2 by 3 fields give 3 * 4 = 12 points.
