@@ -723,6 +723,11 @@ namespace Brivelin.ZenlaFen
 
 				bool top = false;
 
+				if (null == categoryToolData.CategoryTools)
+				{
+					categoryToolData.CategoryTools = new ToolsDataList(1);
+				}
+
 				// Add the tool
 				if (Guid.Empty == parentToolID)
 				{
