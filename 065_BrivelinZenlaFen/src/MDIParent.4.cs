@@ -525,12 +525,14 @@ namespace Brivelin.ZenlaFen
          using (Graphics graphics = Graphics.FromImage(bitmap))
          {
             graphics.Clear(Color.White);
-            Font font = new Font(A.TX.L(7830), 38);
-            string text = number.ToString();
-            SizeF size = graphics.MeasureString(text, font);
-            float x = (96f - size.Width) / 2f;
-            float y = (96f - size.Height) / 2f;
-            graphics.DrawString(text, font, Brushes.Blue, new PointF(x, y));
+            using (Font font = new Font(A.TX.L(7830), 38))
+            {
+               string text = number.ToString();
+               SizeF size = graphics.MeasureString(text, font);
+               float x = (96f - size.Width) / 2f;
+               float y = (96f - size.Height) / 2f;
+               graphics.DrawString(text, font, Brushes.Blue, new PointF(x, y));
+            }
          }
          return bitmap;
       }
