@@ -51,6 +51,7 @@ namespace Brivelin.ZenlaFen {
 
         // -----------------------------------------------------------------------------------------
         public void ToolbarRemoveTool(ApplicationToolbars toolBar, Guid toolGuid) {
+            bool beganUpdate = false;
             // An empty Guid is rejected before the try block, so the caller gets this exception
             // instead of having it logged.
             if (toolGuid == Guid.Empty) {
@@ -58,9 +59,10 @@ namespace Brivelin.ZenlaFen {
             }
             try {
                 // Every return inside the try still passes through the finally block below, so
-                // EndUpdate runs on each exit path.
+                // EndUpdate runs on each exit path when this method began the update.
                 if (!MainToolbarsManager.IsUpdating) {
                     MainToolbarsManager.BeginUpdate();
+                    beganUpdate = true;
                 }
                 // Tool keys are Guid strings in the default "D" format: 32 lowercase hex digits in
                 // 8-4-4-4-12 groups. A tool must be added under that same text, or it will not be
@@ -110,7 +112,7 @@ namespace Brivelin.ZenlaFen {
                 // from a missing tool.
                 Logging.Log(this, A.TX.L(8158), exc, LoggingType.Error);
             } finally {
-                if (MainToolbarsManager.IsUpdating) {
+                if (beganUpdate && MainToolbarsManager.IsUpdating) {
                     MainToolbarsManager.EndUpdate();
                 }
             }
@@ -118,6 +120,7 @@ namespace Brivelin.ZenlaFen {
 
         // -----------------------------------------------------------------------------------------
         public void ToolbarEnableTool(ApplicationToolbars toolBar, Guid toolGuid, bool enable) {
+            bool beganUpdate = false;
             // An empty Guid throws here, outside the try, and is not logged.
             if (toolGuid == Guid.Empty) {
                 throw new BaseArgumentException(A.TX.L(8111));
@@ -125,6 +128,7 @@ namespace Brivelin.ZenlaFen {
             try {
                 if (!MainToolbarsManager.IsUpdating) {
                     MainToolbarsManager.BeginUpdate();
+                    beganUpdate = true;
                 }
                 string toolKey = toolGuid.ToString();
                 UltraToolbar toolbar = null;
@@ -151,7 +155,7 @@ namespace Brivelin.ZenlaFen {
             } catch (Exception exc) {
                 Logging.Log(this, A.TX.L(8193), exc, LoggingType.Error);
             } finally {
-                if (MainToolbarsManager.IsUpdating) {
+                if (beganUpdate && MainToolbarsManager.IsUpdating) {
                     MainToolbarsManager.EndUpdate();
                 }
             }
