@@ -150,21 +150,33 @@ namespace Brivelin.ZenlaFen
 				bh = new ManagedPipe(Brivelin.ZenlaFen.Modules.cnstMSZenlaFenOneService, ManagedPipe.ManagedPipeType.Server, ManagedPipe.BlockingMode.Wait, 4096u);
 				bh.Open();
 
-				// This loop runs for the life of the thread. Any exception leaves it through the
-				// empty catch, and after that no more commands are received.
+				// This loop runs for the life of the thread. An exception while reading or
+				// dispatching one client's command is logged, that client is disconnected and the
+				// next one is awaited; a failure to wait for a client ends the loop.
 				while (true)
 				{
 					bh.WaitForClientToConnect();
-					string msg = bh.Receive();
-					if (msg != null)
+					try
 					{
-						// bj is set before the Invoke and read by PipeCommand. Invoke waits until
-						// the UI thread has finished, so the next message cannot overwrite bj
-						// while it is still in use.
-						bj = msg;
-						// Invoke moves PipeCommand onto the UI thread, because form controls may
-						// only be touched there.
-						object o = Invoke(new MethodInvoker(PipeCommand));
+						string msg = bh.Receive();
+						if (msg != null)
+						{
+							// bj is set before the Invoke and read by PipeCommand. Invoke waits until
+							// the UI thread has finished, so the next message cannot overwrite bj
+							// while it is still in use.
+							bj = msg;
+							// Invoke moves PipeCommand onto the UI thread, because form controls may
+							// only be touched there.
+							object o = Invoke(new MethodInvoker(PipeCommand));
+						}
+					}
+					catch (Exception e)
+					{
+						Logging.Log(this, e.Message, LoggingType.Error);
+						if (IsDisposed)
+						{
+							break;
+						}
 					}
 
 					// The current client must be disconnected before WaitForClientToConnect can
@@ -172,8 +184,9 @@ namespace Brivelin.ZenlaFen
 					bh.DisconnectClient();
 				}
 			}
-			catch
+			catch (Exception e)
 			{
+				Logging.Log(this, e.Message, LoggingType.Error);
 			}
 		}
 
@@ -1075,7 +1088,7 @@ namespace Brivelin.ZenlaFen
 				{
 					if (option.Value != null)
 					{
-						ShowHideFilePathSearchBox(bv);
+						ShowHideFilePathSearchBox((bool)option.Value);
 					}
 				}
 				#endregion
