@@ -350,15 +350,20 @@ namespace Brivelin.ZenlaFen
 
 				// remove temporary files from previous run
 				string strTempFilesDefinitions = RegistryAccess.GetStringRegistryValue( Brivelin.CyAEC.Repository.TEMPFILES_REGISTRY_ENTRY, String.Empty );
-				// The entry is a list of leftover temp file paths separated by ';'. An empty
-				// segment or a path that cannot be deleted makes File.Delete throw, and that
-				// aborts startup through the outer catch, leaving the registry entry in place.
+				// The entry is a list of leftover temp file paths separated by ';'. Empty
+				// segments are skipped, and a path that cannot be deleted is left behind.
 				if( !string.IsNullOrEmpty( strTempFilesDefinitions ) )
 				{
-					string [] arrStrFiles = strTempFilesDefinitions.Split( new char []{ ';' } );
+					string [] arrStrFiles = strTempFilesDefinitions.Split( new char []{ ';' }, StringSplitOptions.RemoveEmptyEntries );
 					foreach( string strFile in arrStrFiles )
 					{
-						File.Delete( strFile );
+						try
+						{
+							File.Delete( strFile );
+						}
+						catch ( Exception )
+						{
+						}
 					}//foreach
 
 					// Remove entry from registry
@@ -559,12 +564,13 @@ namespace Brivelin.ZenlaFen
 		/// <param name="m">Message</param>
 		protected override void WndProc(ref Message m)
 		{
+			bool bPrevApplicationClosing = mbApplicationClosing;
 			try
 			{
 				// Set only while WM_CLOSE (0x0010) is in base.WndProc, so close handlers reached
-				// from there see IsApplicationClosing as true. The finally below always clears it,
-				// even when an exception leaves this method.
-				mbApplicationClosing = m.Msg == 0x0010;
+				// from there see IsApplicationClosing as true. The finally below always restores
+				// the previous value, even when an exception leaves this method.
+				mbApplicationClosing = bPrevApplicationClosing || m.Msg == 0x0010;
 			
 				base.WndProc(ref m);
 
@@ -684,7 +690,7 @@ namespace Brivelin.ZenlaFen
 			}
 			finally
 			{
-				mbApplicationClosing = false;			
+				mbApplicationClosing = bPrevApplicationClosing;
 			}
 		}
 
