@@ -80,6 +80,7 @@ namespace Brivelin.BridaRen
 		/// </summary>
 		private NcPara FindPara(ref string name1, ref string name2, NcBaseObj theObj, NcParaCollection parentParaList)
 		{
+			string orgName1 = name1;
 			try 
 			{
 				if(name1.Length > 3
@@ -185,6 +186,7 @@ namespace Brivelin.BridaRen
 			}
 			catch 
 			{
+				name1 = orgName1;
 				return null;
 			}
 		}
