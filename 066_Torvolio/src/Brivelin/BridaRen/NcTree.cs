@@ -326,7 +326,7 @@ namespace Brivelin.BridaRen
 				//
 				// Turbo movement and Para
 				//
-				bool bRedundantTreeComputing = mRedundantTree.Update(null);
+				bool bRedundantTreeComputing = (mRedundantTree == null) || mRedundantTree.Update(null);
 
 				// call all SolidObj positioning
 				root.InitAllSolidObjects();
@@ -335,7 +335,8 @@ namespace Brivelin.BridaRen
 				{
 					node.CrossReference = null;
 				}
-				mRedundantTree.Dispose();
+				if(mRedundantTree != null)
+					mRedundantTree.Dispose();
 				mRedundantTree = null;
 				return bRet;
 			}
