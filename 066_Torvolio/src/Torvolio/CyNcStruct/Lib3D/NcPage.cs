@@ -244,9 +244,9 @@ namespace Torvolio.CyNcStruct.Lib3D
 			}
 			catch (Exception e)
 			{
-				// On failure the frame is null, which the inverse step in init then receives.
+				// On failure the error is logged and passed on to the caller.
 				Logging.Log(this, e.StackTrace, LoggingType.eERROR);
-				return null;
+				throw;
 			}
 		}
 
