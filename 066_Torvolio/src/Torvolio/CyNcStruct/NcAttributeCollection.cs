@@ -61,7 +61,7 @@ namespace Torvolio.CyNcStruct
 				if (String.Compare(att.mName, obj.mName, true) == 0)
 					{
 					// overwrite found entry
-					att.mVal = (obj.mVal.Clone()) as String;
+					att.mVal = obj.mVal;
 					att.mIsForCompare = obj.mIsForCompare;
 					return att;
 					}
