@@ -326,6 +326,7 @@ namespace Torvolio.CyNcStruct.Solids {
           Vector3 dcp = Vector3.CrossProduct(currDir, nextDir);
           //--- for colinear panels, diagonal panels have to be removed:
           bool hasDiag = dcp.LengthSquared > 1e-06;
+          currDir = nextDir;
           for (int k2 = 0; k2 < this.polyYKoords.Count; k2++) {
             int h = k2 + 1;
             if (h >= this.polyYKoords.Count) {
