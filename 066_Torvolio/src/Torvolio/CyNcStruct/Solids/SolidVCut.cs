@@ -87,8 +87,8 @@ namespace Torvolio.CyNcStruct.Solids
 				double halfHeight = 0.5 * heightZ;
 				// The half width is widened so that it covers the cut axis points, keeping the
 				// side corners outside the cut line.
-				halfWidth = Torvolio.CyMath.Util.Max (Torvolio.CyMath.Util.Abs (points [0].y + 0.5), halfWidth);
-				halfWidth = Torvolio.CyMath.Util.Max (Torvolio.CyMath.Util.Abs (points [5].y + 0.5), halfWidth);
+				halfWidth = Torvolio.CyMath.Util.Max (Torvolio.CyMath.Util.Abs (points [0].y) + 0.5, halfWidth);
+				halfWidth = Torvolio.CyMath.Util.Max (Torvolio.CyMath.Util.Abs (points [5].y) + 0.5, halfWidth);
 				// Points 1, 6, 4 and 9 are where the top and bottom side edges (parallel to X)
 				// meet the left and right cut planes.
 				if (!Torvolio.CyMath.Vector3.IntersectionLinePlane (new Torvolio.CyMath.Vector3 (0.0, halfWidth, halfHeight), new Torvolio.CyMath.Vector3 (10.0, halfWidth, halfHeight), origin, dirLeft, ref points [1])) {
