@@ -97,7 +97,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
             this.numSegments.BackColor = System.Drawing.Color.Transparent;
             this.numSegments.DecimalPlaces = 0;
             resources.ApplyResources(this.numSegments, "numSegments");
-            this.numSegments.MinValue = 0.001D;
+            this.numSegments.MinValue = 1D;
             this.numSegments.Name = "numSegments";
             // 
             // grpCommon
