@@ -108,8 +108,8 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 
 					// Parameters
 					node.Radius = this.numRadius.Value;
-					node.VerticalSegments = (int)this.numVerticalSegments.Value;
-					node.HorizontalSegments = (int)this.numHorizontalSegments.Value;
+					node.VerticalSegments = Math.Max(1, (int)Math.Round(this.numVerticalSegments.Value));
+					node.HorizontalSegments = Math.Max(1, (int)Math.Round(this.numHorizontalSegments.Value));
 
 					return UpdateDialogDataResult.DataUpdated;
 				}
