@@ -407,10 +407,13 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
       BBox2 bounds = treeNode.Profile.GetBBox();
 
       // The turn is made around the centre of the profile's 2D bounds, so the profile stays in
-      // place while its origin point moves with it. The origin fields are then refreshed.
+      // place while its origin point moves with it. The origin and size fields are then refreshed.
       treeNode.Profile.Rotate (bounds.GetCenter(), angleRad);
       this.numOriginX.Value = treeNode.Profile.origin.x;
       this.numOriginY.Value = treeNode.Profile.origin.y;
+      bounds = treeNode.Profile.GetBBox();
+      this.numWidth.Value = bounds.Width;
+      this.numHeight.Value = bounds.Height;
       this.OnDialogPageChanged (this, null);
     }
 
