@@ -93,7 +93,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
                 {
                     firstOperand = processed;
                 }
-                else
+                else if (processed != firstOperand)
                 {
                     // Picking an already chosen operand again toggles it off the selection.
                     if (otherOperands.Contains(processed))
