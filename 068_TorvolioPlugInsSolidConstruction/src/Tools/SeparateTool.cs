@@ -83,6 +83,7 @@ public class SeparateTool : ToolChooseObject {
             if (dissolve ? DoDissolving(operand) : DoSeparation(operand)) {
                 return Result.ObjectTransferred;
             }
+            operand = null;
             return Result.HadSideEffects;
         }
     }
