@@ -85,7 +85,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
       restrictedLine2D.Rotate(restrictedLine2D.p1, test.Angle);
       Line3 restrictedLine3D = new Line3(restrictedLine2D);
       restrictedLine3D.p2.z = restrictedLine.p2.z;
-      restrictedLine3D.p1.z = restrictedLine.p2.z;
+      restrictedLine3D.p1.z = restrictedLine.p1.z;
       verticalAn = restrictedLine3D.GetAngleTo(Torvolio.CyMath.Util.PlaneType.YZ);
     }
 
@@ -298,7 +298,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
      {
       if (_showSegmentDialog)
       {
-        SegmentDialog showText = new SegmentDialog();
+        using (SegmentDialog showText = new SegmentDialog())
 
         // Once ShowAgain is cleared the dialog is not shown again while this tool lives.
         if (_showAgain && showText.ShowDialog() == DialogResult.OK)
@@ -358,7 +358,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
     {
       // The remainder shorter than one segment is not split off; the end point gets the leg's
       // original 3D end again, so it keeps its height.
-      if (currentLen + SegmentLength > line2D.Length)
+      if (currentLen + SegmentLength >= line2D.Length)
       {
         Vector3 t = (ViewMap3D.GetTopInterSectionPoint(new Vector3(line2D.p2), viewmap, snl, null, null)); 
         Poly.Points[Poly.PointCount - 1].CopyValuesFrom(line.p2); return;
