@@ -91,6 +91,9 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
 
     private void Create ()
     {
+      if (null == this.profileMarkerResult)
+        return;
+
       if (null != this.referencePlane)
       {
         // A profile whose normal differs from the reference plane is reversed so its orientation
