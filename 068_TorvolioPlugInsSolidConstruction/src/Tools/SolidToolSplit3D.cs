@@ -82,7 +82,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
         string zzToolStep = ResourceHelper.GetString ("strToolStep");
 
         string zzArbeitsschrittUndo =
-          string.Format ("{0} ({1} 1//2)", zzBezeichnungUndo, zzToolStep);
+          string.Format ("{0} ({1} 1/2)", zzBezeichnungUndo, zzToolStep);
         // Removal and insertion are two separate undo entries, labelled step 1/2 and step 2/2 with
         // the tool's undo text.
         doc.DocUndoManager.OpenEntry (Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Remove, zzArbeitsschrittUndo);
@@ -93,7 +93,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
 
         doc.DocUndoManager.OpenEntry (
           Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Insert,
-          string.Format ("{0} ({1} 2//2)", zzBezeichnungUndo, zzToolStep));
+          string.Format ("{0} ({1} 2/2)", zzBezeichnungUndo, zzToolStep));
 
         // The new body goes on the original body's foil.
         doc.Insert (sckKoerper, foil, Torvolio.CyCore.Document.UndoMode.UseParentUndoEntry);
