@@ -135,7 +135,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
 
       // Bitmuster für Visualisierung prüfen!
       if (false == Torvolio.PrilaZo.FlagSet.AnyFlagsSet (
-            this.drawFlags, Torvolio.CyCore.Cursors.CursorDrawingFlags.LabelCenter))
+            this.drawFlags, Torvolio.CyCore.Cursors.CursorDrawingFlags.DrawCrosswireCursor))
       {
         return;
       }
