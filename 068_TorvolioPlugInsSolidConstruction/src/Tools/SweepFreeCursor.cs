@@ -271,6 +271,10 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
 
       // The guide planes are two-sided so they stay visible from either side of the plane.
       restrictedPlaneNode.Material.TwoSided = true;
+      if (sTool != null && sTool.RestrictedPlane != null)
+      {
+        visuObject.AddChild(restrictedPlaneNode);
+      }
       viewMap2.AddVisuObject(visuObject);
 
       if (sTool != null && sTool.RestrictedPlane2 != null)
