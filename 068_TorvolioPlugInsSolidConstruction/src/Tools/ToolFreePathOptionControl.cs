@@ -189,6 +189,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
         {
             optChangeAngle.Enabled = !chkFreezeInputDir.Checked;
             numLength.Enabled = chkInputLength.Checked;
+            OnChangeAngleValueChanged(sender, e);
         }
 
         /// <summary>
@@ -468,7 +469,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
             this.numVertValue.BackColor = System.Drawing.Color.Transparent;
             this.numVertValue.DecimalPlaces = 0;
             this.numVertValue.Location = new System.Drawing.Point(153, 20);
-            this.numVertValue.MaxValue = 256;
+            this.numVertValue.MaxValue = 360;
             this.numVertValue.Name = "numVertValue";
             this.numVertValue.Size = new System.Drawing.Size(87, 22);
             this.numVertValue.TabIndex = 24;
@@ -585,6 +586,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
             this.numSegmentlength.TabIndex = 23;
             this.numSegmentlength.Value = 0.01;
             this.numSegmentlength.ValueType = NumericValueType.Length;
+            this.numSegmentlength.ValueChanged += new System.EventHandler(this.OnSegmentsCheckedChanged);
             // 
             // chkSegments
             // 
