@@ -47,6 +47,9 @@ namespace A
         /// <summary> Scale applied to all coordinates </summary>
         private double scale = 1.0;
 
+        /// <summary> Scale passed in, before the unit factor is applied </summary>
+        private readonly double baseScale = 1.0;
+
         /// <summary>
         /// Stores the number of drawaing object types
         /// </summary>
@@ -57,6 +60,7 @@ namespace A
         {
             view = _view;
             this.scale = _scale;
+            baseScale = _scale;
             design = _design;
             dxfFileName = _dxfFilename;
             try
@@ -88,7 +92,8 @@ namespace A
             {
                 entityTypeCounts.Clear();
                 // Layer names are read before the workspace is cleared, so they come from the
-                // design as it was passed in, not from the new file.
+                // design as it was passed in (the layers the import dialog left checked), not
+                // from the new file.
                 layerNames = GetLayerNames(design);
 
                 // do we need to load design for dxf file?
@@ -107,14 +112,14 @@ namespace A
                     // Adds the entities to the workspace.
                     reader.AddTo(design);
 
-                    // Exploded parts are appended while the originals stay, so each original
-                    // entity is still converted alongside its pieces.
+                    // Exploded parts are appended while the originals stay; an original composite
+                    // curve is only counted for the import protocol (see L), so nothing is drawn twice.
                     Entity[] explodedEntities = design.Entities.Explode(false, false);
                     design.Entities.AddRange(explodedEntities);
                 }
 
                 // get scaling from workspace
-                scale *= GetUnitScale(design);
+                scale = baseScale * GetUnitScale(design);
 
                 dxfDrawObjects.Clear();
 
@@ -137,7 +142,7 @@ namespace A
         /// </summary>
         public static double GetUnitScale(Design design)
         {
-            // Units not listed, including feet, fall back to 1.0 and are treated as metres.
+            // Units not listed fall back to 1.0 and are treated as metres.
             switch (design.CurrentBlock.Units)
             {
                 case linearUnitsType.Meters:
@@ -150,6 +155,8 @@ namespace A
                     // 1 inch = 0.0254 m; the trailing digits come from floating point
                     // representation.
                     return 0.025400000000000002;
+                case linearUnitsType.Feet:
+                    return 0.3048;
                 default:
                     return 1.0;
             }
