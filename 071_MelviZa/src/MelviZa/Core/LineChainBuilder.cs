@@ -201,24 +201,24 @@ namespace MelviZa.Core
 					forwardIndex++;
 				}
 				chains.Add(chain);
-				// Nodes with no link on either side are still unused; a lone segment has none and
-				// is put back.
+				// Nodes with no link on either side are still unused; nodes already placed in a
+				// chain are skipped.
 				remaining.Clear();
 				foreach (LinkNode node in nodes)
 				{
-					if (node.Next != null || node.Previous != null)
+					if (node.Next != null || node.Previous != null || chains.Any(c => c.Contains(node)))
 					{
 						continue;
 					}
 					remaining.Add(node);
 				}
-				// Stops after one pass per segment, or when at most one unlinked segment is left.
+				// Stops after one pass per segment, or when no unused segment is left.
 				if (pass >= count)
 				{
 					break;
 				}
 				int remainingCount = remaining.Count;
-				if (remainingCount <= 1)
+				if (remainingCount < 1)
 				{
 					break;
 				}
