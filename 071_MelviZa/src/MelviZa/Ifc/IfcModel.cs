@@ -374,8 +374,32 @@ namespace MelviZa.Ifc
         }
 
         /// <summary>
+        /// True when p, lying in the triangle's plane, falls inside the triangle a, b, c (edges
+        /// included, with a tolerance of 0.0001 in barycentric terms).
+        /// </summary>
+        private static bool IsPointInTriangle(Point3D p, Point3D a, Point3D b, Point3D c)
+        {
+            double v0x = c.X - a.X, v0y = c.Y - a.Y, v0z = c.Z - a.Z;
+            double v1x = b.X - a.X, v1y = b.Y - a.Y, v1z = b.Z - a.Z;
+            double v2x = p.X - a.X, v2y = p.Y - a.Y, v2z = p.Z - a.Z;
+            double d00 = v0x * v0x + v0y * v0y + v0z * v0z;
+            double d01 = v0x * v1x + v0y * v1y + v0z * v1z;
+            double d11 = v1x * v1x + v1y * v1y + v1z * v1z;
+            double d20 = v2x * v0x + v2y * v0y + v2z * v0z;
+            double d21 = v2x * v1x + v2y * v1y + v2z * v1z;
+            double denom = d00 * d11 - d01 * d01;
+            if (denom == 0.0)
+            {
+                return false;
+            }
+            double u = (d11 * d20 - d01 * d21) / denom;
+            double v = (d00 * d21 - d01 * d20) / denom;
+            return u >= -0.0001 && v >= -0.0001 && u + v <= 1.0001;
+        }
+
+        /// <summary>
         /// Walks block references depth first and returns the first mesh triangle whose plane
-        /// passes within 0.0001 of the hit point.
+        /// passes within 0.0001 of the hit point and which contains the hit point.
         /// </summary>
         private TriangleUnderCursor FindTriangleAtPoint(Entity entity, Entity parent, ref Transformation transformation, Point3D point)
         {
@@ -384,6 +408,7 @@ namespace MelviZa.Ifc
                 if (base.Blocks.TryGetValue(((BlockReference)entity).BlockName, out var value))
                 {
                     Transformation fullTransformation = ((BlockReference)entity).GetFullTransformation(base.Blocks);
+                    Transformation previous = transformation.Clone() as Transformation;
                     // Transformations accumulate along the nesting path and are stored per block,
                     // so children of nested blocks use their parent's total transformation.
                     transformation *= fullTransformation;
@@ -398,6 +423,7 @@ namespace MelviZa.Ifc
                             return triangleUnderCursor;
                         }
                     }
+                    transformation = previous;
                 }
             }
             else if (entity is Mesh)
@@ -414,7 +440,11 @@ namespace MelviZa.Ifc
                         Plane plane = new Plane(vertices[indexTriangle.V1], vertices[indexTriangle.V2], vertices[indexTriangle.V3]);
                         plane.TransformBy(current);
                         double num = Math.Abs(plane.DistanceTo(point));
-                        if (num < 0.0001)
+                        Transformation inverse = current.Clone() as Transformation;
+                        inverse.Invert();
+                        Point3D localPoint = point.Clone() as Point3D;
+                        localPoint.TransformBy(inverse);
+                        if (num < 0.0001 && IsPointInTriangle(localPoint, vertices[indexTriangle.V1], vertices[indexTriangle.V2], vertices[indexTriangle.V3]))
                         {
                             Triangle triangle = new Triangle(vertices[indexTriangle.V1], vertices[indexTriangle.V2], vertices[indexTriangle.V3]);
                             // The clone is transformed into global coordinates so the mesh's own
