@@ -1280,7 +1280,7 @@ namespace MelviZa.Ifc
 
         internal Mesh createQuadArrow(double d1, double d2, double db, double dd, Plane pl)
         {
-            return createQuadArrow(d1, d1, d2, db, dd, pl);
+            return createQuadArrow(d1, d2, dd, dd, db, pl);
         }
 
         internal Mesh createQuadArrow(double d1, double d2, double dd, double dh,
