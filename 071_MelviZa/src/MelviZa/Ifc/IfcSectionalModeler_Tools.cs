@@ -336,8 +336,8 @@ namespace MelviZa.Ifc {
             const double fx = 2.0;
             const double ffh = 0.1;
             const double ffa = ffh*2;
-            // Fixed default section: 1 m legs, 0.2 thickness and sh values of 0.5, given
-            // unconverted in model units.
+            // Fixed default section: 1 m legs, 0.2 thickness and sh values of 0.5, given in
+            // meters; the modeler scales section properties into model units itself.
             IfcSectionalProperties sprops = new IfcSectionalProperties(fx/2, fx/2, fx/2, fx/2, ffa, fx/4, fx/4);
             Entity fr= sectmodeler.CreateSectionElement(sprops, t);
             if(fr!=null) {
