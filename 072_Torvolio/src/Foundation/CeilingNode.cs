@@ -85,7 +85,7 @@ namespace Foundation
         layerDescription += CreateUnitFromValue(layerVolume, Torvolio.PrilaZo.UnitType.Volume, AddUnit) + ")";
         AppendElementInfo("", layerDescription);
 
-        formula += CreateUnitFromValue(layerWidth, Torvolio.PrilaZo.UnitType.Area, AddUnit);
+        formula += CreateUnitFromValue(layerWidth, Torvolio.PrilaZo.UnitType.Length, AddUnit);
         formula += (layoutCount == 1) ? " x " : (i < layoutCount - 1) ? " + " : ") x ";
 
         var detailInfo = new AnyBaseInformation();
