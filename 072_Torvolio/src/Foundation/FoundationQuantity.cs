@@ -101,7 +101,7 @@ namespace Foundation
 
                     AppendElementInfo("", _layerInformationString);
 
-                    formula = formula + CreateUnitFromValue(_foundationSpeed, UnitType.Area, AddUnit);
+                    formula = formula + CreateUnitFromValue(_foundationSpeed, UnitType.Length, AddUnit);
 
                     if (layersCount == 1)
                         formula = formula + " x ";
