@@ -107,6 +107,7 @@ namespace Foundation
             int layerCount = bRoom.Floor.Layout.Layers.Count;
             if (layerCount <= 0)
             {
+                exitDescription.FeatureList.Clear();
                 return;
             }
             string str = roomName + " (" + buildingName + " / " + storyName + ")";
