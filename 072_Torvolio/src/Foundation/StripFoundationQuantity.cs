@@ -274,12 +274,12 @@ namespace Foundation
 			List<double> layerWidths = new List<double>();
 			for (int i = 0; i < layerCount; i++)
 			{
-				// Faces 0 and 2 are read per layer, giving up to two entries per layer. Layer i is
-				// expected at indices 2i and 2i+1.
+				// Faces 0 and 2 are read per layer, giving two entries per layer (0 for a missing
+				// face). Layer i is at indices 2i and 2i+1.
 				Poly3ExList polys = side.GetWallSideFacePolys(0, i, false, false);
-				if (polys != null) layerWidths.Add(polys.Area);
+				layerWidths.Add(polys != null ? polys.Area : 0.0);
 				polys = side.GetWallSideFacePolys(2, i, false, false);
-				if (polys != null) layerWidths.Add(polys.Area);
+				layerWidths.Add(polys != null ? polys.Area : 0.0);
 			}
 			AppendElementInfo(ResourceHelper.GetString("strMaterial"), "");
 			LayerInfo.FeatureList.Clear();
@@ -295,7 +295,7 @@ namespace Foundation
 				{
 					int ii = 2 * i;
 					int ii2 = ii + 1;
-					vol = layerWidths[ii] + layerWidths[ii2];
+					vol = (layerWidths[ii] + layerWidths[ii2]) * 0.5 * width;
 					// If a layer yields no face area, the estimate is half the first layer's two
 					// face areas times this layer's width. For example, faces 10 and 12 with width
 					// 0.2 give 2.2.
@@ -337,9 +337,9 @@ namespace Foundation
 			for (int i = 0; i < layerCount; i++)
 			{
 				Poly3ExList polys = side.GetWallSideFacePolys(0, i, false, false);
-				if (polys != null) layerWidths.Add(polys.Area);
+				layerWidths.Add(polys != null ? polys.Area : 0.0);
 				polys = side.GetWallSideFacePolys(2, i, false, false);
-				if (polys != null) layerWidths.Add(polys.Area);
+				layerWidths.Add(polys != null ? polys.Area : 0.0);
 			}
 			for (int i = 0; i < layerCount; i++)
 			{
@@ -349,7 +349,7 @@ namespace Foundation
 				{
 					int ii = 2 * i;
 					int ii2 = ii + 1;
-					vol = layerWidths[ii] + layerWidths[ii2];
+					vol = (layerWidths[ii] + layerWidths[ii2]) * 0.5 * width;
 					if (vol == 0.0)
 					{
 						vol = layerWidths[0] + layerWidths[1];
