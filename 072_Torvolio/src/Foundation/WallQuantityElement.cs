@@ -196,14 +196,15 @@ namespace Foundation
                     {
                         var nettoFlaecheVerlust = (length * maxWallHeight) - openingArea;
                         // A zero or negative net value means no usable room height was found. The
-                        // wall height is used instead, and that net area is added to the summed
-                        // face area.
+                        // wall height is used instead, and that net area is used only when no
+                        // face area was summed.
                         if (nettoFlaecheVerlust <= 0)
                         {
                             nettoFlaecheVerlust = length * height - openingArea;
                             AppendElementInfo("", "    " + Strings.strArea + " " + CreateUnitFromValue(area, UnitType.Area, AddUnit));
                             AppendElementInfo("", "    " + ResourceHelper.GetString("strHeight") + " " + CreateUnitFromValue(height, UnitType.Length, AddUnit));
-                            area = area + nettoFlaecheVerlust;
+                            if (area <= 0)
+                                area = nettoFlaecheVerlust;
                         }
                         else
                         {
@@ -226,8 +227,8 @@ namespace Foundation
 
         /// <summary>
         /// Sums a volume over all layers. Layer 0 always contributes the whole wall volume. Each
-        /// later layer uses its pair of bottom face areas, which assumes both polygons were
-        /// non-null for every layer.
+        /// later layer uses its pair of bottom face areas; a face that is missing counts as 0, so
+        /// every layer keeps its pair.
         /// </summary>
         internal double CalculateLayerVolume(BaseWall wall)
         {
@@ -246,11 +247,19 @@ namespace Foundation
                 {
                     polygonAreaCollection.Add(floorEdgePoly.Area);
                 }
+                else
+                {
+                    polygonAreaCollection.Add(0);
+                }
                 //--- wallBottomRear
                 floorEdgePoly = wall.GetWallSideFacePolys(2, layerIdx, false, false);
                 if (floorEdgePoly != null)
                 {
                     polygonAreaCollection.Add(floorEdgePoly.Area);
+                }
+                else
+                {
+                    polygonAreaCollection.Add(0);
                 }
             }
 
@@ -369,11 +378,19 @@ namespace Foundation
                 {
                     polygonAreaCollection.Add(floorEdgePoly.Area);
                 }
+                else
+                {
+                    polygonAreaCollection.Add(0);
+                }
                 //--- wallBottomRear
                 floorEdgePoly = wall.GetWallSideFacePolys(2, layerIdx, false, false);
                 if (floorEdgePoly != null)
                 {
                     polygonAreaCollection.Add(floorEdgePoly.Area);
+                }
+                else
+                {
+                    polygonAreaCollection.Add(0);
                 }
             }
 
