@@ -70,7 +70,7 @@ namespace Foundation
             }
 
             // This runs after the window checks, so the identifier shows the window description if
-            // one was already set. Otherwise it shows the previous or empty name. The values here
+            // one was already set. Otherwise it shows an empty name. The values here
             // are the raw opening size, passed as text.
             BaseOpening op = element as BaseOpening;
             if (op != null)
@@ -79,6 +79,16 @@ namespace Foundation
                 double openingHeight = op.OpeningHeight;
                 double openingDepth = op.Depth;
                 double openingArea = (op.OpeningHeight * op.OpeningWidth);
+
+                if (window == null && windowConstr == null)
+                {
+                    WindowTypeName = string.Empty;
+                    length = openingWidth;
+                    height = openingHeight;
+                    depth = openingDepth;
+                    area = openingArea;
+                    volume = openingArea * openingDepth;
+                }
 
                 AppendElementInfo(ResourceHelper.GetString("strIdentifier"), WindowTypeName);
                 AppendElementInfo(ResourceHelper.GetString("strWidth"), openingWidth.ToString(), UnitType.Length);
