@@ -37,6 +37,7 @@ namespace Torvolio.PlugIns.QuantitySurvey.BaseInformation
 			this.BuildingHeight = anyInfo.FeatureList[2];
 			this.BuildingArea = anyInfo.FeatureList[3];
 			this.BuildingVolume = anyInfo.FeatureList[4];
+			this.StoryQuantityInfoList = new List<StoryQuantityInformation>();
 		}
 
 		/// <summary>
