@@ -93,6 +93,8 @@ namespace Torvolio.PlugIns.QuantitySurvey
                 // This is overwritten on every pass, so after the loop the button reflects only
                 // the feature count of the last entry.
                 this.btnExportResults.Enabled = (anyinfo.FeatureList.Count > 0);
+                if (anyinfo.FeatureList.Count == 0)
+                    continue;
 
                 // The first feature string selects the kind of entry. Strings that match no case
                 // are skipped without being shown or reported.
@@ -433,6 +435,8 @@ namespace Torvolio.PlugIns.QuantitySurvey
                     {
                         ultraGrid.DisplayLayout.Bands[1].Columns[i].Hidden = true;
                     }
+                    columnList = new List<string>();
+                    this.setColumnNameCeiling(columnList);
                     break;
                 case "ultraGridStripFoundation":
                     // The strip foundation grid's band 1 is its LayerInfoList.
