@@ -349,6 +349,9 @@ namespace Torvolio.PlugIns.QuantitySurvey.Facade {
 
 		public List<FrontViewDisplayItem> GetDisplayList() {
 			var facadeDisplayList = new List<FrontViewDisplayItem>();
+			facadeArea = 0.0;
+			openingsArea = 0.0;
+			facadeWallInfos.FacadeWallInfos.Clear();
 		    bool nameNotSet = false;
 		    Plane facadePlane = null;
 			
@@ -505,9 +508,8 @@ namespace Torvolio.PlugIns.QuantitySurvey.Facade {
 								fwi.Area = fullArea - openingswidth;
 								fwi.FullArea = fullArea;
 								facadeWallInfos.FacadeWallInfos.Add(fwi);
-								// Both totals accumulate across calls and are never reset here, so
-								// calling GetDisplayList twice on the same instance doubles
-								// FacadeArea, OpeningsArea and the wall info list.
+								// Both totals accumulate over the walls of this call and are reset
+								// at its start together with the wall info list.
 								facadeArea += fullArea;
 							}
 						}
