@@ -106,7 +106,12 @@ namespace Torvolio.PlugIns.QuantitySurvey.Facade
                 // The snapshot replaces the data's previous picture on every click and is captured
                 // before the report data is built, because that data takes the picture in its
                 // constructor.
+                var previousPicture = data.FacadePicture;
                 data.FacadePicture = new Bitmap(333, 307);
+                if (previousPicture != null)
+                {
+                    previousPicture.Dispose();
+                }
                 this.fvFacade.DrawToBitmap(data.FacadePicture, this.fvFacade.ClientRectangle);
 
                 QuantitySurveyReportDataSingleFacade reportData = new QuantitySurveyReportDataSingleFacade(data) { PrintDoc = true };
