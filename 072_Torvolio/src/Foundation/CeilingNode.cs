@@ -96,8 +96,6 @@ namespace Foundation
         detailInfo.FeatureList.Add(CreateUnitFromValue(layerVolume, Torvolio.PrilaZo.UnitType.Volume, AddUnit));
         layerInfo.FeatureList.AddRange(detailInfo.FeatureList);
       }
-      // volumeFormula is static, so this value is shared by all nodes and holds whatever the last
-      // writer stored.
       volumeFormula = formula + "(" + areaFormula + ")";
     }
 

@@ -127,7 +127,7 @@ namespace Foundation
                     ElementInformation.FeatureList.AddRange(foundationInformation.FeatureList);
                 }
 
-                QuantityNode.volumeFormula = formula + "(" + areaFormula + ")";
+                volumeFormula = formula + "(" + areaFormula + ")";
             }
         }
 

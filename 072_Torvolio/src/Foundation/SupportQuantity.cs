@@ -95,7 +95,7 @@ namespace Foundation
 					var volumeResult = volumeProvider.GetVolumeResult();
 					if (volumeResult != null)
 					{
-						QuantityNode.volumeFormula = volumeResult.Formula;
+						volumeFormula = volumeResult.Formula;
 					}
 				}
 			}

@@ -74,7 +74,7 @@ namespace Torvolio.PlugIns.QuantitySurvey.QuantityElements
     /// <summary>
     /// the formula of the volume quantity
     /// </summary>
-    protected internal static string volumeFormula;
+    protected internal string volumeFormula;
 
     /// <summary>
     /// base name(without namespace)
