@@ -60,7 +60,7 @@ namespace Torvolio.PlugIns.QuantitySurvey
     {
       InitializeComponent();
 
-      // These handlers are added here and never removed in Dispose.
+      // These handlers are added here and removed in Dispose.
       Document.SelectedObjectsChanging += OnSelectedObjectsChanging;
       Application.DocManager.ActiveViewChanged += OnActiveViewChanged;
 
@@ -133,14 +133,18 @@ namespace Torvolio.PlugIns.QuantitySurvey
           {
             // The floor and text are added when either one is not already selected; they can then
             // end up in the list twice.
-            if (!bRoom.Floor.IsSelected || !bRoom.FindChildText().IsSelected)
+            var bRoomChildText = bRoom.FindChildText();
+            if (!bRoom.Floor.IsSelected || (bRoomChildText != null && !bRoomChildText.IsSelected))
             {
               // Set guid of BRoom
               guid = bRoom.ObjectGuid;
 
               // Add selected objects
               selections.Add(new Selection(bRoom.Floor));
-              selections.Add(new Selection(bRoom.FindChildText()));
+              if (bRoomChildText != null)
+              {
+                selections.Add(new Selection(bRoomChildText));
+              }
             }
           }
         }
@@ -348,8 +352,11 @@ namespace Torvolio.PlugIns.QuantitySurvey
           }
         }
       }
-      var detailsForm = new DetailsForm(detailsInfoList);
-      detailsForm.ShowDialog(Application.MDIWindow);
+      projTree.Dispose();
+      using (var detailsForm = new DetailsForm(detailsInfoList))
+      {
+        detailsForm.ShowDialog(Application.MDIWindow);
+      }
 
       // Emptied after the dialog closes so the data is not carried into the next report or the
       // next tree selection.
@@ -371,6 +378,11 @@ namespace Torvolio.PlugIns.QuantitySurvey
 
     protected override void Dispose(bool disposing)
     {
+      if (disposing)
+      {
+        Document.SelectedObjectsChanging -= OnSelectedObjectsChanging;
+        Application.DocManager.ActiveViewChanged -= OnActiveViewChanged;
+      }
       if (disposing && components != null)
       {
         components.Dispose();
