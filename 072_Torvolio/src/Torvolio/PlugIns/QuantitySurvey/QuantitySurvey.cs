@@ -459,9 +459,9 @@ namespace Torvolio.PlugIns.QuantitySurvey
 						Application.ActiveDocument.FindBaseObjectsByType<BaseRoofShape>( false );
 					foreach (BaseRoofShape roofShape in roofShapes)
 					{
-						// This is a substring match, not an equality check: for example, a roof in
-						// building "A" also matches the selected name "Block A".
-						if (building.Contains(roofShape.ParentStory.Building.Props.ObjectName))
+						// This is an exact name match: for example, a roof in building "A" does not
+						// match the selected name "Block A".
+						if (building == roofShape.ParentStory.Building.Props.ObjectName)
 						{
 							RoofInformationItem roofInformationItem = new RoofInformationItem(roofShape);
 							roofInformationItemCollection.RoofInformationItems.Add(roofInformationItem);
@@ -472,7 +472,7 @@ namespace Torvolio.PlugIns.QuantitySurvey
 						Application.ActiveDocument.FindBaseObjectsByType<BaseRoofShapeEx>( false );
 					foreach (BaseRoofShapeEx roofShape in roofShapesEx)
 					{
-						if (building.Contains(roofShape.ParentStory.Building.Props.ObjectName))
+						if (building == roofShape.ParentStory.Building.Props.ObjectName)
 						{
 							RoofInformationItem roofInformationItem = new RoofInformationItem(roofShape);
 							roofInformationItemCollection.RoofInformationItems.Add(roofInformationItem);
@@ -483,7 +483,7 @@ namespace Torvolio.PlugIns.QuantitySurvey
 						Application.ActiveDocument.FindBaseObjectsByType<BaseDormerShape>( false );
 					foreach (BaseDormerShape dormerShape in dormerShapes)
 					{
-						if (building.Contains(dormerShape.ParentStory.Building.Props.ObjectName))
+						if (building == dormerShape.ParentStory.Building.Props.ObjectName)
 						{
 							RoofInformationItem roofInformationItem = new RoofInformationItem(dormerShape);
 							roofInformationItemCollection.RoofInformationItems.Add(roofInformationItem);
@@ -513,8 +513,8 @@ namespace Torvolio.PlugIns.QuantitySurvey
 			foreach (string building in ChosenBuildings)
 			{
 				string chosenBuilding = building;
-				// First throws if no building has exactly this name, unlike the substring match
-				// used for roofs.
+				// First throws if no building has exactly this name, unlike the roof report, which
+				// skips names without a match.
 				BBuilding targetBuilding = baseEnvironment.Buildings.OfType<BBuilding>().First(b => b.Props.ObjectName == chosenBuilding);
 				List<BaseWall> exteriorWallCollection = GetExteriorFacadeLines( baseEnvironment, targetBuilding );
 				List<FacadeWallInfoCollection> exteriorFacadeInfoList = new List<FacadeWallInfoCollection>();
@@ -579,6 +579,7 @@ namespace Torvolio.PlugIns.QuantitySurvey
 			frontView.Insert( new BaseList<IFrontViewRepresentable>() { imageZipItem }, true );
 			Bitmap resultBitmap = new Bitmap( 480, 480 );
 			frontView.DrawToBitmap( resultBitmap, frontView.ClientRectangle);
+			frontView.Dispose();
 			return resultBitmap;
 		}
 
