@@ -134,6 +134,7 @@ namespace Torvolio.PlugIns.QuantitySurvey.Roof
             viewForm.Insert(new BaseList<IFrontViewRepresentable> {frontViewObject}, true);
             // Renders off screen. The form is never shown.
             viewForm.DrawToBitmap(bitmap, viewForm.ClientRectangle);
+            viewForm.Dispose();
 
             return bitmap;
         }
