@@ -708,7 +708,8 @@ namespace Torvolio.CyMath.Geo2D
         // a right angle.
         if (edges[0].IsParallelTo(edges[2]))
           if (edges[1].IsParallelTo(edges[3]))
-            if (Util.NearEqual(Util.NormalizeAngle(edges[1].Angle - edges[0].Angle), 0.5*Math.PI))
+            if (Util.NearEqual(Math.Abs(Util.NormalizeAngle(edges[1].Angle - edges[0].Angle)), 0.5*Math.PI) ||
+                Util.NearEqual(Util.NormalizeAngle(edges[1].Angle - edges[0].Angle), 1.5*Math.PI))
               return true;
 
         return false;
@@ -1360,12 +1361,13 @@ namespace Torvolio.CyMath.Geo2D
       }
       else
       {
-        // The neighbouring edges are found with wraparound over EdgeCount. The two ends of the
-        // shifted edge are moved to where the shifted edge meets the unmoved neighbours, so the
-        // neighbours keep their directions.
-        Line2 eP = this.GetEdge(Util.NormalizeIndex(index - 1, this.EdgeCount));
+        // The neighbouring edges are found with wraparound over EdgeCount for a closed polygon;
+        // the first and last edge of an open polyline have no neighbour at their free end. The
+        // ends of the shifted edge are moved to where the shifted edge meets the unmoved
+        // neighbours, so the neighbours keep their directions; a free end keeps its offset point.
+        Line2 eP = (this.closed || index > 0) ? this.GetEdge(Util.NormalizeIndex(index - 1, this.EdgeCount)) : null;
         Line2 eC = this.GetEdge(index);
-        Line2 eA = this.GetEdge(Util.NormalizeIndex(index + 1, this.EdgeCount));
+        Line2 eA = (this.closed || index < this.EdgeCount - 1) ? this.GetEdge(Util.NormalizeIndex(index + 1, this.EdgeCount)) : null;
 
         Line2 eBig = eC.CreateParallel(xy);
 
@@ -1681,7 +1683,11 @@ namespace Torvolio.CyMath.Geo2D
               if (Vector2.NearEqual(l1.p2, l2.p1))
                 l1.p2.CopyValuesTo(intersection);
               else
+              {
+                if (i == pointCount - 3)
+                  this.points.Add(new Vector2(l2.p2));
                 continue;
+              }
             }
 
             this.points.Add(new Vector2(intersection));
