@@ -1128,7 +1128,7 @@ namespace Torvolio.CyMath.Geo3D
 			{
 				return true;
 			}
-			Plane polyPlane = GetPolygonPlane();
+			Plane polyPlane = (pointCount == 2) ? new Plane(new Vector3(0.0, 0.0, 1.0), points[0].z) : GetPolygonPlane();
 			if (pointCount == 2)
 			{
 				Line3 paraLine = GetEdge(0).CreateParallelEx(xy, polyPlane);
@@ -1141,18 +1141,17 @@ namespace Torvolio.CyMath.Geo3D
 			else
 			{
 				Line3 prevLine = null;
-				// Only the closing edge of a closed polygon is joined here to its neighbour. For
-				// any other index the offset edge's raw end points are used, so the adjacent edges
-				// bend to meet them.
-				if (index == 0 && closed)
+				// The offset edge is joined to each existing neighbouring edge, so the adjacent
+				// edges keep their direction. Free ends of an open polyline use the raw end points.
+				if (index > 0 || closed)
 				{
-					prevLine = GetEdge(EdgeCount - 1);
+					prevLine = GetEdge((index + EdgeCount - 1) % EdgeCount);
 				}
 				Line3 line = GetEdge(index);
 				Line3 nextLine = null;
-				if (index == EdgeCount - 1 && closed)
+				if (index < EdgeCount - 1 || closed)
 				{
-					nextLine = GetEdge(0);
+					nextLine = GetEdge((index + 1) % EdgeCount);
 				}
 				Line3 paraLine = line.CreateParallelEx(xy, polyPlane);
 				Vector3 p1 = (Vector3)paraLine.p1.Clone();
@@ -1201,14 +1200,16 @@ namespace Torvolio.CyMath.Geo3D
 			return MoveEdgesParallel(SideOfPlane(plane) * xy);
 		}
 
-		// 1 when the given plane faces the way of the polygon's own plane, else -1.
+		// 1 when the given plane faces the way of the polygon's own plane, else -1. A line of two
+		// points has no plane of its own; it is moved about the z axis (see MoveEdgeParallel).
 		private double SideOfPlane(Plane plane)
 		{
 			if (plane == null)
 			{
 				return 1.0;
 			}
-			return Vector3.DotProduct(GetPolygonPlane().Normal, plane.Normal) < 0.0 ? -1.0 : 1.0;
+			Vector3 normal = PointCount < 3 ? new Vector3(0.0, 0.0, 1.0) : GetPolygonPlane().Normal;
+			return Vector3.DotProduct(normal, plane.Normal) < 0.0 ? -1.0 : 1.0;
 		}
 
 		/// <summary>
@@ -1247,10 +1248,11 @@ namespace Torvolio.CyMath.Geo3D
 				throw new BaseArgumentException("distances", 
 					"distances.Length != EdgeCount");
 			}
-			Plane polyPlane = GetPolygonPlane();
+			// Two points have no plane of their own: their edge is offset in the xy plane, as
+			// MoveEdgeParallel offsets it.
+			Plane polyPlane = (pointCount == 2) ? new Plane(new Vector3(0.0, 0.0, 1.0), points[0].z) : GetPolygonPlane();
 			// Two points: the single edge is offset directly, because there is no neighbouring
-			// edge to intersect. GetPolygonPlane above already throws for fewer than 3 points, so
-			// this path is not reached through here.
+			// edge to intersect.
 			if (pointCount == 2)
 			{
 				Line3 paraLine = GetEdge(0).CreateParallelEx(distances[0], polyPlane);
