@@ -122,8 +122,8 @@ namespace Brivelin.PlugIns.PdfConverter
     private void CopyDataTo(PdfImportData destination)
     {
       destination.myFileName = this.myFileName;
-      // Appends rather than replaces, so a destination that already holds names ends up with both
-      // sets.
+      // Replaces the destination's names with this instance's names.
+      destination.myOutputFiles.Clear();
       foreach(string str in this.myOutputFiles)
       {
         destination.myOutputFiles.Add(str);
