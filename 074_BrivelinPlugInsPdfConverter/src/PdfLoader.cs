@@ -82,17 +82,19 @@ namespace Brivelin.PlugIns.PdfConverter
         psi.Arguments = string.Format("\"{0}\" \"{1}\" {2}", myPdfImportData.FileName, outFile, ((bool)this.myLoaderOptions["ConvertTextToLines"] ? "true" : "false"));
         psi.UseShellExecute = false;
         psi.WindowStyle = ProcessWindowStyle.Hidden;
-        Process p = Process.Start(psi);
-        // Waits 9 s first, then asks every 3 s; Cancel stops waiting but leaves the converter
-        // running and continues with whatever files already exist.
-        bool exited = p.WaitForExit(9000);
-        while (!exited)
+        using (Process p = Process.Start(psi))
         {
-          if (System.Windows.Forms.MessageBox.Show(ResourceHelper.GetString("msgWaitForProcess"), ResourceHelper.GetString("strPdfImportData"), System.Windows.Forms.MessageBoxButtons.RetryCancel, System.Windows.Forms.MessageBoxIcon.Question) == System.Windows.Forms.DialogResult.Cancel)
+          // Waits 9 s first, then asks every 3 s; Cancel stops waiting but leaves the converter
+          // running and continues with whatever files already exist.
+          bool exited = p.WaitForExit(9000);
+          while (!exited)
           {
-            break;
+            if (System.Windows.Forms.MessageBox.Show(ResourceHelper.GetString("msgWaitForProcess"), ResourceHelper.GetString("strPdfImportData"), System.Windows.Forms.MessageBoxButtons.RetryCancel, System.Windows.Forms.MessageBoxIcon.Question) == System.Windows.Forms.DialogResult.Cancel)
+            {
+              break;
+            }
+            exited = p.WaitForExit(3000);
           }
-          exited = p.WaitForExit(3000);
         }
 
         // check whether we got one file or more
