@@ -93,7 +93,7 @@ namespace Torvolio.ZenlaFen
                 case "PrintPreview":
                     break;
                 case "PrintSequence":
-                    if (m == MouseButtons.Left)
+                    if (m == MouseButtons.Left && a != null)
                     {
                         // A 3D view cannot be printed or sequenced for printing, so only a message
                         // is shown.
@@ -907,12 +907,12 @@ namespace Torvolio.ZenlaFen
                                 {
                                     if (m == MouseButtons.Left)
                                     {
-                                        if (tb.Key == "GuideLine") goto case "GuideLine";
-                                        if (tb.Key == "GuideRange") goto case "GuideLine";
-                                        if (tb.Key == "GuideRect") goto case "GuideRect";
-                                        if (tb.Key == "GuideCircle") goto case "GuideCircle";
-                                        if (tb.Key == "GuideEllipse") goto case "GuideEllipse";
-                                        if (tb.Key == "GuideLine3D") goto case "GuideLine3D";
+                                        if (tb.Key == "GuideLine") { t = tb; goto case "GuideLine"; }
+                                        if (tb.Key == "GuideRange") { t = tb; goto case "GuideLine"; }
+                                        if (tb.Key == "GuideRect") { t = tb; goto case "GuideRect"; }
+                                        if (tb.Key == "GuideCircle") { t = tb; goto case "GuideCircle"; }
+                                        if (tb.Key == "GuideEllipse") { t = tb; goto case "GuideEllipse"; }
+                                        if (tb.Key == "GuideLine3D") { t = tb; goto case "GuideLine3D"; }
                                     }
                                     else if (m == MouseButtons.Right) { Guides.OnGuidesRightClick(a, tb.Key); }
                                 }
@@ -1571,7 +1571,7 @@ namespace Torvolio.ZenlaFen
                     }
                     else if (m == MouseButtons.Right)
                     {
-                        Measures.OnMeasureRightClick(a, "MeasurementHeight1");
+                        Measures.OnMeasureRightClick(a, "AngleMeasurement");
                     }
                     break;
                 case "SingleMeasurement":
