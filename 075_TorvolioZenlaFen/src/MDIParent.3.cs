@@ -281,6 +281,7 @@ namespace Torvolio.ZenlaFen
                             if (categoryData != null && categoryData.DocumentRelated == false)
                             {
                                 categoryToolsList.Add(categoryData.CategoryID.ToString());
+                                if (categoryData.CategoryTools != null)
                                 foreach (ToolsData toolsData in categoryData.CategoryTools)
                                 {
                                     categoryToolsList.Add(toolsData.ToolID.ToString());
@@ -749,7 +750,7 @@ namespace Torvolio.ZenlaFen
             foreach (object entry in cs.Values)
             {
                 CategoryToolsData cat = entry as CategoryToolsData;
-                if (cat == null) continue;
+                if (cat == null || cat.CategoryTools == null) continue;
                 foreach (ToolsData ctd in cat.CategoryTools)
                 {
                     if (ctd.ToolID.Equals(toolsData.ToolID))
