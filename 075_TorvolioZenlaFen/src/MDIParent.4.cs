@@ -96,7 +96,7 @@ namespace Torvolio.ZenlaFen
                         tb.SharedProps.AppearancesSmall.Appearance = appearance1;
                         tb.SharedProps.Caption = toolData.ToolName;
                         tb.SharedProps.CustomizerCaption = toolData.ToolName;
-                        if (toolData.SubOrHowTools != null && toolData == toolData.SubOrHowTools[0] && tb is StateButtonTool)// select first by default
+                        if (parentTool.SubOrHowTools != null && toolData == parentTool.SubOrHowTools[0] && tb is StateButtonTool)// select first by default
                             ((StateButtonTool)tb).Checked = true;
                         fn.Tools.Add(tb);
                         var popupMenuTool3 = (PopupMenuTool)tb2;
