@@ -93,10 +93,17 @@ namespace Torvolio.ZenlaFen
                         }
                     }
                     // ToolbarAddTool throws when toolImages is empty, which happens when the image
-                    // list is null or the tool's own index is out of range. The catch below then
-                    // logs it and ends the loop, so later tools are not added. Position -1
+                    // list is null or the tool's own index is out of range. The catch around the
+                    // call logs it and the loop goes on with the next tool. Position -1
                     // appends.
-                    this.ToolbarAddTool(toolbarToolsData.ApplicationToolbar, toolImages, toolDescriptor, -1);
+                    try
+                    {
+                        this.ToolbarAddTool(toolbarToolsData.ApplicationToolbar, toolImages, toolDescriptor, -1);
+                    }
+                    catch (Exception toolExp)
+                    {
+                        Torvolio.PrilaZo.Logging.Log(this, toolExp);
+                    }
                 }
             }
             catch (Exception exp)
@@ -245,14 +252,16 @@ namespace Torvolio.ZenlaFen
 
             UltraToolbar toolbar0 = !string.IsNullOrEmpty(toolbarName) ? this.fn.Toolbars[toolbarName] : null;
             RibbonTab ribbonTab = GetRibbon(ribbon);
+            RibbonGroup ribbonGroup = ribbonTab == null ? null : (!string.IsNullOrEmpty(ribbonGroupKey) && ribbonTab.Groups.Exists(ribbonGroupKey) ? ribbonTab.Groups[ribbonGroupKey] : (ribbonTab.Groups.Count > 0 ? ribbonTab.Groups[0] : null));
             foreach (string toolKey in toolkeys)
             {
                 if (this.fn.Tools.Exists(toolKey))
                 {
                     if (toolbar0 != null) toolbar0.Tools.Add(this.fn.Tools[toolKey]);
-                    // The tool goes into the first group of the tab, so the tab needs at least one
-                    // group. Keys not in fn.Tools are skipped silently.
-                    if (ribbonTab != null) ribbonTab.Groups[0].Tools.Add(this.fn.Tools[toolKey]);
+                    // The tool goes into the group named by ribbonGroupKey, or the first group of
+                    // the tab when that key is not found; a tab without groups gets nothing.
+                    // Keys not in fn.Tools are skipped silently.
+                    if (ribbonGroup != null) ribbonGroup.Tools.Add(this.fn.Tools[toolKey]);
                 }
                 if (toolbar0 != null && toolbar0.Tools.Count > 0) toolbar0.ShowInToolbarList = true;
             }
