@@ -306,7 +306,7 @@ private void OnToolBase_Click(ToolBase oTool, MouseButtons enMouseButtons)
 
                     foreach (var categoryTool in oCategory.CategoryTools)
                     {
-                        var toolBase = m_tbWhat.Tools[categoryTool.ToolID.ToString()];
+                        var toolBase = m_tbWhat.Tools.Exists(categoryTool.ToolID.ToString()) ? m_tbWhat.Tools[categoryTool.ToolID.ToString()] : null;
                         if (toolBase != null)
                         {
                             toolBase.InstanceProps.Visible = DefaultableBoolean.True;
@@ -502,7 +502,7 @@ private void OnToolBase_Click(ToolBase oTool, MouseButtons enMouseButtons)
                             // skipped.
                             foreach (var oWhatTool in oTwoHowTool.SubOrHowTools)
                             {
-                                if (oWhatTool == null || oWhatTool.IsHiddenByDefault)
+                                if (oWhatTool == null || oWhatTool.IsHiddenByDefault || !m_tbHow.Tools.Exists(oWhatTool.ToolID.ToString()))
                                     continue;
                                 StateButtonTool oT = m_tbHow.Tools[oWhatTool.ToolID.ToString()] as StateButtonTool;
                                 if (oT != null)
