@@ -147,7 +147,7 @@ namespace Torvolio.ZenlaFen {
 
                 ToolBase newTool;
 
-                if (menuEntry.IsCheckable) {
+                if (menuEntry.IsCheckable && menuEntry.SubEntries == null) {
                     newTool = new StateButtonTool(menuEntry.Key);
                     ((StateButtonTool)newTool).MenuDisplayStyle = StateButtonMenuDisplayStyle.DisplayToolImage;
                 }
@@ -495,7 +495,7 @@ namespace Torvolio.ZenlaFen {
                     }
                 }
 
-                if (rt.Groups.Exists(ribbonGroup)) {
+                if (rt != null && rt.Groups.Exists(ribbonGroup)) {
                     rt.Groups[ribbonGroup].Tools.AddTool(bButton.Key);
                 }
             }
@@ -528,7 +528,7 @@ namespace Torvolio.ZenlaFen {
             if (index < 0) {
                 _ = this.ToolbarsManager.Tools.Add(subToolsMenu);
 
-                for (int i = 0; i < tool.SubOrHowTools.Count; i++) {
+                for (int i = 0; tool.SubOrHowTools != null && i < tool.SubOrHowTools.Count; i++) {
                     ToolsData actTool = tool.SubOrHowTools[i];
                     if (this.ToolbarsManager.Tools.Exists(actTool.ToolID.ToString())) {
                         _ = subToolsMenu.Tools.Add(this.ToolbarsManager.Tools[actTool.ToolID.ToString()]);
