@@ -120,7 +120,7 @@ namespace Torvolio.ZenlaFen
 				foreach (var subOrHowTool in tool.SubOrHowTools)
 				{
 					Appearance appearance2 = new Appearance();
-					if (ribbonTab != null && subOrHowTool.SubOrHowTools != null && subOrHowTool.SubOrHowTools.Count > 0)
+					if (ribbonTab != null && toolBase4 != null && subOrHowTool.SubOrHowTools != null && subOrHowTool.SubOrHowTools.Count > 0)
 					{
 						toolBase3 = new PopupMenuTool(ribbonTab.Key + subOrHowTool.ToolID.ToString());
 						appearance2.Image = imageList.Images[subOrHowTool.ToolImageIndex];
