@@ -223,13 +223,14 @@ namespace PowerPlacement
                     isLowerLine = true;
                 }
                 SnapCandidate pd = new SnapCandidate(pointOnLine.OnLineSegment(line.p1, line.p2) ? line : line2, isLowerLine, distanceToLine, pointOnLine);
-                // Keeps at most the two nearest candidates; pdlist[0] is usually the closest.
+                // Keeps at most the two nearest candidates, sorted so that pdlist[0] is the closest.
                 if (pdlist.Count == 2)
                 {
-                    if (pdlist.Max((x) => x.Distance) > distanceToLine && pdlist[0].Distance > distanceToLine)
+                    if (pdlist.Max((x) => x.Distance) > distanceToLine)
                     {
-                        if (pdlist[1].Distance < distanceToLine)
+                        if (pdlist[0].Distance > distanceToLine)
                         {
+                            pdlist[1] = pdlist[0];
                             pdlist[0] = pd;
                             continue;
                         }
@@ -355,7 +356,7 @@ namespace PowerPlacement
                     if (otherObject.Contour.IsIntersecting(resultBox) || otherObject.Contour.IsAnyPointInside(resultBox) || resultBox.IsAnyPointInside(otherObject.Contour))
                     {
                         tool.SuppressSnapping = true;
-                        if (otherObject == null)
+                        if (otherPowerObject == null)
                         {
                             continue;
                         }
