@@ -162,7 +162,7 @@ namespace Torvolio.PlugIns.PowerPlan
 
         /// <summary>
         /// Rooms are replaced, not merged, and each one is copied so edits in a clone never reach
-        /// the source. LineColor is not copied here, so a clone keeps the default colour.
+        /// the source. LineColor is copied as well.
         /// </summary>
         private void CopyValuesInternal(PowerPlanProperties destParams)
         {
@@ -173,6 +173,7 @@ namespace Torvolio.PlugIns.PowerPlan
             }
 
             destParams.m_nEquipmentTypeIndex = this.m_nEquipmentTypeIndex;
+            destParams.m_LineColor = this.m_LineColor;
 
             // A null destination object gets a new copy; otherwise values are copied into the
             // existing instance so outside references to it stay valid.
