@@ -223,6 +223,11 @@ namespace Torvolio.PlugIns.PowerPlan
                     // If the new symbol is closer to the reference end than this one, it takes
                     // this symbol's index. This symbol and every member above it then move up by
                     // one.
+                    if (otherSymbol.WallInfo == null)
+                    {
+                        otherSymbol.wallInfo =
+                            new PowerSymbolWallInfo(wallInfo.Seg, otherSymbol.PowerProps.FixedPosition.z);
+                    }
                     if (otherSymbol.transformation.ExtractTranslate().GetDistanceTo(new Vector3(refPos)) < dist1)
                     {
                         int tmpIndex = wallInfo.Index;
@@ -366,7 +371,7 @@ namespace Torvolio.PlugIns.PowerPlan
                 // because of 45° walls.
                 Vector2 p1 = new Vector2(transformation.ExtractTranslate());
                 Vector2 p2 = wallInfo.Seg.PerpendicularPoint(p1);
-                Line2 moveing = new Line2(p1, p2);
+                Line2 moveing = new Line2(p2, p1);
                 // A zero-length line has no direction, so in that case the symbol is moved to the
                 // foot point on the wall instead.
                 if (moveing.Length > 0.00001)
@@ -422,12 +427,12 @@ namespace Torvolio.PlugIns.PowerPlan
                     }
                 }
                 // Members below the anchor are placed downward from their upper neighbour's
-                // FixedPosition.z. Members without a 3D object keep their PositionZ.
+                // PositionZ. Members without a 3D object keep their PositionZ.
                 for (int i = index-1; i > -1; i--)
                 {
                     if (!symbols[i].PowerProps.PlaceSettings.HasFlag(PowerItemPlaceSettings.NoObject3D))
                     {
-                        symbols[i].WallInfo.PositionZ = symbols[i + 1].PowerProps.FixedPosition.z - symbols[i + 1].real3DSizeZ / 2 -
+                        symbols[i].WallInfo.PositionZ = symbols[i + 1].WallInfo.PositionZ - symbols[i + 1].real3DSizeZ / 2 -
                                                         symbols[i].real3DSizeZ / 2;
                     }
                 }
@@ -1115,9 +1120,9 @@ namespace Torvolio.PlugIns.PowerPlan
                 }
                 else
                 {
-                    // Centre spacing is half the previous model width plus half of this symbol's
-                    // model width. For example, widths of 8 and 6 give 7.
-                    double width = symbols[i - 1].PowerProps.Object3DSize.x / 2 + PowerProps.Object3DSize.x / 2;
+                    // Centre spacing is half the previous model width plus half of the current
+                    // member's model width. For example, widths of 8 and 6 give 7.
+                    double width = symbols[i - 1].PowerProps.Object3DSize.x / 2 + ps.PowerProps.Object3DSize.x / 2;
 
                     if (writeUp)
                     {
@@ -1169,7 +1174,7 @@ namespace Torvolio.PlugIns.PowerPlan
                 }
             }
             Vector3 oldLoc = transformation.ExtractTranslate();
-            Vector3 newLoc = new Vector3(oldLoc.x - props.Width / 2, oldLoc.y - props.Height / 2, oldLoc.z);
+            Vector3 newLoc = new Vector3(oldLoc.x - bounds.Width / 2, oldLoc.y - bounds.Height / 2, oldLoc.z);
             Vector3 oldLocation = new Vector3(oldLoc.x - newWidth / 2, oldLoc.y - newHeight / 2, oldLoc.z);
             BaseObjectEventDataReshaped eventData = new BaseObjectEventDataReshaped(new Rect3(newLoc, bounds.Width, bounds.Height), new Rect3(oldLocation, newWidth, newHeight));
 
