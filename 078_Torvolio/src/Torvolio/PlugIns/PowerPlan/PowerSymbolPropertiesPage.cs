@@ -156,9 +156,12 @@ namespace Torvolio.PlugIns.PowerPlan
                 chk3DObjects.Checked = !symbolProperties.PlaceSettings.HasFlag(PowerItemPlaceSettings.NoObject3D);
                 if (chk3DObjects.Checked)
                 {
-                    numWidth3D.Value = symbolProperties.Object3DSize.x;
-                    numDepth3D.Value = symbolProperties.Object3DSize.y;
-                    numHeight3D.Value = symbolProperties.Object3DSize.z;
+                    if (symbolProperties.Object3DSize != null)
+                    {
+                        numWidth3D.Value = symbolProperties.Object3DSize.x;
+                        numDepth3D.Value = symbolProperties.Object3DSize.y;
+                        numHeight3D.Value = symbolProperties.Object3DSize.z;
+                    }
                     chkDistorted.Checked = symbolProperties.ScaleDistorted;
                 }
 
@@ -630,9 +633,11 @@ namespace Torvolio.PlugIns.PowerPlan
                 symbolProperties.Object3DSize = node.GetWorldExtends();
                 if (symbolProperties.Object3DSize != null)
                 {
+                    updatingDialogData = true;
                     numWidth3D.Value = CyMath.Util.Round(symbolProperties.Object3DSize.x, 4);
                     numDepth3D.Value = CyMath.Util.Round(symbolProperties.Object3DSize.y, 4);
                     numHeight3D.Value = CyMath.Util.Round(symbolProperties.Object3DSize.z, 4);
+                    updatingDialogData = false;
                 }
                 symbolProperties.Object3D = IOManager.IORegistry[CyFileType.SymbolFile3D].DefaultPaths.GetRelativePath(e.FileName);
             }
