@@ -617,7 +617,7 @@ namespace Torvolio.PlugIns.PowerPlan
       #region Methods
 
       /// <summary>
-      /// Copies every persisted setting onto destination. HeightSockets, SocketPhone and
+      /// Copies every persisted setting onto destination. SocketPhone and
       /// InstallationPoints are not copied, so the destination keeps its own values for them.
       /// </summary>
       private void CopyAllValuesTo(RoomPowerEquipment destination)
@@ -663,6 +663,7 @@ namespace Torvolio.PlugIns.PowerPlan
          destination.Socket2 = Socket2;
          destination.Socket1 = Socket1;
          destination.ClimatePresence = ClimatePresence;
+         destination.HeightSockets = HeightSockets;
          destination.DistanceSocketsEdge = DistanceSocketsEdge;
          destination.HeightSwitches = HeightSwitches;
          destination.DistanceSwitchesDoor = DistanceSwitchesDoor;
@@ -768,6 +769,7 @@ namespace Torvolio.PlugIns.PowerPlan
          info.AddValue("Socket2", Socket2);
          info.AddValue("Socket3", Socket3);
          info.AddValue("Socket4", Socket4);
+         info.AddValue("HeightSockets", HeightSockets);
          info.AddValue("DistanceSocketsEdge", DistanceSocketsEdge);
          info.AddValue("HeightSwitches", HeightSwitches);
          info.AddValue("DistanceSwitchesDoor", DistanceSwitchesDoor);
@@ -864,8 +866,7 @@ namespace Torvolio.PlugIns.PowerPlan
       /// </summary>
       internal void SaveToConfig(CyConfigCategory roomConfig, string selectedRoomType)
       {
-         // LampWall, SocketsRuK, WashingMachine and Socket4 are not written. After a save and
-         // reload they come back as 0.
+         // Each count that LoadFromConfig reads is written under the same key. Socket4 has no key.
          roomConfig.Options["Name", true].Value = RoomName;
 
          WriteItemCount(roomConfig, "Sockets", Socket1);
@@ -875,9 +876,11 @@ namespace Torvolio.PlugIns.PowerPlan
          WriteItemCount(roomConfig, "Switch2", Switch2);
          WriteItemCount(roomConfig, "Switch3", Switch3);
          WriteItemCount(roomConfig, "Lamp", Lamp);
+         WriteItemCount(roomConfig, "LampWall", LampWall);
          WriteItemCount(roomConfig, "LUK", LUK);
          WriteItemCount(roomConfig, "SocketsluK", SocketsluK);
          WriteItemCount(roomConfig, "RuK", RuK);
+         WriteItemCount(roomConfig, "SocketsRuK", SocketsRuK);
          WriteItemCount(roomConfig, "Freezer", Freezer);
          WriteItemCount(roomConfig, "SocketCookingHood", SocketCookingHood);
          WriteItemCount(roomConfig, "SocketFan", SocketFan);
@@ -913,6 +916,7 @@ namespace Torvolio.PlugIns.PowerPlan
          WriteItemCount(roomConfig, "FridgeFreezer", FridgeFreezer);
          WriteItemCount(roomConfig, "CoolingDevice", CoolingDevice);
          WriteItemCount(roomConfig, "Microwave", Microwave);
+         WriteItemCount(roomConfig, "WashingMachine", WashingMachine);
          WriteItemCount(roomConfig, "ClothesDryer", ClothesDryer);
          WriteItemCount(roomConfig, "Oven", Oven);
          WriteItemCount(roomConfig, "ElectricCooker", ElectricCooker);
@@ -1025,10 +1029,19 @@ namespace Torvolio.PlugIns.PowerPlan
                return;
             }
 
-            // Item names that are not PowerSymbolType members fall back to CommonDevice. "luK" and
+            // Other item names that are not PowerSymbolType members fall back to CommonDevice. "luK" and
             // "RuK" are examples of names that do not match their Boiler and Radiator types by
-            // spelling.
-            if (!Enum.TryParse(powerItemInfo.Name, out PowerSymbolType result))
+            // spelling, so they are mapped explicitly.
+            PowerSymbolType result;
+            if (powerItemInfo.Name == "luK")
+            {
+               result = PowerSymbolType.Boiler;
+            }
+            else if (powerItemInfo.Name == "RuK")
+            {
+               result = PowerSymbolType.Radiator;
+            }
+            else if (!Enum.TryParse(powerItemInfo.Name, out result))
             {
                result = PowerSymbolType.CommonDevice;
             }
@@ -1335,7 +1348,7 @@ namespace Torvolio.PlugIns.PowerPlan
 
                   // The switch point is discarded if it leaves the segment or lies outside the
                   // room contour, for example when a door sits near a wall end.
-                  if (!switchLine.OnLineSegmentEx(switchLine.p2) || !room.Contour.IsPointInside(switchLine.p2, true, true))
+                  if (!wallSegment2.OnLineSegmentEx(switchLine.p2) || !room.Contour.IsPointInside(switchLine.p2, true, true))
                   {
                      continue;
                   }
@@ -1393,8 +1406,8 @@ namespace Torvolio.PlugIns.PowerPlan
       }
 
       /// <summary>
-      /// This also hashes the room identity, colour, size and heights, which Equals ignores. Two
-      /// instances that are equal can therefore hash differently.
+      /// This hashes only the counts and the type string that Equals compares. The distances are
+      /// left out because Equals compares them with a tolerance.
       /// </summary>
       public override int GetHashCode()
       {
@@ -1427,13 +1440,10 @@ namespace Torvolio.PlugIns.PowerPlan
          num = (num * 23 + ElectricCooker.GetHashCode()) * 23 + Oven.GetHashCode();
          num = (num * 23 + Switch.GetHashCode()) * 23 + Switch2.GetHashCode();
          num = (num * 23 + Switch3.GetHashCode()) * 23 + SocketWW.GetHashCode();
-         // A null RoomName makes the lifted sum null, and GetValueOrDefault then resets num to 0.
-         // This discards all earlier terms.
-         num = (num * 23 + RoomName?.GetHashCode()).GetValueOrDefault();
-         num = (num * 23 + RoomKey?.GetHashCode()).GetValueOrDefault();
-         num = (num * 23 + RoomKey2?.GetHashCode()).GetValueOrDefault();
+         // A null PowerEquipmentType makes the lifted sum null, and GetValueOrDefault then resets
+         // num to 0. This discards all earlier terms.
          num = (num * 23 + PowerEquipmentType?.GetHashCode()).GetValueOrDefault();
-         return (((((((num * 23 + RoomGuid.GetHashCode()) * 23 + LineColor.GetHashCode()) * 23 + SymbolSize.GetHashCode()) * 23 + HeightSockets.GetHashCode()) * 23 + DistanceSocketsEdge.GetHashCode()) * 23 + HeightSwitches.GetHashCode()) * 23 + DistanceSwitchesDoor.GetHashCode()) * 23 + HeightLampWall.GetHashCode();
+         return num;
       }
 
       #endregion
