@@ -113,10 +113,10 @@ namespace Torvolio.PlugIns.PowerPlan
             // 
             this.label1.AutoSize = true;
             this.label1.Location = new System.Drawing.Point(9, 111);
-            this.label1.Name = "Vorschau";
+            this.label1.Name = "label1";
             this.label1.Size = new System.Drawing.Size(64, 13);
             this.label1.TabIndex = 29;
-            this.label1.Text = "Symboldatei";
+            this.label1.Text = "Vorschau";
             // 
             // panel1
             // 
@@ -164,7 +164,7 @@ namespace Torvolio.PlugIns.PowerPlan
             // 
             // lblWidth3D
             // 
-            this.lblWidth3D.AccessibleRole = System.Windows.Forms.AccessibleRole.Clock;
+            this.lblWidth3D.AccessibleRole = System.Windows.Forms.AccessibleRole.StaticText;
             this.lblWidth3D.AutoSize = true;
             this.lblWidth3D.Location = new System.Drawing.Point(6, 30);
             this.lblWidth3D.Name = "lblWidth3D";
