@@ -127,6 +127,7 @@ namespace Torvolio.PlugIns.PowerPlan.Tools
 				foreach (BaseObject item in baseObjects)
 				{
 					var baseObject = (BaseObject)item;
+					Line2List itemLines = null;
 					var powerSymbol = baseObject as PowerSymbol;
 					if (powerSymbol != null)
 					{
@@ -155,11 +156,11 @@ namespace Torvolio.PlugIns.PowerPlan.Tools
 							Matrix4 matrix3 = Matrix4.Translation(vector.x, vector.y, 0.0);
 							lines.Transform(matrix3);
 						}
-						line2List = lines;
+						itemLines = lines;
 					}
 					// Mesh objects get their outline here, and so does a power symbol whose
 					// outline came out empty.
-					if (line2List == null || line2List.Count == 0)
+					if (itemLines == null || itemLines.Count == 0)
 					{
 						if (baseObject is Torvolio.CyCore.Graphics3D.BMeshObject)
 						{
@@ -168,7 +169,7 @@ namespace Torvolio.PlugIns.PowerPlan.Tools
 							V2DObjectList v2DObjectList2 = bMeshObject.Get2DRep(viewMan2D);
 							if (v2DObjectList2 != null && v2DObjectList2.Count > 0)
 							{
-								line2List = v2DObjectList2.GetLines();
+								itemLines = v2DObjectList2.GetLines();
 								if (v2DObjectList2.Count == 1 && v2DObjectList2[0] is V2DMeshObject)
 								{
 									v2DMeshObject = (V2DMeshObject)v2DObjectList2[0];
@@ -182,11 +183,11 @@ namespace Torvolio.PlugIns.PowerPlan.Tools
 								{
 									Matrix4 matrix4 = viewMan2D.Transform.Inverse();
 									v2DMeshObject = new V2DMeshObject(bMeshObject.GetVisualizationObject(), tool.CurrentPoint, matrix4, CyGUI.Drawing.LineProperties.Default, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Snapable, viewMan2D.RepresentationFlags);
-									line2List = v2DMeshObject.GetLines();
+									itemLines = v2DMeshObject.GetLines();
 								}
 								catch
 								{
-									line2List = null;
+									itemLines = null;
 								}
 							}
 							// The mesh outline is cached per view GUID and then per mesh file
@@ -227,6 +228,17 @@ namespace Torvolio.PlugIns.PowerPlan.Tools
 									}
 								}
 							}
+						}
+					}
+					if (itemLines != null)
+					{
+						if (line2List == null)
+						{
+							line2List = itemLines;
+						}
+						else
+						{
+							line2List.AddRange(itemLines);
 						}
 					}
 				}
@@ -325,7 +337,7 @@ namespace Torvolio.PlugIns.PowerPlan.Tools
 									if (viewMan is ViewManTopView)
 									{
 										matrix = new Matrix4();
-										matrix.InitAxisRotated(new Vector3(0.0, 0.0, 1.0), deltaAngle);
+										matrix.InitAxisRotated(new Vector3(0.0, 0.0, 1.0), -deltaAngle);
 									}
 									else
 									{
@@ -333,7 +345,7 @@ namespace Torvolio.PlugIns.PowerPlan.Tools
 										// origin, so the rotation is done about that offset:
 										// translate to the origin, rotate, then translate back.
 										var matrix2 = new Matrix4();
-										matrix2.InitAxisRotated(new Vector3(0.0, 0.0, 1.0), deltaAngle);
+										matrix2.InitAxisRotated(new Vector3(0.0, 0.0, 1.0), -deltaAngle);
 										Vector3 vector3 = viewMan2D.WCtoViewManC(Vector3.zeroVector);
 										matrix = new Matrix4();
 										matrix.PostTranslate(vector3.Inverted());
