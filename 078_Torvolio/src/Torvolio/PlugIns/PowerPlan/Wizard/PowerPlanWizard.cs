@@ -1214,7 +1214,7 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
                 curType.FireAlarm                   = (int)numFireAlarm.Value;
                 curType.SecurityPresenceTest        = (int)numSecurityPresenceTest.Value;
                 curType.SecurityPresence            = (int)numSecurityPresence.Value;
-                curType.SecurityMotion              = (int)numSecurityPresence.Value;
+                curType.SecurityMotion              = (int)numSecurityMotion.Value;
                 curType.Oven                        = (int)numOven.Value;
                 curType.ElectricCooker              = (int)numElectricCooker.Value;
                 curType.Microwave                   = (int)numMicroWave.Value;
@@ -1286,7 +1286,7 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
                 numFireAlarm.Value                          = curType.FireAlarm;
                 numSecurityPresenceTest.Value               = curType.SecurityPresenceTest;
                 numSecurityPresence.Value                   = curType.SecurityPresence;
-                numSecurityPresence.Value                   = curType.SecurityMotion;
+                numSecurityMotion.Value                     = curType.SecurityMotion;
                 numSecurityWindowSensor.Value               = curType.SecurityWindowSensor;
                 numDistanceSwitchesDoor.Value               = curType.DistanceSwitchesDoor;
                 numDistanceSocketsEdge.Value                = curType.DistanceSocketsEdge;
@@ -1576,6 +1576,8 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
             // Example: a 4.05 wide room with 0.3 wide symbols and a 0.06 margin gives 405 / 42 = 9
             // columns and a remainder of 27.
             cols                = Math.DivRem((int)(num3 * 100.0), (int)(num5 * 100.0), out int remainder);
+            if (cols < 1)
+                cols            = 1;
             // The grid never gets more columns than there are unplaced symbols, so a single short
             // row does not stretch across the whole room.
             if (cols > symbolList.Count - num)
@@ -1686,12 +1688,16 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
                 if (sender == this.numSymbolWidth)
                 {
                     double num = this.numSymbolWidth.Value / this.curType.PowerSymbolProps.Width;
+                    this.updatingDialogData = true;
                     this.numSymbolHeight.Value = this.numSymbolHeight.Value * num;
+                    this.updatingDialogData = false;
                 }
                 else if (sender == this.numSymbolHeight)
                 {
                     double num = this.numSymbolHeight.Value / this.curType.PowerSymbolProps.Height;
+                    this.updatingDialogData = true;
                     this.numSymbolWidth.Value = this.numSymbolWidth.Value * num;
+                    this.updatingDialogData = false;
                 }
             }
             this.roomPreview.Document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
@@ -1712,6 +1718,8 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
         /// </summary>
         private void placementSettings_Changed(object sender, EventArgs e)
         {
+            if (updatingDialogData)
+                return;
             this.OnWizardPageChanged(sender, e);
             this.roomInfo.PositionChanged = true;
             Vector3 origin = vm.DCtoWC(new Point(0, 0));
