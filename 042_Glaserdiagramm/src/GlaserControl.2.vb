@@ -27,7 +27,9 @@ Partial Public Class GlaserControl
             Grafik.Clear(Color.White)
 
             'Bitmap der PictureBox zuweisen
+            Dim Altes_Bild As Image = Grafik_Dunst.Image
             Grafik_Dunst.Image = bm_Dunst
+            If Altes_Bild IsNot Nothing AndAlso Altes_Bild IsNot bm_Dunst Then Altes_Bild.Dispose()
 
             'Glättung festlegen
             Select Case VB_Grafik_Qualitaet
@@ -1160,10 +1162,10 @@ Partial Public Class GlaserControl
                                 'Entscheidung welche Seite später austrocknet
                                 If x < y Then
                                     'Berechnung der max. Verdunstungsmenge
-                                    gv = (x * (gv_i + gv_e)) + ((Bauteil.Dunst_Dauer - x) * ((p_k1 - pw) / (s_d1v + s_d2zwv) + gv_e))
+                                    gv = (x * (gv_i + gv_e)) + ((Bauteil.Dunst_Dauer - x) * ((p_k1 - pw) / (s_d1v + s_d2zwv) * 1000 + gv_e))
                                 Else
                                     'Berechnung der max Verdunstungsmenge
-                                    gv = (y * (gv_i + gv_e)) + ((Bauteil.Dunst_Dauer - y) * (gv_i + (p_k1 - pw_e) / (s_d2v + s_d2zwv)))
+                                    gv = (y * (gv_i + gv_e)) + ((Bauteil.Dunst_Dauer - y) * (gv_i + (p_k1 - pw_e) / (s_d2v + s_d2zwv) * 1000))
                                 End If
                                 ' While both planes are wet, the model uses gv_i + gv_e. After the
                                 ' first one is dry, the remaining flux on that side runs over the
@@ -1195,6 +1197,22 @@ Partial Public Class GlaserControl
 
 
             End If
+
+            Grafik.Dispose()
+            Schrift_Titel.Dispose()
+            Schrift_Schichtdicke.Dispose()
+            Schrift_Legende.Dispose()
+            Schrift_Massstab.Dispose()
+            Schrift_Schichten_Nummerierung.Dispose()
+            Schrift_U_Wert.Dispose()
+            Pen_Begrenzungslinie.Dispose()
+            Pen_Kondensatloesung.Dispose()
+            Pen_Kante_Rot.Dispose()
+            Pen_Verdunstungsloesung.Dispose()
+            Pen_Kante_Gruen.Dispose()
+            Pen_Dampf_Druck_Rot.Dispose()
+            Pen_Dampf_Druck_Gruen.Dispose()
+            Pen_Saettigungsdruck_Schwarz.Dispose()
 
             'Grafik in Bitmap einfügen
             Grafik_Dunst.Image = bm_Dunst
