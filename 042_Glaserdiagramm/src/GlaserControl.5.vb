@@ -112,7 +112,9 @@ Partial Public Class GlaserControl
             ' The bitmap is shown before anything is drawn and then filled in place. If an
             ' exception stops the drawing part way, the control keeps the partly drawn bitmap. It
             ' is assigned again after drawing.
+            Dim Bild_Alt As Image = Grafik_Temp.Image
             Grafik_Temp.Image = myBitmap
+            If Bild_Alt IsNot Nothing AndAlso Bild_Alt IsNot myBitmap Then Bild_Alt.Dispose()
             ' Any other value keeps the Graphics defaults.
             Select Case VB_Grafik_Qualitaet
                 Case 0 ' hohe Geschwindigkeit, geringe Qualität
@@ -267,7 +269,7 @@ Partial Public Class GlaserControl
                 '#######################
                 If Bauteil.Dicke(1) > Null Then
                     Dim BHatch As Brush = FunktionHatch(Bauteil.Schraffur(1))
-                    myGraphics.FillRectangle(BHatch, R_1)
+                    myGraphics.FillRectangle(BHatch, R_1) : If TypeOf BHatch Is HatchBrush Then BHatch.Dispose()
                     myGraphics.DrawRectangle(Line_Kontur, R_1)
                     myGraphics.DrawString("1", F_Links_5_fett, Brushes.Black, XHatch(1) - 3, BauteilMitte)
                     If VB_Legende = 1 Then
@@ -279,7 +281,7 @@ Partial Public Class GlaserControl
                 End If
                 If Bauteil.Dicke(2) > Null Then
                     Dim BHatch As Brush = FunktionHatch(Bauteil.Schraffur(2))
-                    myGraphics.FillRectangle(BHatch, R_2)
+                    myGraphics.FillRectangle(BHatch, R_2) : If TypeOf BHatch Is HatchBrush Then BHatch.Dispose()
                     myGraphics.DrawRectangle(Line_Kontur, R_2)
                     myGraphics.DrawString("2", F_Links_5_fett, Brushes.Black, XHatch(2) - 3, BauteilMitte)
                     If VB_Legende = 1 Then
@@ -288,7 +290,7 @@ Partial Public Class GlaserControl
                 End If
                 If Bauteil.Dicke(3) > Null Then
                     Dim BHatch As Brush = FunktionHatch(Bauteil.Schraffur(3))
-                    myGraphics.FillRectangle(BHatch, R_3)
+                    myGraphics.FillRectangle(BHatch, R_3) : If TypeOf BHatch Is HatchBrush Then BHatch.Dispose()
                     myGraphics.DrawRectangle(Line_Kontur, R_3)
                     myGraphics.DrawString("3", F_Links_5_fett, Brushes.Black, XHatch(3) - 3, BauteilMitte)
                     If VB_Legende = 1 Then
@@ -297,7 +299,7 @@ Partial Public Class GlaserControl
                 End If
                 If Bauteil.Dicke(4) > Null Then
                     Dim BHatch As Brush = FunktionHatch(Bauteil.Schraffur(4))
-                    myGraphics.FillRectangle(BHatch, R_4)
+                    myGraphics.FillRectangle(BHatch, R_4) : If TypeOf BHatch Is HatchBrush Then BHatch.Dispose()
                     myGraphics.DrawRectangle(Line_Kontur, R_4)
                     myGraphics.DrawString("4", F_Links_5_fett, Brushes.Black, XHatch(4) - 3, BauteilMitte)
                     If VB_Legende = 1 Then
@@ -306,7 +308,7 @@ Partial Public Class GlaserControl
                 End If
                 If Bauteil.Dicke(5) > Null Then
                     Dim BHatch As Brush = FunktionHatch(Bauteil.Schraffur(5))
-                    myGraphics.FillRectangle(BHatch, R_5)
+                    myGraphics.FillRectangle(BHatch, R_5) : If TypeOf BHatch Is HatchBrush Then BHatch.Dispose()
                     myGraphics.DrawRectangle(Line_Kontur, R_5)
                     myGraphics.DrawString("5", F_Links_5_fett, Brushes.Black, XHatch(5) - 3, BauteilMitte)
                     If VB_Legende = 1 Then
@@ -315,7 +317,7 @@ Partial Public Class GlaserControl
                 End If
                 If Bauteil.Dicke(6) > Null Then
                     Dim BHatch As Brush = FunktionHatch(Bauteil.Schraffur(6))
-                    myGraphics.FillRectangle(BHatch, R_6)
+                    myGraphics.FillRectangle(BHatch, R_6) : If TypeOf BHatch Is HatchBrush Then BHatch.Dispose()
                     myGraphics.DrawRectangle(Line_Kontur, R_6)
                     myGraphics.DrawString("6", F_Links_5_fett, Brushes.Black, XHatch(6) - 3, BauteilMitte)
                     If VB_Legende = 1 Then
@@ -324,7 +326,7 @@ Partial Public Class GlaserControl
                 End If
                 If Bauteil.Dicke(7) > Null Then
                     Dim BHatch As Brush = FunktionHatch(Bauteil.Schraffur(7))
-                    myGraphics.FillRectangle(BHatch, R_7)
+                    myGraphics.FillRectangle(BHatch, R_7) : If TypeOf BHatch Is HatchBrush Then BHatch.Dispose()
                     myGraphics.DrawRectangle(Line_Kontur, R_7)
                     myGraphics.DrawString("7", F_Links_5_fett, Brushes.Black, XHatch(7) - 3, BauteilMitte)
                     If VB_Legende = 1 Then
@@ -333,7 +335,7 @@ Partial Public Class GlaserControl
                 End If
                 If Bauteil.Dicke(8) > Null Then
                     Dim BHatch As Brush = FunktionHatch(Bauteil.Schraffur(8))
-                    myGraphics.FillRectangle(BHatch, R_8)
+                    myGraphics.FillRectangle(BHatch, R_8) : If TypeOf BHatch Is HatchBrush Then BHatch.Dispose()
                     myGraphics.DrawRectangle(Line_Kontur, R_8)
                     myGraphics.DrawString("8", F_Links_5_fett, Brushes.Black, XHatch(8) - 3, BauteilMitte)
                     If VB_Legende = 1 Then
@@ -342,7 +344,7 @@ Partial Public Class GlaserControl
                 End If
                 If Bauteil.Dicke(9) > Null Then
                     Dim BHatch As Brush = FunktionHatch(Bauteil.Schraffur(9))
-                    myGraphics.FillRectangle(BHatch, R_9)
+                    myGraphics.FillRectangle(BHatch, R_9) : If TypeOf BHatch Is HatchBrush Then BHatch.Dispose()
                     myGraphics.DrawRectangle(Line_Kontur, R_9)
                     myGraphics.DrawString("9", F_Links_5_fett, Brushes.Black, XHatch(9) - 3, BauteilMitte)
                     If VB_Legende = 1 Then
@@ -351,7 +353,7 @@ Partial Public Class GlaserControl
                 End If
                 If Bauteil.Dicke(10) > Null Then
                     Dim BHatch As Brush = FunktionHatch(Bauteil.Schraffur(10))
-                    myGraphics.FillRectangle(BHatch, R_10)
+                    myGraphics.FillRectangle(BHatch, R_10) : If TypeOf BHatch Is HatchBrush Then BHatch.Dispose()
                     myGraphics.DrawRectangle(Line_Kontur, R_10)
                     ' Two-digit numbers move 7 px left instead of 3, to stay roughly centred in
                     ' narrow layers.
@@ -362,7 +364,7 @@ Partial Public Class GlaserControl
                 End If
                 If Bauteil.Dicke(11) > Null Then
                     Dim BHatch As Brush = FunktionHatch(Bauteil.Schraffur(11))
-                    myGraphics.FillRectangle(BHatch, R_11)
+                    myGraphics.FillRectangle(BHatch, R_11) : If TypeOf BHatch Is HatchBrush Then BHatch.Dispose()
                     myGraphics.DrawRectangle(Line_Kontur, R_11)
                     myGraphics.DrawString("11", F_Links_5_fett, Brushes.Black, XHatch(11) - 7, BauteilMitte)
                     If VB_Legende = 1 Then
@@ -371,7 +373,7 @@ Partial Public Class GlaserControl
                 End If
                 If Bauteil.Dicke(12) > Null Then
                     Dim BHatch As Brush = FunktionHatch(Bauteil.Schraffur(12))
-                    myGraphics.FillRectangle(BHatch, R_12)
+                    myGraphics.FillRectangle(BHatch, R_12) : If TypeOf BHatch Is HatchBrush Then BHatch.Dispose()
                     myGraphics.DrawRectangle(Line_Kontur, R_12)
                     myGraphics.DrawString("12", F_Links_5_fett, Brushes.Black, XHatch(12) - 7, BauteilMitte)
                     If VB_Legende = 1 Then
@@ -380,7 +382,7 @@ Partial Public Class GlaserControl
                 End If
                 If Bauteil.Dicke(13) > Null Then
                     Dim BHatch As Brush = FunktionHatch(Bauteil.Schraffur(13))
-                    myGraphics.FillRectangle(BHatch, R_13)
+                    myGraphics.FillRectangle(BHatch, R_13) : If TypeOf BHatch Is HatchBrush Then BHatch.Dispose()
                     myGraphics.DrawRectangle(Line_Kontur, R_13)
                     myGraphics.DrawString("13", F_Links_5_fett, Brushes.Black, XHatch(13) - 7, BauteilMitte)
                     If VB_Legende = 1 Then
@@ -389,7 +391,7 @@ Partial Public Class GlaserControl
                 End If
                 If Bauteil.Dicke(14) > Null Then
                     Dim BHatch As Brush = FunktionHatch(Bauteil.Schraffur(14))
-                    myGraphics.FillRectangle(BHatch, R_14)
+                    myGraphics.FillRectangle(BHatch, R_14) : If TypeOf BHatch Is HatchBrush Then BHatch.Dispose()
                     myGraphics.DrawRectangle(Line_Kontur, R_14)
                     myGraphics.DrawString("14", F_Links_5_fett, Brushes.Black, XHatch(14) - 7, BauteilMitte)
                     If VB_Legende = 1 Then
@@ -398,7 +400,7 @@ Partial Public Class GlaserControl
                 End If
                 If Bauteil.Dicke(15) > Null Then
                     Dim BHatch As Brush = FunktionHatch(Bauteil.Schraffur(15))
-                    myGraphics.FillRectangle(BHatch, R_15)
+                    myGraphics.FillRectangle(BHatch, R_15) : If TypeOf BHatch Is HatchBrush Then BHatch.Dispose()
                     myGraphics.DrawRectangle(Line_Kontur, R_15)
                     myGraphics.DrawString("15", F_Links_5_fett, Brushes.Black, XHatch(15) - 7, BauteilMitte)
                     If VB_Legende = 1 Then
@@ -1116,6 +1118,9 @@ Partial Public Class GlaserControl
                 End If
             End If
             '############################
+            myGraphics.Dispose()
+            F_Title.Dispose() : F_Title_2.Dispose() : F_Mitte_6.Dispose() : F_Mitte_5.Dispose() : F_Links_5_fett.Dispose() : F_Mitte_4.Dispose() : F_Kennung.Dispose()
+            Line_Kontur.Dispose() : Line_Dunst.Dispose() : Line_Temp.Dispose() : Line_Schicht.Dispose() : Line_Temp_3.Dispose()
             Grafik_Temp.Image = myBitmap
             '############################
         Catch er As Exception
