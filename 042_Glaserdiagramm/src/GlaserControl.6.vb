@@ -140,8 +140,8 @@ Partial Public Class GlaserControl
                 Case 44, 46
                     ' Once the text holds a comma, any further separator is rejected. When the
                     ' field is empty or fully selected, the key is replaced by "0," so a value
-                    ' never starts with the separator. In any other case the key passes through as
-                    ' typed, so a period stays a period in the text.
+                    ' never starts with the separator. In any other case the key is turned into a
+                    ' comma, so a period never reaches the text.
                     If InStr(.Text, ",") < 1 Then
                         If .textLength = 0 Or .Selectionlength = .TextLength Then
                             ' The text is cleared first so that "0," replaces the whole selection,
@@ -149,6 +149,7 @@ Partial Public Class GlaserControl
                             If .Selectionlength > 0 Then .Text = ""
                             .Appendtext("0,")
                             e.Handled = True
+                        Else : e.KeyChar = ","c
                         End If
                     Else : e.Handled = True
                     End If
