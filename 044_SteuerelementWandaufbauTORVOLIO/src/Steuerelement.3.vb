@@ -480,6 +480,7 @@ Partial Public Class Steuerelement
 
     Private Sub Auswahl_fuellen_Typ()
         ' Füllbox: Bauteiltyp
+        Me.Auswahl_Typ.Items.Clear()
         Me.Auswahl_Typ.Items.Add("keine Auswahl")
         ' For the component types, the list index and the item data are the same, 0 to 13.
         VB6.SetItemData(Me.Auswahl_Typ, 0, 0)
@@ -515,6 +516,7 @@ Partial Public Class Steuerelement
     Private Sub Auswahl_fuellen_Schicht_Schraffur()
         ' The item data is the hatch code and the text is only the caption. Codes are grouped in
         ' tens: 10 to 18 masonry, 20 to 23 concrete, 30 insulation, and so on.
+        Me.Combo_Schicht_Schraffur.Items.Clear()
         Me.Combo_Schicht_Schraffur.Items.Add("keine Schraffur")
         VB6.SetItemData(Me.Combo_Schicht_Schraffur, 0, 0)
         Me.Combo_Schicht_Schraffur.Items.Add("Luft")
@@ -568,6 +570,7 @@ Partial Public Class Steuerelement
 
     Private Sub Auswahl_fuellen_Luftschicht_Typ()
         'Füllbox: Typ Luftschicht
+        Auswahl_Luftschicht_Typ.Items.Clear()
         Auswahl_Luftschicht_Typ.Items.Add("ruhend")
         VB6.SetItemData(Auswahl_Luftschicht_Typ, 0, 0)
         Auswahl_Luftschicht_Typ.Items.Add("schwach belüftet")
