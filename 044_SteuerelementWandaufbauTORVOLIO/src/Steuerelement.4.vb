@@ -174,15 +174,15 @@ Partial Public Class Steuerelement
     End Sub
 
     ''' <summary>
-    ''' CSng throws on text that is not numeric. The fields after the failing one keep their old
-    ''' values in a. With no type selected, SelectedIndex is -1.
+    ''' A field whose text is not numeric keeps its old value in a, and with no type selected
+    ''' (SelectedIndex -1) the type stays; the other fields are still read.
     ''' </summary>
     Private Sub Felder_Auslesen()
         Try
-            a.UWert = CSng(Text_UWert.Text)
-            a.Typ = GetItemData(Auswahl_Typ, Auswahl_Typ.SelectedIndex)
-            a.RSIWert = CSng(Text_RSI.Text)
-            a.RSEWert = CSng(Text_RSE.Text)
+            If IsNumeric(Text_UWert.Text) Then a.UWert = CSng(Text_UWert.Text)
+            If Auswahl_Typ.SelectedIndex >= 0 Then a.Typ = GetItemData(Auswahl_Typ, Auswahl_Typ.SelectedIndex)
+            If IsNumeric(Text_RSI.Text) Then a.RSIWert = CSng(Text_RSI.Text)
+            If IsNumeric(Text_RSE.Text) Then a.RSEWert = CSng(Text_RSE.Text)
 
             ' Value is read here, not Text, so the percentage stays within the control's Minimum
             ' and Maximum.
