@@ -285,7 +285,7 @@ Partial Public Class Steuerelement
     ''' copy target is still the selected tab, not the button's area.
     ''' </summary>
     Private Sub Button_Schichtbereich_1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Schichtbereich_1.Click
-        ContextMenuStrip1.Show(sender, sender.Left, sender.Top)
+        ContextMenuStrip1.Show(sender, 0, 0)
         Kopie_Schicht_1.Enabled = False
         Kopie_Schicht_2.Enabled = True
         Kopie_Schicht_3.Enabled = True
@@ -293,7 +293,7 @@ Partial Public Class Steuerelement
     End Sub
 
     Private Sub Button_Schichtbereich_2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Schichtbereich_2.Click
-        ContextMenuStrip1.Show(sender, sender.Left, sender.Top)
+        ContextMenuStrip1.Show(sender, 0, 0)
         Kopie_Schicht_1.Enabled = True
         Kopie_Schicht_2.Enabled = False
         Kopie_Schicht_3.Enabled = True
@@ -301,7 +301,7 @@ Partial Public Class Steuerelement
     End Sub
 
     Private Sub Button_Schichtbereich_3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Schichtbereich_3.Click
-        ContextMenuStrip1.Show(sender, sender.Left, sender.Top)
+        ContextMenuStrip1.Show(sender, 0, 0)
         Kopie_Schicht_1.Enabled = True
         Kopie_Schicht_2.Enabled = True
         Kopie_Schicht_3.Enabled = False
@@ -309,7 +309,7 @@ Partial Public Class Steuerelement
     End Sub
 
     Private Sub Button_Schichtbereich_4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Schichtbereich_4.Click
-        ContextMenuStrip1.Show(sender, sender.Left, sender.Top)
+        ContextMenuStrip1.Show(sender, 0, 0)
         Kopie_Schicht_1.Enabled = True
         Kopie_Schicht_2.Enabled = True
         Kopie_Schicht_3.Enabled = True
