@@ -59,7 +59,7 @@ Partial Public Class Steuerelement
 	Public Sub Bauteilaufbauten_Laden(ByVal Datei As String)
 		Dim Eintrag As String = ""         ' Beinhaltet den Datensatz, der eingelesen wurde.
 		Dim Wert As String = ""
-		Dim xRead As XmlReader
+		Dim xRead As XmlReader = Nothing
 		Try
 			If System.IO.File.Exists(Datei) = True Then
 				xRead = New XmlTextReader(Datei)
@@ -96,6 +96,8 @@ Partial Public Class Steuerelement
 			End If
 		Catch ex As Exception
 			MsgBox(ex.Message & "-" & ex.StackTrace)
+		Finally
+			If xRead IsNot Nothing Then xRead.Close()
 		End Try
 	End Sub
 
