@@ -165,16 +165,18 @@ Namespace Global.Brivelin.Plugins.Projektverwaltung
         ''' closed.
         ''' </summary>
         Private Sub Auswahl_Bereich_Click(ByVal activeView As IView, ByVal parentToolID As Guid)
-            Dim f As New Form_Waermebruecke_Bereich_Auswahl
-            f.ShowDialog()
+            Using f As New Form_Waermebruecke_Bereich_Auswahl
+                f.ShowDialog()
+            End Using
         End Sub
 
         Private Sub ScriptControl_Click(ByVal activeView As IView, ByVal parentToolID As Guid)
         End Sub
 
         Private Sub Beiblatt2_Click(ByVal activeView As IView, ByVal parentToolID As Guid)
-            Dim f As New Form_Beiblatt2
-            f.ShowDialog()
+            Using f As New Form_Beiblatt2
+                f.ShowDialog()
+            End Using
         End Sub
 
 
