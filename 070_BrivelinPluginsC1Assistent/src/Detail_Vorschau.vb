@@ -173,7 +173,7 @@ Public Class Detail_Vorschau
 
     ''' <summary>
     ''' Writes DatenPfad\temp\Bildname.Png. An empty Bildname shows a prompt and saves nothing. Any
-    ''' exception while saving ends the call without a message.
+    ''' exception while saving shows its message.
     ''' </summary>
     Public Sub Picture()
 
@@ -184,6 +184,7 @@ Public Class Detail_Vorschau
             End If
             Grafik_Temp.Image.Save(Steuerelement.DatenPfad & "\temp\" & Steuerelement.Bildname & ".Png", System.Drawing.Imaging.ImageFormat.Png)
         Catch ex As Exception
+            MsgBox(ex.Message)
 
         End Try
 
@@ -202,6 +203,7 @@ Public Class Detail_Vorschau
             End If
             Grafik_Temp.Image.Save(Steuerelement.DatenPfad & "\temp\" & Steuerelement.Bildname & "_" & Zusatz & ".Png", System.Drawing.Imaging.ImageFormat.Png)
         Catch ex As Exception
+            MsgBox(ex.Message)
 
         End Try
 
@@ -218,6 +220,8 @@ Public Class Detail_Vorschau
         X_Versatz *= 100
         Y_Versatz *= 100
 
+        If Gr_Temp IsNot Nothing Then Gr_Temp.Dispose()
+        If objBitmap IsNot Nothing AndAlso objBitmap IsNot Grafik_Temp.Image Then objBitmap.Dispose()
         objBitmap = New Bitmap(CInt(Width), CInt(Height), System.Drawing.Imaging.PixelFormat.Format32bppArgb)
         Gr_Temp = Graphics.FromImage(objBitmap)
         Gr_Temp.Clear(Color.White)
@@ -270,7 +274,9 @@ Public Class Detail_Vorschau
     ''' Shows the bitmap built since Start. The next resize or Aktualisieren replaces it.
     ''' </summary>
     Public Sub Ende()
+        Dim Altbild As Image = Grafik_Temp.Image
         Grafik_Temp.Image = objBitmap
+        If Altbild IsNot Nothing AndAlso Altbild IsNot objBitmap Then Altbild.Dispose()
 
     End Sub
 
@@ -410,7 +416,23 @@ Public Class Detail_Vorschau
             Gr_Temp2.DrawLine(Stift2, 100, 100, 900, 100)
             Gr_Temp2.DrawLine(Stift1, 95, 900, 905, 900)
 
+            Dim Altbild As Image = Grafik_Temp.Image
             Grafik_Temp.Image = objBitmap2
+            If Altbild IsNot Nothing AndAlso Altbild IsNot objBitmap Then Altbild.Dispose()
+            Gr_Temp2.Dispose()
+            Font1.Dispose()
+            Font2.Dispose()
+            Font3.Dispose()
+            Font4.Dispose()
+            Farbe1.Dispose()
+            Farbe2.Dispose()
+            Farbe3.Dispose()
+            Farbe4.Dispose()
+            Farbe5.Dispose()
+            Farbe6.Dispose()
+            Stift1.Dispose()
+            Stift2.Dispose()
+            Stift3.Dispose()
 
         Catch ex As Exception
 
