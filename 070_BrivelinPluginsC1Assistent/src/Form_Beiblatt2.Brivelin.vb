@@ -291,7 +291,7 @@ Partial Class Form_Beiblatt2
         Me.Button_7_17.Image = My.Resources.Resources._7_17_Rollladenkasten_Fenster
         Me.Button_7_17.ImagePosition = DevComponents.DotNetBar.eImagePosition.Right
         Me.Button_7_17.Name = "Button_7_17"
-        Me.Button_7_17.Text = "7.17 Rollladenkasten (Wand)"
+        Me.Button_7_17.Text = "7.17 Rollladenkasten (Fenster)"
         'SideBarGruppeDach
         Me.SideBarGruppeDach.FontBold = True
         Me.SideBarGruppeDach.Name = "SideBarGruppeDach"
