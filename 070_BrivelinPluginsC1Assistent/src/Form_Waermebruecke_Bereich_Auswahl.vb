@@ -19,6 +19,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         FormWarm.Text = "Keller"
         ' ShowDialog is modal, so this handler waits here until the editor has been closed.
         FormWarm.ShowDialog()
+        FormWarm.Dispose()
         ' This runs only after the editor has closed. The picker stays open behind the editor
         ' while the area is edited, and closes once editing is done.
         Me.Close()
@@ -28,6 +29,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Dim FormWarm As New Form_Waermebruecke_bauen(1)
         FormWarm.Text = "Bodenplatte auf Erdreich"
         FormWarm.ShowDialog()
+        FormWarm.Dispose()
         Me.Close()
     End Sub
 
@@ -35,6 +37,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Dim FormWarm As New Form_Waermebruecke_bauen(2)
         FormWarm.Text = "Kellerdecke"
         FormWarm.ShowDialog()
+        FormWarm.Dispose()
         Me.Close()
     End Sub
 
@@ -42,6 +45,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Dim FormWarm As New Form_Waermebruecke_bauen(3)
         FormWarm.Text = "Terrasse"
         FormWarm.ShowDialog()
+        FormWarm.Dispose()
         Me.Close()
     End Sub
 
@@ -49,6 +53,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Dim FormWarm As New Form_Waermebruecke_bauen(4)
         FormWarm.Text = "Fensterbrüstung"
         FormWarm.ShowDialog()
+        FormWarm.Dispose()
         Me.Close()
     End Sub
 
@@ -57,6 +62,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Dim FormWarm As New Form_Waermebruecke_bauen(5)
         FormWarm.Text = "Fensterlaibung"
         FormWarm.ShowDialog()
+        FormWarm.Dispose()
         Me.Close()
     End Sub
 
@@ -64,6 +70,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Dim FormWarm As New Form_Waermebruecke_bauen(6)
         FormWarm.Text = "Fenstersturz"
         FormWarm.ShowDialog()
+        FormWarm.Dispose()
         Me.Close()
     End Sub
 
@@ -71,6 +78,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Dim FormWarm As New Form_Waermebruecke_bauen(7)
         FormWarm.Text = "Rollladenkasten"
         FormWarm.ShowDialog()
+        FormWarm.Dispose()
         Me.Close()
     End Sub
 
@@ -79,6 +87,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Dim FormWarm As New Form_Waermebruecke_bauen(8)
         FormWarm.Text = "Geschossdecke"
         FormWarm.ShowDialog()
+        FormWarm.Dispose()
         Me.Close()
     End Sub
 
@@ -86,6 +95,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Dim FormWarm As New Form_Waermebruecke_bauen(9)
         FormWarm.Text = "Balkonplatte"
         FormWarm.ShowDialog()
+        FormWarm.Dispose()
         Me.Close()
     End Sub
 
@@ -93,6 +103,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Dim FormWarm As New Form_Waermebruecke_bauen(10)
         FormWarm.Text = "Pfettendach"
         FormWarm.ShowDialog()
+        FormWarm.Dispose()
         Me.Close()
     End Sub
 
@@ -100,6 +111,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Dim FormWarm As New Form_Waermebruecke_bauen(11)
         FormWarm.Text = "Sparrendach"
         FormWarm.ShowDialog()
+        FormWarm.Dispose()
         Me.Close()
     End Sub
 
@@ -107,6 +119,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Dim FormWarm As New Form_Waermebruecke_bauen(12)
         FormWarm.Text = "Flachdach"
         FormWarm.ShowDialog()
+        FormWarm.Dispose()
         Me.Close()
     End Sub
 
@@ -114,6 +127,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Dim FormWarm As New Form_Waermebruecke_bauen(13)
         FormWarm.Text = "Ortgang"
         FormWarm.ShowDialog()
+        FormWarm.Dispose()
         Me.Close()
     End Sub
 
@@ -121,6 +135,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Dim FormWarm As New Form_Waermebruecke_bauen(14)
         FormWarm.Text = "Innenwand"
         FormWarm.ShowDialog()
+        FormWarm.Dispose()
         Me.Close()
     End Sub
 
@@ -132,6 +147,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Dim FormWarm As New Form_Waermebruecke_bauen(101)
         FormWarm.Text = "Keller"
         FormWarm.ShowDialog()
+        FormWarm.Dispose()
         Me.Close()
     End Sub
 
@@ -139,6 +155,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Dim FormWarm As New Form_Waermebruecke_bauen(102)
         FormWarm.Text = "Bodenplatte auf Erdreich"
         FormWarm.ShowDialog()
+        FormWarm.Dispose()
         Me.Close()
     End Sub
 
@@ -146,6 +163,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Dim FormWarm As New Form_Waermebruecke_bauen(103)
         FormWarm.Text = "Aussenwand"
         FormWarm.ShowDialog()
+        FormWarm.Dispose()
         Me.Close()
     End Sub
 
@@ -153,6 +171,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Dim FormWarm As New Form_Waermebruecke_bauen(104)
         FormWarm.Text = "Innenwand"
         FormWarm.ShowDialog()
+        FormWarm.Dispose()
         Me.Close()
     End Sub
 
@@ -160,6 +179,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Dim FormWarm As New Form_Waermebruecke_bauen(105)
         FormWarm.Text = "Haustrennwand"
         FormWarm.ShowDialog()
+        FormWarm.Dispose()
         Me.Close()
     End Sub
 
@@ -167,6 +187,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Dim FormWarm As New Form_Waermebruecke_bauen(107)
         FormWarm.Text = "Dachbereich (Holzbau)"
         FormWarm.ShowDialog()
+        FormWarm.Dispose()
         Me.Close()
     End Sub
 
@@ -174,6 +195,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Dim FormWarm As New Form_Waermebruecke_bauen(108)
         FormWarm.Text = "Dachbereich (Porenbeton)"
         FormWarm.ShowDialog()
+        FormWarm.Dispose()
         Me.Close()
     End Sub
 
@@ -181,6 +203,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Dim FormWarm As New Form_Waermebruecke_bauen(109)
         FormWarm.Text = "Flachdach"
         FormWarm.ShowDialog()
+        FormWarm.Dispose()
         Me.Close()
     End Sub
 
@@ -190,6 +213,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Dim FormWarm As New Form_Waermebruecke_bauen(1016)
         FormWarm.Text = "Innendämmung"
         FormWarm.ShowDialog()
+        FormWarm.Dispose()
         Me.Close()
     End Sub
 
@@ -197,6 +221,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Dim FormWarm As New Form_Waermebruecke_bauen(1019)
         FormWarm.Text = "Multipor"
         FormWarm.ShowDialog()
+        FormWarm.Dispose()
         Me.Close()
     End Sub
     ''' <summary>
