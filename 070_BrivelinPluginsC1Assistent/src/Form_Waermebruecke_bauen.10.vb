@@ -173,10 +173,10 @@ Partial Public Class Form_Waermebruecke_bauen
             Fliesenbelag.AddPoint(Punkt(29))
             Detail_el.CreateHeatArea(Fliesenbelag, Auswahl_Material(3).AecMaterial, False, eMeshDensity.Normal, False)
 
-            ' Only BA 0 and 2 get boundaries here. BA 1 shares the areas and the Temperatures
-            ' calculation with BA 0 but gets no boundary or U-value section from this Select.
+            ' BA 0, 1 and 2 get boundaries here. BA 1 shares the areas, the Temperatures
+            ' calculation and the boundary and U-value sections with BA 0.
             Select Case BA
-                Case 0
+                Case 0, 1
 
                     Dim RB_1 As New Poly2
                         RB_1.AddPoint(Punkt(3))
