@@ -579,6 +579,13 @@ Partial Public Class Form_Waermebruecke_bauen
             Text_einfuegen(PsiThermView, punkt(211), My.Resources.Name_Auswahl_116_015, HAlignment.Left)
 
             Dim Beschriftungsarray As Boolean = Beschriftung
+            If Beschriftungsarray = True Then
+                Fahne_einfuegen(PsiThermView, punkt(240), punkt(241), "1", "SN")
+                Fahne_einfuegen(PsiThermView, punkt(242), punkt(243), "2", "SN")
+                Fahne_einfuegen(PsiThermView, punkt(244), punkt(245), "3", "SN")
+                Fahne_einfuegen(PsiThermView, punkt(246), punkt(247), "4", "SN")
+                Fahne_einfuegen(PsiThermView, punkt(248), punkt(249), "5", "SN")
+            End If
 
             PsiThermView.ZoomAll()
             Application.OnMdiChildActivate(PsiThermView.ParentView)
