@@ -712,13 +712,13 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Cases are tried in order, so boundary angles such as 90 or 180 take the earlier
             ' case.
             Select Case Winkel
-                Case 0 To 90, -270 To -360
+                Case 0 To 90, -360 To -270
                     DeltaX = LaengeX
                     ' For example, 45° with LaengeX 1 gives (X + 1, Y + 1).
                     LaengeY = Tan((Winkel / 180) * PI) * (LaengeX)
                     pX = Ursprung.X + DeltaX
                     pY = Ursprung.Y + LaengeY
-                Case 90 To 180, -180 To -270
+                Case 90 To 180, -270 To -180
                     DeltaX = LaengeX
                     ' For example, 135° with LaengeX 1 gives tan = -1, negated to 1, so the point
                     ' is (X - 1, Y + 1). The later cases mirror this: 225° gives (X - 1, Y - 1)
@@ -726,12 +726,12 @@ Partial Public Class Form_Waermebruecke_bauen
                     LaengeY = Tan((Winkel / 180) * PI) * (LaengeX) * (-1)
                     pX = Ursprung.X - DeltaX
                     pY = Ursprung.Y + LaengeY
-                Case 180 To 270, -90 To -180
+                Case 180 To 270, -180 To -90
                     DeltaX = LaengeX
                     LaengeY = Tan((Winkel / 180) * PI) * (LaengeX)
                     pX = Ursprung.X - DeltaX
                     pY = Ursprung.Y - LaengeY
-                Case 270 To 360, 0 To -90
+                Case 270 To 360, -90 To 0
                     DeltaX = LaengeX
                     LaengeY = Tan((Winkel / 180) * PI) * (LaengeX) * (-1)
                     pX = Ursprung.X + DeltaX
