@@ -173,7 +173,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.eHigh, False)
             'Randbedingungen
             Select Case Auswahl_Berechungsart_Index
-                Case 0
+                Case 0, 1
                     Dim Konturpunkt As Torvolio.CyMath.Geo2D.Poly2
                     Konturpunkt = New Torvolio.CyMath.Geo2D.Poly2
                     Konturpunkt.AddPoint(Punkt(4))
