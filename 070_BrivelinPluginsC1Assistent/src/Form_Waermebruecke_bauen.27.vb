@@ -113,7 +113,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Masskette_einfuegen(psiView, Punkt(30), Punkt(31), -0.2, "AW")
             Masskette_einfuegen(psiView, Punkt(32), Punkt(33), -0.2, "AAW")
             Text_einfuegen(psiView, Punkt(34), My.Resources.Text_Beheizt)
-            Text_einfuegen(psiView, Punkt(100), My.Resources.Name_Auswahl_41, HAlignment.Center)
+            Text_einfuegen(psiView, Punkt(100), My.Resources.Name_Auswahl_42, HAlignment.Center)
             ' damit die Bemaßung mit erfasst wird bei der Dämmungstriche
             Daemmung_einfuegen(psiView, Punkt(10), Punkt(9), Punkt(15))
             Daemmung_einfuegen(psiView, Punkt(10), Punkt(28), Punkt(9))
