@@ -103,7 +103,7 @@ Partial Public Class Form_Waermebruecke_bauen
       Polygon.AddPoint(Punkt(2))
       Polygon.AddPoint(Punkt(3))
       Polygon.AddPoint(Punkt(4))
-      ' Heat areas read selectors 1, 2 and 4 to 9, so Auswahl_Material must hold a selector at
+      ' Heat areas read selectors 1 to 9, so Auswahl_Material must hold a selector at
       ' each of these indices before this runs.
       PolyMaterial = Auswahl_Material(7).AecMaterial
       PsiThermObject.CreateHeatArea(Polygon, PolyMaterial, False, PlugIns.PsiTherm.eMeshDensity.coarse)
@@ -161,7 +161,7 @@ Partial Public Class Form_Waermebruecke_bauen
       Polygon.AddPoint(Punkt(22))
       Polygon.AddPoint(Punkt(23))
       Polygon.AddPoint(Punkt(24))
-      PolyMaterial = Auswahl_Material(5).AecMaterial
+      PolyMaterial = Auswahl_Material(3).AecMaterial
       PsiThermObject.CreateHeatArea(Polygon, PolyMaterial, False, PlugIns.PsiTherm.eMeshDensity.coarse)
       'Randbedingung aussen
       Polygon = New CyMath.Geo2D.Poly2
