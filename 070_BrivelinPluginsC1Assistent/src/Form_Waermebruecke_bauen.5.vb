@@ -450,7 +450,11 @@ Partial Public Class Form_Waermebruecke_bauen
             ' an upper bound of at least 10. Anzahl should not exceed 10, or pickers above index
             ' 10 from an earlier call stay in the group box.
             For I = 0 To 10
-                Me.GroupBox_Materialauswahl.Controls.Remove(Auswahl_Material(I))
+                If Auswahl_Material(I) IsNot Nothing Then
+                    Me.GroupBox_Materialauswahl.Controls.Remove(Auswahl_Material(I))
+                    RemoveHandler Auswahl_Material(I).Click, AddressOf Auswahl_Material_Click
+                    Auswahl_Material(I).Dispose()
+                End If
             Next
 
 
@@ -498,6 +502,14 @@ Partial Public Class Form_Waermebruecke_bauen
             ' The hidden preset pickers use fixed slots: 0 is concrete, 1 is masonry lintel, 2 is
             ' timber and 3 is insulation. Auswahl_Material_unsichtbar needs an upper bound of at
             ' least 3. Code that reads these slots depends on this order.
+            For I = 0 To 3
+                If Auswahl_Material_unsichtbar(I) IsNot Nothing Then
+                    Me.GroupBox_Materialauswahl.Controls.Remove(Auswahl_Material_unsichtbar(I))
+                    RemoveHandler Auswahl_Material_unsichtbar(I).Click, AddressOf Auswahl_Material_Click
+                    Auswahl_Material_unsichtbar(I).Dispose()
+                End If
+            Next
+
             Auswahl_Material_unsichtbar(0) = New UserMaterialSelector
             Me.GroupBox_Materialauswahl.Controls.Add(Auswahl_Material_unsichtbar(0))
 
