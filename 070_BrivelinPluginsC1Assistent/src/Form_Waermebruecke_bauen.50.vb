@@ -117,8 +117,8 @@ Partial Public Class Form_Waermebruecke_bauen
             Wirkungslaenge(2) = (Punkt_Abstand(Punkt(54), Punkt(27)))
 
         Catch ex As Exception
-            ' The message and stack trace are shown, and the exception is not rethrown.
-            MsgBox(ex.Message & "/" & ex.StackTrace)
+            ' The exception is rethrown; Detail_111_Bauen shows its message and stack trace once.
+            Throw
         End Try
     End Sub
 
@@ -132,8 +132,8 @@ Partial Public Class Form_Waermebruecke_bauen
             berechn_art = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
 
             ' Must run before any area is built, since every polygon, boundary, section and label
-            ' below reads Punkt and Wirkungslaenge filled there. Errors inside it are shown there
-            ' and not rethrown, so this method continues afterwards.
+            ' below reads Punkt and Wirkungslaenge filled there. Errors inside it are rethrown and
+            ' shown by the Catch below, so this method stops without building the detail.
             Detail_111_Abmessungen()
 
             'Kontrolle ob View vorhanden ist
