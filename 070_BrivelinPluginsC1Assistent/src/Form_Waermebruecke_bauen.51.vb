@@ -167,6 +167,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
         Catch ex As Exception
             MsgBox(ex.Message & "/" & ex.StackTrace)
+            Wirkungslaenge = Nothing
         End Try
     End Sub
 
@@ -176,6 +177,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
         ' Must run before any polygon is built, because it fills Punkt and Wirkungslaenge.
         Detail_120_Abmessungen()
+        If Wirkungslaenge Is Nothing Then Exit Sub
 
         Dim viewZielEbene As IView
         viewZielEbene = ZenlaFen.ActiveView
