@@ -78,6 +78,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Wirkungslaenge(1) = Punkt_Abstand(Punkt(11), Punkt(12))
         Catch ex As Exception
             MsgBox(ex.Message & "/" & ex.StackTrace)
+            Punkt = Nothing
         End Try
 
     End Sub
@@ -89,6 +90,8 @@ Partial Public Class Form_Waermebruecke_bauen
         ' Punkt is a shared field, so the geometry must be rebuilt here before any area, boundary
         ' or label reads it.
         Detail_141_Abmessungen()
+        ' Without valid geometry nothing is created and the form stays open.
+        If Punkt Is Nothing Then Exit Sub
 
         Dim iView As CyCore.IView = CyCore.Application.ActiveView
         Dim psiView As Brivelin.PlugIns.PsiTherm.IPsiDetailElement = Brivelin.PlugIns.PsiTherm.PsiTherm.PsiThermObject.CreatePsiThermView(iView, 20)
