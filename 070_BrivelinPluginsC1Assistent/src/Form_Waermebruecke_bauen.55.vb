@@ -121,9 +121,10 @@ Partial Public Class Form_Waermebruecke_bauen
       Wirkungslaenge(1) = Punkt_Abstand(Punkt(11), Punkt(12))
 
     Catch ex As Exception
-      ' Errors are shown and not rethrown, so the caller carries on with whatever points were set
-      ' before the failure.
+      ' Errors are shown and not rethrown. The points are cleared, so the caller can tell that
+      ' the dimensions are not usable.
       MsgBox(ex.Message & "/" & ex.StackTrace)
+      Erase Punkt
     End Try
 
   End Sub
@@ -133,6 +134,7 @@ Partial Public Class Form_Waermebruecke_bauen
     Dim Berechnungsart As Integer = GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
     ' The points must exist before any zone or boundary below reads them.
     Detail_142_Abmessungen()
+    If Punkt Is Nothing Then Exit Sub
 
     Dim view As CyCore.IView = CyCore.Application.ActiveView
     Dim psiDetail As IPsiDetailElement = PsiTherm.PsiTherm.PsiThermObject.CreatePsiThermView(view, 20)
