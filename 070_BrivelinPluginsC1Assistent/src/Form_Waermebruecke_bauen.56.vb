@@ -11,7 +11,10 @@ Imports Torvolio.CaltaRa.Materials
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form
 
+    Private Detail_143_Abmessungen_Fehler As Boolean
+
     Private Sub Detail_143_Abmessungen()
+        Detail_143_Abmessungen_Fehler = False
         Try
 
             Dim Seitenmass As Double
@@ -107,6 +110,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Exceptions end here in a message box and do not reach Detail_143_Bauen. One example
             ' is CSng on a thickness box that holds no number in the current culture.
             MsgBox(ex.Message & "/" & ex.StackTrace)
+            Detail_143_Abmessungen_Fehler = True
         End Try
     End Sub
 
@@ -119,6 +123,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Must run first, because it fills Punkt and Wirkungslaenge, which every following
             ' step reads.
             Detail_143_Abmessungen()
+            If Detail_143_Abmessungen_Fehler Then Exit Sub
 
             Dim v As IView = Application.ActiveView
 
