@@ -474,8 +474,8 @@ Partial Class Form_Waermebruecke_bauen
         Punkt(249) = New Vector2(Punkt(1).x + 0.1, Laenge / 2 + 0.18)
         Punkt(250) = New Vector2(Punkt(1).x - Dicke4 - Dicke5 - Dicke6 / 2, Laenge / 2 + 0.26)
         Punkt(251) = New Vector2(Punkt(1).x + 0.1, Laenge / 2 + 0.26)
-        Punkt(252) = New Vector2(Punkt(1).x - Dicke4 - Dicke5 - Dicke6 + Dicke6 + Dicke7 / 2, Dicke1 - Dicke2 - Dicke3 - Laenge / 2 - 0.2)
-        Punkt(253) = New Vector2(Punkt(63).x + 0.1, Dicke1 - Dicke2 - Dicke3 - Laenge / 2 - 0.2)
+        Punkt(252) = New Vector2(Punkt(1).x - Dicke4 - Dicke5 - Dicke6 + Dicke6 + Dicke7 / 2, 0 - Dicke1 - Dicke2 - Dicke3 - Laenge / 2 - 0.2)
+        Punkt(253) = New Vector2(Punkt(63).x + 0.1, 0 - Dicke1 - Dicke2 - Dicke3 - Laenge / 2 - 0.2)
         ' Index 1 is the upper wall's inner face from y = -D1 - D2 to Laenge. Index 2 is the
         ' lower wall's length plus slab thickness D3. Example: Laenge 1, D1 0.05, D2 0.05, D3
         ' 0.2 gives 1.1 and 1.2.
