@@ -417,8 +417,8 @@ Partial Public Class Form_Waermebruecke_bauen
         Punkt(250) = New CyMath.Vector2(Punkt(1).X - Dicke_Material_C - Dicke_Material_C1 - Dicke_Material_C2 / 2, Abmessung_Bauteildicke / 2 + 0.26)
         Punkt(251) = New CyMath.Vector2(Punkt(1).X + 0.1, Abmessung_Bauteildicke / 2 + 0.26)
 
-        Punkt(252) = New CyMath.Vector2(Punkt(1).X - Dicke_Material_C - Dicke_Material_C1 - Dicke_Material_C2 + Dicke_Material_C2 + Dicke_Material_D / 2, Dicke_Material_A - Dicke_Material_B1 - Dicke_Material_B2 - Abmessung_Bauteildicke / 2 - 0.2)
-        Punkt(253) = New CyMath.Vector2(Punkt(63).X + 0.1, Dicke_Material_A - Dicke_Material_B1 - Dicke_Material_B2 - Abmessung_Bauteildicke / 2 - 0.2)
+        Punkt(252) = New CyMath.Vector2(Punkt(1).X - Dicke_Material_C - Dicke_Material_C1 - Dicke_Material_C2 + Dicke_Material_C2 + Dicke_Material_D / 2, 0 - Dicke_Material_A - Dicke_Material_B1 - Dicke_Material_B2 - Abmessung_Bauteildicke / 2 - 0.2)
+        Punkt(253) = New CyMath.Vector2(Punkt(63).X + 0.1, 0 - Dicke_Material_A - Dicke_Material_B1 - Dicke_Material_B2 - Abmessung_Bauteildicke / 2 - 0.2)
 
         'Wirkungslänge definieren
         Wirkungslaenge(1) = Abmessung_Bauteildicke + Dicke_Material_A + Dicke_Material_B1
