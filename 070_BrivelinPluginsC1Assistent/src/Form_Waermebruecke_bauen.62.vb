@@ -517,8 +517,8 @@ Partial Public Class Form_Waermebruecke_bauen
         Punkt(251) = New Vector2(Punkt(1).x + 0.1, Ay_Drittel / 2 + 0.26)
         Punkt(252) = New Vector2(Punkt(1).x - Ax1 - Ax2 - Ax3 - Ax4 / 2, Ay_Drittel / 2 + 0.34)
         Punkt(253) = New Vector2(Punkt(1).x + 0.1, Ay_Drittel / 2 + 0.34)
-        Punkt(254) = New Vector2(Punkt(1).x - Ax1 - Ax2 - Ax3 - Ax4 + Ax4 + Ax3 + Ax6 / 2, Ay1 - Ay2 - Ay4 - Ay_Drittel / 2 - 0.2)
-        Punkt(255) = New Vector2(Punkt(63).x + 0.1, Ay1 - Ay2 - Ay4 - Ay_Drittel / 2 - 0.2)
+        Punkt(254) = New Vector2(Punkt(1).x - Ax1 - Ax2 - Ax3 - Ax4 + Ax4 + Ax3 + Ax6 / 2, 0 - Ay1 - Ay2 - Ay4 - Ay_Drittel / 2 - 0.2)
+        Punkt(255) = New Vector2(Punkt(63).x + 0.1, 0 - Ay1 - Ay2 - Ay4 - Ay_Drittel / 2 - 0.2)
 
         'U-Wert Berechnung der Wärmflussrichtung
         'U-Wert Berechnung innere Temperatur 
