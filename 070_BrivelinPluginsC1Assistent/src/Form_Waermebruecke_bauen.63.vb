@@ -515,8 +515,8 @@ Partial Public Class Form_Waermebruecke_bauen
         Punkt(251) = New Vector2(Punkt(1).x + 0.1, Max_von_allen_dicken / 2.0 + 0.26)
         Punkt(252) = New Vector2(Punkt(1).x - Putz_Dämmung_dick - KS_Boden_dick - KS_Wand_flanken_dick - KS_Wand_dick / 2.0, Max_von_allen_dicken / 2.0 + 0.34)
         Punkt(253) = New Vector2(Punkt(1).x + 0.1, Max_von_allen_dicken / 2.0 + 0.34)
-        Punkt(254) = New Vector2(Punkt(1).x - Putz_Dämmung_dick - KS_Boden_dick - KS_Wand_flanken_dick - KS_Wand_dick + KS_Wand_dick + KS_Wand_flanken_dick + Aussensockel_dick / 2.0, Putz_Aussenwand_dick - Dämmung_dick - Ytong_dick - Max_von_allen_dicken / 2.0 - 0.2)
-        Punkt(255) = New Vector2(Punkt(63).x + 0.1, Putz_Aussenwand_dick - Dämmung_dick - Ytong_dick - Max_von_allen_dicken / 2.0 - 0.2)
+        Punkt(254) = New Vector2(Punkt(1).x - Putz_Dämmung_dick - KS_Boden_dick - KS_Wand_flanken_dick - KS_Wand_dick + KS_Wand_dick + KS_Wand_flanken_dick + Aussensockel_dick / 2.0, -Putz_Aussenwand_dick - Dämmung_dick - Ytong_dick - Max_von_allen_dicken / 2.0 - 0.2)
+        Punkt(255) = New Vector2(Punkt(63).x + 0.1, -Putz_Aussenwand_dick - Dämmung_dick - Ytong_dick - Max_von_allen_dicken / 2.0 - 0.2)
 
         'Lage des U-Wertes
         Wirkungslaenge(1) = Max_von_allen_dicken + Putz_Aussenwand_dick + Dämmung_dick
