@@ -176,10 +176,10 @@ Partial Public Class Form_Waermebruecke_bauen
         Punkt(249) = New Vector2(Punkt(1).x + 0.1, Breite / 2 + 0.18)
         Punkt(250) = New Vector2(Punkt(1).x - d1 - d2 - d3 / 2, Breite / 2 + 0.26)
         Punkt(251) = New Vector2(Punkt(1).x + 0.1, Breite / 2 + 0.26)
-        Punkt(252) = New Vector2(Punkt(1).x - d1 - d2 - d3 + d3 + Prüfstab_Schenkel + Prüfstab_Schenkelfüße / 2, d5 - d11 - d4 - Prüfstab_Abstand - Prüfstab_Steghöhe / 2)
-        Punkt(253) = New Vector2(Punkt(63).x + 0.1, d5 - d11 - d4 - Prüfstab_Abstand - Prüfstab_Steghöhe / 2)
-        Punkt(254) = New Vector2(Punkt(1).x - d1 - d2 - d3 + d3 + d6 / 2, d5 - d11 - d4 - Prüfstab_Abstand - Prüfstab_Steghöhe - Breite / 2)
-        Punkt(255) = New Vector2(Punkt(63).x + 0.1, d5 - d11 - d4 - Prüfstab_Abstand - Prüfstab_Steghöhe - Breite / 2)
+        Punkt(252) = New Vector2(Punkt(1).x - d1 - d2 - d3 + d3 + Prüfstab_Schenkel + Prüfstab_Schenkelfüße / 2, 0 - d5 - d11 - d4 - Prüfstab_Abstand - Prüfstab_Steghöhe / 2)
+        Punkt(253) = New Vector2(Punkt(63).x + 0.1, 0 - d5 - d11 - d4 - Prüfstab_Abstand - Prüfstab_Steghöhe / 2)
+        Punkt(254) = New Vector2(Punkt(1).x - d1 - d2 - d3 + d3 + d6 / 2, 0 - d5 - d11 - d4 - Prüfstab_Abstand - Prüfstab_Steghöhe - Breite / 2)
+        Punkt(255) = New Vector2(Punkt(63).x + 0.1, 0 - d5 - d11 - d4 - Prüfstab_Abstand - Prüfstab_Steghöhe - Breite / 2)
 
         ' First effective length is the wall height plus both base layers. Example: Breite 1.05,
         ' d5 0.02 and d11 0.1 give 1.17.
