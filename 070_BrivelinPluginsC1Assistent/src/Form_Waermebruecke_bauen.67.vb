@@ -163,11 +163,11 @@ Partial Public Class Form_Waermebruecke_bauen
         Punkt(250) = New Vector2(Punkt(1).x - s4 - s5 - s6 / 2, bt / 2 + 0.26)
         Punkt(251) = New Vector2(Punkt(1).x + d, bt / 2 + 0.26)
         'Anfang bis Position d
-        Punkt(252) = New Vector2(Punkt(1).x - s4 - s5 - s6 + s6 + d + c / 2, s1 - s2 - s3 - a - b / 2)
+        Punkt(252) = New Vector2(Punkt(1).x - s4 - s5 - s6 + s6 + d + c / 2, -s1 - s2 - s3 - a - b / 2)
         ' Point 63 is read here, so this must follow its assignment.
-        Punkt(253) = New Vector2(Punkt(63).x + d, s1 - s2 - s3 - a - b / 2)
-        Punkt(254) = New Vector2(Punkt(1).x - s4 - s5 - s6 + s6 + s7 / 2, s1 - s2 - s3 - a - b - bt / 2)
-        Punkt(255) = New Vector2(Punkt(63).x + d, s1 - s2 - s3 - a - b - bt / 2)
+        Punkt(253) = New Vector2(Punkt(63).x + d, -s1 - s2 - s3 - a - b / 2)
+        Punkt(254) = New Vector2(Punkt(1).x - s4 - s5 - s6 + s6 + s7 / 2, -s1 - s2 - s3 - a - b - bt / 2)
+        Punkt(255) = New Vector2(Punkt(63).x + d, -s1 - s2 - s3 - a - b - bt / 2)
         '______________________________Zusammenfassung______________________________
         'Wirkungslänge der Zeichnung
         Wirkungslaenge(1) = bt + s1 + s2
