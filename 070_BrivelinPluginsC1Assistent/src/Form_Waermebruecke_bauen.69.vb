@@ -200,12 +200,12 @@ Partial Public Class Form_Waermebruecke_bauen
         Punkt(252) = New Vector2(Punkt(1).x - Mat4Dicke - Mat5Dicke - Mat6Dicke - Mat7Dicke / 2, Maxänge / 2 + 0.34)
         Punkt(253) = New Vector2(Punkt(1).x + 0.1, Maxänge / 2 + 0.34)
 
-        Punkt(254) = New Vector2(Punkt(1).x - Mat4Dicke - Mat5Dicke - Mat6Dicke - Mat7Dicke + Mat7Dicke + Parkett + PuDa / 2, Mat1Dicke - Mat2Dicke - Mat3Dicke - Belag - Decke / 2)
-        Punkt(255) = New Vector2(Punkt(63).X + 0.1, Mat1Dicke - Mat2Dicke - Mat3Dicke - Belag - Decke / 2)
-        Punkt(256) = New Vector2(Punkt(1).x - Mat4Dicke - Mat5Dicke - Mat6Dicke - Mat7Dicke + Mat7Dicke + Mat6Dicke + Mat8Dicke / 2, Mat1Dicke - Mat2Dicke - Mat3Dicke - Belag - Decke - Maxänge / 2)
-        Punkt(257) = New Vector2(Punkt(63).X + 0.1, Mat1Dicke - Mat2Dicke - Mat3Dicke - Belag - Decke - Maxänge / 2)
-        Punkt(258) = New Vector2(Punkt(1).x - Mat4Dicke - Mat5Dicke - Mat6Dicke - Mat7Dicke + Mat7Dicke + Mat6Dicke / 2, Mat1Dicke - Mat2Dicke - Mat3Dicke - Belag - Decke - Maxänge / 2 + 0.08)
-        Punkt(259) = New Vector2(Punkt(63).X + 0.1, Mat1Dicke - Mat2Dicke - Mat3Dicke - Belag - Decke - Maxänge / 2 + 0.08)
+        Punkt(254) = New Vector2(Punkt(1).x - Mat4Dicke - Mat5Dicke - Mat6Dicke - Mat7Dicke + Mat7Dicke + Parkett + PuDa / 2, 0 - Mat1Dicke - Mat2Dicke - Mat3Dicke - Belag - Decke / 2)
+        Punkt(255) = New Vector2(Punkt(63).X + 0.1, 0 - Mat1Dicke - Mat2Dicke - Mat3Dicke - Belag - Decke / 2)
+        Punkt(256) = New Vector2(Punkt(1).x - Mat4Dicke - Mat5Dicke - Mat6Dicke - Mat7Dicke + Mat7Dicke + Mat6Dicke + Mat8Dicke / 2, 0 - Mat1Dicke - Mat2Dicke - Mat3Dicke - Belag - Decke - Maxänge / 2)
+        Punkt(257) = New Vector2(Punkt(63).X + 0.1, 0 - Mat1Dicke - Mat2Dicke - Mat3Dicke - Belag - Decke - Maxänge / 2)
+        Punkt(258) = New Vector2(Punkt(1).x - Mat4Dicke - Mat5Dicke - Mat6Dicke - Mat7Dicke + Mat7Dicke + Mat6Dicke / 2, 0 - Mat1Dicke - Mat2Dicke - Mat3Dicke - Belag - Decke - Maxänge / 2 + 0.08)
+        Punkt(259) = New Vector2(Punkt(63).X + 0.1, 0 - Mat1Dicke - Mat2Dicke - Mat3Dicke - Belag - Decke - Maxänge / 2 + 0.08)
 
         ' Index 0 stays unused. (1) is Maxänge plus layers 1 and 2, e.g. 1 + 0.05 + 0.04 = 1.09;
         ' (3) is layer 3 plus Belag plus Maxänge.
