@@ -193,12 +193,12 @@ Partial Public Class Form_Waermebruecke_bauen
         Punkt(252) = New Vector2(Punkt(1).x - e - f - g - h / 2, range / 2 + 0.34)
         Punkt(253) = New Vector2(Punkt(1).x + 0.1, range / 2 + 0.34)
 
-        Punkt(254) = New Vector2(Punkt(1).x - e - f - g - h + h + o + n / 2, b - c - d - l - m / 2)
-        Punkt(255) = New Vector2(Punkt(63).x + 0.1, b - c - d - l - m / 2)
-        Punkt(256) = New Vector2(Punkt(1).x - e - f - g - h + h + g + i / 2, b - c - d - l - m - range / 2)
-        Punkt(257) = New Vector2(Punkt(63).x + 0.1, b - c - d - l - m - range / 2)
-        Punkt(258) = New Vector2(Punkt(1).x - e - f - g - h + h + g / 2, b - c - d - l - m - range / 2 + 0.08)
-        Punkt(259) = New Vector2(Punkt(63).x + 0.1, b - c - d - l - m - range / 2 + 0.08)
+        Punkt(254) = New Vector2(Punkt(1).x - e - f - g - h + h + o + n / 2, -b - c - d - l - m / 2)
+        Punkt(255) = New Vector2(Punkt(63).x + 0.1, -b - c - d - l - m / 2)
+        Punkt(256) = New Vector2(Punkt(1).x - e - f - g - h + h + g + i / 2, -b - c - d - l - m - range / 2)
+        Punkt(257) = New Vector2(Punkt(63).x + 0.1, -b - c - d - l - m - range / 2)
+        Punkt(258) = New Vector2(Punkt(1).x - e - f - g - h + h + g / 2, -b - c - d - l - m - range / 2 + 0.08)
+        Punkt(259) = New Vector2(Punkt(63).x + 0.1, -b - c - d - l - m - range / 2 + 0.08)
 
         ' These are the two spans of the model. (1) runs vertically from y = -b-c up to y = range;
         ' with range 1, b 0.2 and c 0.1 it is 1.3. (2) runs horizontally from x = -(e+f+g+h) to x
