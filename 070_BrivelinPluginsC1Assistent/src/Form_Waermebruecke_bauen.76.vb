@@ -549,8 +549,8 @@ Partial Public Class Form_Waermebruecke_bauen
         Punkt(249) = New Vector2(Punkt(1).x + 0.1, Fensterbreite / 2 + 0.18)
         Punkt(250) = New Vector2(Punkt(1).x - Dicke_Putz - Dicke_Mauerwerk - Dicke_Putz_2 / 2, Fensterbreite / 2 + 0.26)
         Punkt(251) = New Vector2(Punkt(1).x + 0.1, Fensterbreite / 2 + 0.26)
-        Punkt(252) = New Vector2(-Dicke_Putz - Dicke_Mauerwerk - Dicke_Putz_2 + B4 + B5 / 2, Dicke_Estrich - Dicke_Daemmung - Dicke_Stahlbeton - Fensterbreite / 2 - 0.2)
-        Punkt(253) = New Vector2(Punkt(73).x + 0.15, Dicke_Estrich - Dicke_Daemmung - Dicke_Stahlbeton - Fensterbreite / 2 - 0.2)
+        Punkt(252) = New Vector2(-Dicke_Putz - Dicke_Mauerwerk - Dicke_Putz_2 + B4 + B5 / 2, -Dicke_Estrich - Dicke_Daemmung - Dicke_Stahlbeton - Fensterbreite / 2 - 0.2)
+        Punkt(253) = New Vector2(Punkt(73).x + 0.15, -Dicke_Estrich - Dicke_Daemmung - Dicke_Stahlbeton - Fensterbreite / 2 - 0.2)
 
         'Wirkungslängen für U-Wert-Berechnung
         Wirkungslaenge(1) = Fensterbreite + Dicke_Estrich + Dicke_Daemmung + Dicke_Stahlbeton + B3
