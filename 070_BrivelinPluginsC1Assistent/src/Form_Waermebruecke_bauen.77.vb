@@ -495,8 +495,8 @@ Partial Public Class Form_Waermebruecke_bauen
         Punkt(252) = New Vector2(Punkt(1).x - Dicke_Putz_Decke - Dicke_Putz_Boden - Dicke_Mauerwerk_YTONG_WM - Dicke_Mauerwerk_Multipor_WA / 2, HoeheBauteil / 2 + 0.34)
         Punkt(253) = New Vector2(Punkt(1).x + 0.1, HoeheBauteil / 2 + 0.34)
 
-        Punkt(254) = New Vector2(0 - Dicke_Putz_Decke - Dicke_Putz_Boden - Dicke_Sturzdaemmung + Versatz_Daemmung / 2, Dicke_Estrich - Dicke_Daemmung - Dicke_Stahlbeton - HoeheBauteil / 2 - 0.2)
-        Punkt(255) = New Vector2(Punkt(73).x + 0.15, Dicke_Estrich - Dicke_Daemmung - Dicke_Stahlbeton - HoeheBauteil / 2 - 0.2)
+        Punkt(254) = New Vector2(0 - Dicke_Putz_Decke - Dicke_Putz_Boden - Dicke_Sturzdaemmung + Versatz_Daemmung / 2, 0 - Dicke_Estrich - Dicke_Daemmung - Dicke_Stahlbeton - HoeheBauteil / 2 - 0.2)
+        Punkt(255) = New Vector2(Punkt(73).x + 0.15, 0 - Dicke_Estrich - Dicke_Daemmung - Dicke_Stahlbeton - HoeheBauteil / 2 - 0.2)
 
         ' Sums HoeheBauteil, the three floor layers and the lintel cover height. With defaults 1.0
         ' + 0.05 + 0.05 + 0.2 + 0.25 = 1.55.
