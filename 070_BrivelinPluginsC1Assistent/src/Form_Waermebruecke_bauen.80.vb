@@ -463,8 +463,8 @@ Partial Public Class Form_Waermebruecke_bauen
         Punkt(250) = New CyMath.Vector2(Punkt(1).X - B4 - B5 - (B6 / 2), Laenge / 2 + 0.26)
         Punkt(251) = New CyMath.Vector2(Punkt(1).X + 0.1, Laenge / 2 + 0.26)
 
-        Punkt(252) = New CyMath.Vector2(-B4 - B5 - B6 + B10 + Stuetz / 2, B1 - B2 - B3 - Laenge / 2 - 0.2)
-        Punkt(253) = New CyMath.Vector2(Punkt(73).X + 0.15, B1 - B2 - B3 - Laenge / 2 - 0.2)
+        Punkt(252) = New CyMath.Vector2(-B4 - B5 - B6 + B10 + Stuetz / 2, -B1 - B2 - B3 - Laenge / 2 - 0.2)
+        Punkt(253) = New CyMath.Vector2(Punkt(73).X + 0.15, -B1 - B2 - B3 - Laenge / 2 - 0.2)
 
 
         'Wirkungslängen
