@@ -90,6 +90,7 @@ Partial Public Class Form_Beiblatt2
         Dim FormWarm As New Form_Waermebruecke_bauen(CInt(Val(VB_NavLabel(Auswahl_Eintrag).Katalog)))
         FormWarm.Text = VB_NavLabel(Auswahl_Eintrag).Bezeichnung
         FormWarm.ShowDialog()
+        FormWarm.Dispose()
         Me.DialogResult = DialogResult.OK
         Me.Close()
     End Sub
