@@ -485,8 +485,8 @@ Partial Public Class Form_Waermebruecke_bauen
         Punkt(249) = New Vector2(Punkt(1).x + 0.1, Gleich / 2 + 0.18)
         Punkt(250) = New Vector2(Punkt(1).x - Putz_Dicke - Mauerwerk_Dicke - (Putzsand_Dicke / 2), Gleich / 2 + 0.26)
         Punkt(251) = New Vector2(Punkt(1).x + 0.1, Gleich / 2 + 0.26)
-        Punkt(252) = New Vector2(0 - Putz_Dicke - Mauerwerk_Dicke - Putzsand_Dicke + Klinker_Putz + (Klinker_Mauerwerk / 2), Estrich_Dicke - Daemmung_Dicke - Stahlbeton_Dicke - Gleich / 2 - 0.2)
-        Punkt(253) = New Vector2(Punkt(73).x + 0.15, Estrich_Dicke - Daemmung_Dicke - Stahlbeton_Dicke - Gleich / 2 - 0.2)
+        Punkt(252) = New Vector2(0 - Putz_Dicke - Mauerwerk_Dicke - Putzsand_Dicke + Klinker_Putz + (Klinker_Mauerwerk / 2), 0 - Estrich_Dicke - Daemmung_Dicke - Stahlbeton_Dicke - Gleich / 2 - 0.2)
+        Punkt(253) = New Vector2(Punkt(73).x + 0.15, 0 - Estrich_Dicke - Daemmung_Dicke - Stahlbeton_Dicke - Gleich / 2 - 0.2)
 
         ' With default thicknesses and Gleich = 1: 1 + 0.05 + 0.05 + 0.2 + 0.25 = 1.55.
         Wirkungslaenge(1) = Gleich + Estrich_Dicke + Daemmung_Dicke + Stahlbeton_Dicke + Klinker_Stahlbeton
