@@ -463,8 +463,8 @@ Partial Public Class Form_Waermebruecke_bauen
 		Punkt(252) = New Vector2(Punkt(1).x - Ziegel_1cm - Ziegel_7cm - Ziegel_5cm - Putz / 2, Temp / 2 + 0.34)
 		Punkt(253) = New Vector2(Punkt(1).x + 0.1, Temp / 2 + 0.34)
 
-		Punkt(254) = New Vector2(Punkt(1).x - Ziegel_1cm - Ziegel_7cm - Ziegel_5cm - Putz + Putz + Beton_30cm / 2, Einschub1 - Einschub2 - Daemmung_2cm - Temp / 2 - 0.2)
-		Punkt(255) = New Vector2(Punkt(63).x + 0.1, Einschub1 - Einschub2 - Daemmung_2cm - Temp / 2 - 0.2)
+		Punkt(254) = New Vector2(Punkt(1).x - Ziegel_1cm - Ziegel_7cm - Ziegel_5cm - Putz + Putz + Beton_30cm / 2, 0 - Einschub1 - Einschub2 - Daemmung_2cm - Temp / 2 - 0.2)
+		Punkt(255) = New Vector2(Punkt(63).x + 0.1, 0 - Einschub1 - Einschub2 - Daemmung_2cm - Temp / 2 - 0.2)
 
 
 		' Each effective length is the height its U-value section stands for. The upper wall runs
