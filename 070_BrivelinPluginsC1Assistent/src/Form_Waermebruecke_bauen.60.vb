@@ -567,8 +567,8 @@ Partial Public Class Form_Waermebruecke_bauen
         Punkt(251) = New Vector2(Punkt(1).X + 0.1, Hoehe / 2 + 0.26)
         Punkt(252) = New Vector2(Punkt(1).X - Putz_Dicke - YTONG_Ziegel_Dicke - Multipor_Dicke - YTONG_Ziegel_2_Dicke / 2, Hoehe / 2 + 0.34)
         Punkt(253) = New Vector2(Punkt(1).X + 0.1, Hoehe / 2 + 0.34)
-        Punkt(254) = New Vector2(Punkt(1).X - Putz_Dicke - YTONG_Ziegel_Dicke - Multipor_Dicke - YTONG_Ziegel_2_Dicke + YTONG_Ziegel_2_Dicke + Putz_2_Dicke / 2, Stahlbeton_Dicke - Estrich_Dicke - Daemmung_Dicke - Hoehe / 2 - 0.2)
-        Punkt(255) = New Vector2(Punkt(63).X + 0.1, Stahlbeton_Dicke - Estrich_Dicke - Daemmung_Dicke - Hoehe / 2 - 0.2)
+        Punkt(254) = New Vector2(Punkt(1).X - Putz_Dicke - YTONG_Ziegel_Dicke - Multipor_Dicke - YTONG_Ziegel_2_Dicke + YTONG_Ziegel_2_Dicke + Putz_2_Dicke / 2, -Stahlbeton_Dicke - Estrich_Dicke - Daemmung_Dicke - Hoehe / 2 - 0.2)
+        Punkt(255) = New Vector2(Punkt(63).X + 0.1, -Stahlbeton_Dicke - Estrich_Dicke - Daemmung_Dicke - Hoehe / 2 - 0.2)
 
         ' Example: Hoehe 1 with Stahlbeton 0.05 and Estrich 0.05 gives 1.1. With wall layers
         ' totalling 0.3, Wirkungslaenge(2) is 1.3. Putz_2_Dicke is not part of either value.
