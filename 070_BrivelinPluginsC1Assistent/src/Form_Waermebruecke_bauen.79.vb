@@ -561,8 +561,8 @@ Partial Public Class Form_Waermebruecke_bauen
         Punkt(251) = New Vector2(Punkt(1).x + 0.1, ZZ_A / 2 + 0.26)
         Punkt(252) = New Vector2(Punkt(1).x - Dicke_Mauerwerk_Ziegel_4 - Dicke_Mauerwerk_Ytong_5 - Dicke_Mauerwerk_Multipor_6 - Dicke_Sumpfkalkputz_7 / 2, ZZ_A / 2 + 0.34)
         Punkt(253) = New Vector2(Punkt(1).x + 0.1, ZZ_A / 2 + 0.34)
-        Punkt(254) = New Vector2(-Dicke_Mauerwerk_Ziegel_4 - Dicke_Mauerwerk_Ytong_5 - ZZ_C + ZZ_E1 / 2, Dicke_EPS_1 - Dicke_Estrich_2 - Dicke_Stahlbeton_3 - ZZ_A / 2 - 0.2)
-        Punkt(255) = New Vector2(Punkt(73).x + 0.15, Dicke_EPS_1 - Dicke_Estrich_2 - Dicke_Stahlbeton_3 - ZZ_A / 2 - 0.2)
+        Punkt(254) = New Vector2(-Dicke_Mauerwerk_Ziegel_4 - Dicke_Mauerwerk_Ytong_5 - ZZ_C + ZZ_E1 / 2, -Dicke_EPS_1 - Dicke_Estrich_2 - Dicke_Stahlbeton_3 - ZZ_A / 2 - 0.2)
+        Punkt(255) = New Vector2(Punkt(73).x + 0.15, -Dicke_EPS_1 - Dicke_Estrich_2 - Dicke_Stahlbeton_3 - ZZ_A / 2 - 0.2)
 
         ' Example: ZZ_A = 1, thicknesses 0.05, 0.05 and 0.2, plus ZZ_B = 0.25, gives 1.55.
         Wirkungslaenge(1) = ZZ_A + Dicke_EPS_1 + Dicke_Estrich_2 + Dicke_Stahlbeton_3 + ZZ_B
