@@ -216,9 +216,9 @@ namespace Torvolio.CyCatalog.Addresses
                 var entryInfo = doc.CreateNavigator().Select("CatalogEntries/Entries");
                 // The first entry is read before the loop and the siblings afterwards. The
                 // navigator moves to the first child of Entries and then steps through the
-                // siblings with MoveToNext.
-                entryInfo.MoveNext();
-                entryInfo.Current.MoveToFirstChild();
+                // siblings with MoveToNext. A file without entries gives an empty list.
+                if (!entryInfo.MoveNext() || !entryInfo.Current.MoveToFirstChild())
+                    return result;
 
                 result.Add(GetAddressDataFromNavigator(entryInfo.Current));
 
@@ -244,8 +244,8 @@ namespace Torvolio.CyCatalog.Addresses
             {
                 var doc = new XPathDocument(_dataBasePath);
                 var entryInfo = doc.CreateNavigator().Select("CatalogEntries/Entries");
-                entryInfo.MoveNext();
-                entryInfo.Current.MoveToFirstChild();
+                if (!entryInfo.MoveNext() || !entryInfo.Current.MoveToFirstChild())
+                    return result;
 
                 // A do-while is used so that the first child of Entries is tested before
                 // MoveToNext advances to the following siblings.
@@ -491,7 +491,7 @@ namespace Torvolio.CyCatalog.Addresses
                 {
                     BusinessSegmentInfo branch = element.Value as BusinessSegmentInfo;
 
-                    if(branch != null)
+                    if(branch != null && branch.Names.Count > 0)
                         if (branch.Names[0] == occupation)
                             return null;
                 }
@@ -511,9 +511,8 @@ namespace Torvolio.CyCatalog.Addresses
                 var filePath = Path.Combine(GlobalConfig.DatabasePath, @"Addresses\OccupationGroups.xml");
                 var doc = new XmlDocument();
                 doc.Load(filePath);
-                // The new element is appended to the first child of the document, which is taken
-                // to be the root element of the file.
-                var root = doc.FirstChild;
+                // The new element is appended to the root element of the file.
+                var root = doc.DocumentElement;
 
                 var occupationGroup = doc.CreateElement("OccupationGroup");
                 occupationGroup.SetAttribute("ID", _occupationGroupID.ToString());
@@ -540,24 +539,27 @@ namespace Torvolio.CyCatalog.Addresses
                 {
                     occGroup = newOccupation;
 
-                    para_categories.Add(_categoryID.ToString(), newOccupation);
+                    para_occupationGroups[data.Key] = newOccupation;
 
                     var filePath = Path.Combine(GlobalConfig.DatabasePath, @"Addresses\OccupationGroups.xml");
                     var doc = new XmlDocument();
                     doc.Load(filePath);
                     var rootNav = doc.CreateNavigator();
 
-                    var searchString = @"//Professions/OccupationGroup//*[contains(@ID,'$')]".Replace("$", occGroup.ID);
+                    var searchString = @"//Professions/OccupationGroup[@ID='$']".Replace("$", data.Key);
 
                     var text = rootNav.Select(searchString);
 
                     if (text.MoveNext())
                         text.Current.DeleteSelf();
 
-                    var root = doc.FirstChild;
+                    var root = doc.DocumentElement;
 
                     var occupationGroup = doc.CreateElement("OccupationGroup");
-                    occupationGroup.SetAttribute("ID", _occupationGroupID.ToString());
+                    occupationGroup.SetAttribute("ID", data.Key);
+                    occupationGroup.SetAttribute("Names", GetOccupationGroupIDs(newOccupation.Names, para_occupations));
+                    occupationGroup.SetAttribute("Categories", GetOccupationGroupIDs(newOccupation.Categories, para_categories));
+                    occupationGroup.SetAttribute("MainCategories", GetOccupationGroupIDs(newOccupation.MainCategories, para_mainCategories));
                     root.AppendChild(occupationGroup);
 
                     doc.Save(filePath);
@@ -586,7 +588,7 @@ namespace Torvolio.CyCatalog.Addresses
                 var filePath = Path.Combine(GlobalConfig.DatabasePath, @"Addresses\Categories.xml");
                 var doc = new XmlDocument();
                 doc.Load(filePath);
-                var root = doc.FirstChild;
+                var root = doc.DocumentElement;
 
                 var newCategory = doc.CreateElement("Category");
                 newCategory.SetAttribute("ID", _categoryID.ToString());
