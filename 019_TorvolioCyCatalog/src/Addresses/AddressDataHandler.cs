@@ -80,9 +80,10 @@ namespace Torvolio.CyCatalog.Addresses
 				XPathDocument doc = new XPathDocument(adressesPath);
 				XPathNodeIterator nodes = doc.CreateNavigator().Select("CatalogEntries/Entries");
 				// The first entry is read before the loop because MoveToNext only moves to the
-				// following sibling. The order of these calls keeps every entry in the list.
-				nodes.MoveNext();
-				nodes.Current.MoveToFirstChild();
+				// following sibling. The order of these calls keeps every entry in the list. A file
+				// without entries gives an empty list.
+				if (!nodes.MoveNext() || !nodes.Current.MoveToFirstChild())
+					return dataList;
 				dataList.Add(this.ReadEntry(nodes.Current));
 				while (nodes.Current.MoveToNext())
 				{
@@ -99,10 +100,10 @@ namespace Torvolio.CyCatalog.Addresses
 			{
 				XPathDocument doc = new XPathDocument(adressesPath);
 				XPathNodeIterator nodes = doc.CreateNavigator().Select("CatalogEntries/Entries");
-				nodes.MoveNext();
 				// Moves from the Entries element to its first Entry child. The do/while then
 				// visits it and each later sibling exactly once.
-				nodes.Current.MoveToFirstChild();
+				if (!nodes.MoveNext() || !nodes.Current.MoveToFirstChild())
+					return results;
 				do
 				{
 					// The filter IDs are held on the OccupationGroup child of each entry, not on
@@ -276,7 +277,7 @@ namespace Torvolio.CyCatalog.Addresses
 					BusinessSegmentInfo test = pair.Value as BusinessSegmentInfo;
 					// A group whose first name equals the new occupation counts as a duplicate,
 					// and null is returned without any write.
-					if (test != null && test.Names[0] == occupation)
+					if (test != null && test.Names.Count > 0 && test.Names[0] == occupation)
 						return null;
 				}
 				// The counter is incremented until it is not used as a key, so the new ID never
@@ -289,7 +290,7 @@ namespace Torvolio.CyCatalog.Addresses
 				XmlDocument doc = new XmlDocument();
 				doc.Load(occupationsPath);
 
-				XmlNode root = doc.FirstChild;
+				XmlNode root = doc.DocumentElement;
 				XmlElement child = doc.CreateElement("OccupationGroup");
 				child.SetAttribute("ID", _iOccupationsID.ToString());
 				// The new group is written to the file as a single OccupationGroup element with ID
@@ -311,23 +312,24 @@ namespace Torvolio.CyCatalog.Addresses
 				if (info != null && info.Name == newOccupation.Name)
 				{
 					info = newOccupation;
-					categories.Add(_iCateogriesID.ToString(), newOccupation);
+					occupationGroups[pair.Key] = newOccupation;
 					string occupationsPath = Path.Combine(GlobalConfig.DatabasePath, @"Addresses\OccupationGroups.xml");
 					XmlDocument doc = new XmlDocument();
 					doc.Load(occupationsPath);
 					XPathNavigator navigator = doc.CreateNavigator();
-					// The XPath contains() test on @ID matches substrings, so the ID "1" also
-					// matches "10" and "21".
-					string xmlPath = @"//Professions/OccupationGroup//*[contains(@ID,'$')]".Replace("$", info.ID);
+					string xmlPath = @"//Professions/OccupationGroup[@ID='$']".Replace("$", pair.Key);
 					XPathNodeIterator groupIter = navigator.Select(xmlPath);
 					if (groupIter.MoveNext())
 					{
 						XPathNavigator nav = groupIter.Current;
 						nav.DeleteSelf();
 					}
-					XmlNode root = doc.FirstChild;
+					XmlNode root = doc.DocumentElement;
 					XmlElement child = doc.CreateElement("OccupationGroup");
-					child.SetAttribute("ID", _iOccupationsID.ToString());
+					child.SetAttribute("ID", pair.Key);
+					child.SetAttribute("Names", GetConcatValues(newOccupation.Names, this.occupations));
+					child.SetAttribute("Categories", GetConcatValues(newOccupation.Categories, this.categories));
+					child.SetAttribute("MainCategories", GetConcatValues(newOccupation.MainCategories, this.mainCategories));
 					root.AppendChild(child);
 					doc.Save(occupationsPath);
 					break;
@@ -350,7 +352,7 @@ namespace Torvolio.CyCatalog.Addresses
 				string activitiesPath = Path.Combine(GlobalConfig.DatabasePath, @"Addresses\Categories.xml");
 				XmlDocument doc = new XmlDocument();
 				doc.Load(activitiesPath);
-				XmlNode root = doc.FirstChild;
+				XmlNode root = doc.DocumentElement;
 				XmlElement child = doc.CreateElement("Category");
 				child.SetAttribute("ID", _iCateogriesID.ToString());
 				child.SetAttribute("Name", category);
