@@ -188,11 +188,10 @@ namespace Brivelin.CyCatalog.Addresses
 				{
 					XPathDocument doc = new XPathDocument(_AddressFilePath);					
 					XPathNodeIterator path = doc.CreateNavigator().Select("Addresses/AddressList");					
-					// The results of these moves are not checked; the code expects an
-					// AddressList element with a child, and reads that child and all its following
-					// siblings as address nodes.
-					bool hasAddress = path.MoveNext();
-                    bool hasChild = path.Current.MoveToFirstChild();					                    
+					// An AddressList element without a child gives an empty list; otherwise that
+					// child and all its following siblings are read as address nodes.
+					if (!path.MoveNext() || !path.Current.MoveToFirstChild())
+						return ReturnValue;
 					ReturnValue.Add(GetAddressDataFromNode(path.Current));
 					while (path.Current.MoveToNext())
 					{
@@ -213,10 +212,10 @@ namespace Brivelin.CyCatalog.Addresses
                 {
                     XPathDocument doc = new XPathDocument(_AddressFilePath);
                     XPathNodeIterator path = doc.CreateNavigator().Select("Addresses/AddressList");
-                    // The do-while processes the first child before testing for siblings, so it
-                    // expects at least one address node to be present.
-                    bool hasAddress = path.MoveNext();
-                    bool hasChild = path.Current.MoveToFirstChild();
+                    // The do-while processes the first child before testing for siblings, so a
+                    // list without an address node gives an empty result first.
+                    if (!path.MoveNext() || !path.Current.MoveToFirstChild())
+                        return ReturnValue;
                     do
                     {                        
                         // Filtering reads the stored ID lists under BusinessesInfo, while
@@ -425,9 +424,8 @@ namespace Brivelin.CyCatalog.Addresses
                     string filepath = Path.Combine(GlobalConfig.DatabasePath, "OccupationsGroups.Xml");
 					XmlDocument doc = new XmlDocument();
 					doc.Load(filepath);
-					// New elements are appended to the document's first child, which the file is
-					// expected to have as its root element.
-					XmlNode occupations = doc.FirstChild;
+					// New elements are appended to the document's root element.
+					XmlNode occupations = doc.DocumentElement;
 					System.Xml.XmlElement occupationElement = doc.CreateElement("OccupationsGroup");
 					occupationElement.SetAttribute("ID", _LastOccupationGroupIndex.ToString());
 					occupationElement.SetAttribute("Value", occupation);
@@ -450,7 +448,7 @@ namespace Brivelin.CyCatalog.Addresses
 					if (info.Name == newOccupation.Name)
 					{
 						info = newOccupation;						
-						int add = _Categories.Add(_LastIndex.ToString(), newOccupation);						
+						_OccupationsGroups[element.Key] = newOccupation;
 						string filepath = Path.Combine(GlobalConfig.DatabasePath, "OccupationsGroups.Xml");
 						XmlDocument xmlDoc = new XmlDocument();
 						xmlDoc.Load(filepath);
@@ -461,7 +459,7 @@ namespace Brivelin.CyCatalog.Addresses
 						XPathNodeIterator groupIterator = nav.Select(path);
 						if (groupIterator.MoveNext())
 							groupIterator.Current.DeleteSelf();
-						XmlNode response = xmlDoc.FirstChild;
+						XmlNode response = xmlDoc.DocumentElement;
 						System.Xml.XmlElement resp = xmlDoc.CreateElement("OccupationsGroup");
 						resp.SetAttribute("ID", info.ID);
 						resp.SetAttribute("Occupation", GetElementsIDString(info.Names, _Occupations));
@@ -492,7 +490,7 @@ namespace Brivelin.CyCatalog.Addresses
 					string filepath = Path.Combine(GlobalConfig.DatabasePath, "Categories.Xml");
 					XmlDocument doc = new XmlDocument();
 					doc.Load(filepath);
-					XmlNode categories = doc.FirstChild;
+					XmlNode categories = doc.DocumentElement;
 					System.Xml.XmlElement categoryElement = doc.CreateElement("Category");
 					categoryElement.SetAttribute("ID", _LastIndex.ToString());
 					categoryElement.SetAttribute("Value", category);
