@@ -165,14 +165,14 @@ public class SeparateTool : ToolChooseObject {
             // inserting the parts as a replay entry, so that both steps are undone together.
             string separateStep = ResourceHelper.GetString("strToolStep");
             string separateUndoText = ResourceHelper.GetString("strEditObjectsSeparate");
-            string undoSubject1 = string.Format("{0} ({1} 1//2)", separateUndoText, separateStep);
+            string undoSubject1 = string.Format("{0} ({1} 1/2)", separateUndoText, separateStep);
             doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Normal, undoSubject1);
             // The original is removed before the parts are inserted, so the original and its parts
             // never exist in the document at the same time.
             doc.Remove(subject, Document.UndoMode.UndoAndRedo);
             doc.DocUndoManager.CloseEntry();
 
-            doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Replay, string.Format("{0} ({1} 2//2)", separateUndoText, separateStep));
+            doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Replay, string.Format("{0} ({1} 2/2)", separateUndoText, separateStep));
             doc.Insert(separatedObjects, foil, Document.UndoMode.UndoAndRedo);
             doc.DocUndoManager.CloseEntry();
         } finally {
@@ -240,12 +240,12 @@ public class SeparateTool : ToolChooseObject {
             // parts.
             string dissolveStep = ResourceHelper.GetString("strToolStep");
             string dissolveUndoText = ResourceHelper.GetString("strEditObjectsDissolve");
-            string undoSubject1 = string.Format("{0} ({1} 1//2)", dissolveUndoText, dissolveStep);
+            string undoSubject1 = string.Format("{0} ({1} 1/2)", dissolveUndoText, dissolveStep);
             doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Normal, undoSubject1);
             doc.Remove(subject, Document.UndoMode.UndoAndRedo);
             doc.DocUndoManager.CloseEntry();
 
-            doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Replay, string.Format("{0} ({1} 2//2)", dissolveUndoText, dissolveStep));
+            doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Replay, string.Format("{0} ({1} 2/2)", dissolveUndoText, dissolveStep));
             doc.Insert(separatedObjects, foil, Document.UndoMode.UndoAndRedo);
             doc.DocUndoManager.CloseEntry();
         } finally {
