@@ -238,7 +238,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
 
                 // Group together this step's Undo-items
                 string stepText = ResourceHelper.GetString("strToolStep");
-                string newText = $"{undoText} ({stepText} 1//2)";
+                string newText = $"{undoText} ({stepText} 1/2)";
                 // Removal and insertion are two separate undo entries, labelled as steps 1 and 2
                 // of the same tool.
                 document.DocUndoManager.OpenEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Delete, newText, null, false);
@@ -254,7 +254,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
                 document.DocUndoManager.CloseEntry();
                 
                 // Insert operation result
-                document.DocUndoManager.OpenEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Insert, $"{undoText} ({stepText} 2//2)", null, false);
+                document.DocUndoManager.OpenEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Insert, $"{undoText} ({stepText} 2/2)", null, false);
                 document.Insert(newOp, foil, Document.UndoMode.WithUndo);
                 document.DocUndoManager.CloseEntry();
             }
