@@ -402,7 +402,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 					string steptext2 = ResourceHelper.GetString("strToolStep");
 					// More than one piece gives two undo entries: the Replace of the original and
 					// the Add of the new pieces.
-					string strToolSplitLinesFull = resultingList.Count > 1 ? string.Format("{0} ({1} 1//2)", steptext, steptext2) : steptext;
+					string strToolSplitLinesFull = resultingList.Count > 1 ? string.Format("{0} ({1} 1/2)", steptext, steptext2) : steptext;
 
 					document.DocUndoManager.OpenEntry(UndoManager.UndoType.Replace, strToolSplitLinesFull, null);
 					document.DocUndoManager.AddElement(line);
@@ -419,7 +419,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
 					if(resultingList.Count > 1)
 					{
-						document.DocUndoManager.OpenEntry(UndoManager.UndoType.Add, string.Format("{0} ({1} 2//2)", steptext, steptext2), null);
+						document.DocUndoManager.OpenEntry(UndoManager.UndoType.Add, string.Format("{0} ({1} 2/2)", steptext, steptext2), null);
 
 						for(int i = 1; i < resultingList.Count; i++)
 						{
@@ -445,7 +445,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
 					string steptext = ResourceHelper.GetString("strToolSplitLines");
 					string steptext2 = ResourceHelper.GetString("strToolStep");
-					string strToolSplitPolygonFull = polyList.Count > 1 ? string.Format("{0} ({1} 1//2)", steptext, steptext2) : steptext;
+					string strToolSplitPolygonFull = polyList.Count > 1 ? string.Format("{0} ({1} 1/2)", steptext, steptext2) : steptext;
 
 
 					document.DocUndoManager.OpenEntry(UndoManager.UndoType.Replace, strToolSplitPolygonFull, null);
@@ -459,7 +459,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
 					if(polyList.Count > 1)
 					{
-						document.DocUndoManager.OpenEntry(UndoManager.UndoType.Add, string.Format("{0} ({1} 2//2)", steptext, steptext2), null);
+						document.DocUndoManager.OpenEntry(UndoManager.UndoType.Add, string.Format("{0} ({1} 2/2)", steptext, steptext2), null);
 
 						for(int i = 1; i < polyList.Count; i++)
 						{
