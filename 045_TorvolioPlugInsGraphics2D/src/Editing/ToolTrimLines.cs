@@ -606,7 +606,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
           string str1 = ResourceHelper.GetString("strToolTrimLinesUndo");
           string str2 = ResourceHelper.GetString("strToolStep");
           string undoText = newPolysWhileTrimming.Count > 1 ?
-            string.Format("{0} ({1} 1//2)", str1, str2) : str1;
+            string.Format("{0} ({1} 1/2)", str1, str2) : str1;
 
           document.DocUndoManager.OpenEntry(UndoManager.UndoType.ObjectRedim, undoText);
 
@@ -620,7 +620,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
           if (newPolysWhileTrimming.Count > 1)
           {
             document.DocUndoManager.OpenEntry(UndoManager.UndoType.ObjectCreation,
-              string.Format("{0} ({1} 2//2)", str1, str2));
+              string.Format("{0} ({1} 2/2)", str1, str2));
             for (int i = 1; i < newPolysWhileTrimming.Count; i++)
             {
               BasePoly bp =
