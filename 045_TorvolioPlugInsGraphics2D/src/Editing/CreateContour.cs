@@ -638,7 +638,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
                 string stepText = ResourceHelper.GetString("strToolStep");
 
 				// Delete the source objects in an undo entry.
-				string createCompleteUndoText = string.Format ("{0} ({1} 1//2)", toolText, stepText);
+				string createCompleteUndoText = string.Format ("{0} ({1} 1/2)", toolText, stepText);
 				// Step one records the removal of every chained object in one undoable entry.
 				document.DocUndoManager.OpenEntry (UndoManager.UndoType.UndoRedo, createCompleteUndoText, null, false);
 				foreach (IBaseObject iObj in collSegments)
@@ -649,7 +649,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 				document.DocUndoManager.CloseEntry ();
 
 				// Insert the contour in an undo entry.
-                string createContourUndoText = string.Format("{0} ({1} 2//2)", toolText, stepText);
+                string createContourUndoText = string.Format("{0} ({1} 2/2)", toolText, stepText);
                 // Step two records the insertion of the new polygon as a second entry, giving the
                 // two undo steps shown in the texts.
                 document.DocUndoManager.OpenEntry(UndoManager.UndoType.Undo, createContourUndoText, null, false);
