@@ -227,8 +227,8 @@ namespace Foundation
 
         /// <summary>
         /// Sums a volume over all layers. Layer 0 always contributes the whole wall volume. Each
-        /// later layer uses its pair of bottom face areas; a face that is missing counts as 0, so
-        /// every layer keeps its pair.
+        /// later layer takes the mean of its pair of face areas times its width; a face that is
+        /// missing counts as 0, so every layer keeps its pair.
         /// </summary>
         internal double CalculateLayerVolume(BaseWall wall)
         {
@@ -278,7 +278,7 @@ namespace Foundation
                     // 2n+1. For example, layer 2 uses entries 4 and 5.
                     int BotIdx1 = (2 * layerIdx);
                     int BotIdx2 = BotIdx1 + 1;
-                    layerVolume = polygonAreaCollection[BotIdx1] + polygonAreaCollection[BotIdx2]; //vbottom
+                    layerVolume = (polygonAreaCollection[BotIdx1] + polygonAreaCollection[BotIdx2]) * 0.5 * wallThick; //vbottom
                     // When a layer's bottom faces have no area, the first layer's bottom areas are
                     // used instead. For example, (3 + 3) × 0.5 × 0.2 = 0.6.
                     if (layerVolume == 0)
@@ -420,7 +420,7 @@ namespace Foundation
                 {
                     int BotIdx1 = (2 * layerIdx);
                     int BotIdx2 = BotIdx1 + 1;
-                    layerVolume = polygonAreaCollection[BotIdx1] + polygonAreaCollection[BotIdx2]; //vbottom
+                    layerVolume = (polygonAreaCollection[BotIdx1] + polygonAreaCollection[BotIdx2]) * 0.5 * wallThickness; //vbottom
                     if (layerVolume == 0)
                     {
                         layerVolume = polygonAreaCollection[0] + polygonAreaCollection[1];
