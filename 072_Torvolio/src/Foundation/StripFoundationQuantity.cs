@@ -202,14 +202,15 @@ namespace Foundation
 							// Example: width 5, height 0.8 and openings 0.5 give 3.5.
 							double tempArea = wallSideWidth * wallSideHeight - openings;
 							// A non-positive result, such as when no room-facing height was found,
-							// falls back to the foundation height. The area line is written before
-							// tempArea is added, so it shows only the segment-face sum.
+							// falls back to the foundation height; that estimate is used only when
+							// no segment face area was summed.
 							if (tempArea <= 0.0)
 							{
 								tempArea = wallSideWidth * height - openings;
 								AppendElementInfo("", "    " + Strings.strArea + " " + CreateUnitFromValue(wallSideArea, UnitType.utAreaOrDimension, AddUnit));
 								AppendElementInfo("", "    " + ResourceHelper.GetString("strHeight") + " " + CreateUnitFromValue(height, UnitType.utLength, AddUnit));
-								wallSideArea += tempArea;
+								if (wallSideArea <= 0.0)
+									wallSideArea = tempArea;
 							}
 							else
 							{
@@ -217,8 +218,8 @@ namespace Foundation
 								AppendElementInfo("", "    " + ResourceHelper.GetString("strHeight") + " " + CreateUnitFromValue(wallSideHeight, UnitType.utLength, AddUnit));
 							}
 						}
-						// Inner sides in the fallback case count both the face areas and the
-						// width-times-height estimate.
+						// Inner sides in the fallback case count the face areas, or the
+						// width-times-height estimate when there are none.
 						sides += wallSideArea;
 					}
 				}
