@@ -110,6 +110,12 @@ namespace Torvolio.CyMath.Tests
     }
 
     [Fact]
+    public void ClockwiseSquareIsARectangle()
+    {
+      Assert.True(Square(false).IsRectangle);
+    }
+
+    [Fact]
     public void PathOutlineLiesAtItsOriginAndScalesAroundIt()
     {
       Path2 path = new Path2();
