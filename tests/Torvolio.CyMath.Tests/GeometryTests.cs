@@ -116,6 +116,14 @@ namespace Torvolio.CyMath.Tests
     }
 
     [Fact]
+    public void LineOfTwoPointsMovesParallelInThePlan()
+    {
+      var line = new Poly3(new Vector3List { new Vector3(0, 0, 1), new Vector3(4, 0, 1) }, false);
+      Assert.True(line.MoveEdgeParallel(0, 1.0));
+      Assert.True(line.Points[0].NearEqual(new Vector3(0, -1, 1)) && line.Points[1].NearEqual(new Vector3(4, -1, 1)));
+    }
+
+    [Fact]
     public void PathOutlineLiesAtItsOriginAndScalesAroundIt()
     {
       Path2 path = new Path2();
