@@ -124,6 +124,17 @@ namespace Torvolio.CyMath.Tests
     }
 
     [Fact]
+    public void MovedSideEdgeOfATrapezoidEndsOnItsNeighboursLines()
+    {
+      var trapezoid = new Poly3(new Vector3List { new Vector3(0, 0, 0), new Vector3(4, 0, 0), new Vector3(3, 3, 0), new Vector3(0, 3, 0) }, true);
+      Assert.True(trapezoid.MoveEdgeParallel(1, 1.0));
+      // the sloped edge moved outward; its ends slide along the bottom and top edges
+      Assert.Equal(0.0, trapezoid.Points[1].y, 6);
+      Assert.Equal(3.0, trapezoid.Points[2].y, 6);
+      Assert.Equal(4.0 + Math.Sqrt(10) / 3, trapezoid.Points[1].x, 6);
+    }
+
+    [Fact]
     public void PathOutlineLiesAtItsOriginAndScalesAroundIt()
     {
       Path2 path = new Path2();
