@@ -105,10 +105,10 @@ namespace QuantitySurveyTreeViews
       var buildingInfoList = new BuildingQuantityInformation();
       var storyInfoList = new StoryQuantityInformation();
 
-      // FeatureList[0] holds the type key; types with no case here are dropped from the report
-      // without notice.
+      // FeatureList[0] holds the type key; types with no case here, and entries without
+      // features, are dropped from the report without notice.
       foreach (AnyBaseInformation anyInformation in anyInformationList)
-        switch (anyInformation.FeatureList[0])
+        switch (anyInformation.FeatureList.Count > 0 ? anyInformation.FeatureList[0] : string.Empty)
         {
           case "BBuilding":
             // Each building starts a fresh storey list, and later storeys attach to the building
