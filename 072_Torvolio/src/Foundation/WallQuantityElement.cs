@@ -367,7 +367,11 @@ namespace Foundation
             int layerCount = wall.LayoutProps.Layers.Count;
             showElementInfoList.Add(wall.ItemDescription);
             if (layerCount <= 0)
+            {
+                // cleared here too, so the export row does not carry the previous wall's layers
+                LayerInfo.FeatureList.Clear();
                 return; //cancel this method
+            }
 
             List<double> polygonAreaCollection = new List<double>();
             for (int layerIdx = 0; layerIdx < layerCount; ++layerIdx)
