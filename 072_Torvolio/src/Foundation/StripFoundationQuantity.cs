@@ -271,7 +271,12 @@ namespace Foundation
 			var layerCount = side.LayoutProps.Layers.Count;
 			// The item description is listed even when there are no layers.
 			showElementInfoList.Add(side.ItemDescription);
-			if (layerCount <= 0) return;
+			if (layerCount <= 0)
+			{
+				// Cleared here too, so the export row does not carry the previous foundation's layers.
+				LayerInfo.FeatureList.Clear();
+				return;
+			}
 			List<double> layerWidths = new List<double>();
 			for (int i = 0; i < layerCount; i++)
 			{
