@@ -46,6 +46,9 @@ namespace Torvolio.ZenlaFen
             // document is null whenever spView is null. AllViewsShowAll reassigns it to the active
             // document.
             Document document = spView?.Document;
+            // The guide tool whose family a Guide case stores: the clicked tool, or the checked child
+            // when the Guides popup jumps to its case.
+            ToolBase guideTool = tbase;
             // The switch picks the action from the tool key. Most cases run their command on a
             // left click and use a right click for that command's options, where it has any. Cases
             // that jump with goto case keep both tbase and buttons.
@@ -830,7 +833,8 @@ namespace Torvolio.ZenlaFen
                         goto case "GuideLine";
                     break;
                 // The popup forwards to whichever child is checked. GuideRange shares the
-                // GuideLine case. After the jump, tbase is still this popup.
+                // GuideLine case. After the jump, tbase is still this popup; guideTool is the
+                // child, so its family is stored.
                 case "Guides":
                     if (tbase is PopupMenuTool ppmtmp)
                     {
@@ -844,17 +848,17 @@ namespace Torvolio.ZenlaFen
                                 if (buttons == MouseButtons.Left)
                                 {
                                     if (tool.Key == "GuideLine")            // L
-                                        goto case "GuideLine";
+                                        { guideTool = tool; goto case "GuideLine"; }
                                     if (tool.Key == "GuideRange")           // H
-                                        goto case "GuideLine"; // gleicher Code!
+                                        { guideTool = tool; goto case "GuideLine"; } // gleicher Code!
                                     if (tool.Key == "GuideRect")            // R
-                                        goto case "GuideRect";
+                                        { guideTool = tool; goto case "GuideRect"; }
                                     if (tool.Key == "GuideCircle")          // C
-                                        goto case "GuideCircle";
+                                        { guideTool = tool; goto case "GuideCircle"; }
                                     if (tool.Key == "GuideEllipse")         // E
-                                        goto case "GuideEllipse";
+                                        { guideTool = tool; goto case "GuideEllipse"; }
                                     if (tool.Key == "GuideLine3D")          // LI
-                                        goto case "GuideLine3D";
+                                        { guideTool = tool; goto case "GuideLine3D"; }
                                 }
                                 else if (buttons == MouseButtons.Right)
                                     Guides.OnGuidesRightClick(spView, tool.Key);
@@ -865,10 +869,9 @@ namespace Torvolio.ZenlaFen
                 case "GuideLine":
                 case "GuideRange":
                     // This records which guide family was clicked. The GuideHowN cases read it
-                    // back when they start a guide tool. A goto from another case keeps tbase, so
-                    // the stored value is the key of the tool actually clicked. For example, a
-                    // jump from Guides stores "Guides", not "GuideLine".
-                    _GuideLineOrRange = tbase.Key;
+                    // back when they start a guide tool. A jump from Guides stores the checked
+                    // child's key ("GuideRange" for a range), not "Guides".
+                    _GuideLineOrRange = guideTool.Key;
                     if (buttons == MouseButtons.Left)
                     {
                         // updated starts as true. If something throws before BeginToolbarUpdate
@@ -1028,7 +1031,7 @@ namespace Torvolio.ZenlaFen
                 // directly instead of looking for a checked one. That jump happens even when
                 // showing the tool threw and was logged.
                 case "GuideRect":
-                    _GuideLineOrRange = tbase.Key;
+                    _GuideLineOrRange = guideTool.Key;
                     if (buttons == MouseButtons.Left)
                     {
                         bool updated = true;
@@ -1068,7 +1071,7 @@ namespace Torvolio.ZenlaFen
                 // The same show-and-restore sequence as GuideLine, covering the six circle
                 // how-tools.
                 case "GuideCircle":
-                    _GuideLineOrRange = tbase.Key;
+                    _GuideLineOrRange = guideTool.Key;
                     if (buttons == MouseButtons.Left)
                     {
                         bool updated = true;
@@ -1164,7 +1167,7 @@ namespace Torvolio.ZenlaFen
                 // The same show-and-restore sequence as GuideLine, covering the three ellipse
                 // how-tools.
                 case "GuideEllipse":
-                    _GuideLineOrRange = tbase.Key;
+                    _GuideLineOrRange = guideTool.Key;
                     if (buttons == MouseButtons.Left)
                     {
                         bool updated = true;
@@ -1232,7 +1235,7 @@ namespace Torvolio.ZenlaFen
                 // The same show-and-restore sequence as GuideLine, covering the twelve 3D guide
                 // how-tools.
                 case "GuideLine3D":
-                    _GuideLineOrRange = tbase.Key;
+                    _GuideLineOrRange = guideTool.Key;
                     if (buttons == MouseButtons.Left)
                     {
                         bool updated = true;
