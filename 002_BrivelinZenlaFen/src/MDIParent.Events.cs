@@ -53,6 +53,9 @@ namespace Brivelin.ZenlaFen
             // doc is null whenever no IView child is active; the cases that use doc or view check
             // for null first, because a click can arrive with no document open.
             Document doc = (view != null) ? view.Document : null;
+			// The guide kind a guide case stores: the clicked tool, or the checked sub button when
+			// the Guides popup jumps to its case.
+			ToolBase guideTool = tool;
 
 			// Each case ends with break, so UpdateToolState at the end still runs. The cases that
 			// return skip that update.
@@ -754,22 +757,28 @@ namespace Brivelin.ZenlaFen
 
 							// standard functionality (definition of user start point of guide polygon etc.)
 							if (subButton.Key == "GuideLine") {
+								guideTool = subButton;
 								goto case "GuideLine";
 							}
 							else if (subButton.Key == "GuideRange") {
 								// A guide range uses the same creation modes as a guide line.
+								guideTool = subButton;
 								goto case "GuideLine";
 							}
 							else if (subButton.Key == "GuideRect") {
+								guideTool = subButton;
 								goto case "GuideRect";
 							}
 							else if (subButton.Key == "GuideCircle") {
+								guideTool = subButton;
 								goto case "GuideCircle";
 							}
 							else if (subButton.Key == "GuideEllipse") {
+								guideTool = subButton;
 								goto case "GuideEllipse";
 							}
 							else if (subButton.Key == "GuideLine3D") {
+								guideTool = subButton;
 								goto case "GuideLine3D";
 							}
 
@@ -791,7 +800,7 @@ namespace Brivelin.ZenlaFen
 				// The guide kind is stored first, because every GuideHowN handler passes
 				// m_lastSubGuidesTool to tell Guides which shape to build. For example, after
 				// GuideLine, GuideHow3 builds a line in mode 3.
-				m_lastSubGuidesTool = tool.Key;
+				m_lastSubGuidesTool = guideTool.Key;
 
 				if (mouseButton == MouseButtons.Left) {
 					bool redraw = true;
@@ -967,7 +976,7 @@ namespace Brivelin.ZenlaFen
 			case "GuideRect":
 				// Rectangle guides have a single creation mode. After showing it, control moves
 				// straight to that mode without checking any button state.
-				m_lastSubGuidesTool = tool.Key;
+				m_lastSubGuidesTool = guideTool.Key;
 				if (mouseButton == MouseButtons.Left) {
 					bool redraw = true;
 					try {
@@ -1002,7 +1011,7 @@ namespace Brivelin.ZenlaFen
 			case "GuideCircle":
 				// The guide kind is stored before the mode handlers, which read it when they start
 				// creation.
-				m_lastSubGuidesTool = tool.Key;
+				m_lastSubGuidesTool = guideTool.Key;
 				if (mouseButton == MouseButtons.Left) {
 					bool redraw = true;
 					try {
@@ -1108,7 +1117,7 @@ namespace Brivelin.ZenlaFen
 				break;
 			// GuideEllipse
 			case "GuideEllipse":
-				m_lastSubGuidesTool = tool.Key;
+				m_lastSubGuidesTool = guideTool.Key;
 				if (mouseButton == MouseButtons.Left) {
 					bool redraw = true;
 					try {
@@ -1177,7 +1186,7 @@ namespace Brivelin.ZenlaFen
 			case "GuideLine3D":
 				// 3D guide lines offer twelve creation modes. The checked one is resumed after the
 				// ribbon rebuild.
-				m_lastSubGuidesTool = tool.Key;
+				m_lastSubGuidesTool = guideTool.Key;
 				if (mouseButton == MouseButtons.Left) {
 					bool redraw = true;
 					try {
