@@ -73,6 +73,9 @@ namespace Torvolio.ZenlaFen
                     }
                 }
 
+                // A category registered without a tools list gets one with its first tool.
+                if (categoryToolData.CategoryTools == null)
+                    categoryToolData.CategoryTools = new ToolsDataList(1);
                 // An empty parent ID marks a top-level category tool.
                 if (parentToolID == Guid.Empty)
                 {
