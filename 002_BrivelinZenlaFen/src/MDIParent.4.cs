@@ -47,6 +47,9 @@ namespace Brivelin.ZenlaFen {
                         }
                     }
                 }
+                if ((categoryToolsData.CategoryTools == null)) {
+                    categoryToolsData.CategoryTools = new Brivelin.CyCore.PlugIn.ToolsDataList(1);
+                }
                 if ((parentToolID == System.Guid.Empty)) {
                     categoryToolsData.CategoryTools.Add(toolData);
                     bool ribbonToolAdded = false;
