@@ -41,6 +41,8 @@ namespace Torvolio.ZenlaFen
                         }
                     }
                 }
+                // A category registered without a tools list gets one with its first tool.
+                if (categoryPlugInsData.CategoryTools == null) categoryPlugInsData.CategoryTools = new ToolsDataList(1);
                 // An empty parent GUID makes the tool a main tool of the category.
                 if (parentToolID == Guid.Empty)
                 {
