@@ -339,14 +339,16 @@ namespace Torvolio.ZenlaFen
         // Used to intercept WM_CLOSE
         protected override void WndProc(ref Message m)
         {
+            bool closingBefore = m_PreFilterMessage;
             try
             {
                 /// flag that the window is being closed
-                m_PreFilterMessage = m.Msg == 0x0010;
+                m_PreFilterMessage = closingBefore || m.Msg == 0x0010;
 
                 // The closing flag is set before base.WndProc so that handlers running while
                 // WM_CLOSE is dispatched see IsApplicationClosing as true. The finally block
-                // clears it after every message, so it is true only during that dispatch.
+                // gives it back the value it had before this message, so messages pumped while
+                // WM_CLOSE is handled (a save prompt) leave it true.
                 base.WndProc(ref m);
 
                 switch (m.Msg)
@@ -497,7 +499,7 @@ namespace Torvolio.ZenlaFen
             finally
             {
 
-                m_PreFilterMessage = false;
+                m_PreFilterMessage = closingBefore;
             }
         }
 
@@ -569,7 +571,8 @@ namespace Torvolio.ZenlaFen
         {
             get
             {
-                // This is true only while a WM_CLOSE message is being dispatched in WndProc.
+                // This is true only while a WM_CLOSE message is being dispatched in WndProc,
+                // including the messages pumped during that dispatch.
                 return m_PreFilterMessage;
             }
         }
