@@ -504,9 +504,10 @@ namespace Brivelin.ZenlaFen {
 		/// </remarks>
 		/// <param name="m"><see cref="Message"/> to process.</param>
 		protected override void WndProc(ref Message m) {
+			bool wasApplicationClosing = this.isApplicationClosing;
 			try {
-				// WM_CLOSE
-				this.isApplicationClosing = (m.Msg == 0x0010);
+				// WM_CLOSE; messages pumped while it is handled keep the flag set
+				this.isApplicationClosing = wasApplicationClosing || (m.Msg == 0x0010);
 				base.WndProc(ref m);
 
 				#region Message Handling
@@ -627,9 +628,9 @@ namespace Brivelin.ZenlaFen {
 				}
 			}
 			finally {
-				// Reset on every exit path, including the early returns in the interop branch, so
-				// the closing flag never outlives the WM_CLOSE message that set it.
-				this.isApplicationClosing = false;
+				// Restored on every exit path, including the early returns in the interop branch,
+				// so the closing flag never outlives the WM_CLOSE message that set it.
+				this.isApplicationClosing = wasApplicationClosing;
 			}
 		}
 		#endregion
