@@ -330,8 +330,8 @@ namespace Torvolio.ZenlaFen
       } //switch
       UltraToolbar targetToolbar = !string.IsNullOrEmpty(toolbarKey) ? toolbarsManager.Toolbars[toolbarKey] : null;
 
-      // Without a group key tools go into the first group of the tab, so the tab must have at
-      // least one group. An unmapped ribbon value gives null and skips the ribbon.
+      // Without a group key tools go into the first group of the tab; a tab without groups gets
+      // nothing. An unmapped ribbon value gives null and skips the ribbon.
       RibbonTab targetRibbonTab = GetRibbonTab(ribbon);
 
       foreach (string toolKey in toolkeys)
@@ -348,7 +348,7 @@ namespace Torvolio.ZenlaFen
             GetOrCreateRibbonGroup(out groupTab, out ribbonGroup, targetRibbonTab.Key, ribbonGroupKey);
             ribbonGroup.Tools.Add(toolbarsManager.Tools[toolKey]);
           }
-          else if(targetRibbonTab != null)
+          else if(targetRibbonTab != null && targetRibbonTab.Groups.Count > 0)
             targetRibbonTab.Groups[0].Tools.Add(toolbarsManager.Tools[toolKey]);          
         }
 
