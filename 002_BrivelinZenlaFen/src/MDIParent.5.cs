@@ -194,10 +194,10 @@ namespace Brivelin.ZenlaFen
                             GetUltraRibbonTabAndGroup(out groupTab, out ribbonGroup, ribbonTab.Key, ribbonGroupKey);
                             ribbonGroup.Tools.Add(fn.Tools[key]);
                         }
-                        else
+                        else if (ribbonTab.Groups.Count > 0)
                         {
-                            // Without a group key the tool goes into the first group of the tab,
-                            // so the tab must hold at least one group.
+                            // Without a group key the tool goes into the first group of the tab;
+                            // a tab without groups gets nothing.
                             ribbonTab.Groups[0].Tools.Add(fn.Tools[key]);
                         }
                     }
