@@ -625,7 +625,7 @@ namespace Torvolio.ZenlaFen
       {
         this.toolbarsManager.Tools.Add(p_popupMenu);
         // Only sub tools already in the manager are added to the new popup.
-        for (int i = 0; i < tool.SubOrHowTools.Count; i++)
+        for (int i = 0; tool.SubOrHowTools != null && i < tool.SubOrHowTools.Count; i++)
         {
           var p_sub   = tool.SubOrHowTools[i];
           if (this.toolbarsManager.Tools.Exists(p_sub.ToolID.ToString()))
