@@ -275,7 +275,7 @@ namespace Torvolio.ZenlaFen
                         {
                             // Main toolbar tools are keyed by the guid's ToString form. Category
                             // tools with no toolbar entry are skipped.
-                            Infragistics.Win.UltraWinToolbars.ToolBase toolbarTool = mainToolbar2.Tools[categoryTool.ToolID.ToString()];
+                            Infragistics.Win.UltraWinToolbars.ToolBase toolbarTool = mainToolbar2.Tools.Exists(categoryTool.ToolID.ToString()) ? mainToolbar2.Tools[categoryTool.ToolID.ToString()] : null;
                             if (null != toolbarTool)
                             {
                                 toolbarTool.InstanceProps.Visible = Infragistics.Win.DefaultableBoolean.True;
@@ -459,7 +459,7 @@ namespace Torvolio.ZenlaFen
                             // Tools hidden by default are skipped in both passes.
                             foreach (Torvolio.CyCore.PlugIn.ToolsData howTool in subToolData.SubOrHowTools)
                             {
-                                if (null == howTool || howTool.IsHiddenByDefault)
+                                if (null == howTool || howTool.IsHiddenByDefault || !secondaryToolbar.Tools.Exists(howTool.ToolID.ToString()))
                                     continue;
 
                                 if (secondaryToolbar.Tools[howTool.ToolID.ToString()] is Infragistics.Win.UltraWinToolbars.StateButtonTool stateButton)
