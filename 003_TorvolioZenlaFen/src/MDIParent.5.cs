@@ -625,7 +625,8 @@ namespace Torvolio.ZenlaFen
 
         private void ListenOnPipe()
         {
-            // Any exception ends listening for the rest of the session without notice.
+            // An exception while reading or handing on one client's message is logged and the next
+            // client is awaited; any other exception ends listening for the rest of the session.
             try
             {
                 viewerPipe = new ManagedPipe("CyViewerTransfer",
@@ -636,21 +637,30 @@ namespace Torvolio.ZenlaFen
                 while (true)
                 {
                     viewerPipe.WaitForClientToConnect();
-                    string receivedString = viewerPipe.Receive();
-
-                    if (receivedString != null)
+                    try
                     {
-                        // The text is handed over in a field. The window message with
-                        // m_viewerInteropMessage tells the UI thread to read it.
-                        m_draggedObjectBitmapFilename = receivedString;
-                        // Invoke hands the message to the window's handler on the UI thread. This
-                        // thread waits until it is handled, so the next client cannot overwrite
-                        // the field first.
-                        Invoke((MethodInvoker) delegate
+                        string receivedString = viewerPipe.Receive();
+
+                        if (receivedString != null)
                         {
-                            Message msg = Message.Create(Handle, m_viewerInteropMessage, new IntPtr(1), IntPtr.Zero);
-                            WndProc(ref msg);
-                        });
+                            // The text is handed over in a field. The window message with
+                            // m_viewerInteropMessage tells the UI thread to read it.
+                            m_draggedObjectBitmapFilename = receivedString;
+                            // Invoke hands the message to the window's handler on the UI thread. This
+                            // thread waits until it is handled, so the next client cannot overwrite
+                            // the field first.
+                            Invoke((MethodInvoker) delegate
+                            {
+                                Message msg = Message.Create(Handle, m_viewerInteropMessage, new IntPtr(1), IntPtr.Zero);
+                                WndProc(ref msg);
+                            });
+                        }
+                    }
+                    catch (Exception ex)
+                    {
+                        Logging.Log(this, "ListenOnPipe", ex.Message, LoggingType.Error);
+                        if (IsDisposed)
+                            break;
                     }
 
                     viewerPipe.DisconnectClient();
