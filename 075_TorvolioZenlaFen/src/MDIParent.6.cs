@@ -557,8 +557,9 @@ namespace Torvolio.ZenlaFen
 		}
 
 		/// <summary>
-		/// Runs forever on the worker thread and serves one client at a time. Any exception,
-		/// including an Invoke after the form is gone, ends the loop and the thread silently.
+		/// Runs forever on the worker thread and serves one client at a time. An exception while
+		/// reading or handing on one client's message is logged and the next client is awaited;
+		/// any other exception, or an Invoke after the form is gone, ends the loop and the thread.
 		/// </summary>
 		private void StartPipe()
 		{
@@ -570,19 +571,28 @@ namespace Torvolio.ZenlaFen
 				while (true)
 				{
 					this.dd.WaitForClientToConnect();
-					string data = this.dd.Receive();
-					if (data != null)
+					try
 					{
-						// Stored before the message is posted so that whatever handles message dc
-						// finds the received data in df.
-						df = data;
-						// Invoke runs the post on the UI thread, where this.Handle is read.
-						// PostMessage queues the message and returns, so the pipe goes back to
-						// waiting without waiting for the file to open.
-						this.Invoke((MethodInvoker)delegate()
+						string data = this.dd.Receive();
+						if (data != null)
 						{
-							User32Api.PostMessage(this.Handle, dc, 1, 0);
-						});
+							// Stored before the message is posted so that whatever handles message dc
+							// finds the received data in df.
+							df = data;
+							// Invoke runs the post on the UI thread, where this.Handle is read.
+							// PostMessage queues the message and returns, so the pipe goes back to
+							// waiting without waiting for the file to open.
+							this.Invoke((MethodInvoker)delegate()
+							{
+								User32Api.PostMessage(this.Handle, dc, 1, 0);
+							});
+						}
+					}
+					catch (Exception e)
+					{
+						Logging.Log(this, "StartPipe", e.Message, LoggingType.Error);
+						if (IsDisposed)
+							break;
 					}
 					// The client is dropped after each message so the next program start can
 					// connect.
