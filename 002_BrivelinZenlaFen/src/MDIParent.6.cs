@@ -197,30 +197,43 @@ namespace Brivelin.ZenlaFen
                 {
                     // wait for signal that there is data available to receive
                     this.dd.WaitForClientToConnect();
-                    openingFilename = this.dd.Receive();
-                    // A null from Receive means nothing was read; the client is still disconnected
-                    // below.
-                    if (openingFilename != null)
+                    try
                     {
-                        // The name is stored in df before the message is sent, so the message
-                        // handler reads it from df rather than from the message arguments.
-                        this.df = openingFilename;
-                        if (callback == null)
+                        openingFilename = this.dd.Receive();
+                        // A null from Receive means nothing was read; the client is still disconnected
+                        // below.
+                        if (openingFilename != null)
                         {
-                            // The delegate is built once and reused for every later connection,
-                            // since it captures nothing but this.
-                            callback = delegate()
+                            // The name is stored in df before the message is sent, so the message
+                            // handler reads it from df rather than from the message arguments.
+                            this.df = openingFilename;
+                            if (callback == null)
                             {
-                                // Hands message dc with wParam 0x01 straight to the form's message
-                                // handler, which runs on the UI thread before Invoke returns.
-                                System.Windows.Forms.Message msg = System.Windows.Forms.Message.Create(this.Handle, (int)MDIParent.dc, new IntPtr(0x01), IntPtr.Zero);
-                                this.WndProc(ref msg);
-                            };
+                                // The delegate is built once and reused for every later connection,
+                                // since it captures nothing but this.
+                                callback = delegate()
+                                {
+                                    // Hands message dc with wParam 0x01 straight to the form's message
+                                    // handler, which runs on the UI thread before Invoke returns.
+                                    System.Windows.Forms.Message msg = System.Windows.Forms.Message.Create(this.Handle, (int)MDIParent.dc, new IntPtr(0x01), IntPtr.Zero);
+                                    this.WndProc(ref msg);
+                                };
+                            }
+                            // Invoke blocks this background thread until the UI thread has run the
+                            // callback, so df is not overwritten by the next client before the message
+                            // is handled.
+                            this.Invoke(callback);
                         }
-                        // Invoke blocks this background thread until the UI thread has run the
-                        // callback, so df is not overwritten by the next client before the message
-                        // is handled.
-                        this.Invoke(callback);
+                    }
+                    catch (Exception ex)
+                    {
+                        // A failed read or hand-over of one client's message is logged and the
+                        // next client is awaited.
+                        Logging.Log(this, "InitSingleInstanceThread", ex.Message, LoggingType.Error);
+                        if (this.IsDisposed)
+                        {
+                            break;
+                        }
                     }
                     this.dd.DisconnectClient();
                 }
