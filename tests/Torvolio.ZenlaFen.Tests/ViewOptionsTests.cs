@@ -1,4 +1,5 @@
 using System.Linq;
+using Infragistics.Win.UltraWinToolbars;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Guides;
 using Torvolio.Tests;
@@ -35,6 +36,32 @@ namespace Torvolio.ZenlaFen.Tests
                 Assert.Equal(!shown, viewMan.ObjectV2DDictionary.ContainsKey(guide));
                 window.InvokeToolClickEvent("ShowGuides");
                 Assert.Equal(shown, viewMan.ObjectV2DDictionary.ContainsKey(guide));
+            });
+        }
+
+        /// <summary>Guide Range chosen in the Guides popup, then the popup's own button clicked again (it starts the
+        /// checked guide): Two Points draws a range from the first to the second point, as the range chosen directly
+        /// does, not an endless guide line.</summary>
+        [Fact]
+        public void TheGuidesPopupStartsTheCheckedGuideRange()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
+                View2D view = (View2D)window.ActiveMdiChild;
+                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                ((StateButtonTool)bars.Tools["GuideRange"]).Checked = true;
+                CyApp.ActiveDocument.ToolStack.AbortAllTools();
+
+                window.InvokeToolClickEvent("Guides");
+                window.InvokeToolClickEvent("GuideHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(4, 0);
+                CyApp.ActiveDocument.ToolStack.AbortAllTools();
+                BGuide guide = view.ActiveFoil.BaseObjectList.OfType<BGuide>().Single();
+                Assert.Equal(GuideLineExtensionType.SraightLineTwoPoint, guide.ExtensionType);
             });
         }
 
