@@ -67,7 +67,9 @@ Partial Public Class GlaserControl
 
             ' Assigned before any drawing, so if an exception cuts the method short, the box shows
             ' this new bitmap instead of the previous diagram.
+            Dim Altes_Bild As Image = Grafik_Tau.Image
             Grafik_Tau.Image = Grafikdaten_Tauperiode
+            If Altes_Bild IsNot Nothing AndAlso Altes_Bild IsNot Grafikdaten_Tauperiode Then Altes_Bild.Dispose()
 
             'Festlegen von Qualitätseinstellungen
             Select Case VB_Grafik_Qualitaet
@@ -1753,6 +1755,12 @@ Partial Public Class GlaserControl
                 End If
 
             End If
+
+            Grafikflaeche.Dispose()
+            Font_Festformat_Arial_Beschriftung_Tau_12_Fett.Dispose() : Font_Festformat_Arial_Beschriftung_Tau_9_Fett.Dispose() : Font_Festformat_Arial_Beschriftung_Tau_8.Dispose()
+            Font_Festformat_Arial_Beschriftung_Tau_7Kursiv.Dispose() : Font_Festformat_Arial_Beschriftung_Tau_7Fett.Dispose() : Font_Festformat_Arial_Beschriftung_Tau_6.Dispose()
+            Stift_Tau_1_0_Grau.Dispose() : Stift_Tau_1_6.Dispose() : Stift_Tau_1_0_Rot_Dash_Punkt.Dispose() : Stift_Tau_1_0_Rot_Linie.Dispose()
+            Stift_Tau_1_6_Sicke.Dispose() : Stift_Tau_1_0_Sicke_Dash_Punkt.Dispose() : Stift_Tau_1_0_Feuchte_Twunge_Dash.Dispose()
 
             Grafik_Tau.Image = Grafikdaten_Tauperiode
 
