@@ -5,6 +5,7 @@ Partial Public Class Steuerelement
 
     Private Sub Auswahl_fuellen_Luftschicht_Luftstrom()
         ' Luftschichteingaben
+        Auswahl_Luftschicht_Luftstrom.Items.Clear()
         Auswahl_Luftschicht_Luftstrom.Items.Add("aufwärts")
         ' SetItemData works by index, so each item must be added before its data is set. Here the
         ' data matches the position, 0 to 2.
