@@ -46,6 +46,25 @@ Public Class GlaserTests
         Assert.Equal("Erfüllt", e.Ergebnis)
     End Sub
 
+    ' Two tight layers wet two separate planes in the dew period. The inner plane is dry after
+    ' about 1511 h; the outer one then still dries outwards and also inwards through both inner
+    ' layers: 0.47 kg in all against 0.458 kg of condensate, which meets the limit.
+    <Fact>
+    Public Sub OuterPlaneAlsoDriesInwardsOnceTheInnerIsDry()
+        Dim g = NewControl()
+        g.Add(1, "Platte", 900, 0.0125, 0.25, 40, 40, 101)
+        g.Add(2, "Holzfaser", 50, 0.1, 0.04, 5, 5, 101)
+        g.Add(3, "Platte", 2400, 0.02, 2.1, 500, 500, 101)
+        g.Add(4, "Holzfaser", 50, 0.06, 0.04, 5, 5, 101)
+        g.Add(5, "Platte", 2400, 0.02, 2.1, 1000, 1000, 101)
+        g.Aktualisieren()
+        Dim e = CType(Field(g, "Ergebnis"), GlaserControl.VarErgebnis)
+        Assert.Equal("c", e.Fall)
+        Assert.Equal(0.458, e.Tauwasser_m_W_T, 3)
+        Assert.Equal(0.47, e.Verdunstung_m_W_V, 2)
+        Assert.Equal("Erfüllt", e.Ergebnis)
+    End Sub
+
     ' Without condensation the vapour pressure falls linearly with the sd value, so eight equal
     ' layers lower it in eight equal steps down to the outdoor pressure.
     <Fact>
