@@ -59,4 +59,31 @@ Public Class SchichtTests
         End Using
     End Sub
 
+    ' Clear resets a loaded control: its lists hold each entry once, and a layer inserted
+    ' afterwards still gets its U value although no component type is selected any more.
+    <Fact>
+    Public Sub ClearedControlListsEachEntryOnceAndStillComputes()
+        Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture
+        Using f As New Form With {.Size = New Size(1100, 800)}
+            Dim s As New Steuerelement With {.Dock = DockStyle.Fill}
+            f.Controls.Add(s)
+            f.Show()
+            s.Werte_sind_geladen()
+            s.Clear()
+            Assert.Equal(14, Feld(s, "Auswahl_Typ").Items.Count)
+
+            Feld(s, "Button_1_1").PerformClick()
+            Feld(s, "TextBox_Schichtauswahl_Bezeichnung").Text = "Beton"
+            Feld(s, "TextBox_Schichtauswahl_Dichte").Text = "2400"
+            Feld(s, "TextBox_Schichtauswahl_Lambda").Text = "2.1"
+            Feld(s, "TextBox_Schichtauswahl_C").Text = "1"
+            Feld(s, "TextBox_Schichtauswahl_Dicke").Text = "0.2"
+            Feld(s, "TextBox_Schichtauswahl_MueMin").Text = "70"
+            Feld(s, "TextBox_Schichtauswahl_MueMax").Text = "150"
+            Feld(s, "TextBox_Schichtauswahl_Schraffur").Text = "20"
+            Feld(s, "Button_Schicht_einfuegen").PerformClick()
+            Assert.Equal(1 / (0.13 + 0.04 + 0.2 / 2.1), s.UWert, 2)
+        End Using
+    End Sub
+
 End Class
