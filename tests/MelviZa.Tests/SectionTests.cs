@@ -38,6 +38,33 @@ namespace MelviZa.Tests
         }
 
         /// <summary>
+        /// A cut with a loose segment before and after a closed 1 x 1 area: the area is still found, and each loose
+        /// segment comes out once as a line.
+        /// </summary>
+        [Fact]
+        public void LooseSegmentsAroundAClosedAreaAreKept()
+        {
+            var cut = new List<Line2>
+            {
+                new Line2(5.0, 5.0, 6.0, 5.0),
+                new Line2(0.0, 0.0, 1.0, 0.0),
+                new Line2(1.0, 0.0, 1.0, 1.0),
+                new Line2(1.0, 1.0, 0.0, 1.0),
+                new Line2(0.0, 1.0, 0.0, 0.0),
+                new Line2(5.0, 8.0, 6.0, 8.0),
+            };
+            var polys = new List<Poly2>();
+            var lines = new List<Line2>();
+
+            Assert.True(new LineChainBuilder(cut).Process(polys, lines));
+
+            Assert.Single(polys);
+            Assert.Equal(1.0, System.Math.Abs(polys[0].Area), 6);
+            Assert.Single(lines, l => l.p1.y == 5.0 && l.p2.y == 5.0);
+            Assert.Single(lines, l => l.p1.y == 8.0 && l.p2.y == 8.0);
+        }
+
+        /// <summary>
         /// The model keeps its thermal material table and section data as XML; read back, an element's layer is
         /// found by its IFC data (name case-insensitive, thickness within 0.1 mm), not by another thickness.
         /// </summary>
