@@ -87,5 +87,16 @@ namespace MelviZa.Tests
             Assert.Equal(3.0, box.Height, 6);
             File.Delete(path);
         }
+
+        /// <summary>A drawing in feet is converted to metres at 0.3048 m per foot.</summary>
+        [Fact]
+        public void FeetAreConvertedToMetres()
+        {
+            using (var design = new devDept.Eyeshot.Control.Design())
+            {
+                design.CurrentBlock.Units = devDept.Geometry.linearUnitsType.Feet;
+                Assert.Equal(0.3048, A.DxfDrawing.GetUnitScale(design), 10);
+            }
+        }
     }
 }
