@@ -90,6 +90,7 @@ namespace Torvolio.CyNcStruct
 			NcBaseObj baseObj, 
 			NcParaCollection parentParaList)
 		{
+			string orgS = s;
 			try
 			{
 				// Handles tokens of the form "Get<name>", which read a parameter of the parent
@@ -179,6 +180,7 @@ namespace Torvolio.CyNcStruct
 			}
 			catch
 			{
+				s = orgS;
 				return null;
 			}
 		}
