@@ -419,7 +419,7 @@ namespace Torvolio.PlugIns.PowerPlan
             // 
             // lblHeight3D
             // 
-            lblHeight3D.AccessibleRole = AccessibleRole.Clock;
+            lblHeight3D.AccessibleRole = AccessibleRole.StaticText;
             resources.ApplyResources(lblHeight3D, "lblHeight3D");
             lblHeight3D.Name = "lblHeight3D";
             // 
@@ -454,7 +454,7 @@ namespace Torvolio.PlugIns.PowerPlan
             // 
             // lblDepth3D
             // 
-            lblDepth3D.AccessibleRole = AccessibleRole.Clock;
+            lblDepth3D.AccessibleRole = AccessibleRole.StaticText;
             resources.ApplyResources(lblDepth3D, "lblDepth3D");
             lblDepth3D.Name = "lblDepth3D";
             // 
