@@ -143,6 +143,47 @@ namespace Torvolio.PlugIns.PowerPlan.Tests
             });
         }
 
+        /// <summary>In the wizard the user frees the symbols' aspect ratio and types a symbol width of 6 m, wider than
+        /// the room shown, then checks both rooms and finishes: the symbols are laid out in one column and each room
+        /// is equipped.</summary>
+        [Fact]
+        public void SymbolsWiderThanTheRoomAreLaidOutAndPlaced()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BStory story = DrawTwoRooms(window);
+                System.Windows.Forms.Application.DoEvents();
+                List<string> said = new List<string>();
+                ProgramWindow.Answering(form =>
+                {
+                    if (!(form is CyWizard))
+                    {
+                        said.Add(BoxText(form));
+                        return ProgramWindow.Confirm(form);
+                    }
+                    List<Control> controls = ProgramWindow.AllControls(form).ToList();
+                    controls.OfType<CheckBox>().Single(c => c.Name == "chkDistorted").Checked = true;
+                    TextBox width = ProgramWindow.AllControls(controls.Single(c => c.Name == "numSymbolWidth")).OfType<TextBox>().Single();
+                    width.Focus();
+                    width.Text = "6";
+                    try { ProgramWindow.Key(width, Keys.Tab); }
+                    catch (Exception e)
+                    {
+                        said.Add(e.Message);
+                        return ((CyWizard)form).btnCancel;
+                    }
+                    TreeView tree = controls.OfType<TreeView>().Single();
+                    foreach (TreeNode room in tree.Nodes.Cast<TreeNode>().SelectMany(b => b.Nodes.Cast<TreeNode>()).SelectMany(s => s.Nodes.Cast<TreeNode>()))
+                        room.Checked = true;
+                    return ((CyWizard)form).btnNext;
+                }, () => window.InvokeToolClickEvent(EquipTool(window).Key));
+
+                Assert.Empty(said);
+                List<PowerSymbol> symbols = CyApp.ActiveDocument.FindBaseObjectsByType<PowerSymbol>(true);
+                Assert.All(story.Rooms.Cast<BRoom>(), room => Assert.Equal(3, symbols.Count(s => s.ReferencedGuids.Contains(room.ObjectGuid))));
+            });
+        }
+
         /// <summary>The wizard run again on equipped rooms and finished replaces each room's symbols (the rooms
         /// start checked, the one shown is rebuilt): each room keeps one set.</summary>
         [Fact]
