@@ -26,8 +26,8 @@ namespace Torvolio.CyVisu.Public
         Wireframe,
 
         // BoundingBox: the same as Wireframe: the selection overlay that draws the selected node's bounds box
-        // tests BoundingBox in App/Rendering/SceneGraphRenderer.2.cs:892 (RenderNodeWithOverlays) and Wireframe in
-        // its other copy, SceneGraphRenderer.3.cs:69 (RenderNodeSurface).
+        // tests BoundingBox in App/Rendering/SceneGraphRenderer.OverlaysAndNodes.cs:892 (RenderNodeWithOverlays) and Wireframe in
+        // its other copy, SceneGraphRenderer.SurfacesAndOutlines.cs:69 (RenderNodeSurface).
         BoundingBox = Wireframe,
     };
 }
