@@ -278,22 +278,22 @@ namespace Torvolio.CyCore.Measurement
 		/// </summary>
 		public double GetAutoAngle(int childTextIndex)
 		{
-			double num = Props.TextProps.Angle;
+			double angle = Props.TextProps.Angle;
 			// The range [3pi/2, 2pi] wraps by a full turn, e.g. 300 degrees becomes -60 degrees.
 			// It keeps the text's direction, unlike the half-turn flips below.
-			if (num >= 4.71238898038469 && num <= 6.283185307179586)
+			if (angle >= 4.71238898038469 && angle <= 6.283185307179586)
 			{
-				num -= 6.283185307179586;
+				angle -= 6.283185307179586;
 			}
-			else if (num < -1.5707963267948966 || Util.NearEqual(num, -1.5707963267948966))
+			else if (angle < -1.5707963267948966 || Util.NearEqual(angle, -1.5707963267948966))
 			{
-				num += 3.141592653589793;
+				angle += 3.141592653589793;
 			}
-			else if (num > 1.5707963267948966)
+			else if (angle > 1.5707963267948966)
 			{
-				num -= 3.141592653589793;
+				angle -= 3.141592653589793;
 			}
-			return num;
+			return angle;
 		}
 		public HAlignment GetAutoHAlign(int childTextIndex)
 		{
@@ -472,33 +472,33 @@ namespace Torvolio.CyCore.Measurement
 			// are dropped, because the ends are added explicitly below.
 			while (vector3List.Count > 0)
 			{
-				bool flag = false;
+				bool isEndPoint = false;
 				// Starting bound is unlimited, so the nearest remaining point is always chosen and
 				// removed on each pass.
-				double num3 = double.MaxValue;
-				int num4 = -1;
+				double nearestDistance = double.MaxValue;
+				int nearestIndex = -1;
 				for (int i = 0; i < vector3List.Count; i++)
 				{
 					Vector2 vector3 = new Vector2(viewMan.WCtoViewManC(vector3List[i]));
-					flag = (vector3.NearEqual(vector) || vector3.NearEqual(vector2));
-					if (flag)
+					isEndPoint = (vector3.NearEqual(vector) || vector3.NearEqual(vector2));
+					if (isEndPoint)
 					{
-						num4 = i;
+						nearestIndex = i;
 						break;
 					}
-					if (vector.GetDistanceTo(vector3) < num3)
+					if (vector.GetDistanceTo(vector3) < nearestDistance)
 					{
-						num3 = vector.GetDistanceTo(vector3);
-						num4 = i;
+						nearestDistance = vector.GetDistanceTo(vector3);
+						nearestIndex = i;
 					}
 				}
-				if (num4 != -1)
+				if (nearestIndex != -1)
 				{
-					if (!flag)
+					if (!isEndPoint)
 					{
-						vector3List3.Add(vector3List[num4]);
+						vector3List3.Add(vector3List[nearestIndex]);
 					}
-					vector3List.RemoveAt(num4);
+					vector3List.RemoveAt(nearestIndex);
 				}
 			}
 			vector3List3.RemoveDuplicates();
@@ -591,26 +591,26 @@ namespace Torvolio.CyCore.Measurement
 			{
 				onLeftSide = !onLeftSide;
 			}
-			double num = Props.TextProps.Angle;
+			double angle = Props.TextProps.Angle;
 			// The label is rotated a quarter turn so it runs across the dimension line. The result
 			// is folded with the same rule as GetAutoAngle.
-			num += (onLeftSide ? -1.5707963267948966 : 1.5707963267948966);
-			if (num >= 4.71238898038469 && num <= 6.283185307179586)
+			angle += (onLeftSide ? -1.5707963267948966 : 1.5707963267948966);
+			if (angle >= 4.71238898038469 && angle <= 6.283185307179586)
 			{
-				num -= 6.283185307179586;
+				angle -= 6.283185307179586;
 			}
-			else if (num < -1.5707963267948966 || Util.NearEqual(num, -1.5707963267948966))
+			else if (angle < -1.5707963267948966 || Util.NearEqual(angle, -1.5707963267948966))
 			{
-				num += 3.141592653589793;
+				angle += 3.141592653589793;
 			}
-			else if (num > 1.5707963267948966)
+			else if (angle > 1.5707963267948966)
 			{
-				num -= 3.141592653589793;
+				angle -= 3.141592653589793;
 			}
 			// This writes back to the shared text properties, so every call rotates the stored
 			// angle again.
-			Props.TextProps.Angle = num;
-			int num2 = 0;
+			Props.TextProps.Angle = angle;
+			int textIndex = 0;
 			IVector3Enumerator enumerator2 = linePoints.GetEnumerator();
 			try
 			{
@@ -621,10 +621,10 @@ namespace Torvolio.CyCore.Measurement
 					vector4.AddToPoint(Distance, vector3);
 					// Child texts are indexed 0..n-1 in linePoints order, and that index is used
 					// by the GetAuto* methods.
-					BMeasureText measureText = new BMeasureText(Document, this, view, new TextProperties(Props.TextProps), num2);
+					BMeasureText measureText = new BMeasureText(Document, this, view, new TextProperties(Props.TextProps), textIndex);
 					measureText.Transformation.Reset();
 					measureText.Transformation.MoveTo(viewMan2D.ViewManCtoWC(new Vector3(vector4)));
-					num2++;
+					textIndex++;
 				}
 			}
 			finally
@@ -650,43 +650,43 @@ namespace Torvolio.CyCore.Measurement
 			{
 				labelValues.Clear();
 			}
-			double num = 0.0;
-			labelValues.Add(num);
-			int num2 = 1;
-			while (num2 < linePoints.Count)
+			double runningLength = 0.0;
+			labelValues.Add(runningLength);
+			int pointIndex = 1;
+			while (pointIndex < linePoints.Count)
 			{
 				// Once the origin is met, values are rebuilt: negative going back toward P1,
 				// positive going on. Example: with points at 0, 3, 5 and origin at 3, the values
 				// are -3, 0, 2.
-				if (cumulativeOrigin.NearEqual(linePoints[num2]))
+				if (cumulativeOrigin.NearEqual(linePoints[pointIndex]))
 				{
-					num = 0.0;
-					int num3 = num2;
-					double[] array = new double[linePoints.Count];
-					array[num2] = 0.0;
-					while (num2 > 0)
+					runningLength = 0.0;
+					int originIndex = pointIndex;
+					double[] valuesFromOrigin = new double[linePoints.Count];
+					valuesFromOrigin[pointIndex] = 0.0;
+					while (pointIndex > 0)
 					{
-						double num4 = (linePoints[num2] - linePoints[num2 - 1]).Length;
-						num -= num4;
-						array[num2 - 1] = num;
-						num2--;
+						double segmentLength = (linePoints[pointIndex] - linePoints[pointIndex - 1]).Length;
+						runningLength -= segmentLength;
+						valuesFromOrigin[pointIndex - 1] = runningLength;
+						pointIndex--;
 					}
-					num2 = num3 + 1;
-					num = 0.0;
-					while (num2 < linePoints.Count)
+					pointIndex = originIndex + 1;
+					runningLength = 0.0;
+					while (pointIndex < linePoints.Count)
 					{
-						double num5 = (linePoints[num2] - linePoints[num2 - 1]).Length;
-						num += num5;
-						array[num2] = num;
-						num2++;
+						double segmentLength = (linePoints[pointIndex] - linePoints[pointIndex - 1]).Length;
+						runningLength += segmentLength;
+						valuesFromOrigin[pointIndex] = runningLength;
+						pointIndex++;
 					}
 					labelValues.Clear();
-					labelValues.AddRange(array);
+					labelValues.AddRange(valuesFromOrigin);
 					break;
 				}
-				num += (linePoints[num2] - linePoints[num2 - 1]).Length;
-				labelValues.Add(num);
-				num2++;
+				runningLength += (linePoints[pointIndex] - linePoints[pointIndex - 1]).Length;
+				labelValues.Add(runningLength);
+				pointIndex++;
 			}
 			// One modifier slot per label. This array is reset on every recompute, so handed-over
 			// modifiers are lost.
@@ -721,34 +721,34 @@ namespace Torvolio.CyCore.Measurement
 			}
 			// Labels move half a guide length off the dimension line. The sign depends on text
 			// behavior and the effective side, and Middle centres them.
-			double num = Props.GuideLength / 2.0;
+			double labelOffset = Props.GuideLength / 2.0;
 			if (Props.TextBehavior == TextBehavior.Top && !onLeftSide)
 			{
-				num *= -1.0;
+				labelOffset *= -1.0;
 			}
 			else
 			{
 				if (Props.TextBehavior == TextBehavior.Top && onLeftSide)
 				{
-					num *= 1.0;
+					labelOffset *= 1.0;
 				}
 				else
 				{
 					if (Props.TextBehavior == TextBehavior.Bottom && !onLeftSide)
 					{
-						num *= 1.0;
+						labelOffset *= 1.0;
 					}
 					else
 					{
 						if (Props.TextBehavior == TextBehavior.Bottom && onLeftSide)
 						{
-							num *= -1.0;
+							labelOffset *= -1.0;
 						}
 						else
 						{
 							if (Props.TextBehavior == TextBehavior.Middle)
 							{
-								num = 0.0;
+								labelOffset = 0.0;
 							}
 						}
 					}
@@ -762,7 +762,7 @@ namespace Torvolio.CyCore.Measurement
 					Vector3 current = enumerator.Current;
 					Vector2 vector4 = new Vector2(viewMan.WCtoViewManC(current));
 					vector4.AddToPoint(Distance, vector3);
-					vector4.AddToPoint(num, vector3);
+					vector4.AddToPoint(labelOffset, vector3);
 					labelPositions.Add(viewMan.ViewManCtoWC(new Vector3(vector4)));
 				}
 			}
