@@ -1504,10 +1504,10 @@ namespace Torvolio.CyGUI
 			// while directory entries are moved to the top.
 			fileListView.Sorting = sortOrders[e.Column];
 			fileListView.Sort();
-			int num = 0;
+			int topCount = 0;
 			fileListView.Sorting = SortOrder.None;
 			// After sorting, the parent-folder entry goes to index 0 and the folders follow it in
-			// their sorted order, ahead of all files. num counts how many entries are already
+			// their sorted order, ahead of all files. topCount counts how many entries are already
 			// placed at the top.
 			for (int j = 0; j < fileListView.Items.Count; j++)
 			{
@@ -1518,12 +1518,12 @@ namespace Torvolio.CyGUI
 					// their indices, so the loop still sees each item once.
 					fileListView.Items.Remove(catalogListViewItem);
 					fileListView.Items.Insert(0, catalogListViewItem);
-					num++;
+					topCount++;
 				}
 				else if (catalogListViewItem.IsDir)
 				{
 					fileListView.Items.Remove(catalogListViewItem);
-					fileListView.Items.Insert(num++, catalogListViewItem);
+					fileListView.Items.Insert(topCount++, catalogListViewItem);
 				}
 			}
 			fileListView.Refresh();
