@@ -114,36 +114,36 @@ public class SketchMeasureAngle : SketchMeasureLength
 		g.DrawLine(pen, point, point3);
 		// The arc radius is 80% of the leg length. For example, a leg of 20 gives a radius of 16
 		// and a 32x32 bounding box.
-		int num = Util.RoundToInt((double)lineLength * 0.8);
-		int num2 = point.X - num;
-		int num3 = point.Y - num;
-		int num4 = 1;
+		int arcRadius = Util.RoundToInt((double)lineLength * 0.8);
+		int arcLeft = point.X - arcRadius;
+		int arcTop = point.Y - arcRadius;
+		int angleSign = 1;
 		if (angle < 0.0)
 		{
-			num4 = -1;
+			angleSign = -1;
 		}
 		if (direction == MoveDirection.Left)
 		{
-			g.DrawArc(pen, num2, num3, num * 2, num * 2, (int)angle - 10 * -num4, -(int)angle + 15 * -num4);
+			g.DrawArc(pen, arcLeft, arcTop, arcRadius * 2, arcRadius * 2, (int)angle - 10 * -angleSign, -(int)angle + 15 * -angleSign);
 		}
 		else
 		{
-			g.DrawArc(pen, num2, num3, num * 2, num * 2, 0 - (int)angle - 10 * num4, (int)angle + 15 * num4);
+			g.DrawArc(pen, arcLeft, arcTop, arcRadius * 2, arcRadius * 2, 0 - (int)angle - 10 * angleSign, (int)angle + 15 * angleSign);
 		}
 		g.Transform = transform;
 		transform.Dispose();
 		matrix.Dispose();
 		// The label shows the absolute value in degrees, but in radians it keeps the sign.
-		double num5 = Util.Abs(Util.Round(angle, angleUnit.PresentationDescription.DecimalPlaces));
+		double labelValue = Util.Abs(Util.Round(angle, angleUnit.PresentationDescription.DecimalPlaces));
 		string text;
 		if (angleUnit.PresentationDescription.Name == "Radian")
 		{
-			num5 = Util.Round(Util.DegreesToRadians(angle), angleUnit.PresentationDescription.DecimalPlaces);
-			text = num5 + " arc";
+			labelValue = Util.Round(Util.DegreesToRadians(angle), angleUnit.PresentationDescription.DecimalPlaces);
+			text = labelValue + " arc";
 		}
 		else
 		{
-			text = num5 + "°";
+			text = labelValue + "°";
 		}
 		SizeF sizeF = g.MeasureString(text, font);
 		Line2 line2 = new Line2(new Vector2(point.X, point.Y), new Vector2(point2.X, point2.Y));
@@ -185,8 +185,8 @@ public class SketchMeasureAngle : SketchMeasureLength
 		// Shortens the chord between the two leg ends to half its length. Its end point is then
 		// the chord's midpoint, which sets the label's vertical centre.
 		line2.Extend(0.0, (0.0 - line2.Length) / 2.0);
-		int num6 = Util.RoundToInt(line2.p2.y);
-		vector2.y = num6 - Util.RoundToInt((double)sizeF.Height / 2.0);
+		int chordMidY = Util.RoundToInt(line2.p2.y);
+		vector2.y = chordMidY - Util.RoundToInt((double)sizeF.Height / 2.0);
 		if (selected)
 		{
 			g.DrawString(text, font, Brushes.Red, (float)(int)vector2.x, (float)(int)vector2.y);

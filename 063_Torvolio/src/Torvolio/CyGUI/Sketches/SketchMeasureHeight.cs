@@ -55,37 +55,37 @@ public class SketchMeasureHeight : SketchMeasureLength
 		lineProps.SetPenStyle(pen);
 		// The direction enum acts as a sign: a cast of -1 gives a marker offset of -10 pixels,
 		// which mirrors the marker to the left.
-		int num = 10 * (int)direction;
+		int markerOffset = 10 * (int)direction;
 		// The marker is placed at the end point with the greater model y.
 		Vector2 vector = ((line.p1.y > line.p2.y) ? line.p1 : line.p2);
 		Point point = trans.ViewManCtoDC(vector);
-		Point point2 = new Point(point.X + 2 * num, point.Y);
+		Point point2 = new Point(point.X + 2 * markerOffset, point.Y);
 		g.DrawLine(pen, point, point2);
-		Point[] array = new Point[3];
-		array[0] = new Point(point.X + num, point.Y);
-		array[1] = new Point(array[0].X - num / 2, point.Y - 10);
-		array[2] = new Point(array[0].X + num / 2, point.Y - 10);
-		g.FillPolygon(Brushes.Red, array);
-		g.DrawPolygon(pen, array);
-		g.DrawLine(pen, array[2], new Point(array[2].X + num, array[2].Y));
+		Point[] triangle = new Point[3];
+		triangle[0] = new Point(point.X + markerOffset, point.Y);
+		triangle[1] = new Point(triangle[0].X - markerOffset / 2, point.Y - 10);
+		triangle[2] = new Point(triangle[0].X + markerOffset / 2, point.Y - 10);
+		g.FillPolygon(Brushes.Red, triangle);
+		g.DrawPolygon(pen, triangle);
+		g.DrawLine(pen, triangle[2], new Point(triangle[2].X + markerOffset, triangle[2].Y));
 		SizeF sizeF = g.MeasureString(base.text, font);
-		Point point3 = new Point(0, array[1].Y - Util.RoundToInt(sizeF.Height));
+		Point point3 = new Point(0, triangle[1].Y - Util.RoundToInt(sizeF.Height));
 		// For leftward markers the text is right-aligned to the triangle, so it ends at the left
 		// corner.
-		if (num < 0)
+		if (markerOffset < 0)
 		{
-			point3.X = array[1].X - Util.RoundToInt(sizeF.Width);
+			point3.X = triangle[1].X - Util.RoundToInt(sizeF.Width);
 		}
 		else
 		{
-			point3.X = array[1].X;
+			point3.X = triangle[1].X;
 		}
 		g.DrawString(base.text, font, Brushes.Blue, (PointF)point3);
 		selectPoly.Points.Clear();
 		selectPoly.Points.Add(new Vector2(point.X, point.Y));
 		selectPoly.Points.Add(new Vector2(point2.X, point2.Y));
-		selectPoly.Points.Add(new Vector2(point2.X, array[2].Y));
-		selectPoly.Points.Add(new Vector2(point.X, array[2].Y));
+		selectPoly.Points.Add(new Vector2(point2.X, triangle[2].Y));
+		selectPoly.Points.Add(new Vector2(point.X, triangle[2].Y));
 		pen.Dispose();
 	}
 
