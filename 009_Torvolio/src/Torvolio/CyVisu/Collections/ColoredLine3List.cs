@@ -159,13 +159,13 @@ namespace Torvolio.CyVisu.Collections
 				// Growth doubles the array to keep appends amortized, starting from
 				// DefaultCapacity when the array is empty. For example, 16 slots grow to 32. A
 				// larger bulk request such as minimum = 50 on 16 slots jumps straight to 50.
-				int num = (this.Items.Length == 0 ? DefaultCapacity
+				int newCapacity = (this.Items.Length == 0 ? DefaultCapacity
 					: this.Items.Length * 2);
-				if (num < minimum)
+				if (newCapacity < minimum)
 				{
-					num = minimum;
+					newCapacity = minimum;
 				}
-				this.SetCapacity(num);
+				this.SetCapacity(newCapacity);
 			}
 
 			public void SetCapacity(int capacity)

@@ -287,18 +287,18 @@ namespace Torvolio.CyVisu.Collections
 		/// </summary>
 		public int IndexOf(IRenderer value)
 		{
-			var num = this._data.Count;
+			var count = this._data.Count;
 			var items = this._data.Items;
 			if (value == null)
 			{
-				for (var index = 0; index < num; ++index)
+				for (var index = 0; index < count; ++index)
 				{
 					if (items[index] == null)
 						return index;
 				}
 				return -1;
 			}
-			for (var index = 0; index < num; ++index)
+			for (var index = 0; index < count; ++index)
 			{
 				if (value == items[index])
 					return index;
@@ -513,8 +513,8 @@ namespace Torvolio.CyVisu.Collections
 		/// </summary>
 		void CheckUnique(IRenderer value, int index)
 		{
-			var num = IndexOf(value);
-			if (num >= 0 && num != index)
+			var existingIndex = IndexOf(value);
+			if (existingIndex >= 0 && existingIndex != index)
 				throw new NotSupportedException("Unique collections cannot contain duplicate elements.");
 		}
 
@@ -562,9 +562,9 @@ namespace Torvolio.CyVisu.Collections
 			/// </summary>
 			public void EnsureCapacity(int minimum)
 			{
-				var num = Items.Length == 0 ? DefaultCapacity : Items.Length * 2;
-				if (num < minimum) num = minimum;
-				SetCapacity(num);
+				var newCapacity = Items.Length == 0 ? DefaultCapacity : Items.Length * 2;
+				if (newCapacity < minimum) newCapacity = minimum;
+				SetCapacity(newCapacity);
 			}
 
 			/// <summary>

@@ -170,14 +170,14 @@ namespace Torvolio.CyVisu.Collections
 			{
 				VerifyValue(value);
 			}
-			int num = _data.Count;
+			int count = _data.Count;
 			// Grows only when the array is full; EnsureCapacity at least doubles it, so a run of
 			// adds reallocates rarely.
-			if (num == _data.Items.Length)
+			if (count == _data.Items.Length)
 			{
-				_data.EnsureCapacity(num + 1);
+				_data.EnsureCapacity(count + 1);
 			}
-			_data.Items[num] = value;
+			_data.Items[count] = value;
 			return _data.Count++;
 		}
 
@@ -325,12 +325,12 @@ namespace Torvolio.CyVisu.Collections
 
 		public virtual void Insert(int index, ISceneNodeFactory value)
 		{
-			int num = _data.Count;
+			int count = _data.Count;
 			if (index < 0)
 			{
 				throw new BaseArgumentOutOfRangeException("index", index, "Argument cannot be negative.");
 			}
-			if (index > num)
+			if (index > count)
 			{
 				throw new BaseArgumentOutOfRangeException("index", index, "Argument cannot exceed Count.");
 			}
@@ -340,15 +340,15 @@ namespace Torvolio.CyVisu.Collections
 			}
 			// Room for one more item is made before the shift, because the shift writes into slot
 			// Count.
-			if (num == _data.Items.Length)
+			if (count == _data.Items.Length)
 			{
-				_data.EnsureCapacity(num + 1);
+				_data.EnsureCapacity(count + 1);
 			}
-			if (index < num)
+			if (index < count)
 			{
 				// Moves the tail up one place to open the gap at index; an insert at Count needs
 				// no shift.
-				Array.Copy(_data.Items, index, _data.Items, index + 1, num - index);
+				Array.Copy(_data.Items, index, _data.Items, index + 1, count - index);
 			}
 			_data.Items[index] = value;
 			_data.Count++;
@@ -394,17 +394,17 @@ namespace Torvolio.CyVisu.Collections
 			{
 				throw new BaseArgumentOutOfRangeException("index", index, "Argument must be less than Count.");
 			}
-			// Count is reduced first, so num is the index of the last item before removal; that
+			// Count is reduced first, so lastIndex is the index of the last item before removal; that
 			// slot is cleared afterwards.
-			int num = --_data.Count;
+			int lastIndex = --_data.Count;
 			ISceneNodeFactory[] items = _data.Items;
-			if (index < num)
+			if (index < lastIndex)
 			{
-				Array.Copy(items, index + 1, items, index, num - index);
+				Array.Copy(items, index + 1, items, index, lastIndex - index);
 			}
 			// Clears the vacated last slot so the array no longer holds a reference to the removed
 			// item.
-			items[num] = null;
+			items[lastIndex] = null;
 		}
 
 		public virtual void RemoveRange(int index, int count)
@@ -573,8 +573,8 @@ namespace Torvolio.CyVisu.Collections
 		/// </summary>
 		private void VerifyValue(ISceneNodeFactory value, int index)
 		{
-			int num = IndexOf(value);
-			if (num >= 0 && num != index)
+			int existingIndex = IndexOf(value);
+			if (existingIndex >= 0 && existingIndex != index)
 			{
 				throw new NotSupportedException("Unique collections cannot contain duplicate elements.");
 			}

@@ -249,14 +249,14 @@ namespace Torvolio.CyVisu.Collections {
             if( _data.IsUnique )
                 CheckUnique(value);
             
-            // num is both the first spare slot and the index that Add returns.
-            int num = _data.Count;
+            // count is both the first spare slot and the index that Add returns.
+            int count = _data.Count;
             // Growing doubles the array length, or uses 16 when the array is empty. For example,
             // 16 becomes 32.
-            if( num == _data.Items.Length )
-                _data.EnsureCapacity(num + 1);
+            if( count == _data.Items.Length )
+                _data.EnsureCapacity(count + 1);
             
-            _data.Items[num] = value;
+            _data.Items[count] = value;
             
             // Post-increment returns the index of the new element, then raises Count.
             return _data.Count++;
@@ -420,13 +420,13 @@ namespace Torvolio.CyVisu.Collections {
         
         public int IndexOf(ITextureFactory value) {
             // Count and the array are read once into locals before the loop runs.
-            int num = _data.Count;
+            int count = _data.Count;
             ITextureFactory[] vs = _data.Items;
 
             // Null gets its own loop, so a null stored in the list can be found.
             if( value == null )
                 {
-                    for( int i = 0; i < num; i++ )
+                    for( int i = 0; i < count; i++ )
                         {
                             if (vs[i] == null)
                                 return i;
@@ -436,7 +436,7 @@ namespace Torvolio.CyVisu.Collections {
 
             // The == here compares references. An Equals override on a factory does not affect the
             // result.
-            for( int i = 0; i < num; i++ )
+            for( int i = 0; i < count; i++ )
                 {
                     if( value == vs[i] )
                         return i;
@@ -455,14 +455,14 @@ namespace Torvolio.CyVisu.Collections {
         
         public virtual void Insert(int index, ITextureFactory value) {
             // index may equal Count, which appends to the end.
-            int num = _data.Count;
+            int count = _data.Count;
             
             if( index < 0 )
                 throw new BaseArgumentOutOfRangeException(
                     "index", index,
                     "Argument cannot be negative.");
             
-            if( index > num )
+            if( index > count )
                 throw new BaseArgumentOutOfRangeException(
                     "index", index,
                     "Argument cannot exceed Count.");
@@ -474,14 +474,14 @@ namespace Torvolio.CyVisu.Collections {
             
             // Growth must happen before the shift, so that slot Count exists to receive the last
             // element.
-            if( num == _data.Items.Length )
-                _data.EnsureCapacity(num+1);
+            if( count == _data.Items.Length )
+                _data.EnsureCapacity(count+1);
             
             // Elements from index to the end move up by one. For example, with Count 4 and index
             // 1, three elements shift.
-            if( index < num )
+            if( index < count )
                 Array.Copy(_data.Items, index, _data.Items,
-                    index+1, num-index);
+                    index+1, count-index);
             _data.Items[index] = value;
             
             // Count rises only after the new slot is filled.
@@ -542,17 +542,17 @@ namespace Torvolio.CyVisu.Collections {
                     "index", index,
                     "Argument must be less than Count.");
             
-            // After the decrement, num is the new Count and also the index of the old last slot.
-            int num = --_data.Count;
+            // After the decrement, lastIndex is the new Count and also the index of the old last slot.
+            int lastIndex = --_data.Count;
             var vs = _data.Items;
             
             // Later elements shift down by one. For example, with old Count 5 and index 1, three
             // elements move.
-            if( index < num )
-                Array.Copy(vs, index+1, vs, index, num-index);
+            if( index < lastIndex )
+                Array.Copy(vs, index+1, vs, index, lastIndex-index);
             
             // The vacated last slot is nulled, so spare slots never hold references.
-            vs[num] = null;
+            vs[lastIndex] = null;
         }
         
         // ---------------------------------------------
@@ -741,9 +741,9 @@ namespace Torvolio.CyVisu.Collections {
             int indexOfValue
         ) {
             // Used by the indexer setter. A match at the target index itself is allowed.
-            int num = this.IndexOf(value);
+            int existingIndex = this.IndexOf(value);
             
-            if( (num >= 0) && (num != indexOfValue) )
+            if( (existingIndex >= 0) && (existingIndex != indexOfValue) )
                 throw new NotSupportedException(
                     "Unique collections cannot contain "
                         + "duplicate elements.");
