@@ -71,12 +71,12 @@ public class SketchItemList : ISketchItemList, ISketchItemCollection, IList, ICo
 		/// </summary>
 		public void EnsureCapacity(int minimum)
 		{
-			int num = ((Items.Length != 0) ? (Items.Length * 2) : 16);
-			if (num < minimum)
+			int newCapacity = ((Items.Length != 0) ? (Items.Length * 2) : DefaultCapacity);
+			if (newCapacity < minimum)
 			{
-				num = minimum;
+				newCapacity = minimum;
 			}
-			SetCapacity(num);
+			SetCapacity(newCapacity);
 		}
 
 		/// <summary>
@@ -91,7 +91,7 @@ public class SketchItemList : ISketchItemList, ISketchItemCollection, IList, ICo
 			}
 			if (capacity == 0)
 			{
-				Items = new SketchItem[16];
+				Items = new SketchItem[DefaultCapacity];
 				return;
 			}
 			SketchItem[] array = new SketchItem[capacity];
@@ -383,7 +383,7 @@ public class SketchItemList : ISketchItemList, ISketchItemCollection, IList, ICo
 	public SketchItemList()
 	{
 		data = new Data();
-		data.Items = new SketchItem[16];
+		data.Items = new SketchItem[Data.DefaultCapacity];
 	}
 
 	public SketchItemList(int capacity)
@@ -491,9 +491,9 @@ public class SketchItemList : ISketchItemList, ISketchItemCollection, IList, ICo
 		SketchItem[] items = data.Items;
 		// Each item must be found first at its own index. Index 0 needs no check, since nothing
 		// comes before it.
-		for (int num = data.Count - 1; num > 0; num--)
+		for (int index = data.Count - 1; index > 0; index--)
 		{
-			if (IndexOf(items[num]) < num)
+			if (IndexOf(items[index]) < index)
 			{
 				throw new InvalidOperationException("Collection cannot contain duplicate elements.");
 			}
@@ -510,8 +510,8 @@ public class SketchItemList : ISketchItemList, ISketchItemCollection, IList, ICo
 
 	private void CheckUniqueState(SketchItem value, int ignoreIndex)
 	{
-		int num = IndexOf(value);
-		if (num >= 0 && num != ignoreIndex)
+		int existingIndex = IndexOf(value);
+		if (existingIndex >= 0 && existingIndex != ignoreIndex)
 		{
 			throw new BaseNotSupportedException("Unique collections cannot contain duplicate elements.");
 		}
@@ -685,10 +685,10 @@ public class SketchItemList : ISketchItemList, ISketchItemCollection, IList, ICo
 
 	public void Remove(SketchItem value)
 	{
-		int num = IndexOf(value);
-		if (num >= 0)
+		int index = IndexOf(value);
+		if (index >= 0)
 		{
-			RemoveAt(num);
+			RemoveAt(index);
 		}
 	}
 
