@@ -985,10 +985,10 @@ namespace Torvolio.CyCore
 						// either order, matching the check in SaveToMeshViewObjectHook.
 						if(view.Document.SelectedObjects.Count == 2)
 						{
-							IBaseObject obj1 = view.Document.SelectedObjects[0];
-							IBaseObject obj2 = view.Document.SelectedObjects[1];
-							if((obj1 is BMeshObject && obj2 is BSymbol) ||
-								(obj2 is BMeshObject && obj1 is BSymbol))
+							IBaseObject firstSelected = view.Document.SelectedObjects[0];
+							IBaseObject secondSelected = view.Document.SelectedObjects[1];
+							if((firstSelected is BMeshObject && secondSelected is BSymbol) ||
+								(secondSelected is BMeshObject && firstSelected is BSymbol))
 							{
 								showTagMenu = true;
 							}

@@ -648,15 +648,15 @@ namespace Torvolio.CyCore.Measurement
 				return;
 			}
 
-			BaseObject obj1 = FindAnchorObject(vMan, objectsAtP1, objectsAtP2);
-			BaseObject obj2 = FindAnchorObject(vMan, objectsAtP2, objectsAtP1);
+			BaseObject anchorAtP1 = FindAnchorObject(vMan, objectsAtP1, objectsAtP2);
+			BaseObject anchorAtP2 = FindAnchorObject(vMan, objectsAtP2, objectsAtP1);
 
-			if (obj1 != null && obj1 is IAnchorPointsProvider)
+			if (anchorAtP1 != null && anchorAtP1 is IAnchorPointsProvider)
 			{
-				int index = map.GetAnchorPointIndex(obj1, p1);
+				int index = map.GetAnchorPointIndex(anchorAtP1, p1);
 				if (index >= 0)
 				{
-					anchorObject1 = new BaseObjectAnchorPointIndex(obj1, index);
+					anchorObject1 = new BaseObjectAnchorPointIndex(anchorAtP1, index);
 					if (!HasReferenceTo(anchorObject1.Obj))
 					{
 						AddReferenceTo(anchorObject1.Obj);
@@ -664,12 +664,12 @@ namespace Torvolio.CyCore.Measurement
 				}
 			}
 
-			if (obj2 != null && obj2 is IAnchorPointsProvider)
+			if (anchorAtP2 != null && anchorAtP2 is IAnchorPointsProvider)
 			{
-				int index = map.GetAnchorPointIndex(obj2, p2);
+				int index = map.GetAnchorPointIndex(anchorAtP2, p2);
 				if (index >= 0)
 				{
-					anchorObject2 = new BaseObjectAnchorPointIndex(obj2, index);
+					anchorObject2 = new BaseObjectAnchorPointIndex(anchorAtP2, index);
 					if (!HasReferenceTo(anchorObject2.Obj))
 					{
 						AddReferenceTo(anchorObject2.Obj);
