@@ -261,30 +261,30 @@ namespace Brivelin.CyGUI.Drawing
 			if(ReferenceEquals(obj, null))
 				return false;
 
-			LineProperties obj2 = obj as LineProperties;
-			if(obj2 != null)
+			LineProperties other = obj as LineProperties;
+			if(other != null)
 			{
-				if(lineStyle != obj2.lineStyle)
+				if(lineStyle != other.lineStyle)
 					return false;
 
 				// Line styles other than Empty, Solid and Filled never compare equal, even to an
 				// identical instance, so x.Equals(x) is false for them.
-				switch (obj2.lineStyle)
+				switch (other.lineStyle)
 				{
 
 				case LineStyle.Solid:
 					// Width uses a tolerance comparison; fill is not compared for solid lines.
-					if(Util.NearEqual(width, obj2.width) && 
-						lineColor == obj2.lineColor && 
-						penStyle == obj2.penStyle)
+					if(Util.NearEqual(width, other.width) && 
+						lineColor == other.lineColor && 
+						penStyle == other.penStyle)
 						return true;
 					
 					return false;
 
 				case LineStyle.Filled:
-					if(Util.NearEqual(width, obj2.width) && 
-						penStyle == obj2.penStyle && 
-						fillProperties == obj2.fillProperties)
+					if(Util.NearEqual(width, other.width) && 
+						penStyle == other.penStyle && 
+						fillProperties == other.fillProperties)
 						return true;
 
 					return false;

@@ -147,9 +147,9 @@ namespace Torvolio.CyGUI.Controls {
 				int pos = this.textBox.SelectionStart;
 				// Example: text "ab" with the caret at 1 gives "a" and "b", so the result is
 				// "a\nb" and the caret ends at 2.
-				string text1 = this.textBox.Text.Substring(0, pos);
-				string text2 = this.textBox.Text.Substring(pos, this.textBox.Text.Length - pos);
-				this.textBox.Text = text1 + "\n" + text2;
+				string textBeforeCaret = this.textBox.Text.Substring(0, pos);
+				string textAfterCaret = this.textBox.Text.Substring(pos, this.textBox.Text.Length - pos);
+				this.textBox.Text = textBeforeCaret + "\n" + textAfterCaret;
 				// Assigning Text moves the caret, so it is put back just after the new line break.
 				this.textBox.SelectionStart = pos + 1;
 			}
