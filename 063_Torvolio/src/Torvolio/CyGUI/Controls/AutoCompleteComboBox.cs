@@ -94,11 +94,11 @@ namespace Torvolio.CyGUI.Controls
             // keep the focus.
             if (this.LimitToList)
             {
-                int num = this.FindStringExact(this.Text);
-                if (num == -1)
+                int matchIndex = this.FindStringExact(this.Text);
+                if (matchIndex == -1)
                     this.OnNotInList(e);
                 else
-                    this.SelectedIndex = num;
+                    this.SelectedIndex = matchIndex;
             }
             base.OnValidating(e);
         }
