@@ -120,8 +120,8 @@ namespace Torvolio.PrilaZo.Globalization
             string result = null;
             foreach (var val in this._Values)
             {
-                uint num = Convert.ToUInt32(val);
-                if (IsSingleFlag(num) && ((num & x) == num))
+                uint flagValue = Convert.ToUInt32(val);
+                if (IsSingleFlag(flagValue) && ((flagValue & x) == flagValue))
                 {
                     string desc = this.EnumToString(val);
 
