@@ -117,34 +117,34 @@ namespace Torvolio.CyCore.Measurement
 					return;
 				}
 			}
-			Vector2 vector = new Vector2(viewMan.WCtoViewManC(P1));
-			Vector2 vector2 = new Vector2(viewMan.WCtoViewManC(P2));
-			Vector2 vector3 = vector2.SubtractNormalized(vector);
-			Vector2 vector4 = vector3.Perpendiculared();
-			Vector2 vector5 = vector3.PerpendicularedRight();
-			Vector2 vector6;
-			Vector2 vector7;
+			Vector2 p1View = new Vector2(viewMan.WCtoViewManC(P1));
+			Vector2 p2View = new Vector2(viewMan.WCtoViewManC(P2));
+			Vector2 direction = p2View.SubtractNormalized(p1View);
+			Vector2 leftNormal = direction.Perpendiculared();
+			Vector2 rightNormal = direction.PerpendicularedRight();
+			Vector2 lineStart;
+			Vector2 lineEnd;
 			if (OnLeftSide)
 			{
-				vector6 = vector.AddedToPoint(Distance, vector4);
-				vector7 = vector2.AddedToPoint(Distance, vector4);
+				lineStart = p1View.AddedToPoint(Distance, leftNormal);
+				lineEnd = p2View.AddedToPoint(Distance, leftNormal);
 			}
 			else
 			{
-				vector6 = vector.AddedToPoint(Distance, vector5);
-				vector7 = vector2.AddedToPoint(Distance, vector5);
+				lineStart = p1View.AddedToPoint(Distance, rightNormal);
+				lineEnd = p2View.AddedToPoint(Distance, rightNormal);
 			}
 			// The dimension line overshoots both ends by ExtensionLength along the P1-to-P2
 			// direction.
-			Vector3 vector8 = viewMan.ViewManCtoWC(new Vector3(vector6 + vector3.Inverted() * Props.ExtensionLength));
-			Vector3 vector9 = viewMan.ViewManCtoWC(new Vector3(vector7 + vector3 * Props.ExtensionLength));
+			Vector3 extendedStart = viewMan.ViewManCtoWC(new Vector3(lineStart + direction.Inverted() * Props.ExtensionLength));
+			Vector3 extendedEnd = viewMan.ViewManCtoWC(new Vector3(lineEnd + direction * Props.ExtensionLength));
 			if (viewManSection != null)
 			{
-				viewManSection.InsertLineSegmentNoClip(this, vector8, vector9, LineProperties.Default, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable);
+				viewManSection.InsertLineSegmentNoClip(this, extendedStart, extendedEnd, LineProperties.Default, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable);
 			}
 			else
 			{
-				viewMan.InsertLineSegment(this, vector8, vector9, LineProperties.Default, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable);
+				viewMan.InsertLineSegment(this, extendedStart, extendedEnd, LineProperties.Default, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable);
 			}
 			IVector3Enumerator enumerator = linePoints.GetEnumerator();
 			try
@@ -152,23 +152,23 @@ namespace Torvolio.CyCore.Measurement
 				while (enumerator.MoveNext())
 				{
 					Vector3 current = enumerator.Current;
-					Vector2 vector10 = new Vector2(viewMan.WCtoViewManC(current));
-					Vector2 vector11 = new Vector2(vector10);
+					Vector2 pointView = new Vector2(viewMan.WCtoViewManC(current));
+					Vector2 stripStart = new Vector2(pointView);
 					// Selection highlight strip: it starts 0.05 behind the point and is 0.1 wide
 					// across the line, reaching distanceToText forward.
-					vector11.AddToPoint(0.05, vector3.Inverted());
+					stripStart.AddToPoint(0.05, direction.Inverted());
 					Poly2 poly = new Poly2();
-					poly.Points.Add(vector11.AddedToPoint(0.05, vector4));
-					poly.Points.Add(vector11.AddedToPoint(0.05, vector5));
-					poly.Points.Add(poly.Points[1].AddedToPoint(BMeasure.distanceToText, vector3));
-					poly.Points.Add(poly.Points[0].AddedToPoint(BMeasure.distanceToText, vector3));
+					poly.Points.Add(stripStart.AddedToPoint(0.05, leftNormal));
+					poly.Points.Add(stripStart.AddedToPoint(0.05, rightNormal));
+					poly.Points.Add(poly.Points[1].AddedToPoint(BMeasure.distanceToText, direction));
+					poly.Points.Add(poly.Points[0].AddedToPoint(BMeasure.distanceToText, direction));
 					poly.Closed = true;
 					viewMan.InsertPoly2(this, poly, LineProperties.Default, BMeasure.fillProps, V2DObjectBehaviorFlags.DrawSelectedOnly);
 					// Moves the point out to the dimension line, on the same side as the main
 					// line.
-					vector10.AddToPoint(Distance, OnLeftSide ? vector4 : vector5);
-					Vector3 firstPoint = viewMan.ViewManCtoWC(new Vector3(vector10.AddedToPoint(Props.GuideLength / 2.0, vector5)));
-					Vector3 secondPoint = viewMan.ViewManCtoWC(new Vector3(vector10.AddedToPoint(Props.GuideLength / 2.0, vector4)));
+					pointView.AddToPoint(Distance, OnLeftSide ? leftNormal : rightNormal);
+					Vector3 firstPoint = viewMan.ViewManCtoWC(new Vector3(pointView.AddedToPoint(Props.GuideLength / 2.0, rightNormal)));
+					Vector3 secondPoint = viewMan.ViewManCtoWC(new Vector3(pointView.AddedToPoint(Props.GuideLength / 2.0, leftNormal)));
 					if (viewManSection != null)
 					{
 						viewManSection.InsertLineSegmentNoClip(this, firstPoint, secondPoint, Props.GuideLineProps, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable);
@@ -181,9 +181,9 @@ namespace Torvolio.CyCore.Measurement
 					{
 						// Tick direction is the 45-degree diagonal between the line direction and
 						// its left normal.
-						Vector2 vector12 = vector10.AddedToPoint(Props.GuideLength / 2.0, vector3).AddedToPoint(Props.GuideLength / 2.0, vector4).SubtractNormalized(vector10);
-						Vector3 firstPoint2 = viewMan.ViewManCtoWC(new Vector3(vector10.AddedToPoint(Props.MarginLength / 2.0, vector12)));
-						Vector3 secondPoint2 = viewMan.ViewManCtoWC(new Vector3(vector10.AddedToPoint(Props.MarginLength / 2.0, vector12.Inverted())));
+						Vector2 tickDirection = pointView.AddedToPoint(Props.GuideLength / 2.0, direction).AddedToPoint(Props.GuideLength / 2.0, leftNormal).SubtractNormalized(pointView);
+						Vector3 firstPoint2 = viewMan.ViewManCtoWC(new Vector3(pointView.AddedToPoint(Props.MarginLength / 2.0, tickDirection)));
+						Vector3 secondPoint2 = viewMan.ViewManCtoWC(new Vector3(pointView.AddedToPoint(Props.MarginLength / 2.0, tickDirection.Inverted())));
 						if (viewManSection != null)
 						{
 							viewManSection.InsertLineSegmentNoClip(this, firstPoint2, secondPoint2, Props.MarginLineProps, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable);
@@ -197,14 +197,14 @@ namespace Torvolio.CyCore.Measurement
 					{
 						// Non-line margin styles draw a 32-segment circle with diameter
 						// MarginLength.
-						Poly2 poly2 = new Circle2(vector10, Props.MarginLength / 2.0).Discretize(32);
+						Poly2 marginCircle = new Circle2(pointView, Props.MarginLength / 2.0).Discretize(32);
 						if (viewManSection != null)
 						{
-							viewManSection.InsertPoly2ExNoClip(this, new Poly2Ex(poly2), LineProperties.Default, FillProperties.Empty, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable);
+							viewManSection.InsertPoly2ExNoClip(this, new Poly2Ex(marginCircle), LineProperties.Default, FillProperties.Empty, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable);
 						}
 						else
 						{
-							viewMan.InsertPoly2Ex(this, new Poly2Ex(poly2), LineProperties.Default, FillProperties.Empty, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable);
+							viewMan.InsertPoly2Ex(this, new Poly2Ex(marginCircle), LineProperties.Default, FillProperties.Empty, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable);
 						}
 					}
 				}
@@ -421,20 +421,20 @@ namespace Torvolio.CyCore.Measurement
 			{
 				return;
 			}
-			BaseObjectCollList baseObjectCollList = new BaseObjectCollList();
-			Vector3List vector3List = new Vector3List();
+			BaseObjectCollList usedObjects = new BaseObjectCollList();
+			Vector3List intersectionPoints = new Vector3List();
 			Line3 line = new Line3(this.P1, this.P2);
-			BaseObjectCollList baseObjectCollList2 = viewMan.ObjectsIntersectedByLine(viewMap2D, line, null);
+			BaseObjectCollList crossedObjects = viewMan.ObjectsIntersectedByLine(viewMap2D, line, null);
 			// With no intersection result, the line runs straight from P1 to P2 with no inner
 			// points.
-			if (baseObjectCollList2 == null)
+			if (crossedObjects == null)
 			{
 				linePoints = new Vector3List();
 				linePoints.Add(P1);
 				linePoints.Add(P2);
 				return;
 			}
-			IIBaseObjectEnumerator enumerator = baseObjectCollList2.GetEnumerator();
+			IIBaseObjectEnumerator enumerator = crossedObjects.GetEnumerator();
 			try
 			{
 				while (enumerator.MoveNext())
@@ -442,16 +442,16 @@ namespace Torvolio.CyCore.Measurement
 					BaseObject baseObject = (BaseObject)enumerator.Current;
 					if (baseObject.Foil == viewMap2D.ActiveFoil && baseObject is IMeasureIntersectionLinesProvider)
 					{
-						Vector3List vector3List2 = new Vector3List();
-						if (viewMap2D.GetMeasureIntersectionPoints(baseObject, line, vector3List2))
+						Vector3List objectPoints = new Vector3List();
+						if (viewMap2D.GetMeasureIntersectionPoints(baseObject, line, objectPoints))
 						{
-							if (vector3List2.Count > 0)
+							if (objectPoints.Count > 0)
 							{
-								vector3List.AddRange(vector3List2);
+								intersectionPoints.AddRange(objectPoints);
 							}
-							if (!baseObjectCollList.Contains(baseObject))
+							if (!usedObjects.Contains(baseObject))
 							{
-								baseObjectCollList.Add(baseObject);
+								usedObjects.Add(baseObject);
 							}
 						}
 					}
@@ -465,30 +465,30 @@ namespace Torvolio.CyCore.Measurement
 					disposable.Dispose();
 				}
 			}
-			Vector3List vector3List3 = new Vector3List();
-			Vector2 vector = new Vector2(viewMan.WCtoViewManC(this.P1));
-			Vector2 vector2 = new Vector2(viewMan.WCtoViewManC(this.P2));
+			Vector3List sortedPoints = new Vector3List();
+			Vector2 p1View = new Vector2(viewMan.WCtoViewManC(this.P1));
+			Vector2 p2View = new Vector2(viewMan.WCtoViewManC(this.P2));
 			// Selection sort by view-space distance from P1. Points that coincide with P1 or P2
 			// are dropped, because the ends are added explicitly below.
-			while (vector3List.Count > 0)
+			while (intersectionPoints.Count > 0)
 			{
 				bool isEndPoint = false;
 				// Starting bound is unlimited, so the nearest remaining point is always chosen and
 				// removed on each pass.
 				double nearestDistance = double.MaxValue;
 				int nearestIndex = -1;
-				for (int i = 0; i < vector3List.Count; i++)
+				for (int i = 0; i < intersectionPoints.Count; i++)
 				{
-					Vector2 vector3 = new Vector2(viewMan.WCtoViewManC(vector3List[i]));
-					isEndPoint = (vector3.NearEqual(vector) || vector3.NearEqual(vector2));
+					Vector2 pointView = new Vector2(viewMan.WCtoViewManC(intersectionPoints[i]));
+					isEndPoint = (pointView.NearEqual(p1View) || pointView.NearEqual(p2View));
 					if (isEndPoint)
 					{
 						nearestIndex = i;
 						break;
 					}
-					if (vector.GetDistanceTo(vector3) < nearestDistance)
+					if (p1View.GetDistanceTo(pointView) < nearestDistance)
 					{
-						nearestDistance = vector.GetDistanceTo(vector3);
+						nearestDistance = p1View.GetDistanceTo(pointView);
 						nearestIndex = i;
 					}
 				}
@@ -496,18 +496,18 @@ namespace Torvolio.CyCore.Measurement
 				{
 					if (!isEndPoint)
 					{
-						vector3List3.Add(vector3List[nearestIndex]);
+						sortedPoints.Add(intersectionPoints[nearestIndex]);
 					}
-					vector3List.RemoveAt(nearestIndex);
+					intersectionPoints.RemoveAt(nearestIndex);
 				}
 			}
-			vector3List3.RemoveDuplicates();
+			sortedPoints.RemoveDuplicates();
 			linePoints = new Vector3List();
 			linePoints.Add(P1);
-			linePoints.AddRange(vector3List3);
+			linePoints.AddRange(sortedPoints);
 			linePoints.Add(P2);
 			// Objects whose intersections were used become references of this measure.
-			enumerator = baseObjectCollList.GetEnumerator();
+			enumerator = usedObjects.GetEnumerator();
 			try
 			{
 				while (enumerator.MoveNext())
@@ -573,21 +573,21 @@ namespace Torvolio.CyCore.Measurement
 				return;
 			}
 			ComputeLabelValues();
-			Vector2 vector = new Vector2(viewMan2D.WCtoViewManC(P1));
-			Vector2 vector2 = new Vector2(viewMan2D.WCtoViewManC(P2));
-			Vector2 vector3 = vector2.SubtractNormalized(vector);
+			Vector2 p1View = new Vector2(viewMan2D.WCtoViewManC(P1));
+			Vector2 p2View = new Vector2(viewMan2D.WCtoViewManC(P2));
+			Vector2 offsetDirection = p2View.SubtractNormalized(p1View);
 			bool onLeftSide = OnLeftSide;
 			if (onLeftSide)
 			{
-				vector3.Perpendicular();
+				offsetDirection.Perpendicular();
 			}
 			else
 			{
-				vector3.PerpendicularRight();
+				offsetDirection.PerpendicularRight();
 			}
 			// The side is flipped when P1 lies right of or above P2. Labels then sit on a
 			// consistent side whichever way the line was drawn.
-			if (vector.x > vector2.x || vector.y > vector2.y)
+			if (p1View.x > p2View.x || p1View.y > p2View.y)
 			{
 				onLeftSide = !onLeftSide;
 			}
@@ -617,13 +617,13 @@ namespace Torvolio.CyCore.Measurement
 				while (enumerator2.MoveNext())
 				{
 					Vector3 current = enumerator2.Current;
-					Vector2 vector4 = new Vector2(viewMan2D.WCtoViewManC(current));
-					vector4.AddToPoint(Distance, vector3);
+					Vector2 labelView = new Vector2(viewMan2D.WCtoViewManC(current));
+					labelView.AddToPoint(Distance, offsetDirection);
 					// Child texts are indexed 0..n-1 in linePoints order, and that index is used
 					// by the GetAuto* methods.
 					BMeasureText measureText = new BMeasureText(Document, this, view, new TextProperties(Props.TextProps), textIndex);
 					measureText.Transformation.Reset();
-					measureText.Transformation.MoveTo(viewMan2D.ViewManCtoWC(new Vector3(vector4)));
+					measureText.Transformation.MoveTo(viewMan2D.ViewManCtoWC(new Vector3(labelView)));
 					textIndex++;
 				}
 			}
@@ -703,19 +703,19 @@ namespace Torvolio.CyCore.Measurement
 				labelPositions = new Vector3List();
 			}
 			labelPositions.Clear();
-			Vector2 vector = new Vector2(viewMan.WCtoViewManC(P1));
-			Vector2 vector2 = new Vector2(viewMan.WCtoViewManC(P2));
-			Vector2 vector3 = vector2.SubtractNormalized(vector);
+			Vector2 p1View = new Vector2(viewMan.WCtoViewManC(P1));
+			Vector2 p2View = new Vector2(viewMan.WCtoViewManC(P2));
+			Vector2 offsetDirection = p2View.SubtractNormalized(p1View);
 			bool onLeftSide = OnLeftSide;
 			if (onLeftSide)
 			{
-				vector3.Perpendicular();
+				offsetDirection.Perpendicular();
 			}
 			else
 			{
-				vector3.PerpendicularRight();
+				offsetDirection.PerpendicularRight();
 			}
-			if (vector.x > vector2.x || vector.y > vector2.y)
+			if (p1View.x > p2View.x || p1View.y > p2View.y)
 			{
 				onLeftSide = !onLeftSide;
 			}
@@ -760,10 +760,10 @@ namespace Torvolio.CyCore.Measurement
 				while (enumerator.MoveNext())
 				{
 					Vector3 current = enumerator.Current;
-					Vector2 vector4 = new Vector2(viewMan.WCtoViewManC(current));
-					vector4.AddToPoint(Distance, vector3);
-					vector4.AddToPoint(labelOffset, vector3);
-					labelPositions.Add(viewMan.ViewManCtoWC(new Vector3(vector4)));
+					Vector2 labelView = new Vector2(viewMan.WCtoViewManC(current));
+					labelView.AddToPoint(Distance, offsetDirection);
+					labelView.AddToPoint(labelOffset, offsetDirection);
+					labelPositions.Add(viewMan.ViewManCtoWC(new Vector3(labelView)));
 				}
 			}
 			finally
