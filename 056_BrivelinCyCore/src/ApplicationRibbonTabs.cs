@@ -37,7 +37,7 @@ namespace Torvolio.CyCore
 		// named by the stair construction and the 2D graphics plug-ins, each its own
 		Build,
 		WorkPlane,
-		// named by the first commit's plan composition plug-in (061 PlanComposition.cs), its own
+		// named by the plan composition plug-in (061 PlanComposition.cs), its own
 		Apps,
 	}
 }

@@ -55,7 +55,7 @@ namespace Torvolio.CyCore
 		/// <summary>The document explorer's building and story handling (no built file raises it; the callers
 		/// that insert a building list it in its environment themselves).</summary>
 		ObjectAdded,
-		// The first commit's handlers and raisers name these; each has its own value.
+		// The handlers and raisers name these; each has its own value.
 		AddObject, AddedChild, AddedToObject, All, Append, BaseObjectCalculateMesh, BaseObjectCreated,
 		BaseObjectMeshVersionChanged, BaseObjectParameterChanged, BaseObjectPositionChanged, BaseObjectRefChanged,
 		BelongingElementInserted, BoeDetachingReferenceWithDestry, BoeReferencedObjectModified, BoeTransformationChanged,

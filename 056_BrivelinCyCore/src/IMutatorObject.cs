@@ -29,7 +29,7 @@ namespace Torvolio.CyCore
 		Enclose,
 		/// <summary>The same statements of 060 Brivelin/CyAEC/Elements/BaseSolidSubtraction.cs (CheckBounds) name Intersection.</summary>
 		Intersect = Intersection,
-		/// <summary>None above is the first commit's "The bounds don't intersect at all", and 060 Torvolio/CaltaRa/Elements/
+		/// <summary>None above is "The bounds don't intersect at all", and 060 Torvolio/CaltaRa/Elements/
 		/// BaseOpening.cs:296 tests CheckBounds(..) != None for a mutator whose bounds meet the opening's.</summary>
 		NotIntersect = None
 	}

@@ -14,7 +14,7 @@ namespace Torvolio.CyCore
 		// starts them at NoModification
 		NoModification = None,
 		// The first 16 bits in the order of Document.GetSelectedObjectsModifications' list (056 Document.cs), as
-		// the first commit's numbers read them: 060 AECManager.4.cs asks (Modifications)4 or 8 and the parent of
+		// the callers' numbers read them: 060 AECManager.4.cs asks (Modifications)4 or 8 and the parent of
 		// 12 for the objects that can be moved (MoveX, MoveY: the copies are moved in the plan, as the same filter
 		// in 014 CopyStoryTool.CreateList), 060 WallElementTool.cs passes 28 (Move) to AddToggleOffsets, as
 		// 060 ToolPlaceProfile.cs passes Move.

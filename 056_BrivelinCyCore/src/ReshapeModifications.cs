@@ -25,11 +25,11 @@ namespace Torvolio.CyCore
 		AddRemovePoints = 1 << 12,
 		MovePoints = 1 << 13,
 		ROTATE = 1 << 14,
-		// named by the first commit's terrain outer wall (060 CaltaRa/Elements/Terrain/OuterWall.cs), each its own
+		// named by the terrain outer wall (060 CaltaRa/Elements/Terrain/OuterWall.cs), each its own
 		MovePoint = 1 << 15,
 		InsertPoint = 1 << 16,
 		DeletePoint = 1 << 17,
-		// named by the first commit's railing (060 CaltaRa/Elements/BaseRailing.cs IsModifiableBy), its own
+		// named by the railing (060 CaltaRa/Elements/BaseRailing.cs IsModifiableBy), its own
 		Movable = 1 << 18,
 		/// <summary>The same statement of 060 Brivelin/CyAEC/Elements/BaseSolidConstruction.cs (IsModifiableBy) names Move.</summary>
 		Orten = Move,

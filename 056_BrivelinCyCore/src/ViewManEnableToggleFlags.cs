@@ -79,7 +79,7 @@ namespace Torvolio.CyCore
 		ToggleViewMans = 1L << 62,
 		CauseRefresh = 1L << 63,
 		// no bit is left for the other names that the parts 036, 037, 050, 060 and 078 pass (they stay AccumulateUpdates)
-		// the same as another member, as a first-commit file shows:
+		// the same as another member, as a caller shows:
 		/// <summary>014 Wall/ExtendWallTool.cs HighlightWalls disables with External where its twin 060 CaltaRa/Elements/Wall/ExtendWallTool.cs (ShowTopViewEdgesBla) names Insert.</summary>
 		External = Insert,
 		/// <summary>060 CaltaRa/Elements/BaseSurfaceArea.cs OnUpdateOpenings; its twin 060 Brivelin/CyAEC/Elements/BaseSurfaceArea.cs names Visualization.</summary>

@@ -116,10 +116,10 @@ namespace Torvolio.CyCore
 		structureEdit,
 		tool,
 		urAll,
-		// named by the first commit's window (003 MDIParent.10.cs, RefreshView) and solar plants (028 SolarPlants.cs), each its own
+		// named by the window (003 MDIParent.10.cs, RefreshView) and solar plants (028 SolarPlants.cs), each its own
 		EntireView,
 		BaseObject,
-		// the same as another member, as a first-commit file shows:
+		// the same as another member, as a caller shows:
 		/// <summary>061 ViewMapComp.cs UpdateView repaints for Invalidate as ViewMap2D.cs does for InvalidateView.</summary>
 		Invalidate = InvalidateView,
 		/// <summary>061 Plan/ViewMapPlan.cs UpdateView: the cursor cases of ViewMap3D.cs's switch under these names.</summary>

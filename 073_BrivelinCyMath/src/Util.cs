@@ -23,14 +23,14 @@ namespace Torvolio.CyMath
       XY = 3,
       XZ = 4,
       YZ = 5,
-      // The first commit's Poly2/Poly3.GetPointMin/GetPointMax (073 Geo2D/Poly2.cs, Geo3D/Poly3.cs) know only
+      // The Poly2/Poly3.GetPointMin/GetPointMax (073 Geo2D/Poly2.cs, Geo3D/Poly3.cs) know only
       // XAxis, YAxis, ZAxis ("an unknown axis ... returns null"), and its callers read the point they return for
       // X, Y, Z (060 Brivelin/CyAEC/Elements/BaseSurfaceArea.cs:654-665 GetPointMin(Util.AxisType.Z).z, 014
       // Openings/SillPropertiesPage.cs:312 GetPointMax(AxisType.Y).y): the names are the same axes.
       XAxis = X,
       YAxis = Y,
       ZAxis = Z,
-      // named by the first commit's building tools, grids, roofs, panels, terrain, DXF import and solar grid; each has its
+      // named by the building tools, grids, roofs, panels, terrain, DXF import and solar grid; each has its
       // own value and projects as its callers use the result (Vector2(Vector3, AxisType))
       eZ = 6,
       axisZ = 7,
@@ -85,12 +85,12 @@ namespace Torvolio.CyMath
       Reverse = Clockwise,
       // named by the facade grid's column and row elements (060 Torvolio/CaltaRa/Elements/Wall/FacadeGrid)
       AllWindingRules = 11,
-      // named by the first commit's roofs, roof window and 3D cursor; each has its own value
+      // named by the roofs, roof window and 3D cursor; each has its own value
       RuleNonzero = 12,
       NONZERO = 13,
       RuleOdd = 14,
       Invalid = 15,
-      // named by the first commit's floors, opening bars and terrain, which set it on an outline before they sweep
+      // named by the floors, opening bars and terrain, which set it on an outline before they sweep
       // it; each has its own value, and Poly2/Poly3.Winding turn the outline for it as before (see there)
       Right = 16,
       Left = 17,
@@ -103,7 +103,7 @@ namespace Torvolio.CyMath
       Clock = Clockwise,
       CounterClock = CounterClockwise,
       ClockWise = Clockwise,
-      // The first commit's Poly2.Winding (073 Geo2D/Poly2.cs getWindingRule) reads CounterClockwise for a positive
+      // The Poly2.Winding (073 Geo2D/Poly2.cs getWindingRule) reads CounterClockwise for a positive
       // area and Clockwise otherwise: 036 Tools/VisualSurfaceDectetion/VisibleSurface.cs:83-84, 90, 108 part the
       // outlines by it into POSITIVE ones and HOLEs, and 060 Terrain/Fence2.cs:519 tells ClockwiseOrNegative from
       // the other orientation ("for both orientations").
@@ -113,13 +113,13 @@ namespace Torvolio.CyMath
       // 057 StartWizard/NewRoofPage.cs:1191-1192: the outer faces "use positive winding", the inner "negative winding".
       GLU_TESS_WINDING_POSITIVE = Positive,
       GLU_TESS_WINDING_NEGATIVE = Negative,
-      // named by the first commit's drag cursor (056 Cursors/CursorDragging.cs); its own value
+      // named by the drag cursor (056 Cursors/CursorDragging.cs); its own value
       GL_WINDING_ODD = 21,
       /// <summary>060 OpeningConstruction/Elements.cs sets WindingRuleClockwise as the "Clockwise winding" of the outline.</summary>
       WindingRuleClockwise = Clockwise,
       /// <summary>028 SolarPlants.cs MakePolyFit calls the contour it tests for ToTheLeft "counter-clockwise (ToTheLeft)".</summary>
       ToTheLeft = CounterClockwise,
-      // named by the first commit's fence handrail (060 Terrain/Fence2.cs); its own value
+      // named by the fence handrail (060 Terrain/Fence2.cs); its own value
       Opposite = 22,
     }
 
@@ -133,7 +133,7 @@ namespace Torvolio.CyMath
       PlaneXZ = 2,
       PlaneYZ = 3,
       // 014 Openings/HoleToolPolygon.cs:182-189 flattens "to xy plane" with Flatten(Util.PlaneType.XY), which only
-      // the PlaneXY case of the first commit's Poly3.Flatten (073 Geo3D/Poly3.cs) does.
+      // the PlaneXY case of Poly3.Flatten (073 Geo3D/Poly3.cs) does.
       XY = PlaneXY,
       XZ = 4,
       YZ = 5,

@@ -23,7 +23,7 @@ public class DragPoint
     normal_point = change_coordinates,
     /// <summary>056 Graphics2D/BaseInsulationlineTrapez.cs GetDragPoints adds the second line's ends as change_coordinates drag points to those of its base BaseLine under standard || touch_point ("the extra points").</summary>
     standard = change_coordinates,
-    /// <summary>Named by the first commit's thermal bridge colour bar, evaluation line and print box (034 Elements); each has its own value.</summary>
+    /// <summary>Named by the thermal bridge colour bar, evaluation line and print box (034 Elements); each has its own value.</summary>
     TYPE_FREE_POINT = 9,
     TYPE_VERTEX_2D_POLY = 10,
     TYPE_LINE_2D_POLY = 11,

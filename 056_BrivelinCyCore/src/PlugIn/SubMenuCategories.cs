@@ -61,7 +61,7 @@ namespace Torvolio.CyCore.PlugIn
 		BuildingPlanning,
 		// named by the ArCon XML import (024 ArConXmlImport.cs) for its help entry, its own
 		PlugIns,
-		// named by the first commit's AshWeb plug-in (030 AshWeb.cs) beside PlugIns for its help entries, its own
+		// named by the AshWeb plug-in (030 AshWeb.cs) beside PlugIns for its help entries, its own
 		TeachingMaterial,
 		// the same as another member: the window's placing of plug-in entries, 003 MDIParent.3.cs, names these where
 		// its twin 075 MdiParent.Methods.cs names the members they stand for, menu for menu

@@ -22,7 +22,7 @@ namespace Torvolio.CyCore.Tools
 			DynamicReferenceLine,
 			Plane,
 			Object,
-			// named by the first commit's tools that read snaps; each has its own value
+			// named by the tools that read snaps; each has its own value
 			EDGE,
 			Edge,
 			Curve,

@@ -182,7 +182,7 @@ namespace Torvolio.CyCore.Tools
 			autoRedraw = 0x400,
 			ReceivesMouseMove = 0x800,
 			RecurringToolOff = 0x1000,
-			// named by the first commit's split lines tool (045) and boolean tool (068), each its own
+			// named by the split lines tool (045) and boolean tool (068), each its own
 			SupportsLtrSelection = 0x2000,
 			AllowShift = 0x4000
 		}
@@ -210,7 +210,7 @@ namespace Torvolio.CyCore.Tools
 			DialogsOnly, normal, loop, eFull, disableAll, With, WindowsMouseEvents, UserActionExclusiveMoves, SingleShot,
 			Single, SelectRequested, On, MODAL, ExclusiveToSplines, ExclusivePrim, ExclusiveCooperative, Document,
 			Commanded, ByType, Both, Active,
-			// named by the first commit's free solid tool (068 SolidToolFree.cs), its own
+			// named by the free solid tool (068 SolidToolFree.cs), its own
 			SingleExclusive,
 			// 003_TorvolioZenlaFen/src/MDIParent.10.cs places the point-of-view and material editing tools with
 			// NO_EXCLUSIVE where its twin 002_BrivelinZenlaFen/src/MDIParent.Events.cs places them with Exclusive.

@@ -19,7 +19,7 @@ namespace Torvolio.CyCore.Tools
 			ThreePointsRadius,
 			/// <summary>Two points of a diameter (centre between them), then the end direction.</summary>
 			ThreePointsDiameter,
-			// named by the first commit's 2D graphics arc tool and its how tools; each has its own value
+			// named by the 2D graphics arc tool and its how tools; each has its own value
 			Arc3P,
 			ArcCenterStartPoints,
 			Sector,

@@ -16,7 +16,7 @@ namespace Torvolio.CyCore.Tools
 			CenterRadius,
 			CenterDiameter,
 			ThreePointsToCircle,
-			// named by the first commit's how tools (2D graphics, foundations, openings) and the
+			// named by the how tools (2D graphics, foundations, openings) and the
 			// foundation tool; each has its own value
 			CENTER,
 			DIAMETER,

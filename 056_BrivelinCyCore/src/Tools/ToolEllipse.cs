@@ -15,7 +15,7 @@ namespace Torvolio.CyCore.Tools
 			CenterPosition,
 			CornerToCorner,
 			CenterScaleAngle,
-			// named by the first commit's 2D graphics how tools; each has its own value
+			// named by the 2D graphics how tools; each has its own value
 			CENTER,
 			Diameter2PntsTool,
 			DIAMETER

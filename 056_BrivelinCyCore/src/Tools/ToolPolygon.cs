@@ -31,7 +31,7 @@ namespace Torvolio.CyCore.Tools
 			ptPolygon,
 			Whole,
 			Contour, Endless, Poly, tClosedPolyline, Lines, Rect, open, Opened, Filled, Regular, Half,
-			// named by the first commit's free solid tool (068 SolidToolFree.cs) for a closed outline (OpenPoly otherwise), its own
+			// named by the free solid tool (068 SolidToolFree.cs) for a closed outline (OpenPoly otherwise), its own
 			ClosedPoly
 		}
 

@@ -29,7 +29,7 @@ namespace Torvolio.CyCore.Tools
 			RectTwoPoints,
 			Standard,
 			TwoPoint,
-			// named by the first commit's 2D graphics tools and cursor, ceilings and foundations;
+			// named by the 2D graphics tools and cursor, ceilings and foundations;
 			// each has its own value
 			MIDDLE,
 			LOWERRIGHTUPPERLEFT,

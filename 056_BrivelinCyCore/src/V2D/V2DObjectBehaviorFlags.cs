@@ -103,7 +103,7 @@ namespace Torvolio.CyCore.V2D
 		Default = Visible | Selectable | Snapable,
 		// the default flags under a second name (AECElement's measure lines, which are drawn only when visible)
 		DefaultFlags = Default,
-		// The value its name gives, which the first commit casts for plainly drawn entities
+		// The value its name gives, which the callers cast for plainly drawn entities
 		// (036_FenviVan/src/MelvaTix/Elements/Roof/Cladding/SheetBaseElement.cs:276, 071_MelviZa/src/A/DxfDrawing.cs:330).
 		BehaviorFlags7 = 7,
 		// 036_FenviVan/src/MelvaTix/Elements/Roof/BaseRoofShape.cs:2116 draws the same fallback roof surfaces as

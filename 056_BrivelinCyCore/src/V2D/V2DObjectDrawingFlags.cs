@@ -11,7 +11,7 @@ namespace Torvolio.CyCore.V2D
 		None = 0,
 		Highlighted = 1 << 0,
 		Pale = 1 << 1,
-		// 061 V2DPlanChild.Draw colours with Selected and Inactive where the Draw of every first-commit 2D object
+		// 061 V2DPlanChild.Draw colours with Selected and Inactive where the Draw of every other 2D object
 		// (V2DLine.cs, V2DPoint.cs, V2DMultiLines.cs, V2DText.cs...) colours with Highlighted and Pale
 		Selected = Highlighted,
 		Inactive = Pale,

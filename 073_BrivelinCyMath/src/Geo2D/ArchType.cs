@@ -19,9 +19,9 @@ namespace Torvolio.CyMath.Geo2D
     ThreeCentered,
     /// <summary>Quarter ellipse rising over the whole span from the left springing point to the apex at the right end.</summary>
     QuarterTurn,
-    /// <summary>Named by the first commit's casement parameters; drawn as the half ellipse like Semi.</summary>
+    /// <summary>Named by the casement parameters; drawn as the half ellipse like Semi.</summary>
     SemiCircular,
-    /// <summary>Named by the first commit's half arch casement (its type name); its own value.</summary>
+    /// <summary>Named by the half arch casement (its type name); its own value.</summary>
     ArchTypePointed,
   }
 }

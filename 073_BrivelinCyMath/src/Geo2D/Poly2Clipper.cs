@@ -20,7 +20,7 @@ namespace Torvolio.CyMath.Geo2D
       Union = 1,
       Difference = 2,
       Xor = 3,
-      // names the first commit's callers use; each has its own value and clips as the callers' results show
+      // names the callers use; each has its own value and clips as the callers' results show
       INTERSECTION = 4,
       CLIP_INTERSECTION = 5,
       CLIP_DIFFERENCE = 6,

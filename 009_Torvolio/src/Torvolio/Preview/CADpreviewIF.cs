@@ -484,7 +484,7 @@ namespace Torvolio.Preview
 		Light = 3,
 		Middle = 5,
 		Strong= 7,
-		// named by the first commit's previews, material lists and catalog pages; each has its own (free) value,
+		// named by the previews, material lists and catalog pages; each has its own (free) value,
 		// which the ray tracer takes as its sample count like the others
 		Standard = 2,
 		Fast = 4,

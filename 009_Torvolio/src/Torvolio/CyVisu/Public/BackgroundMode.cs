@@ -40,7 +40,7 @@ namespace Torvolio.CyVisu.Public
     BACKGROUND_IMAGE = BitmapCenter,
     BitmapEnvironment = 12,
     BACKGROUND_ENVIRONMENT = BitmapEnvironment,
-    // named by the first commit's previews, catalog dialogs and view menu; each has its own value
+    // named by the previews, catalog dialogs and view menu; each has its own value
     VerticalColor = 13,
     Simple,
     HighQuality,

@@ -39,7 +39,7 @@ namespace Torvolio.CyVisu.Public
     TextureMapping = 7,			// the DispGTex button's mode
     DISPLAY_GOURAUD = TextureMapping,
     Texture = TextureMapping,		// 002's DispGTex sets Texture
-    // named by the first commit's previews, converter, catalog and view menu; each has its own value
+    // named by the previews, converter, catalog and view menu; each has its own value
     Smooth = 8,
     ShadedWired,
     SmoothShaded,

@@ -44,7 +44,7 @@ namespace Torvolio.CyVisu.Public
         SnapOnAll = (SnapOnPoints | SnapOnEdges | SnapOnFaces | SnapOnLines),
 
         // *******************************************************************
-        // Named by the first commit's previews, catalog dialogs, 3D view and solid tool; each has a bit of its own
+        // Named by the previews, catalog dialogs, 3D view and solid tool; each has a bit of its own
 
         SnapToLine = 0x10,
         SnapToPoint = 0x20,
@@ -62,7 +62,7 @@ namespace Torvolio.CyVisu.Public
         None = 0x20000,
 
         // *******************************************************************
-        // Named by the first commit's terrain elements page (050) and converter progress dialog (053); each has a bit of its own
+        // Named by the terrain elements page (050) and converter progress dialog (053); each has a bit of its own
 
         Subpoints = 0x40000,
         Edge = 0x80000,

@@ -40,7 +40,7 @@ namespace Torvolio.CyVisu.Public
         Asymetric,
         Y,
 
-        // named by the first commit's solids (cone, cylinder, sphere, torus, wedge), terrain and carousel; each its own
+        // named by the solids (cone, cylinder, sphere, torus, wedge), terrain and carousel; each its own
         Cylindric,
         Cylindrical,
         Radial,

@@ -112,7 +112,7 @@ namespace Torvolio.PrilaZo.IO {
         Undefined,
         V2DObject,
         Visu,
-        // Names that first-commit files show to be the same file type as another: the same statement in two
+        // Names that the callers show to be the same file type as another: the same statement in two
         // versions of a file, or a value, names one type under both names.
         // The document, symbol, report, report template, library and object group loaders/writers are registered
         // under one name of each pair by 003_TorvolioZenlaFen/src/MDIParent.5.cs:385-403 and under the other by its

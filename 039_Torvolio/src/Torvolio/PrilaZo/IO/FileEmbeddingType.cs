@@ -23,7 +23,7 @@ namespace Torvolio.PrilaZo.IO {
         ForceInternalFile,
         Embedded,
         Internal,
-        // named by the first commit's mesh object (056 Graphics3D/BMeshObject.cs), each its own
+        // named by the mesh object (056 Graphics3D/BMeshObject.cs), each its own
         NonStandard,
         AllowForeignFormat,
     }

@@ -561,7 +561,7 @@ namespace Torvolio.CyGUI.Base
 		ValuesTransferred,
 		ValuesValidated,
 		Write,
-		// named by the pages' first-commit results of UpdateDialogData, each its own
+		// named by the pages' results of UpdateDialogData, each its own
 		Abort,
 		AllChanges,
 		AlreadyUpdating,

@@ -35,17 +35,17 @@ namespace Torvolio.CyGUI.Drawing
 		HatchFill,
 		HorzFill,
 		VertFill,
-		// named by the first commit's roof wind zone preview and grid array properties; each has its own value
+		// named by the roof wind zone preview and grid array properties; each has its own value
 		HS_FDIAGONAL,
 		kNone,
-		// named by the first commit's elements, pages and the DXF import; each has its own value
+		// named by the elements, pages and the DXF import; each has its own value
 		None,
 		Clear,
 		Invalid,
 		NoFill,
 		TransparentFill,
 		CustomShade,
-		// named by the first commit's sketches, visualizers, previews, element properties and the foil fill dialog; each has its own value
+		// named by the sketches, visualizers, previews, element properties and the foil fill dialog; each has its own value
 		Color,
 		HatchedGradient,
 		Hatched,
@@ -71,7 +71,7 @@ namespace Torvolio.CyGUI.Drawing
 		Left,
 		Center,
 		Right,
-		// named by the first commit's stair, element labels and C1 assistant forms; each has its own value
+		// named by the stair, element labels and C1 assistant forms; each has its own value
 		Centre,
 		Far,
 		// the C1 assistant's haCenter binds to this member (Visual Basic names are case-insensitive)
@@ -116,7 +116,7 @@ namespace Torvolio.CyGUI.Drawing
 		/// </summary>
 		UseBackLine,
 		Dash,
-		// named by the first commit's elements, previews and views; each has its own value
+		// named by the elements, previews and views; each has its own value
 		None,
 		DEVIATION,
 		Standard,
@@ -124,7 +124,7 @@ namespace Torvolio.CyGUI.Drawing
 		Null,
 		Arrow,
 		Invalid,
-		// named by the first commit's colour bar, evaluation line, trapezoid profile, door and wall properties and the view manager; each has its own value
+		// named by the colour bar, evaluation line, trapezoid profile, door and wall properties and the view manager; each has its own value
 		Default,
 		Simple,
 		HDASHED,
@@ -146,7 +146,7 @@ namespace Torvolio.CyGUI.Drawing
 		DashDotDot,
 		Point,
 		Centered,
-		// named by the first commit's elements and view properties; each has its own value
+		// named by the elements and view properties; each has its own value
 		ByBlock,
 		ByLayer,
 		Dashed,
@@ -172,7 +172,7 @@ namespace Torvolio.CyGUI.Drawing
 		Center,
 		Bottom,
 		Middle,
-		// named by the first commit's DXF import, stair, quantities and colour bar texts; each has its own value
+		// named by the DXF import, stair, quantities and colour bar texts; each has its own value
 		Base,
 		Baseline,
 		Default,
