@@ -222,7 +222,7 @@ namespace Torvolio.CyVisu.Collections {
         object IList.this[int index] {
             // The non-generic indexer forwards to the typed one and keeps its bounds checks.
             get {
-                return (object) this[index];
+                return this[index];
             }
             set {
                 // The cast throws InvalidCastException for any object that is not an
