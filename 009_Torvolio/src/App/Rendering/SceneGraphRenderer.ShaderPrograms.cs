@@ -13,8 +13,8 @@ namespace App.Rendering {
             Tao.OpenGl.Gl.glAttachShader(program, fragmentShader);
             Tao.OpenGl.Gl.glLinkProgram(program);
             int[] status = new int[1];
-            // 35714 is GL_LINK_STATUS; zero in the result means the link failed.
-            Tao.OpenGl.Gl.glGetProgramiv(program, 35714, status);
+            // Zero in the result means the link failed.
+            Tao.OpenGl.Gl.glGetProgramiv(program, Tao.OpenGl.Gl.GL_LINK_STATUS, status);
             if (status[0] == 0) {
                 this.ReportProgramLog(program, "LinkProgram()");
                 Tao.OpenGl.Gl.glDeleteProgram(program);
@@ -31,15 +31,13 @@ namespace App.Rendering {
         /// </summary>
         private int CompileProgram(string vertexSource, string fragmentSource, ref int vertexShader, ref int fragmentShader) {
             if (vertexShader < 0) {
-                // 35633 is GL_VERTEX_SHADER.
-                vertexShader = this.CompileShader2(35633, vertexSource);
+                vertexShader = this.CompileShader2(Tao.OpenGl.Gl.GL_VERTEX_SHADER, vertexSource);
                 if (vertexShader < 0) {
                     return -1;
                 }
             }
             if (fragmentShader < 0) {
-                // 35632 is GL_FRAMEBUFFER_COMPLETE's neighbour enum GL_FRAGMENT_SHADER.
-                fragmentShader = this.CompileShader2(35632, fragmentSource);
+                fragmentShader = this.CompileShader2(Tao.OpenGl.Gl.GL_FRAGMENT_SHADER, fragmentSource);
                 if (fragmentShader < 0) {
                     return -1;
                 }
@@ -113,13 +111,13 @@ namespace App.Rendering {
             int texCoordBuffer = 0;
             int altNormalBuffer = 0;
             if (this.TryCreateBuffers(displayList, out vertexBuffer, out normalBuffer, out texCoordBuffer, out altNormalBuffer)) {
-                Tao.OpenGl.Gl.glBindBufferARB(34962, vertexBuffer);
-                Tao.OpenGl.Gl.glVertexPointer(3, 5126, 0, null);
-                Tao.OpenGl.Gl.glBindBufferARB(34962, texCoordBuffer);
-                Tao.OpenGl.Gl.glTexCoordPointer(2, 5126, 0, null);
-                Tao.OpenGl.Gl.glBindBufferARB(34962, useAltNormals ? altNormalBuffer : normalBuffer);
-                Tao.OpenGl.Gl.glNormalPointer(5126, 0, null);
-                Tao.OpenGl.Gl.glDrawArrays(4, 0, displayList.FaceCount * 3);
+                Tao.OpenGl.Gl.glBindBufferARB(Tao.OpenGl.Gl.GL_ARRAY_BUFFER_ARB, vertexBuffer);
+                Tao.OpenGl.Gl.glVertexPointer(3, Tao.OpenGl.Gl.GL_FLOAT, 0, null);
+                Tao.OpenGl.Gl.glBindBufferARB(Tao.OpenGl.Gl.GL_ARRAY_BUFFER_ARB, texCoordBuffer);
+                Tao.OpenGl.Gl.glTexCoordPointer(2, Tao.OpenGl.Gl.GL_FLOAT, 0, null);
+                Tao.OpenGl.Gl.glBindBufferARB(Tao.OpenGl.Gl.GL_ARRAY_BUFFER_ARB, useAltNormals ? altNormalBuffer : normalBuffer);
+                Tao.OpenGl.Gl.glNormalPointer(Tao.OpenGl.Gl.GL_FLOAT, 0, null);
+                Tao.OpenGl.Gl.glDrawArrays(Tao.OpenGl.Gl.GL_TRIANGLES, 0, displayList.FaceCount * 3);
             }
         }
 
@@ -181,40 +179,40 @@ namespace App.Rendering {
             // must come before every SetUniform.
             Tao.OpenGl.Gl.glUseProgram(program);
             this.SetUniform(program, "tex", 0);
-            Tao.OpenGl.Gl.glBindTexture(3553, textureId);
+            Tao.OpenGl.Gl.glBindTexture(Tao.OpenGl.Gl.GL_TEXTURE_2D, textureId);
             // Blending is turned on only for images with alpha, and the same check turns it off at
             // the end, so both checks must stay in step.
             if (backgroundImage.AlphaChannel) {
-                Tao.OpenGl.Gl.glEnable(3042);
-                Tao.OpenGl.Gl.glBlendFunc(771, 770);
+                Tao.OpenGl.Gl.glEnable(Tao.OpenGl.Gl.GL_BLEND);
+                Tao.OpenGl.Gl.glBlendFunc(Tao.OpenGl.Gl.GL_ONE_MINUS_SRC_ALPHA, Tao.OpenGl.Gl.GL_SRC_ALPHA);
             }
             // Depth writes are off so the backdrop never hides scene geometry. Culling is off
             // because the y-down ortho flips the quad's winding.
-            Tao.OpenGl.Gl.glDepthMask(0);
-            Tao.OpenGl.Gl.glDisable(2884);
+            Tao.OpenGl.Gl.glDepthMask(Tao.OpenGl.Gl.GL_FALSE);
+            Tao.OpenGl.Gl.glDisable(Tao.OpenGl.Gl.GL_CULL_FACE);
             double width = (double)this.Width;
             double height = (double)this.Height;
-            Tao.OpenGl.Gl.glMatrixMode(5889);
+            Tao.OpenGl.Gl.glMatrixMode(Tao.OpenGl.Gl.GL_PROJECTION);
             Tao.OpenGl.Gl.glPushMatrix();
             Tao.OpenGl.Gl.glLoadIdentity();
             // Top and bottom are swapped, so units are pixels with y growing downward from the
             // top-left corner.
             Tao.OpenGl.Gl.glOrtho(0.0, (double)this.Width, (double)this.Height, 0.0, -1.0, 1.0);
-            Tao.OpenGl.Gl.glMatrixMode(5888);
+            Tao.OpenGl.Gl.glMatrixMode(Tao.OpenGl.Gl.GL_MODELVIEW);
             Tao.OpenGl.Gl.glPushMatrix();
             Tao.OpenGl.Gl.glLoadIdentity();
             // Stretches the unit quad to the viewport size in pixels.
             Tao.OpenGl.Gl.glScaled(width, height, 1.0);
             this.DrawQuad(this.UnitQuadDisplayList, true);
             // Both matrices are popped, leaving GL_MODELVIEW as the current mode for the caller.
-            Tao.OpenGl.Gl.glMatrixMode(5889);
+            Tao.OpenGl.Gl.glMatrixMode(Tao.OpenGl.Gl.GL_PROJECTION);
             Tao.OpenGl.Gl.glPopMatrix();
-            Tao.OpenGl.Gl.glMatrixMode(5888);
+            Tao.OpenGl.Gl.glMatrixMode(Tao.OpenGl.Gl.GL_MODELVIEW);
             Tao.OpenGl.Gl.glPopMatrix();
-            Tao.OpenGl.Gl.glEnable(2884);
-            Tao.OpenGl.Gl.glDepthMask(1);
+            Tao.OpenGl.Gl.glEnable(Tao.OpenGl.Gl.GL_CULL_FACE);
+            Tao.OpenGl.Gl.glDepthMask(Tao.OpenGl.Gl.GL_TRUE);
             if (backgroundImage.AlphaChannel) {
-                Tao.OpenGl.Gl.glDisable(3042);
+                Tao.OpenGl.Gl.glDisable(Tao.OpenGl.Gl.GL_BLEND);
             }
         }
 
@@ -233,13 +231,13 @@ namespace App.Rendering {
             int program = this.EnsureProgram(ref this.programHandle05, SceneGraphRenderer.shadowTexturedVertexSource, this.textureFragmentShader, ref this.inklinedListId, ref this.ghostListId);
             Tao.OpenGl.Gl.glUseProgram(program);
             this.SetUniform(program, "tex", 0);
-            Tao.OpenGl.Gl.glBindTexture(3553, textureId);
+            Tao.OpenGl.Gl.glBindTexture(Tao.OpenGl.Gl.GL_TEXTURE_2D, textureId);
             if (backgroundImage.AlphaChannel) {
-                Tao.OpenGl.Gl.glEnable(3042);
-                Tao.OpenGl.Gl.glBlendFunc(771, 770);
+                Tao.OpenGl.Gl.glEnable(Tao.OpenGl.Gl.GL_BLEND);
+                Tao.OpenGl.Gl.glBlendFunc(Tao.OpenGl.Gl.GL_ONE_MINUS_SRC_ALPHA, Tao.OpenGl.Gl.GL_SRC_ALPHA);
             }
-            Tao.OpenGl.Gl.glDepthMask(0);
-            Tao.OpenGl.Gl.glDisable(2884);
+            Tao.OpenGl.Gl.glDepthMask(Tao.OpenGl.Gl.GL_FALSE);
+            Tao.OpenGl.Gl.glDisable(Tao.OpenGl.Gl.GL_CULL_FACE);
             // The arithmetic shift floors the difference, so an image larger than the viewport
             // gets a negative offset. For example, (800 - 1025) >> 1 = -113, and the image
             // overhangs both sides evenly.
@@ -247,24 +245,24 @@ namespace App.Rendering {
             double offsetY = (double)(this.Height - backgroundImage.Height >> 1);
             double width = (double)backgroundImage.Width;
             double height = (double)backgroundImage.Height;
-            Tao.OpenGl.Gl.glMatrixMode(5889);
+            Tao.OpenGl.Gl.glMatrixMode(Tao.OpenGl.Gl.GL_PROJECTION);
             Tao.OpenGl.Gl.glPushMatrix();
             Tao.OpenGl.Gl.glLoadIdentity();
             Tao.OpenGl.Gl.glOrtho(0.0, (double)this.Width, (double)this.Height, 0.0, -1.0, 1.0);
-            Tao.OpenGl.Gl.glMatrixMode(5888);
+            Tao.OpenGl.Gl.glMatrixMode(Tao.OpenGl.Gl.GL_MODELVIEW);
             Tao.OpenGl.Gl.glPushMatrix();
             Tao.OpenGl.Gl.glLoadIdentity();
             Tao.OpenGl.Gl.glTranslated(offsetX, offsetY, 0.0);
             Tao.OpenGl.Gl.glScaled(width, height, 1.0);
             this.DrawQuad(this.UnitQuadDisplayList, true);
-            Tao.OpenGl.Gl.glMatrixMode(5889);
+            Tao.OpenGl.Gl.glMatrixMode(Tao.OpenGl.Gl.GL_PROJECTION);
             Tao.OpenGl.Gl.glPopMatrix();
-            Tao.OpenGl.Gl.glMatrixMode(5888);
+            Tao.OpenGl.Gl.glMatrixMode(Tao.OpenGl.Gl.GL_MODELVIEW);
             Tao.OpenGl.Gl.glPopMatrix();
-            Tao.OpenGl.Gl.glEnable(2884);
-            Tao.OpenGl.Gl.glDepthMask(1);
+            Tao.OpenGl.Gl.glEnable(Tao.OpenGl.Gl.GL_CULL_FACE);
+            Tao.OpenGl.Gl.glDepthMask(Tao.OpenGl.Gl.GL_TRUE);
             if (backgroundImage.AlphaChannel) {
-                Tao.OpenGl.Gl.glDisable(3042);
+                Tao.OpenGl.Gl.glDisable(Tao.OpenGl.Gl.GL_BLEND);
             }
         }
 
@@ -283,15 +281,15 @@ namespace App.Rendering {
             int program = this.EnsureProgram(ref this.programHandle05, SceneGraphRenderer.shadowTexturedVertexSource, this.textureFragmentShader, ref this.inklinedListId, ref this.ghostListId);
             Tao.OpenGl.Gl.glUseProgram(program);
             this.SetUniform(program, "tex", 0);
-            Tao.OpenGl.Gl.glBindTexture(3553, textureId);
-            Tao.OpenGl.Gl.glTexParameteri(3553, 10242, 10497);
-            Tao.OpenGl.Gl.glTexParameteri(3553, 10243, 10497);
+            Tao.OpenGl.Gl.glBindTexture(Tao.OpenGl.Gl.GL_TEXTURE_2D, textureId);
+            Tao.OpenGl.Gl.glTexParameteri(Tao.OpenGl.Gl.GL_TEXTURE_2D, Tao.OpenGl.Gl.GL_TEXTURE_WRAP_S, Tao.OpenGl.Gl.GL_REPEAT);
+            Tao.OpenGl.Gl.glTexParameteri(Tao.OpenGl.Gl.GL_TEXTURE_2D, Tao.OpenGl.Gl.GL_TEXTURE_WRAP_T, Tao.OpenGl.Gl.GL_REPEAT);
             if (backgroundImage.AlphaChannel) {
-                Tao.OpenGl.Gl.glEnable(3042);
-                Tao.OpenGl.Gl.glBlendFunc(771, 770);
+                Tao.OpenGl.Gl.glEnable(Tao.OpenGl.Gl.GL_BLEND);
+                Tao.OpenGl.Gl.glBlendFunc(Tao.OpenGl.Gl.GL_ONE_MINUS_SRC_ALPHA, Tao.OpenGl.Gl.GL_SRC_ALPHA);
             }
-            Tao.OpenGl.Gl.glDepthMask(0);
-            Tao.OpenGl.Gl.glDisable(2884);
+            Tao.OpenGl.Gl.glDepthMask(Tao.OpenGl.Gl.GL_FALSE);
+            Tao.OpenGl.Gl.glDisable(Tao.OpenGl.Gl.GL_CULL_FACE);
             int offsetX = -this.ImageOffsetX;
             int offsetY = -this.ImageOffsetY;
             double width = (double)this.Width;
@@ -302,11 +300,11 @@ namespace App.Rendering {
                 width *= 2.0;
                 height *= 2.0;
             }
-            Tao.OpenGl.Gl.glMatrixMode(5889);
+            Tao.OpenGl.Gl.glMatrixMode(Tao.OpenGl.Gl.GL_PROJECTION);
             Tao.OpenGl.Gl.glPushMatrix();
             Tao.OpenGl.Gl.glLoadIdentity();
             Tao.OpenGl.Gl.glOrtho(0.0, (double)this.Width, (double)this.Height, 0.0, -1.0, 1.0);
-            Tao.OpenGl.Gl.glMatrixMode(5888);
+            Tao.OpenGl.Gl.glMatrixMode(Tao.OpenGl.Gl.GL_MODELVIEW);
             Tao.OpenGl.Gl.glPushMatrix();
             Tao.OpenGl.Gl.glLoadIdentity();
             if (offsetX != 0 || offsetY != 0) {
@@ -315,21 +313,21 @@ namespace App.Rendering {
             Tao.OpenGl.Gl.glScaled(width, height, 1.0);
             // Scaling texture coordinates by quad size over image size gives one repeat per image
             // size. For example, an 800-pixel quad with a 200-pixel image gives 4 repeats.
-            Tao.OpenGl.Gl.glMatrixMode(5890);
+            Tao.OpenGl.Gl.glMatrixMode(Tao.OpenGl.Gl.GL_TEXTURE);
             Tao.OpenGl.Gl.glPushMatrix();
             Tao.OpenGl.Gl.glLoadIdentity();
             Tao.OpenGl.Gl.glScaled(width / (double)backgroundImage.Width, height / (double)backgroundImage.Height, 1.0);
             this.DrawQuad(this.UnitQuadDisplayList, true);
-            Tao.OpenGl.Gl.glMatrixMode(5890);
+            Tao.OpenGl.Gl.glMatrixMode(Tao.OpenGl.Gl.GL_TEXTURE);
             Tao.OpenGl.Gl.glPopMatrix();
-            Tao.OpenGl.Gl.glMatrixMode(5889);
+            Tao.OpenGl.Gl.glMatrixMode(Tao.OpenGl.Gl.GL_PROJECTION);
             Tao.OpenGl.Gl.glPopMatrix();
-            Tao.OpenGl.Gl.glMatrixMode(5888);
+            Tao.OpenGl.Gl.glMatrixMode(Tao.OpenGl.Gl.GL_MODELVIEW);
             Tao.OpenGl.Gl.glPopMatrix();
-            Tao.OpenGl.Gl.glEnable(2884);
-            Tao.OpenGl.Gl.glDepthMask(1);
+            Tao.OpenGl.Gl.glEnable(Tao.OpenGl.Gl.GL_CULL_FACE);
+            Tao.OpenGl.Gl.glDepthMask(Tao.OpenGl.Gl.GL_TRUE);
             if (backgroundImage.AlphaChannel) {
-                Tao.OpenGl.Gl.glDisable(3042);
+                Tao.OpenGl.Gl.glDisable(Tao.OpenGl.Gl.GL_BLEND);
             }
         }
 
@@ -383,37 +381,37 @@ namespace App.Rendering {
             this.SetUniform(program, "xmax", xMax);
             this.SetUniform(program, "ymax", yMax);
             this.SetUniform(program, "tex", 0);
-            Tao.OpenGl.Gl.glBindTexture(3553, textureId);
+            Tao.OpenGl.Gl.glBindTexture(Tao.OpenGl.Gl.GL_TEXTURE_2D, textureId);
             // Clamp-to-edge on S and T, so lookups past the image edge repeat the border texels
             // instead of wrapping around. This state stays set on the texture afterwards.
-            Tao.OpenGl.Gl.glTexParameteri(3553, 10242, 33071);
-            Tao.OpenGl.Gl.glTexParameteri(3553, 10243, 33071);
+            Tao.OpenGl.Gl.glTexParameteri(Tao.OpenGl.Gl.GL_TEXTURE_2D, Tao.OpenGl.Gl.GL_TEXTURE_WRAP_S, Tao.OpenGl.Gl.GL_CLAMP_TO_EDGE);
+            Tao.OpenGl.Gl.glTexParameteri(Tao.OpenGl.Gl.GL_TEXTURE_2D, Tao.OpenGl.Gl.GL_TEXTURE_WRAP_T, Tao.OpenGl.Gl.GL_CLAMP_TO_EDGE);
             if (backgroundImage.AlphaChannel) {
-                Tao.OpenGl.Gl.glEnable(3042);
-                Tao.OpenGl.Gl.glBlendFunc(771, 770);
+                Tao.OpenGl.Gl.glEnable(Tao.OpenGl.Gl.GL_BLEND);
+                Tao.OpenGl.Gl.glBlendFunc(Tao.OpenGl.Gl.GL_ONE_MINUS_SRC_ALPHA, Tao.OpenGl.Gl.GL_SRC_ALPHA);
             }
-            Tao.OpenGl.Gl.glDepthMask(0);
-            Tao.OpenGl.Gl.glDisable(2884);
+            Tao.OpenGl.Gl.glDepthMask(Tao.OpenGl.Gl.GL_FALSE);
+            Tao.OpenGl.Gl.glDisable(Tao.OpenGl.Gl.GL_CULL_FACE);
             double width = (double)this.Width;
             double height = (double)this.Height;
-            Tao.OpenGl.Gl.glMatrixMode(5889);
+            Tao.OpenGl.Gl.glMatrixMode(Tao.OpenGl.Gl.GL_PROJECTION);
             Tao.OpenGl.Gl.glPushMatrix();
             Tao.OpenGl.Gl.glLoadIdentity();
             Tao.OpenGl.Gl.glOrtho(0.0, width, height, 0.0, -1.0, 1.0);
-            Tao.OpenGl.Gl.glMatrixMode(5888);
+            Tao.OpenGl.Gl.glMatrixMode(Tao.OpenGl.Gl.GL_MODELVIEW);
             Tao.OpenGl.Gl.glPushMatrix();
             Tao.OpenGl.Gl.glLoadIdentity();
             Tao.OpenGl.Gl.glScaled(width, height, 1.0);
             // Uses the regular normals, unlike the screen-aligned image modes.
             this.DrawQuad(this.UnitQuadDisplayList, false);
-            Tao.OpenGl.Gl.glMatrixMode(5889);
+            Tao.OpenGl.Gl.glMatrixMode(Tao.OpenGl.Gl.GL_PROJECTION);
             Tao.OpenGl.Gl.glPopMatrix();
-            Tao.OpenGl.Gl.glMatrixMode(5888);
+            Tao.OpenGl.Gl.glMatrixMode(Tao.OpenGl.Gl.GL_MODELVIEW);
             Tao.OpenGl.Gl.glPopMatrix();
-            Tao.OpenGl.Gl.glEnable(2884);
-            Tao.OpenGl.Gl.glDepthMask(1);
+            Tao.OpenGl.Gl.glEnable(Tao.OpenGl.Gl.GL_CULL_FACE);
+            Tao.OpenGl.Gl.glDepthMask(Tao.OpenGl.Gl.GL_TRUE);
             if (backgroundImage.AlphaChannel) {
-                Tao.OpenGl.Gl.glDisable(3042);
+                Tao.OpenGl.Gl.glDisable(Tao.OpenGl.Gl.GL_BLEND);
             }
         }
 
@@ -447,25 +445,25 @@ namespace App.Rendering {
             this.SetUniform(program, "topColor", this.TopColor);
             this.SetUniform(program, "lowColor", this.LowColor);
             this.SetUniform(program, "bottomColor", this.BottomColor);
-            Tao.OpenGl.Gl.glDepthMask(0);
-            Tao.OpenGl.Gl.glDisable(2884);
+            Tao.OpenGl.Gl.glDepthMask(Tao.OpenGl.Gl.GL_FALSE);
+            Tao.OpenGl.Gl.glDisable(Tao.OpenGl.Gl.GL_CULL_FACE);
             double width = (double)this.Width;
             double height = (double)this.Height;
-            Tao.OpenGl.Gl.glMatrixMode(5889);
+            Tao.OpenGl.Gl.glMatrixMode(Tao.OpenGl.Gl.GL_PROJECTION);
             Tao.OpenGl.Gl.glPushMatrix();
             Tao.OpenGl.Gl.glLoadIdentity();
             Tao.OpenGl.Gl.glOrtho(0.0, width, height, 0.0, -1.0, 1.0);
-            Tao.OpenGl.Gl.glMatrixMode(5888);
+            Tao.OpenGl.Gl.glMatrixMode(Tao.OpenGl.Gl.GL_MODELVIEW);
             Tao.OpenGl.Gl.glPushMatrix();
             Tao.OpenGl.Gl.glLoadIdentity();
             Tao.OpenGl.Gl.glScaled(width, height, 1.0);
             this.DrawQuad(this.UnitQuadDisplayList, false);
-            Tao.OpenGl.Gl.glMatrixMode(5889);
+            Tao.OpenGl.Gl.glMatrixMode(Tao.OpenGl.Gl.GL_PROJECTION);
             Tao.OpenGl.Gl.glPopMatrix();
-            Tao.OpenGl.Gl.glMatrixMode(5888);
+            Tao.OpenGl.Gl.glMatrixMode(Tao.OpenGl.Gl.GL_MODELVIEW);
             Tao.OpenGl.Gl.glPopMatrix();
-            Tao.OpenGl.Gl.glEnable(2884);
-            Tao.OpenGl.Gl.glDepthMask(1);
+            Tao.OpenGl.Gl.glEnable(Tao.OpenGl.Gl.GL_CULL_FACE);
+            Tao.OpenGl.Gl.glDepthMask(Tao.OpenGl.Gl.GL_TRUE);
         }
 
         /// <summary>
@@ -481,32 +479,32 @@ namespace App.Rendering {
             Tao.OpenGl.Gl.glGenFramebuffersEXT(1, ids);
             // Stores the new framebuffer's id in fboDepthBuffer.
             this.fboDepthBuffer = ids[0];
-            Tao.OpenGl.Gl.glBindFramebufferEXT(36160, this.fboDepthBuffer);
+            Tao.OpenGl.Gl.glBindFramebufferEXT(Tao.OpenGl.Gl.GL_FRAMEBUFFER_EXT, this.fboDepthBuffer);
             Tao.OpenGl.Gl.glGenRenderbuffersEXT(1, ids);
             this.colorRenderbuffer = ids[0];
-            Tao.OpenGl.Gl.glBindRenderbufferEXT(36161, this.colorRenderbuffer);
+            Tao.OpenGl.Gl.glBindRenderbufferEXT(Tao.OpenGl.Gl.GL_RENDERBUFFER_EXT, this.colorRenderbuffer);
             // Both attachments use shadowMapSize × shadowMapSize, since mismatched sizes make the
             // framebuffer incomplete.
-            Tao.OpenGl.Gl.glRenderbufferStorageEXT(36161, this.glProperties.FBOColorMode, this.shadowMapSize, this.shadowMapSize);
-            Tao.OpenGl.Gl.glFramebufferRenderbufferEXT(36160, 36064, 36161, this.colorRenderbuffer);
+            Tao.OpenGl.Gl.glRenderbufferStorageEXT(Tao.OpenGl.Gl.GL_RENDERBUFFER_EXT, this.glProperties.FBOColorMode, this.shadowMapSize, this.shadowMapSize);
+            Tao.OpenGl.Gl.glFramebufferRenderbufferEXT(Tao.OpenGl.Gl.GL_FRAMEBUFFER_EXT, Tao.OpenGl.Gl.GL_COLOR_ATTACHMENT0_EXT, Tao.OpenGl.Gl.GL_RENDERBUFFER_EXT, this.colorRenderbuffer);
             Tao.OpenGl.Gl.glGenRenderbuffersEXT(1, ids);
             this.depthRenderbuffer = ids[0];
-            Tao.OpenGl.Gl.glBindRenderbufferEXT(36161, this.depthRenderbuffer);
-            Tao.OpenGl.Gl.glRenderbufferStorageEXT(36161, this.glProperties.FBODepthMode, this.shadowMapSize, this.shadowMapSize);
-            Tao.OpenGl.Gl.glFramebufferRenderbufferEXT(36160, 36096, 36161, this.depthRenderbuffer);
+            Tao.OpenGl.Gl.glBindRenderbufferEXT(Tao.OpenGl.Gl.GL_RENDERBUFFER_EXT, this.depthRenderbuffer);
+            Tao.OpenGl.Gl.glRenderbufferStorageEXT(Tao.OpenGl.Gl.GL_RENDERBUFFER_EXT, this.glProperties.FBODepthMode, this.shadowMapSize, this.shadowMapSize);
+            Tao.OpenGl.Gl.glFramebufferRenderbufferEXT(Tao.OpenGl.Gl.GL_FRAMEBUFFER_EXT, Tao.OpenGl.Gl.GL_DEPTH_ATTACHMENT_EXT, Tao.OpenGl.Gl.GL_RENDERBUFFER_EXT, this.depthRenderbuffer);
             int status;
-            // 36053 is GL_FRAMEBUFFER_COMPLETE_EXT. Any other status turns shadow mapping off for
+            // Any status but GL_FRAMEBUFFER_COMPLETE_EXT turns shadow mapping off for
             // good on this renderer and restores the previous binding before logging.
-            if ((status = Tao.OpenGl.Gl.glCheckFramebufferStatusEXT(36160)) != 36053) {
+            if ((status = Tao.OpenGl.Gl.glCheckFramebufferStatusEXT(Tao.OpenGl.Gl.GL_FRAMEBUFFER_EXT)) != Tao.OpenGl.Gl.GL_FRAMEBUFFER_COMPLETE_EXT) {
                 this.glProperties.CanDoShadowMapping = false;
-                Tao.OpenGl.Gl.glBindFramebufferEXT(36160, this.previousFramebuffer);
-                Tao.OpenGl.Gl.glBindTexture(3553, 0);
+                Tao.OpenGl.Gl.glBindFramebufferEXT(Tao.OpenGl.Gl.GL_FRAMEBUFFER_EXT, this.previousFramebuffer);
+                Tao.OpenGl.Gl.glBindTexture(Tao.OpenGl.Gl.GL_TEXTURE_2D, 0);
                 this.CheckFramebufferStatus("RenderShadowMap()", status);
                 return;
             }
             // Even on success the previous framebuffer is bound again, so creating the buffer
             // leaves no bindings changed for the caller.
-            Tao.OpenGl.Gl.glBindFramebufferEXT(36160, this.previousFramebuffer);
+            Tao.OpenGl.Gl.glBindFramebufferEXT(Tao.OpenGl.Gl.GL_FRAMEBUFFER_EXT, this.previousFramebuffer);
         }
     }
 }
