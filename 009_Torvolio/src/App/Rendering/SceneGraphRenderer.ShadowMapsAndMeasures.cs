@@ -8,7 +8,6 @@ namespace App.Rendering {
 	using Torvolio.CyVisu.Public;
 
 	using Tao.OpenGl;
-	using GLEnum = Tao.OpenGl.Gl;
 	using static Tao.OpenGl.Gl;
 
 	internal partial class SceneGraphRenderer : SceneRenderer {
@@ -48,19 +47,19 @@ namespace App.Rendering {
 			} else {
 				// Create new depth texture object.
 				int[] id = new int[1];
-				GLEnum.glGenTextures(1, id);
+				Gl.glGenTextures(1, id);
 				depthmap = id[0];
 
 				// Configure depth texture object based on light type.
 				if (node.HasPosition && !node.HasDirection) { // Point Light Source
 					// Configure depth texture object to support depth cube maps.
-					GLEnum.glBindTexture(GL_TEXTURE_CUBE_MAP, depthmap);
+					Gl.glBindTexture(GL_TEXTURE_CUBE_MAP, depthmap);
 
 					// Each of the six cube faces gets its own image, in the order POSITIVE_X,
 					// NEGATIVE_X, POSITIVE_Y, NEGATIVE_Y, POSITIVE_Z, NEGATIVE_Z; adding i depends
 					// on these targets being consecutive enum values.
 					for (int i = 0; i < 6; ++i) {
-						GLEnum.glTexImage2D(
+						Gl.glTexImage2D(
 							GL_TEXTURE_CUBE_MAP_POSITIVE_X + i,
 							0,
 							this.glProperties.FBOColorMode,
@@ -72,21 +71,21 @@ namespace App.Rendering {
 							System.IntPtr.Zero);
 					}
 
-					GLEnum.glTexParameteri(GL_TEXTURE_CUBE_MAP, GL_TEXTURE_MIN_FILTER, GL_LINEAR);
-					GLEnum.glTexParameterf(GL_TEXTURE_CUBE_MAP, GL_TEXTURE_MAG_FILTER, GL_LINEAR);
-					GLEnum.glTexParameteri(GL_TEXTURE_CUBE_MAP, GL_TEXTURE_WRAP_S, GL_CLAMP_TO_EDGE);
-					GLEnum.glTexParameteri(GL_TEXTURE_CUBE_MAP, GL_TEXTURE_WRAP_T, GL_CLAMP_TO_EDGE);
+					Gl.glTexParameteri(GL_TEXTURE_CUBE_MAP, GL_TEXTURE_MIN_FILTER, GL_LINEAR);
+					Gl.glTexParameterf(GL_TEXTURE_CUBE_MAP, GL_TEXTURE_MAG_FILTER, GL_LINEAR);
+					Gl.glTexParameteri(GL_TEXTURE_CUBE_MAP, GL_TEXTURE_WRAP_S, GL_CLAMP_TO_EDGE);
+					Gl.glTexParameteri(GL_TEXTURE_CUBE_MAP, GL_TEXTURE_WRAP_T, GL_CLAMP_TO_EDGE);
 
 					// All point lights share one depth texture. It is only scratch depth for the
 					// colour cube render, so it is created once at shadowMapSize and never resized
 					// here.
 					if (backgroundTextureId < 0) {
-						GLEnum.glGenTextures(1, id);
+						Gl.glGenTextures(1, id);
 						backgroundTextureId = id[0];
 						// Buffer used to calculate depth.
-						GLEnum.glBindTexture(GL_TEXTURE_2D, backgroundTextureId);
+						Gl.glBindTexture(GL_TEXTURE_2D, backgroundTextureId);
 
-						GLEnum.glTexImage2D(
+						Gl.glTexImage2D(
 							GL_TEXTURE_2D,
 							0,
 							this.glProperties.FBODepthMode,
@@ -97,17 +96,17 @@ namespace App.Rendering {
 							GL_UNSIGNED_BYTE,
 							System.IntPtr.Zero);
 
-						GLEnum.glTexParameteri(GL_TEXTURE_2D, GL_DEPTH_TEXTURE_MODE, GL_INTENSITY);
-						GLEnum.glTexParameteri(GL_TEXTURE_2D, GL_TEXTURE_MIN_FILTER, GL_LINEAR);
-						GLEnum.glTexParameterf(GL_TEXTURE_2D, GL_TEXTURE_MAG_FILTER, GL_LINEAR);
-						GLEnum.glTexParameteri(GL_TEXTURE_2D, GL_TEXTURE_WRAP_S, GL_CLAMP_TO_EDGE);
-						GLEnum.glTexParameteri(GL_TEXTURE_2D, GL_TEXTURE_WRAP_T, GL_CLAMP_TO_EDGE);
+						Gl.glTexParameteri(GL_TEXTURE_2D, GL_DEPTH_TEXTURE_MODE, GL_INTENSITY);
+						Gl.glTexParameteri(GL_TEXTURE_2D, GL_TEXTURE_MIN_FILTER, GL_LINEAR);
+						Gl.glTexParameterf(GL_TEXTURE_2D, GL_TEXTURE_MAG_FILTER, GL_LINEAR);
+						Gl.glTexParameteri(GL_TEXTURE_2D, GL_TEXTURE_WRAP_S, GL_CLAMP_TO_EDGE);
+						Gl.glTexParameteri(GL_TEXTURE_2D, GL_TEXTURE_WRAP_T, GL_CLAMP_TO_EDGE);
 					}
 				} else { // Spot Light
 					// Configure depth texture object.
-					GLEnum.glBindTexture(GL_TEXTURE_2D, depthmap);
+					Gl.glBindTexture(GL_TEXTURE_2D, depthmap);
 
-					GLEnum.glTexImage2D(
+					Gl.glTexImage2D(
 						GL_TEXTURE_2D,
 						0,
 						this.glProperties.FBODepthMode,
@@ -118,17 +117,17 @@ namespace App.Rendering {
 						GL_UNSIGNED_BYTE,
 						System.IntPtr.Zero);
 
-					GLEnum.glTexParameteri(GL_TEXTURE_2D, GL_DEPTH_TEXTURE_MODE, GL_INTENSITY);
-					GLEnum.glTexParameteri(GL_TEXTURE_2D, GL_TEXTURE_MIN_FILTER, GL_LINEAR);
-					GLEnum.glTexParameterf(GL_TEXTURE_2D, GL_TEXTURE_MAG_FILTER, GL_LINEAR);
-					GLEnum.glTexParameteri(GL_TEXTURE_2D, GL_TEXTURE_WRAP_S, GL_CLAMP_TO_EDGE);
-					GLEnum.glTexParameteri(GL_TEXTURE_2D, GL_TEXTURE_WRAP_T, GL_CLAMP_TO_EDGE);
+					Gl.glTexParameteri(GL_TEXTURE_2D, GL_DEPTH_TEXTURE_MODE, GL_INTENSITY);
+					Gl.glTexParameteri(GL_TEXTURE_2D, GL_TEXTURE_MIN_FILTER, GL_LINEAR);
+					Gl.glTexParameterf(GL_TEXTURE_2D, GL_TEXTURE_MAG_FILTER, GL_LINEAR);
+					Gl.glTexParameteri(GL_TEXTURE_2D, GL_TEXTURE_WRAP_S, GL_CLAMP_TO_EDGE);
+					Gl.glTexParameteri(GL_TEXTURE_2D, GL_TEXTURE_WRAP_T, GL_CLAMP_TO_EDGE);
 
 					// Configure to detect shadows.
-					GLEnum.glTexParameteri(GL_TEXTURE_2D, GL_TEXTURE_COMPARE_MODE, GL_COMPARE_R_TO_TEXTURE);
+					Gl.glTexParameteri(GL_TEXTURE_2D, GL_TEXTURE_COMPARE_MODE, GL_COMPARE_R_TO_TEXTURE);
 					// With GL_LEQUAL, a lookup returns lit when the fragment's depth is less than
 					// or equal to the stored depth.
-					GLEnum.glTexParameteri(GL_TEXTURE_2D, GL_TEXTURE_COMPARE_FUNC, GL_LEQUAL);
+					Gl.glTexParameteri(GL_TEXTURE_2D, GL_TEXTURE_COMPARE_FUNC, GL_LEQUAL);
 				}
 
 				// Add to known ShadowMaps.
@@ -138,8 +137,8 @@ namespace App.Rendering {
 				shadowMapCache.Add(node.GUID, sm);
 
 				// Done creating/configuring depth texture object.
-				GLEnum.glBindTexture(GL_TEXTURE_2D, 0);
-				GLEnum.glBindTexture(GL_TEXTURE_CUBE_MAP, 0);
+				Gl.glBindTexture(GL_TEXTURE_2D, 0);
+				Gl.glBindTexture(GL_TEXTURE_CUBE_MAP, 0);
 			}
 
 			// Check that we can do shadow mapping.
@@ -157,27 +156,27 @@ namespace App.Rendering {
 			// *********** Generate ShadowMap Texture ************
 			bool sceneIsEmpty = false;
 			try {
-				GLEnum.glBindTexture(GL_TEXTURE_2D, 0);
-				GLEnum.glBindTexture(GL_TEXTURE_CUBE_MAP, 0);
+				Gl.glBindTexture(GL_TEXTURE_2D, 0);
+				Gl.glBindTexture(GL_TEXTURE_CUBE_MAP, 0);
 
 				// Configure off-screen buffer and shader
-				GLEnum.glBindFramebufferEXT(GL_FRAMEBUFFER_EXT, fboDepthBuffer);
-				GLEnum.glDepthMask(GL_TRUE);
-				GLEnum.glDepthFunc(GL_LEQUAL);
-				GLEnum.glEnable(GL_DEPTH_TEST);
-				GLEnum.glDisable(GL_BLEND);
-				GLEnum.glDisable(GL_CULL_FACE);
-				GLEnum.glCullFace(GL_FRONT); // Cull front faces to prevent peter-panning.
+				Gl.glBindFramebufferEXT(GL_FRAMEBUFFER_EXT, fboDepthBuffer);
+				Gl.glDepthMask(GL_TRUE);
+				Gl.glDepthFunc(GL_LEQUAL);
+				Gl.glEnable(GL_DEPTH_TEST);
+				Gl.glDisable(GL_BLEND);
+				Gl.glDisable(GL_CULL_FACE);
+				Gl.glCullFace(GL_FRONT); // Cull front faces to prevent peter-panning.
 
-				GLEnum.glPushAttrib(GL_VIEWPORT_BIT);
-				GLEnum.glViewport(0, 0, this.shadowMapSize, this.shadowMapSize);
+				Gl.glPushAttrib(GL_VIEWPORT_BIT);
+				Gl.glViewport(0, 0, this.shadowMapSize, this.shadowMapSize);
 
-				GLEnum.glClearDepth(1.0);
-				GLEnum.glClearColor(0, 0, 0, 0);
+				Gl.glClearDepth(1.0);
+				Gl.glClearColor(0, 0, 0, 0);
 
 				// Set polygon offset parameters - needed for shadow mapping.
-				GLEnum.glPolygonOffset(2.0F, 2.0F);
-				GLEnum.glEnable(GLEnum.GL_POLYGON_OFFSET_FILL);
+				Gl.glPolygonOffset(2.0F, 2.0F);
+				Gl.glEnable(Gl.GL_POLYGON_OFFSET_FILL);
 
 				#region Calculate ShadowMap
 				double radius = sg.WorldBounds.SphereRadius;
@@ -192,8 +191,8 @@ namespace App.Rendering {
 
 				// Depth-only passes have no colour target. The point light branch turns drawing
 				// back on for its colour cube faces.
-				GLEnum.glDrawBuffer(GLEnum.GL_NONE);
-				GLEnum.glReadBuffer(GLEnum.GL_NONE);
+				Gl.glDrawBuffer(Gl.GL_NONE);
+				Gl.glReadBuffer(Gl.GL_NONE);
 
 				if (!node.HasDirection && node.HasPosition) { // LIGHT IS A POINT LIGHT SOURCE.
 					// Compute world position of node.
@@ -215,35 +214,35 @@ namespace App.Rendering {
 
 
 					// Render scene 6 times - once for each direction of light.
-					GLEnum.glMatrixMode(GL_PROJECTION);
-					GLEnum.glPushMatrix();
-					GLEnum.glLoadIdentity();
+					Gl.glMatrixMode(GL_PROJECTION);
+					Gl.glPushMatrix();
+					Gl.glLoadIdentity();
 					// A 90 degree field of view with aspect 1 makes the six faces tile the full
 					// sphere around the light.
 					Glu.gluPerspective(90, 1.0, zNear, zFar);
 
 
 					// Compute light's View Matrix.
-					GLEnum.glMatrixMode(GL_MODELVIEW);
-					GLEnum.glPushMatrix();
-					GLEnum.glLoadIdentity();
+					Gl.glMatrixMode(GL_MODELVIEW);
+					Gl.glPushMatrix();
+					Gl.glLoadIdentity();
 
-					GLEnum.glEnable(GL_TEXTURE_CUBE_MAP);
-					GLEnum.glDrawBuffer(GL_COLOR_ATTACHMENT0_EXT);
+					Gl.glEnable(GL_TEXTURE_CUBE_MAP);
+					Gl.glDrawBuffer(GL_COLOR_ATTACHMENT0_EXT);
 					for (int i = 0; i < 6; ++i) {
 						int texture = GL_TEXTURE_CUBE_MAP_POSITIVE_X + i;
 
 						// Bind next cube map side as target for render to texture.
-						GLEnum.glFramebufferTexture2DEXT(GL_FRAMEBUFFER_EXT, GL_COLOR_ATTACHMENT0_EXT, texture, depthmap, 0);
-						GLEnum.glFramebufferTexture2DEXT(GL_FRAMEBUFFER_EXT, GL_DEPTH_ATTACHMENT_EXT, GL_TEXTURE_2D, backgroundTextureId, 0);
+						Gl.glFramebufferTexture2DEXT(GL_FRAMEBUFFER_EXT, GL_COLOR_ATTACHMENT0_EXT, texture, depthmap, 0);
+						Gl.glFramebufferTexture2DEXT(GL_FRAMEBUFFER_EXT, GL_DEPTH_ATTACHMENT_EXT, GL_TEXTURE_2D, backgroundTextureId, 0);
 
 						// A near-white clear value marks texels where nothing was drawn as far
 						// away, so empty directions cast no shadow.
-						GLEnum.glClearColor(0.99F, 0.99F, 0.99F, 1.0F);
-						GLEnum.glClear(GL_COLOR_BUFFER_BIT | GL_DEPTH_BUFFER_BIT);
+						Gl.glClearColor(0.99F, 0.99F, 0.99F, 1.0F);
+						Gl.glClear(GL_COLOR_BUFFER_BIT | GL_DEPTH_BUFFER_BIT);
 
 						// Set view for this direction of light.
-						GLEnum.glLoadIdentity();
+						Gl.glLoadIdentity();
 
 						// The up vectors follow the usual cube map face orientation. Changing them
 						// rotates each face's contents relative to the lookup direction.
@@ -326,8 +325,8 @@ namespace App.Rendering {
 									if (!object.ReferenceEquals(mat.BaseTexture, currentTexture)) {
 										int tex = this.textureCache.TextureToGL(mat.BaseTexture);
 										if (tex >= 0) {
-											GLEnum.glActiveTextureARB(GL_TEXTURE0_ARB);
-											GLEnum.glBindTexture(GL_TEXTURE_2D, tex);
+											Gl.glActiveTextureARB(GL_TEXTURE0_ARB);
+											Gl.glBindTexture(GL_TEXTURE_2D, tex);
 
 											currentTexture = mat.BaseTexture;
 										}
@@ -339,7 +338,7 @@ namespace App.Rendering {
 								}
 
 								if (shader != currentShader) {
-									GLEnum.glUseProgram(shader);
+									Gl.glUseProgram(shader);
 									if (shader == this.handleBufferId) {
 										this.SetUniform(shader, "tex", 0);
 									}
@@ -353,31 +352,31 @@ namespace App.Rendering {
 							// Only the textured shader reads the texture matrix, so loading it is
 							// skipped for the plain shader.
 							if (currentShader == this.handleBufferId) {
-								GLEnum.glMatrixMode(GL_TEXTURE);
-								GLEnum.glLoadIdentity();
+								Gl.glMatrixMode(GL_TEXTURE);
+								Gl.glLoadIdentity();
 								matrixBuffer = dl.SceneNode.TextureTransform.Matrix.AsArray;
-								GLEnum.glLoadMatrixd(matrixBuffer);
-								GLEnum.glMatrixMode(GL_MODELVIEW);
+								Gl.glLoadMatrixd(matrixBuffer);
+								Gl.glMatrixMode(GL_MODELVIEW);
 							}
 
-							GLEnum.glPushMatrix();
+							Gl.glPushMatrix();
 							matrixBuffer = dl.SceneNode.WorldTransform.Matrix.AsArray;
-							GLEnum.glMultMatrixd(matrixBuffer);
+							Gl.glMultMatrixd(matrixBuffer);
 
 							DrawQuad(dl, true);
-							GLEnum.glPopMatrix();
+							Gl.glPopMatrix();
 						}
 					}
 
-					GLEnum.glDisable(GL_TEXTURE_CUBE_MAP);
-					GLEnum.glMatrixMode(GL_PROJECTION);
-					GLEnum.glPopMatrix();
-					GLEnum.glMatrixMode(GL_MODELVIEW);
-					GLEnum.glPopMatrix();
+					Gl.glDisable(GL_TEXTURE_CUBE_MAP);
+					Gl.glMatrixMode(GL_PROJECTION);
+					Gl.glPopMatrix();
+					Gl.glMatrixMode(GL_MODELVIEW);
+					Gl.glPopMatrix();
 				} else if (node.HasDirection && !node.HasPosition) { // LIGHT IS AN INFINITE DIRECTIONAL LIGHT SOURCE.
 					// Attach depth texture.
-					GLEnum.glFramebufferTexture2DEXT(GL_FRAMEBUFFER_EXT, GL_DEPTH_ATTACHMENT_EXT, GL_TEXTURE_2D, depthmap, 0);
-					GLEnum.glClear(GL_DEPTH_BUFFER_BIT);
+					Gl.glFramebufferTexture2DEXT(GL_FRAMEBUFFER_EXT, GL_DEPTH_ATTACHMENT_EXT, GL_TEXTURE_2D, depthmap, 0);
+					Gl.glClear(GL_DEPTH_BUFFER_BIT);
 
 					// Compute placement of ortho-projection camera
 					Vector3 dir = new Vector3(node.Direction);
@@ -404,9 +403,9 @@ namespace App.Rendering {
 					// Render scene from the view of this light, then save depth texture.
 					// Set view using gluLookAt(cameraPos, center, to z-axis).
 					// Set projection using glOrtho to fit all elements into light's camera.
-					GLEnum.glMatrixMode(GL_MODELVIEW);
-					GLEnum.glPushMatrix();
-					GLEnum.glLoadIdentity();
+					Gl.glMatrixMode(GL_MODELVIEW);
+					Gl.glPushMatrix();
+					Gl.glLoadIdentity();
 
 					Glu.gluLookAt(
 						cameraPos.x, cameraPos.y, cameraPos.z, 
@@ -414,7 +413,7 @@ namespace App.Rendering {
 						0.0, 0.0, 1.0);
 
 					double[] m = new double[16];
-					GLEnum.glGetDoublev(GLEnum.GL_MODELVIEW_MATRIX, m);
+					Gl.glGetDoublev(Gl.GL_MODELVIEW_MATRIX, m);
 					LightView = new Matrix4(m);
 
 					IBounds worldBounds = (IBounds) sg.WorldBounds.Clone();
@@ -422,9 +421,9 @@ namespace App.Rendering {
 					// the scene as the light sees it.
 					worldBounds.Transform(LightView);
 
-					GLEnum.glMatrixMode(GL_PROJECTION);
-					GLEnum.glPushMatrix();
-					GLEnum.glLoadIdentity();
+					Gl.glMatrixMode(GL_PROJECTION);
+					Gl.glPushMatrix();
+					Gl.glLoadIdentity();
 
 					// Dividing the full width by 1.95 gives a half-width about 2.5% larger than
 					// half the extent. For example, a width of 39 gives 20 instead of 19.5,
@@ -434,14 +433,14 @@ namespace App.Rendering {
 
 					// Bottom and top are swapped, which flips Y in the light's projection; any
 					// sampling of this map has to expect that.
-					GLEnum.glOrtho(-orthoWidth, orthoWidth, orthoHeight, -orthoHeight, zNear, zFar);
+					Gl.glOrtho(-orthoWidth, orthoWidth, orthoHeight, -orthoHeight, zNear, zFar);
 
 					double[] m2 = new double[16];
-					GLEnum.glGetDoublev(GL_PROJECTION_MATRIX, m2);
+					Gl.glGetDoublev(GL_PROJECTION_MATRIX, m2);
 					LightProjection = new Matrix4(m2);
 
 					// Render world to light's depth buffer.
-					GLEnum.glMatrixMode(GL_MODELVIEW);
+					Gl.glMatrixMode(GL_MODELVIEW);
 
 					int currentShader = -1;
 					IMaterial currentMaterial = null;
@@ -476,8 +475,8 @@ namespace App.Rendering {
 								if (!object.ReferenceEquals(mat.BaseTexture, currentTexture)) {
 									int tex = this.textureCache.TextureToGL(mat.BaseTexture);
 									if (tex >= 0) {
-										GLEnum.glActiveTextureARB(GL_TEXTURE0_ARB);
-										GLEnum.glBindTexture(GL_TEXTURE_2D, tex);
+										Gl.glActiveTextureARB(GL_TEXTURE0_ARB);
+										Gl.glBindTexture(GL_TEXTURE_2D, tex);
 
 										currentTexture = mat.BaseTexture;
 									}
@@ -489,7 +488,7 @@ namespace App.Rendering {
 							}
 
 							if (shader != currentShader) {
-								GLEnum.glUseProgram(shader);
+								Gl.glUseProgram(shader);
 								if (shader == this.gridTextureId) {
 									this.SetUniform(shader, "tex", 0);
 								}
@@ -498,31 +497,31 @@ namespace App.Rendering {
 						}
 
 						if (currentShader == this.gridTextureId) {
-							GLEnum.glMatrixMode(GL_TEXTURE);
-							GLEnum.glLoadIdentity();
+							Gl.glMatrixMode(GL_TEXTURE);
+							Gl.glLoadIdentity();
 							matrixBuffer = dl.SceneNode.TextureTransform.Matrix.AsArray;
-							GLEnum.glLoadMatrixd(matrixBuffer);
-							GLEnum.glMatrixMode(GL_MODELVIEW);
+							Gl.glLoadMatrixd(matrixBuffer);
+							Gl.glMatrixMode(GL_MODELVIEW);
 						}
 
-						GLEnum.glPushMatrix();
+						Gl.glPushMatrix();
 						matrixBuffer = dl.SceneNode.WorldTransform.Matrix.AsArray;
-						GLEnum.glMultMatrixd(matrixBuffer);
+						Gl.glMultMatrixd(matrixBuffer);
 
 						DrawQuad(dl, true);
-						GLEnum.glPopMatrix();
+						Gl.glPopMatrix();
 					}
 
-					GLEnum.glMatrixMode(GL_PROJECTION);
-					GLEnum.glPopMatrix();
-					GLEnum.glMatrixMode(GL_MODELVIEW);
-					GLEnum.glPopMatrix();
+					Gl.glMatrixMode(GL_PROJECTION);
+					Gl.glPopMatrix();
+					Gl.glMatrixMode(GL_MODELVIEW);
+					Gl.glPopMatrix();
 				} else if (node.HasDirection && node.HasPosition) { // LIGHT IS A SPOT LIGHT SOURCE.
 					// Bind render target of this ShadowMap.
-					GLEnum.glFramebufferTexture2DEXT(GL_FRAMEBUFFER_EXT, GL_DEPTH_ATTACHMENT_EXT, GL_TEXTURE_2D, depthmap, 0);
+					Gl.glFramebufferTexture2DEXT(GL_FRAMEBUFFER_EXT, GL_DEPTH_ATTACHMENT_EXT, GL_TEXTURE_2D, depthmap, 0);
 
 					// Generate lightView matrix.
-					GLEnum.glCullFace(GL_BACK); // Cull back faces.
+					Gl.glCullFace(GL_BACK); // Cull back faces.
 
 					// Apply light search direction.
 					Vector3 dir = new Vector3(node.Direction);
@@ -541,12 +540,12 @@ namespace App.Rendering {
 					double zFar = radius * 2.001;
 					double zNear = 0.001;
 
-					GLEnum.glClear(GL_DEPTH_BUFFER_BIT);
+					Gl.glClear(GL_DEPTH_BUFFER_BIT);
 
 					// Set view using gluLookAt(cameraPos, cameraDir, to z-axis).
-					GLEnum.glMatrixMode(GL_MODELVIEW);
-					GLEnum.glPushMatrix();
-					GLEnum.glLoadIdentity();
+					Gl.glMatrixMode(GL_MODELVIEW);
+					Gl.glPushMatrix();
+					Gl.glLoadIdentity();
 
 					Glu.gluLookAt(
 						pos.x, pos.y, pos.z, 
@@ -555,24 +554,24 @@ namespace App.Rendering {
 
 					// Generate lightView matrix multiplied by the modelView matrix
 					double[] m = new double[16];
-					GLEnum.glGetDoublev(GLEnum.GL_MODELVIEW_MATRIX, m);
+					Gl.glGetDoublev(Gl.GL_MODELVIEW_MATRIX, m);
 					LightView = new Matrix4(m);
 
 					// Set perspective matrix using gluPerspective(...).
-					GLEnum.glMatrixMode(GL_PROJECTION);
-					GLEnum.glPushMatrix();
-					GLEnum.glLoadIdentity();
+					Gl.glMatrixMode(GL_PROJECTION);
+					Gl.glPushMatrix();
+					Gl.glLoadIdentity();
 					// CutoffAngle is in radians and is passed as the full vertical field of view.
 					// For example, 0.785 radians gives about 45 degrees.
 					Glu.gluPerspective(Util.RadiansToDegrees(node.CutoffAngle), 1.0, zNear, zFar);
 
 					// Generate lightProjection matrix multiplied by the projection matrix.
 					double[] m2 = new double[16];
-					GLEnum.glGetDoublev(GLEnum.GL_PROJECTION_MATRIX, m2);
+					Gl.glGetDoublev(Gl.GL_PROJECTION_MATRIX, m2);
 					LightProjection = new Matrix4(m2);
 
 					// Render world to light's depth buffer.
-					GLEnum.glMatrixMode(GL_MODELVIEW);
+					Gl.glMatrixMode(GL_MODELVIEW);
 
 
 					int currentShader = -1;
@@ -608,8 +607,8 @@ namespace App.Rendering {
 								if (!object.ReferenceEquals(mat.BaseTexture, currentTexture)) {
 									int tex = this.textureCache.TextureToGL(mat.BaseTexture);
 									if (tex >= 0) {
-										GLEnum.glActiveTextureARB(GL_TEXTURE0_ARB);
-										GLEnum.glBindTexture(GL_TEXTURE_2D, tex);
+										Gl.glActiveTextureARB(GL_TEXTURE0_ARB);
+										Gl.glBindTexture(GL_TEXTURE_2D, tex);
 
 										currentTexture = mat.BaseTexture;
 									}
@@ -621,7 +620,7 @@ namespace App.Rendering {
 							}
 
 							if (shader != currentShader) {
-								GLEnum.glUseProgram(shader);
+								Gl.glUseProgram(shader);
 								if (shader == this.gridTextureId) {
 									this.SetUniform(shader, "tex", 0);
 								}
@@ -630,25 +629,25 @@ namespace App.Rendering {
 						}
 
 						if (currentShader == this.gridTextureId) {
-							GLEnum.glMatrixMode(GL_TEXTURE);
-							GLEnum.glLoadIdentity();
+							Gl.glMatrixMode(GL_TEXTURE);
+							Gl.glLoadIdentity();
 							matrixBuffer = dl.SceneNode.TextureTransform.Matrix.AsArray;
-							GLEnum.glLoadMatrixd(matrixBuffer);
-							GLEnum.glMatrixMode(GL_MODELVIEW);
+							Gl.glLoadMatrixd(matrixBuffer);
+							Gl.glMatrixMode(GL_MODELVIEW);
 						}
 
-						GLEnum.glPushMatrix();
+						Gl.glPushMatrix();
 						matrixBuffer = dl.SceneNode.WorldTransform.Matrix.AsArray;
-						GLEnum.glMultMatrixd(matrixBuffer);
+						Gl.glMultMatrixd(matrixBuffer);
 
 						DrawQuad(dl, true);
-						GLEnum.glPopMatrix();
+						Gl.glPopMatrix();
 					}
 
-					GLEnum.glMatrixMode(GL_PROJECTION);
-					GLEnum.glPopMatrix();
-					GLEnum.glMatrixMode(GL_MODELVIEW);
-					GLEnum.glPopMatrix();
+					Gl.glMatrixMode(GL_PROJECTION);
+					Gl.glPopMatrix();
+					Gl.glMatrixMode(GL_MODELVIEW);
+					Gl.glPopMatrix();
 				}
 				#endregion Calculate ShadowMapping
 
@@ -658,16 +657,16 @@ namespace App.Rendering {
 			} catch {
 				return -1;
 			} finally { // Restore state.
-				GLEnum.glDisable(GLEnum.GL_POLYGON_OFFSET_FILL);
-				GLEnum.glPopAttrib();
-				GLEnum.glDepthMask(GL_FALSE);
+				Gl.glDisable(Gl.GL_POLYGON_OFFSET_FILL);
+				Gl.glPopAttrib();
+				Gl.glDepthMask(GL_FALSE);
 				// Leaves depth testing at GL_EQUAL with depth writes off, so passes drawn after
 				// this only touch fragments whose depth matches what is already in the depth
 				// buffer.
-				GLEnum.glDepthFunc(GL_EQUAL);
-				GLEnum.glEnable(GL_BLEND);
-				GLEnum.glCullFace(GL_BACK); // Cull back faces.
-				GLEnum.glBindFramebufferEXT(GL_FRAMEBUFFER_EXT, previousFramebuffer);
+				Gl.glDepthFunc(GL_EQUAL);
+				Gl.glEnable(GL_BLEND);
+				Gl.glCullFace(GL_BACK); // Cull back faces.
+				Gl.glBindFramebufferEXT(GL_FRAMEBUFFER_EXT, previousFramebuffer);
 
 				// If caching is used for this shadowmap, save parameters.
 				if (node.HasDirection) {
@@ -705,11 +704,11 @@ namespace App.Rendering {
 			}
 
 			// Center the text around the current position.
-			GLEnum.glTranslated(-width / 2.0, -height / 2.0, 0.0);
-			GLEnum.glPushAttrib(GL_LIST_BIT | GL_POLYGON_BIT);
-			GLEnum.glListBase(fontListBase);
-			GLEnum.glCallLists(text.Length, GL_UNSIGNED_BYTE, chars);
-			GLEnum.glPopAttrib();
+			Gl.glTranslated(-width / 2.0, -height / 2.0, 0.0);
+			Gl.glPushAttrib(GL_LIST_BIT | GL_POLYGON_BIT);
+			Gl.glListBase(fontListBase);
+			Gl.glCallLists(text.Length, GL_UNSIGNED_BYTE, chars);
+			Gl.glPopAttrib();
 		}
 
 		private void DrawMeasures(ISceneGraph sg, ref bool isShaderInUse)
@@ -727,25 +726,25 @@ namespace App.Rendering {
 			if (!isShaderInUse)
 			{
 				shader = this.EnsureProgram(ref this.fixedColorProgram, fixedColorVertexSource, fixedColorFragmentSource, ref this.fixedColorVertexShader, ref this.arrowListId);
-				GLEnum.glUseProgram(shader);
+				Gl.glUseProgram(shader);
 				isShaderInUse = true;
 			}
 
 			// store matrices
-			GLEnum.glMatrixMode(GL_MODELVIEW);
+			Gl.glMatrixMode(GL_MODELVIEW);
 			// Both matrices are reset to identity because the vertices below are already in clip
 			// coordinates, built from the view and projection matrices.
-			GLEnum.glPushMatrix();
-			GLEnum.glLoadIdentity();
+			Gl.glPushMatrix();
+			Gl.glLoadIdentity();
 
-			GLEnum.glMatrixMode(GL_PROJECTION);
-			GLEnum.glPushMatrix();
-			GLEnum.glLoadIdentity();
+			Gl.glMatrixMode(GL_PROJECTION);
+			Gl.glPushMatrix();
+			Gl.glLoadIdentity();
 
 			if (this.SnapPointTransparency > 0.05)
 			{
-				GLEnum.glEnable(GL_BLEND);
-				GLEnum.glBlendFunc(GL_SRC_ALPHA, GL_ONE_MINUS_SRC_ALPHA);
+				Gl.glEnable(GL_BLEND);
+				Gl.glBlendFunc(GL_SRC_ALPHA, GL_ONE_MINUS_SRC_ALPHA);
 			}
 
 			// get matrices
@@ -801,8 +800,8 @@ namespace App.Rendering {
 						double facetWidth0 = w0 * ((double)this.Height / (double)this.Width) * areaSizeInNPCFactor;
 						double facetHeight0 = w0 * areaSizeInNPCFactor;
 
-						GLEnum.glBegin(GLEnum.GL_TRIANGLE_FAN);
-						GLEnum.glVertex4d(transPosition0.x, transPosition0.y, transPosition0.z, w0);
+						Gl.glBegin(Gl.GL_TRIANGLE_FAN);
+						Gl.glVertex4d(transPosition0.x, transPosition0.y, transPosition0.z, w0);
 						// Using <= repeats the first rim vertex at the end, which closes the fan.
 						for (int fi = 0; fi <= facetCount2; fi++)
 						{
@@ -811,9 +810,9 @@ namespace App.Rendering {
 							double f_cos = Math.Cos(fp);
 							double f_sin = Math.Sin(fp);
 
-							GLEnum.glVertex4d(transPosition0.x + facetWidth0 * f_cos, transPosition0.y + facetHeight0 * f_sin, transPosition0.z, w0);
+							Gl.glVertex4d(transPosition0.x + facetWidth0 * f_cos, transPosition0.y + facetHeight0 * f_sin, transPosition0.z, w0);
 						}
-						GLEnum.glEnd();
+						Gl.glEnd();
 						#endregion
 					}
 
@@ -830,8 +829,8 @@ namespace App.Rendering {
 						double facetWidth1 = w1 * ((double)this.Height / (double)this.Width) * areaSizeInNPCFactor;
 						double facetHeight1 = w1 * areaSizeInNPCFactor;
 
-						GLEnum.glBegin(GLEnum.GL_TRIANGLE_FAN);
-						GLEnum.glVertex4d(transPosition1.x, transPosition1.y, transPosition1.z, w1);
+						Gl.glBegin(Gl.GL_TRIANGLE_FAN);
+						Gl.glVertex4d(transPosition1.x, transPosition1.y, transPosition1.z, w1);
 
 						for (int fi = 0; fi <= facetCount2; fi++)
 						{
@@ -840,21 +839,21 @@ namespace App.Rendering {
 							double f_cos = Math.Cos(fp);
 							double f_sin = Math.Sin(fp);
 
-							GLEnum.glVertex4d(transPosition1.x + facetWidth1 * f_cos, transPosition1.y + facetHeight1 * f_sin, transPosition1.z, w1);
+							Gl.glVertex4d(transPosition1.x + facetWidth1 * f_cos, transPosition1.y + facetHeight1 * f_sin, transPosition1.z, w1);
 						}
-						GLEnum.glEnd();
+						Gl.glEnd();
 						#endregion
 					}
 
 					#region line
 					if (transPosition0 != null && transPosition1 != null && ! transPosition0.NearEqual(transPosition1))
 					{
-						GLEnum.glBegin(GLEnum.GL_LINES);
+						Gl.glBegin(Gl.GL_LINES);
 						// The line is pulled 0.025 toward the viewer in normalized depth, then
 						// multiplied by w again, so it draws over the markers it joins.
-						GLEnum.glVertex4d(transPosition0.x, transPosition0.y, (transPosition0.z / w0 - 0.025) * w0, w0);
-						GLEnum.glVertex4d(transPosition1.x, transPosition1.y, (transPosition1.z / w1 - 0.025) * w1, w1);
-						GLEnum.glEnd();
+						Gl.glVertex4d(transPosition0.x, transPosition0.y, (transPosition0.z / w0 - 0.025) * w0, w0);
+						Gl.glVertex4d(transPosition1.x, transPosition1.y, (transPosition1.z / w1 - 0.025) * w1, w1);
+						Gl.glEnd();
 					}
 					#endregion
 
@@ -865,8 +864,8 @@ namespace App.Rendering {
 					double distance = m.Position1.Transformed(m.Node1.WorldTransform.Matrix).GetDistanceTo(m.Position2.Transformed(m.Node2.WorldTransform.Matrix)) * m.Factor; 
 					string s = distance.ToString("F") + " " + m.Label;
 
-					GLEnum.glMatrixMode(GL_MODELVIEW);
-					GLEnum.glPushMatrix();
+					Gl.glMatrixMode(GL_MODELVIEW);
+					Gl.glPushMatrix();
 					Vector3 pos = (position0 + position1) / 2.0;
 					pos.Transform(mWC_VRC);
 					double w = this.TransformPoint(pos, mVRC_NPC);
@@ -878,23 +877,23 @@ namespace App.Rendering {
 					double scale = 1.0 / this.Height * 24;
 
 					// Draw text.
-					GLEnum.glTranslated(pos.x, pos.y, pos.z - 0.05);
-					GLEnum.glScaled(scale, scale, 1.0);
+					Gl.glTranslated(pos.x, pos.y, pos.z - 0.05);
+					Gl.glScaled(scale, scale, 1.0);
 					this.DrawLabelText(s);
 
-					GLEnum.glPopMatrix();
+					Gl.glPopMatrix();
 					#endregion
 				}
 			}
 
 			if (this.SnapPointTransparency > 0.05)
-				GLEnum.glDisable(GL_BLEND);
+				Gl.glDisable(GL_BLEND);
 
-			GLEnum.glMatrixMode(GL_PROJECTION);
-			GLEnum.glPopMatrix();
+			Gl.glMatrixMode(GL_PROJECTION);
+			Gl.glPopMatrix();
 
-			GLEnum.glMatrixMode(GL_MODELVIEW);
-			GLEnum.glPopMatrix();
+			Gl.glMatrixMode(GL_MODELVIEW);
+			Gl.glPopMatrix();
 		}
 
 		private void DrawLines(ISceneGraph sg, ref bool isShaderInUse)
@@ -903,7 +902,7 @@ namespace App.Rendering {
 			int shader = this.fixedColorProgram;
 			if (!isShaderInUse) {
 				shader = this.EnsureProgram(ref this.fixedColorProgram, fixedColorVertexSource, fixedColorFragmentSource, ref this.fixedColorVertexShader, ref this.arrowListId);
-				GLEnum.glUseProgram(shader);
+				Gl.glUseProgram(shader);
 				isShaderInUse = true;
 			}
 
@@ -913,24 +912,24 @@ namespace App.Rendering {
 			System.Drawing.Color previousselectedcolor = Color.Empty;
 
 			// Loop through all the lines in the scene.
-			GLEnum.glBegin(Tao.OpenGl.Gl.GL_LINES);
+			Gl.glBegin(Tao.OpenGl.Gl.GL_LINES);
 			foreach (Torvolio.CyVisu.Public.ColoredLine3 cl in sg.Lines3D) {
 				// Displaylist options.
 				if (placedOntop != cl.StayOnTop || (Math.Abs(cl.Width - linewidth) > 0.00001F)) {
-					GLEnum.glEnd();
+					Gl.glEnd();
 
 					placedOntop = cl.StayOnTop;
 					linewidth = cl.Width;
 
 					if (placedOntop) {
-						GLEnum.glDisable(Tao.OpenGl.Gl.GL_DEPTH_TEST);
+						Gl.glDisable(Tao.OpenGl.Gl.GL_DEPTH_TEST);
 					} else {
-						GLEnum.glEnable(Tao.OpenGl.Gl.GL_DEPTH_TEST);
+						Gl.glEnable(Tao.OpenGl.Gl.GL_DEPTH_TEST);
 					}
 
-					GLEnum.glLineWidth(cl.Width);
+					Gl.glLineWidth(cl.Width);
 
-					GLEnum.glBegin(Tao.OpenGl.Gl.GL_LINES);
+					Gl.glBegin(Tao.OpenGl.Gl.GL_LINES);
 				}
 
 				System.Drawing.Color lc;
@@ -943,10 +942,10 @@ namespace App.Rendering {
 				// The uniform is likewise only changed outside a glBegin/glEnd pair. The initial
 				// empty colour matches no line colour, so the first line always sets it.
 				if (lc != previousselectedcolor) {
-					GLEnum.glEnd();
+					Gl.glEnd();
 					this.SetUniform(shader, "fixedColor", new Color4(lc));
 					previousselectedcolor = lc;
-					GLEnum.glBegin(Tao.OpenGl.Gl.GL_LINES);
+					Gl.glBegin(Tao.OpenGl.Gl.GL_LINES);
 				}
 
 				Torvolio.CyMath.Vector3 lp1 = cl.Line.p1.Transformed(cl.ParentNode.WorldTransform.Matrix);
@@ -960,17 +959,17 @@ namespace App.Rendering {
 					Torvolio.CyMath.Vector3 lineMax = lp1 + dir;
 					Torvolio.CyMath.Vector3 lineMin = lp1 - dir;
 
-					GLEnum.glVertex3d(lineMax.x, lineMax.y, lineMax.z); // Line start.
-					GLEnum.glVertex3d(lineMin.x, lineMin.y, lineMin.z); // Line end.
+					Gl.glVertex3d(lineMax.x, lineMax.y, lineMax.z); // Line start.
+					Gl.glVertex3d(lineMin.x, lineMin.y, lineMin.z); // Line end.
 				} else {
-					GLEnum.glVertex3d(lp1.x, lp1.y, lp1.z);
-					GLEnum.glVertex3d(lp2.x, lp2.y, lp2.z);
+					Gl.glVertex3d(lp1.x, lp1.y, lp1.z);
+					Gl.glVertex3d(lp2.x, lp2.y, lp2.z);
 				}
 			}
-			GLEnum.glEnd();
+			Gl.glEnd();
 			// Re-enable things.
 			if (placedOntop) {
-				GLEnum.glEnable(Tao.OpenGl.Gl.GL_DEPTH_TEST);
+				Gl.glEnable(Tao.OpenGl.Gl.GL_DEPTH_TEST);
 			}
 			#endregion
 		}
