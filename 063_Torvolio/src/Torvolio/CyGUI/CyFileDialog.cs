@@ -470,7 +470,7 @@ namespace Torvolio.CyGUI
 			this.UpdateTexts();
 			// This simulates a click on the first column, so the first sort is by title,
 			// ascending, with its arrow showing.
-			CataloglistView_ColumnClick(this, new ColumnClickEventArgs((int)0));
+			CataloglistView_ColumnClick(this, new ColumnClickEventArgs(0));
 			
 			//
 			// Set the dialog arguments like DialogResult.Cancel
