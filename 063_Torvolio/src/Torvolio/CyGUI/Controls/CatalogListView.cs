@@ -355,12 +355,10 @@ namespace Torvolio.CyGUI.Controls
 
 			try
 			{
-				// LVM_GETEXTENDEDLISTVIEWSTYLE
-				var Style = User32Api.SendMessage(Handle, 0x1037, 0, 0);
+				var Style = User32Api.SendMessage(Handle, User32Api.LVM_GETEXTENDEDLISTVIEWSTYLE, 0, 0);
 				// LVS_EX_DOUBLEBUFFER
 				Style |= 0x10000;
-				// LVM_SETEXTENDEDLISTVIEWSTYLE
-				User32Api.SendMessage(Handle, 0x1036, 0, Style);
+				User32Api.SendMessage(Handle, User32Api.LVM_SETEXTENDEDLISTVIEWSTYLE, 0, Style);
 			}
 			catch
 			{
