@@ -1068,7 +1068,7 @@ namespace App.Rendering
 		/// <param name="kind">Shader type: <code>GL_FRAGMENT_SHADER</code> or <code>GL_VERTEX_SHADER</code>.</param>
 		/// <param name="source">Source code of the shader.</param>
 		/// <returns>The shader ID, or -1.</returns>
-		private int CompileShader2(int kind, string source)
+		private int CompileShader(int kind, string source)
 		{
 			string[] src = new string[1] { source };
 

@@ -530,7 +530,7 @@ namespace App.Rendering
 
                         // A negative texture means the shadow map could not be made; this light is
                         // then drawn without shadows.
-                        if ((shadowTexture = RenderShadowMap2(lightNode, scene, ref packingMatrix, ref lightProjectionMatrix, ref shadowMapMaxDistance)) >= 0)
+                        if ((shadowTexture = RenderShadowMap(lightNode, scene, ref packingMatrix, ref lightProjectionMatrix, ref shadowMapMaxDistance)) >= 0)
                         {
                             Gl.glActiveTextureARB(Gl.GL_TEXTURE2_ARB);
                             Gl.glMatrixMode(Gl.GL_TEXTURE);

@@ -7,7 +7,7 @@ namespace App.Rendering {
         /// Returns -1 when the link status query reports failure, after logging the program's log.
         /// The failed program is deleted; the shaders themselves are not deleted here.
         /// </summary>
-        private int LinkProgram2(int vertexShader, int fragmentShader) {
+        private int LinkProgram(int vertexShader, int fragmentShader) {
             int program = Tao.OpenGl.Gl.glCreateProgram();
             Tao.OpenGl.Gl.glAttachShader(program, vertexShader);
             Tao.OpenGl.Gl.glAttachShader(program, fragmentShader);
@@ -31,19 +31,19 @@ namespace App.Rendering {
         /// </summary>
         private int CompileProgram(string vertexSource, string fragmentSource, ref int vertexShader, ref int fragmentShader) {
             if (vertexShader < 0) {
-                vertexShader = this.CompileShader2(Tao.OpenGl.Gl.GL_VERTEX_SHADER, vertexSource);
+                vertexShader = this.CompileShader(Tao.OpenGl.Gl.GL_VERTEX_SHADER, vertexSource);
                 if (vertexShader < 0) {
                     return -1;
                 }
             }
             if (fragmentShader < 0) {
-                fragmentShader = this.CompileShader2(Tao.OpenGl.Gl.GL_FRAGMENT_SHADER, fragmentSource);
+                fragmentShader = this.CompileShader(Tao.OpenGl.Gl.GL_FRAGMENT_SHADER, fragmentSource);
                 if (fragmentShader < 0) {
                     return -1;
                 }
             }
             int result;
-            if ((result = this.LinkProgram2(vertexShader, fragmentShader)) < 0) {
+            if ((result = this.LinkProgram(vertexShader, fragmentShader)) < 0) {
                 return -1;
             }
             return result;

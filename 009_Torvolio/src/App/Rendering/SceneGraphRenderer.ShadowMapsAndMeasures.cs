@@ -11,7 +11,7 @@ namespace App.Rendering {
 	using static Tao.OpenGl.Gl;
 
 	internal partial class SceneGraphRenderer : SceneRenderer {
-		private int RenderShadowMap2(ILightNode node, ISceneGraph sg, ref Matrix4 LightProjection, ref Matrix4 LightView, ref float LightZfar)
+		private int RenderShadowMap(ILightNode node, ISceneGraph sg, ref Matrix4 LightProjection, ref Matrix4 LightView, ref float LightZfar)
 		{
 			int depthmap = -1;
 
