@@ -92,31 +92,31 @@ public class SketchMeasureAngle : SketchMeasureLength
 	{
 		Pen pen = new Pen(lineProps.LineColor);
 		lineProps.SetPenStyle(pen);
-		Point point = trans.ViewManCtoDC(position);
-		point.X += Util.RoundToInt(offset.x);
-		point.Y += Util.RoundToInt(offset.y);
-		Point point2 = new Point(point.X + lineLength, point.Y);
-		Vector2 vector = new Vector2(point2.X, point2.Y);
+		Point anchor = trans.ViewManCtoDC(position);
+		anchor.X += Util.RoundToInt(offset.x);
+		anchor.Y += Util.RoundToInt(offset.y);
+		Point firstLegEnd = new Point(anchor.X + lineLength, anchor.Y);
+		Vector2 secondLegTip = new Vector2(firstLegEnd.X, firstLegEnd.Y);
 		// Turns the second leg by the angle around the anchor. The sign depends on direction, so
 		// the leg opens to one side or the other.
-		vector.Rotate(new Vector2(point.X, point.Y), Util.DegreesToRadians((direction == MoveDirection.Left) ? angle : (0.0 - angle)));
-		line = new Line2(position, vector);
-		Point point3 = new Point(Util.RoundToInt(vector.x), Util.RoundToInt(vector.y));
-		Matrix transform = g.Transform;
-		Matrix matrix = new Matrix();
-		matrix.Translate(-point.X, -point.Y, MatrixOrder.Append);
-		matrix.Rotate((float)rotation, MatrixOrder.Append);
-		matrix.Translate(point.X, point.Y, MatrixOrder.Append);
+		secondLegTip.Rotate(new Vector2(anchor.X, anchor.Y), Util.DegreesToRadians((direction == MoveDirection.Left) ? angle : (0.0 - angle)));
+		line = new Line2(position, secondLegTip);
+		Point secondLegEnd = new Point(Util.RoundToInt(secondLegTip.x), Util.RoundToInt(secondLegTip.y));
+		Matrix previousTransform = g.Transform;
+		Matrix pivotRotation = new Matrix();
+		pivotRotation.Translate(-anchor.X, -anchor.Y, MatrixOrder.Append);
+		pivotRotation.Rotate((float)rotation, MatrixOrder.Append);
+		pivotRotation.Translate(anchor.X, anchor.Y, MatrixOrder.Append);
 		// Rotates the drawing about the anchor point by first translating to the origin. This
 		// replaces any existing transform until it is restored below.
-		g.Transform = matrix;
-		g.DrawLine(pen, point, point2);
-		g.DrawLine(pen, point, point3);
+		g.Transform = pivotRotation;
+		g.DrawLine(pen, anchor, firstLegEnd);
+		g.DrawLine(pen, anchor, secondLegEnd);
 		// The arc radius is 80% of the leg length. For example, a leg of 20 gives a radius of 16
 		// and a 32x32 bounding box.
 		int arcRadius = Util.RoundToInt((double)lineLength * 0.8);
-		int arcLeft = point.X - arcRadius;
-		int arcTop = point.Y - arcRadius;
+		int arcLeft = anchor.X - arcRadius;
+		int arcTop = anchor.Y - arcRadius;
 		int angleSign = 1;
 		if (angle < 0.0)
 		{
@@ -130,9 +130,9 @@ public class SketchMeasureAngle : SketchMeasureLength
 		{
 			g.DrawArc(pen, arcLeft, arcTop, arcRadius * 2, arcRadius * 2, 0 - (int)angle - 10 * angleSign, (int)angle + 15 * angleSign);
 		}
-		g.Transform = transform;
-		transform.Dispose();
-		matrix.Dispose();
+		g.Transform = previousTransform;
+		previousTransform.Dispose();
+		pivotRotation.Dispose();
 		// The label shows the absolute value in degrees, but in radians it keeps the sign.
 		double labelValue = Util.Abs(Util.Round(angle, angleUnit.PresentationDescription.DecimalPlaces));
 		string text;
@@ -145,61 +145,61 @@ public class SketchMeasureAngle : SketchMeasureLength
 		{
 			text = labelValue + "°";
 		}
-		SizeF sizeF = g.MeasureString(text, font);
-		Line2 line2 = new Line2(new Vector2(point.X, point.Y), new Vector2(point2.X, point2.Y));
-		line2.Rotate(new Vector2(point.X, point.Y), Util.DegreesToRadians(rotation));
-		Line2 line3 = new Line2(new Vector2(point.X, point.Y), new Vector2(point3.X, point3.Y));
-		line3.Rotate(new Vector2(point.X, point.Y), Util.DegreesToRadians(rotation));
-		Vector2 vector2 = new Vector2();
+		SizeF labelSize = g.MeasureString(text, font);
+		Line2 line2 = new Line2(new Vector2(anchor.X, anchor.Y), new Vector2(firstLegEnd.X, firstLegEnd.Y));
+		line2.Rotate(new Vector2(anchor.X, anchor.Y), Util.DegreesToRadians(rotation));
+		Line2 line3 = new Line2(new Vector2(anchor.X, anchor.Y), new Vector2(secondLegEnd.X, secondLegEnd.Y));
+		line3.Rotate(new Vector2(anchor.X, anchor.Y), Util.DegreesToRadians(rotation));
+		Vector2 labelPosition = new Vector2();
 		if (line2.p1.x > line2.p2.x)
 		{
 			// When the rotated base leg points left, the label goes to the left of the leg's end,
 			// clamped so x never goes below 0.
-			vector2.x = line2.p2.x - (double)Util.RoundToInt(sizeF.Width) - 5.0 - (double)distance;
-			if (vector2.x < 0.0)
+			labelPosition.x = line2.p2.x - (double)Util.RoundToInt(labelSize.Width) - 5.0 - (double)distance;
+			if (labelPosition.x < 0.0)
 			{
-				vector2.x = 0.0;
+				labelPosition.x = 0.0;
 			}
 		}
 		else
 		{
 			if (direction == MoveDirection.Left)
 			{
-				vector2.x = point.X - lineLength - (double)sizeF.Width;
+				labelPosition.x = anchor.X - lineLength - (double)labelSize.Width;
 				if (line3.p2.x < line3.p1.x)
 				{
-					vector2.x -= distance;
+					labelPosition.x -= distance;
 				}
 			}
 			else
 			{
-				vector2.x = point.X + lineLength;
+				labelPosition.x = anchor.X + lineLength;
 			}
 			if (line3.p2.x > line3.p1.x)
 			{
-				vector2.x += distance;
+				labelPosition.x += distance;
 			}
 		}
-		line2 = new Line2(new Vector2(point2.X, point2.Y), new Vector2(point3.X, point3.Y));
-		line2.Rotate(new Vector2(point.X, point.Y), Util.DegreesToRadians(rotation));
+		line2 = new Line2(new Vector2(firstLegEnd.X, firstLegEnd.Y), new Vector2(secondLegEnd.X, secondLegEnd.Y));
+		line2.Rotate(new Vector2(anchor.X, anchor.Y), Util.DegreesToRadians(rotation));
 		// Shortens the chord between the two leg ends to half its length. Its end point is then
 		// the chord's midpoint, which sets the label's vertical centre.
 		line2.Extend(0.0, (0.0 - line2.Length) / 2.0);
 		int chordMidY = Util.RoundToInt(line2.p2.y);
-		vector2.y = chordMidY - Util.RoundToInt((double)sizeF.Height / 2.0);
+		labelPosition.y = chordMidY - Util.RoundToInt((double)labelSize.Height / 2.0);
 		if (selected)
 		{
-			g.DrawString(text, font, Brushes.Red, (float)(int)vector2.x, (float)(int)vector2.y);
+			g.DrawString(text, font, Brushes.Red, (float)(int)labelPosition.x, (float)(int)labelPosition.y);
 		}
 		else
 		{
-			g.DrawString(text, font, brush, (float)(int)vector2.x, (float)(int)vector2.y);
+			g.DrawString(text, font, brush, (float)(int)labelPosition.x, (float)(int)labelPosition.y);
 		}
 		selectPoly.Points.Clear();
 		// The hit area is the label rectangle, widened by 5 pixels.
-		selectPoly.Points.Add(new Vector2(vector2.x, vector2.y));
-		selectPoly.Points.Add(new Vector2(vector2.x + (double)sizeF.Width + 5.0, vector2.y));
-		selectPoly.Points.Add(new Vector2(selectPoly.Points[1].x, vector2.y + (double)sizeF.Height));
+		selectPoly.Points.Add(new Vector2(labelPosition.x, labelPosition.y));
+		selectPoly.Points.Add(new Vector2(labelPosition.x + (double)labelSize.Width + 5.0, labelPosition.y));
+		selectPoly.Points.Add(new Vector2(selectPoly.Points[1].x, labelPosition.y + (double)labelSize.Height));
 		selectPoly.Points.Add(new Vector2(selectPoly.Points[0].x, selectPoly.Points[2].y));
 		pen.Dispose();
 	}

@@ -57,35 +57,35 @@ public class SketchMeasureHeight : SketchMeasureLength
 		// which mirrors the marker to the left.
 		int markerOffset = 10 * (int)direction;
 		// The marker is placed at the end point with the greater model y.
-		Vector2 vector = ((line.p1.y > line.p2.y) ? line.p1 : line.p2);
-		Point point = trans.ViewManCtoDC(vector);
-		Point point2 = new Point(point.X + 2 * markerOffset, point.Y);
-		g.DrawLine(pen, point, point2);
+		Vector2 topEnd = ((line.p1.y > line.p2.y) ? line.p1 : line.p2);
+		Point markerPoint = trans.ViewManCtoDC(topEnd);
+		Point tickEnd = new Point(markerPoint.X + 2 * markerOffset, markerPoint.Y);
+		g.DrawLine(pen, markerPoint, tickEnd);
 		Point[] triangle = new Point[3];
-		triangle[0] = new Point(point.X + markerOffset, point.Y);
-		triangle[1] = new Point(triangle[0].X - markerOffset / 2, point.Y - 10);
-		triangle[2] = new Point(triangle[0].X + markerOffset / 2, point.Y - 10);
+		triangle[0] = new Point(markerPoint.X + markerOffset, markerPoint.Y);
+		triangle[1] = new Point(triangle[0].X - markerOffset / 2, markerPoint.Y - 10);
+		triangle[2] = new Point(triangle[0].X + markerOffset / 2, markerPoint.Y - 10);
 		g.FillPolygon(Brushes.Red, triangle);
 		g.DrawPolygon(pen, triangle);
 		g.DrawLine(pen, triangle[2], new Point(triangle[2].X + markerOffset, triangle[2].Y));
-		SizeF sizeF = g.MeasureString(base.text, font);
-		Point point3 = new Point(0, triangle[1].Y - Util.RoundToInt(sizeF.Height));
+		SizeF textSize = g.MeasureString(base.text, font);
+		Point textPosition = new Point(0, triangle[1].Y - Util.RoundToInt(textSize.Height));
 		// For leftward markers the text is right-aligned to the triangle, so it ends at the left
 		// corner.
 		if (markerOffset < 0)
 		{
-			point3.X = triangle[1].X - Util.RoundToInt(sizeF.Width);
+			textPosition.X = triangle[1].X - Util.RoundToInt(textSize.Width);
 		}
 		else
 		{
-			point3.X = triangle[1].X;
+			textPosition.X = triangle[1].X;
 		}
-		g.DrawString(base.text, font, Brushes.Blue, (PointF)point3);
+		g.DrawString(base.text, font, Brushes.Blue, (PointF)textPosition);
 		selectPoly.Points.Clear();
-		selectPoly.Points.Add(new Vector2(point.X, point.Y));
-		selectPoly.Points.Add(new Vector2(point2.X, point2.Y));
-		selectPoly.Points.Add(new Vector2(point2.X, triangle[2].Y));
-		selectPoly.Points.Add(new Vector2(point.X, triangle[2].Y));
+		selectPoly.Points.Add(new Vector2(markerPoint.X, markerPoint.Y));
+		selectPoly.Points.Add(new Vector2(tickEnd.X, tickEnd.Y));
+		selectPoly.Points.Add(new Vector2(tickEnd.X, triangle[2].Y));
+		selectPoly.Points.Add(new Vector2(markerPoint.X, triangle[2].Y));
 		pen.Dispose();
 	}
 
