@@ -5,13 +5,13 @@
 ''' </summary>
 Public Class Form_Waermebruecke_Bereich_Auswahl
 
-    Private Sub Form_Waermebrueckenbereich_Auswahl__Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub Form_Waermebruecke_Bereich_Auswahl_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
     End Sub
 
     ''' <summary>
     ''' All area handlers below follow this pattern. Keep the steps in the same order in each one.
     ''' </summary>
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Keller.Click
+    Private Sub Button_Keller_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Keller.Click
         ' The area is chosen by this code, not by the title. Several catalogue handlers reuse a
         ' general title, such as "Keller" for both 0 and 101.
         Dim FormWarm As New Form_Waermebruecke_bauen(0)
@@ -25,7 +25,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Me.Close()
     End Sub
 
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Bodenplatte.Click
+    Private Sub Button_Bodenplatte_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Bodenplatte.Click
         Dim FormWarm As New Form_Waermebruecke_bauen(1)
         FormWarm.Text = "Bodenplatte auf Erdreich"
         FormWarm.ShowDialog()
@@ -33,7 +33,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Me.Close()
     End Sub
 
-    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Kellerdecke.Click
+    Private Sub Button_Kellerdecke_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Kellerdecke.Click
         Dim FormWarm As New Form_Waermebruecke_bauen(2)
         FormWarm.Text = "Kellerdecke"
         FormWarm.ShowDialog()
@@ -41,7 +41,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Me.Close()
     End Sub
 
-    Private Sub Button7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Terrassenfenster.Click
+    Private Sub Button_Terrassenfenster_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Terrassenfenster.Click
         Dim FormWarm As New Form_Waermebruecke_bauen(3)
         FormWarm.Text = "Terrasse"
         FormWarm.ShowDialog()
@@ -49,7 +49,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Me.Close()
     End Sub
 
-    Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Bruestung.Click
+    Private Sub Button_Bruestung_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Bruestung.Click
         Dim FormWarm As New Form_Waermebruecke_bauen(4)
         FormWarm.Text = "Fensterbrüstung"
         FormWarm.ShowDialog()
@@ -58,7 +58,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
     End Sub
 
 
-    Private Sub Button5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Laibung.Click
+    Private Sub Button_Laibung_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Laibung.Click
         Dim FormWarm As New Form_Waermebruecke_bauen(5)
         FormWarm.Text = "Fensterlaibung"
         FormWarm.ShowDialog()
@@ -66,7 +66,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Me.Close()
     End Sub
 
-    Private Sub Button10_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Sturz.Click
+    Private Sub Button_Sturz_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Sturz.Click
         Dim FormWarm As New Form_Waermebruecke_bauen(6)
         FormWarm.Text = "Fenstersturz"
         FormWarm.ShowDialog()
@@ -74,7 +74,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Me.Close()
     End Sub
 
-    Private Sub Button9_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Rollladenkasten.Click
+    Private Sub Button_Rollladenkasten_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Rollladenkasten.Click
         Dim FormWarm As New Form_Waermebruecke_bauen(7)
         FormWarm.Text = "Rollladenkasten"
         FormWarm.ShowDialog()
@@ -83,7 +83,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
     End Sub
 
 
-    Private Sub Button8_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Decke.Click
+    Private Sub Button_Decke_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Decke.Click
         Dim FormWarm As New Form_Waermebruecke_bauen(8)
         FormWarm.Text = "Geschossdecke"
         FormWarm.ShowDialog()
@@ -91,7 +91,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Me.Close()
     End Sub
 
-    Private Sub Button6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Balkon.Click
+    Private Sub Button_Balkon_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Balkon.Click
         Dim FormWarm As New Form_Waermebruecke_bauen(9)
         FormWarm.Text = "Balkonplatte"
         FormWarm.ShowDialog()
@@ -99,7 +99,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Me.Close()
     End Sub
 
-    Private Sub Button14_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Pfettendach.Click
+    Private Sub Button_Pfettendach_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Pfettendach.Click
         Dim FormWarm As New Form_Waermebruecke_bauen(10)
         FormWarm.Text = "Pfettendach"
         FormWarm.ShowDialog()
@@ -107,7 +107,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Me.Close()
     End Sub
 
-    Private Sub Button15_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Satteldach.Click
+    Private Sub Button_Satteldach_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Satteldach.Click
         Dim FormWarm As New Form_Waermebruecke_bauen(11)
         FormWarm.Text = "Sparrendach"
         FormWarm.ShowDialog()
@@ -115,7 +115,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Me.Close()
     End Sub
 
-    Private Sub Button13_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Flachdach.Click
+    Private Sub Button_Flachdach_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Flachdach.Click
         Dim FormWarm As New Form_Waermebruecke_bauen(12)
         FormWarm.Text = "Flachdach"
         FormWarm.ShowDialog()
@@ -123,7 +123,7 @@ Public Class Form_Waermebruecke_Bereich_Auswahl
         Me.Close()
     End Sub
 
-    Private Sub Button12_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Ortgang.Click
+    Private Sub Button_Ortgang_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Ortgang.Click
         Dim FormWarm As New Form_Waermebruecke_bauen(13)
         FormWarm.Text = "Ortgang"
         FormWarm.ShowDialog()
