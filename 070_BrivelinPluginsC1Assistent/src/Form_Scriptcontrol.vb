@@ -1,6 +1,6 @@
 Public Class Form_Scriptcontrol
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub Form_Scriptcontrol_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.Text = "Testform <Verwendung Microsoft Script Control>"
         Me.CenterToScreen()
 
