@@ -35,7 +35,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Dim Berechnungsart As Integer
             ' The value comes from the item data of the selected entry, not from its position in
             ' the list.
-            Berechnungsart = CInt(GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex))
+            Berechnungsart = GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
 
             'Abmessungen--------------------------------------------------------------------------------------------------------------------------------
             Call Detail_1010141_Abmessungen()

@@ -161,7 +161,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Try
             ' The combo index is read before the build, and GetItemData maps it to the calculation
             ' type.
-            Dim Berechungsart As Integer = CInt(GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex))
+            Dim Berechungsart As Integer = GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
             ' This must run first because it fills Punkt and Wirkungslaenge. It catches its own
             ' exceptions and only shows them, so the build below still runs with whatever points
             ' were set before the failure.

@@ -21,7 +21,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Try
             ' Takes the item data of the chosen entry, not its position, so the list order can
             ' change without changing the codes tested below.
-            Index = CInt(Microsoft.VisualBasic.Compatibility.VB6.Support.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex))
+            Index = Microsoft.VisualBasic.Compatibility.VB6.Support.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
 
             ' Must run first, because every polygon, boundary and section below reads Punkt and
             ' Wirkungslaenge.

@@ -26,7 +26,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
         ' The calculation type comes from the ItemData of the selected entry, not from its list
         ' position, so reordering the combo box items does not change the mapping.
-        Dim Calculation_Type As Integer = CInt(VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex))
+        Dim Calculation_Type As Integer = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
         ' Must run before any Punkt or Wirkungslaenge element is read, because it re-creates and
         ' fills both arrays.
         Detail_107005_Abmessungen()

@@ -14,7 +14,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
             ' The item data of the selected entry, not its index, decides the calculation type
             ' below.
-            Dim Berechnungsart As Integer = CInt(GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex))
+            Dim Berechnungsart As Integer = GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
 
             ' This call has to run first, because every Punkt and Wirkungslaenge read below is
             ' filled there.

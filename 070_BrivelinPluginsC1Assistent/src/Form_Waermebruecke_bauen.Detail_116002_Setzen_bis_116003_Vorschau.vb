@@ -215,7 +215,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Dim Material_unsichtbar(3) As IAECMaterial
 
             ' Auswahl is the ItemData of the selected entry, not its position in the list.
-            Auswahl = CType(VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex), Integer)
+            Auswahl = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
 
             ' This must run before any polygon is built, because it rebuilds Punkt and
             ' Wirkungslaenge from the current thickness inputs.

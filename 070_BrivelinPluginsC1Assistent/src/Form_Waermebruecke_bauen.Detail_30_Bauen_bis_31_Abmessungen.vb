@@ -14,7 +14,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Dim Berechnungsart As Integer
 
         'Berechnungsart ermitteln
-        Berechnungsart = CInt(GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex))
+        Berechnungsart = GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
 
         'Abmessungen
         Detail_30_Abmessungen()

@@ -146,7 +146,7 @@ Partial Class Form_Waermebruecke_bauen
 
         ' The item data of the selected entry picks the calculation type further down. Only 0, 1
         ' and 2 are handled there.
-        Dim Berechnungsart As Integer = CInt(GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex))
+        Dim Berechnungsart As Integer = GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
 
         Detail_61_Abmessungen()
 
