@@ -4,13 +4,13 @@ Public Class Form_Scriptcontrol
         Me.Text = "Testform <Verwendung Microsoft Script Control>"
         Me.CenterToScreen()
 
-        Dim obj_Script As String
-        obj_Script = "Sub Main" & System.Environment.NewLine & System.Environment.NewLine & _
+        Dim Skripttext As String
+        Skripttext = "Sub Main" & System.Environment.NewLine & System.Environment.NewLine & _
         "       Script.Bezeichnung=""Testzeile""" & System.Environment.NewLine & System.Environment.NewLine & _
         "       Script.TestSub" & System.Environment.NewLine & System.Environment.NewLine & _
         "       Script.TestSubSingle(Wert_Test)" & System.Environment.NewLine & System.Environment.NewLine & _
         "End Sub"
-        Me.TextBox1.Text = obj_Script
+        Me.TextBox1.Text = Skripttext
     End Sub
 
 
