@@ -18,11 +18,11 @@ Partial Public Class Form_Waermebruecke_bauen
 
 	Private Sub Detail_1010051_Bauen()
 		Try
-			Dim Nummer As Integer
-			' Nummer is the item data of the selected entry, not its index. Values 0 and 1 use
+			Dim Berechnungsart As Integer
+			' Berechnungsart is the item data of the selected entry, not its index. Values 0 and 1 use
 			' plain heat flow and get dimension chains, and 2 uses the VDI variant. Any other
 			' value leaves CalculationType as created.
-			Nummer = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
+			Berechnungsart = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
 
 			Detail_1010051_Abmessungen()
 
@@ -202,7 +202,7 @@ Partial Public Class Form_Waermebruecke_bauen
 			Dim UWert_Ziegel_unbeheizt2 As Vector2 = Punkt(203)       'Ts
 			newdetail.CreateUValueSection(UWert_Ziegel_unbeheizt1, UWert_Ziegel_unbeheizt2, "U2", Wirkungslaenge(2), 0.6)
 
-			Select Case Nummer
+			Select Case Berechnungsart
 				Case Is = 0, Is = 1 'Wärmestrom
 					newdetail.CalculationType = eCalculationType.eTypeHeatFlow
 
@@ -210,7 +210,7 @@ Partial Public Class Form_Waermebruecke_bauen
 					newdetail.CalculationType = eCalculationType.eTypeHeatFlowVDI
 			End Select
 
-			If Nummer = 0 Or Nummer = 1 Then
+			If Berechnungsart = 0 Or Berechnungsart = 1 Then
 
 				Masskette_einfuegen(newdetail, Punkt(220), Punkt(221), -0.3, "AAW")
 				Masskette_einfuegen(newdetail, Punkt(222), Punkt(223), -0.3, "AG")

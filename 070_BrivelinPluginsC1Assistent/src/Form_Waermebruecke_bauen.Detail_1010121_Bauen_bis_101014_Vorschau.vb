@@ -12,10 +12,10 @@ Partial Public Class Form_Waermebruecke_bauen
 
     Private Sub Detail_1010121_Bauen()
         Try
-            Dim wahl As Integer
+            Dim Berechnungsart As Integer
             ' Reads the ItemData of the selected entry, not its position; the Select Case below
             ' branches on that stored value.
-            wahl = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
+            Berechnungsart = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
 
             ' Geometrie Erzeugung
             Detail_1010121_Abmessungen()
@@ -241,14 +241,14 @@ Partial Public Class Form_Waermebruecke_bauen
             psiObj.CreateUValueSection(Punkt(200), Punkt(201), "U1", Wirkungslaenge(1), 1.0)
             psiObj.CreateUValueSection(Punkt(202), Punkt(203), "U2", Wirkungslaenge(2), 0.6)
             ' Values other than 0, 1 and 2 leave CalculationType as CreatePsiThermView set it.
-            Select Case wahl
+            Select Case Berechnungsart
                 Case 0, 1
                     psiObj.CalculationType = eCalculationType.PsiTwoD
                 Case 2
                     psiObj.CalculationType = eCalculationType.PsiTwoD_and_ThreeD
             End Select
             ' Dimension chains are added only for the pure 2D types 0 and 1, not for type 2.
-            If wahl = 0 Or wahl = 1 Then
+            If Berechnungsart = 0 Or Berechnungsart = 1 Then
                 Masskette_einfuegen(psiObj, Punkt(220), Punkt(221), -0.3, "AAW")
                 Masskette_einfuegen(psiObj, Punkt(222), Punkt(223), -0.3, "AG")
             End If

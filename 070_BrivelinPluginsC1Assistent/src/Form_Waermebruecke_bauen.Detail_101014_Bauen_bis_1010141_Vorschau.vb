@@ -33,7 +33,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' The item data of the selected entry drives the calculation type and the dimension
             ' chains, not its list position. Reordering the combo is fine as long as each item
             ' keeps its data value.
-            Dim AuswahlData As Integer = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
+            Dim Berechnungsart As Integer = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
 
             ' Every Punkt and Wirkungslaenge index read below must already be filled at this
             ' point, so this call has to stay ahead of the first geometry access.
@@ -286,7 +286,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
             ' Values 0 and 1 both give a psi calculation and 2 gives FRsi. Any other value leaves
             ' CalculationType as the new detail already had it.
-            Select Case AuswahlData
+            Select Case Berechnungsart
                 Case 0, 1
                     PsiDetail.CalculationType = PsiTherm.eCalculationType.psi
                 Case 2
@@ -298,7 +298,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
             ' This is the same 0 to 1 range as the psi case above, so dimension chains appear only
             ' for psi calculations, never for FRsi.
-            If AuswahlData >= 0 AndAlso AuswahlData <= 1 Then
+            If Berechnungsart >= 0 AndAlso Berechnungsart <= 1 Then
                 ' Erste Masskettelinie
                 Masskette_einfuegen(PsiDetail, Punkt(220), Punkt(221), -0.3, "AAW1")
                 ' Zweite Masskettelinie

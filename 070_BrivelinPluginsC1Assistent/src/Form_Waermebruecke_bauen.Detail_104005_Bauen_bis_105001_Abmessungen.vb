@@ -24,7 +24,7 @@ Partial Public Class Form_Waermebruecke_bauen
         'Stahlbetondecke, Estrich, Wärmedämmung
 
         'Variablen
-        Dim eType As Integer
+        Dim Berechnungsart As Integer
         Dim current_view As CyCore.IView
         Dim psi_detail_element As IPsiDetailElement
 
@@ -53,7 +53,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
             ' This is the item data of the selected entry, not its index. Below, 0 and 1 select
             ' Psi and 2 selects fRsi.
-            eType = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
+            Berechnungsart = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
 
             ' This must run before any Punkt or Wirkungslaenge access below, because it rebuilds
             ' both arrays for this detail.
@@ -245,7 +245,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
 
             ' Any other item data leaves CalculationType as the new view set it.
-            Select Case eType
+            Select Case Berechnungsart
                 Case 0, 1
                     psi_detail_element.CalculationType = eCalculationType.Psi
                 Case 2
@@ -255,7 +255,7 @@ Partial Public Class Form_Waermebruecke_bauen
             End Select
 
             ' The dimension chain is drawn only for a Psi calculation.
-            If eType = 0 Or eType = 1 Then
+            If Berechnungsart = 0 Or Berechnungsart = 1 Then
                 Position = Punkt(220)
                 Call Masskette_einfuegen(psi_detail_element, Punkt(220), Punkt(221), -0.3, "AAW")
             End If

@@ -20,7 +20,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' The item data, not the list position, decides the calculation type and whether
             ' dimension chains are drawn. Values other than 0, 1 or 2 leave the calculation type
             ' as the view created it.
-            Dim Art_Temp As Integer = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
+            Dim Berechnungsart As Integer = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
 
             ' Everything below reads Punkt and Wirkungslaenge, so the dimension routine must run
             ' before any polygon is built.
@@ -259,9 +259,9 @@ Partial Public Class Form_Waermebruecke_bauen
 
             Detail_Neu.CreateUValueSection(Flaeche_2_p1, Flaeche_2_p2, "U2", Wirkungslaenge(2), 1)
 
-            ' Art_Temp is also tested below for the dimension chains, so both places must agree on
+            ' Berechnungsart is also tested below for the dimension chains, so both places must agree on
             ' which values count as 0 and 1.
-            Select Case Art_Temp
+            Select Case Berechnungsart
 
                 Case 0, 1
                     Detail_Neu.CalculationType = eCalculationType.PsiAndSuspendUor
@@ -275,7 +275,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Masskette und Fahne einfügen
             '---------------------------------------------------------------------
             '---------------------------------------------------------------------
-            If Art_Temp = 0 Or Art_Temp = 1 Then
+            If Berechnungsart = 0 Or Berechnungsart = 1 Then
                 ' The offset of -0.3 places the chain beside the drawn outline rather than on it.
                 Masskette_einfuegen(Detail_Neu, Punkt(220), Punkt(221), -0.3, "AAW")
                 Masskette_einfuegen(Detail_Neu, Punkt(222), Punkt(223), -0.3, "AD")

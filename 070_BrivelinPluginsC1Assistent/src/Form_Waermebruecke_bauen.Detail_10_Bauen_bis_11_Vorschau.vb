@@ -17,7 +17,7 @@ Partial Public Class Form_Waermebruecke_bauen
     ''' </summary>
     Private Sub Detail_10_Bauen()
         'Auswahl der Berechnungsvariante
-        Dim Modus1 As Integer = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
+        Dim Berechnungsart As Integer = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
 
         'Abmessungen wurden über eine Routine eingetragen und werden an dieser Stelle abgerufen.
         Detail_10_Abmessungen()
@@ -78,10 +78,10 @@ Partial Public Class Form_Waermebruecke_bauen
             PsiThermView.CreateHeatArea(Bauwerksaussenseite_Dachlatte, Auswahl_Material(5).AecMaterial, False, eMeshDensity.Fine, False)
 
 
-            ' Modus1 comes from the ItemData of the selected entry, not from SelectedIndex. A
+            ' Berechnungsart comes from the ItemData of the selected entry, not from SelectedIndex. A
             ' value other than 0, 1 or 2 skips every mode-specific area, boundary and calculation
             ' type below.
-            Select Case Modus1
+            Select Case Berechnungsart
                 Case 0, 1
                     'Modus 0 und 1
                     'Der Rohrquerschnitt der Oberen Installationsebene muss gezeichnet werden
@@ -186,7 +186,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
             ' Boden außerhalb
             '-----------------
-            Select Case Modus1
+            Select Case Berechnungsart
                 Case 0
 
                     Dim Bauwerksaussenseite_Dämmung_4 As Poly2
@@ -262,14 +262,14 @@ Partial Public Class Form_Waermebruecke_bauen
 
             ' Modes 0 and 1 share the temperature calculation. Mode 2, whose air layers are
             ' replaced by solids, is set to a U-value calculation.
-            Select Case Modus1
+            Select Case Berechnungsart
                 Case 0, 1
                     PsiThermView.CalculationType = eCalculationType.Temperature
                 Case 2
                     PsiThermView.CalculationType = eCalculationType.UValue
             End Select
 
-            Select Case Modus1
+            Select Case Berechnungsart
                 Case 0, 1
                     ' Dimension chains are added only in modes 0 and 1. The two offsets have
                     ' opposite signs.

@@ -23,7 +23,7 @@ Partial Public Class Form_Waermebruecke_bauen
     '**********************************************************************************************
     Private Sub Detail_2_Bauen()
         ' Abmessungen in das Formular Detail_2_Abmessungen schreiben
-        Dim BA As Integer = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
+        Dim Berechnungsart As Integer = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
         ' Detail_2_Abmessungen is called before any Punkt or Wirkungslaenge entry is read below,
         ' so these two steps must stay in this order.
         Detail_2_Abmessungen()
@@ -50,10 +50,10 @@ Partial Public Class Form_Waermebruecke_bauen
             Daemmung_1.AddPoint(Punkt(5))
             Detail_el.CreateHeatArea(Daemmung_1, Auswahl_Material(2).AecMaterial, False, eMeshDensity.Normal, False)
 
-            ' BA is the item data of the selected entry, not its list index. Cases 0 and 1 build
+            ' Berechnungsart is the item data of the selected entry, not its list index. Cases 0 and 1 build
             ' the slab variant and case 2 the ceiling variant; any other value gets only the areas
             ' outside this Select.
-            Select Case BA
+            Select Case Berechnungsart
                 Case 0, 1 'Bodenplatte
                     Dim Stahlbeton_1 As New Poly2
                     Stahlbeton_1.AddPoint(Punkt(6))
@@ -151,7 +151,7 @@ Partial Public Class Form_Waermebruecke_bauen
                     Detail_el.CreateHeatArea(Erdreich_1, Auswahl_Material(0).AecMaterial, True, eMeshDensity.Fine, False)
             End Select
 
-            ' The areas after End Select are built for every BA value.
+            ' The areas after End Select are built for every Berechnungsart value.
             Dim Daemmung_2 As New Poly2
             Daemmung_2.AddPoint(Punkt(24))
             Daemmung_2.AddPoint(Punkt(25))
@@ -173,9 +173,9 @@ Partial Public Class Form_Waermebruecke_bauen
             Fliesenbelag.AddPoint(Punkt(29))
             Detail_el.CreateHeatArea(Fliesenbelag, Auswahl_Material(3).AecMaterial, False, eMeshDensity.Normal, False)
 
-            ' BA 0, 1 and 2 get boundaries here. BA 1 shares the areas, the Temperatures
-            ' calculation and the boundary and U-value sections with BA 0.
-            Select Case BA
+            ' Berechnungsart 0, 1 and 2 get boundaries here. Berechnungsart 1 shares the areas, the Temperatures
+            ' calculation and the boundary and U-value sections with Berechnungsart 0.
+            Select Case Berechnungsart
                 Case 0, 1
 
                     Dim RB_1 As New Poly2
@@ -243,8 +243,8 @@ Partial Public Class Form_Waermebruecke_bauen
                                                      RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
 
             End Select
-            ' For a BA outside 0 to 2, CalculationType keeps whatever value the created view had.
-            Select Case BA
+            ' For a Berechnungsart outside 0 to 2, CalculationType keeps whatever value the created view had.
+            Select Case Berechnungsart
                 Case 0, 1
                     Detail_el.CalculationType = eCalculationType.Temperatures
                 Case 2
@@ -254,7 +254,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
             ' The AAW and Abf chains exist only for the slab variants, so Punkt(34) to Punkt(37)
             ' are read only in that case.
-            If BA = 0 OrElse BA = 1 Then
+            If Berechnungsart = 0 OrElse Berechnungsart = 1 Then
                 Masskette_einfuegen(Detail_el, Punkt(34), Punkt(35), -0.25, "AAW")
                 Masskette_einfuegen(Detail_el, Punkt(36), Punkt(37), 0.2, "Abf")
             End If

@@ -28,7 +28,7 @@ Partial Public Class Form_Waermebruecke_bauen
         #Region "Deklarationen"
 
         ' The item data of the selected entry, not its position, picks the calculation type below.
-        Dim WLG As Integer = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
+        Dim Berechnungsart As Integer = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
 
 
         #End Region
@@ -237,7 +237,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
         ' 0 and 1 both give Uniform and 2 gives TwoDim. Any other value leaves the view's
         ' calculation type untouched.
-        Select Case (WLG)
+        Select Case (Berechnungsart)
             Case 0, 1
                 psi_View.CalculationType = eCalculationType.Uniform
             Case 2

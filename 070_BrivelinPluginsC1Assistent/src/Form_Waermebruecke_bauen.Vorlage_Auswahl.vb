@@ -45,13 +45,13 @@ Partial Public Class Form_Waermebruecke_bauen
     ''' </summary>
     Private Sub Auswahl_Berechungsart_SelectedIndexChanged(sender As Object, e As EventArgs) Handles Auswahl_Berechungsart.SelectedIndexChanged
 
-        Dim buffer As Integer
+        Dim Berechnungsart As Integer
 
         'Auswahl prüfen
-        buffer = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
+        Berechnungsart = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
 
         'Je nach Auswahl OCX entsprechend sperren oder freigeben
-        Select Case buffer
+        Select Case Berechnungsart
             ' Item data values other than 0, 1 and 2 match no case, so the house-width controls
             ' keep whatever state they had.
             Case Is = 0, 2
