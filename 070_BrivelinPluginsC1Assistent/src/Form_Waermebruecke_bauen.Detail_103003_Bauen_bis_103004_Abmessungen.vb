@@ -17,11 +17,11 @@ Partial Public Class Form_Waermebruecke_bauen
 
     '-----------------------------------------------------------------------------------
     Private Sub Detail_103003_Bauen()
-        Dim Index As Integer
+        Dim Berechnungsart As Integer
         Try
             ' Takes the item data of the chosen entry, not its position, so the list order can
             ' change without changing the codes tested below.
-            Index = Microsoft.VisualBasic.Compatibility.VB6.Support.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
+            Berechnungsart = Microsoft.VisualBasic.Compatibility.VB6.Support.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
 
             ' Must run first, because every polygon, boundary and section below reads Punkt and
             ' Wirkungslaenge.
@@ -233,14 +233,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Call PsiDetail.CreateUValueSection(Auswertepunkt_1_2, Auswertepunkt_2_2, "U2", Wirkungslaenge(2), 1.0)
             '------------------------------------------------------------------------------------------------------------
             'Berechnungsart auswählen
-            Select Case Index
+            Select Case Berechnungsart
                 Case 0, 1
                     PsiDetail.CalculationType = eCalculationType.kTemperaturefactor
                 Case 2
                     PsiDetail.CalculationType = eCalculationType.kCobond2
             End Select
             '-------------------------------------------------------------------------------------------------------------
-            If Index = 0 Or Index = 1 Then
+            If Berechnungsart = 0 Or Berechnungsart = 1 Then
                 'Maskettenposition
                 Call Masskette_einfuegen(PsiDetail, Punkt(220), Punkt(221), -0.3, "AAW")
                 Call Masskette_einfuegen(PsiDetail, Punkt(222), Punkt(223), -0.3, "AW")

@@ -36,10 +36,10 @@ Partial Public Class Form_Waermebruecke_bauen
     Private Sub Detail_108011_Bauen()
         Try
             'Abfragen der Auswahl, ob 2D Berechnung gewählt
-            Dim Auswahl_Temp As Integer
+            Dim Berechnungsart As Integer
             ' The item data of the selected entry, not its position in the list, decides the
             ' calculation type and whether dimension chains are drawn below.
-            Auswahl_Temp = Microsoft.VisualBasic.Compatibility.VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
+            Berechnungsart = Microsoft.VisualBasic.Compatibility.VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
 
             Detail_108011_Abmessungen()
 
@@ -187,15 +187,15 @@ Partial Public Class Form_Waermebruecke_bauen
             PsiThermView.CreateUValueSection(Punkt(202), Punkt(203), "U2", Wirkungslaenge(2), 1)
 
             'Berechnungsart
-            If Auswahl_Temp = 0 Or Auswahl_Temp = 1 Then
+            If Berechnungsart = 0 Or Berechnungsart = 1 Then
                 PsiThermView.CalculationType = eCalculationType.PsiHeatFlux
-            ElseIf Auswahl_Temp = 2 Then
+            ElseIf Berechnungsart = 2 Then
                 PsiThermView.CalculationType = eCalculationType.Psi1D
             End If
 
             ' Dimension chains are drawn only for the heat-flux choices; with Psi1D they are left
             ' out.
-            If Auswahl_Temp = 0 Or Auswahl_Temp = 1 Then
+            If Berechnungsart = 0 Or Berechnungsart = 1 Then
                 Masskette_einfuegen(PsiThermView, Punkt(220), Punkt(221), 0.3, "AAW")
                 Masskette_einfuegen(PsiThermView, Punkt(222), Punkt(223), -0.3, "AD")
             End If

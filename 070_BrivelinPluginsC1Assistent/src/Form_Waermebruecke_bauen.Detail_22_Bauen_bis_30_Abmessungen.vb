@@ -26,7 +26,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
         ' This reads the item data of the selected entry, not its position. Reordering the list
         ' keeps each entry's meaning as long as its item data stays the same.
-        Dim Psi_BHZ As Integer = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
+        Dim Berechnungsart As Integer = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
 
         ' Aufrufen der Methode zum Festlegen der Punktkoordinaten
         Detail_22_Abmessungen()
@@ -211,7 +211,7 @@ Partial Public Class Form_Waermebruecke_bauen
         PsiDetail.CreateUValueSection(Pfeil_2_Anfang, Pfeil_2_Ende, "U2", Wirkungslaenge(2), 1.0)
         '**********************U-Wert-Pfeile*********************************************
         '*************Vorbereitung Psi Berechnung Berechnungsart**************
-        Select Case Psi_BHZ
+        Select Case Berechnungsart
             ' Only item data 0, 1 and 2 are mapped. Any other value leaves the calculation type
             ' the new detail already has.
             Case 0, 1 : PsiDetail.CalculationType = eCalculationType.R
@@ -219,7 +219,7 @@ Partial Public Class Form_Waermebruecke_bauen
         End Select
         '*************Vorbereitung Psi Berechnung Berechnungsart**************
         '*****************Ausgabe der AAW**********************
-        If Psi_BHZ >= 0 AndAlso Psi_BHZ <= 1 Then ' AAW1
+        If Berechnungsart >= 0 AndAlso Berechnungsart <= 1 Then ' AAW1
             ' Dimension chains are drawn only for item data 0 and 1, the same values that select
             ' eCalculationType.R.
             Masskette_einfuegen(PsiDetail, Punkt(40), Punkt(41), -0.2, "AAW1")
