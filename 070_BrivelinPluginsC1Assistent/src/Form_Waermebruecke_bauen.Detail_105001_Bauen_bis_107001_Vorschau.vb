@@ -21,9 +21,9 @@ Partial Public Class Form_Waermebruecke_bauen
 
             Const Aussentemperatur As Double = 7.5
 
-            Dim Temperaturauswahl As Integer
+            Dim Berechnungsart As Integer
 
-            Temperaturauswahl = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
+            Berechnungsart = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
 
             ' Runs first because every area, boundary, section and label below reads Punkt and
             ' Wirkungslaenge.
@@ -225,7 +225,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PsiTherm_View.CreateUValueSection(U1_Section_1, U1_Section_2, "U1", Wirkungslaenge(1), 1.0)
 
             ' Values other than 0, 1 or 2 leave CalculationType as the view set it.
-            Select Case Temperaturauswahl
+            Select Case Berechnungsart
 
                 Case 0, 1
                     PsiTherm_View.CalculationType = PsiTherm.eCalculationType.Annual
@@ -240,7 +240,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
             ' The dimension chain is added only for the annual selections 0 and 1, not for steady
             ' state.
-            If Temperaturauswahl >= 0 And Temperaturauswahl <= 1 Then Masskette_einfuegen(PsiTherm_View, Punkt(220), Punkt(221), 0.3)
+            If Berechnungsart >= 0 And Berechnungsart <= 1 Then Masskette_einfuegen(PsiTherm_View, Punkt(220), Punkt(221), 0.3)
 
             Text_einfuegen(PsiTherm_View, Punkt(210), My.Resources.Text_Beheizt, HAlignment.Right)
             Text_einfuegen(PsiTherm_View, Punkt(211), My.Resources.Text_Beheizt, HAlignment.Right)
