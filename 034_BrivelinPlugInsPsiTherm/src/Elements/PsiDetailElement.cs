@@ -945,15 +945,15 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 		/// </summary>
 		internal void FindPointIsoValue()
 		{
-			Vector2 vector = new Vector2();
-			Vector2 vector2 = new Vector2();
+			Vector2 isoLineStart = new Vector2();
+			Vector2 isoLineEnd = new Vector2();
 			if (femPlot != null)
 			{
 				bool flag = femPlot.CalcIsoThermes((float)PsiProps.DrawIsoStepDistance, PsiProps.GetFreeIsothermesTemperatures());
 				if (PsiProps != null && PsiProps.DrawIsoWithLettering)
 				{
 					((List<PlotIsoThermPoly>)femPlot.IsoLetteringList).Clear();
-					List<BoundaryElement> list = GetBounds(aInListLinesOnly: false);
+					List<BoundaryElement> bounds = GetBounds(aInListLinesOnly: false);
 					Line2List line2List = new Line2List();
 					IEnumerator<Poly2Ex> enumerator = BoundContur.GetEnumerator();
 					try
@@ -985,10 +985,10 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 							disposable2.Dispose();
 						}
 					}
-					List<PlotIsoThermPoly> list2 = new PlotList<PlotIsoThermPoly>();
-					list2.AddRange(femPlot.IsoThermList);
-					list2.AddRange(femPlot.IsoThermListFix);
-					foreach (PlotIsoThermPoly item in list2)
+					List<PlotIsoThermPoly> isoThermPolys = new PlotList<PlotIsoThermPoly>();
+					isoThermPolys.AddRange(femPlot.IsoThermList);
+					isoThermPolys.AddRange(femPlot.IsoThermListFix);
+					foreach (PlotIsoThermPoly item in isoThermPolys)
 					{
 						if (((List<HeatNode>)item.nodes).Count <= 1)
 						{
@@ -996,12 +996,12 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 						}
 						HeatNode heatNode = ((List<HeatNode>)item.nodes)[0];
 						HeatNode heatNode2 = ((List<HeatNode>)item.nodes)[((List<HeatNode>)item.nodes).Count - 1];
-						vector.x = heatNode.X;
-						vector.y = heatNode.Y;
-						vector2.x = heatNode2.X;
-						vector2.y = heatNode2.Y;
-						Line2 val = FindMaterialLine(line2List, vector);
-						if (val != null && !IsLineBoundary(list, vector))
+						isoLineStart.x = heatNode.X;
+						isoLineStart.y = heatNode.Y;
+						isoLineEnd.x = heatNode2.X;
+						isoLineEnd.y = heatNode2.Y;
+						Line2 val = FindMaterialLine(line2List, isoLineStart);
+						if (val != null && !IsLineBoundary(bounds, isoLineStart))
 						{
 							if (val.Tag == null)
 							{
@@ -1009,8 +1009,8 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 							}
 							((List<HeatNode>)((PlotIsoThermPoly)val.Tag).nodes).Add(heatNode);
 						}
-						val = FindMaterialLine(line2List, vector2);
-						if (val != null && !IsLineBoundary(list, vector2))
+						val = FindMaterialLine(line2List, isoLineEnd);
+						if (val != null && !IsLineBoundary(bounds, isoLineEnd))
 						{
 							if (val.Tag == null)
 							{
@@ -1050,27 +1050,27 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 							{
 								continue;
 							}
-							List<double> list3 = new List<double>();
+							List<double> edgeLambdas = new List<double>();
 							foreach (HeatNode item3 in (List<HeatNode>)item2.nodes)
 							{
 								Vector2 at = new Vector2(item3.X, (double)item3.Y);
-								list3.Add(FindLambdaPoint(at, current4.p1, current4.p2));
+								edgeLambdas.Add(FindLambdaPoint(at, current4.p1, current4.p2));
 							}
 							int count = ((List<HeatNode>)item2.nodes).Count;
 							// Shell sort of the label nodes by their position along the edge.
 							for (int gap = count / 2; gap > 0; gap /= 2)
 							{
-								for (int num = gap; num < count; num++)
+								for (int i = gap; i < count; i++)
 								{
-									for (int num2 = num - gap; num2 >= 0 && list3[num2] > list3[num2 + gap]; num2 -= gap)
+									for (int j = i - gap; j >= 0 && edgeLambdas[j] > edgeLambdas[j + gap]; j -= gap)
 									{
-										int index = num2 + gap;
-										HeatNode value = ((List<HeatNode>)item2.nodes)[num2];
-										((List<HeatNode>)item2.nodes)[num2] = ((List<HeatNode>)item2.nodes)[index];
+										int index = j + gap;
+										HeatNode value = ((List<HeatNode>)item2.nodes)[j];
+										((List<HeatNode>)item2.nodes)[j] = ((List<HeatNode>)item2.nodes)[index];
 										((List<HeatNode>)item2.nodes)[index] = value;
-										double num3 = list3[num2];
-										list3[num2] = list3[index];
-										list3[index] = num3;
+										double lambda = edgeLambdas[j];
+										edgeLambdas[j] = edgeLambdas[index];
+										edgeLambdas[index] = lambda;
 									}
 								}
 							}
@@ -1088,10 +1088,10 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 			}
 			if (flowPlot != null)
 			{
-				float num4 = flowPlot.maxT - flowPlot.minT;
+				float heatFlowTemperatureRange = flowPlot.maxT - flowPlot.minT;
 				if (PsiProps.DrawHeatFlowIsoStepCount > 0)
 				{
-					flowPlot.CalcIsoThermes(num4 / (float)PsiProps.DrawHeatFlowIsoStepCount);
+					flowPlot.CalcIsoThermes(heatFlowTemperatureRange / (float)PsiProps.DrawHeatFlowIsoStepCount);
 				}
 			}
 		}
@@ -1102,12 +1102,12 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 		/// </summary>
 		internal static double FindLambdaPoint(Vector2 P, Vector2 P1, Vector2 P2)
 		{
-			Vector2 val = new Vector2(P2 - P1);
-			double num = val.x * (P.x - P1.x) + val.y * (P.y - P1.y);
-			double num2 = val.x * val.x + val.y * val.y;
-			if (num2 > 1E-14)
+			Vector2 edge = new Vector2(P2 - P1);
+			double projection = edge.x * (P.x - P1.x) + edge.y * (P.y - P1.y);
+			double edgeLengthSquared = edge.x * edge.x + edge.y * edge.y;
+			if (edgeLengthSquared > 1E-14)
 			{
-				return num / num2;
+				return projection / edgeLengthSquared;
 			}
 			return 1E+99;
 		}
@@ -1535,7 +1535,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 		{
 			try
 			{
-				bool flag = false;
+				bool hasDoublePolygon = false;
 				// A null mesh still lets the geometry be rebuilt; a throw-away mesh receives the
 				// boundary columns.
 				if (aMesh == null)
@@ -1618,7 +1618,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 				BaseObjectCollList baseObjectCollList2 = new BaseObjectCollList();
 				BaseObjectCollList baseObjectCollList3 = new BaseObjectCollList();
 				InitSortObjectsInScratchList(aObjsToFind, baseObjectCollList2, baseObjectCollList3);
-				List<PsiModuleSymbol> list = InitModuleSymbols(aObjsToFind, baseObjectCollList2, baseObjectCollList3, aView);
+				List<PsiModuleSymbol> moduleSymbols = InitModuleSymbols(aObjsToFind, baseObjectCollList2, baseObjectCollList3, aView);
 				// With no material area there is nothing to mesh, so the user is told and the
 				// model stays unchanged.
 				if (baseObjectCollList2.Count < 1)
@@ -1706,12 +1706,12 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 					{
 						for (int i = gap; i < count; i++)
 						{
-							for (int num2 = i - gap; num2 >= 0 && DrawingPriority(poly2ExList[num2]) > DrawingPriority(poly2ExList[num2 + gap]); num2 -= gap)
+							for (int j = i - gap; j >= 0 && DrawingPriority(poly2ExList[j]) > DrawingPriority(poly2ExList[j + gap]); j -= gap)
 							{
-								int num3 = num2 + gap;
-								Poly2Ex value = poly2ExList[num2];
-								poly2ExList[num2] = poly2ExList[num3];
-								poly2ExList[num3] = value;
+								int swapIndex = j + gap;
+								Poly2Ex value = poly2ExList[j];
+								poly2ExList[j] = poly2ExList[swapIndex];
+								poly2ExList[swapIndex] = value;
 							}
 						}
 					}
@@ -1725,7 +1725,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 							// Each polygon loses every other polygon of equal or higher priority
 							// that overlaps it. So for two overlapping areas of equal priority,
 							// both lose the overlap.
-							List<Poly2Ex> list2 = new List<Poly2Ex>();
+							List<Poly2Ex> overlappingPolys = new List<Poly2Ex>();
 							IEnumerator<Poly2Ex> polyEnumerator2 = poly2ExList.GetEnumerator();
 							try
 							{
@@ -1734,10 +1734,10 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 									Poly2Ex current3 = polyEnumerator2.Current;
 									if (!current2.Equals((object)current3) && DrawingPriority(current3) >= DrawingPriority(current2))
 									{
-										List<Poly2Ex> list3 = Poly2Ex.ClipPoly2Ex(Poly2Clipper.OperationType.Intersection, current2, current3);
-										if (list3 != null && list3.Count > 0)
+										List<Poly2Ex> intersection = Poly2Ex.ClipPoly2Ex(Poly2Clipper.OperationType.Intersection, current2, current3);
+										if (intersection != null && intersection.Count > 0)
 										{
-											list2.Add(current3.Clone() as Poly2Ex);
+											overlappingPolys.Add(current3.Clone() as Poly2Ex);
 										}
 									}
 								}
@@ -1749,25 +1749,25 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 									disposable5.Dispose();
 								}
 							}
-							List<Poly2Ex> list4 = Poly2Ex.Union(list2);
+							List<Poly2Ex> overlapUnion = Poly2Ex.Union(overlappingPolys);
 							Poly2Ex poly2Ex2 = new Poly2Ex();
-							foreach (Poly2Ex item in list4)
+							foreach (Poly2Ex item in overlapUnion)
 							{
 								poly2Ex2.AddPoly(item.Contours[0]);
 							}
-							List<Poly2Ex> list5 = Poly2Ex.ClipPoly2Ex(Poly2Clipper.OperationType.Difference, current2, poly2Ex2);
+							List<Poly2Ex> difference = Poly2Ex.ClipPoly2Ex(Poly2Clipper.OperationType.Difference, current2, poly2Ex2);
 							// A difference that splits the polygon keeps the first piece in place,
 							// and later pieces are added after the loop so this enumeration is not
 							// changed.
-							if (list5 != null && list5.Count > 0)
+							if (difference != null && difference.Count > 0)
 							{
 								current2.Contours.Clear();
-								list5[0].Tag = current2.Tag;
-								current2.CopyValuesFrom(list5[0]);
-								for (int j = 1; j < list5.Count; j++)
+								difference[0].Tag = current2.Tag;
+								current2.CopyValuesFrom(difference[0]);
+								for (int j = 1; j < difference.Count; j++)
 								{
-									list5[j].Tag = current2.Tag;
-									int index5 = poly2ExList2.Add(list5[j]);
+									difference[j].Tag = current2.Tag;
+									int index5 = poly2ExList2.Add(difference[j]);
 								}
 							}
 							else
@@ -1779,22 +1779,22 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 								{
 									continue;
 								}
-								double num4 = Math.Abs(current2.Area);
-								List<Poly2Ex> list6 = Poly2Ex.ClipPoly2Ex(Poly2Clipper.OperationType.Intersection, current2, poly2Ex2);
-								if (list6 == null || list6.Count <= 0)
+								double ownArea = Math.Abs(current2.Area);
+								List<Poly2Ex> coveredParts = Poly2Ex.ClipPoly2Ex(Poly2Clipper.OperationType.Intersection, current2, poly2Ex2);
+								if (coveredParts == null || coveredParts.Count <= 0)
 								{
 									continue;
 								}
-								double num5 = Math.Abs(list6[0].Area);
-								for (int k = 1; k < list6.Count; k++)
+								double coveredArea = Math.Abs(coveredParts[0].Area);
+								for (int k = 1; k < coveredParts.Count; k++)
 								{
-									num5 += Math.Abs(list6[k].Area);
+									coveredArea += Math.Abs(coveredParts[k].Area);
 								}
-								if (!(Math.Abs(num5 - num4) < 1E-05))
+								if (!(Math.Abs(coveredArea - ownArea) < 1E-05))
 								{
 									continue;
 								}
-								flag = true;
+								hasDoublePolygon = true;
 								ISuperElement superElement = current2.Tag as ISuperElement;
 								if (superElement != null)
 								{
@@ -1828,7 +1828,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 					}
 					// Heat sources are numbered from 1 in list order, and -1 set above marks one
 					// that did not take part.
-					int num6 = 1;
+					int heatSourceNumber = 1;
 					polyEnumerator = poly2ExList.GetEnumerator();
 					try
 					{
@@ -1849,8 +1849,8 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 							}
 							if (current4.Tag is HeatSourceElement heatSourceElement2)
 							{
-								heatSourceElement2.HeatSourceProps.UsedNumber = num6;
-								num6++;
+								heatSourceElement2.HeatSourceProps.UsedNumber = heatSourceNumber;
+								heatSourceNumber++;
 							}
 						}
 					}
@@ -1975,12 +1975,12 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 				// Snapping tolerance of 0.5 mm used for boundary endpoints against the material
 				// outline.
 				double defaultPointDistance = 0.0005;
-				if (list.Count > 0)
+				if (moduleSymbols.Count > 0)
 				{
-					foreach (PsiModuleSymbol item3 in list)
+					foreach (PsiModuleSymbol item3 in moduleSymbols)
 					{
 						PsiModuleSymbol psiModuleSymbol2 = item3;
-						List<BoundaryElement> list7 = new List<BoundaryElement>();
+						List<BoundaryElement> droppedBounds = new List<BoundaryElement>();
 						BaseObjectCollList baseObjectCollList4 = new BaseObjectCollList();
 						List<BoundaryElement>.Enumerator enumerator3 = psiModuleSymbol2.clippedBounds.GetEnumerator();
 						try
@@ -1992,37 +1992,37 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 								// outline. Null means unchanged, empty means the boundary lies
 								// wholly off the outline and is dropped, and several pieces become
 								// extra cloned boundaries.
-								List<Line2> list8 = Clip4108BoundarysToOwn(current8.Polygon, defaultPointDistance);
-								if (list8 == null)
+								List<Line2> clippedLines = Clip4108BoundarysToOwn(current8.Polygon, defaultPointDistance);
+								if (clippedLines == null)
 								{
 									continue;
 								}
-								if (list8.Count == 0)
+								if (clippedLines.Count == 0)
 								{
-									list7.Add(current8);
+									droppedBounds.Add(current8);
 									continue;
 								}
-								if (list8.Count == 1)
+								if (clippedLines.Count == 1)
 								{
 									current8.Polygon.Points.Clear();
-									current8.Polygon.Points.Add(new Vector3(list8[0].p1));
-									int index10 = current8.Polygon.Points.Add(new Vector3(list8[0].p2));
+									current8.Polygon.Points.Add(new Vector3(clippedLines[0].p1));
+									int index10 = current8.Polygon.Points.Add(new Vector3(clippedLines[0].p2));
 									continue;
 								}
 								// Unreachable after the checks for 0 and 1; kept as a guard.
-								if (list8.Count <= 1)
+								if (clippedLines.Count <= 1)
 								{
 									continue;
 								}
 								current8.Polygon.Points.Clear();
-								current8.Polygon.Points.Add(new Vector3(list8[0].p1));
-								current8.Polygon.Points.Add(new Vector3(list8[0].p2));
-								for (int l = 1; l < list8.Count; l++)
+								current8.Polygon.Points.Add(new Vector3(clippedLines[0].p1));
+								current8.Polygon.Points.Add(new Vector3(clippedLines[0].p2));
+								for (int l = 1; l < clippedLines.Count; l++)
 								{
 									BoundaryElement boundaryElement = current8.Clone() as BoundaryElement;
 									boundaryElement.Polygon.Points.Clear();
-									boundaryElement.Polygon.Points.Add(new Vector3(list8[l].p1));
-									boundaryElement.Polygon.Points.Add(new Vector3(list8[l].p2));
+									boundaryElement.Polygon.Points.Add(new Vector3(clippedLines[l].p1));
+									boundaryElement.Polygon.Points.Add(new Vector3(clippedLines[l].p2));
 									baseObjectCollList4.Add(boundaryElement);
 								}
 							}
@@ -2051,9 +2051,9 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 							}
 							baseObjectCollList3.AddRange(baseObjectCollList4);
 						}
-						foreach (BoundaryElement current10 in list7)
+						foreach (BoundaryElement current10 in droppedBounds)
 						{
-							bool flag2 = psiModuleSymbol2.clippedBounds.Remove(current10);
+							bool wasRemoved = psiModuleSymbol2.clippedBounds.Remove(current10);
 							baseObjectCollList3.Remove(current10);
 						}
 					}
@@ -2126,7 +2126,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 					}
 					if (PsiProps.CalcType == ePsiThermTypeOfCalculation.fValue)
 					{
-						List<HeatSourceElement> list9 = new List<HeatSourceElement>();
+						List<HeatSourceElement> heatSources = new List<HeatSourceElement>();
 						enumerator = baseObjectCollList2.GetEnumerator();
 						try
 						{
@@ -2135,7 +2135,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 								BaseObject baseObject3 = (BaseObject)enumerator.Current;
 								if (baseObject3 is HeatSourceElement)
 								{
-									list9.Add(baseObject3 as HeatSourceElement);
+									heatSources.Add(baseObject3 as HeatSourceElement);
 								}
 							}
 						}
@@ -2146,7 +2146,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 								disposable14.Dispose();
 							}
 						}
-						foreach (HeatSourceElement item4 in list9)
+						foreach (HeatSourceElement item4 in heatSources)
 						{
 							// A heat source acts as convection with a coefficient of 1000 at its
 							// temperature in the first list, and as a fixed temperature in the
@@ -2202,7 +2202,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 				}
 				// The overlap error only blocks the rebuild when a view is given; without one the
 				// geometry is kept and true is returned.
-				if (flag && aView != null)
+				if (hasDoublePolygon && aView != null)
 				{
 					DialogResult dialogResult2 = MessageBox.Show(ResourceHelper.GetString(RsId.le_gsOverlapError));
 					aView.ViewMap.ViewMan.RemoveAllObjects(true);
@@ -2285,7 +2285,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 		/// </summary>
 		public int CntPointOnBorder(Vector2 pt)
 		{
-			int num = 0;
+			int borderHits = 0;
 			double defaultPointDistance = 0.0005;
 			IEnumerator<Poly2Ex> enumerator = boundContur.GetEnumerator();
 			try
@@ -2303,7 +2303,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 								int index = (i + 1) % current.Points.Count;
 								if (pt.OnLineSegment(current.Points[i], current.Points[index], true, defaultPointDistance))
 								{
-									num++;
+									borderHits++;
 									break;
 								}
 							}
@@ -2325,7 +2325,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 					disposable2.Dispose();
 				}
 			}
-			return num;
+			return borderHits;
 		}
 
 		/// <summary>
@@ -2335,14 +2335,14 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 		/// </summary>
 		private List<Line2> CalculateMaterialCutInBoundLine(Line2 AdiabatLine, double minimunDeltaDistance, out int anAction)
 		{
-			int num = 0;
+			int pointCount = 0;
 			anAction = 0;
 			bool b = false;
 			bool b2 = false;
-			double num2 = AdiabatLine.p1.GetDistanceTo(AdiabatLine.p2);
+			double lineLength = AdiabatLine.p1.GetDistanceTo(AdiabatLine.p2);
 			// Segments shorter than 2.1 × the tolerance (about 1 mm at 0.5 mm) are dropped
 			// outright.
-			if (num2 < 2.1 * minimunDeltaDistance)
+			if (lineLength < 2.1 * minimunDeltaDistance)
 			{
 				anAction = 2;
 				return new List<Line2>();
@@ -2384,7 +2384,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 					disposable2.Dispose();
 				}
 			}
-			List<Vector2> list = new List<Vector2>();
+			List<Vector2> cutPoints = new List<Vector2>();
 			enumerator = boundContur.GetEnumerator();
 			try
 			{
@@ -2396,10 +2396,10 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 						while (enumerator2.MoveNext())
 						{
 							Poly2 current2 = enumerator2.Current;
-							num = current2.Points.Count;
-							for (int i = 0; i < num; i++)
+							pointCount = current2.Points.Count;
+							for (int i = 0; i < pointCount; i++)
 							{
-								int index = (i + 1) % num;
+								int index = (i + 1) % pointCount;
 								Vector2 vector = current2.Points[i];
 								Vector2 vector2 = current2.Points[index];
 								Vector2 vector3 = Vector2.InterSectionTwoRays(AdiabatLine.p1, AdiabatLine.p2, vector, vector2);
@@ -2409,11 +2409,11 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 									// The lambda values scaled by the lengths give distances along
 									// each edge, so the tolerance window is in metres, not in
 									// fractions.
-									double num3 = Vector2.CalcLambdaPlumb(vector3, AdiabatLine.p1, AdiabatLine.p2) * num2;
-									double num4 = Vector2.CalcLambdaPlumb(vector3, vector, vector2) * distanceTo;
-									if (num3 > 0.0 - minimunDeltaDistance && num3 < num2 + minimunDeltaDistance && num4 > 0.0 - minimunDeltaDistance && num4 < distanceTo + minimunDeltaDistance)
+									double lambdaOnLine = Vector2.CalcLambdaPlumb(vector3, AdiabatLine.p1, AdiabatLine.p2) * lineLength;
+									double lambdaOnEdge = Vector2.CalcLambdaPlumb(vector3, vector, vector2) * distanceTo;
+									if (lambdaOnLine > 0.0 - minimunDeltaDistance && lambdaOnLine < lineLength + minimunDeltaDistance && lambdaOnEdge > 0.0 - minimunDeltaDistance && lambdaOnEdge < distanceTo + minimunDeltaDistance)
 									{
-										list.Add(vector3);
+										cutPoints.Add(vector3);
 									}
 								}
 							}
@@ -2446,8 +2446,8 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 						while (enumerator2.MoveNext())
 						{
 							Poly2 current3 = enumerator2.Current;
-							num = current3.Points.Count;
-							for (int j = 0; j < num; j++)
+							pointCount = current3.Points.Count;
+							for (int j = 0; j < pointCount; j++)
 							{
 								if (Vector2.IsPointOnLine(current3.Points[j], AdiabatLine.p1, AdiabatLine.p2, 0.0005))
 								{
@@ -2458,7 +2458,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 											Vector2 vector4 = AdiabatLine.PerpendicularPoint(current3.Points[j]);
 											if (vector4 != null)
 											{
-												list.Add(vector4);
+												cutPoints.Add(vector4);
 											}
 										}
 									}
@@ -2484,55 +2484,55 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 			}
 			// Both ends outside and exactly two crossings is taken as a segment that spans the
 			// material, so it is kept whole.
-			if (!b && !b2 && list.Count == 2)
+			if (!b && !b2 && cutPoints.Count == 2)
 			{
 				anAction = 0;
 				return new List<Line2>();
 			}
-			list.Add(new Vector2(AdiabatLine.p1));
-			list.Add(new Vector2(AdiabatLine.p2));
-			List<double> list2 = new List<double>();
-			foreach (Vector2 item in list)
+			cutPoints.Add(new Vector2(AdiabatLine.p1));
+			cutPoints.Add(new Vector2(AdiabatLine.p2));
+			List<double> cutLambdas = new List<double>();
+			foreach (Vector2 item in cutPoints)
 			{
-				double num5 = Vector2.CalcLambdaPlumb(item, AdiabatLine.p1, AdiabatLine.p2);
-				list2.Add(num5);
+				double lambda = Vector2.CalcLambdaPlumb(item, AdiabatLine.p1, AdiabatLine.p2);
+				cutLambdas.Add(lambda);
 			}
-			int count = list2.Count;
+			int count = cutLambdas.Count;
 			// Shell sort of the cut points by their position along the line, so that consecutive
 			// pairs form the pieces.
 			for (int gap = count / 2; gap > 0; gap /= 2)
 			{
 				for (int i = gap; i < count; i++)
 				{
-					for (int pos = i - gap; pos >= 0 && list2[pos] > list2[pos + gap]; pos -= gap)
+					for (int pos = i - gap; pos >= 0 && cutLambdas[pos] > cutLambdas[pos + gap]; pos -= gap)
 					{
 						int index2 = pos + gap;
-						Vector2 value = list[pos];
-						list[pos] = list[index2];
-						list[index2] = value;
-						double swap = list2[pos];
-						list2[pos] = list2[index2];
-						list2[index2] = swap;
+						Vector2 value = cutPoints[pos];
+						cutPoints[pos] = cutPoints[index2];
+						cutPoints[index2] = value;
+						double swap = cutLambdas[pos];
+						cutLambdas[pos] = cutLambdas[index2];
+						cutLambdas[index2] = swap;
 					}
 				}
 			}
-			List<Line2> list3 = new List<Line2>();
+			List<Line2> pieces = new List<Line2>();
 			int k = 0;
-			while (k < list.Count - 1)
+			while (k < cutPoints.Count - 1)
 			{
 				int index3 = k + 1;
-				if (list[k].GetDistanceTo(list[index3]) > minimunDeltaDistance)
+				if (cutPoints[k].GetDistanceTo(cutPoints[index3]) > minimunDeltaDistance)
 				{
-					Line2 line = new Line2(new Vector2(list[k]), new Vector2(list[index3]));
+					Line2 line = new Line2(new Vector2(cutPoints[k]), new Vector2(cutPoints[index3]));
 					Vector2 pt = (line.p1 + line.p2) * 0.5;
 					if (IsPointOnBorder(pt))
 					{
-						list3.Add(line);
+						pieces.Add(line);
 					}
 				}
 				k++;
 			}
-			if (list3.Count > 0)
+			if (pieces.Count > 0)
 			{
 				anAction = 1;
 			}
@@ -2540,7 +2540,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 			{
 				anAction = 2;
 			}
-			return list3;
+			return pieces;
 		}
 
 		/// <summary>
