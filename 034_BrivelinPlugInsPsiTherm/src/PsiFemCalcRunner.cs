@@ -673,17 +673,17 @@ namespace Brivelin.PlugIns.PsiTherm
         /// <summary>
         /// Only the second key is looked up; the first argument is not used.
         /// </summary>
-        public void femRessourceText(String text1, String text2)
+        public void femRessourceText(String text, String resourceKey)
         {
-            this.femWriteln(ResourceHelper.GetString(text2));
+            this.femWriteln(ResourceHelper.GetString(resourceKey));
         }
-        public void femRessourceText2(String text1, String text2)
+        public void femRessourceText2(String text, String resourceKey)
         {
-            this.femWrite(ResourceHelper.GetString(text2)); 
+            this.femWrite(ResourceHelper.GetString(resourceKey)); 
         }
-        public void femRessourceText(String text1, String text2, String text3)
+        public void femRessourceText(String text, String resourceKey, String suffix)
         {
-            this.femWriteln(ResourceHelper.GetString(text2) + text3);
+            this.femWriteln(ResourceHelper.GetString(resourceKey) + suffix);
         }
 
         private void OnCalculateForm(Mesh2DEventArgs e)
