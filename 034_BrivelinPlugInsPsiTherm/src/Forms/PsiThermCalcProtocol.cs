@@ -226,8 +226,8 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
 				int count = this.lstProtocol.Items.Count;
 				if (count > 2)
 				{
-					int num = count / 2;
-					for (int i = 0; i < num; i++)
+					int removeCount = count / 2;
+					for (int i = 0; i < removeCount; i++)
 					{
 						this.lstProtocol.Items.RemoveAt(0);
 					}
@@ -281,7 +281,6 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
 		/// </summary>
 		public void Writeln(string s, bool doEvents = true)
 		{
-			int num = this.lstProtocol.Items.Count;
 			this.lstProtocol.Items.Add(s);
 			this.protocolLines.Add(s);
 			if (doEvents)
@@ -295,9 +294,8 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
 		/// </summary>
 		public void ResWrLn(string s, string strKey, bool doEvents = true)
 		{
-			int num = this.lstProtocol.Items.Count;
 			string str = ResourceHelper.GetString(strKey);
-			int num1 = this.lstProtocol.Items.Add(str);
+			this.lstProtocol.Items.Add(str);
 			this.protocolLines.Add(str);
 			if (doEvents)
 			{
@@ -307,9 +305,8 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
 
 		public void ResWrLn(string s, string strKey, string strAdd1, bool doEvents = true)
 		{
-			int num = this.lstProtocol.Items.Count;
 			string str = ResourceHelper.GetString(strKey) + strAdd1;
-			int num1 = this.lstProtocol.Items.Add(str);
+			this.lstProtocol.Items.Add(str);
 			this.protocolLines.Add(str);
 			if (doEvents)
 			{
