@@ -167,7 +167,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 		{
 			// View updates are disabled during the batch and re-enabled only if this call disabled
 			// them, so nested calls leave an outer disable in place.
-			bool flag = this.document.DisableAllViewMans(ViewManEnableToggleFlags.Elements);
+			bool disabledHere = this.document.DisableAllViewMans(ViewManEnableToggleFlags.Elements);
 			BaseObjectCollList baseObjectCollList = new BaseObjectCollList();
 			foreach (BaseObject baseObject in objects)
 			{
@@ -197,7 +197,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 			{
 				this.isHighlightedObjs.Remove(obj);
 			}
-			if (flag)
+			if (disabledHere)
 			{
 				this.document.EnableAllViewMans(true);
 			}
