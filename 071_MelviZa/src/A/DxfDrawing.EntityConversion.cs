@@ -14,7 +14,7 @@ namespace A
         /// holds exploded. The converters add what they make to dxfDrawObjects themselves, so the list returned
         /// stays empty. No caller passes the flag set, and nothing says what it selects.
         /// </summary>
-        private V2DObjectList L(Entity entity, bool flag)
+        private V2DObjectList ConvertEntity(Entity entity, bool flag)
         {
             V2DObjectList list = new V2DObjectList();
             if (entity == null || !IsLayerName(entity.LayerName))

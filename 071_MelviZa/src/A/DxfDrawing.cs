@@ -127,7 +127,7 @@ namespace A
                 for (int index = 0; index < design.Entities.Count(); index++)
                 {
                     Entity eyeshotEntity = design.Entities[index];
-                    dxfDrawObjects.AddRange(L(eyeshotEntity, flag));
+                    dxfDrawObjects.AddRange(ConvertEntity(eyeshotEntity, flag));
                 }
             }
             catch
