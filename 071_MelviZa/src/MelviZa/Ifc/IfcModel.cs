@@ -126,7 +126,7 @@ namespace MelviZa.Ifc
             {
                 // Tolerance of 0.01 for an edge endpoint to count as lying in the picked
                 // triangle's plane.
-                double num = 0.01;
+                double tolerance = 0.01;
                 var list = new List<IndexLine>();
                 // The triangle is in global coordinates while the mesh vertices are local, so the
                 // plane is moved into local space before distances are measured.
@@ -137,13 +137,13 @@ namespace MelviZa.Ifc
                 // distance is checked alone so the second is computed only when needed.
                 foreach (IndexLine indexLine in edges)
                 {
-                    double num2 = plane.DistanceTo(ParentMesh.Vertices[indexLine.V1]);
-                    if (Math.Abs(num2) > num)
+                    double startDistance = plane.DistanceTo(ParentMesh.Vertices[indexLine.V1]);
+                    if (Math.Abs(startDistance) > tolerance)
                     {
                         continue;
                     }
-                    double num3 = plane.DistanceTo(ParentMesh.Vertices[indexLine.V2]);
-                    if (Math.Abs(num3) <= num)
+                    double endDistance = plane.DistanceTo(ParentMesh.Vertices[indexLine.V2]);
+                    if (Math.Abs(endDistance) <= tolerance)
                     {
                         list.Add(indexLine);
                     }
@@ -439,12 +439,12 @@ namespace MelviZa.Ifc
                         Point3D[] vertices = ((Mesh)entity).Vertices;
                         Plane plane = new Plane(vertices[indexTriangle.V1], vertices[indexTriangle.V2], vertices[indexTriangle.V3]);
                         plane.TransformBy(current);
-                        double num = Math.Abs(plane.DistanceTo(point));
+                        double distanceToPlane = Math.Abs(plane.DistanceTo(point));
                         Transformation inverse = current.Clone() as Transformation;
                         inverse.Invert();
                         Point3D localPoint = point.Clone() as Point3D;
                         localPoint.TransformBy(inverse);
-                        if (num < 0.0001 && IsPointInTriangle(localPoint, vertices[indexTriangle.V1], vertices[indexTriangle.V2], vertices[indexTriangle.V3]))
+                        if (distanceToPlane < 0.0001 && IsPointInTriangle(localPoint, vertices[indexTriangle.V1], vertices[indexTriangle.V2], vertices[indexTriangle.V3]))
                         {
                             Triangle triangle = new Triangle(vertices[indexTriangle.V1], vertices[indexTriangle.V2], vertices[indexTriangle.V3]);
                             // The clone is transformed into global coordinates so the mesh's own
