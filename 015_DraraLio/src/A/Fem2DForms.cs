@@ -114,16 +114,16 @@ namespace A
 		/// </summary>
 		internal double heatTransferCoefficient = 0.1;
 		internal double heatFlux;
-		internal DK boundaryType;
+		internal FvmBoundaryKind boundaryType;
 		internal DraraLio.FemMath.FemVector direction;
-		private PK cell;
+		private FvmTemperatureField cell;
 
         public FvmBoundaryCell(double dirX, double dirY)
         {
             direction = new DraraLio.FemMath.FemVector(dirX, dirY);
         }
 
-        internal PK Cell
+        internal FvmTemperatureField Cell
         {
             get { return cell; }
             set { cell = value; }
@@ -133,7 +133,7 @@ namespace A
         {
 			// Adiabatic is stored as the same boundary type as a fixed flux, only with the flux
 			// forced to zero.
-			boundaryType = DK.U;
+			boundaryType = FvmBoundaryKind.U;
 			heatFlux = 0.0;
         }
 
@@ -144,11 +144,11 @@ namespace A
         public void SetAsRobin(double t, double Rs)
         {
 			// Surface resistances at or below 1E-3 in magnitude are not inverted, which keeps 1/Rs
-			// bounded; such a face becomes a DK.F boundary with the temperature stored and a
+			// bounded; such a face becomes a FvmBoundaryKind.F boundary with the temperature stored and a
 			// coefficient of zero.
 			if (Math.Abs(Rs) > 1E-3)
 			{
-				boundaryType = DK.P;
+				boundaryType = FvmBoundaryKind.P;
 				temperature = t;
 				// Conductance is the reciprocal of resistance, e.g. Rs = 0.2 gives a coefficient
 				// of 5.
@@ -156,7 +156,7 @@ namespace A
 			}
 			else
 			{
-				boundaryType = DK.F;
+				boundaryType = FvmBoundaryKind.F;
 				temperature = t;
 				heatTransferCoefficient = 0.0;
 			}
@@ -165,7 +165,7 @@ namespace A
         public void SetHeatFlux(double q)
         {
 			// A later SetAsRobin call replaces this type, but the flux value stays in the field.
-			boundaryType = DK.U;
+			boundaryType = FvmBoundaryKind.U;
 			heatFlux = q;
         }
 
@@ -194,17 +194,17 @@ namespace A
 					{
 						// Flux, adiabatic and never-configured boundaries (the enum default) draw
 						// gray instead of a temperature color.
-						if (boundaryType == DK.U || boundaryType == default(DK))
+						if (boundaryType == FvmBoundaryKind.U || boundaryType == default(FvmBoundaryKind))
 						{
 						white = Color.DarkGray;
 						}
 						else
 						{
 						float u = (float)temperature;
-						float v = (float)cell.L;
-						// If cell.U is zero, float division yields infinity rather than throwing,
+						float v = (float)cell.MinTemperature;
+						// If cell.TemperatureSpan is zero, float division yields infinity rather than throwing,
 						// so the value still reaches CalcColor.
-						float dt = 1000f / (float)cell.U;
+						float dt = 1000f / (float)cell.TemperatureSpan;
 						white = DraraLio.Fem2DHeat.Plot.PlotManager.CalcColor(u, v, dt);
 						}
 					}

@@ -15,12 +15,12 @@ namespace DraraLio.FVM
         public static IFvmHeat2D CreateHeatSolver2D()
         {
             // Each call returns a new, independent solver instance.
-            return new A.IK();
+            return new A.FvmHeat2DSolver();
         }
 
         public static IFvmMaterial CreateMaterial()
         {
-            return new A.SK();
+            return new A.FvmMaterial();
         }
 
         /// <summary>

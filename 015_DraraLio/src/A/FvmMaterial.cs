@@ -3,7 +3,7 @@ namespace A
 	/// <summary>
 	/// Material of finite volume cells.
 	/// </summary>
-	internal class SK : DraraLio.FVM.IFvmMaterial
+	internal class FvmMaterial : DraraLio.FVM.IFvmMaterial
 	{
 	}
 }

@@ -5,13 +5,13 @@ namespace A
 {
 	/// <summary>
 	/// Solved temperature field of a finite volume grid: each cell as its corner polygon carrying
-	/// the cell temperature; L is the lowest temperature, U the span up to the highest.
+	/// the cell temperature; MinTemperature is the lowest temperature, TemperatureSpan the span up to the highest.
 	/// </summary>
-	internal class PK
+	internal class FvmTemperatureField
 	{
 		internal readonly List<HeatNode[]> cells = new List<HeatNode[]>();
 
-		internal double L
+		internal double MinTemperature
 		{
 			get
 			{
@@ -27,7 +27,7 @@ namespace A
 			}
 		}
 
-		internal double U
+		internal double TemperatureSpan
 		{
 			get
 			{
@@ -39,7 +39,7 @@ namespace A
 						max = cell[0].temperature;
 					}
 				}
-				return cells.Count > 0 ? max - L : 0.0;
+				return cells.Count > 0 ? max - MinTemperature : 0.0;
 			}
 		}
 	}

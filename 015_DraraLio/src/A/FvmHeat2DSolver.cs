@@ -10,7 +10,7 @@ namespace A
 	/// The 2D finite volume heat solver as the plug-in sees it: draws and writes its solved
 	/// temperature field.
 	/// </summary>
-	internal class IK : PK, DraraLio.FVM.IFvmHeat2D
+	internal class FvmHeat2DSolver : FvmTemperatureField, DraraLio.FVM.IFvmHeat2D
 	{
 		/// <summary>
 		/// Each cell is fanned into triangles from its first corner.

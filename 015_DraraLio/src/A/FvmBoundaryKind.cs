@@ -4,7 +4,7 @@ namespace A
 	/// Kind of a finite volume boundary face: V not set, U given flux, P surrounding temperature
 	/// with surface resistance, F fixed temperature.
 	/// </summary>
-	internal enum DK
+	internal enum FvmBoundaryKind
 	{
 		V,
 		U,
