@@ -25,7 +25,7 @@ using Brivelin.PlugIns.PsiTherm.Calculation;
 using Torvolio.CaltaRa;
 using Brivelin.PlugIns.PsiTherm.L2DMatrix;
 using ZT = A.ZT;
-using MeshNode = A.AR;
+using MeshNode = A.MeshNode;
 using MeshFace = A.KM;
 using FaceLink = A.WM;
 

@@ -117,7 +117,7 @@ namespace Brivelin.PlugIns.PsiTherm
 
     private static void OnToolTrialEvaluationLine(IView view, Guid id)
     {
-      pushTool(view, v => new A.AT(v.Document, v.ActiveFoil,
+      pushTool(view, v => new A.ToolTrialEvaluationLine(v.Document, v.ActiveFoil,
         ResourceHelper.GetString(MyString.d(10289))));
     }
 

@@ -49,7 +49,7 @@ namespace A {
         /// <summary>
         /// Holds the grid nodes (2D array).
         /// </summary>
-        private AR[,] gridNodes;
+        private MeshNode[,] gridNodes;
 
         /// <summary>
         /// Holds the counter structure (2D array).
@@ -59,12 +59,12 @@ namespace A {
         /// <summary>
         /// Holds the section with which this region must align.
         /// </summary>
-        public UR Section;
+        public SectionGrid Section;
 
         /// <summary>
         /// Holds a list of profile points for setting the profile mark.
         /// </summary>
-        public List<PR> ProfilePoints;
+        public List<ProfilePoint> ProfilePoints;
 
         /// <summary>
         /// Constructor.
@@ -97,7 +97,7 @@ namespace A {
         /// <summary>
         /// Holds a list of nodes along the whole outer contour sorted by angle.
         /// </summary>
-        public List<AR> Nodes = new List<AR>();
+        public List<MeshNode> Nodes = new List<MeshNode>();
 
         /// <summary>
         /// Holds the element side distance.
@@ -285,8 +285,8 @@ namespace A {
         /// <summary>
         /// Returns a node.
         /// </summary>
-        public AR AddNode(double x, double y) {
-            AR node = new AR(x, y);
+        public MeshNode AddNode(double x, double y) {
+            MeshNode node = new MeshNode(x, y);
             Nodes.Add(node);
             return node;
         }
@@ -333,10 +333,10 @@ namespace A {
         /// <summary>
         /// Returns a node.
         /// </summary>
-        public AR GetNode(double x, double y, double tolerance) {
+        public MeshNode GetNode(double x, double y, double tolerance) {
             // Linear search: the first node within the tolerance is reused, otherwise a new node
             // is added to Nodes.
-            foreach (AR node in Nodes) {
+            foreach (MeshNode node in Nodes) {
                 if (node.L(x, y, tolerance)) {
                     return node;
                 }
@@ -348,8 +348,8 @@ namespace A {
         /// <summary>
         /// Returns a node.
         /// </summary>
-        public AR GetNode(Vector2 point) {
-            foreach (AR node in Nodes) {
+        public MeshNode GetNode(Vector2 point) {
+            foreach (MeshNode node in Nodes) {
                 if (node.ate(point)) {
                     return node;
                 }
@@ -361,8 +361,8 @@ namespace A {
         /// <summary>
         /// Returns a node.
         /// </summary>
-        public AR GetMatchingNode(AR other) {
-            foreach (AR node in Nodes) {
+        public MeshNode GetMatchingNode(MeshNode other) {
+            foreach (MeshNode node in Nodes) {
                 if (node.atc(other)) {
                     return node;
                 }
@@ -594,9 +594,9 @@ namespace A {
         /// <summary>
         /// Returns an edge between the nodes.
         /// </summary>
-        private WM CreateEdge(AR node1, AR node2, AR node3, AR node4, Vector2 start, Vector2 end) {
-            AR startNode = FindCornerNode(node1, node2, node3, node4, start);
-            AR endNode = FindCornerNode(node1, node2, node3, node4, end);
+        private WM CreateEdge(MeshNode node1, MeshNode node2, MeshNode node3, MeshNode node4, Vector2 start, Vector2 end) {
+            MeshNode startNode = FindCornerNode(node1, node2, node3, node4, start);
+            MeshNode endNode = FindCornerNode(node1, node2, node3, node4, end);
             // The edge length is computed from the actual node positions, which may have been
             // snapped away from the cell corners.
             return new WM(startNode, endNode, startNode.atb(endNode));
@@ -605,8 +605,8 @@ namespace A {
         /// <summary>
         /// Returns the node for a given position.
         /// </summary>
-        private AR FindCornerNode(AR node1, AR node2, AR node3, AR node4, Vector2 point) {
-            AR node;
+        private MeshNode FindCornerNode(MeshNode node1, MeshNode node2, MeshNode node3, MeshNode node4, Vector2 point) {
+            MeshNode node;
             if (node1.ate(point)) {
                 node = node1;
             } else if (node2.ate(point)) {
@@ -639,9 +639,9 @@ namespace A {
             double tolerance = 0.000001 * LR.iv;
             foreach (FemEleCoords fixElement in SuperElement.FixElements) {
                 if (fixElement.Coords.Length == 3) {
-                    AR node1 = GetNode(fixElement.Coords[0].x, fixElement.Coords[0].y, tolerance);
-                    AR node2 = GetNode(fixElement.Coords[1].x, fixElement.Coords[1].y, tolerance);
-                    AR node3 = GetNode(fixElement.Coords[2].x, fixElement.Coords[2].y, tolerance);
+                    MeshNode node1 = GetNode(fixElement.Coords[0].x, fixElement.Coords[0].y, tolerance);
+                    MeshNode node2 = GetNode(fixElement.Coords[1].x, fixElement.Coords[1].y, tolerance);
+                    MeshNode node3 = GetNode(fixElement.Coords[2].x, fixElement.Coords[2].y, tolerance);
                     double length1 = fixElement.Coords[0].GetDistanceTo(fixElement.Coords[1]);
                     double length2 = fixElement.Coords[1].GetDistanceTo(fixElement.Coords[2]);
                     double length3 = fixElement.Coords[2].GetDistanceTo(fixElement.Coords[0]);
@@ -657,10 +657,10 @@ namespace A {
                         fixedElements.Add(triangle);
                     }
                 } else if (fixElement.Coords.Length == 4) {
-                    AR node1 = GetNode(fixElement.Coords[0].x, fixElement.Coords[0].y, tolerance);
-                    AR node2 = GetNode(fixElement.Coords[1].x, fixElement.Coords[1].y, tolerance);
-                    AR node3 = GetNode(fixElement.Coords[2].x, fixElement.Coords[2].y, tolerance);
-                    AR node4 = GetNode(fixElement.Coords[3].x, fixElement.Coords[3].y, tolerance);
+                    MeshNode node1 = GetNode(fixElement.Coords[0].x, fixElement.Coords[0].y, tolerance);
+                    MeshNode node2 = GetNode(fixElement.Coords[1].x, fixElement.Coords[1].y, tolerance);
+                    MeshNode node3 = GetNode(fixElement.Coords[2].x, fixElement.Coords[2].y, tolerance);
+                    MeshNode node4 = GetNode(fixElement.Coords[3].x, fixElement.Coords[3].y, tolerance);
                     double length1 = fixElement.Coords[0].GetDistanceTo(fixElement.Coords[1]);
                     double length2 = fixElement.Coords[1].GetDistanceTo(fixElement.Coords[2]);
                     double length3 = fixElement.Coords[2].GetDistanceTo(fixElement.Coords[3]);
@@ -730,7 +730,7 @@ namespace A {
             // grid keep their regular positions.
             for (int row = 1; row < rows - 1; row++) {
                 for (int column = 1; column < columns - 1; column++) {
-                    AR node = gridNodes[column, row];
+                    MeshNode node = gridNodes[column, row];
                     // A node nearer than MinElementSize to a contour vertex moves onto that vertex
                     // and is marked as a corner, so clipped cells reuse the grid node.
                     foreach (Line2 line in lines) {
@@ -769,7 +769,7 @@ namespace A {
 
             for (int row = 1; row < rows - 1; row++) {
                 for (int column = 1; column < columns - 1; column++) {
-                    AR node = gridNodes[column, row];
+                    MeshNode node = gridNodes[column, row];
                     // Nodes already snapped to a vertex are skipped; the rest may be projected
                     // onto a nearby contour segment.
                     if (node.iz || node.iy != null) {
@@ -842,10 +842,10 @@ namespace A {
             List<KM> partialElements = new List<KM>();
             for (int row = 0; row < rows; row++) {
                 for (int column = 0; column < columns; column++) {
-                    AR node1 = gridNodes[column, row];
-                    AR node2 = gridNodes[column + 1, row];
-                    AR node3 = gridNodes[column + 1, row + 1];
-                    AR node4 = gridNodes[column, row + 1];
+                    MeshNode node1 = gridNodes[column, row];
+                    MeshNode node2 = gridNodes[column + 1, row];
+                    MeshNode node3 = gridNodes[column + 1, row + 1];
+                    MeshNode node4 = gridNodes[column, row + 1];
                     // The shared cell polygon is reused for every cell by copying the four grid
                     // node positions into its corners before clipping.
                     node1.atf(cell.Points[0]);
@@ -944,8 +944,8 @@ namespace A {
                             // The node to remove (source) is chosen so that a node on a contour
                             // survives: a contour node becomes the target, and otherwise the node
                             // with more edges is kept.
-                            AR source = shortEdge.hc;
-                            AR target = shortEdge.hd;
+                            MeshNode source = shortEdge.hc;
+                            MeshNode target = shortEdge.hd;
                             if (source.iy != null && target.iy == null) {
                                 source = shortEdge.hd;
                                 target = shortEdge.hc;
@@ -953,7 +953,7 @@ namespace A {
                                 source = shortEdge.hc;
                                 target = shortEdge.hd;
                             } else if (source.L.Count > target.L.Count) {
-                                AR swap = source;
+                                MeshNode swap = source;
                                 source = target;
                                 target = swap;
                             }
@@ -975,7 +975,7 @@ namespace A {
                             // A corner node must never be moved, so it is swapped into the target
                             // role.
                             if (source.iz) {
-                                AR swap = source;
+                                MeshNode swap = source;
                                 source = target;
                                 target = swap;
                             }
@@ -1145,11 +1145,11 @@ namespace A {
 
                 // The arrays hold columns + 1 by rows + 1 nodes, because each cell needs its upper
                 // right corner node.
-                gridNodes = new AR[columns + 1, rows + 1];
+                gridNodes = new MeshNode[columns + 1, rows + 1];
                 nodeCounters = new int[columns + 1, rows + 1];
                 for (int row = 0; row <= rows; row++) {
                     for (int column = 0; column <= columns; column++) {
-                        gridNodes[column, row] = new AR(originX + column * ElementSize.x, originY + row * ElementSize.y);
+                        gridNodes[column, row] = new MeshNode(originX + column * ElementSize.x, originY + row * ElementSize.y);
                         nodeCounters[column, row] = 0;
                     }
                 }
@@ -1159,11 +1159,11 @@ namespace A {
 
             // Module regions use a raster through every contour vertex, refined to the element
             // size, so the grid lines pass through the contour corners.
-            IR raster = new IR();
+            Raster raster = new Raster();
             foreach (Poly2 ring in polygon.Contours) {
                 foreach (Vector2 point in ring.Points) {
-                    SR xLine = raster.F(point.x);
-                    SR yLine = raster.U(point.y);
+                    RasterLine xLine = raster.F(point.x);
+                    RasterLine yLine = raster.U(point.y);
                 }
             }
 
@@ -1175,11 +1175,11 @@ namespace A {
             rows = raster.U.Length - 1;
             originX = raster.F[0];
             originY = raster.U[0];
-            gridNodes = new AR[columns + 1, rows + 1];
+            gridNodes = new MeshNode[columns + 1, rows + 1];
             nodeCounters = new int[columns + 1, rows + 1];
             for (int row = 0; row <= rows; row++) {
                 for (int column = 0; column <= columns; column++) {
-                    gridNodes[column, row] = new AR(raster.F[column], raster.U[row]);
+                    gridNodes[column, row] = new MeshNode(raster.F[column], raster.U[row]);
                     nodeCounters[column, row] = 0;
                 }
             }
@@ -1188,7 +1188,7 @@ namespace A {
         /// <summary>
         /// Creates element and add to the list, also creates nodes if required.
         /// </summary>
-        private void AddElement(List<KM> elements, AR node1, AR node2, AR node3, AR node4, List<KM> partialElements, int row, int column, OM gridCell, Poly2 contour) {
+        private void AddElement(List<KM> elements, MeshNode node1, MeshNode node2, MeshNode node3, MeshNode node4, List<KM> partialElements, int row, int column, OM gridCell, Poly2 contour) {
             // Parts with up to four corners become one element; larger parts are split into
             // triangles.
             if (contour.Points.Count <= 4) {
@@ -1220,7 +1220,7 @@ namespace A {
         /// <summary>
         /// Creates elements from a polyex using triangulation.
         /// </summary>
-        private void AddTriangles(List<KM> elements, AR node1, AR node2, AR node3, AR node4, List<KM> partialElements, int row, int column, OM gridCell, Poly2 contour) {
+        private void AddTriangles(List<KM> elements, MeshNode node1, MeshNode node2, MeshNode node3, MeshNode node4, List<KM> partialElements, int row, int column, OM gridCell, Poly2 contour) {
             foreach (Triangle2 triangle in Tesselator.Tesselate(contour)) {
                 WM edge1 = CreateEdge(node1, node2, node3, node4, triangle.p1, triangle.p2);
                 WM edge2 = CreateEdge(node1, node2, node3, node4, triangle.p2, triangle.p3);
@@ -1280,7 +1280,7 @@ namespace A {
         /// <summary>
         /// Fills in the references to adjacent areas (for edges).
         /// </summary>
-        private static void AssignAdjacentEdges(int columns, int rows, AR[,] grid, List<KM> elements, List<KM> excluded) {
+        private static void AssignAdjacentEdges(int columns, int rows, MeshNode[,] grid, List<KM> elements, List<KM> excluded) {
             List<KM> neighbours = new List<KM>();
             foreach (KM element in elements) {
                 AssignElementEdges(columns, rows, grid, neighbours, element, excluded);
@@ -1290,7 +1290,7 @@ namespace A {
         /// <summary>
         /// Updates the contour reference of a node.
         /// </summary>
-        private void UpdateNodeContour(AR node, double tolerance) {
+        private void UpdateNodeContour(MeshNode node, double tolerance) {
             node.iy = null;
             node.iz = false;
             Vector2 position = node.L();
@@ -1316,7 +1316,7 @@ namespace A {
         /// <summary>
         /// Fills in the references to adjacent areas (for elements).
         /// </summary>
-        private static void LinkGridCells(int bottom, int right, int top, int left, int columns, int rows, AR[,] grid) {
+        private static void LinkGridCells(int bottom, int right, int top, int left, int columns, int rows, MeshNode[,] grid) {
             for (int row = 0; row < rows; row++) {
                 for (int column = 0; column < columns; column++) {
                     OM cell = grid[column, row].ix as OM;
@@ -1389,7 +1389,7 @@ namespace A {
         /// <summary>
         /// edge reference for the element edges.
         /// </summary>
-        private static void AssignElementEdges(int columns, int rows, AR[,] grid, List<KM> neighbours, KM element, List<KM> excluded) {
+        private static void AssignElementEdges(int columns, int rows, MeshNode[,] grid, List<KM> neighbours, KM element, List<KM> excluded) {
             neighbours.Clear();
             // hq is the element's row and hr its column, so neighbours are gathered from the four
             // adjacent grid cells.
@@ -1481,13 +1481,13 @@ namespace A {
         /// Collects the profile points of the section cells inside the contour.
         /// </summary>
         public void CreateProfilePoints() {
-            ProfilePoints = new List<PR>();
+            ProfilePoints = new List<ProfilePoint>();
             // Holes have no profile points; the list stays empty.
             if (SuperElement.IsHole) {
                 return;
             }
 
-            UR section = Section;
+            SectionGrid section = Section;
             Plane[] rowPlanes = section.F('Y', section.P, section.V);
             Plane[] columnPlanes = section.F('X', section.F, section.U);
             Vector2 center = new Vector2();
@@ -1530,7 +1530,7 @@ namespace A {
                         if (inside) {
                             // Indices are offset by the section's start indices so they refer to
                             // the whole section, not to this region.
-                            ProfilePoints.Add(new PR(section.jw + column, section.jx + row));
+                            ProfilePoints.Add(new ProfilePoint(section.jw + column, section.jx + row));
                         }
                     }
                 }
@@ -1540,8 +1540,8 @@ namespace A {
         /// <summary>
         /// Returns the Node.
         /// </summary>
-        private AR CreateGridNode(Plane[] xPlanes, Plane[] yPlanes, int column, int row) {
-            return new AR(xPlanes[column].D, yPlanes[row].D);
+        private MeshNode CreateGridNode(Plane[] xPlanes, Plane[] yPlanes, int column, int row) {
+            return new MeshNode(xPlanes[column].D, yPlanes[row].D);
         }
 
         /// <summary>
@@ -1551,7 +1551,7 @@ namespace A {
             List<KM> cellElements = new List<KM>();
             int columns = xPlanes.Length - 1;
             int rows = yPlanes.Length - 1;
-            gridNodes = new AR[columns + 1, rows + 1];
+            gridNodes = new MeshNode[columns + 1, rows + 1];
             nodeCounters = new int[columns + 1, rows + 1];
             for (int row = 0; row <= rows; row++) {
                 for (int column = 0; column <= columns; column++) {
@@ -1575,11 +1575,11 @@ namespace A {
             List<KM> partialElements = new List<KM>();
             for (int row = 0; row < rows; row++) {
                 for (int column = 0; column < columns; column++) {
-                    AR node1 = gridNodes[column, row];
-                    AR node2 = gridNodes[column + 1, row];
-                    AR node3 = gridNodes[column + 1, row + 1];
-                    AR node4 = gridNodes[column, row + 1];
-                    cellSize = AR.ati(node1, node3);
+                    MeshNode node1 = gridNodes[column, row];
+                    MeshNode node2 = gridNodes[column + 1, row];
+                    MeshNode node3 = gridNodes[column + 1, row + 1];
+                    MeshNode node4 = gridNodes[column, row + 1];
+                    cellSize = MeshNode.ati(node1, node3);
                     cellArea = cellSize.x * cellSize.y;
                     node1.atf(cell.Points[0]);
                     node2.atf(cell.Points[1]);
@@ -1651,7 +1651,7 @@ namespace A {
                 return;
             }
 
-            UR section = Section;
+            SectionGrid section = Section;
             Plane[] rowPlanes = section.F('Y', section.P, section.V);
             Plane[] columnPlanes = section.F('X', section.F, section.U);
             foreach (Poly2Ex contour in Contours) {
@@ -1725,7 +1725,7 @@ namespace A {
                 }
             }
 
-            foreach (AR node in Nodes) {
+            foreach (MeshNode node in Nodes) {
                 UpdateNodeContour(node, 1e-5);
             }
 
@@ -1744,7 +1744,7 @@ namespace A {
                 element.hs = element.asq();
             }
 
-            foreach (AR node in Nodes) {
+            foreach (MeshNode node in Nodes) {
                 if (node.L.Count < 3) {
                     continue;
                 }
@@ -1775,7 +1775,7 @@ namespace A {
         /// <summary>
         /// Sorts the edge list.
         /// </summary>
-        private static void SortEdgesByAngle(AR node, double[] angles) {
+        private static void SortEdgesByAngle(MeshNode node, double[] angles) {
             int count = node.L.Count;
             // Shell sort with halving gaps; edges and angles are swapped together so the two lists
             // stay in step.
@@ -1804,7 +1804,7 @@ namespace A {
 
             double totalShift = 0;
             try {
-                foreach (AR node in Nodes) {
+                foreach (MeshNode node in Nodes) {
                     // Nodes with fewer than three edges and nodes on a contour or at a contour
                     // corner stay fixed, so the boundary shape survives smoothing.
                     if (node.L.Count < 3) {

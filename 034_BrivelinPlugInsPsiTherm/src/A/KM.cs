@@ -22,7 +22,7 @@ namespace A {
         /// <summary>
         /// Holds the solver element numbers of the element.
         /// </summary>
-        public MM hk;
+        public SolverElementNumbers hk;
 
         /// <summary>
         /// Holds true for a fixed element, which is not refined and is passed as inactive.
@@ -152,7 +152,7 @@ namespace A {
         /// </summary>
         public List<KM> L(WM edge, List<WM> others) {
             List<KM> parts = new List<KM>();
-            List<AR> ring = new List<AR>();
+            List<MeshNode> ring = new List<MeshNode>();
             bool split = false;
             foreach (WM own in hm) {
                 ring.Add(own.hc);
@@ -160,10 +160,10 @@ namespace A {
                     continue;
                 }
 
-                List<AR> inner = new List<AR>();
+                List<MeshNode> inner = new List<MeshNode>();
                 List<double> positions = new List<double>();
                 foreach (WM other in others) {
-                    foreach (AR node in new AR[] { other.hc, other.hd }) {
+                    foreach (MeshNode node in new MeshNode[] { other.hc, other.hd }) {
                         double t = own.L(node);
                         if (t * own.hg <= LR.ir || (1 - t) * own.hg <= LR.ir || inner.Contains(node)) {
                             continue;
@@ -220,9 +220,9 @@ namespace A {
             outer.AddRange(others);
             WM previous = null;
             for (int i = 1; i < ring.Count - 1; i++) {
-                AR a = ring[apex];
-                AR b = ring[(apex + i) % ring.Count];
-                AR c = ring[(apex + i + 1) % ring.Count];
+                MeshNode a = ring[apex];
+                MeshNode b = ring[(apex + i) % ring.Count];
+                MeshNode c = ring[(apex + i + 1) % ring.Count];
                 KM part = new KM((ForeignRegion)hj, new WM(a, b, a.atb(b)), new WM(b, c, b.atb(c)), new WM(c, a, c.atb(a)));
                 part.hl = hl;
                 part.hr = hr;
@@ -268,8 +268,8 @@ namespace A {
         public double asq() {
             double sum = 0;
             for (int i = 0; i < hm.Length; i++) {
-                AR a = hm[i].hc;
-                AR b = hm[(i + 1) % hm.Length].hc;
+                MeshNode a = hm[i].hc;
+                MeshNode b = hm[(i + 1) % hm.Length].hc;
                 sum += a.F * b.U - b.F * a.U;
             }
 

@@ -47,7 +47,7 @@ namespace A
 		private LR.TM meshEventHandler;
 		public List<ForeignRegion> ii = new List<ForeignRegion>();
 		public List<KM> ij = new List<KM>();
-		public List<AR> ik = new List<AR>();
+		public List<MeshNode> ik = new List<MeshNode>();
 		public List<BoundaryColum> il = new List<BoundaryColum>();
 		public List<BoundaryColum> im = new List<BoundaryColum>();
 		protected IView hz;
@@ -305,7 +305,7 @@ namespace A
 			return found;
 		}
 
-		private static void RefreshEdges(WM edge, AR node)
+		private static void RefreshEdges(WM edge, MeshNode node)
 		{
 			edge.asp();
 			foreach (WM linked in node.L)
@@ -314,9 +314,9 @@ namespace A
 			}
 		}
 
-		private static void MergeNodes(WM edge, AR node, WM otherEdge, AR otherNode)
+		private static void MergeNodes(WM edge, MeshNode node, WM otherEdge, MeshNode otherNode)
 		{
-			AR copy = new AR(otherNode.F, otherNode.U);
+			MeshNode copy = new MeshNode(otherNode.F, otherNode.U);
 			otherNode.atd(node);
 			LR.RefreshEdges(otherEdge, otherNode);
 		}
@@ -1068,7 +1068,7 @@ namespace A
 				{
 					continue;
 				}
-				AR middle = new AR((edge.hc.F + edge.hd.F) / 2.0, (edge.hc.U + edge.hd.U) / 2.0);
+				MeshNode middle = new MeshNode((edge.hc.F + edge.hd.F) / 2.0, (edge.hc.U + edge.hd.U) / 2.0);
 				List<WM> split = new List<WM>();
 				split.Add(new WM(middle, middle, 0.0));
 				WM twin = edge.hf;
@@ -1445,9 +1445,9 @@ namespace A
 			return result;
 		}
 
-		public AR V(AR node)
+		public MeshNode V(MeshNode node)
 		{
-			foreach (AR existing in this.ik)
+			foreach (MeshNode existing in this.ik)
 			{
 				if (existing.atc(node))
 				{
@@ -1465,7 +1465,7 @@ namespace A
 			return node;
 		}
 
-		public AR V(KM element, AR node)
+		public MeshNode V(KM element, MeshNode node)
 		{
 			// Nodes with iy set or iz true skip the per-region lookup and are deduplicated only
 			// against the global list.
@@ -1478,14 +1478,14 @@ namespace A
 			{
 				return this.V(node);
 			}
-			foreach (AR existing in region.Nodes)
+			foreach (MeshNode existing in region.Nodes)
 			{
 				if (existing.atc(node))
 				{
 					return existing;
 				}
 			}
-			foreach (AR existing in this.ik)
+			foreach (MeshNode existing in this.ik)
 			{
 				if (existing.atc(node))
 				{
@@ -1502,9 +1502,9 @@ namespace A
 			return node;
 		}
 
-		public AR V(AR node, double tolerance)
+		public MeshNode V(MeshNode node, double tolerance)
 		{
-			foreach (AR existing in this.ik)
+			foreach (MeshNode existing in this.ik)
 			{
 				if (existing.L(node, tolerance))
 				{
@@ -1564,7 +1564,7 @@ namespace A
 			// step uses.
 			int triangleCount = this.SetGlobalRef(openEdges);
 			heat.ExternStep001_Init(this.ik.Count, triangleCount, this.ii.Count, openEdges.Count);
-			foreach (AR node in this.ik)
+			foreach (MeshNode node in this.ik)
 			{
 				// The solver uses 1-based node numbers, and jb is 0-based.
 				heat.ExternStep002_SetNodeCoord(node.jb + 1, node.F, node.U);
@@ -1886,7 +1886,7 @@ namespace A
 				heat.ExternStep004_SetElement(elementIndex++, element.hm[0].hc.jb + 1, element.hm[1].hc.jb + 1, element.hm[2].hc.jb + 1, material, active);
 				// hk records the 1-based solver element numbers created for this cell, either one
 				// triangle or two.
-				element.hk = new MM(elementIndex - 1);
+				element.hk = new SolverElementNumbers(elementIndex - 1);
 				return;
 			}
 			if (element.hm.Length == 4)
@@ -1901,12 +1901,12 @@ namespace A
 				{
 					heat.ExternStep004_SetElement(elementIndex++, element.hm[0].hc.jb + 1, element.hm[1].hc.jb + 1, element.hm[2].hc.jb + 1, material, active);
 					heat.ExternStep004_SetElement(elementIndex++, element.hm[2].hc.jb + 1, element.hm[3].hc.jb + 1, element.hm[0].hc.jb + 1, material, active);
-					element.hk = new MM(elementIndex - 2, elementIndex - 1);
+					element.hk = new SolverElementNumbers(elementIndex - 2, elementIndex - 1);
 					return;
 				}
 				heat.ExternStep004_SetElement(elementIndex++, element.hm[0].hc.jb + 1, element.hm[1].hc.jb + 1, element.hm[3].hc.jb + 1, material, active);
 				heat.ExternStep004_SetElement(elementIndex++, element.hm[1].hc.jb + 1, element.hm[2].hc.jb + 1, element.hm[3].hc.jb + 1, material, active);
-				element.hk = new MM(elementIndex - 2, elementIndex - 1);
+				element.hk = new SolverElementNumbers(elementIndex - 2, elementIndex - 1);
 				return;
 			}
 			throw new Exception("Too much nodes: " + element.hm.Length);

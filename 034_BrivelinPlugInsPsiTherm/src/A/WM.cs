@@ -9,12 +9,12 @@ namespace A {
         /// <summary>
         /// Holds the start node.
         /// </summary>
-        public AR hc;
+        public MeshNode hc;
 
         /// <summary>
         /// Holds the end node.
         /// </summary>
-        public AR hd;
+        public MeshNode hd;
 
         /// <summary>
         /// Holds the element the edge belongs to.
@@ -44,7 +44,7 @@ namespace A {
         /// <summary>
         /// Constructor.
         /// </summary>
-        public WM(AR start, AR end, double length) {
+        public WM(MeshNode start, MeshNode end, double length) {
             hc = start;
             hd = end;
             hg = length;
@@ -76,7 +76,7 @@ namespace A {
         /// Returns the position of the node's projection on the edge as a fraction of the edge
         /// (0 at the start, 1 at the end).
         /// </summary>
-        public double L(AR node) {
+        public double L(MeshNode node) {
             double dx = hd.F - hc.F;
             double dy = hd.U - hc.U;
             double square = dx * dx + dy * dy;
@@ -104,7 +104,7 @@ namespace A {
         /// <summary>
         /// Returns true if the node lies on the edge (tolerance LR.ir).
         /// </summary>
-        private bool IsOnEdge(AR node) {
+        private bool IsOnEdge(MeshNode node) {
             double t = L(node);
             if (t < -LR.ir || t > 1 + LR.ir) {
                 return false;

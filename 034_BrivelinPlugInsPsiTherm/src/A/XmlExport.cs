@@ -111,7 +111,7 @@ namespace A
                         AddElement(position, "moduleType", element.PsiProps.ModuleCalcType.ToString());
 
 
-                        List<PsiThermItem> items = JM.L(element);
+                        List<PsiThermItem> items = PsiThermItemCollector.CollectItems(element);
 
                         foreach (PsiThermItem item in items)
                         {

@@ -213,7 +213,7 @@ namespace Brivelin.PlugIns.PsiTherm.Calculation
 			double tMax = 0.0;
 			double mean = 0.0;
 			int count = 0;
-			foreach (AR node in ik)
+			foreach (MeshNode node in ik)
 			{
 				tMax = Math.Max(tMax, node.T);
 				if (node.T > 0.0)
@@ -226,7 +226,7 @@ namespace Brivelin.PlugIns.PsiTherm.Calculation
 			{
 				mean /= count;
 			}
-			foreach (AR node in ik)
+			foreach (MeshNode node in ik)
 			{
 				if (node.T > share * tMax && node.T > factor * mean)
 				{

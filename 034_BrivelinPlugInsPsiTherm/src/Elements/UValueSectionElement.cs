@@ -332,7 +332,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
                 Vector2 v12 = v2 - v1;
                 Vector3 TextPos = new Vector3((v1 + v2) * 0.5);
 
-                A.PM.asd(ref v1, ref v2);
+                A.LetteringHelper.OrientLeftToRight(ref v1, ref v2);
 
                 Vector2 v = v2 - v1;
 

@@ -102,7 +102,7 @@ namespace Brivelin.PlugIns.PsiTherm.PdfReport
 				return false;
 			}
 
-			List<PsiThermItem> items = JM.L(detail);
+			List<PsiThermItem> items = PsiThermItemCollector.CollectItems(detail);
 			AddAddressVariables(report, detail);
 			report.SetDataBinding(items, typeof(PsiThermItem).Name);
 			report.AutoMasterMode = LlAutoMasterMode.AsVariables;

@@ -2,7 +2,7 @@ namespace A {
     /// <summary>
     /// Profile point: a cell of a U-value section, by column and row.
     /// </summary>
-    internal class PR {
+    internal class ProfilePoint {
         /// <summary>
         /// Holds the column.
         /// </summary>
@@ -16,7 +16,7 @@ namespace A {
         /// <summary>
         /// Constructor.
         /// </summary>
-        public PR(int column, int row) {
+        public ProfilePoint(int column, int row) {
             Column = column;
             Row = row;
         }

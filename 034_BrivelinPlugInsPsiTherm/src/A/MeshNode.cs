@@ -4,7 +4,7 @@ namespace A {
     /// <summary>
     /// Node of the 2D mesh.
     /// </summary>
-    internal class AR : ARBase {
+    internal class MeshNode : MeshNodeBase {
         /// <summary>
         /// Holds the edges that meet at the node.
         /// </summary>
@@ -49,7 +49,7 @@ namespace A {
         /// <summary>
         /// Constructor.
         /// </summary>
-        public AR(double x, double y) : base(x, y) {
+        public MeshNode(double x, double y) : base(x, y) {
         }
 
         /// <summary>

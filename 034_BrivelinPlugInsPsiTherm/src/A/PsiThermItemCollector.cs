@@ -13,12 +13,12 @@ namespace A {
     /// <summary>
     /// Collects the export and report records of a detail.
     /// </summary>
-    internal static class JM {
+    internal static class PsiThermItemCollector {
         /// <summary>
         /// Returns the records of the detail's calculation: position data, results, protocol, and
         /// the materials, boundaries and U-value sections of the detail as input data.
         /// </summary>
-        internal static List<PsiThermItem> L(PsiDetailElement element) {
+        internal static List<PsiThermItem> CollectItems(PsiDetailElement element) {
             List<PsiThermItem> items = new List<PsiThermItem>();
             PsiDetailProperties props = element.PsiProps;
             PsiThermItem item = new PsiThermItem();

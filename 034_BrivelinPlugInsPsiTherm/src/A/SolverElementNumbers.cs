@@ -3,7 +3,7 @@ namespace A {
     /// The 1-based solver element numbers of a mesh element: one triangle or the two triangles of
     /// a quadrilateral.
     /// </summary>
-    internal class MM {
+    internal class SolverElementNumbers {
         /// <summary>
         /// Holds the solver element numbers.
         /// </summary>
@@ -12,14 +12,14 @@ namespace A {
         /// <summary>
         /// Constructor for a triangle.
         /// </summary>
-        public MM(int number) {
+        public SolverElementNumbers(int number) {
             Numbers = new int[] { number };
         }
 
         /// <summary>
         /// Constructor for a quadrilateral split into two triangles.
         /// </summary>
-        public MM(int first, int second) {
+        public SolverElementNumbers(int first, int second) {
             Numbers = new int[] { first, second };
         }
     }

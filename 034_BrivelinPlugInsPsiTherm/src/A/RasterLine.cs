@@ -1,8 +1,8 @@
 namespace A {
     /// <summary>
-    /// Line of a raster (IR) at a coordinate.
+    /// Line of a raster (Raster) at a coordinate.
     /// </summary>
-    internal class SR {
+    internal class RasterLine {
         /// <summary>
         /// Holds the coordinate.
         /// </summary>
@@ -11,7 +11,7 @@ namespace A {
         /// <summary>
         /// Constructor.
         /// </summary>
-        public SR(double value) {
+        public RasterLine(double value) {
             Value = value;
         }
     }

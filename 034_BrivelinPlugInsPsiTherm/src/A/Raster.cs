@@ -2,7 +2,7 @@ namespace A {
     /// <summary>
     /// Raster of x and y lines through the vertices of a contour, used as mesh grid.
     /// </summary>
-    internal class IR : IRBase {
+    internal class Raster : RasterBase {
         /// <summary>
         /// Gets the x coordinates of the lines.
         /// </summary>

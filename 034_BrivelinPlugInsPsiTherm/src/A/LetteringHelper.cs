@@ -4,12 +4,12 @@ namespace A {
     /// <summary>
     /// Helpers for placing lettering along a line.
     /// </summary>
-    internal static class PM {
+    internal static class LetteringHelper {
         /// <summary>
         /// Swaps the two points if the line from the first to the second runs leftwards (or
         /// straight down), so a text along it reads from left to right.
         /// </summary>
-        internal static void asd(ref Vector2 start, ref Vector2 end) {
+        internal static void OrientLeftToRight(ref Vector2 start, ref Vector2 end) {
             double dx = end.x - start.x;
             double dy = end.y - start.y;
             if (dx < -1e-9 || (dx <= 1e-9 && dy < 0)) {

@@ -3,11 +3,11 @@ using Torvolio.CyMath;
 
 namespace A {
     /// <summary>
-    /// Position and position tests of a mesh node (<see cref="AR"/>). The code calls these methods
-    /// under the names that AR also uses for its fields (L, F); C# keeps a field and a method of one
+    /// Position and position tests of a mesh node (<see cref="MeshNode"/>). The code calls these methods
+    /// under the names that MeshNode also uses for its fields (L, F); C# keeps a field and a method of one
     /// name apart only across a base class, so the methods sit here.
     /// </summary>
-    internal abstract class ARBase {
+    internal abstract class MeshNodeBase {
         /// <summary>
         /// Holds the x coordinate.
         /// </summary>
@@ -21,7 +21,7 @@ namespace A {
         /// <summary>
         /// Constructor.
         /// </summary>
-        protected ARBase(double x, double y) {
+        protected MeshNodeBase(double x, double y) {
             this.x = x;
             this.y = y;
         }
@@ -73,7 +73,7 @@ namespace A {
         /// <summary>
         /// Returns true if the node lies within the tolerance of the other node.
         /// </summary>
-        public bool L(AR other, double tolerance) {
+        public bool L(MeshNode other, double tolerance) {
             return L(other.x, other.y, tolerance);
         }
 
@@ -88,7 +88,7 @@ namespace A {
         /// Adds an edge to the node's edge list once.
         /// </summary>
         public void L(WM edge) {
-            AR node = (AR)this;
+            MeshNode node = (MeshNode)this;
             if (!node.L.Contains(edge)) {
                 node.L.Add(edge);
             }
@@ -97,8 +97,8 @@ namespace A {
         /// <summary>
         /// Moves the other node onto this node's position.
         /// </summary>
-        public void F(AR other) {
-            other.atd((AR)this);
+        public void F(MeshNode other) {
+            other.atd((MeshNode)this);
         }
 
         /// <summary>
@@ -111,14 +111,14 @@ namespace A {
         /// <summary>
         /// Returns true if both nodes lie on one point (tolerance LR.ip).
         /// </summary>
-        public bool atc(AR other) {
+        public bool atc(MeshNode other) {
             return L(other.x, other.y, LR.ip);
         }
 
         /// <summary>
         /// Returns the distance to the other node.
         /// </summary>
-        public double atb(AR other) {
+        public double atb(MeshNode other) {
             double dx = other.x - x;
             double dy = other.y - y;
             return Math.Sqrt(dx * dx + dy * dy);
@@ -135,7 +135,7 @@ namespace A {
         /// <summary>
         /// Moves this node onto the other node's position.
         /// </summary>
-        public void atd(AR other) {
+        public void atd(MeshNode other) {
             x = other.x;
             y = other.y;
         }
@@ -143,7 +143,7 @@ namespace A {
         /// <summary>
         /// Returns the extent from the first to the second node.
         /// </summary>
-        public static Vector2 ati(AR from, AR to) {
+        public static Vector2 ati(MeshNode from, MeshNode to) {
             return new Vector2(to.x - from.x, to.y - from.y);
         }
     }

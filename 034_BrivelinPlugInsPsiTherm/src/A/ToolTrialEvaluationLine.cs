@@ -6,11 +6,11 @@ namespace A {
     /// Tool of the trial evaluation line command: draws an evaluation line like
     /// <see cref="ToolEvaluationLine"/>.
     /// </summary>
-    internal class AT : ToolEvaluationLine {
+    internal class ToolTrialEvaluationLine : ToolEvaluationLine {
         /// <summary>
         /// Constructor.
         /// </summary>
-        public AT(Document doc, BFoil foil, string undoText)
+        public ToolTrialEvaluationLine(Document doc, BFoil foil, string undoText)
             : base(doc, foil, undoText) {
         }
     }

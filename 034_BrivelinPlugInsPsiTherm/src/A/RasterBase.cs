@@ -3,20 +3,20 @@ using System.Collections.Generic;
 
 namespace A {
     /// <summary>
-    /// Building of a raster (<see cref="IR"/>): x and y lines through given coordinates, sorted and
-    /// refined. The code calls these methods under the names (F, U) that IR uses for its line
+    /// Building of a raster (<see cref="Raster"/>): x and y lines through given coordinates, sorted and
+    /// refined. The code calls these methods under the names (F, U) that Raster uses for its line
     /// arrays; C# keeps a field and a method of one name apart only across a base class.
     /// </summary>
-    internal abstract class IRBase {
+    internal abstract class RasterBase {
         /// <summary>
         /// Holds the x lines.
         /// </summary>
-        protected List<SR> xLines = new List<SR>();
+        protected List<RasterLine> xLines = new List<RasterLine>();
 
         /// <summary>
         /// Holds the y lines.
         /// </summary>
-        protected List<SR> yLines = new List<SR>();
+        protected List<RasterLine> yLines = new List<RasterLine>();
 
         /// <summary>
         /// Holds two coordinates closer than this as one line.
@@ -26,14 +26,14 @@ namespace A {
         /// <summary>
         /// Returns the x line at the coordinate, adding it if there is none.
         /// </summary>
-        public SR F(double x) {
+        public RasterLine F(double x) {
             return GetLine(xLines, x);
         }
 
         /// <summary>
         /// Returns the y line at the coordinate, adding it if there is none.
         /// </summary>
-        public SR U(double y) {
+        public RasterLine U(double y) {
             return GetLine(yLines, y);
         }
 
@@ -53,19 +53,19 @@ namespace A {
             Refine(yLines, sizeY);
         }
 
-        private static SR GetLine(List<SR> lines, double value) {
-            foreach (SR line in lines) {
+        private static RasterLine GetLine(List<RasterLine> lines, double value) {
+            foreach (RasterLine line in lines) {
                 if (Math.Abs(line.Value - value) < Tolerance) {
                     return line;
                 }
             }
 
-            SR added = new SR(value);
+            RasterLine added = new RasterLine(value);
             lines.Add(added);
             return added;
         }
 
-        private static void Refine(List<SR> lines, double size) {
+        private static void Refine(List<RasterLine> lines, double size) {
             if (size <= 0) {
                 return;
             }
@@ -75,7 +75,7 @@ namespace A {
                 double gap = lines[i].Value - start;
                 int count = (int)Math.Ceiling(gap / size - 1e-9);
                 for (int j = count - 1; j > 0; j--) {
-                    lines.Insert(i, new SR(start + gap * j / count));
+                    lines.Insert(i, new RasterLine(start + gap * j / count));
                 }
             }
         }

@@ -5,7 +5,7 @@ namespace A {
     /// <summary>
     /// Section grid of the detail (columns and rows of planes) that regions align their mesh with.
     /// </summary>
-    internal class UR : URBase {
+    internal class SectionGrid : SectionGridBase {
         /// <summary>
         /// Holds the smallest x coordinate.
         /// </summary>
@@ -39,7 +39,7 @@ namespace A {
         /// <summary>
         /// Constructor from the x and y coordinates of the grid lines.
         /// </summary>
-        public UR(IEnumerable<double> xLines, IEnumerable<double> yLines) {
+        public SectionGrid(IEnumerable<double> xLines, IEnumerable<double> yLines) {
             foreach (double x in xLines) {
                 xPlanes.Add(new Plane(new Vector3(1, 0, 0), x));
             }

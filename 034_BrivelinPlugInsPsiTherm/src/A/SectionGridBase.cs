@@ -3,11 +3,11 @@ using Torvolio.CyMath;
 
 namespace A {
     /// <summary>
-    /// Grid planes of a section (<see cref="UR"/>). The code calls the method under the name (F)
-    /// that UR uses for a field; C# keeps a field and a method of one name apart only across a
+    /// Grid planes of a section (<see cref="SectionGrid"/>). The code calls the method under the name (F)
+    /// that SectionGrid uses for a field; C# keeps a field and a method of one name apart only across a
     /// base class.
     /// </summary>
-    internal abstract class URBase {
+    internal abstract class SectionGridBase {
         /// <summary>
         /// Holds the planes across the x axis (normal x, D the x coordinate), sorted.
         /// </summary>
