@@ -874,11 +874,11 @@ namespace A {
                             element.hn = true;
                             element.L(column, row, false);
                             cellElements.Add(element);
-                            gridNodes[column, row].ix = new OM(element);
+                            gridNodes[column, row].ix = new GridCell(element);
                             continue;
                         }
 
-                        OM gridCell = new OM();
+                        GridCell gridCell = new GridCell();
                         foreach (Poly2Ex part in clipped) {
                             Poly2 partContour = part.Contours[0];
                             AddElement(cellElements, node1, node2, node3, node4, partialElements, row, column, gridCell, partContour);
@@ -1091,7 +1091,7 @@ namespace A {
 
                     for (int row = 1; row < rows - 1; row++) {
                         for (int column = 1; column < columns - 1; column++) {
-                            OM gridCell = gridNodes[column, row].ix as OM;
+                            GridCell gridCell = gridNodes[column, row].ix as GridCell;
                             if (gridCell != null) {
                                 foreach (KM element in gridCell.hv) {
                                     if (element.hm.Length != 4) {
@@ -1188,7 +1188,7 @@ namespace A {
         /// <summary>
         /// Creates element and add to the list, also creates nodes if required.
         /// </summary>
-        private void AddElement(List<KM> elements, MeshNode node1, MeshNode node2, MeshNode node3, MeshNode node4, List<KM> partialElements, int row, int column, OM gridCell, Poly2 contour) {
+        private void AddElement(List<KM> elements, MeshNode node1, MeshNode node2, MeshNode node3, MeshNode node4, List<KM> partialElements, int row, int column, GridCell gridCell, Poly2 contour) {
             // Parts with up to four corners become one element; larger parts are split into
             // triangles.
             if (contour.Points.Count <= 4) {
@@ -1220,7 +1220,7 @@ namespace A {
         /// <summary>
         /// Creates elements from a polyex using triangulation.
         /// </summary>
-        private void AddTriangles(List<KM> elements, MeshNode node1, MeshNode node2, MeshNode node3, MeshNode node4, List<KM> partialElements, int row, int column, OM gridCell, Poly2 contour) {
+        private void AddTriangles(List<KM> elements, MeshNode node1, MeshNode node2, MeshNode node3, MeshNode node4, List<KM> partialElements, int row, int column, GridCell gridCell, Poly2 contour) {
             foreach (Triangle2 triangle in Tesselator.Tesselate(contour)) {
                 WM edge1 = CreateEdge(node1, node2, node3, node4, triangle.p1, triangle.p2);
                 WM edge2 = CreateEdge(node1, node2, node3, node4, triangle.p2, triangle.p3);
@@ -1319,7 +1319,7 @@ namespace A {
         private static void LinkGridCells(int bottom, int right, int top, int left, int columns, int rows, MeshNode[,] grid) {
             for (int row = 0; row < rows; row++) {
                 for (int column = 0; column < columns; column++) {
-                    OM cell = grid[column, row].ix as OM;
+                    GridCell cell = grid[column, row].ix as GridCell;
                     if (cell == null) {
                         continue;
                     }
@@ -1333,7 +1333,7 @@ namespace A {
                     // edge only skips that direction.
                     try {
                         if (row > 0 && cell.L[bottom].hf == null) {
-                            OM belowCell = grid[column, row - 1].ix as OM;
+                            GridCell belowCell = grid[column, row - 1].ix as GridCell;
                             if (belowCell != null) {
                                 if (belowCell.L != null) {
                                     cell.L[bottom].hf = belowCell.L[top];
@@ -1348,7 +1348,7 @@ namespace A {
                         // This direction tests the bottom edge, not the right one, before linking
                         // the right side.
                         if (column < columns && cell.L[bottom].hf == null) {
-                            OM rightCell = grid[column + 1, row].ix as OM;
+                            GridCell rightCell = grid[column + 1, row].ix as GridCell;
                             if (rightCell != null && rightCell.L != null) {
                                 cell.L[right].hf = rightCell.L[left];
                                 rightCell.L[left].hf = cell.L[right];
@@ -1359,7 +1359,7 @@ namespace A {
 
                     try {
                         if (row < rows && cell.L[top].hf == null) {
-                            OM aboveCell = grid[column, row + 1].ix as OM;
+                            GridCell aboveCell = grid[column, row + 1].ix as GridCell;
                             if (aboveCell != null) {
                                 if (aboveCell.L != null) {
                                     cell.L[top].hf = aboveCell.L[bottom];
@@ -1372,7 +1372,7 @@ namespace A {
 
                     try {
                         if (column > 0 && cell.L[left].hf == null) {
-                            OM leftCell = grid[column - 1, row].ix as OM;
+                            GridCell leftCell = grid[column - 1, row].ix as GridCell;
                             if (leftCell != null) {
                                 if (leftCell.L != null) {
                                     cell.L[left].hf = leftCell.L[right];
@@ -1394,28 +1394,28 @@ namespace A {
             // hq is the element's row and hr its column, so neighbours are gathered from the four
             // adjacent grid cells.
             if (element.hq > 0) {
-                OM belowCell = grid[element.hr, element.hq - 1].ix as OM;
+                GridCell belowCell = grid[element.hr, element.hq - 1].ix as GridCell;
                 if (belowCell != null) {
                     neighbours.AddRange(belowCell.hv);
                 }
             }
 
             if (element.hr < columns) {
-                OM rightCell = grid[element.hr + 1, element.hq].ix as OM;
+                GridCell rightCell = grid[element.hr + 1, element.hq].ix as GridCell;
                 if (rightCell != null) {
                     neighbours.AddRange(rightCell.hv);
                 }
             }
 
             if (element.hq < rows) {
-                OM aboveCell = grid[element.hr, element.hq + 1].ix as OM;
+                GridCell aboveCell = grid[element.hr, element.hq + 1].ix as GridCell;
                 if (aboveCell != null) {
                     neighbours.AddRange(aboveCell.hv);
                 }
             }
 
             if (element.hr > 0) {
-                OM leftCell = grid[element.hr - 1, element.hq].ix as OM;
+                GridCell leftCell = grid[element.hr - 1, element.hq].ix as GridCell;
                 if (leftCell != null) {
                     neighbours.AddRange(leftCell.hv);
                 }
@@ -1433,7 +1433,7 @@ namespace A {
                 }
             }
 
-            OM ownCell = grid[element.hr, element.hq].ix as OM;
+            GridCell ownCell = grid[element.hr, element.hq].ix as GridCell;
             if (ownCell != null) {
                 // In a cell split into several parts the parts also border each other, so the
                 // search repeats with the other parts of the own cell.
@@ -1600,11 +1600,11 @@ namespace A {
                         element.hn = true;
                         element.L(column, row, false);
                         cellElements.Add(element);
-                        gridNodes[column, row].ix = new OM(element);
+                        gridNodes[column, row].ix = new GridCell(element);
                         continue;
                     }
 
-                    OM gridCell = new OM();
+                    GridCell gridCell = new GridCell();
                     foreach (Poly2Ex part in clipped) {
                         Poly2 partContour = part.Contours[0];
                         AddElement(cellElements, node1, node2, node3, node4, partialElements, row, column, gridCell, partContour);

@@ -11,7 +11,7 @@ namespace A {
         public new List<WM> L = new List<WM>();
 
         /// <summary>
-        /// Holds the grid cell (OM) of the grid node.
+        /// Holds the grid cell (GridCell) of the grid node.
         /// </summary>
         public object ix;
 

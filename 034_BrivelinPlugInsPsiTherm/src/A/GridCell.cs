@@ -4,7 +4,7 @@ namespace A {
     /// <summary>
     /// Grid cell of the mesh grid with the elements made from it.
     /// </summary>
-    internal class OM {
+    internal class GridCell {
         /// <summary>
         /// Holds the elements of the cell.
         /// </summary>
@@ -13,13 +13,13 @@ namespace A {
         /// <summary>
         /// Constructor for a cell cut by a contour; its parts are added later.
         /// </summary>
-        public OM() {
+        public GridCell() {
         }
 
         /// <summary>
         /// Constructor for a whole cell made of one element.
         /// </summary>
-        public OM(KM element) {
+        public GridCell(KM element) {
             hv.Add(element);
         }
 
