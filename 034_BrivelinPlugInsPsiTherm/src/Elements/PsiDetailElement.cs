@@ -949,7 +949,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 			Vector2 isoLineEnd = new Vector2();
 			if (femPlot != null)
 			{
-				bool flag = femPlot.CalcIsoThermes((float)PsiProps.DrawIsoStepDistance, PsiProps.GetFreeIsothermesTemperatures());
+				bool isoThermesCalculated = femPlot.CalcIsoThermes((float)PsiProps.DrawIsoStepDistance, PsiProps.GetFreeIsothermesTemperatures());
 				if (PsiProps != null && PsiProps.DrawIsoWithLettering)
 				{
 					((List<PlotIsoThermPoly>)femPlot.IsoLetteringList).Clear();
@@ -1122,8 +1122,8 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 			SetVisibility(visi, picSettingProps.UvValueSectionElement, typeof(UValueSectionElement));
 			SetVisibility(visi, picSettingProps.TemperatureLabel, typeof(TemperatureLabel));
 			SetVisibility(visi, picSettingProps.ColorBarElement, typeof(ColorBarElement));
-			bool flag = detailProps.CalcType == ePsiThermTypeOfCalculation.fValue && picSettingProps.HeatSourceElement;
-			SetVisibility(visi, flag, typeof(HeatSourceElement));
+			bool showHeatSources = detailProps.CalcType == ePsiThermTypeOfCalculation.fValue && picSettingProps.HeatSourceElement;
+			SetVisibility(visi, showHeatSources, typeof(HeatSourceElement));
 			SetVisibility(visi, picSettingProps.PsiDetailElement, typeof(PsiDetailElement));
 			SetVisibility(visi, picSettingProps.PsiIsoElement, typeof(PsiIsoElement));
 			SetVisibility(visi, picSettingProps.PsiNetElement, typeof(PsiNetElement));
@@ -1488,7 +1488,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 		{
 			try
 			{
-				bool flag = InitWithSingleTemperature(null, aView);
+				bool initialized = InitWithSingleTemperature(null, aView);
 			}
 			catch
 			{
@@ -2549,10 +2549,10 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 		/// </summary>
 		private List<Line2> Clip4108BoundarysToOwn(Poly3 AdiabatVector, double defaultPointDistance)
 		{
-			List<Line2> list = new List<Line2>();
+			List<Line2> segments = new List<Line2>();
 			int anAction = 0;
-			int num = 0;
-			int num2 = 0;
+			int cutEdges = 0;
+			int droppedEdges = 0;
 			Line3List edges = AdiabatVector.GetEdges();
 			ILine3Enumerator enumerator = edges.GetEnumerator();
 			try
@@ -2564,14 +2564,14 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 					switch (anAction)
 					{
 					default:
-						list.Add(line);
+						segments.Add(line);
 						break;
 					case 1:
-						num++;
-						list.AddRange(collection);
+						cutEdges++;
+						segments.AddRange(collection);
 						break;
 					case 2:
-						num2++;
+						droppedEdges++;
 						break;
 					}
 				}
@@ -2585,15 +2585,15 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 			}
 			// Every edge dropped gives an empty list, which the caller reads as "remove this
 			// boundary".
-			if (num2 == edges.Count)
+			if (droppedEdges == edges.Count)
 			{
 				return new List<Line2>();
 			}
-			if (list.Count == edges.Count && num == 0)
+			if (segments.Count == edges.Count && cutEdges == 0)
 			{
 				return null;
 			}
-			return list;
+			return segments;
 		}
 
 		internal static void DeleteDegenerateObjectsInBaseObjectCollList(BaseObjectCollList aObjsToFind)
@@ -2617,17 +2617,17 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 					}
 					if (baseObject is BoundaryElement boundaryElement)
 					{
-						bool flag = false;
+						bool hasShortEdge = false;
 						for (int i = 1; i < boundaryElement.Polygon.Points.Count; i++)
 						{
 							// A boundary with any two consecutive points closer than 1E-06 is
 							// removed as a whole.
 							if (boundaryElement.Polygon.Points[i - 1].GetDistanceTo(boundaryElement.Polygon.Points[i]) < 1E-06)
 							{
-								flag = true;
+								hasShortEdge = true;
 							}
 						}
-						if (flag)
+						if (hasShortEdge)
 						{
 							int index3 = baseObjectCollList.Add(baseObject);
 						}
@@ -2919,7 +2919,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 			try
 			{
 				List<BoundaryElement> boundaryList = GetBoundaryList();
-				List<BoundaryElement> array = new List<BoundaryElement>();
+				List<BoundaryElement> temperatureGroups = new List<BoundaryElement>();
 				foreach (BoundaryElement baseObject in boundaryList)
 				{
 					if (baseObject.BoundProps.BoundType == BoundaryType.adiabat)
@@ -2933,7 +2933,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 						// Boundaries count as the same temperature group when they differ by at
 						// most 1 K, matched against the first member of a group, so the result
 						// depends on order. For example, 20, 20.8 and 21.5 give two groups.
-						foreach (BoundaryElement boundaryElement3 in array)
+						foreach (BoundaryElement boundaryElement3 in temperatureGroups)
 						{
 							if (Math.Abs(baseObject.BoundProps.Data.fTemp - boundaryElement3.BoundProps.Data.fTemp) <= 1.0)
 							{
@@ -2943,7 +2943,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 						}
 						break;
 					default:
-						foreach (BoundaryElement boundaryElement2 in array)
+						foreach (BoundaryElement boundaryElement2 in temperatureGroups)
 						{
 							if (Math.Abs(baseObject.BoundProps.Data.psiTemp - boundaryElement2.BoundProps.Data.psiTemp) <= 1.0)
 							{
@@ -2955,10 +2955,10 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 					}
 					if (boundaryElement == null)
 					{
-						array.Add(baseObject);
+						temperatureGroups.Add(baseObject);
 					}
 				}
-				return array.Count;
+				return temperatureGroups.Count;
 			}
 			catch (Exception ex)
 			{
@@ -3046,7 +3046,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 
 		internal void AddOwnSingleValueFVMNetToMesh(IView aView)
 		{
-			bool flag = InitWithSingleTemperature(mesh2D, aView);
+			bool initialized = InitWithSingleTemperature(mesh2D, aView);
 		}
 
 		internal void OneTimePrepareForFVM()
@@ -3416,14 +3416,14 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 			{
 				for (int j = i; j < bList.Count; j++)
 				{
-					int num2 = j - i;
-					while (num2 >= 0 && bList[num2].Number > bList[num2 + i].Number)
+					int pos = j - i;
+					while (pos >= 0 && bList[pos].Number > bList[pos + i].Number)
 					{
-						int num = num2 + i;
-						BoundaryItem value = bList[num2];
-						bList[num2] = bList[num];
-						bList[num] = value;
-						num2 -= i;
+						int swapIndex = pos + i;
+						BoundaryItem value = bList[pos];
+						bList[pos] = bList[swapIndex];
+						bList[swapIndex] = value;
+						pos -= i;
 					}
 				}
 				i /= 2;
@@ -3508,13 +3508,13 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 				{
 					// Other solvers report a dot per iteration with a line break every 75. The
 					// data is offset by 2, so the first break comes at iteration 2.
-					int num = 75;
-					int num2 = (int)mfea.data - 2;
-					if (num2 % num == 0)
+					int dotsPerLine = 75;
+					int iteration = (int)mfea.data - 2;
+					if (iteration % dotsPerLine == 0)
 					{
-						if (num2 > 1)
+						if (iteration > 1)
 						{
-							string stree = "   #" + num2 + text;
+							string stree = "   #" + iteration + text;
 							protoForm.Write(stree, true);
 						}
 						protoForm.Writeln("***", true);
@@ -3526,11 +3526,11 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 				}
 				else
 				{
-					int num3 = 100;
-					int num4 = (int)mfea.data;
-					if (num4 % num3 == 0 && num4 > 1)
+					int reportInterval = 100;
+					int iteration = (int)mfea.data;
+					if (iteration % reportInterval == 0 && iteration > 1)
 					{
-						string stree2 = "***  #" + num4 + text;
+						string stree2 = "***  #" + iteration + text;
 						protoForm.Writeln(stree2, true);
 					}
 				}
@@ -3549,11 +3549,11 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 			{
 				PsiDetailProperties psiProps = PsiProps;
 				Poly2 poly = new Poly2();
-				double num = 0.5 * psiProps.Size;
-				poly.AddPoint(new Vector2(psiProps.Origin.x - num, psiProps.Origin.y - num));
-				poly.AddPoint(new Vector2(psiProps.Origin.x + num, psiProps.Origin.y - num));
-				int num2 = poly.AddPoint(new Vector2(psiProps.Origin.x + num, psiProps.Origin.y + num)) ? 1 : 0;
-				int num3 = poly.AddPoint(new Vector2(psiProps.Origin.x - num, psiProps.Origin.y + num)) ? 1 : 0;
+				double halfSize = 0.5 * psiProps.Size;
+				poly.AddPoint(new Vector2(psiProps.Origin.x - halfSize, psiProps.Origin.y - halfSize));
+				poly.AddPoint(new Vector2(psiProps.Origin.x + halfSize, psiProps.Origin.y - halfSize));
+				poly.AddPoint(new Vector2(psiProps.Origin.x + halfSize, psiProps.Origin.y + halfSize));
+				poly.AddPoint(new Vector2(psiProps.Origin.x - halfSize, psiProps.Origin.y + halfSize));
 				poly.Closed = true;
 				return poly;
 			}
@@ -3581,13 +3581,13 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 						{
 							continue;
 						}
-						float num = (float)psiProps.DrawFreeIsoTemp[i];
-						bool flag = false;
+						float freeIsoTemperature = (float)psiProps.DrawFreeIsoTemp[i];
+						bool isInPlot = false;
 						foreach (PlotIsoThermPoly item in (List<PlotIsoThermPoly>)femPlot.IsoThermList)
 						{
-							if (Math.Abs(num - ((List<HeatNode>)item.nodes)[0].temperature) < 0.0999f)
+							if (Math.Abs(freeIsoTemperature - ((List<HeatNode>)item.nodes)[0].temperature) < 0.0999f)
 							{
-								flag = true;
+								isInPlot = true;
 								break;
 							}
 						}
@@ -3611,13 +3611,13 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 				flowPlot = femHeat.GetFlowGetSolutionToDraw(GetFemPlot());
 				if (flowPlot != null)
 				{
-					double num = flowPlot.maxT - flowPlot.minT;
+					double temperatureRange = flowPlot.maxT - flowPlot.minT;
 					// At least two flow steps, and a range no larger than 0.001 builds no
 					// isotherms at all, so there is no divide by a near-zero range.
-					int num2 = Math.Max(2, PsiProps.DrawHeatFlowIsoStepCount);
-					if (num > 0.001)
+					int stepCount = Math.Max(2, PsiProps.DrawHeatFlowIsoStepCount);
+					if (temperatureRange > 0.001)
 					{
-						bool b = flowPlot.CalcIsoThermes((float)(num / (double)num2));
+						bool b = flowPlot.CalcIsoThermes((float)(temperatureRange / (double)stepCount));
 					}
 					float atStepDistance = (float)PsiProps.DrawHeatFlowArrowGridDist;
 					float atLength = (float)PsiProps.DrawHeatFlowArrowMaxLen;
