@@ -135,7 +135,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 					// Numbering follows the count of existing lines on the foil, for example two
 					// lines already present give "L3". Deleted lines can therefore lead to
 					// repeated numbers.
-					int num = foil.BaseObjectList.ToArray().ToList().FindAll(o => o is EvaluationLineElement).Count + 1;
+					int lineNumber = foil.BaseObjectList.ToArray().ToList().FindAll(o => o is EvaluationLineElement).Count + 1;
 
 					Vector2 p1 = new Vector2(Poly.Points[0]);
 					Vector2 p2 = new Vector2(Poly.Points[1]);
@@ -148,7 +148,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 					evaluationLine.SetCurvePoints(scalePoints);
 					evaluationLine.ParentObj = detail;
 
-					evaluationLine.EvaProps.SectionNumber = String.Format("L{0}", num);
+					evaluationLine.EvaProps.SectionNumber = String.Format("L{0}", lineNumber);
 
 					// Makes the evaluation line type visible so the inserted line is not hidden
 					// right away.
