@@ -193,10 +193,10 @@ namespace Brivelin.PlugIns.PsiTherm
 			{
 				var prop = sender as PsiModuleProperties;
 
-				// If atx returns null, the null-conditional makes the comparison false, so the
+				// If FindPsiDetailElement returns null, the null-conditional makes the comparison false, so the
 				// page is built in non-module mode.
 				var isModule =
-					bq.atx()
+					bq.FindPsiDetailElement()
 					?.PsiProps.Modus == ePsiThermModus.psiTherm_Module;
 				var page = new Elements.Pages.PsiModuleElementPage(isModule);
 				page.SetDataReference(prop);
@@ -524,7 +524,7 @@ namespace Brivelin.PlugIns.PsiTherm
 			{
 				// The detail element and its mode are read before the document checks, and the
 				// mode decides the module branch further down.
-				PsiDetailElement psiDetailElement=bq?.atx();
+				PsiDetailElement psiDetailElement=bq?.FindPsiDetailElement();
 				ePsiThermModus? modus = psiDetailElement?.PsiProps.Modus;
 
 				#region Creating FileName

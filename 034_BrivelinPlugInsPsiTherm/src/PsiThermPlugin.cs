@@ -313,7 +313,7 @@ namespace Brivelin.PlugIns.PsiTherm
             {
                 // Any failure, including a missing bq, is returned as null, so callers must check
                 // for null.
-                return bq.atx();
+                return bq.FindPsiDetailElement();
             }
             catch
             {
@@ -325,7 +325,7 @@ namespace Brivelin.PlugIns.PsiTherm
         {
             // here you gets notice if dataValue in detail is changed
             if (bq == null) { return; }
-            PsiDetailElement psiTherm = bq.atx();
+            PsiDetailElement psiTherm = bq.FindPsiDetailElement();
             if (psiTherm == null) { return; }
             if (psiTherm.PsiProps == null) { return; }
 
@@ -366,7 +366,7 @@ namespace Brivelin.PlugIns.PsiTherm
         {
             try
             {
-                PsiDetailElement psiTherm = bq.atx();
+                PsiDetailElement psiTherm = bq.FindPsiDetailElement();
                 // Each edition mode handles saving differently; other modes do nothing before the
                 // save.
                 switch (psiTherm.PsiProps.Modus)
@@ -457,7 +457,7 @@ namespace Brivelin.PlugIns.PsiTherm
                                 {
                                     psiTherm.PsiProps.GenePosNum = sPosList[0];
                                     psiTherm.PsiProps.GenePosName1 = newDescription;
-                                    UpdateDialogDataResult udr = bq.atu(false);
+                                    UpdateDialogDataResult udr = bq.UpdateDialogData(false);
                                 }
                             }
                         }
@@ -483,7 +483,7 @@ namespace Brivelin.PlugIns.PsiTherm
                 }
                 // An exception in this method is only logged, so a failed export never aborts the
                 // save that has already happened.
-                PsiDetailElement psiTherm = bq.atx();
+                PsiDetailElement psiTherm = bq.FindPsiDetailElement();
                 ePsiThermModus modus = psiTherm.PsiProps.Modus;
                 switch (modus)
                 {
@@ -860,7 +860,7 @@ namespace Brivelin.PlugIns.PsiTherm
             {
                 psiProps.GenePosNum = posNumDescDialogl.PositionNumber;
                 psiProps.GenePosName1 = posNumDescDialogl.Description;
-                UpdateDialogDataResult udr = bq.atu(false);
+                UpdateDialogDataResult udr = bq.UpdateDialogData(false);
             }
         }
 

@@ -12,12 +12,12 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
     public partial class PsiThermMainCrtl : UserControl
     {
         /// <summary>
-        /// Set while atu(false) writes the properties into the controls, so the control events
+        /// Set while UpdateDialogData(false) writes the properties into the controls, so the control events
         /// raised by that do not write back.
         /// </summary>
-        private bool xp;
+        private bool updatingControls;
 
-        private bool xt;
+        private bool geneLengthEntered;
 
         private IView theViewRef;
 
@@ -62,10 +62,10 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
         {
             psiDetailProps = detailProps;
             theViewRef = view;
-            atu(false);
+            UpdateDialogData(false);
         }
 
-        private PsiDetailProperties atw()
+        private PsiDetailProperties GetPsiDetailProperties()
         {
             return psiDetailProps;
         }
@@ -75,9 +75,9 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
         /// the fRsi values and their automatic flags are stored by their own handlers only.
         /// false: shows all values of the properties in the controls.
         /// </summary>
-        internal UpdateDialogDataResult atu(bool updateData)
+        internal UpdateDialogDataResult UpdateDialogData(bool updateData)
         {
-            PsiDetailProperties props = atw();
+            PsiDetailProperties props = GetPsiDetailProperties();
             if (props == null)
                 return UpdateDialogDataResult.NoOperation;
 
@@ -94,7 +94,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
                 return UpdateDialogDataResult.DataValidated;
             }
 
-            xp = true;
+            updatingControls = true;
             try
             {
                 ultraOptionSet1.CheckedIndex = (int)props.CalcType;
@@ -111,23 +111,23 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
                 numericEditor12.Value = props.DrawHeatFlowArrowGridDist;
                 numericEditor13.Value = props.DrawHeatFlowIsoStepCount;
                 numericEditor14.Value = props.DrawIsoStepDistance;
-                // Last, because its handler has no xp guard and stores the controls (atu(true)).
+                // Last, because its handler has no updatingControls guard and stores the controls (UpdateDialogData(true)).
                 checkBox1.Checked = props.CalcWithMultiTemp;
             }
             finally
             {
-                xp = false;
+                updatingControls = false;
             }
             return UpdateDialogDataResult.DialogUpdated;
         }
 
-        private void F(PsiEventArgs e)
+        private void RaiseChangeCalculateProperties(PsiEventArgs e)
         {
             if (OnChangeCalculateProperties != null)
                 OnChangeCalculateProperties(e);
         }
 
-        private void L(PsiEventArgs e)
+        private void RaiseChangeDrawingProperties(PsiEventArgs e)
         {
             if (OnChangeDrawingProperties != null)
                 OnChangeDrawingProperties(e);
@@ -136,7 +136,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
         /// <summary>
         /// Asks the question with Yes/No; true when the user answers Yes.
         /// </summary>
-        private bool F(string question)
+        private bool AskYesNo(string question)
         {
             return MessageBox.Show(question, Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question) == DialogResult.Yes;
         }
@@ -145,7 +145,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
         /// Returns the editor's value and sets changed when it differs from the stored value by
         /// more than 0.00001; otherwise the stored value is kept.
         /// </summary>
-        private static double L(double storedValue, NumericEditor editor, ref bool changed)
+        private static double ReadChangedValue(double storedValue, NumericEditor editor, ref bool changed)
         {
             double value = editor.Value;
             if (Math.Abs(value - storedValue) <= 0.00001)
@@ -156,17 +156,17 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
 
         private void OnFRsiValueChanged(object sender, EventArgs e)
         {
-            if (xp)
+            if (updatingControls)
                 return;
-            // When locked, the panel is refreshed with atu(false) so the edited control is not
+            // When locked, the panel is refreshed with UpdateDialogData(false) so the edited control is not
             // written into the properties and nothing is stored.
             if (IsFeatureLocked())
             {
-                atu(false);
+                UpdateDialogData(false);
             }
             else
             {
-                PsiDetailProperties currentDialogProps = atw();
+                PsiDetailProperties currentDialogProps = GetPsiDetailProperties();
                 if (currentDialogProps == null)
                     return;
 
@@ -178,53 +178,53 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
                 if (!currentDialogProps.FRsiAutoTsi)
                 {
                     if (sender == numericEditor9)
-                        currentDialogProps.FRsiPosX = L(currentDialogProps.FRsiPosX, numericEditor9, ref changeProp);
+                        currentDialogProps.FRsiPosX = ReadChangedValue(currentDialogProps.FRsiPosX, numericEditor9, ref changeProp);
                     if (sender == numericEditor10)
-                        currentDialogProps.FRsiPosY = L(currentDialogProps.FRsiPosY, numericEditor10, ref changeProp);
+                        currentDialogProps.FRsiPosY = ReadChangedValue(currentDialogProps.FRsiPosY, numericEditor10, ref changeProp);
                     if (sender == numericEditor8)
-                        currentDialogProps.FRsiTsi = L(currentDialogProps.FRsiTsi, numericEditor8, ref changeProp);
+                        currentDialogProps.FRsiTsi = ReadChangedValue(currentDialogProps.FRsiTsi, numericEditor8, ref changeProp);
                 }
                 // Likewise, Te and Ti are only taken from the controls while FRsiAutoTiTe is off.
                 if (!currentDialogProps.FRsiAutoTiTe)
                 {
                     if (sender == numericEditor6)
-                        currentDialogProps.FRsiTe = L(currentDialogProps.FRsiTe, numericEditor6, ref changeProp);
+                        currentDialogProps.FRsiTe = ReadChangedValue(currentDialogProps.FRsiTe, numericEditor6, ref changeProp);
                     if (sender == numericEditor7)
-                        currentDialogProps.FRsiTi = L(currentDialogProps.FRsiTi, numericEditor7, ref changeProp);
+                        currentDialogProps.FRsiTi = ReadChangedValue(currentDialogProps.FRsiTi, numericEditor7, ref changeProp);
                 }
                 if (sender == numericEditor3)
-                    currentDialogProps.FRsiMinValue = L(currentDialogProps.FRsiMinValue, numericEditor3, ref changeProp);
+                    currentDialogProps.FRsiMinValue = ReadChangedValue(currentDialogProps.FRsiMinValue, numericEditor3, ref changeProp);
 
                 // changeProp is only set by L when a value actually differs, so the mesh is
                 // cleared only on a real change and not on every event.
                 if (changeProp)
                 {
-                    UpdateDialogDataResult result = atu(true);
-                    F(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eClickedAndClearMesh));
+                    UpdateDialogDataResult result = UpdateDialogData(true);
+                    RaiseChangeCalculateProperties(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eClickedAndClearMesh));
                 }
             }
         }
 
         private void OnValueChanged(object sender, EventArgs e)
         {
-            if (xp)
+            if (updatingControls)
                 return;
 
-            UpdateDialogDataResult result = atu(true);
+            UpdateDialogDataResult result = UpdateDialogData(true);
         }
 
         private void OnFRsiAutoCheckChanged(object sender, EventArgs e)
         {
-            if (xp)
+            if (updatingControls)
                 return;
 
             if (IsFeatureLocked())
             {
-                UpdateDialogDataResult lockedResult = atu(false);
+                UpdateDialogDataResult lockedResult = UpdateDialogData(false);
                 return;
             }
 
-            PsiDetailProperties currentDialogProps = atw();
+            PsiDetailProperties currentDialogProps = GetPsiDetailProperties();
             if (currentDialogProps == null)
                 return;
 
@@ -232,19 +232,19 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             {
                 #region
                 // Confirmation is only asked when the checkbox disagrees with the stored flag; if
-                // the user declines, atu(false) refreshes the panel from the unchanged properties.
+                // the user declines, UpdateDialogData(false) refreshes the panel from the unchanged properties.
                 if (currentDialogProps.FRsiAutoTsi != ultraCheckEditor3.Checked)
                 {
-                    if (!F(ResourceHelper.GetString(ZT.L(21884))))
+                    if (!AskYesNo(ResourceHelper.GetString(ZT.L(21884))))
                     {
-                        UpdateDialogDataResult updateResult = atu(false); //not changed
+                        UpdateDialogDataResult updateResult = UpdateDialogData(false); //not changed
                         return;
                     }
                 }
                 // The mesh is cleared whenever this branch is reached, even if the flag was
                 // already equal to the checkbox.
                 currentDialogProps.FRsiAutoTsi = ultraCheckEditor3.Checked;
-                F(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eClickedAndClearMesh));
+                RaiseChangeCalculateProperties(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eClickedAndClearMesh));
                 #endregion
             }
             if (sender == ultraCheckEditor2)
@@ -252,48 +252,48 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
                 #region
                 if (currentDialogProps.FRsiAutoTiTe != ultraCheckEditor2.Checked)
                 {
-                    if (!F(ResourceHelper.GetString(ZT.L(21884))))
+                    if (!AskYesNo(ResourceHelper.GetString(ZT.L(21884))))
                     {
-                        UpdateDialogDataResult updateResult = atu(false); //not changed
+                        UpdateDialogDataResult updateResult = UpdateDialogData(false); //not changed
                         return;
                     }
                 }
                 currentDialogProps.FRsiAutoTiTe = ultraCheckEditor2.Checked;
-                F(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eClickedAndClearMesh));
+                RaiseChangeCalculateProperties(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eClickedAndClearMesh));
                 #endregion
             }
-            // atu(false) is used here because the flags were already written directly above, so
+            // UpdateDialogData(false) is used here because the flags were already written directly above, so
             // the panel is only refreshed.
-            UpdateDialogDataResult result = atu(false);
+            UpdateDialogDataResult result = UpdateDialogData(false);
         }
 
         private void OnIsoStepDistanceChanged(object sender, EventArgs e)
         {
-            if (xp)
+            if (updatingControls)
                 return;
 
-            PsiDetailProperties currentDialogProps = atw();
+            PsiDetailProperties currentDialogProps = GetPsiDetailProperties();
             if (currentDialogProps == null)
                 return;
 
-            // The comparison must come before atu(true), which stores the new value; afterwards
+            // The comparison must come before UpdateDialogData(true), which stores the new value; afterwards
             // the difference would always be zero and isotherms would never be rebuilt. The
             // 0.00001 tolerance ignores rounding noise, so 0.5 against 0.500001 counts as
             // unchanged.
             bool recreateIsohermen = Math.Abs(numericEditor14.Value - currentDialogProps.DrawIsoStepDistance) > 0.00001;
 
 
-            UpdateDialogDataResult result = atu(true);
+            UpdateDialogDataResult result = UpdateDialogData(true);
             if (recreateIsohermen)
-                F(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eClickedChangeIsoThermDistance));
+                RaiseChangeCalculateProperties(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eClickedChangeIsoThermDistance));
         }
 
         private void OnHeatFlowIsoStepCountChanged(object sender, EventArgs e)
         {
-            if (xp)
+            if (updatingControls)
                 return;
 
-            PsiDetailProperties currentDialogProps = atw();
+            PsiDetailProperties currentDialogProps = GetPsiDetailProperties();
             if (currentDialogProps == null)
                 return;
 
@@ -301,48 +301,48 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             // redraw.
             bool recreateIsohermen = Math.Abs(numericEditor13.Value - currentDialogProps.DrawHeatFlowIsoStepCount) > 0.00001;
 
-            UpdateDialogDataResult result = atu(true);
+            UpdateDialogDataResult result = UpdateDialogData(true);
             if (recreateIsohermen)
-                F(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eClickedChangeIsoThermDistance));
+                RaiseChangeCalculateProperties(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eClickedChangeIsoThermDistance));
         }
 
         private void OnCalculationOptionClicked(object sender, EventArgs e)
         {
-            if (xp)
+            if (updatingControls)
                 return;
             // The eClick event is sent before the dialog data is stored and eClicked after it, so
             // listeners can see the state both before and after.
-            L(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eClick));
+            RaiseChangeDrawingProperties(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eClick));
 
-            UpdateDialogDataResult result = atu(true);
+            UpdateDialogDataResult result = UpdateDialogData(true);
 
-            L(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eClicked));
+            RaiseChangeDrawingProperties(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eClicked));
         }
 
         private void OnHeatFlowArrowSettingsChanged(object sender, EventArgs e)
         {
-            if (xp)
+            if (updatingControls)
                 return;
 
-            PsiDetailProperties currentDialogProps = atw();
+            PsiDetailProperties currentDialogProps = GetPsiDetailProperties();
             if (currentDialogProps == null)
                 return;
 
             // Arrows are rebuilt when either the maximum length or the grid distance changed
-            // beyond the tolerance; both are read before atu stores them.
+            // beyond the tolerance; both are read before UpdateDialogData stores them.
             bool recreateArrows = Math.Abs(numericEditor11.Value - currentDialogProps.DrawHeatFlowArrowMaxLen) > 0.00001 || Math.Abs(numericEditor12.Value - currentDialogProps.DrawHeatFlowArrowGridDist) > 0.00001;
 
-            UpdateDialogDataResult result = atu(true);
+            UpdateDialogDataResult result = UpdateDialogData(true);
             if (recreateArrows)
-                F(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eClickedChangeHeatFlowArrows));
+                RaiseChangeCalculateProperties(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eClickedChangeHeatFlowArrows));
         }
 
         private void OnCreateFemFileClicked(object sender, EventArgs e)
         {
-            if (xp)
+            if (updatingControls)
                 return;
 
-            F(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eCleckedCreateFEMFile));
+            RaiseChangeCalculateProperties(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eCleckedCreateFEMFile));
         }
 
         internal bool IsFeatureLocked()
@@ -385,9 +385,9 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
 
         private void OnPrintOutClicked(object sender, EventArgs e)
         {
-            if (xp)
+            if (updatingControls)
                 return;
-            F(new PsiEventArgs(this, ZT.L(7376), ePsiEventArgsDescription.eClickedPrintOut));
+            RaiseChangeCalculateProperties(new PsiEventArgs(this, ZT.L(7376), ePsiEventArgsDescription.eClickedPrintOut));
         }
 
         /// <summary>
@@ -427,15 +427,15 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
 
         private void OnExtendedPrintOutClicked(object sender, EventArgs e)
         {
-            // Extended printouts check the print licence before xp, so the notice appears even
-            // while xp is set.
+            // Extended printouts check the print licence before updatingControls, so the notice appears even
+            // while updatingControls is set.
             if (IsPrintFeatureLocked())
                 return;
 
-            if (xp)
+            if (updatingControls)
                 return;
 
-            F(new PsiEventArgs(this, ZT.L(8640), ePsiEventArgsDescription.eClickedPrintOut));
+            RaiseChangeCalculateProperties(new PsiEventArgs(this, ZT.L(8640), ePsiEventArgsDescription.eClickedPrintOut));
         }
 
         private void OnSecondExtendedPrintOutClicked(object sender, EventArgs e)
@@ -443,10 +443,10 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             if (IsPrintFeatureLocked())
                 return;
 
-            if (xp)
+            if (updatingControls)
                 return;
 
-            F(new PsiEventArgs(this, ZT.L(8671), ePsiEventArgsDescription.eClickedPrintOut));
+            RaiseChangeCalculateProperties(new PsiEventArgs(this, ZT.L(8671), ePsiEventArgsDescription.eClickedPrintOut));
         }
 
         private void OnLicensedPrintOutClicked(object sender, EventArgs e)
@@ -455,25 +455,25 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             if (IsFeatureLocked())
                 return;
 
-            if (xp)
+            if (updatingControls)
                 return;
 
-            F(new PsiEventArgs(this, ZT.L(8552), ePsiEventArgsDescription.eClickedPrintOut));
+            RaiseChangeCalculateProperties(new PsiEventArgs(this, ZT.L(8552), ePsiEventArgsDescription.eClickedPrintOut));
         }
 
         private void OnPrintOutMouseClick(object sender, MouseEventArgs e)
         {
-            if (xp)
+            if (updatingControls)
                 return;
 
             // Only a right click starts this printout; other buttons do nothing.
             if (e.Button == MouseButtons.Right)
-                F(new PsiEventArgs(this, ZT.L(8706), ePsiEventArgsDescription.eClickedPrintOut));
+                RaiseChangeCalculateProperties(new PsiEventArgs(this, ZT.L(8706), ePsiEventArgsDescription.eClickedPrintOut));
         }
 
         private void OnPrintSettingsClicked(object sender, EventArgs e)
         {
-            PsiDetailProperties currentDialogProps = atw();
+            PsiDetailProperties currentDialogProps = GetPsiDetailProperties();
             if (currentDialogProps == null)
                 return;
 
@@ -503,7 +503,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
         /// Every missing link in the view chain yields null, and any exception is swallowed and
         /// also yields null, so callers only need to check for null.
         /// </summary>
-        internal PsiDetailElement atx()
+        internal PsiDetailElement FindPsiDetailElement()
         {
             try
             {
@@ -526,35 +526,35 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
 
         private void OnShowProtocolClicked(object sender, EventArgs e)
         {
-            PsiDetailElement psiDetailElement = atx();
+            PsiDetailElement psiDetailElement = FindPsiDetailElement();
             if (psiDetailElement != null)
                 psiDetailElement.ShowCalculationProtocol();
         }
 
         /// <summary>
-        /// xt marks that the field was entered by the user; the warning on validation is only shown
+        /// geneLengthEntered marks that the field was entered by the user; the warning on validation is only shown
         /// while it is set.
         /// </summary>
         private void OnGeneLengthEnter(object sender, EventArgs e)
         {
-            xt = true;
+            geneLengthEntered = true;
         }
 
         private void OnGeneLengthReset(object sender, EventArgs e)
         {
-            xt = false;
+            geneLengthEntered = false;
         }
 
         private void OnGeneLengthValidated(object sender, EventArgs e)
         {
-            PsiDetailProperties currentDialogProps = atw();
+            PsiDetailProperties currentDialogProps = GetPsiDetailProperties();
             if (currentDialogProps == null)
                 return;
 
             // The warning appears only if the length differs by more than 0.0001 and the
-            // calculation type is fValue; the value itself is not rejected. xt is always cleared
+            // calculation type is fValue; the value itself is not rejected. geneLengthEntered is always cleared
             // afterwards.
-            if (Math.Abs(numericEditor2.Value - currentDialogProps.GeneLength) > 0.0001 && xt)
+            if (Math.Abs(numericEditor2.Value - currentDialogProps.GeneLength) > 0.0001 && geneLengthEntered)
             {
                 if (currentDialogProps.CalcType == ePsiThermTypeOfCalculation.fValue)
                 {
@@ -563,7 +563,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
                 }
             }
 
-            xt = false;
+            geneLengthEntered = false;
         }
 
         private void eHeadUndLAdialogtoolStripMenuItem_Click(object sender, EventArgs e)
@@ -589,7 +589,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             // so it cannot remain set.
             if (IsFeatureLocked())
             {
-                PsiDetailProperties currentDialogProps = atw();
+                PsiDetailProperties currentDialogProps = GetPsiDetailProperties();
                 if (currentDialogProps == null)
                     return;
                 currentDialogProps.CalcWithMultiTemp = false;
@@ -597,12 +597,12 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
                 return;
             }
 
-            UpdateDialogDataResult result = atu(true);
+            UpdateDialogDataResult result = UpdateDialogData(true);
         }
 
         private void OnMultiTempSettingsClicked(object sender, EventArgs e)
         {
-            atu(true);
+            UpdateDialogData(true);
         }
 
         private void OnPanelMouseDown(object sender, MouseEventArgs e)
@@ -618,7 +618,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
         {
             try
             {
-                PsiDetailElement psiDetailElement = atx();
+                PsiDetailElement psiDetailElement = FindPsiDetailElement();
                 if (psiDetailElement == null)
                 {
                     // With no detail element in the view, button1 is shown and PsiTherm.OnChangedView is not
@@ -639,7 +639,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             if (IsFeatureLocked())
                 return;
 
-            PsiDetailElement psiDetailElement = atx();
+            PsiDetailElement psiDetailElement = FindPsiDetailElement();
             if (psiDetailElement == null) return;
             var psiProps = psiDetailElement.PsiProps;
             if (psiProps == null) return;

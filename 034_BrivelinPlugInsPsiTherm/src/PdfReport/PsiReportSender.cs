@@ -75,7 +75,7 @@ namespace Brivelin.PlugIns.PsiTherm.PdfReport
 		/// </summary>
 		private void CreatePdf(string templateName)
 		{
-			PsiDetailElement detail = mainCtrl.atx();
+			PsiDetailElement detail = mainCtrl.FindPsiDetailElement();
 			if (detail == null)
 				return;
 			using (SaveFileDialog dialog = new SaveFileDialog())
