@@ -397,12 +397,12 @@ namespace Brivelin.PlugIns.PsiTherm
 
 					EnablePsiThermTools(true);
 
-					// bt makes the toolbar activation below happen only on the first detail view
+					// toolsActivated makes the toolbar activation below happen only on the first detail view
 					// activation after it was reset. Later activations skip it until a document is
 					// opened again.
-					if (!bt)
+					if (!toolsActivated)
 					{
-						bt = true;
+						toolsActivated = true;
 						object t;
 						{
 							t = CyCore_Application.MDIParent.CategoryGetToolObject(_gArchitectCategoryTools.CategoryID);

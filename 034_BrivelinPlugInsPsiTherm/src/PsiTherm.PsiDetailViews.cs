@@ -536,11 +536,11 @@ namespace Brivelin.PlugIns.PsiTherm
             view.Document.InsertExclusively(psiDetail, target, Document.UndoMode.None);
 
 
-            if (bz != null)
+            if (nextDetailState != null)
             {
-                psiDetail.PsiProps.Modus = bz.Modus;
-                psiDetail.PsiProps.ModuleCalcType = bz.ModuleCalcTyp;
-                bz = null;
+                psiDetail.PsiProps.Modus = nextDetailState.Modus;
+                psiDetail.PsiProps.ModuleCalcType = nextDetailState.ModuleCalcTyp;
+                nextDetailState = null;
             }
 
             if (createAllAtOnce)
@@ -565,7 +565,7 @@ namespace Brivelin.PlugIns.PsiTherm
 
         private void CreatePsiDetail(ProjectStartCategorieEventArgs e, PsiDetailState message)
         {
-            bz = message;
+            nextDetailState = message;
             try
             {
                 Document doc = e.dataDoc as Document;

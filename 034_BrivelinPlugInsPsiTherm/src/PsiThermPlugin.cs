@@ -67,11 +67,11 @@ namespace Brivelin.PlugIns.PsiTherm
         /// <summary>True once CheckDongle has run for this instance.</summary>
         private bool cb;
         /// <summary>True once the plug-in tools were activated for a detail view; reset when a document opens.</summary>
-        private bool bt;
+        private bool toolsActivated;
         /// <summary>True: saving a detail also writes its .cbq companion export; false deletes a stale one.</summary>
-        private static bool ap;
+        private static bool writeCompanionExport;
         /// <summary>Mode and module calculation type the next new detail view starts with.</summary>
-        private static PsiDetailState bz;
+        private static PsiDetailState nextDetailState;
         /// <summary>Description of the plug-in.</summary>
         private readonly string u = ResourceHelper.GetString("PlugInDescription");
         /// <summary>Author of the plug-in.</summary>
@@ -497,10 +497,10 @@ namespace Brivelin.PlugIns.PsiTherm
                             string newPath = sender.Document.DocumentFileName.Replace("qDo", "cbq");
                             if (newPath.IndexOf("\\cbq") > 0)
                             {
-                                // When ap is false, a stale export from an earlier save is
+                                // When writeCompanionExport is false, a stale export from an earlier save is
                                 // deleted, so no outdated companion file stays next to the
                                 // document.
-                                if (ap)
+                                if (writeCompanionExport)
                                 {
                                     bool bOk = ExportCurrentDrawingAsBqtFormat(newPath, theDoc);
                                 }
@@ -765,7 +765,7 @@ namespace Brivelin.PlugIns.PsiTherm
                     }
                 }
                 // make startupdate...
-                bt = false;
+                toolsActivated = false;
             }
             catch (Exception ex)
             {
