@@ -73,9 +73,9 @@ namespace Brivelin.PlugIns.PsiTherm
         /// <summary>Mode and module calculation type the next new detail view starts with.</summary>
         private static PsiDetailState nextDetailState;
         /// <summary>Description of the plug-in.</summary>
-        private readonly string u = ResourceHelper.GetString("PlugInDescription");
+        private readonly string description = ResourceHelper.GetString("PlugInDescription");
         /// <summary>Author of the plug-in.</summary>
-        private readonly string r = ResourceHelper.GetString("PlugInAuthor");
+        private readonly string author = ResourceHelper.GetString("PlugInAuthor");
         /// <summary>The licence data the host stored for the plug-in, upper case ("" if none); Initialize reads it.</summary>
         internal static string LicenseInfoCode = "";
         /// <summary>True when the stored licence data marks a demo.</summary>
@@ -888,7 +888,7 @@ namespace Brivelin.PlugIns.PsiTherm
         {
             get
             {
-                return u;
+                return description;
             }
         }
         /// <summary>
@@ -899,7 +899,7 @@ namespace Brivelin.PlugIns.PsiTherm
         {
             get
             {
-                return r;
+                return author;
             }
         }
         /// <summary>
