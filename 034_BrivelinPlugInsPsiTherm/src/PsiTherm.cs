@@ -111,7 +111,7 @@ namespace Brivelin.PlugIns.PsiTherm
 		/// </summary>
 		public static IPsiTherm PsiThermObject => s_psiTherm;
 
-		private PsiTherm.FM fm = new FM();
+		private PsiTherm.MaterialImageIndices materialImages = new MaterialImageIndices();
 		/// <summary>
 		/// Visibility locking is on by default for each new instance.
 		/// </summary>
@@ -241,11 +241,11 @@ namespace Brivelin.PlugIns.PsiTherm
 			image_EditPsiDetail_ExtendHow20_18 = m_ld_images.Images.Add (Properties.Resources.createtransition_20x18, m_ld_images.TransparentColor);
 			image_EditPsiDetail_ExtendHow_InternalGap = m_ld_images.Images.Add (Properties.Resources.EditPsiDetailExtendHow6, m_ld_images.TransparentColor);
 			image_EditPsiDetail_ExtendHow16_38 = m_ld_images.Images.Add ((Image)Properties.Resources.adddim_16x38, m_ld_images.TransparentColor);
-			// The two material image indices are stored in fm, not in static fields. They still
+			// The two material image indices are stored in materialImages, not in static fields. They still
 			// live in the shared static image list, so their values depend on every Add made
 			// before them.
-			fm.image_MaterialPic_16x16 = m_ld_images.Images.Add (Properties.Resources.MaterialPic16, m_ld_images.TransparentColor);
-			fm.image_MaterialSet_16x16 = m_ld_images.Images.Add (Properties.Resources.MaterialSet16, m_ld_images.TransparentColor);
+			materialImages.image_MaterialPic_16x16 = m_ld_images.Images.Add (Properties.Resources.MaterialPic16, m_ld_images.TransparentColor);
+			materialImages.image_MaterialSet_16x16 = m_ld_images.Images.Add (Properties.Resources.MaterialSet16, m_ld_images.TransparentColor);
 
 			m_ld_bildersLarge.Add(PsiTherm.image_EditPsiDetail_ExtendHow_3D_add, Properties.Resources.Image_P_032);
 			m_ld_bildersLarge.Add(PsiTherm.image_EditPsiDetail_ExtendHow_3D_addReverse, Properties.Resources.Image_P_018);
@@ -254,9 +254,9 @@ namespace Brivelin.PlugIns.PsiTherm
 			m_ld_bildersLarge.Add(PsiTherm.image_EditPsiDetail_ExtendHow20_18, Properties.Resources.Image_P_021);
 			m_ld_bildersLarge.Add(PsiTherm.image_EditPsiDetail_ExtendHow_InternalGap, Properties.Resources.Image_P_023);
 			m_ld_bildersLarge.Add(PsiTherm.image_EditPsiDetail_ExtendHow16_38, Properties.Resources.Image_P_022);
-			m_ld_bildersLarge.Add(fm.image_MaterialPic_16x16, Properties.Resources.Image_P_024);
+			m_ld_bildersLarge.Add(materialImages.image_MaterialPic_16x16, Properties.Resources.Image_P_024);
 			// MaterialPic and MaterialSet share large image 024 under different keys.
-			m_ld_bildersLarge.Add(fm.image_MaterialSet_16x16, Properties.Resources.Image_P_024);
+			m_ld_bildersLarge.Add(materialImages.image_MaterialSet_16x16, Properties.Resources.Image_P_024);
 		}
 		#endregion Constructor
 

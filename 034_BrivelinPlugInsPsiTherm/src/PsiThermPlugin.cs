@@ -177,7 +177,7 @@ namespace Brivelin.PlugIns.PsiTherm
         /// <summary>
         /// Image indices of the material tools in the plug-in's image list.
         /// </summary>
-        internal class FM
+        internal class MaterialImageIndices
         {
             internal int image_MaterialPic_16x16;
             internal int image_MaterialSet_16x16;
