@@ -954,7 +954,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 				{
 					((List<PlotIsoThermPoly>)femPlot.IsoLetteringList).Clear();
 					List<BoundaryElement> bounds = GetBounds(aInListLinesOnly: false);
-					Line2List line2List = new Line2List();
+					Line2List materialEdges = new Line2List();
 					IEnumerator<Poly2Ex> enumerator = BoundContur.GetEnumerator();
 					try
 					{
@@ -965,8 +965,8 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 							{
 								while (enumerator2.MoveNext())
 								{
-									Poly2 current = enumerator2.Current;
-									line2List.AddRange(current.GetEdges());
+									Poly2 contour = enumerator2.Current;
+									materialEdges.AddRange(contour.GetEdges());
 								}
 							}
 							finally
@@ -988,47 +988,47 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 					List<PlotIsoThermPoly> isoThermPolys = new PlotList<PlotIsoThermPoly>();
 					isoThermPolys.AddRange(femPlot.IsoThermList);
 					isoThermPolys.AddRange(femPlot.IsoThermListFix);
-					foreach (PlotIsoThermPoly item in isoThermPolys)
+					foreach (PlotIsoThermPoly isoThermPoly in isoThermPolys)
 					{
-						if (((List<HeatNode>)item.nodes).Count <= 1)
+						if (((List<HeatNode>)isoThermPoly.nodes).Count <= 1)
 						{
 							continue;
 						}
-						HeatNode heatNode = ((List<HeatNode>)item.nodes)[0];
-						HeatNode heatNode2 = ((List<HeatNode>)item.nodes)[((List<HeatNode>)item.nodes).Count - 1];
-						isoLineStart.x = heatNode.X;
-						isoLineStart.y = heatNode.Y;
-						isoLineEnd.x = heatNode2.X;
-						isoLineEnd.y = heatNode2.Y;
-						Line2 val = FindMaterialLine(line2List, isoLineStart);
-						if (val != null && !IsLineBoundary(bounds, isoLineStart))
+						HeatNode startNode = ((List<HeatNode>)isoThermPoly.nodes)[0];
+						HeatNode endNode = ((List<HeatNode>)isoThermPoly.nodes)[((List<HeatNode>)isoThermPoly.nodes).Count - 1];
+						isoLineStart.x = startNode.X;
+						isoLineStart.y = startNode.Y;
+						isoLineEnd.x = endNode.X;
+						isoLineEnd.y = endNode.Y;
+						Line2 materialEdge = FindMaterialLine(materialEdges, isoLineStart);
+						if (materialEdge != null && !IsLineBoundary(bounds, isoLineStart))
 						{
-							if (val.Tag == null)
+							if (materialEdge.Tag == null)
 							{
-								val.Tag = new PlotIsoThermPoly();
+								materialEdge.Tag = new PlotIsoThermPoly();
 							}
-							((List<HeatNode>)((PlotIsoThermPoly)val.Tag).nodes).Add(heatNode);
+							((List<HeatNode>)((PlotIsoThermPoly)materialEdge.Tag).nodes).Add(startNode);
 						}
-						val = FindMaterialLine(line2List, isoLineEnd);
-						if (val != null && !IsLineBoundary(bounds, isoLineEnd))
+						materialEdge = FindMaterialLine(materialEdges, isoLineEnd);
+						if (materialEdge != null && !IsLineBoundary(bounds, isoLineEnd))
 						{
-							if (val.Tag == null)
+							if (materialEdge.Tag == null)
 							{
-								val.Tag = new PlotIsoThermPoly();
+								materialEdge.Tag = new PlotIsoThermPoly();
 							}
-							((List<HeatNode>)((PlotIsoThermPoly)val.Tag).nodes).Add(heatNode2);
+							((List<HeatNode>)((PlotIsoThermPoly)materialEdge.Tag).nodes).Add(endNode);
 						}
 					}
-					Line2List line2List2 = new Line2List();
-					ILine2Enumerator enumerator_ = line2List.GetEnumerator();
+					Line2List letteredEdges = new Line2List();
+					ILine2Enumerator enumerator_ = materialEdges.GetEnumerator();
 					try
 					{
 						while (enumerator_.MoveNext())
 						{
-							Line2 current3 = enumerator_.Current;
-							if (current3.Tag is PlotIsoThermPoly)
+							Line2 edge = enumerator_.Current;
+							if (edge.Tag is PlotIsoThermPoly)
 							{
-								line2List2.Add(current3);
+								letteredEdges.Add(edge);
 							}
 						}
 					}
@@ -1039,24 +1039,24 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 							disposable3.Dispose();
 						}
 					}
-					enumerator_ = line2List2.GetEnumerator();
+					enumerator_ = letteredEdges.GetEnumerator();
 					try
 					{
 						while (enumerator_.MoveNext())
 						{
-							Line2 current4 = enumerator_.Current;
-							PlotIsoThermPoly item2 = current4.Tag as PlotIsoThermPoly;
-							if (item2 == null)
+							Line2 edge = enumerator_.Current;
+							PlotIsoThermPoly letteringPoly = edge.Tag as PlotIsoThermPoly;
+							if (letteringPoly == null)
 							{
 								continue;
 							}
 							List<double> edgeLambdas = new List<double>();
-							foreach (HeatNode item3 in (List<HeatNode>)item2.nodes)
+							foreach (HeatNode node in (List<HeatNode>)letteringPoly.nodes)
 							{
-								Vector2 at = new Vector2(item3.X, (double)item3.Y);
-								edgeLambdas.Add(FindLambdaPoint(at, current4.p1, current4.p2));
+								Vector2 at = new Vector2(node.X, (double)node.Y);
+								edgeLambdas.Add(FindLambdaPoint(at, edge.p1, edge.p2));
 							}
-							int count = ((List<HeatNode>)item2.nodes).Count;
+							int count = ((List<HeatNode>)letteringPoly.nodes).Count;
 							// Shell sort of the label nodes by their position along the edge.
 							for (int gap = count / 2; gap > 0; gap /= 2)
 							{
@@ -1065,16 +1065,16 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 									for (int j = i - gap; j >= 0 && edgeLambdas[j] > edgeLambdas[j + gap]; j -= gap)
 									{
 										int index = j + gap;
-										HeatNode value = ((List<HeatNode>)item2.nodes)[j];
-										((List<HeatNode>)item2.nodes)[j] = ((List<HeatNode>)item2.nodes)[index];
-										((List<HeatNode>)item2.nodes)[index] = value;
+										HeatNode value = ((List<HeatNode>)letteringPoly.nodes)[j];
+										((List<HeatNode>)letteringPoly.nodes)[j] = ((List<HeatNode>)letteringPoly.nodes)[index];
+										((List<HeatNode>)letteringPoly.nodes)[index] = value;
 										double lambda = edgeLambdas[j];
 										edgeLambdas[j] = edgeLambdas[index];
 										edgeLambdas[index] = lambda;
 									}
 								}
 							}
-							((List<PlotIsoThermPoly>)femPlot.IsoLetteringList).Add(item2);
+							((List<PlotIsoThermPoly>)femPlot.IsoLetteringList).Add(letteringPoly);
 						}
 					}
 					finally
@@ -1715,13 +1715,13 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 							}
 						}
 					}
-					Poly2ExList poly2ExList2 = new Poly2ExList();
+					Poly2ExList splitOffPieces = new Poly2ExList();
 					IEnumerator<Poly2Ex> polyEnumerator = poly2ExList.GetEnumerator();
 					try
 					{
 						while (polyEnumerator.MoveNext())
 						{
-							Poly2Ex current2 = polyEnumerator.Current;
+							Poly2Ex area = polyEnumerator.Current;
 							// Each polygon loses every other polygon of equal or higher priority
 							// that overlaps it. So for two overlapping areas of equal priority,
 							// both lose the overlap.
@@ -1731,13 +1731,13 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 							{
 								while (polyEnumerator2.MoveNext())
 								{
-									Poly2Ex current3 = polyEnumerator2.Current;
-									if (!current2.Equals((object)current3) && DrawingPriority(current3) >= DrawingPriority(current2))
+									Poly2Ex otherArea = polyEnumerator2.Current;
+									if (!area.Equals((object)otherArea) && DrawingPriority(otherArea) >= DrawingPriority(area))
 									{
-										List<Poly2Ex> intersection = Poly2Ex.ClipPoly2Ex(Poly2Clipper.OperationType.Intersection, current2, current3);
+										List<Poly2Ex> intersection = Poly2Ex.ClipPoly2Ex(Poly2Clipper.OperationType.Intersection, area, otherArea);
 										if (intersection != null && intersection.Count > 0)
 										{
-											overlappingPolys.Add(current3.Clone() as Poly2Ex);
+											overlappingPolys.Add(otherArea.Clone() as Poly2Ex);
 										}
 									}
 								}
@@ -1750,24 +1750,24 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 								}
 							}
 							List<Poly2Ex> overlapUnion = Poly2Ex.Union(overlappingPolys);
-							Poly2Ex poly2Ex2 = new Poly2Ex();
+							Poly2Ex cover = new Poly2Ex();
 							foreach (Poly2Ex item in overlapUnion)
 							{
-								poly2Ex2.AddPoly(item.Contours[0]);
+								cover.AddPoly(item.Contours[0]);
 							}
-							List<Poly2Ex> difference = Poly2Ex.ClipPoly2Ex(Poly2Clipper.OperationType.Difference, current2, poly2Ex2);
+							List<Poly2Ex> difference = Poly2Ex.ClipPoly2Ex(Poly2Clipper.OperationType.Difference, area, cover);
 							// A difference that splits the polygon keeps the first piece in place,
 							// and later pieces are added after the loop so this enumeration is not
 							// changed.
 							if (difference != null && difference.Count > 0)
 							{
-								current2.Contours.Clear();
-								difference[0].Tag = current2.Tag;
-								current2.CopyValuesFrom(difference[0]);
+								area.Contours.Clear();
+								difference[0].Tag = area.Tag;
+								area.CopyValuesFrom(difference[0]);
 								for (int j = 1; j < difference.Count; j++)
 								{
-									difference[j].Tag = current2.Tag;
-									int index5 = poly2ExList2.Add(difference[j]);
+									difference[j].Tag = area.Tag;
+									int index5 = splitOffPieces.Add(difference[j]);
 								}
 							}
 							else
@@ -1775,12 +1775,12 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 								// An empty difference means the polygon is fully covered. When the
 								// covered area equals its own area within 1E-05, it is flagged as
 								// a double polygon and the user is warned at the end.
-								if (poly2Ex2.Contours.Count <= 0)
+								if (cover.Contours.Count <= 0)
 								{
 									continue;
 								}
-								double ownArea = Math.Abs(current2.Area);
-								List<Poly2Ex> coveredParts = Poly2Ex.ClipPoly2Ex(Poly2Clipper.OperationType.Intersection, current2, poly2Ex2);
+								double ownArea = Math.Abs(area.Area);
+								List<Poly2Ex> coveredParts = Poly2Ex.ClipPoly2Ex(Poly2Clipper.OperationType.Intersection, area, cover);
 								if (coveredParts == null || coveredParts.Count <= 0)
 								{
 									continue;
@@ -1795,7 +1795,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 									continue;
 								}
 								hasDoublePolygon = true;
-								ISuperElement superElement = current2.Tag as ISuperElement;
+								ISuperElement superElement = area.Tag as ISuperElement;
 								if (superElement != null)
 								{
 									superElement.IsDoublePoly = true;
@@ -1810,7 +1810,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 							disposable6.Dispose();
 						}
 					}
-					polyEnumerator = poly2ExList2.GetEnumerator();
+					polyEnumerator = splitOffPieces.GetEnumerator();
 					try
 					{
 						while (polyEnumerator.MoveNext())
