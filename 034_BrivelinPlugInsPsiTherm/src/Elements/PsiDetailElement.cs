@@ -1557,7 +1557,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 							BSymbol symbol = current as BSymbol;
 							if (symbol != null)
 							{
-								int index = baseObjectCollList.Add(symbol);
+								baseObjectCollList.Add(symbol);
 							}
 						}
 					}
@@ -1653,7 +1653,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 								}
 								poly2Ex = new Poly2Ex(new Poly2(superElementPoly.Polygon));
 								poly2Ex.Tag = superElementPoly;
-								int index2 = poly2ExList.Add(poly2Ex);
+								poly2ExList.Add(poly2Ex);
 							}
 							if (baseObject is SuperElementRect superElementRect)
 							{
@@ -1669,7 +1669,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 								}
 								poly2Ex = new Poly2Ex(superElementRect.GetPoly2D());
 								poly2Ex.Tag = superElementRect;
-								int index3 = poly2ExList.Add(poly2Ex);
+								poly2ExList.Add(poly2Ex);
 							}
 							if (baseObject is PsiModuleElement psiModuleElement)
 							{
@@ -1679,7 +1679,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 									psiModuleElement.SuperProps.DrawingPriority = 9;
 									poly2Ex = new Poly2Ex(psiModuleElement.BoundContur[0].Contours[0]);
 									poly2Ex.Tag = psiModuleElement;
-									int index4 = poly2ExList.Add(poly2Ex);
+									poly2ExList.Add(poly2Ex);
 									psiModuleElement.BoundPolys.Clear();
 								}
 								catch
@@ -1767,7 +1767,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 								for (int j = 1; j < difference.Count; j++)
 								{
 									difference[j].Tag = area.Tag;
-									int index5 = splitOffPieces.Add(difference[j]);
+									splitOffPieces.Add(difference[j]);
 								}
 							}
 							else
@@ -1816,7 +1816,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 						while (polyEnumerator.MoveNext())
 						{
 							Poly2Ex aPoly = polyEnumerator.Current;
-							int index6 = poly2ExList.Add(aPoly);
+							poly2ExList.Add(aPoly);
 						}
 					}
 					finally
@@ -1837,11 +1837,11 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 							Poly2Ex current4 = polyEnumerator.Current;
 							if (current4.Tag is SuperElementRect superElementRect2)
 							{
-								int index7 = superElementRect2.BoundPolys.Add(current4);
+								superElementRect2.BoundPolys.Add(current4);
 							}
 							else if (current4.Tag is SuperElementPoly superElementPoly2)
 							{
-								int index8 = superElementPoly2.BoundPolys.Add(current4);
+								superElementPoly2.BoundPolys.Add(current4);
 							}
 							else if (current4.Tag is PsiModuleElement psiModuleElement2)
 							{
@@ -1935,7 +1935,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 										while (boundEnumerator.MoveNext())
 										{
 											Poly2Ex current6 = boundEnumerator.Current;
-											int index9 = item2.BoundPolys.Add(current6.Clone() as Poly2Ex);
+											item2.BoundPolys.Add(current6.Clone() as Poly2Ex);
 										}
 									}
 									finally
@@ -2006,7 +2006,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 								{
 									current8.Polygon.Points.Clear();
 									current8.Polygon.Points.Add(new Vector3(clippedLines[0].p1));
-									int index10 = current8.Polygon.Points.Add(new Vector3(clippedLines[0].p2));
+									current8.Polygon.Points.Add(new Vector3(clippedLines[0].p2));
 									continue;
 								}
 								// Unreachable after the checks for 0 and 1; kept as a guard.
@@ -2609,11 +2609,11 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 					// as degenerate.
 					if (baseObject is SuperElementPoly superElementPoly && Math.Abs(superElementPoly.BoundPolys.Area) < 1E-08 && Math.Abs(superElementPoly.Polygon.Area) < 1E-08)
 					{
-						int index = baseObjectCollList.Add(superElementPoly);
+						baseObjectCollList.Add(superElementPoly);
 					}
 					if (baseObject is SuperElementRect superElementRect && Math.Abs(superElementRect.BoundPolys.Area) < 1E-08 && Math.Abs(superElementRect.GetPoly2D().Area) < 1E-08)
 					{
-						int index2 = baseObjectCollList.Add(superElementRect);
+						baseObjectCollList.Add(superElementRect);
 					}
 					if (baseObject is BoundaryElement boundaryElement)
 					{
@@ -2629,7 +2629,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 						}
 						if (hasShortEdge)
 						{
-							int index3 = baseObjectCollList.Add(baseObject);
+							baseObjectCollList.Add(baseObject);
 						}
 					}
 				}
@@ -2671,15 +2671,15 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 					BaseObject baseObject = (BaseObject)enumerator.Current;
 					if (baseObject is SuperElementPoly)
 					{
-						int index = aSPolygonList.Add(baseObject as SuperElementPoly);
+						aSPolygonList.Add(baseObject as SuperElementPoly);
 					}
 					if (baseObject is SuperElementRect)
 					{
-						int index2 = aSPolygonList.Add(baseObject as SuperElementRect);
+						aSPolygonList.Add(baseObject as SuperElementRect);
 					}
 					if (baseObject is BoundaryElement)
 					{
-						int index3 = aBoundElemList.Add(baseObject);
+						aBoundElemList.Add(baseObject);
 					}
 				}
 			}
@@ -2800,7 +2800,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 						}
 						if (current is V2DBoundaryElement)
 						{
-							int index = ((V2DObjectCollList)v2DObjectList2).Add(current);
+							((V2DObjectCollList)v2DObjectList2).Add(current);
 						}
 					}
 				}
@@ -2858,7 +2858,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 						if (boundaryElement.Polygon.Length > 0.0001)
 						{
 							((BaseObject)boundaryElement).Transform(((BaseObject)psiModuleSymbol).Transformation.Matrix, false);
-							int index2 = aBoundElemList.Add(boundaryElement);
+							aBoundElemList.Add(boundaryElement);
 							psiModuleSymbol.clippedBounds.Add(boundaryElement);
 						}
 					}
@@ -2884,20 +2884,20 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 					BaseObject baseObject = (BaseObject)enumerator.Current;
 					if (baseObject is SuperElementPoly)
 					{
-						int index = aSPolygonList.Add(baseObject as SuperElementPoly);
+						aSPolygonList.Add(baseObject as SuperElementPoly);
 					}
 					if (baseObject is SuperElementRect)
 					{
-						int index2 = aSPolygonList.Add(baseObject as SuperElementRect);
+						aSPolygonList.Add(baseObject as SuperElementRect);
 					}
 					if (baseObject is BoundaryElement)
 					{
-						int index4 = aBoundElemList.Add(baseObject);
+						aBoundElemList.Add(baseObject);
 					}
 					UValueSectionElement uValueSectionElement = baseObject as UValueSectionElement;
 					if (uValueSectionElement != null)
 					{
-						int index5 = aAdiabatBElemList.Add(uValueSectionElement);
+						aAdiabatBElemList.Add(uValueSectionElement);
 					}
 				}
 			}
@@ -3122,7 +3122,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 					Guid id = enumerator.Current;
 					if (objectDocument.FindBaseObjectByGuid(id) is BaseObject item)
 					{
-						int index = baseObjectCollList.Add(item);
+						baseObjectCollList.Add(item);
 					}
 				}
 			}
@@ -3443,7 +3443,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 					{
 						if ((baseObject as UValueSectionElement).UValProps != null)
 						{
-							int index = baseObjectCollList.Add(baseObject);
+							baseObjectCollList.Add(baseObject);
 						}
 					}
 				}

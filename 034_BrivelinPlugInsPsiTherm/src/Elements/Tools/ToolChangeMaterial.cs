@@ -30,7 +30,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 		{
 			exclusivityMode = ExclusiveMode.None;
 			// Only poly and rect super elements can be picked.
-			int value = this.includeTypes.Add(typeof(SuperElementPoly));
+			this.includeTypes.Add(typeof(SuperElementPoly));
 			this.includeTypes.Add(typeof(SuperElementRect));
 			startViewMap = viewMap;
 			document.SelectedObjectsWithDragging = false;
@@ -158,7 +158,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 			if (!flag)
 			{
 				BaseObjectCollList baseObjectCollList = new BaseObjectCollList();
-				int value = baseObjectCollList.Add(obj);
+				baseObjectCollList.Add(obj);
 				this.SetHighlighted(highlighted, baseObjectCollList);
 			}
 		}
@@ -180,7 +180,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 				}
 				else if (highlighted)
 				{
-					int value = this.isHighlightedObjs.Add(baseObject);
+					this.isHighlightedObjs.Add(baseObject);
 				}
 				// The highlight flag is changed between ViewManRemove and ViewManInsert so the
 				// views pick up the new state.
@@ -245,7 +245,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 						// Clicking a target again deselects it and drops its highlight.
 						if (!this.targetObjects.Contains(this.hovering))
 						{
-							int value = this.targetObjects.Add(this.hovering);
+							this.targetObjects.Add(this.hovering);
 						}
 						else
 						{
