@@ -49,7 +49,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			get
 			{
 				Torvolio.CyCore.Collections.BasePropertiesCollList properties = new Torvolio.CyCore.Collections.BasePropertiesCollList();
-				int index = properties.Add(evaProps);
+				properties.Add(evaProps);
 				return properties;
 			}
 		}
