@@ -161,7 +161,7 @@ namespace MelviZa.Forms
 			{
 				if (!materials.Contains(mAuxiliary))
 				{
-					int index = materials.Add(mAuxiliary);
+					materials.Add(mAuxiliary);
 				}
 				составнойАдаптерВыбораМатериала.InitializeSelection(materials, mAuxiliary);
 				return;

@@ -432,7 +432,7 @@ namespace MelviZa.Dxf.Forms {
             this.design.Size = new Size(0x2e3, 0x32e);
             this.design.TabIndex = 14;
             this.design.Text = FX.L(9130);
-            int index = this.design.Viewports.Add(viewport);
+            this.design.Viewports.Add(viewport);
             this.splitContainer.Anchor = AnchorStyles.Top | AnchorStyles.Bottom | AnchorStyles.Left | AnchorStyles.Right;
             this.splitContainer.Location = new Point(0x12, 0x12);
             this.splitContainer.Margin = new System.Windows.Forms.Padding(4, 5, 4, 5);
