@@ -1834,20 +1834,20 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 					{
 						while (polyEnumerator.MoveNext())
 						{
-							Poly2Ex current4 = polyEnumerator.Current;
-							if (current4.Tag is SuperElementRect superElementRect2)
+							Poly2Ex area = polyEnumerator.Current;
+							if (area.Tag is SuperElementRect superElementRect2)
 							{
-								superElementRect2.BoundPolys.Add(current4);
+								superElementRect2.BoundPolys.Add(area);
 							}
-							else if (current4.Tag is SuperElementPoly superElementPoly2)
+							else if (area.Tag is SuperElementPoly superElementPoly2)
 							{
-								superElementPoly2.BoundPolys.Add(current4);
+								superElementPoly2.BoundPolys.Add(area);
 							}
-							else if (current4.Tag is PsiModuleElement psiModuleElement2)
+							else if (area.Tag is PsiModuleElement psiModuleElement2)
 							{
-								psiModuleElement2.BoundPolys.Add(current4);
+								psiModuleElement2.BoundPolys.Add(area);
 							}
-							if (current4.Tag is HeatSourceElement heatSourceElement2)
+							if (area.Tag is HeatSourceElement heatSourceElement2)
 							{
 								heatSourceElement2.HeatSourceProps.UsedNumber = heatSourceNumber;
 								heatSourceNumber++;
@@ -1861,31 +1861,31 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 							disposable8.Dispose();
 						}
 					}
-					Poly2ExList poly2ExList3 = new Poly2ExList();
+					Poly2ExList solidAreas = new Poly2ExList();
 					polyEnumerator = poly2ExList.GetEnumerator();
 					try
 					{
 						while (polyEnumerator.MoveNext())
 						{
-							Poly2Ex current5 = polyEnumerator.Current;
+							Poly2Ex area = polyEnumerator.Current;
 							SuperElementBaseProperties superElementBaseProperties = null;
-							if (current5.Tag is SuperElementRect)
+							if (area.Tag is SuperElementRect)
 							{
-								superElementBaseProperties = ((SuperElementRect)current5.Tag).SuperProps;
+								superElementBaseProperties = ((SuperElementRect)area.Tag).SuperProps;
 							}
-							else if (current5.Tag is SuperElementPoly)
+							else if (area.Tag is SuperElementPoly)
 							{
-								superElementBaseProperties = ((SuperElementPoly)current5.Tag).SuperProps;
+								superElementBaseProperties = ((SuperElementPoly)area.Tag).SuperProps;
 							}
-							else if (current5.Tag is PsiModuleElement)
+							else if (area.Tag is PsiModuleElement)
 							{
-								superElementBaseProperties = ((PsiModuleElement)current5.Tag).SuperProps;
+								superElementBaseProperties = ((PsiModuleElement)area.Tag).SuperProps;
 							}
 							// Holes are left out of the union, so boundContur is the outline of
 							// solid material only.
 							if (superElementBaseProperties != null && !superElementBaseProperties.IsHole)
 							{
-								poly2ExList3.Add(current5);
+								solidAreas.Add(area);
 							}
 						}
 					}
@@ -1896,7 +1896,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 							disposable9.Dispose();
 						}
 					}
-					boundContur = Poly2Ex.Union(poly2ExList3);
+					boundContur = Poly2Ex.Union(solidAreas);
 					if (aMesh != null)
 					{
 						aMesh.Edges.Clear();
