@@ -879,115 +879,115 @@ namespace Torvolio.CySolid
 				this.Transform(new Matrix4(matrix));
 				return;
 			}
-			Plane[] array = new Plane[pointCount];
+			Plane[] jointPlanes = new Plane[pointCount];
 			for (int i = 0; i < pointCount; i++)
 			{
 				if (i == 0)
 				{
 					if (sweepPolygon.Closed)
 					{
-						array[i] = Solid.CreateMiterPlane(sweepPolygon.Points[pointCount - 1], sweepPolygon.Points[0], sweepPolygon.Points[1]);
+						jointPlanes[i] = Solid.CreateMiterPlane(sweepPolygon.Points[pointCount - 1], sweepPolygon.Points[0], sweepPolygon.Points[1]);
 					}
 					else
 					{
-						array[i] = Solid.CreateEndPlane(sweepPolygon.Points[0], sweepPolygon.Points[1]);
+						jointPlanes[i] = Solid.CreateEndPlane(sweepPolygon.Points[0], sweepPolygon.Points[1]);
 					}
 				}
 				else if (i == pointCount - 1)
 				{
 					if (sweepPolygon.Closed)
 					{
-						array[i] = Solid.CreateMiterPlane(sweepPolygon.Points[i - 1], sweepPolygon.Points[i], sweepPolygon.Points[0]);
+						jointPlanes[i] = Solid.CreateMiterPlane(sweepPolygon.Points[i - 1], sweepPolygon.Points[i], sweepPolygon.Points[0]);
 					}
 					else
 					{
 						// Open ends get planes perpendicular to the first and last edge. The last
 						// one is inverted so that both ends keep the segment on the same side as
 						// the interior miters.
-						array[i] = Solid.CreateEndPlane(sweepPolygon.Points[i], sweepPolygon.Points[i - 1]);
-						array[i].Normal.Invert();
+						jointPlanes[i] = Solid.CreateEndPlane(sweepPolygon.Points[i], sweepPolygon.Points[i - 1]);
+						jointPlanes[i].Normal.Invert();
 					}
 				}
 				else
 				{
-					array[i] = Solid.CreateMiterPlane(sweepPolygon.Points[i - 1], sweepPolygon.Points[i], sweepPolygon.Points[i + 1]);
+					jointPlanes[i] = Solid.CreateMiterPlane(sweepPolygon.Points[i - 1], sweepPolygon.Points[i], sweepPolygon.Points[i + 1]);
 				}
 			}
-			Line3[] array2 = new Line3[edgeCount];
+			Line3[] segmentLines = new Line3[edgeCount];
 			BBox3 bBox = basePolygon.GetBBox();
 			// Segments are lengthened past their joints by at least 10, or by the profile's larger
 			// extent, so that the miter cut always removes material. For example, a 25 x 4 profile
 			// extends by 25.
-			double num = Util.Max(10.0, Util.Max(bBox.Width, bBox.Height));
+			double overlap = Util.Max(10.0, Util.Max(bBox.Width, bBox.Height));
 			for (int j = 0; j < edgeCount; j++)
 			{
-				array2[j] = sweepPolygon.GetEdge(j);
+				segmentLines[j] = sweepPolygon.GetEdge(j);
 				if (j == 0 && !sweepPolygon.Closed)
 				{
-					array2[j].Extend(0.0, num);
+					segmentLines[j].Extend(0.0, overlap);
 				}
 				else if (j == edgeCount - 1 && !sweepPolygon.Closed)
 				{
-					array2[j].Extend(num, 0.0);
+					segmentLines[j].Extend(overlap, 0.0);
 				}
 				else
 				{
-					array2[j].Extend(num, num);
+					segmentLines[j].Extend(overlap, overlap);
 				}
 			}
-			Solid[] array3 = new Solid[edgeCount];
+			Solid[] segmentSolids = new Solid[edgeCount];
 			for (int k = 0; k < edgeCount; k++)
 			{
-				Line3 localLine = array2[k];
-				array3[k] = new Solid();
+				Line3 localLine = segmentLines[k];
+				segmentSolids[k] = new Solid();
 				try
 				{
-					Adapter.SolidSweep(array3[k].solid, basePolygon, new Vector3(0.0, 0.0, localLine.Length), topMaterialID, bottomMaterialID, lateralMaterialID);
+					Adapter.SolidSweep(segmentSolids[k].solid, basePolygon, new Vector3(0.0, 0.0, localLine.Length), topMaterialID, bottomMaterialID, lateralMaterialID);
 				}
 				catch (Exception ex)
 				{
 					Logging.Log(this, ex);
 				}
 				Matrix34 matrix2 = Matrix34.RotationY(0.0, -1.0) * Matrix34.FromTwoPoints(localLine.p1, localLine.p2);
-				array3[k].Transform(new Matrix4(matrix2));
-				int num2 = k;
+				segmentSolids[k].Transform(new Matrix4(matrix2));
+				int nearJoint = k;
 				// Each segment k is bounded by the planes at points k and k+1. The modulo closes a
 				// closed path back to point 0.
-				int num3 = (k + 1) % pointCount;
+				int farJoint = (k + 1) % pointCount;
 				if (k == 0 && !sweepPolygon.Closed)
 				{
 					Solid localSolid = new Solid();
 					Solid localSolid2 = new Solid();
 					// The first open segment is only trimmed at its far joint, the last open
 					// segment only at its near joint, and middle segments at both joints.
-					array3[k].Split(array[num3], localSolid, localSolid2, sectionMaterialID);
-					array3[k].Dispose();
+					segmentSolids[k].Split(jointPlanes[farJoint], localSolid, localSolid2, sectionMaterialID);
+					segmentSolids[k].Dispose();
 					localSolid.Dispose();
-					array3[k] = localSolid2;
+					segmentSolids[k] = localSolid2;
 				}
 				else if (k == edgeCount - 1 && !sweepPolygon.Closed)
 				{
 					Solid localSolid3 = new Solid();
 					Solid localSolid4 = new Solid();
-					array3[k].Split(array[num2], localSolid3, localSolid4, sectionMaterialID);
-					array3[k].Dispose();
+					segmentSolids[k].Split(jointPlanes[nearJoint], localSolid3, localSolid4, sectionMaterialID);
+					segmentSolids[k].Dispose();
 					localSolid4.Dispose();
-					array3[k] = localSolid3;
+					segmentSolids[k] = localSolid3;
 				}
 				else
 				{
 					Solid localSolid5 = new Solid();
 					Solid localSolid6 = new Solid();
-					array3[k].Split(array[num2], localSolid5, localSolid6, sectionMaterialID);
-					array3[k].Dispose();
+					segmentSolids[k].Split(jointPlanes[nearJoint], localSolid5, localSolid6, sectionMaterialID);
+					segmentSolids[k].Dispose();
 					localSolid6.Dispose();
-					array3[k] = localSolid5;
+					segmentSolids[k] = localSolid5;
 					localSolid5 = new Solid();
 					localSolid6 = new Solid();
-					array3[k].Split(array[num3], localSolid5, localSolid6, sectionMaterialID);
-					array3[k].Dispose();
+					segmentSolids[k].Split(jointPlanes[farJoint], localSolid5, localSolid6, sectionMaterialID);
+					segmentSolids[k].Dispose();
 					localSolid5.Dispose();
-					array3[k] = localSolid6;
+					segmentSolids[k] = localSolid6;
 				}
 			}
 			// Merge, not Union, joins the segments, because neighbouring pieces only touch along
@@ -995,8 +995,8 @@ namespace Torvolio.CySolid
 			this.Clear();
 			for (int l = 0; l < edgeCount; l++)
 			{
-				this.Merge(array3[l]);
-				array3[l].Dispose();
+				this.Merge(segmentSolids[l]);
+				segmentSolids[l].Dispose();
 			}
 		}
 
@@ -1018,7 +1018,7 @@ namespace Torvolio.CySolid
 			{
 				throw new BaseArgumentNullException("sweepPolygon");
 			}
-			bool flag = basePolygon.Winding == WindingRule.CounterClockwise;
+			bool counterClockwise = basePolygon.Winding == WindingRule.CounterClockwise;
 			Poly3 localPoly = new Poly3(basePolygon);
 			foreach (Vector3 item in localPoly.Points)
 			{
@@ -1029,7 +1029,7 @@ namespace Torvolio.CySolid
 			}
 			// Counter-clockwise profiles are reversed so the faces point outward after the axis
 			// swap.
-			if (flag)
+			if (counterClockwise)
 			{
 				localPoly.Revert();
 			}
@@ -1058,122 +1058,122 @@ namespace Torvolio.CySolid
 				this.Transform(matrix);
 				return;
 			}
-			Plane[] array = new Plane[pointCount];
+			Plane[] jointPlanes = new Plane[pointCount];
 			for (int i = 0; i < pointCount; i++)
 			{
 				if (i == 0)
 				{
 					if (sweepPolygon.Closed)
 					{
-						array[i] = Solid.CreateMiterPlane(sweepPolygon.Points[pointCount - 1], sweepPolygon.Points[0], sweepPolygon.Points[1]);
+						jointPlanes[i] = Solid.CreateMiterPlane(sweepPolygon.Points[pointCount - 1], sweepPolygon.Points[0], sweepPolygon.Points[1]);
 					}
 					else
 					{
-						array[i] = Solid.CreateEndPlane(sweepPolygon.Points[0], sweepPolygon.Points[1]);
+						jointPlanes[i] = Solid.CreateEndPlane(sweepPolygon.Points[0], sweepPolygon.Points[1]);
 					}
 				}
 				else if (i == pointCount - 1)
 				{
 					if (sweepPolygon.Closed)
 					{
-						array[i] = Solid.CreateMiterPlane(sweepPolygon.Points[i - 1], sweepPolygon.Points[i], sweepPolygon.Points[0]);
+						jointPlanes[i] = Solid.CreateMiterPlane(sweepPolygon.Points[i - 1], sweepPolygon.Points[i], sweepPolygon.Points[0]);
 					}
 					else
 					{
-						array[i] = Solid.CreateEndPlane(sweepPolygon.Points[i], sweepPolygon.Points[i - 1]);
-						array[i].Normal.Invert();
+						jointPlanes[i] = Solid.CreateEndPlane(sweepPolygon.Points[i], sweepPolygon.Points[i - 1]);
+						jointPlanes[i].Normal.Invert();
 					}
 				}
 				else
 				{
-					array[i] = Solid.CreateMiterPlane(sweepPolygon.Points[i - 1], sweepPolygon.Points[i], sweepPolygon.Points[i + 1]);
+					jointPlanes[i] = Solid.CreateMiterPlane(sweepPolygon.Points[i - 1], sweepPolygon.Points[i], sweepPolygon.Points[i + 1]);
 				}
 			}
-			Line3[] array2 = new Line3[edgeCount];
+			Line3[] segmentLines = new Line3[edgeCount];
 			BBox2 bBox = basePolygon.GetBBox();
-			double num = Util.Max(10.0, Util.Max(bBox.Width, bBox.Height));
+			double overlap = Util.Max(10.0, Util.Max(bBox.Width, bBox.Height));
 			for (int j = 0; j < edgeCount; j++)
 			{
-				array2[j] = sweepPolygon.GetEdge(j);
+				segmentLines[j] = sweepPolygon.GetEdge(j);
 				if (j == 0 && !sweepPolygon.Closed)
 				{
-					array2[j].Extend(0.0, num);
+					segmentLines[j].Extend(0.0, overlap);
 				}
 				else if (j == edgeCount - 1 && !sweepPolygon.Closed)
 				{
-					array2[j].Extend(num, 0.0);
+					segmentLines[j].Extend(overlap, 0.0);
 				}
 				else
 				{
-					array2[j].Extend(num, num);
+					segmentLines[j].Extend(overlap, overlap);
 				}
 			}
-			Solid[] array3 = new Solid[edgeCount];
+			Solid[] segmentSolids = new Solid[edgeCount];
 			for (int k = 0; k < edgeCount; k++)
 			{
-				Line3 localLine = array2[k];
-				array3[k] = new Solid();
+				Line3 localLine = segmentLines[k];
+				segmentSolids[k] = new Solid();
 				try
 				{
-					Adapter.SolidSweep(array3[k].solid, localPoly, new Vector3(localLine.Length, 0.0, 0.0), topMaterialID, bottomMaterialID, lateralMaterialID);
+					Adapter.SolidSweep(segmentSolids[k].solid, localPoly, new Vector3(localLine.Length, 0.0, 0.0), topMaterialID, bottomMaterialID, lateralMaterialID);
 				}
 				catch (Exception ex)
 				{
 					Logging.Log(this, ex);
 				}
-				int num2 = k;
+				int planeIndex = k;
 				// If fewer planes than edges are given, plane 0 is used for the rest.
-				if (num2 < 0 || num2 >= planes.Count)
+				if (planeIndex < 0 || planeIndex >= planes.Count)
 				{
-					num2 = 0;
+					planeIndex = 0;
 				}
 				Vector3 onedWithDirection2 = localLine.GetDirection(true);
-				Vector3 normal2 = planes[num2].Normal;
+				Vector3 normal2 = planes[planeIndex].Normal;
 				Vector3 lateral2 = normal2.CrossProduct(onedWithDirection2);
 				Matrix4 matrix2 = new Matrix4();
 				matrix2.SetCoordinateSystem(localLine.p1, onedWithDirection2, lateral2, normal2);
-				array3[k].Transform(matrix2);
-				int num3 = k;
-				int num4 = (k + 1) % pointCount;
+				segmentSolids[k].Transform(matrix2);
+				int nearJoint = k;
+				int farJoint = (k + 1) % pointCount;
 				if (k == 0 && !sweepPolygon.Closed)
 				{
 					Solid localSolid = new Solid();
 					Solid localSolid2 = new Solid();
-					array3[k].Split(array[num4], localSolid, localSolid2, sectionMaterialID);
-					array3[k].Dispose();
+					segmentSolids[k].Split(jointPlanes[farJoint], localSolid, localSolid2, sectionMaterialID);
+					segmentSolids[k].Dispose();
 					localSolid.Dispose();
-					array3[k] = localSolid2;
+					segmentSolids[k] = localSolid2;
 				}
 				else if (k == edgeCount - 1 && !sweepPolygon.Closed)
 				{
 					Solid localSolid3 = new Solid();
 					Solid localSolid4 = new Solid();
-					array3[k].Split(array[num3], localSolid3, localSolid4, sectionMaterialID);
-					array3[k].Dispose();
+					segmentSolids[k].Split(jointPlanes[nearJoint], localSolid3, localSolid4, sectionMaterialID);
+					segmentSolids[k].Dispose();
 					localSolid4.Dispose();
-					array3[k] = localSolid3;
+					segmentSolids[k] = localSolid3;
 				}
 				else
 				{
 					Solid localSolid5 = new Solid();
 					Solid localSolid6 = new Solid();
-					array3[k].Split(array[num3], localSolid5, localSolid6, sectionMaterialID);
-					array3[k].Dispose();
+					segmentSolids[k].Split(jointPlanes[nearJoint], localSolid5, localSolid6, sectionMaterialID);
+					segmentSolids[k].Dispose();
 					localSolid6.Dispose();
-					array3[k] = localSolid5;
+					segmentSolids[k] = localSolid5;
 					localSolid5 = new Solid();
 					localSolid6 = new Solid();
-					array3[k].Split(array[num4], localSolid5, localSolid6, sectionMaterialID);
-					array3[k].Dispose();
+					segmentSolids[k].Split(jointPlanes[farJoint], localSolid5, localSolid6, sectionMaterialID);
+					segmentSolids[k].Dispose();
 					localSolid5.Dispose();
-					array3[k] = localSolid6;
+					segmentSolids[k] = localSolid6;
 				}
 			}
 			this.Clear();
 			for (int l = 0; l < edgeCount; l++)
 			{
-				this.Union(array3[l]);
-				array3[l].Dispose();
+				this.Union(segmentSolids[l]);
+				segmentSolids[l].Dispose();
 			}
 		}
 
