@@ -2080,16 +2080,16 @@ namespace Torvolio.CySolid
 			{
 				throw new InvalidSolidException("External solid is null.");
 			}
-			Face[] array = null;
+			Face[] solidFaces = null;
 			try
 			{
-				array = Adapter.GetGeometry(this.solid);
+				solidFaces = Adapter.GetGeometry(this.solid);
 			}
 			catch (Exception ex)
 			{
 				Logging.Log(this, "VisualizationObject", ex.Message, LoggingType.Error);
 			}
-			if (array == null || array.Length == 0)
+			if (solidFaces == null || solidFaces.Length == 0)
 			{
 				return SceneManager.CreateGeometryNode();
 			}
@@ -2098,27 +2098,27 @@ namespace Torvolio.CySolid
 				materials = new MaterialList();
 				materials.Add(SceneManager.CreateBaseMaterial());
 			}
-			int num = 0;
-			IGeometryNode[] array2 = new IGeometryNode[materials.Count];
-			foreach (Face countedFace in array)
+			int usedMaterialCount = 0;
+			IGeometryNode[] materialNodes = new IGeometryNode[materials.Count];
+			foreach (Face countedFace in solidFaces)
 			{
-				int num3 = countedFace.SurfaceNb;
-				if (num3 < 0 || num3 >= materials.Count)
+				int surfaceIndex = countedFace.SurfaceNb;
+				if (surfaceIndex < 0 || surfaceIndex >= materials.Count)
 				{
-					num3 = 0;
+					surfaceIndex = 0;
 				}
-				if (array2[num3] == null)
+				if (materialNodes[surfaceIndex] == null)
 				{
-					array2[num3] = SceneManager.CreateGeometryNode();
-					array2[num3].Material = materials[num3];
-					array2[num3].SolidMaterialIndex = num3;
-					num++;
+					materialNodes[surfaceIndex] = SceneManager.CreateGeometryNode();
+					materialNodes[surfaceIndex].Material = materials[surfaceIndex];
+					materialNodes[surfaceIndex].SolidMaterialIndex = surfaceIndex;
+					usedMaterialCount++;
 				}
 			}
 			if (this.textureMatrixInverted != null)
 			{
 				Matrix34 matrix33 = Matrix34.Invert(this.textureMatrixInverted);
-				foreach (Face localFace in array)
+				foreach (Face localFace in solidFaces)
 				{
 					// Faces without an outer loop of at least 3 vertices are skipped.
 					if (localFace.loops == null || localFace.loops.Length < 1 || localFace.loops[0].vertexCount < 3)
@@ -2141,11 +2141,11 @@ namespace Torvolio.CySolid
 						if (localMatrix != null)
 						{
 							Vector2 uv = localMatrix.MultPointUV(localVertex.x, localVertex.y, localVertex.z);
-							array2[materialIndex].AddVertex(localVertex.x, localVertex.y, localVertex.z, 0.0 - localVertex.nx, 0.0 - localVertex.ny, 0.0 - localVertex.nz, uv.x, uv.y);
+							materialNodes[materialIndex].AddVertex(localVertex.x, localVertex.y, localVertex.z, 0.0 - localVertex.nx, 0.0 - localVertex.ny, 0.0 - localVertex.nz, uv.x, uv.y);
 						}
 						else
 						{
-							array2[materialIndex].AddVertex(localVertex.x, localVertex.y, localVertex.z, 0.0 - localVertex.nx, 0.0 - localVertex.ny, 0.0 - localVertex.nz, localVertex.u, localVertex.v);
+							materialNodes[materialIndex].AddVertex(localVertex.x, localVertex.y, localVertex.z, 0.0 - localVertex.nx, 0.0 - localVertex.ny, 0.0 - localVertex.nz, localVertex.u, localVertex.v);
 						}
 					}
 					if (localFace.loopCount > 1)
@@ -2161,21 +2161,21 @@ namespace Torvolio.CySolid
 									Vector2 holeUv = localMatrix.MultPointUV(localVertex2.x, localVertex2.y, localVertex2.z);
 									// Hole loops are numbered from 0, so loop j becomes hole j -
 									// 1.
-									array2[materialIndex].AddHoleVertex(j - 1, localVertex2.x, localVertex2.y, localVertex2.z, 0.0 - localVertex2.nx, 0.0 - localVertex2.ny, 0.0 - localVertex2.nz, holeUv.x, holeUv.y);
+									materialNodes[materialIndex].AddHoleVertex(j - 1, localVertex2.x, localVertex2.y, localVertex2.z, 0.0 - localVertex2.nx, 0.0 - localVertex2.ny, 0.0 - localVertex2.nz, holeUv.x, holeUv.y);
 								}
 								else
 								{
-									array2[materialIndex].AddHoleVertex(j - 1, localVertex2.x, localVertex2.y, localVertex2.z, 0.0 - localVertex2.nx, 0.0 - localVertex2.ny, 0.0 - localVertex2.nz, localVertex2.u, localVertex2.v);
+									materialNodes[materialIndex].AddHoleVertex(j - 1, localVertex2.x, localVertex2.y, localVertex2.z, 0.0 - localVertex2.nx, 0.0 - localVertex2.ny, 0.0 - localVertex2.nz, localVertex2.u, localVertex2.v);
 								}
 							}
 						}
 					}
-					array2[materialIndex].AddFace();
+					materialNodes[materialIndex].AddFace();
 				}
 			}
 			else
 			{
-				foreach (Face localFace2 in array)
+				foreach (Face localFace2 in solidFaces)
 				{
 					if (localFace2.loops == null || localFace2.loops.Length < 1 || localFace2.loops[0].vertexCount < 3)
 					{
@@ -2191,7 +2191,7 @@ namespace Torvolio.CySolid
 						Array.Reverse(localFace2.loops[0].vertices);
 						foreach (Vertex localVertex3 in localFace2.loops[0].vertices)
 						{
-							array2[materialIndex2].AddVertex(localVertex3.x, localVertex3.y, localVertex3.z, 0.0 - localVertex3.nx, 0.0 - localVertex3.ny, 0.0 - localVertex3.nz, localVertex3.u, localVertex3.v);
+							materialNodes[materialIndex2].AddVertex(localVertex3.x, localVertex3.y, localVertex3.z, 0.0 - localVertex3.nx, 0.0 - localVertex3.ny, 0.0 - localVertex3.nz, localVertex3.u, localVertex3.v);
 						}
 					}
 					else
@@ -2200,7 +2200,7 @@ namespace Torvolio.CySolid
 						Array.Reverse(localLoop3.vertices);
 						foreach (Vertex localVertex4 in localLoop3.vertices)
 						{
-							array2[materialIndex2].AddVertex(localVertex4.x, localVertex4.y, localVertex4.z, 0.0 - localVertex4.nx, 0.0 - localVertex4.ny, 0.0 - localVertex4.nz, localVertex4.u, localVertex4.v);
+							materialNodes[materialIndex2].AddVertex(localVertex4.x, localVertex4.y, localVertex4.z, 0.0 - localVertex4.nx, 0.0 - localVertex4.ny, 0.0 - localVertex4.nz, localVertex4.u, localVertex4.v);
 						}
 						for (int j = 1; j < localFace2.loopCount; j++)
 						{
@@ -2208,21 +2208,21 @@ namespace Torvolio.CySolid
 							Array.Reverse(localLoop4.vertices);
 							foreach (Vertex localVertex5 in localLoop4.vertices)
 							{
-								array2[materialIndex2].AddHoleVertex(j - 1, localVertex5.x, localVertex5.y, localVertex5.z, 0.0 - localVertex5.nx, 0.0 - localVertex5.ny, 0.0 - localVertex5.nz, localVertex5.u, localVertex5.v);
+								materialNodes[materialIndex2].AddHoleVertex(j - 1, localVertex5.x, localVertex5.y, localVertex5.z, 0.0 - localVertex5.nx, 0.0 - localVertex5.ny, 0.0 - localVertex5.nz, localVertex5.u, localVertex5.v);
 							}
 						}
 					}
-					array2[materialIndex2].AddFace();
+					materialNodes[materialIndex2].AddFace();
 				}
 			}
 			ISceneNode localISceneNode = null;
-			if (num == 1)
+			if (usedMaterialCount == 1)
 			{
 				for (int i = 0; i < materials.Count; i++)
 				{
-					if (array2[i] != null)
+					if (materialNodes[i] != null)
 					{
-						localISceneNode = array2[i];
+						localISceneNode = materialNodes[i];
 						break;
 					}
 				}
@@ -2232,9 +2232,9 @@ namespace Torvolio.CySolid
 				localISceneNode = SceneManager.CreateGroupNode();
 				for (int i = 0; i < materials.Count; i++)
 				{
-					if (array2[i] != null)
+					if (materialNodes[i] != null)
 					{
-						localISceneNode.AddChild(array2[i]);
+						localISceneNode.AddChild(materialNodes[i]);
 					}
 				}
 			}
