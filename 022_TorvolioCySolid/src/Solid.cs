@@ -2412,8 +2412,7 @@ namespace Torvolio.CySolid
 			{
 				Array.Reverse(face.loops[0].vertices);
 				Poly3 localPoly = new Poly3();
-				Vertex[] array = face.loops[0].vertices;
-				foreach (Vertex localVertex in array)
+				foreach (Vertex localVertex in face.loops[0].vertices)
 				{
 					localPoly.Points.Add(new Vector3(localVertex.x, localVertex.y, localVertex.z));
 				}
@@ -2428,8 +2427,7 @@ namespace Torvolio.CySolid
 				Loop localLoop = face.loops[0];
 				Array.Reverse(localLoop.vertices);
 				Poly3 localPoly2 = new Poly3();
-				Vertex[] array2 = localLoop.vertices;
-				foreach (Vertex localVertex2 in array2)
+				foreach (Vertex localVertex2 in localLoop.vertices)
 				{
 					localPoly2.Points.Add(new Vector3(localVertex2.x, localVertex2.y, localVertex2.z));
 				}
@@ -2442,8 +2440,7 @@ namespace Torvolio.CySolid
 						Loop localLoop2 = face.loops[i];
 						Array.Reverse(localLoop2.vertices);
 						localPoly2 = new Poly3();
-						Vertex[] array3 = localLoop2.vertices;
-						foreach (Vertex localVertex3 in array3)
+						foreach (Vertex localVertex3 in localLoop2.vertices)
 						{
 							localPoly2.Points.Add(new Vector3(localVertex3.x, localVertex3.y, localVertex3.z));
 						}
@@ -2459,8 +2456,7 @@ namespace Torvolio.CySolid
 					Loop localLoop3 = face.loops[1];
 					Array.Reverse(localLoop3.vertices);
 					localPoly2 = new Poly3();
-					Vertex[] array4 = localLoop3.vertices;
-					foreach (Vertex localVertex4 in array4)
+					foreach (Vertex localVertex4 in localLoop3.vertices)
 					{
 						localPoly2.Points.Add(new Vector3(localVertex4.x, localVertex4.y, localVertex4.z));
 					}
