@@ -2968,44 +2968,44 @@ namespace Torvolio.CySolid
 					{
 						Poly3 localPoly = new Poly3();
 						localPoly.Closed = true;
-						int num = item.Contours[0].Points.IndexOf(line.p1, true);
-						int num2 = item.Contours[0].Points.IndexOf(line.p2, true);
-						int num3 = item2.Contours[0].Points.IndexOf(line.p1, true);
-						int num4 = item2.Contours[0].Points.IndexOf(line.p2, true);
+						int sharedStart = item.Contours[0].Points.IndexOf(line.p1, true);
+						int sharedEnd = item.Contours[0].Points.IndexOf(line.p2, true);
+						int otherSharedStart = item2.Contours[0].Points.IndexOf(line.p1, true);
+						int otherSharedEnd = item2.Contours[0].Points.IndexOf(line.p2, true);
 						// The point order decides where each outline is entered so that the shared
 						// edge is crossed once. The wrap case covers an edge between the last and
 						// first point.
-						if (num > num2 || (num == 0 && num2 == item.Contours[0].Points.Count - 1))
+						if (sharedStart > sharedEnd || (sharedStart == 0 && sharedEnd == item.Contours[0].Points.Count - 1))
 						{
-							localPoly.Points.AddRange(item.Contours[0].Points, num);
+							localPoly.Points.AddRange(item.Contours[0].Points, sharedStart);
 						}
 						else
 						{
-							localPoly.Points.AddRange(item.Contours[0].Points, num2);
+							localPoly.Points.AddRange(item.Contours[0].Points, sharedEnd);
 						}
-						if (num3 > num4 || (num3 == 0 && num4 == item2.Contours[0].Points.Count - 1))
+						if (otherSharedStart > otherSharedEnd || (otherSharedStart == 0 && otherSharedEnd == item2.Contours[0].Points.Count - 1))
 						{
-							localPoly.Points.AddRange(item2.Contours[0].Points, num3);
+							localPoly.Points.AddRange(item2.Contours[0].Points, otherSharedStart);
 						}
 						else
 						{
-							localPoly.Points.AddRange(item2.Contours[0].Points, num4);
+							localPoly.Points.AddRange(item2.Contours[0].Points, otherSharedEnd);
 						}
 						localPoly.RemoveUnnecessaryPoints();
 						Plane polygonPlane = localPoly.GetPolygonPlane();
-						bool flag = false;
+						bool orientationFits = false;
 						// The joined polygon must match the original face orientation. If its
 						// normal is reversed it is flipped, and any other result is discarded.
 						if (polygonPlane.Normal.NearEqual(FaceData.FacePolyNormal(item)))
 						{
-							flag = true;
+							orientationFits = true;
 						}
 						else if (polygonPlane.Normal.NearEqual(FaceData.FacePolyNormalInverted(item)))
 						{
 							localPoly.Revert();
-							flag = true;
+							orientationFits = true;
 						}
-						if (flag)
+						if (orientationFits)
 						{
 							if (localPoly3List == null)
 							{
