@@ -3178,20 +3178,20 @@ namespace Torvolio.CySolid
 			{
 				Vector3 return_cVectorNormalN = null;
 				Loop localLoop = oSolidFace.loops[0];
-				int num = localLoop.vertexCount - 2;
+				int tripleCount = localLoop.vertexCount - 2;
 				int i = 0;
 				// The loop stops at the first triple whose cross product has a usable length. For
 				// a face of n vertices it tries at most n - 2 triples.
-				while (i < num && !(return_cVectorNormalN != null))
+				while (i < tripleCount && !(return_cVectorNormalN != null))
 				{
-					int num2 = i + 2;
-					if (num2 >= localLoop.vertexCount)
+					int thirdIndex = i + 2;
+					if (thirdIndex >= localLoop.vertexCount)
 					{
-						num2 = 0;
+						thirdIndex = 0;
 					}
 					Vertex vertex = localLoop.vertices[i];
 					Vertex vertex2 = localLoop.vertices[i + 1];
-					Vertex vertex3 = localLoop.vertices[num2];
+					Vertex vertex3 = localLoop.vertices[thirdIndex];
 					Vector3 a = new Vector3(vertex2.x - vertex.x, vertex2.y - vertex.y, vertex2.z - vertex.z);
 					Vector3 b = new Vector3(vertex3.x - vertex2.x, vertex3.y - vertex2.y, vertex3.z - vertex2.z);
 					return_cVectorNormalN = Vector3.Normalize(Vector3.CrossProduct(a, b));
@@ -3213,19 +3213,19 @@ namespace Torvolio.CySolid
 					vector = this.textureMatrixInverted.MultNormalNotNormalize(return_cVectorNormalN);
 				}
 				Matrix34 matrix = new Matrix34();
-				// num3 is the length of the normal projected onto XY. When it is not near zero,
+				// xyLength is the length of the normal projected onto XY. When it is not near zero,
 				// the face is tilted, and rotations about Z and then X bring the normal onto the Z
 				// axis.
-				double num3 = Math.Sqrt(vector.x * vector.x + vector.y * vector.y);
-				if (num3 > 1E-08)
+				double xyLength = Math.Sqrt(vector.x * vector.x + vector.y * vector.y);
+				if (xyLength > 1E-08)
 				{
-					double num4 = Math.Sqrt(num3 * num3 + vector.z * vector.z);
-					// Worked example: for normal (0, 1, 1), num3 = 1 and num4 = sqrt(2), so sin =
+					double normalLength = Math.Sqrt(xyLength * xyLength + vector.z * vector.z);
+					// Worked example: for normal (0, 1, 1), xyLength = 1 and normalLength = sqrt(2), so sin =
 					// -0.707 and cos = 0.707.
-					double sinTheta = (0.0 - num3) / num4;
-					double cosTheta = vector.z / num4;
-					double num5 = 0.0 - vector.x / num3;
-					Matrix34 matrix2 = Matrix34.RotationZ(vector.y / num3, num5);
+					double sinTheta = (0.0 - xyLength) / normalLength;
+					double cosTheta = vector.z / normalLength;
+					double sinZ = 0.0 - vector.x / xyLength;
+					Matrix34 matrix2 = Matrix34.RotationZ(vector.y / xyLength, sinZ);
 					matrix *= matrix2;
 					Matrix34 matrix3 = Matrix34.RotationX(cosTheta, sinTheta);
 					matrix *= matrix3;
@@ -3234,16 +3234,16 @@ namespace Torvolio.CySolid
 				{
 					Vector3 v = m_mDefToLogic.MultNormalNotNormalize(new Vector3(0.0, 0.0, 1.0));
 					double lambdaPlumb = Vector3.GetLambdaPlumb(new Vector3(), v, return_cVectorNormalN);
-					int num6 = 1;
+					int signCount = 1;
 					if (lambdaPlumb < 0.0)
 					{
-						num6++;
+						signCount++;
 					}
 					if (vector.z < 0.0)
 					{
-						num6++;
+						signCount++;
 					}
-					if (num6 % 2 != 0)
+					if (signCount % 2 != 0)
 					{
 						Matrix34 matrix4 = Matrix34.RotationX(-1.0, 0.0);
 						matrix *= matrix4;
