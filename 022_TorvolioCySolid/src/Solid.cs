@@ -2545,7 +2545,7 @@ namespace Torvolio.CySolid
 			{
 				item = localPoly3ExList2[0];
 			}
-			double num2 = 0.0;
+			double baseAngle = 0.0;
 			Vector3 vector = new Vector3();
 			Vector3 vector2 = new Vector3();
 			// At the top level and again at depth 2, the solid is moved so that its base's
@@ -2560,9 +2560,9 @@ namespace Torvolio.CySolid
 					longestEdge = item.Contours[0].GetLongestEdge();
 				}
 				vector.CopyValuesFrom(longestEdge.p1);
-				num2 = -longestEdge.Angle;
+				baseAngle = -longestEdge.Angle;
 				localPoly3ExList.Translate(-vector);
-				localPoly3ExList.Rotate(Vector3.zeroVector, Vector3.unitZ, -num2);
+				localPoly3ExList.Rotate(Vector3.zeroVector, Vector3.unitZ, -baseAngle);
 				BBox3 bBox = localPoly3ExList.GetBBox();
 				vector2.CopyValuesFrom(bBox.min);
 				localPoly3ExList.Translate(-vector2);
@@ -2607,16 +2607,16 @@ namespace Torvolio.CySolid
 				doubleList3.RemoveAt(doubleList3.Count - 1);
 				doubleList3.RemoveAt(0);
 			}
-			// flag is set when there is nothing left to cut on any axis, so no further recursion
+			// stopRecursion is set when there is nothing left to cut on any axis, so no further recursion
 			// is tried.
-			bool flag = false;
+			bool stopRecursion = false;
 			if (doubleList.Count == 0 && doubleList2.Count == 0 && doubleList3.Count == 0)
 			{
-				flag = true;
+				stopRecursion = true;
 			}
 			localSolidCollList.Add((Solid)theSolid.Clone());
 			localSolidCollList.Translate(-vector);
-			localSolidCollList.Rotate(Vector3.zeroVector, Vector3.unitZ, -num2);
+			localSolidCollList.Rotate(Vector3.zeroVector, Vector3.unitZ, -baseAngle);
 			localSolidCollList.Translate(-vector2);
 			SolidCollList localSolidCollList2;
 			// The axis with more cut positions is split first, or Y first once SwapXY is set after
@@ -2701,11 +2701,11 @@ namespace Torvolio.CySolid
 					}
 					else
 					{
-						flag = true;
+						stopRecursion = true;
 					}
 				}
 				SolidCollList localSolidCollList8 = null;
-				if (!flag)
+				if (!stopRecursion)
 				{
 					localSolidCollList8 = Solid.DissectSolid(item5, settings, new Solid.DissectionData(data));
 				}
@@ -2728,7 +2728,7 @@ namespace Torvolio.CySolid
 			if (data.OptimizeLocation || data.RecursionDepth == 2)
 			{
 				localSolidCollList.Translate(vector2);
-				localSolidCollList.Rotate(Vector3.zeroVector, Vector3.unitZ, num2);
+				localSolidCollList.Rotate(Vector3.zeroVector, Vector3.unitZ, baseAngle);
 				localSolidCollList.Translate(vector);
 				foreach (Solid item6 in localSolidCollList)
 				{
@@ -2757,15 +2757,15 @@ namespace Torvolio.CySolid
 					item.tag = new FaceData(item);
 				}
 			}
-			int num = 0;
-			bool flag;
+			int iterations = 0;
+			bool merged;
 			do
 			{
-				flag = Solid.MergeNextPrimitives(list);
-				num++;
+				merged = Solid.MergeNextPrimitives(list);
+				iterations++;
 			}
-			while (flag && num < settings.OptimzationMaxIterations);
-			if (num >= settings.OptimzationMaxIterations)
+			while (merged && iterations < settings.OptimzationMaxIterations);
+			if (iterations >= settings.OptimzationMaxIterations)
 			{
 				Logging.Log(null, "OptimizePrimitives", "Exceeded iteration limit.", LoggingType.Warning);
 			}
@@ -2808,7 +2808,7 @@ namespace Torvolio.CySolid
 					{
 						continue;
 					}
-					bool flag = false;
+					bool neighbourFound = false;
 					Poly3ExList facesPolys = data.FacesPolys;
 					foreach (Poly3Ex item3 in facesPolys)
 					{
@@ -2828,7 +2828,7 @@ namespace Torvolio.CySolid
 										solidCollList3 = new SolidCollList();
 									}
 									solidCollList3.Add(item2);
-									flag = true;
+									neighbourFound = true;
 								}
 								else
 								{
@@ -2837,15 +2837,15 @@ namespace Torvolio.CySolid
 										solidCollList = new SolidCollList();
 									}
 									solidCollList.Add(item2);
-									flag = true;
+									neighbourFound = true;
 								}
-								if (flag)
+								if (neighbourFound)
 								{
 									break;
 								}
 							}
 						}
-						if (flag)
+						if (neighbourFound)
 						{
 							break;
 						}
@@ -3086,7 +3086,7 @@ namespace Torvolio.CySolid
 			foreach (Solid item2 in solids)
 			{
 				Solid solid = (Solid)item2.Clone();
-				bool flag = true;
+				bool restOwned = true;
 				double localV = solid.Volume();
 				for (int i = 0; i < list.Count; i++)
 				{
@@ -3094,7 +3094,7 @@ namespace Torvolio.CySolid
 					// whose volume no longer matches is handed over whole.
 					if (!Util.NearEqual(localV, solid.Volume()))
 					{
-						flag = false;
+						restOwned = false;
 						output.Add(solid);
 						break;
 					}
@@ -3153,14 +3153,14 @@ namespace Torvolio.CySolid
 						solidBelow.Dispose();
 						if (i == list.Count - 1)
 						{
-							flag = false;
+							restOwned = false;
 							output.Add(solid);
 						}
 					}
 				}
-				// flag is false once the remainder has been handed to output, so it must not be
+				// restOwned is false once the remainder has been handed to output, so it must not be
 				// disposed then.
-				if (flag)
+				if (restOwned)
 				{
 					solid.Dispose();
 				}
@@ -3287,7 +3287,7 @@ namespace Torvolio.CySolid
 				{
 					return SolidGeometryType.Complex;
 				}
-				int num = 0;
+				int triangleCount = 0;
 				Poly3 poly = null;
 				Vector3List vector3List = new Vector3List(facesPolys.Count);
 				foreach (Poly3Ex item in facesPolys)
@@ -3302,7 +3302,7 @@ namespace Torvolio.CySolid
 					vector3List.Add(plane.Normal);
 					if (item.Contours[0].PointCount == 3)
 					{
-						num++;
+						triangleCount++;
 					}
 					// The last face facing straight down is kept as the base polygon for the
 					// pyramid and tetrahedron tests.
@@ -3311,8 +3311,8 @@ namespace Torvolio.CySolid
 						poly = item.Contours[0];
 					}
 				}
-				int num2 = 0;
-				// num2 counts faces that have an opposite-facing partner. A box gives 6, and a
+				int opposedFaceCount = 0;
+				// opposedFaceCount counts faces that have an opposite-facing partner. A box gives 6, and a
 				// triangular prism gives 2 (top and bottom).
 				foreach (Vector3 item2 in vector3List)
 				{
@@ -3320,30 +3320,30 @@ namespace Torvolio.CySolid
 					{
 						if (!object.ReferenceEquals(item2, item3) && item2.NearEqual(item3.Inverted()))
 						{
-							num2++;
+							opposedFaceCount++;
 							break;
 						}
 					}
 				}
 				// The order of the checks matters. A 5-face solid with two triangles is a prism
 				// before it is tested as a pyramid.
-				if (facesPolys.Count == 5 && num2 == 2 && num == 2)
+				if (facesPolys.Count == 5 && opposedFaceCount == 2 && triangleCount == 2)
 				{
 					return SolidGeometryType.TriangularPrism;
 				}
-				if (facesPolys.Count == 6 && num2 == 6)
+				if (facesPolys.Count == 6 && opposedFaceCount == 6)
 				{
 					return SolidGeometryType.RectangularPrism;
 				}
-				if (facesPolys.Count == 5 && num == 4 && poly != null && poly.IsRectangle)
+				if (facesPolys.Count == 5 && triangleCount == 4 && poly != null && poly.IsRectangle)
 				{
 					return SolidGeometryType.Pyramid;
 				}
-				if (facesPolys.Count == 7 && num == 4 && poly != null && poly.IsRectangle)
+				if (facesPolys.Count == 7 && triangleCount == 4 && poly != null && poly.IsRectangle)
 				{
 					return SolidGeometryType.NegativePyramid;
 				}
-				if (facesPolys.Count == 4 && num == 4 && poly != null)
+				if (facesPolys.Count == 4 && triangleCount == 4 && poly != null)
 				{
 					return SolidGeometryType.Tetrahedron;
 				}
