@@ -20,54 +20,47 @@ namespace Torvolio.CyOpenSolid
         /// </summary>
         public void Transform(Matrix4 mat, Matrix4 invMat)
         {
-            double num18 = mat[1, 0] * this.y;
-            double num16 = (mat[0, 0] * this.x) + num18;
-            double num15 = (mat[2, 0] * this.z) + num16;
-            double num14 = mat[3, 0] + num15;
-            double num13 = mat[1, 1] * this.y;
-            double num12 = (mat[0, 1] * this.x) + num13;
-            double num11 = (mat[2, 1] * this.z) + num12;
-            double num10 = mat[3, 1] + num11;
-            double num9 = mat[1, 2] * this.y;
-            double num8 = (mat[0, 2] * this.x) + num9;
-            double num7 = (mat[2, 2] * this.z) + num8;
-            double num6 = mat[3, 2] + num7;
-            double num5 = mat[1, 3] * this.y;
-            double num4 = (mat[0, 3] * this.x) + num5;
-            double num3 = (mat[2, 3] * this.z) + num4;
-            // num2 is the homogeneous w; with an affine mat it is 1, and if it is 0 the divisions
+            double xFromY = mat[1, 0] * this.y;
+            double xFromXY = (mat[0, 0] * this.x) + xFromY;
+            double xFromXYZ = (mat[2, 0] * this.z) + xFromXY;
+            double newX = mat[3, 0] + xFromXYZ;
+            double yFromY = mat[1, 1] * this.y;
+            double yFromXY = (mat[0, 1] * this.x) + yFromY;
+            double yFromXYZ = (mat[2, 1] * this.z) + yFromXY;
+            double newY = mat[3, 1] + yFromXYZ;
+            double zFromY = mat[1, 2] * this.y;
+            double zFromXY = (mat[0, 2] * this.x) + zFromY;
+            double zFromXYZ = (mat[2, 2] * this.z) + zFromXY;
+            double newZ = mat[3, 2] + zFromXYZ;
+            double wFromY = mat[1, 3] * this.y;
+            double wFromXY = (mat[0, 3] * this.x) + wFromY;
+            double wFromXYZ = (mat[2, 3] * this.z) + wFromXY;
+            // w is the homogeneous coordinate; with an affine mat it is 1, and if it is 0 the divisions
             // below give infinities or NaN.
-            double num2 = mat[3, 3] + num3;
-            double num32 = num14;
-            double num31 = num10;
-            this.x = num32 / num2;
-            this.y = num31 / num2;
-            this.z = num6 / num2;
+            double w = mat[3, 3] + wFromXYZ;
+            this.x = newX / w;
+            this.y = newY / w;
+            this.z = newZ / w;
             // Multiplying by invMat with the indices swapped applies its transpose, the
             // inverse-transpose that keeps normals perpendicular to surfaces under non-uniform
             // scaling.
-            double num30 = invMat[0, 1] * this.ny;
-            double num29 = (invMat[0, 0] * this.nx) + num30;
-            double num28 = (invMat[0, 2] * this.nz) + num29;
-            double num27 = invMat[1, 1] * this.ny;
-            double num26 = (invMat[1, 0] * this.nx) + num27;
-            double num25 = (invMat[1, 2] * this.nz) + num26;
-            double num24 = invMat[2, 1] * this.ny;
-            double num23 = (invMat[2, 0] * this.nx) + num24;
-            double num22 = (invMat[2, 2] * this.nz) + num23;
-            double num20 = num25;
-            double num19 = num28;
-            double d = Math.Sqrt(((num20 * num20) + (num19 * num19)) + (num22 * num22));
+            double nxFromY = invMat[0, 1] * this.ny;
+            double nxFromXY = (invMat[0, 0] * this.nx) + nxFromY;
+            double newNx = (invMat[0, 2] * this.nz) + nxFromXY;
+            double nyFromY = invMat[1, 1] * this.ny;
+            double nyFromXY = (invMat[1, 0] * this.nx) + nyFromY;
+            double newNy = (invMat[1, 2] * this.nz) + nyFromXY;
+            double nzFromY = invMat[2, 1] * this.ny;
+            double nzFromXY = (invMat[2, 0] * this.nx) + nzFromY;
+            double newNz = (invMat[2, 2] * this.nz) + nzFromXY;
+            double d = Math.Sqrt(((newNy * newNy) + (newNx * newNx)) + (newNz * newNz));
             // A normal that collapses to zero length is left as it was, so nx, ny and nz hold the
             // untransformed values.
             if (d > double.Epsilon)
             {
-                double num21 = num19;
-                double num36 = num20;
-                double num35 = num22;
-                this.nx = num21 / d;
-                this.ny = num36 / d;
-                this.nz = num35 / d;
+                this.nx = newNx / d;
+                this.ny = newNy / d;
+                this.nz = newNz / d;
             }
         }
 
