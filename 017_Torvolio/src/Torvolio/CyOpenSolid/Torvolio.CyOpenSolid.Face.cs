@@ -29,9 +29,9 @@ namespace Torvolio.CyOpenSolid
                 Vertex[] vertices;
                 int length;
                 Loop[] loopArray2;
-                double num7 = 0.0;
-                double num6 = 0.0;
-                double num5 = 0.0;
+                double normalX = 0.0;
+                double normalY = 0.0;
+                double normalZ = 0.0;
                 Loop[] loops = this.loops;
                 // Throws if loops is null or empty; only a null vertex array in loop 0 is
                 // tolerated.
@@ -47,24 +47,24 @@ namespace Torvolio.CyOpenSolid
                     if (index < length)
                     {
                         vertices = loops[0].vertices; 
-                        int num4 = 1;
+                        int nextOffset = 1;
                         do
                         {
                             ref var local = ref vertices[index];
                             double y = local.y;
                             // The modulo wraps the last vertex back to vertex 0, closing the
                             // polygon; for 4 vertices, index 3 pairs with 0.
-                            int idx = (index + num4) % length;
+                            int idx = (index + nextOffset) % length;
                             ref var local2 = ref vertices[idx];
-                            double num14 = local2.y;
+                            double nextY = local2.y;
                             double z = local2.z;
-                            double num12 = local.z;
-                            num7 += (y - num14) * (z + num12);
+                            double currentZ = local.z;
+                            normalX += (y - nextY) * (z + currentZ);
                             ref var local3 = ref vertices[idx];
                             double x = local3.x;
-                            double num15 = local.x;
-                            num6 += (num12 - z) * (x + num15);
-                            num5 += (num15 - x) * (num14 + y);
+                            double currentX = local.x;
+                            normalY += (currentZ - z) * (x + currentX);
+                            normalZ += (currentX - x) * (nextY + y);
                             index++;
                         }
                         while (index < length);
@@ -73,10 +73,10 @@ namespace Torvolio.CyOpenSolid
                 // Falls back to +Z when the loop is degenerate (collinear points or fewer than 3
                 // vertices), where the summed length stays below 1E-08.
                 Vector3 target = new Vector3(Vector3.unitZ);
-                double s = Util.Sqrt(num6 * num6 + num7 * num7 + num5 * num5);
+                double s = Util.Sqrt(normalY * normalY + normalX * normalX + normalZ * normalZ);
                 if (s >= 1E-08)
                 {
-                    target.SetValues(num7 / s, num6 / s, num5 / s);
+                    target.SetValues(normalX / s, normalY / s, normalZ / s);
                 }
                 index = 0;
                 if (index < length)
