@@ -113,8 +113,8 @@ namespace QuantitySurveyTreeViews
                   posTextProvider.PosNumber = number;
                 }
                 BaseObject obj = foil.BaseObjectList[i] as BaseObject;
-                QuantityNodeTag obj3 = new(node1, obj);
-                child.Tag = obj3;
+                QuantityNodeTag nodeTag = new(node1, obj);
+                child.Tag = nodeTag;
                 _ = foundNodes[0].Nodes.Add(child);
               }
             }
@@ -173,8 +173,8 @@ namespace QuantitySurveyTreeViews
                 TreeNode child = indexStr == String.Empty ? new TreeNode(node1.GetName(foil.BaseObjectList[i]) + " (" + story.Props.ObjectName + "/" + building.Props.ObjectName + ")") : new TreeNode(node1.GetName(foil.BaseObjectList[i]) + " " + indexStr + " (" + story.Props.ObjectName + "/" + building.Props.ObjectName + ")");
                 child.Name = foil.BaseObjectList[i].ObjectGuid.ToString();
                 BaseObject obj = foil.BaseObjectList[i] as BaseObject;
-                QuantityNodeTag obj3 = new(node1, obj);
-                child.Tag = obj3;
+                QuantityNodeTag nodeTag = new(node1, obj);
+                child.Tag = nodeTag;
                 _ = foundNodes[0].Nodes.Add(child);
               }
             }
@@ -243,8 +243,8 @@ namespace QuantitySurveyTreeViews
                 TreeNode child = indexStr == String.Empty ? new TreeNode(node1.GetName(foil.BaseObjectList[i])) : new TreeNode(node1.GetName(foil.BaseObjectList[i]) + " " + indexStr);
                 child.Name = foil.BaseObjectList[i].ObjectGuid.ToString();
                 BaseObject obj = foil.BaseObjectList[i] as BaseObject;
-                QuantityNodeTag obj3 = new(node1, obj);
-                child.Tag = obj3;
+                QuantityNodeTag nodeTag = new(node1, obj);
+                child.Tag = nodeTag;
                 _ = foundNodes[0].Nodes.Add(child);
               }
             }
@@ -295,8 +295,8 @@ namespace QuantitySurveyTreeViews
                 TreeNode child = indexStr == String.Empty ? new TreeNode(node1.GetName(foil.BaseObjectList[i]) + " (" + story.Props.ObjectName + "/" + building.Props.ObjectName + ")") : new TreeNode(node1.GetName(foil.BaseObjectList[i]) + " " + indexStr + " (" + story.Props.ObjectName + "/" + building.Props.ObjectName + ")");
                 child.Name = foil.BaseObjectList[i].ObjectGuid.ToString();
                 BaseObject obj = foil.BaseObjectList[i] as BaseObject;
-                QuantityNodeTag obj3 = new(node1, obj);
-                child.Tag = obj3;
+                QuantityNodeTag nodeTag = new(node1, obj);
+                child.Tag = nodeTag;
                 _ = foundNodes[0].Nodes.Add(child);
               }
             }
