@@ -491,15 +491,15 @@ namespace Torvolio.PlugIns.DxfImport
             if (result == Result.Done)
             {
                 // Measured length in drawing units; this is the denominator of the scale ratio.
-                double num = (this.CurrentPoint - StartPoint).Length;
-                EditValueDialog editValueDialog = new EditValueDialog(num);
-                string str = num.ToString();
+                double measuredLength = (this.CurrentPoint - StartPoint).Length;
+                EditValueDialog editValueDialog = new EditValueDialog(measuredLength);
+                string str = measuredLength.ToString();
                 // Falls back to the raw number when there is no unit at index 1 of the settings
                 // units.
                 Unit lengthUnit = Application.Settings.Unit.Units[1];
                 if (lengthUnit != null)
                 {
-                    str = lengthUnit.FormatValue(num, true);
+                    str = lengthUnit.FormatValue(measuredLength, true);
                 }
                 editValueDialog.Text = string.Format("{0} {1}", ResourceHelper.GetString("strScaleTitle"), str);
                 editValueDialog.Description = ResourceHelper.GetString("strScaleDescription");
@@ -512,7 +512,7 @@ namespace Torvolio.PlugIns.DxfImport
                     {
                         return result;
                     }
-                    bool flag = this.objectToScale.InitializeUpdate();
+                    bool updateStarted = this.objectToScale.InitializeUpdate();
                     SymbolProperties spsymbol = bAcadDrawing.Props;
                     AcadDrawingProperties acadDrawingProperties = bAcadDrawing.DrawingProps;
                     if (spsymbol != null && acadDrawingProperties != null)
@@ -520,14 +520,14 @@ namespace Torvolio.PlugIns.DxfImport
                         // Example: measured 50, entered 100 gives a ratio of 2, so both axis
                         // scales double. The factor is multiplied in, so repeated use accumulates.
                         // A zero measured length gives an infinite or NaN ratio.
-                        double num2 = editValueDialog.CurrentValue / num;
-                        acadDrawingProperties.ScaleX *= num2;
-                        acadDrawingProperties.ScaleY *= num2;
+                        double scaleFactor = editValueDialog.CurrentValue / measuredLength;
+                        acadDrawingProperties.ScaleX *= scaleFactor;
+                        acadDrawingProperties.ScaleY *= scaleFactor;
                         spsymbol.ApplyScaling(acadDrawingProperties.ScaleX, acadDrawingProperties.ScaleY);
                         this.objectToScale.FireAppliedData(null);
                     }
                     // Always paired with InitializeUpdate, even when the properties are missing.
-                    this.objectToScale.FinalizeUpdate(flag);
+                    this.objectToScale.FinalizeUpdate(updateStarted);
                 }
             }
             return result;
