@@ -85,11 +85,11 @@ public class ElementTool : ToolTwoPoints {
     // pick.
     element.Node1.CopyValuesFrom (n1);
     element.Node2.CopyValuesFrom (n2);
-    ElementObject obj2 = new (document, _frameElementProperties);
+    ElementObject elementObject = new (document, _frameElementProperties);
     // View procs are suspended during the insert and re-enabled only if this call disabled them.
     bool disabled = document.DisableAllViewMans (ViewManEnableToggleFlags.Procs);
     try {
-      document.InsertExclusively (obj2, currentViewMap, undoText);
+      document.InsertExclusively (elementObject, currentViewMap, undoText);
     } finally {
       if (disabled)
         document.EnableAllViewMans (true);
