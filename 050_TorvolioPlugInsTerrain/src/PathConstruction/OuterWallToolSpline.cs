@@ -87,9 +87,9 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 			// Eight samples per span at t = 0, 0.125 … 0.875; t = 1 is left out because the next
 			// span starts there, and the last click is added after the loop. Three clicks give two
 			// spans, 17 samples.
-			int num = 8;
+			int samplesPerSpan = 8;
 			double t;
-			double num2 = 1.0 / (double)num;
+			double tStep = 1.0 / (double)samplesPerSpan;
 
 			for (int i = 1; i < poly3.PointCount - 2; i++)
 			{
@@ -100,13 +100,13 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 
 				t = 0.0;
 
-				for (int j = 0; j < num; j++)
+				for (int j = 0; j < samplesPerSpan; j++)
 				{
 					Vector3 soil = TerrainMath.CatmullRoomInterpolate(point, point2, point3, point4, t);
 
 					splinePoints.Points.Add(soil);
 
-					t += num2;
+					t += tStep;
 				}
 			}
 
