@@ -191,13 +191,13 @@ namespace Foundation
                     double area = seg.GetArea(true, true);
                     detailInfo.FeatureList.Add(CreateUnitFromValue(area, UnitType.WORLD_UNIT_AREA, AddUnit));
 
-				    string str3 = sName + ": ";
-					str3 = str3 + ResourceHelper.GetString("strLength") + " ";
-					str3 += CreateUnitFromValue(length, UnitType.WORLD_UNIT_LENGTH, AddUnit);
-					str3 += " / ";
-					str3 = str3 + ResourceHelper.GetString("strArea") + " ";
-					str3 += CreateUnitFromValue(area, UnitType.WORLD_UNIT_AREA, AddUnit);
-					AppendElementInfo("", str3);
+				    string segmentInfo = sName + ": ";
+					segmentInfo = segmentInfo + ResourceHelper.GetString("strLength") + " ";
+					segmentInfo += CreateUnitFromValue(length, UnitType.WORLD_UNIT_LENGTH, AddUnit);
+					segmentInfo += " / ";
+					segmentInfo = segmentInfo + ResourceHelper.GetString("strArea") + " ";
+					segmentInfo += CreateUnitFromValue(area, UnitType.WORLD_UNIT_AREA, AddUnit);
+					AppendElementInfo("", segmentInfo);
                     // Each wall segment adds four columns: name, length, height, area.
                     exitDescription.FeatureList.AddRange(detailInfo.FeatureList);
                 }			
@@ -219,8 +219,8 @@ namespace Foundation
 		{
             AnyBaseInformation anyInfo = new AnyBaseInformation();
             anyInfo.FeatureList.Add(this.Type.Name);
-            string str4 = roomName + " (" + buildingName + " / " + storyName + ")";
-            anyInfo.FeatureList.Add(str4);
+            string roomLocation = roomName + " (" + buildingName + " / " + storyName + ")";
+            anyInfo.FeatureList.Add(roomLocation);
             anyInfo.FeatureList.Add(CreateUnitFromValue(height, UnitType.WORLD_UNIT_LENGTH, AddUnit));
             anyInfo.FeatureList.Add(CreateUnitFromValue(area, UnitType.WORLD_UNIT_AREA, AddUnit));
             anyInfo.FeatureList.Add(CreateUnitFromValue(roomArea, UnitType.WORLD_UNIT_AREA, AddUnit));
