@@ -156,10 +156,10 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 			// z.
 			if (this.viewMan is ViewManSection && Util.Abs(vector2.y - vector.y) < 1E-05)
 			{
-				double num = Util.Abs(vector2.x - vector.x);
+				double width = Util.Abs(vector2.x - vector.x);
 				double z = this.WorkingPlane.PlanePoint.z;
 				vector.y = z;
-				vector2.y = z + num;
+				vector2.y = z + width;
 			}
 			base.coordTrans.Construct(clientRectangle, vector, vector2);
 		}
@@ -228,14 +228,14 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 		{
 			// Cursor updates happen only when no tool is active or the top tool accepts this view.
 			// In the Normal case the cursor is cleared just once, until something resets the
-			// cleared flag.
-			bool flag = !this.ToolStack.IsEmpty;
+			// cleared toolActive.
+			bool toolActive = !this.ToolStack.IsEmpty;
 			Tool tool = this.ToolStack.Peek();
 			ViewUpdateReason viewUpdateReason = reason;
 			switch (viewUpdateReason)
 			{
 			case ViewUpdateReason.Normal:
-				if (!flag || (tool != null && tool.IsContextValid(this)))
+				if (!toolActive || (tool != null && tool.IsContextValid(this)))
 				{
 					if (!base.IsCursorCleared)
 					{
@@ -246,21 +246,21 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 				}
 				break;
 			case ViewUpdateReason.CursorReplace:
-				if (!flag || (tool != null && tool.IsContextValid(this)))
+				if (!toolActive || (tool != null && tool.IsContextValid(this)))
 				{
 					this.ToolStack.ReplaceCursor(graphics, this);
 					return;
 				}
 				break;
 			case ViewUpdateReason.CursorDraw:
-				if (!flag || (tool != null && tool.IsContextValid(this)))
+				if (!toolActive || (tool != null && tool.IsContextValid(this)))
 				{
 					this.ToolStack.DrawCursor(graphics, this);
 					return;
 				}
 				break;
 			case ViewUpdateReason.CursorDrawOld:
-				if (!flag || (tool != null && tool.IsContextValid(this)))
+				if (!toolActive || (tool != null && tool.IsContextValid(this)))
 				{
 					this.ToolStack.DrawOldCursor(graphics, this);
 				}
