@@ -487,7 +487,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
         return;
       }
 
-      bool flag = document.DisableAllViewMans(ViewManEnableToggleFlags.ToolPreviewObjects |
+      bool viewsDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.ToolPreviewObjects |
                                               ViewManEnableToggleFlags.Highlighting);
 
       try
@@ -603,10 +603,10 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
           // the rest become clones in a second undo entry.
           Poly2List newPolysWhileTrimming = newLinesWhileTrimming.CreatePolygons(polyToClip.Closed, polyToClip.Winding);
 
-          string str1 = ResourceHelper.GetString("strToolTrimLinesUndo");
-          string str2 = ResourceHelper.GetString("strToolStep");
+          string undoTitle = ResourceHelper.GetString("strToolTrimLinesUndo");
+          string stepText = ResourceHelper.GetString("strToolStep");
           string undoText = newPolysWhileTrimming.Count > 1 ?
-            string.Format("{0} ({1} 1/2)", str1, str2) : str1;
+            string.Format("{0} ({1} 1/2)", undoTitle, stepText) : undoTitle;
 
           document.DocUndoManager.OpenEntry(UndoManager.UndoType.ObjectRedim, undoText);
 
@@ -620,7 +620,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
           if (newPolysWhileTrimming.Count > 1)
           {
             document.DocUndoManager.OpenEntry(UndoManager.UndoType.ObjectCreation,
-              string.Format("{0} ({1} 2/2)", str1, str2));
+              string.Format("{0} ({1} 2/2)", undoTitle, stepText));
             for (int i = 1; i < newPolysWhileTrimming.Count; i++)
             {
               BasePoly bp =
@@ -635,7 +635,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
       }
       finally
       {
-        if (flag)
+        if (viewsDisabled)
         {
           document.EnableAllViewMans(true);
         }
