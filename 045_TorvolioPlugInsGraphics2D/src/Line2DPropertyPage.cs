@@ -305,25 +305,25 @@ public class Line2DPropertyPage : CyUserDialogPage
 			return;
 		}
 		LineData lineData = (LineData)cboUserPenStyle.SelectedItem;
-		int num = -1;
+		int userLineIndex = -1;
 		// The user line is found by comparing patterns, and the first match wins. If none matches,
 		// no dialog opens.
 		for (int i = 0; i < LineProperties.UserLines.Count; i++)
 		{
 			if (LineProperties.UserLines[i].UserLinePattern.SequenceEqual(lineData.UserLinePattern))
 			{
-				num = i;
+				userLineIndex = i;
 				break;
 			}
 		}
-		if (num >= 0 && new UserPenTypeDialog(num, true).ShowDialog(this) == DialogResult.OK)
+		if (userLineIndex >= 0 && new UserPenTypeDialog(userLineIndex, true).ShowDialog(this) == DialogResult.OK)
 		{
 			cboUserPenStyle.EndInit();
 			cboUserPenStyle.Refresh();
 			// Suppress change events while the edited item is selected again; one update follows
 			// afterwards.
 			updatingDialogData = true;
-			cboUserPenStyle.SelectedItem = cboUserPenStyle.Items[num + cboUserPenStyle.DefaultPenStylesCount];
+			cboUserPenStyle.SelectedItem = cboUserPenStyle.Items[userLineIndex + cboUserPenStyle.DefaultPenStylesCount];
 			cboUserPenStyle.SelectedPenStyle = cboUserPenStyle.SelectedItem;
 			updatingDialogData = false;
 			UpdateDialogData(updateDialogData: true);
