@@ -168,7 +168,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         {
             Line3 line = new Line3(this.Poly.Points[this.Poly.Points.Count - 2], this.Poly.Points[this.Poly.Points.Count - 1]);
             Line2 line2 = new Line2(line);
-            double num = 0.0;
+            double splitDistance = 0.0;
             ViewMap3D viewMap = null;
             foreach (IView view in base.Document.Views)
             {
@@ -181,17 +181,17 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             if (viewMap != null)
             {
                 SceneNodeList excludedSceneNodes = ViewMap3D.GetExcludedSceneNodes(base.document, viewMap, null, null);
-                while (num < line2.Length)
+                while (splitDistance < line2.Length)
                 {
-                    if ((num + base.SegmentLength) > line2.Length)
+                    if ((splitDistance + base.SegmentLength) > line2.Length)
                     {
                         Vector3 endPoint = new Vector3(line.p2);
                         ViewMap3D.GetTopInterSectionPoint(endPoint, viewMap, excludedSceneNodes, null, this.nullScene);
                         this.Poly.Points[this.Poly.PointCount - 1].CopyValuesFrom(endPoint);
                         break;
                     }
-                    num += base.SegmentLength;
-                    Vector3 splitPoint = new Vector3(line2.CreateCollinearPoint(num));
+                    splitDistance += base.SegmentLength;
+                    Vector3 splitPoint = new Vector3(line2.CreateCollinearPoint(splitDistance));
                     ViewMap3D.GetTopInterSectionPoint(splitPoint, viewMap, excludedSceneNodes, null, null);
                     this.Poly.Points.Insert(this.Poly.PointCount - 1, splitPoint);
                 }
