@@ -325,14 +325,14 @@ namespace Foundation
                 // list. This updates the wall's PosName and PosNumber as a side effect.
                 if (wall.Props.ObjectName == String.Empty && QuantitySurvey.WallGuidList.Contains(wall.ObjectGuid))
                 {
-                    var num = QuantitySurvey.WallGuidList.IndexOf(wall.ObjectGuid);
+                    var wallIndex = QuantitySurvey.WallGuidList.IndexOf(wall.ObjectGuid);
 
-                    string newnum = (num < 0) ? string.Empty : (1 + num).ToString("");
+                    string newnum = (wallIndex < 0) ? string.Empty : (1 + wallIndex).ToString("");
 
-                    if (num >= 0)
+                    if (wallIndex >= 0)
                     {
                         wall.PosName = GetName(wall) + " " + newnum;
-                        wall.PosNumber = num;
+                        wall.PosNumber = wallIndex;
                     }
                 }
 
