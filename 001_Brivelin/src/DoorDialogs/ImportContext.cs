@@ -695,8 +695,8 @@ namespace DoorDialogs
                             // The i-th distinct texture is replaced by the texture with TexIDs[i],
                             // and extras on either side are ignored. For example, base textures
                             // A,B,A,C with TexIDs [5,7] give A→5, B→7, and C unchanged.
-                            int num = Torvolio.CyMath.Util.Min(uptex.Count, meshElement.TexIDs.Count);
-                            for (int i = 0; i < num; i++)
+                            int replaceCount = Torvolio.CyMath.Util.Min(uptex.Count, meshElement.TexIDs.Count);
+                            for (int i = 0; i < replaceCount; i++)
                             {
                                 TextureReference texture = this.FindTextureById(meshElement.TexIDs[i]);
                                 // An unknown id or an unloaded texture leaves that slot as it is.
