@@ -32,60 +32,59 @@ namespace b
         /// </summary>
         public override string ToString()
         {
-            string str;
-            string str2;
-            string str3;
+            string nestedText;
+            string innerText;
+            string part;
             if (base.InnerException != null)
             {
-                str2 = base.InnerException.ToString();
+                innerText = base.InnerException.ToString();
             }
             else
             {
-                str2 = string.Empty;
+                innerText = string.Empty;
             }
             if (this.NestedException != null)
             {
-                str = this.NestedException.ToString();
+                nestedText = this.NestedException.ToString();
             }
             else
             {
-                str = string.Empty;
+                nestedText = string.Empty;
             }
             object[] args = new object[4];
             Type type = base.GetType();
             args[0] = type;
             if (base.Message != null)
             {
-                str3 = base.Message;
+                part = base.Message;
             }
             else
             {
-                str3 = string.Empty;
+                part = string.Empty;
             }
 
-            args[1] = str3;
-            if (str2 != null)
+            args[1] = part;
+            if (innerText != null)
             {
-                str3 = str2;
+                part = innerText;
             }
             else
             {
-                str3 = string.Empty;
+                part = string.Empty;
             }
 
-            args[2] = str3;
-            if (str != null)
+            args[2] = part;
+            if (nestedText != null)
             {
-                str3 = str;
+                part = nestedText;
             }
             else
             {
-                str3 = string.Empty;
+                part = string.Empty;
             }
 
-            args[3] = str3;
-            // Same text as formatString, kept inline.
-            return string.Format("\n{0}: {1}\n--- Start of primary exception ---\n{2}\n--- End of primary exception ---\n\n--- Start of nested exception ---\n{3}\n--- End of nested exception ---\n", args);
+            args[3] = part;
+            return string.Format(formatString, args);
         }
 
         [SecurityCritical]
