@@ -10,9 +10,9 @@ internal sealed class VectorComparer : IComparer
     // Methods
     public int Compare(object x, object y)
     {
-        int num = Module1.CompareVectors((Torvolio.CyMath.Vector3) x, (Torvolio.CyMath.Vector3) y);
+        int order = KernelEntryPoints.CompareVectors((Torvolio.CyMath.Vector3) x, (Torvolio.CyMath.Vector3) y);
         // Keeps this comparer alive until the native call returns.
         GC.KeepAlive(this);
-        return num;
+        return order;
     }
 }

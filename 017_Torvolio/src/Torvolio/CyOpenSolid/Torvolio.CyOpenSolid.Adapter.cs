@@ -35,7 +35,7 @@ namespace Torvolio.CyOpenSolid
             {
                 unsafe
                 {
-                    int* numPtr = Module1.Solid();
+                    int* numPtr = KernelEntryPoints.Solid();
                     ptr = new IntPtr((void*)numPtr);
                 }
                 return ptr;
@@ -58,7 +58,7 @@ namespace Torvolio.CyOpenSolid
                 unsafe
                 {
                     int* numPtr = (int*) solid.ToPointer();
-                    int* numPtr2 = Module1.Copy(numPtr);
+                    int* numPtr2 = KernelEntryPoints.Copy(numPtr);
                     ptr = new IntPtr((void*) numPtr2);
                     return ptr;
                 }
@@ -79,7 +79,7 @@ namespace Torvolio.CyOpenSolid
                 }
                 unsafe
                 {
-                    Module1.Clear((int*)solid.ToPointer());
+                    KernelEntryPoints.Clear((int*)solid.ToPointer());
                 }
             }
             catch (Exception exception)
@@ -102,7 +102,7 @@ namespace Torvolio.CyOpenSolid
                 }
                 unsafe
                 {
-                    Module1.Dispose((int*)solid.ToPointer());
+                    KernelEntryPoints.Dispose((int*)solid.ToPointer());
                 }
                 solid = IntPtr.Zero;
             }
@@ -125,7 +125,7 @@ namespace Torvolio.CyOpenSolid
                 {
                     // Each diagonal component is scaled by facIn; a diagonal of (1,2,3) reaches
                     // the kernel as (10,20,30).
-                    Module1.Box((int*)solid.ToPointer(), diag.x * facIn, diag.y * facIn, diag.z * facIn, topSf, bottomSf, lateralSf);
+                    KernelEntryPoints.Box((int*)solid.ToPointer(), diag.x * facIn, diag.y * facIn, diag.z * facIn, topSf, bottomSf, lateralSf);
                 }
             }
             catch (Exception exception2)
@@ -146,7 +146,7 @@ namespace Torvolio.CyOpenSolid
                 }
                 unsafe
                 {
-                    Module1.Sphere((int*)solid.ToPointer(), facIn * radius, verticalSegments, horizontalSegments, Sf);
+                    KernelEntryPoints.Sphere((int*)solid.ToPointer(), facIn * radius, verticalSegments, horizontalSegments, Sf);
                 }
             }
             catch (Exception exception4)
@@ -167,7 +167,7 @@ namespace Torvolio.CyOpenSolid
                 }
                 unsafe
                 {
-                    Module1.Cylinder((int*)solid.ToPointer(), facIn * radius, facIn * height, Segments, topSf, bottomSf, lateralSf);
+                    KernelEntryPoints.Cylinder((int*)solid.ToPointer(), facIn * radius, facIn * height, Segments, topSf, bottomSf, lateralSf);
                 }
             }
             catch (Exception exception2)
@@ -188,7 +188,7 @@ namespace Torvolio.CyOpenSolid
                 }
                 unsafe
                 {
-                    Module1.Torus((int*)solid.ToPointer(), facIn * radius1, facIn * radius2, segmentsRadius1, segmentsRadius2, Sf);
+                    KernelEntryPoints.Torus((int*)solid.ToPointer(), facIn * radius1, facIn * radius2, segmentsRadius1, segmentsRadius2, Sf);
                 }
             }
             catch (Exception exception4)
@@ -209,7 +209,7 @@ namespace Torvolio.CyOpenSolid
                 }
                 unsafe
                 {
-                    Module1.Frustrum((int*)solid.ToPointer(), facIn * bottomRadius, facIn * topRadius, facIn * height, Segments, topSf, bottomSf, lateralSf);
+                    KernelEntryPoints.Frustrum((int*)solid.ToPointer(), facIn * bottomRadius, facIn * topRadius, facIn * height, Segments, topSf, bottomSf, lateralSf);
                 }
             }
             catch (Exception exception2)
@@ -236,7 +236,7 @@ namespace Torvolio.CyOpenSolid
                 {
                     // The sweep vector is scaled like the polygon so the sweep height keeps its
                     // proportion.
-                    Module1.SweepComplex((int*)solid.ToPointer(), ex, sweepVector.Transformed(scalIn), topSf, bottomSf, lateralSf);
+                    KernelEntryPoints.SweepComplex((int*)solid.ToPointer(), ex, sweepVector.Transformed(scalIn), topSf, bottomSf, lateralSf);
                 }
             }
             catch (Exception exception2)
@@ -263,7 +263,7 @@ namespace Torvolio.CyOpenSolid
                 Vector3 vector = sweepVector.Transformed(scalIn);
                 unsafe
                 {
-                    Module1.SweepSimple((int*)solid.ToPointer(), poly, vector, topSf, bottomSf, lateralSf);
+                    KernelEntryPoints.SweepSimple((int*)solid.ToPointer(), poly, vector, topSf, bottomSf, lateralSf);
                 }
             }
             catch (Exception exception)
@@ -289,7 +289,7 @@ namespace Torvolio.CyOpenSolid
                 polygon.Transform(scalIn);
                 unsafe
                 {
-                    Module1.SweepRotational((int*)solid.ToPointer(), polygon, nFaces, matSf);
+                    KernelEntryPoints.SweepRotational((int*)solid.ToPointer(), polygon, nFaces, matSf);
                 }
             }
             catch (Exception exception2)
@@ -315,7 +315,7 @@ namespace Torvolio.CyOpenSolid
                 plane2.D = plane.D * facIn;
                 unsafe
                 {
-                    Module1.Split((int*)solid.ToPointer(), plane2, (int*)solidAbove.ToPointer(), (int*)solidBelow.ToPointer(), sectionSf);
+                    KernelEntryPoints.Split((int*)solid.ToPointer(), plane2, (int*)solidAbove.ToPointer(), (int*)solidBelow.ToPointer(), sectionSf);
                 }
             }
             catch (Exception exception2)
@@ -338,7 +338,7 @@ namespace Torvolio.CyOpenSolid
                 }
                 unsafe
                 {
-                    Module1.Construct((int*)solid.ToPointer(), polygons, areaSf);
+                    KernelEntryPoints.Construct((int*)solid.ToPointer(), polygons, areaSf);
                 }
             }
             catch (Exception exception)
@@ -357,7 +357,7 @@ namespace Torvolio.CyOpenSolid
                 }
                 unsafe
                 {
-                    Module1.ConstructEx((int*)solid.ToPointer(), polygons, areaSf);
+                    KernelEntryPoints.ConstructEx((int*)solid.ToPointer(), polygons, areaSf);
                 }
             }
             catch (Exception exception)
@@ -379,7 +379,7 @@ namespace Torvolio.CyOpenSolid
                 }
                 unsafe
                 {
-                    Module1.Construct((int*)solid.ToPointer(), polygons, areaSfs);
+                    KernelEntryPoints.Construct((int*)solid.ToPointer(), polygons, areaSfs);
                 }
             }
             catch (Exception exception)
@@ -398,7 +398,7 @@ namespace Torvolio.CyOpenSolid
                 }
                 unsafe
                 {
-                    Module1.ConstructEx((int*)solid.ToPointer(), polygons, areaSfs);
+                    KernelEntryPoints.ConstructEx((int*)solid.ToPointer(), polygons, areaSfs);
                 }
             }
             catch (Exception exception)
@@ -421,7 +421,7 @@ namespace Torvolio.CyOpenSolid
                 }
                 unsafe
                 {
-                    Module1.Union((int*)solidOperand1.ToPointer(), (int*)solidOperand2.ToPointer());
+                    KernelEntryPoints.Union((int*)solidOperand1.ToPointer(), (int*)solidOperand2.ToPointer());
                 }
             }
             catch (Exception exception)
@@ -440,7 +440,7 @@ namespace Torvolio.CyOpenSolid
                 }
                 unsafe
                 {
-                    Module1.Intersection((int*)solidOperand1.ToPointer(), (int*)solidOperand2.ToPointer());
+                    KernelEntryPoints.Intersection((int*)solidOperand1.ToPointer(), (int*)solidOperand2.ToPointer());
                 }
             }
             catch (Exception exception)
@@ -462,7 +462,7 @@ namespace Torvolio.CyOpenSolid
                 }
                 unsafe
                 {
-                    Module1.Difference((int*)solidOperand1.ToPointer(), (int*)solidOperand2.ToPointer());
+                    KernelEntryPoints.Difference((int*)solidOperand1.ToPointer(), (int*)solidOperand2.ToPointer());
                 }
             }
             catch (Exception exception)
@@ -481,7 +481,7 @@ namespace Torvolio.CyOpenSolid
                 }
                 unsafe
                 {
-                    Module1.Merge((int*)solidOperand1.ToPointer(), (int*)solidOperand2.ToPointer());
+                    KernelEntryPoints.Merge((int*)solidOperand1.ToPointer(), (int*)solidOperand2.ToPointer());
                 }
             }
             catch (Exception exception)
@@ -500,7 +500,7 @@ namespace Torvolio.CyOpenSolid
                 }
                 unsafe
                 {
-                    Module1.Optimize((int*)solid.ToPointer());
+                    KernelEntryPoints.Optimize((int*)solid.ToPointer());
                 }
             }
             catch (Exception exception)
@@ -522,7 +522,7 @@ namespace Torvolio.CyOpenSolid
                 }
                 unsafe
                 {
-                    Module1.Rotate((int*)solid.ToPointer(), rotationX, rotationY, rotationZ);
+                    KernelEntryPoints.Rotate((int*)solid.ToPointer(), rotationX, rotationY, rotationZ);
                 }
             }
             catch (Exception exception)
@@ -544,7 +544,7 @@ namespace Torvolio.CyOpenSolid
                 }
                 unsafe
                 {
-                    Module1.Scale((int*)solid.ToPointer(), scaleFactor);
+                    KernelEntryPoints.Scale((int*)solid.ToPointer(), scaleFactor);
                 }
             }
             catch (Exception exception)
@@ -566,7 +566,7 @@ namespace Torvolio.CyOpenSolid
                 {
                     // Translations are lengths and so are scaled by facIn; 0.5 becomes 5 in the
                     // kernel.
-                    Module1.Translate((int*)solid.ToPointer(), facIn * translationX, facIn * translationY, facIn * translationZ);
+                    KernelEntryPoints.Translate((int*)solid.ToPointer(), facIn * translationX, facIn * translationY, facIn * translationZ);
                 }
             }
             catch (Exception exception2)
@@ -596,7 +596,7 @@ namespace Torvolio.CyOpenSolid
                 }
                 unsafe
                 {
-                    Module1.Transform((int*)solid.ToPointer(), matrix);
+                    KernelEntryPoints.Transform((int*)solid.ToPointer(), matrix);
                 }
             }
             catch (Exception exception)
@@ -615,7 +615,7 @@ namespace Torvolio.CyOpenSolid
                 }
                 unsafe
                 {
-                    Module1.Revert((int*)solid.ToPointer());
+                    KernelEntryPoints.Revert((int*)solid.ToPointer());
                 }
             }
             catch (Exception exception)
@@ -638,7 +638,7 @@ namespace Torvolio.CyOpenSolid
                 }
                 unsafe
                 {
-                    Module1.GetBounds((int*)solid.ToPointer(), min, max);
+                    KernelEntryPoints.GetBounds((int*)solid.ToPointer(), min, max);
                 }
             }
             catch (Exception exception)
@@ -662,7 +662,7 @@ namespace Torvolio.CyOpenSolid
                 faces = null;
                 unsafe
                 {
-                    Module1.GetGeometry((int*)solid.ToPointer(), ref faces);
+                    KernelEntryPoints.GetGeometry((int*)solid.ToPointer(), ref faces);
                 }
             }
             catch (Exception exception)
@@ -683,7 +683,7 @@ namespace Torvolio.CyOpenSolid
                 }
                 unsafe
                 {
-                    double vol = Module1.Volume((int*) solid.ToPointer());
+                    double vol = KernelEntryPoints.Volume((int*) solid.ToPointer());
                     // Volume scales with the cube of length; a kernel value of 1000 becomes 1.
                     return vol * (facOut * (facOut * facOut));
                 }
@@ -706,7 +706,7 @@ namespace Torvolio.CyOpenSolid
                 }
                 unsafe
                 {
-                    double area = Module1.Area((int*) solid.ToPointer());
+                    double area = KernelEntryPoints.Area((int*) solid.ToPointer());
                     // Area scales with the square of length; a kernel value of 100 becomes 1.
                     return area * (facOut * facOut);
                 }
@@ -732,7 +732,7 @@ namespace Torvolio.CyOpenSolid
                 }
                 unsafe
                 {
-                    return Module1.IsEmpty((int*)solid.ToPointer());
+                    return KernelEntryPoints.IsEmpty((int*)solid.ToPointer());
                 }
             }
             catch (Exception exception)
@@ -752,7 +752,7 @@ namespace Torvolio.CyOpenSolid
                 }
                 unsafe
                 {
-                    return Module1.IntegrityTest((int*)solid.ToPointer());
+                    return KernelEntryPoints.IntegrityTest((int*)solid.ToPointer());
                 }
             }
             catch (Exception)
@@ -772,7 +772,7 @@ namespace Torvolio.CyOpenSolid
                 }
                 unsafe
                 {
-                    return Module1.GetSurfaceNb((int*) solid.ToPointer());
+                    return KernelEntryPoints.GetSurfaceNb((int*) solid.ToPointer());
                 }
             }
             catch (Exception exception)
@@ -791,7 +791,7 @@ namespace Torvolio.CyOpenSolid
                 }
                 unsafe
                 {
-                    Module1.SetSurfaceNb((int*) solid.ToPointer(), surfaceNb);
+                    KernelEntryPoints.SetSurfaceNb((int*) solid.ToPointer(), surfaceNb);
                 }
             }
             catch (Exception exception)

@@ -12,7 +12,7 @@ using Torvolio.CyOpenSolid;
 /// except for Construct/ConstructEx, which scale their polygons here; GetBounds and GetGeometry
 /// hand their results back in the caller's units.
 /// </summary>
-internal static unsafe class Module1
+internal static unsafe class KernelEntryPoints
 {
     /// <summary>
     /// Kernel units per caller unit (Adapter.facIn).
