@@ -115,7 +115,7 @@ public abstract class BPlanChild : BaseObject
     public BPlanChild(Document doc, Vector3 p1, Vector3 p2, ViewMapPlan viewMapPlan)
         : base(doc)
     {
-        if ((object)doc == null)
+        if (doc == null)
         {
             throw new BaseArgumentNullException("doc");
         }
@@ -127,7 +127,7 @@ public abstract class BPlanChild : BaseObject
         {
             throw new BaseArgumentNullException("p2");
         }
-        if ((object)viewMapPlan == null)
+        if (viewMapPlan == null)
         {
             throw new BaseArgumentNullException("viewMapPlan");
         }
