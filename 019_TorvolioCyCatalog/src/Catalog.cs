@@ -718,7 +718,7 @@ namespace Torvolio.CyCatalog
 					var ownerMenu =
 						e.Tool.Owner as
 							Infragistics.Win.UltraWinToolbars.PopupMenuTool;
-					if ((object) ownerMenu != null)
+					if (ownerMenu != null)
 					{
 						// The current list folder is stored under its own folder name as display
 						// name. Menus are rebuilt even if the owner key matches no case.
