@@ -90,7 +90,7 @@ namespace Torvolio.Plugins.Terrain
                             // View managers stay disabled while many height points are inserted;
                             // they are re-enabled in the finally block only if this call reported
                             // disabling them.
-                            bool flag = this.document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
+                            bool viewsDisabled = this.document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
                             try
                             {
                                 // Terrain updates are held back during the batch insert. The
@@ -105,7 +105,7 @@ namespace Torvolio.Plugins.Terrain
                             }
                             finally
                             {
-                                if (flag)
+                                if (viewsDisabled)
                                 {
                                     this.document.EnableAllViewMans(true);
                                 }

@@ -128,7 +128,7 @@ namespace Torvolio.Plugins.Terrain
                             BEnvironment environment = AECManager.GetEnvironment(document);
                             // View updates are held off during the bulk insert and turned back on
                             // only if this call disabled them.
-                            bool flag = document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
+                            bool viewsDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
                             try
                             {
                                 // The terrain update lock is not inside the finally block, so an
@@ -140,7 +140,7 @@ namespace Torvolio.Plugins.Terrain
                             }
                             finally
                             {
-                                if (flag)
+                                if (viewsDisabled)
                                     document.EnableAllViewMans(true);
                             }
                         }

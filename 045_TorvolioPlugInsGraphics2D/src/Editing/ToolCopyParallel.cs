@@ -236,7 +236,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
         return;
       }
 
-      bool flag = document.DisableAllViewMans(ViewManEnableToggleFlags.ToolPreviewObjects |
+      bool viewsDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.ToolPreviewObjects |
                                               ViewManEnableToggleFlags.Highlighting);
 
       try
@@ -310,7 +310,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
       }
       finally
       {
-        if (flag)
+        if (viewsDisabled)
         {
           document.EnableAllViewMans(true);
         }
