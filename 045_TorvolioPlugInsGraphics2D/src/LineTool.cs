@@ -51,15 +51,15 @@ public class LineTool : ToolTwoPoints
 	private void CreateLine()
 	{
 		UpdateAllViews(ViewUpdateReason.ChangeInView);
-		bool flag = false;
+		bool viewSpecific = false;
 		// Only a 2D view manager can ask for view-specific lines; any other view gives a normal
 		// line.
 		ViewMan2D viewMan = startViewMap.ViewMan as ViewMan2D;
 		if (viewMan != null)
 		{
-			flag = viewMan.PrefersViewSpecific;
+			viewSpecific = viewMan.PrefersViewSpecific;
 		}
-		BaseLine baseLine = new BaseLine(document, flag, StartPoint, CurrentPoint, lineProperties);
+		BaseLine baseLine = new BaseLine(document, viewSpecific, StartPoint, CurrentPoint, lineProperties);
 		// A view-specific line is inserted only into the view where drawing started; other lines
 		// go to the current foil.
 		if (((BaseObject)baseLine).IsViewSpecific)

@@ -105,10 +105,10 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
             // screen.
             UpdateAllViews(ViewUpdateReason.General);
 
-            bool flag = false;
+            bool viewSpecific = false;
             ViewMan2D viewMan2D = startViewMap.ViewMan as ViewMan2D;
             if (viewMan2D != null)
-                flag = viewMan2D.PrefersViewSpecific;
+                viewSpecific = viewMan2D.PrefersViewSpecific;
 
             BaseArrow baseArrow = null;
             try
@@ -129,7 +129,7 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
                 if (poly == null)
                     return;
 
-                baseArrow = new BaseArrow(document, flag, poly, baseArrowProperties);
+                baseArrow = new BaseArrow(document, viewSpecific, poly, baseArrowProperties);
                 // A view-specific arrow belongs only to the start view; any other arrow goes into
                 // the chosen layer.
                 if (baseArrow.IsViewSpecific)
