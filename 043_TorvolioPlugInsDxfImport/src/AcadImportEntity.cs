@@ -192,8 +192,8 @@ public abstract class AcadImportEntity : ISerializable, ICloneable
         mLayer = null;
         // A null layer list leaves the entity without a layer, which filtering treats as always
         // visible.
-        var num = ((layers != null) ? layers.Count : 0);
-        for (var i = 0; i < num; i++)
+        var layerCount = ((layers != null) ? layers.Count : 0);
+        for (var i = 0; i < layerCount; i++)
         {
             var AcadImportLayer = layers[i];
             // Matching ignores case, so "Walls" and "WALLS" resolve to the same layer; the first

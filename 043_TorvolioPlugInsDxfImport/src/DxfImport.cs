@@ -493,15 +493,15 @@ namespace Torvolio.PlugIns.DxfImport
                 // Measured length in drawing units; this is the denominator of the scale ratio.
                 double measuredLength = (this.CurrentPoint - StartPoint).Length;
                 EditValueDialog editValueDialog = new EditValueDialog(measuredLength);
-                string str = measuredLength.ToString();
+                string lengthText = measuredLength.ToString();
                 // Falls back to the raw number when there is no unit at index 1 of the settings
                 // units.
                 Unit lengthUnit = Application.Settings.Unit.Units[1];
                 if (lengthUnit != null)
                 {
-                    str = lengthUnit.FormatValue(measuredLength, true);
+                    lengthText = lengthUnit.FormatValue(measuredLength, true);
                 }
-                editValueDialog.Text = string.Format("{0} {1}", ResourceHelper.GetString("strScaleTitle"), str);
+                editValueDialog.Text = string.Format("{0} {1}", ResourceHelper.GetString("strScaleTitle"), lengthText);
                 editValueDialog.Description = ResourceHelper.GetString("strScaleDescription");
                 if (editValueDialog.ShowDialog(Application.MDIWindow) == DialogResult.OK)
                 {
