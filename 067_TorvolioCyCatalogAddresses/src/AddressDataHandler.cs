@@ -548,10 +548,10 @@ namespace Torvolio.CyCatalog.Addresses
 
                     var searchString = @"//Professions/OccupationGroup[@ID='$']".Replace("$", data.Key);
 
-                    var text = rootNav.Select(searchString);
+                    var matches = rootNav.Select(searchString);
 
-                    if (text.MoveNext())
-                        text.Current.DeleteSelf();
+                    if (matches.MoveNext())
+                        matches.Current.DeleteSelf();
 
                     var root = doc.DocumentElement;
 
