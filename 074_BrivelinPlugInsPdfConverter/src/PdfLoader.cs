@@ -105,9 +105,9 @@ namespace Brivelin.PlugIns.PdfConverter
           // index ends the list.
           for(int i = 1; i < 9999; ++i)
           {
-            string str = Path.GetFileNameWithoutExtension(outFile); 
-            str = string.Format("{0}{1}.dxf", str, i.ToString("0000"));
-            string file = Path.Combine(tempDir, str);
+            string fileName = Path.GetFileNameWithoutExtension(outFile); 
+            fileName = string.Format("{0}{1}.dxf", fileName, i.ToString("0000"));
+            string file = Path.Combine(tempDir, fileName);
             if (!File.Exists(file))
             {
               break;
