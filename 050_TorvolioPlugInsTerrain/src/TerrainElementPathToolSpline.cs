@@ -89,9 +89,9 @@ namespace Torvolio.Plugins.Terrain
             outline.Points.Add(Poly.Points[Poly.Points.Count - 1] + (Poly.Points[Poly.Points.Count - 1] - Poly.Points[Poly.Points.Count - 2]));
 
             // Each segment is split into 8 samples at t = 0, 0.125, up to 0.875.
-            int num = 8;
+            int samplesPerSpan = 8;
             double t;
-            double deltaT = 1.0 / num;
+            double deltaT = 1.0 / samplesPerSpan;
 
             // One pass per original segment. With n clicked points the outline holds n + 2 points,
             // giving n - 1 segments and 8 * (n - 1) samples, and the last clicked point ends them.
@@ -103,7 +103,7 @@ namespace Torvolio.Plugins.Terrain
                 Vector3 p3 = outline.Points[i + 2];
 
                 t = 0;
-                for (int j = 0; j < num; ++j)
+                for (int j = 0; j < samplesPerSpan; ++j)
                 {
                     // t never reaches 1, so each segment's end point is left to the next segment's
                     // start. The very last clicked point is added after the loop.
