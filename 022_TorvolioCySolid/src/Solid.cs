@@ -305,16 +305,16 @@ namespace Torvolio.CySolid
 			}
 			set
 			{
-				int num = (int)this.flags;
+				int flagBits = (int)this.flags;
 				if (value)
 				{
-					FlagSet.SetFlag(ref num, 1);
+					FlagSet.SetFlag(ref flagBits, 1);
 				}
 				else
 				{
-					FlagSet.RemoveFlag(ref num, 1);
+					FlagSet.RemoveFlag(ref flagBits, 1);
 				}
-				this.flags = (Solid.SolidFlags)num;
+				this.flags = (Solid.SolidFlags)flagBits;
 			}
 		}
 
