@@ -307,11 +307,11 @@ namespace Torvolio.PlugIns.Diagnostics
 				return;
 			}
 
-			string str = 
+			string question = 
 				string.Format("This will remove all black-boxed properties and objects from the currently active document {0}.{1}{1}Do you want to continue?",
 				doc.DocumentName, 
 				Environment.NewLine);
-			if (DialogResult.OK != MessageBox.Show(str, "Warning!",
+			if (DialogResult.OK != MessageBox.Show(question, "Warning!",
 				MessageBoxButtons.OKCancel, MessageBoxIcon.Warning))
 				return;
 
