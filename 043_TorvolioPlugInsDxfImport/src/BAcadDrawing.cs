@@ -60,11 +60,11 @@ public class BAcadDrawing : BSymbol, ICustomTaskProvider
     /// <returns>The cloned object.</returns>
     public override object Clone()
     {
-        var obj = new BAcadDrawing(this);
+        var clone = new BAcadDrawing(this);
         // A clone gets a new object identity, while the undo copy below keeps the same GUID so
         // undo and redo can restore the same object.
-        obj.objectGuid = Guid.NewGuid();
-        return obj;
+        clone.objectGuid = Guid.NewGuid();
+        return clone;
     }
 
     /// <summary>Creates a copy of the object that is used for undo/redo.</summary>
