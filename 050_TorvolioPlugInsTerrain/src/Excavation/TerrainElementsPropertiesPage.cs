@@ -97,7 +97,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
         if (excavationProperties.Excavationelements2 == null)
           { excavationProperties.SetExcavationelements(); excavationProperties.SetExcavationelements2(); }
         // Get the excavation list.
-        List<ExcavationItem> list = excavationProperties.Excavationelements2;
+        List<ExcavationItem> excavationItems = excavationProperties.Excavationelements2;
         BFoil bFoil = null;
         // The foil of the last terrain found is used; without any terrain the tree stays empty.
         foreach (IBaseObject baseObject in Application.ActiveDocument.FoilShell.BaseObjectList)
@@ -117,7 +117,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
           var rootNode = new TreeNode(Strings.strTerrain);
           treeExcavations.Nodes.Add(rootNode);
           treeExcavations.SelectedNode = rootNode;
-          foreach (ExcavationItem item in list)
+          foreach (ExcavationItem item in excavationItems)
           {
             // Project total is the sum of all item volumes, accumulated while the nodes are added.
             numProjectExcavation.Value += item.Volume;
@@ -240,11 +240,11 @@ namespace Torvolio.PlugIns.Terrain.Excavation
           tag.MainNode.Material.BaseColor = unselectedColor;
         }
       }
-      List<TreeNode> list = GetNodes(selectedNode);
+      List<TreeNode> nodes = GetNodes(selectedNode);
       numCurrentExcavation.Value = 0.0;
       numCurrentVolume.Value = 0.0;
       numArea.Value = 0.0;
-      foreach (TreeNode item2 in list)
+      foreach (TreeNode item2 in nodes)
       {
         var tag2 = item2.Tag as ExcavationItem;
         if (tag2 != null)
@@ -267,29 +267,29 @@ namespace Torvolio.PlugIns.Terrain.Excavation
     /// </summary>
     private List<TreeNode> GetNodes(TreeNode rootNode)
     {
-      var list = new List<TreeNode>();
-      list.Add(rootNode);
+      var nodes = new List<TreeNode>();
+      nodes.Add(rootNode);
       foreach (TreeNode item in rootNode.Nodes)
       {
-        list.Add(item);
+        nodes.Add(item);
         foreach (TreeNode item2 in item.Nodes)
         {
-          list.Add(item2);
+          nodes.Add(item2);
           foreach (TreeNode item3 in item2.Nodes)
           {
-            list.Add(item3);
+            nodes.Add(item3);
             foreach (TreeNode item4 in item3.Nodes)
             {
-              list.Add(item4);
+              nodes.Add(item4);
               foreach (TreeNode item5 in item4.Nodes)
               {
-                list.Add(item5);
+                nodes.Add(item5);
               }
             }
           }
         }
       }
-      return list;
+      return nodes;
     }
 
     private void chkHideTerrain_CheckedChanged(object sender, EventArgs e)
