@@ -228,7 +228,7 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 		{
 			// Cursor updates happen only when no tool is active or the top tool accepts this view.
 			// In the Normal case the cursor is cleared just once, until something resets the
-			// cleared toolActive.
+			// cleared flag.
 			bool toolActive = !this.ToolStack.IsEmpty;
 			Tool tool = this.ToolStack.Peek();
 			ViewUpdateReason viewUpdateReason = reason;
