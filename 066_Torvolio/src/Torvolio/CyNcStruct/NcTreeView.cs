@@ -79,16 +79,16 @@ namespace Torvolio.CyNcStruct
 
 		private TreeNode CreateNode(NcNode node, int layer)
 		{
-			string text = node.Name;
+			string nodeText = node.Name;
 			if (withMachineNumber)
 			{
-				text += " [" + node.Typ.ToString(CultureInfo.InvariantCulture) + "]";
+				nodeText += " [" + node.Typ.ToString(CultureInfo.InvariantCulture) + "]";
 			}
 			if (withLayerNumber)
 			{
-				text += " (" + layer.ToString(CultureInfo.InvariantCulture) + ")";
+				nodeText += " (" + layer.ToString(CultureInfo.InvariantCulture) + ")";
 			}
-			TreeNode treeNode = new TreeNode(text);
+			TreeNode treeNode = new TreeNode(nodeText);
 			treeNode.Tag = node;
 			if (withParameter)
 			{
