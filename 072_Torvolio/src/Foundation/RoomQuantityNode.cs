@@ -110,8 +110,8 @@ namespace Foundation
                 exitDescription.FeatureList.Clear();
                 return;
             }
-            string str = roomName + " (" + buildingName + " / " + storyName + ")";
-            AppendElementInfo(ResourceHelper.GetString("strIdentifier"), str);
+            string roomLocation = roomName + " (" + buildingName + " / " + storyName + ")";
+            AppendElementInfo(ResourceHelper.GetString("strIdentifier"), roomLocation);
 
             string strOutline = CreateUnitFromValue(length, UnitType.WORLD_UNIT_LENGTH, AddUnit);
             AppendElementInfo(ResourceHelper.GetString("strOutline"), strOutline);

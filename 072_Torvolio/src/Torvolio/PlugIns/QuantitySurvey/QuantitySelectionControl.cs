@@ -120,15 +120,15 @@ namespace Torvolio.PlugIns.QuantitySurvey
     {
       if (selections != null && selections.Count > 0)
       {
-        var obj = selections[0].SelectedObject;
+        var selectedObject = selections[0].SelectedObject;
         // A floor is looked up through its room, because the tree node is keyed by the room's
         // guid.
-        var guid = obj.GetType() == typeof(BaseFloor) ? ((BaseFloor)obj).Room.ObjectGuid : obj.ObjectGuid;
+        var guid = selectedObject.GetType() == typeof(BaseFloor) ? ((BaseFloor)selectedObject).Room.ObjectGuid : selectedObject.ObjectGuid;
 
         //if selected object is BRoom and is not selected together with BRoomText then add BRoomText to the list of selected objects
-        if (obj.GetType() == typeof(BRoom))
+        if (selectedObject.GetType() == typeof(BRoom))
         {
-          var bRoom = obj as BRoom;
+          var bRoom = selectedObject as BRoom;
           if (bRoom != null)
           {
             // The floor and text are added when either one is not already selected; they can then
@@ -150,9 +150,9 @@ namespace Torvolio.PlugIns.QuantitySurvey
         }
 
         //if selected object is BRoomText and BRoomText is not selected together with BRoom then add BRoom to the list of selected objects
-        if (obj.GetType() == typeof(BRoomText))
+        if (selectedObject.GetType() == typeof(BRoomText))
         {
-          var bRoomText = obj as BRoomText;
+          var bRoomText = selectedObject as BRoomText;
           if (bRoomText != null && bRoomText.Parent is BRoom)
           {
             if (!((BRoom)bRoomText.Parent).Floor.IsSelected || !((BRoom)bRoomText.Parent).IsSelected)
@@ -183,9 +183,9 @@ namespace Torvolio.PlugIns.QuantitySurvey
         }
 
         //if selected object is BFloor and BRoomText is not selected together with BRoom then add BRoomText to the list of selected objects
-        if (obj.GetType() == typeof(BaseFloor))
+        if (selectedObject.GetType() == typeof(BaseFloor))
         {
-          var bFloor = obj as BaseFloor;
+          var bFloor = selectedObject as BaseFloor;
           if (bFloor != null)
           {
             var bRoomText = bFloor.Room.FindChildText();
