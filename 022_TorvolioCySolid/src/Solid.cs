@@ -956,38 +956,38 @@ namespace Torvolio.CySolid
 				int farJoint = (k + 1) % pointCount;
 				if (k == 0 && !sweepPolygon.Closed)
 				{
-					Solid localSolid = new Solid();
-					Solid localSolid2 = new Solid();
+					Solid above = new Solid();
+					Solid below = new Solid();
 					// The first open segment is only trimmed at its far joint, the last open
 					// segment only at its near joint, and middle segments at both joints.
-					segmentSolids[k].Split(jointPlanes[farJoint], localSolid, localSolid2, sectionMaterialID);
+					segmentSolids[k].Split(jointPlanes[farJoint], above, below, sectionMaterialID);
 					segmentSolids[k].Dispose();
-					localSolid.Dispose();
-					segmentSolids[k] = localSolid2;
+					above.Dispose();
+					segmentSolids[k] = below;
 				}
 				else if (k == edgeCount - 1 && !sweepPolygon.Closed)
 				{
-					Solid localSolid3 = new Solid();
-					Solid localSolid4 = new Solid();
-					segmentSolids[k].Split(jointPlanes[nearJoint], localSolid3, localSolid4, sectionMaterialID);
+					Solid above = new Solid();
+					Solid below = new Solid();
+					segmentSolids[k].Split(jointPlanes[nearJoint], above, below, sectionMaterialID);
 					segmentSolids[k].Dispose();
-					localSolid4.Dispose();
-					segmentSolids[k] = localSolid3;
+					below.Dispose();
+					segmentSolids[k] = above;
 				}
 				else
 				{
-					Solid localSolid5 = new Solid();
-					Solid localSolid6 = new Solid();
-					segmentSolids[k].Split(jointPlanes[nearJoint], localSolid5, localSolid6, sectionMaterialID);
+					Solid above = new Solid();
+					Solid below = new Solid();
+					segmentSolids[k].Split(jointPlanes[nearJoint], above, below, sectionMaterialID);
 					segmentSolids[k].Dispose();
-					localSolid6.Dispose();
-					segmentSolids[k] = localSolid5;
-					localSolid5 = new Solid();
-					localSolid6 = new Solid();
-					segmentSolids[k].Split(jointPlanes[farJoint], localSolid5, localSolid6, sectionMaterialID);
+					below.Dispose();
+					segmentSolids[k] = above;
+					above = new Solid();
+					below = new Solid();
+					segmentSolids[k].Split(jointPlanes[farJoint], above, below, sectionMaterialID);
 					segmentSolids[k].Dispose();
-					localSolid5.Dispose();
-					segmentSolids[k] = localSolid6;
+					above.Dispose();
+					segmentSolids[k] = below;
 				}
 			}
 			// Merge, not Union, joins the segments, because neighbouring pieces only touch along
@@ -1137,36 +1137,36 @@ namespace Torvolio.CySolid
 				int farJoint = (k + 1) % pointCount;
 				if (k == 0 && !sweepPolygon.Closed)
 				{
-					Solid localSolid = new Solid();
-					Solid localSolid2 = new Solid();
-					segmentSolids[k].Split(jointPlanes[farJoint], localSolid, localSolid2, sectionMaterialID);
+					Solid above = new Solid();
+					Solid below = new Solid();
+					segmentSolids[k].Split(jointPlanes[farJoint], above, below, sectionMaterialID);
 					segmentSolids[k].Dispose();
-					localSolid.Dispose();
-					segmentSolids[k] = localSolid2;
+					above.Dispose();
+					segmentSolids[k] = below;
 				}
 				else if (k == edgeCount - 1 && !sweepPolygon.Closed)
 				{
-					Solid localSolid3 = new Solid();
-					Solid localSolid4 = new Solid();
-					segmentSolids[k].Split(jointPlanes[nearJoint], localSolid3, localSolid4, sectionMaterialID);
+					Solid above = new Solid();
+					Solid below = new Solid();
+					segmentSolids[k].Split(jointPlanes[nearJoint], above, below, sectionMaterialID);
 					segmentSolids[k].Dispose();
-					localSolid4.Dispose();
-					segmentSolids[k] = localSolid3;
+					below.Dispose();
+					segmentSolids[k] = above;
 				}
 				else
 				{
-					Solid localSolid5 = new Solid();
-					Solid localSolid6 = new Solid();
-					segmentSolids[k].Split(jointPlanes[nearJoint], localSolid5, localSolid6, sectionMaterialID);
+					Solid above = new Solid();
+					Solid below = new Solid();
+					segmentSolids[k].Split(jointPlanes[nearJoint], above, below, sectionMaterialID);
 					segmentSolids[k].Dispose();
-					localSolid6.Dispose();
-					segmentSolids[k] = localSolid5;
-					localSolid5 = new Solid();
-					localSolid6 = new Solid();
-					segmentSolids[k].Split(jointPlanes[farJoint], localSolid5, localSolid6, sectionMaterialID);
+					below.Dispose();
+					segmentSolids[k] = above;
+					above = new Solid();
+					below = new Solid();
+					segmentSolids[k].Split(jointPlanes[farJoint], above, below, sectionMaterialID);
 					segmentSolids[k].Dispose();
-					localSolid5.Dispose();
-					segmentSolids[k] = localSolid6;
+					above.Dispose();
+					segmentSolids[k] = below;
 				}
 			}
 			this.Clear();
