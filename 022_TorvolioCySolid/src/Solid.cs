@@ -629,7 +629,7 @@ namespace Torvolio.CySolid
 		/// <summary>
 		/// Builds one extrusion per contour. Counter-clockwise contours are solids and are united,
 		/// and the others are holes and are subtracted. At least one counter-clockwise contour must
-		/// come first, or localSolidCollList[0] does not exist.
+		/// come first, or outlineSolids[0] does not exist.
 		/// </summary>
 		public void PolyBoxWithHoles(Poly2List contours, double level, double height, int topMaterialID, int bottomMaterialID, int lateralMaterialID)
 		{
@@ -645,36 +645,36 @@ namespace Torvolio.CySolid
 			{
 				throw new BaseArgumentException("Given contour list is empty.");
 			}
-			SolidCollList localSolidCollList = new SolidCollList();
-			SolidCollList localSolidCollList2 = new SolidCollList();
+			SolidCollList outlineSolids = new SolidCollList();
+			SolidCollList holeSolids = new SolidCollList();
 			for (int i = 0; i < contours.Count; i++)
 			{
-				Solid localSolid = new Solid();
+				Solid extrusion = new Solid();
 				if (contours[i].Winding == WindingRule.CounterClockwise)
 				{
-					localSolid.PolyBox(new Poly3(contours[i], level), new Poly3(contours[i], level + height), Solid.PolyBoxAutoFaceOrientation.CenterAndTopPolyWinding, topMaterialID, bottomMaterialID, lateralMaterialID);
-					localSolidCollList.Add(localSolid);
+					extrusion.PolyBox(new Poly3(contours[i], level), new Poly3(contours[i], level + height), Solid.PolyBoxAutoFaceOrientation.CenterAndTopPolyWinding, topMaterialID, bottomMaterialID, lateralMaterialID);
+					outlineSolids.Add(extrusion);
 				}
 				else
 				{
 					// Holes are made 0.01 taller at both ends so the subtraction cuts fully
 					// through instead of leaving coplanar skin faces.
-					localSolid.PolyBox(new Poly3(contours[i], level - 0.01), new Poly3(contours[i], level + height + 0.01), Solid.PolyBoxAutoFaceOrientation.CenterAndTopPolyWinding, topMaterialID, bottomMaterialID, lateralMaterialID);
-					localSolidCollList2.Add(localSolid);
+					extrusion.PolyBox(new Poly3(contours[i], level - 0.01), new Poly3(contours[i], level + height + 0.01), Solid.PolyBoxAutoFaceOrientation.CenterAndTopPolyWinding, topMaterialID, bottomMaterialID, lateralMaterialID);
+					holeSolids.Add(extrusion);
 				}
 			}
-			for (int j = 1; j < localSolidCollList.Count; j++)
+			for (int j = 1; j < outlineSolids.Count; j++)
 			{
-				localSolidCollList[0].Union(localSolidCollList[j]);
+				outlineSolids[0].Union(outlineSolids[j]);
 			}
-			for (int k = 0; k < localSolidCollList2.Count; k++)
+			for (int k = 0; k < holeSolids.Count; k++)
 			{
-				localSolidCollList[0].Difference(localSolidCollList2[k]);
+				outlineSolids[0].Difference(holeSolids[k]);
 			}
 			try
 			{
 				// The result is copied into this instance, replacing its previous kernel solid.
-				IntPtr copy = Adapter.CopySolid(localSolidCollList[0].solid);
+				IntPtr copy = Adapter.CopySolid(outlineSolids[0].solid);
 				Adapter.DisposeSolid(ref this.solid);
 				this.solid = copy;
 			}
@@ -682,8 +682,8 @@ namespace Torvolio.CySolid
 			{
 				Logging.Log(this, "PolyBoxWithHoles", ex.Message, LoggingType.Error);
 			}
-			localSolidCollList.ClearAndDispose();
-			localSolidCollList2.ClearAndDispose();
+			outlineSolids.ClearAndDispose();
+			holeSolids.ClearAndDispose();
 			if (this.solid == IntPtr.Zero)
 			{
 				throw new InvalidSolidException("External solid creation failed.");
@@ -2503,11 +2503,11 @@ namespace Torvolio.CySolid
 		/// </summary>
 		private static SolidCollList DissectSolid(Solid theSolid, DissectionSettings settings, Solid.DissectionData data)
 		{
-			SolidCollList localSolidCollList = new SolidCollList();
+			SolidCollList pieces = new SolidCollList();
 			if (theSolid.IsPrimitve)
 			{
-				localSolidCollList.Add((Solid)theSolid.Clone());
-				return localSolidCollList;
+				pieces.Add((Solid)theSolid.Clone());
+				return pieces;
 			}
 			if (theSolid.Volume() < settings.MinDissectionVolume)
 			{
@@ -2534,7 +2534,7 @@ namespace Torvolio.CySolid
 			if (localPoly3ExList2.Count == 0)
 			{
 				Logging.Log(null, "Solid.DissectSolid", "This kind of solid is currently not supported.", LoggingType.Warning);
-				return localSolidCollList;
+				return pieces;
 			}
 			Poly3Ex item;
 			if (localPoly3ExList2.Count > 1)
@@ -2567,9 +2567,9 @@ namespace Torvolio.CySolid
 				vector2.CopyValuesFrom(bBox.min);
 				localPoly3ExList.Translate(-vector2);
 			}
-			DoubleList doubleList = new DoubleList();
-			DoubleList doubleList2 = new DoubleList();
-			DoubleList doubleList3 = new DoubleList();
+			DoubleList xCuts = new DoubleList();
+			DoubleList yCuts = new DoubleList();
+			DoubleList zCuts = new DoubleList();
 			foreach (Poly3Ex item4 in localPoly3ExList)
 			{
 				foreach (Poly3 contour in item4.Contours)
@@ -2577,123 +2577,123 @@ namespace Torvolio.CySolid
 					contour.Points.RemoveColinearPoints(contour.Closed);
 					foreach (Vector3 point in contour.Points)
 					{
-						doubleList.Add(point.x);
-						doubleList2.Add(point.y);
-						doubleList3.Add(point.z);
+						xCuts.Add(point.x);
+						yCuts.Add(point.y);
+						zCuts.Add(point.z);
 					}
 				}
 			}
 			// Coordinates closer than the split tolerance collapse to one cut position.
-			doubleList.RemoveDuplicates(settings.SplitMarkTolerance);
-			doubleList2.RemoveDuplicates(settings.SplitMarkTolerance);
-			doubleList3.RemoveDuplicates(settings.SplitMarkTolerance);
-			doubleList.Sort();
-			doubleList2.Sort();
-			doubleList3.Sort();
+			xCuts.RemoveDuplicates(settings.SplitMarkTolerance);
+			yCuts.RemoveDuplicates(settings.SplitMarkTolerance);
+			zCuts.RemoveDuplicates(settings.SplitMarkTolerance);
+			xCuts.Sort();
+			yCuts.Sort();
+			zCuts.Sort();
 			// The smallest and largest values are the bounding faces themselves, so cutting there
 			// would produce empty pieces. For x values {0, 2, 5}, only 2 remains.
-			if (doubleList.Count > 1)
+			if (xCuts.Count > 1)
 			{
-				doubleList.RemoveAt(doubleList.Count - 1);
-				doubleList.RemoveAt(0);
+				xCuts.RemoveAt(xCuts.Count - 1);
+				xCuts.RemoveAt(0);
 			}
-			if (doubleList2.Count > 1)
+			if (yCuts.Count > 1)
 			{
-				doubleList2.RemoveAt(doubleList2.Count - 1);
-				doubleList2.RemoveAt(0);
+				yCuts.RemoveAt(yCuts.Count - 1);
+				yCuts.RemoveAt(0);
 			}
-			if (doubleList3.Count > 1)
+			if (zCuts.Count > 1)
 			{
-				doubleList3.RemoveAt(doubleList3.Count - 1);
-				doubleList3.RemoveAt(0);
+				zCuts.RemoveAt(zCuts.Count - 1);
+				zCuts.RemoveAt(0);
 			}
 			// stopRecursion is set when there is nothing left to cut on any axis, so no further recursion
 			// is tried.
 			bool stopRecursion = false;
-			if (doubleList.Count == 0 && doubleList2.Count == 0 && doubleList3.Count == 0)
+			if (xCuts.Count == 0 && yCuts.Count == 0 && zCuts.Count == 0)
 			{
 				stopRecursion = true;
 			}
-			localSolidCollList.Add((Solid)theSolid.Clone());
-			localSolidCollList.Translate(-vector);
-			localSolidCollList.Rotate(Vector3.zeroVector, Vector3.unitZ, -baseAngle);
-			localSolidCollList.Translate(-vector2);
-			SolidCollList localSolidCollList2;
+			pieces.Add((Solid)theSolid.Clone());
+			pieces.Translate(-vector);
+			pieces.Rotate(Vector3.zeroVector, Vector3.unitZ, -baseAngle);
+			pieces.Translate(-vector2);
+			SolidCollList planSplit;
 			// The axis with more cut positions is split first, or Y first once SwapXY is set after
 			// a pass that made no progress.
-			if (data.SwapXY || doubleList2.Count > doubleList.Count)
+			if (data.SwapXY || yCuts.Count > xCuts.Count)
 			{
-				SolidCollList localSolidCollList3 = new SolidCollList();
-				if (doubleList2.Count > 0)
+				SolidCollList firstSplit = new SolidCollList();
+				if (yCuts.Count > 0)
 				{
-					Solid.SplitSolids(localSolidCollList, doubleList2, AxisType.Y, localSolidCollList3);
-					localSolidCollList.ClearAndDispose();
+					Solid.SplitSolids(pieces, yCuts, AxisType.Y, firstSplit);
+					pieces.ClearAndDispose();
 				}
 				else
 				{
-					localSolidCollList3.AddRange(localSolidCollList);
-					localSolidCollList.Clear();
+					firstSplit.AddRange(pieces);
+					pieces.Clear();
 				}
-				SolidCollList localSolidCollList4 = new SolidCollList();
-				if (doubleList.Count > 0)
+				SolidCollList secondSplit = new SolidCollList();
+				if (xCuts.Count > 0)
 				{
-					Solid.SplitSolids(localSolidCollList3, doubleList, AxisType.X, localSolidCollList4);
-					localSolidCollList3.ClearAndDispose();
+					Solid.SplitSolids(firstSplit, xCuts, AxisType.X, secondSplit);
+					firstSplit.ClearAndDispose();
 				}
 				else
 				{
-					localSolidCollList4.AddRange(localSolidCollList3);
-					localSolidCollList3.Clear();
+					secondSplit.AddRange(firstSplit);
+					firstSplit.Clear();
 				}
-				localSolidCollList2 = localSolidCollList4;
+				planSplit = secondSplit;
 			}
 			else
 			{
-				SolidCollList localSolidCollList5 = new SolidCollList();
-				if (doubleList.Count > 0)
+				SolidCollList firstSplit = new SolidCollList();
+				if (xCuts.Count > 0)
 				{
-					Solid.SplitSolids(localSolidCollList, doubleList, AxisType.X, localSolidCollList5);
-					localSolidCollList.ClearAndDispose();
+					Solid.SplitSolids(pieces, xCuts, AxisType.X, firstSplit);
+					pieces.ClearAndDispose();
 				}
 				else
 				{
-					localSolidCollList5.AddRange(localSolidCollList);
-					localSolidCollList.Clear();
+					firstSplit.AddRange(pieces);
+					pieces.Clear();
 				}
-				SolidCollList localSolidCollList6 = new SolidCollList();
-				if (doubleList2.Count > 0)
+				SolidCollList secondSplit = new SolidCollList();
+				if (yCuts.Count > 0)
 				{
-					Solid.SplitSolids(localSolidCollList5, doubleList2, AxisType.Y, localSolidCollList6);
-					localSolidCollList5.ClearAndDispose();
+					Solid.SplitSolids(firstSplit, yCuts, AxisType.Y, secondSplit);
+					firstSplit.ClearAndDispose();
 				}
 				else
 				{
-					localSolidCollList6.AddRange(localSolidCollList5);
-					localSolidCollList5.Clear();
+					secondSplit.AddRange(firstSplit);
+					firstSplit.Clear();
 				}
-				localSolidCollList2 = localSolidCollList6;
+				planSplit = secondSplit;
 			}
-			SolidCollList localSolidCollList7 = new SolidCollList();
-			if (doubleList3.Count > 0)
+			SolidCollList zSplit = new SolidCollList();
+			if (zCuts.Count > 0)
 			{
-				Solid.SplitSolids(localSolidCollList2, doubleList3, AxisType.Z, localSolidCollList7);
-				localSolidCollList2.ClearAndDispose();
+				Solid.SplitSolids(planSplit, zCuts, AxisType.Z, zSplit);
+				planSplit.ClearAndDispose();
 			}
 			else
 			{
-				localSolidCollList7.AddRange(localSolidCollList2);
-				localSolidCollList2.Clear();
+				zSplit.AddRange(planSplit);
+				planSplit.Clear();
 			}
-			foreach (Solid item5 in localSolidCollList7)
+			foreach (Solid item5 in zSplit)
 			{
 				if (item5.IsPrimitve)
 				{
-					localSolidCollList.Add(item5);
+					pieces.Add(item5);
 					continue;
 				}
 				// A single non-primitive piece means this pass changed nothing. The XY order is
 				// swapped once, and the second time recursion is stopped.
-				if (localSolidCollList7.Count == 1)
+				if (zSplit.Count == 1)
 				{
 					if (!data.SwapXY)
 					{
@@ -2704,38 +2704,38 @@ namespace Torvolio.CySolid
 						stopRecursion = true;
 					}
 				}
-				SolidCollList localSolidCollList8 = null;
+				SolidCollList subPieces = null;
 				if (!stopRecursion)
 				{
-					localSolidCollList8 = Solid.DissectSolid(item5, settings, new Solid.DissectionData(data));
+					subPieces = Solid.DissectSolid(item5, settings, new Solid.DissectionData(data));
 				}
 				// A failed or empty recursion keeps the piece as it is rather than losing its
 				// volume.
-				if (localSolidCollList8 != null && localSolidCollList8.Count > 0)
+				if (subPieces != null && subPieces.Count > 0)
 				{
-					localSolidCollList.AddRange(localSolidCollList8);
+					pieces.AddRange(subPieces);
 				}
 				else
 				{
-					localSolidCollList.Add(item5);
+					pieces.Add(item5);
 				}
 			}
 			// Clear only detaches the pieces, because they are now owned by the result list.
-			localSolidCollList7.Clear();
-			Solid.OptimizePrimitives(localSolidCollList, settings);
+			zSplit.Clear();
+			Solid.OptimizePrimitives(pieces, settings);
 			// The pieces are moved back only where the solid was moved, and their face data, made where
 			// they lay, no longer fits them then.
 			if (data.OptimizeLocation || data.RecursionDepth == 2)
 			{
-				localSolidCollList.Translate(vector2);
-				localSolidCollList.Rotate(Vector3.zeroVector, Vector3.unitZ, baseAngle);
-				localSolidCollList.Translate(vector);
-				foreach (Solid item6 in localSolidCollList)
+				pieces.Translate(vector2);
+				pieces.Rotate(Vector3.zeroVector, Vector3.unitZ, baseAngle);
+				pieces.Translate(vector);
+				foreach (Solid item6 in pieces)
 				{
 					item6.tag = null;
 				}
 			}
-			return localSolidCollList;
+			return pieces;
 		}
 
 		/// <summary>
