@@ -534,38 +534,38 @@ namespace Torvolio.CySolid
 			topPoly.Closed = true;
 			Poly3List localPoly3List = new Poly3List();
 			ArrayList localArrayList = new ArrayList();
-			Vector3 localVector = null;
+			Vector3 windingNormal = null;
 			// With a winding mode, each side face is oriented from the chosen outline's normal
 			// crossed with its edge direction, rather than from the centre point. This keeps
 			// non-convex outlines, whose midpoint may lie outside some faces, oriented correctly.
 			if (autoFaceOrientation == Solid.PolyBoxAutoFaceOrientation.CenterAndBottomPolyWinding)
 			{
-				localVector = bottomPoly.GetPolygonPlane().Normal;
+				windingNormal = bottomPoly.GetPolygonPlane().Normal;
 			}
 			else if (autoFaceOrientation == Solid.PolyBoxAutoFaceOrientation.CenterAndTopPolyWinding)
 			{
-				localVector = topPoly.GetPolygonPlane().Normal;
+				windingNormal = topPoly.GetPolygonPlane().Normal;
 			}
-			Line3List localLine3List = bottomPoly.GetEdges();
-			Line3List localLine3List2 = topPoly.GetEdges();
-			for (int i = 0; i < localLine3List.Count; i++)
+			Line3List bottomEdges = bottomPoly.GetEdges();
+			Line3List topEdges = topPoly.GetEdges();
+			for (int i = 0; i < bottomEdges.Count; i++)
 			{
 				Poly3 localPoly = new Poly3();
 				localPoly.Closed = true;
-				localPoly.Points.Add(localLine3List[i].p1);
-				localPoly.Points.Add(localLine3List[i].p2);
-				localPoly.Points.Add(localLine3List2[i].p2);
-				localPoly.Points.Add(localLine3List2[i].p1);
-				if (localVector != null)
+				localPoly.Points.Add(bottomEdges[i].p1);
+				localPoly.Points.Add(bottomEdges[i].p2);
+				localPoly.Points.Add(topEdges[i].p2);
+				localPoly.Points.Add(topEdges[i].p1);
+				if (windingNormal != null)
 				{
 					if (autoFaceOrientation == Solid.PolyBoxAutoFaceOrientation.CenterAndBottomPolyWinding)
 					{
-						Vector3 vector = localVector.CrossProduct(localLine3List[i].GetDirection(true));
+						Vector3 vector = windingNormal.CrossProduct(bottomEdges[i].GetDirection(true));
 						localPoly.Tag = vector;
 					}
 					else if (autoFaceOrientation == Solid.PolyBoxAutoFaceOrientation.CenterAndTopPolyWinding)
 					{
-						Vector3 vector2 = localVector.CrossProduct(localLine3List2[i].GetDirection(true));
+						Vector3 vector2 = windingNormal.CrossProduct(topEdges[i].GetDirection(true));
 						localPoly.Tag = vector2;
 					}
 				}
@@ -1927,10 +1927,10 @@ namespace Torvolio.CySolid
 			}
 			try
 			{
-				Vector3 localVector = new Vector3();
-				Vector3 localVector2 = new Vector3();
-				Adapter.GetBounds(this.solid, localVector, localVector2);
-				return new BoundingBox(localVector, localVector2);
+				Vector3 min = new Vector3();
+				Vector3 max = new Vector3();
+				Adapter.GetBounds(this.solid, min, max);
+				return new BoundingBox(min, max);
 			}
 			catch (Exception theException)
 			{
