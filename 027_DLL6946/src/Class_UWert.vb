@@ -51,18 +51,18 @@ Public Class Class_UWert
         '
         ' U-Wert Homogenes Bauteil Berechnen
         '
-        Dim dummy As Single
+        Dim DickeSumme As Single
         Dim Lambda_BT(0 To 15) As Single
         Dim n As Single
 
-        dummy = 0
+        DickeSumme = 0
         For n = 0 To 15
             Lambda_BT(n) = 0
-            dummy = dummy + VB_Class_BT_Dicke(1, n)
+            DickeSumme = DickeSumme + VB_Class_BT_Dicke(1, n)
         Next n
 
         ' An all-zero thickness total gives U = 0 instead of a division by zero.
-        If dummy > 0 Then
+        If DickeSumme > 0 Then
             Lambda_BT(0) = VB_Class_RSI + VB_Class_RSE
             For n = 1 To 15 ' jetzt die einzelnen Lambda/Dicken Verhältnisse
                 ' Layers with a conductivity of 0 or less add no resistance.
@@ -95,11 +95,11 @@ Public Class Class_UWert
         Dim Lambda_B3(0 To 2000) As Single
         Dim Lambda_B4(0 To 2000) As Single
         Dim dicke As Single                                     'Schichtendicke der einzelnen Abschnitte
-        Dim dummy As Single                                     'Summe der Schichtendicken muss > 0 sein
+        Dim DickeSumme As Single                                'Summe der Schichtendicken muss > 0 sein
         Dim wand, var As Single                                       'Wandvariabel
         Dim m1, m2, m3, m4 As Single                         'Massenanteil der Abschnitte
         Dim x As Single
-        Dim dummyUW As Single
+        Dim R_Schichtweise As Single
         Dim UW_Mittel As Single
         Dim Lambda_0 As Single
         Dim Lambda_R As Single
@@ -113,20 +113,20 @@ Public Class Class_UWert
             Lambda_B4(x) = 0
         Next x
 
-        dummy = 0
+        DickeSumme = 0
         For x = 0 To 15
             Lambda_BT1(x) = 0
             Lambda_BT2(x) = 0
             Lambda_BT3(x) = 0
             Lambda_BT4(x) = 0
 
-            dummy = dummy + VB_Class_BT_Dicke(1, x) + VB_Class_BT_Dicke(2, x) + VB_Class_BT_Dicke(3, x) + VB_Class_BT_Dicke(4, x)
+            DickeSumme = DickeSumme + VB_Class_BT_Dicke(1, x) + VB_Class_BT_Dicke(2, x) + VB_Class_BT_Dicke(3, x) + VB_Class_BT_Dicke(4, x)
         Next x
 
 
         'Berechnen der BT-Schichtung
 
-        If dummy > 0 Then
+        If DickeSumme > 0 Then
 
             ' This method is public, so the check is repeated here; called with no share in
             ' sections 2 to 4 it returns 0.
@@ -211,7 +211,7 @@ Public Class Class_UWert
                     End If
                 Next x
 
-                dummyUW = VB_Class_RSI + BTSumme + VB_Class_RSE
+                R_Schichtweise = VB_Class_RSI + BTSumme + VB_Class_RSE
 
                 ' Each path starts from both surface resistances, so a section with a share but no
                 ' layers counts as RSI + RSE alone.
@@ -266,7 +266,7 @@ Public Class Class_UWert
                 ' The result averages the side-by-side path value and the slice-by-slice value.
                 ' Example: 0.2 m at 0.04, plus a 10 % section of 0.2 m at 0.2, with RSI+RSE 0.17,
                 ' gives 3.853 and 3.741, mean 3.797, so U ≈ 0.263.
-                UW_Mittel = (Lambda_R + dummyUW) / 2
+                UW_Mittel = (Lambda_R + R_Schichtweise) / 2
                 VB_UWert = 1 / UW_Mittel
             Else
                 VB_UWert = 0
