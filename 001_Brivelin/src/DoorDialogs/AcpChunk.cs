@@ -14,7 +14,7 @@ namespace DoorDialogs
     internal class AcpChunk : IDisposable, System.ICloneable
     {
         /// <summary>
-        /// 0xffffffff means the checksum is not known yet. CheckSum computes the CRC32 whenever it
+        /// NoChecksum means the checksum is not known yet. CheckSum computes the CRC32 whenever it
         /// finds this value, so a real CRC equal to it is recomputed on every access.
         /// </summary>
         internal const uint NoChecksum = 0xffffffff;
@@ -58,7 +58,7 @@ namespace DoorDialogs
         {
             this.id = 0;
             this.data = null;
-            this.checkSum = 0xffffffff;
+            this.checkSum = NoChecksum;
             this.reader = null;
             this.fileOffset = 0;
             this.children = null;
@@ -71,7 +71,7 @@ namespace DoorDialogs
         public AcpChunk(uint chunkID)
         {
             this.data = null;
-            this.checkSum = 0xffffffff;
+            this.checkSum = NoChecksum;
             this.reader = null;
             this.fileOffset = 0;
             this.children = null;
@@ -84,7 +84,7 @@ namespace DoorDialogs
         public AcpChunk(uint chunkID, uint chunkLength)
         {
             this.data = null;
-            this.checkSum = 0xffffffff;
+            this.checkSum = NoChecksum;
             this.reader = null;
             this.fileOffset = 0;
             this.children = null;
@@ -107,7 +107,7 @@ namespace DoorDialogs
             {
                 throw new BaseArgumentNullException("AcpChunk(): chunkData must not be null!");
             }
-            this.checkSum = 0xffffffff;
+            this.checkSum = NoChecksum;
             this.reader = null;
             this.fileOffset = 0;
             this.children = null;
@@ -151,7 +151,7 @@ namespace DoorDialogs
                     }
                     this.data = null;
                     this.id = 0;
-                    this.checkSum = 0xffffffff;
+                    this.checkSum = NoChecksum;
                 }
             }
             // Set in both paths, so a repeated Dispose does nothing.
@@ -191,7 +191,7 @@ namespace DoorDialogs
             {
                 // The caller gets the internal array and may change it in place, so the cached
                 // checksum is dropped and recomputed on the next CheckSum access.
-                this.checkSum = 0xffffffff;
+                this.checkSum = NoChecksum;
                 return this.data;
             }
             set
@@ -221,7 +221,7 @@ namespace DoorDialogs
                     this.data = new byte[value.Length];
                     value.CopyTo(this.data, 0);
                 }
-                this.checkSum = 0xffffffff;
+                this.checkSum = NoChecksum;
             }
         }
 
@@ -248,7 +248,7 @@ namespace DoorDialogs
         {
             get
             {
-                if (this.checkSum == 0xffffffff)
+                if (this.checkSum == NoChecksum)
                 {
                     this.ComputeCheckSum();
                 }
