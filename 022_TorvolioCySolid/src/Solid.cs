@@ -713,7 +713,7 @@ namespace Torvolio.CySolid
 
 		public void Sphere(double radius)
 		{
-			this.Sphere(radius, 32, 32, 0);
+			this.Sphere(radius, DefaultNumberOfSegments, DefaultNumberOfSegments, 0);
 		}
 
 		public void Cylinder(double radius, double height, int segments, int topMaterialID, int bottomMaterialID, int lateralMaterialID)
@@ -734,7 +734,7 @@ namespace Torvolio.CySolid
 
 		public void Cylinder(double radius, double height)
 		{
-			this.Cylinder(radius, height, 32, 0, 0, 0);
+			this.Cylinder(radius, height, DefaultNumberOfSegments, 0, 0, 0);
 		}
 
 		public void Torus(double radius1, double radius2, int segmentsRadius1, int segmentsRadius2, int materialID)
@@ -755,7 +755,7 @@ namespace Torvolio.CySolid
 
 		public void Torus(double radius1, double radius2)
 		{
-			this.Torus(radius1, radius2, 32, 32, 0);
+			this.Torus(radius1, radius2, DefaultNumberOfSegments, DefaultNumberOfSegments, 0);
 		}
 
 		public void Frustrum(double bottomRadius, double topRadius, double height, int segments, int topMaterialID, int bottomMaterialID, int lateralMaterialID)
@@ -776,7 +776,7 @@ namespace Torvolio.CySolid
 
 		public void Frustrum(double bottomRadius, double topRadius, double height)
 		{
-			this.Frustrum(bottomRadius, topRadius, height, 32, 0, 0, 0);
+			this.Frustrum(bottomRadius, topRadius, height, DefaultNumberOfSegments, 0, 0, 0);
 		}
 
 		public void Sweep(Poly3 basePolygon, Vector3 sweepVector, int topMaterialID, int bottomMaterialID, int lateralMaterialID)
