@@ -327,7 +327,7 @@ namespace Torvolio.PlugIns.DxfImport
         /// </summary>
         public ImportOptions()
         {
-            base.DataVersion = 10;
+            base.DataVersion = CurrentDataVersion;
             ignoreColors = true;
             scaling = 1.0;
             swapBlackWhite = false;
@@ -437,7 +437,7 @@ namespace Torvolio.PlugIns.DxfImport
         public override void GetObjectData(System.Runtime.Serialization.SerializationInfo info, System.Runtime.Serialization.StreamingContext context)
         {
             // Always written as the current version, so a reader always finds SwapBlackWhite.
-            DataVersion = 10;
+            DataVersion = CurrentDataVersion;
             base.GetObjectData(info, context);
             info.AddValue("IgnoreColors", ignoreColors);
             info.AddValue("Scaling", scaling);

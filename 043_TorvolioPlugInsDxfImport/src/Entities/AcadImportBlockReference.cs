@@ -27,7 +27,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
         private const int CurrentVersion = 11;
         public AcadImportBlockReference(IAcadEntity entity, Vector3 point) : base(entity)
         {
-            Version = 11;
+            Version = CurrentVersion;
             IAcadBlockReference acadBlockReference = entity as IAcadBlockReference;
             if (acadBlockReference == null)
             {
@@ -89,7 +89,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
 
         public override void GetObjectData(SerializationInfo info, StreamingContext context)
         {
-            this.Version = 11;
+            this.Version = CurrentVersion;
             base.GetObjectData(info, context);
             info.AddValue("point", this.insertionPoint);
             info.AddValue("name", this.name);

@@ -27,7 +27,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
         {
             // Sets the version so GetObjectData and later loading know that the "Angle" entry is
             // present.
-            Version = 10;
+            Version = CurrentVersion;
 
             if (!(entity is IAcadText acadText))
             {
@@ -141,7 +141,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
         public override void GetObjectData(SerializationInfo info, StreamingContext context)
         {
             // The version is fixed at 10 before saving, so every saved text includes "Angle".
-            Version = 10;
+            Version = CurrentVersion;
             base.GetObjectData(info, context);
             info.AddValue("point", this.pointField);
             info.AddValue("text", this.textField);
