@@ -167,8 +167,8 @@ namespace Torvolio.PlugIns.Quantities
 
 		public QuantitiesVisualizerProperties() : base(typeof(BQuantitiesVisualizer), 0)
 		{
-			// Matches mc_DataVersion so that a fresh object is written with the newest layout.
-			base.DataVersion = 3;
+			// A fresh object is written with the newest layout.
+			base.DataVersion = mc_DataVersion;
 			this.m_AutoAdjustElements = true;
 			this.m_Visibilities = QuantitiesVisualizerProperties.CreateDefaultVisibilities();
 			this.m_CheckedModelNodes = new AECModelNodeList();
@@ -397,7 +397,7 @@ namespace Torvolio.PlugIns.Quantities
 		{
 			// Always writes version 3, whatever version was loaded, so the older fallbacks apply
 			// only on reading.
-			base.DataVersion = 3;
+			base.DataVersion = mc_DataVersion;
 			base.GetObjectData(info, context);
 			info.AddValue("AutoAdjustElements", this.m_AutoAdjustElements);
 			info.AddValue("Visibilities", this.m_Visibilities);
