@@ -48,8 +48,7 @@ namespace Brivelin.Plugins.Export3D.Collections
         public Export3DMenuEntryList()
         {
             _data = new Data();
-            // The default capacity of 16 matches Data.DefaultCapacity.
-            _data.Items         = new Export3DMenuEntry[16];
+            _data.Items         = new Export3DMenuEntry[Data.DefaultCapacity];
         }
 
         /// <summary>Initializes a new <see cref="Export3DMenuEntryList"/> class that is
