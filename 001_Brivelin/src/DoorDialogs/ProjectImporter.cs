@@ -248,14 +248,14 @@ namespace DoorDialogs
                     Int32 dormerKind = reader.ReadInt32();
                     reader.ReadInt32();
                     Int32 pointCount = reader.ReadInt32();
-                    List<Vector2> list = new List<Vector2>(Math.Max(0, Math.Min(pointCount, 12)));
+                    List<Vector2> dormerPoints = new List<Vector2>(Math.Max(0, Math.Min(pointCount, 12)));
                     for (Int32 j = 0; j < 12; j++)
                     {
                         if (j < pointCount)
                         {
                             Vector2 point = AcpChunkFile.ReadVector2(reader);
                             point.Translate(new Vector2(this.Origin));
-                            list.Add(point);
+                            dormerPoints.Add(point);
                         }
                         else
                         {
@@ -368,7 +368,7 @@ namespace DoorDialogs
                             roofSurfaces.Add((Torvolio.CaltaRa.Elements.Roof.AECRoofSurface)roofSurface);
                         }
                     }
-                    Ray ray = new Ray(new Vector3(list[0], 1000.0), Vector3.negativeUnitZ);
+                    Ray ray = new Ray(new Vector3(dormerPoints[0], 1000.0), Vector3.negativeUnitZ);
                     Vector3 hitPoint = new Vector3();
                     var first = FenviVan.MelvaTix.Elements.Roof.BaseRoofShape.PickRoofSurface(roofSurfaces, ray, ref hitPoint);
                     if (first != null)
@@ -380,11 +380,11 @@ namespace DoorDialogs
                         Line3 referenceEdge = parentRoofSection.ReferenceEdge;
                         Vector3 edgeDirection = referenceEdge.p2 - referenceEdge.p1;
                         Matrix34 offsetMatrix = Matrix34.Translation(-referenceEdge.p1.x, -referenceEdge.p1.y, -referenceEdge.p1.z) * Matrix34.RotationZ(Util.Atan2(edgeDirection.y, edgeDirection.x));
-                        Vector2 localPosition = offsetMatrix.MultPointUV(list[0].x, list[0].y, 0.0);
+                        Vector2 localPosition = offsetMatrix.MultPointUV(dormerPoints[0].x, dormerPoints[0].y, 0.0);
                         specialProps.IsCursoring = false;
                         specialProps.ParentSection = parentRoofSection;
                         specialProps.LocalPosition = localPosition;
-                        specialProps.Width = list[0].GetDistanceTo(list[1]);
+                        specialProps.Width = dormerPoints[0].GetDistanceTo(dormerPoints[1]);
                         var dormer = new FenviVan.MelvaTix.Elements.Roof.BaseDormerShape(document, parentRoofSection, false, properties);
                         dormer.CreateShapeStructure();
                         var section = dormer.GetSectionElement(parentRoofSection);
@@ -2463,28 +2463,28 @@ namespace DoorDialogs
             }
             if (opening is BaseOpeningConstruction)
             {
-                var item2 = new TextureMapping();
-                item2.PropsIndex = 0;
-                item2.MatIndex = 0;
-                item2.TexIndex = texIds[0];
-                tag.Add(item2);
+                var constructionMapping = new TextureMapping();
+                constructionMapping.PropsIndex = 0;
+                constructionMapping.MatIndex = 0;
+                constructionMapping.TexIndex = texIds[0];
+                tag.Add(constructionMapping);
             }
             var typedObject = opening.Properties.GetTypedObject(typeof(SillProperties)) as SillProperties;
             if ((typedObject != null) && (insideIndex < texIds.Count))
             {
-                var item3 = new TextureMapping();
-                item3.PropsIndex = opening.Properties.IndexOf(typedObject);
-                item3.MatIndex = 0;
-                item3.TexIndex = texIds[insideIndex];
-                tag.Add(item3);
+                var insideSillMapping = new TextureMapping();
+                insideSillMapping.PropsIndex = opening.Properties.IndexOf(typedObject);
+                insideSillMapping.MatIndex = 0;
+                insideSillMapping.TexIndex = texIds[insideIndex];
+                tag.Add(insideSillMapping);
             }
             if ((typedObject != null) && (outsideIndex < texIds.Count))
             {
-                var item4 = new TextureMapping();
-                item4.PropsIndex = opening.Properties.IndexOf(typedObject);
-                item4.MatIndex = 1;
-                item4.TexIndex = texIds[outsideIndex];
-                tag.Add(item4);
+                var outsideSillMapping = new TextureMapping();
+                outsideSillMapping.PropsIndex = opening.Properties.IndexOf(typedObject);
+                outsideSillMapping.MatIndex = 1;
+                outsideSillMapping.TexIndex = texIds[outsideIndex];
+                tag.Add(outsideSillMapping);
             }
         }
 
