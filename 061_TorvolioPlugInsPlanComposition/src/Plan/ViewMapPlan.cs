@@ -56,12 +56,12 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 						if (this.activePlanChild.V2DChild != null)
 						{
 							BBox2 boundingRect = this.activePlanChild.V2DChild.GetDrawingRect(this.ViewMan2D, this);
-							Point point = ViewManCtoDC(boundingRect.min);
-							Point point2 = ViewManCtoDC(boundingRect.max);
+							Point minCorner = ViewManCtoDC(boundingRect.min);
+							Point maxCorner = ViewManCtoDC(boundingRect.max);
 							// The corners are normalised with Min and Abs because the device Y
 							// axis may point the opposite way to the drawing axis, so min can map
 							// below max.
-							rectangle = new Rectangle(Math.Min(point.X, point2.X), Math.Min(point.Y, point2.Y), Math.Abs(point.X - point2.X), Math.Abs(point.Y - point2.Y));
+							rectangle = new Rectangle(Math.Min(minCorner.X, maxCorner.X), Math.Min(minCorner.Y, maxCorner.Y), Math.Abs(minCorner.X - maxCorner.X), Math.Abs(minCorner.Y - maxCorner.Y));
 						}
 						else
 						{
@@ -77,9 +77,9 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 						if (this.activePlanChild.V2DChild != null)
 						{
 							BBox2 boundingRect2 = this.activePlanChild.V2DChild.GetDrawingRect(this.ViewMan2D, this);
-							Point point3 = ViewManCtoDC(boundingRect2.min);
-							Point point4 = ViewManCtoDC(boundingRect2.max);
-							rectangle = new Rectangle(Math.Min(point3.X, point4.X), Math.Min(point3.Y, point4.Y), Math.Abs(point3.X - point4.X), Math.Abs(point3.Y - point4.Y));
+							Point minCorner = ViewManCtoDC(boundingRect2.min);
+							Point maxCorner = ViewManCtoDC(boundingRect2.max);
+							rectangle = new Rectangle(Math.Min(minCorner.X, maxCorner.X), Math.Min(minCorner.Y, maxCorner.Y), Math.Abs(minCorner.X - maxCorner.X), Math.Abs(minCorner.Y - maxCorner.Y));
 						}
 						else
 						{
@@ -140,28 +140,28 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 		public override void InitViewMap(Vector3 wcMin, Vector3 wcMax)
 		{
 			System.Drawing.Rectangle clientRectangle = this.viewForm.ClientRectangle;
-			Vector3 point = wcMin;
-			Vector3 point2 = wcMax;
+			Vector3 minPoint = wcMin;
+			Vector3 maxPoint = wcMax;
 			BViewPlan bViewPlan = base.ViewFoil as BViewPlan;
 			if (bViewPlan != null)
 			{
 				SizeF sheetSize = bViewPlan.ViewSheetProps.SheetSize;
-				point = new Vector3(-1.0, -1.0, 0.0);
-				point2 = new Vector3((double)sheetSize.Width * base.ViewMan2D.Scale + 1.0, (double)sheetSize.Height * base.ViewMan2D.Scale + 1.0, 0.0);
+				minPoint = new Vector3(-1.0, -1.0, 0.0);
+				maxPoint = new Vector3((double)sheetSize.Width * base.ViewMan2D.Scale + 1.0, (double)sheetSize.Height * base.ViewMan2D.Scale + 1.0, 0.0);
 			}
-			Vector3 vector = base.ViewMan2D.WCtoViewManC(point);
-			Vector3 vector2 = base.ViewMan2D.WCtoViewManC(point2);
+			Vector3 viewMin = base.ViewMan2D.WCtoViewManC(minPoint);
+			Vector3 viewMax = base.ViewMan2D.WCtoViewManC(maxPoint);
 			// In a section view a flat extent (height under 1E-05) would give a degenerate
 			// transform, so the height is set equal to the width, starting at the working plane's
 			// z.
-			if (this.viewMan is ViewManSection && Util.Abs(vector2.y - vector.y) < 1E-05)
+			if (this.viewMan is ViewManSection && Util.Abs(viewMax.y - viewMin.y) < 1E-05)
 			{
-				double width = Util.Abs(vector2.x - vector.x);
+				double width = Util.Abs(viewMax.x - viewMin.x);
 				double z = this.WorkingPlane.PlanePoint.z;
-				vector.y = z;
-				vector2.y = z + width;
+				viewMin.y = z;
+				viewMax.y = z + width;
 			}
-			base.coordTrans.Construct(clientRectangle, vector, vector2);
+			base.coordTrans.Construct(clientRectangle, viewMin, viewMax);
 		}
 		/// <summary>
 		/// Only the listed tools, plus any tool whose type namespace contains
@@ -620,8 +620,8 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 				Rectangle childRect = this.activePlanChild.ChildRect;
 				if (childRect.Contains(point))
 				{
-					Point point2 = new Point(point.X - childRect.Left, point.Y - childRect.Top);
-					return this.activePlanChild.ViewMapChild.GetToolTipInfoAtPoint(point2);
+					Point childPoint = new Point(point.X - childRect.Left, point.Y - childRect.Top);
+					return this.activePlanChild.ViewMapChild.GetToolTipInfoAtPoint(childPoint);
 				}
 			}
 			return base.GetToolTipInfoAtPoint(point);
@@ -693,7 +693,7 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 			bool result;
 			if (bViewPlan != null)
 			{
-				Point point2 = this.WCtoDC(point);
+				Point devicePoint = this.WCtoDC(point);
 				foreach (IBaseObject baseObject in bViewPlan.BaseObjectList)
 				{
 					BPlanChild bPlanChild = baseObject as BPlanChild;
@@ -702,7 +702,7 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 						Rectangle childRect = bPlanChild.ChildRect;
 						int selectionRadius = Application.Settings.Selection.SelectionRadius;
 						childRect.Inflate(selectionRadius, selectionRadius);
-						if (childRect.Contains(point2))
+						if (childRect.Contains(devicePoint))
 						{
 							if (bPlanChild != this.activePlanChild)
 							{
@@ -712,9 +712,9 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 									if (this.activePlanChild.V2DChild != null)
 									{
 										BBox2 boundingRect = this.activePlanChild.V2DChild.GetDrawingRect(this.ViewMan2D, this);
-										Point point3 = ViewManCtoDC(boundingRect.min);
-										Point point4 = ViewManCtoDC(boundingRect.max);
-										rectangle = new Rectangle(Math.Min(point3.X, point4.X), Math.Min(point3.Y, point4.Y), Math.Abs(point3.X - point4.X), Math.Abs(point3.Y - point4.Y));
+										Point minCorner = ViewManCtoDC(boundingRect.min);
+										Point maxCorner = ViewManCtoDC(boundingRect.max);
+										rectangle = new Rectangle(Math.Min(minCorner.X, maxCorner.X), Math.Min(minCorner.Y, maxCorner.Y), Math.Abs(minCorner.X - maxCorner.X), Math.Abs(minCorner.Y - maxCorner.Y));
 									}
 									else
 									{
@@ -728,9 +728,9 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 								if (this.activePlanChild.V2DChild != null)
 								{
 									BBox2 boundingRect2 = this.activePlanChild.V2DChild.GetDrawingRect(this.ViewMan2D, this);
-									Point point5 = ViewManCtoDC(boundingRect2.min);
-									Point point6 = ViewManCtoDC(boundingRect2.max);
-									rectangle = new Rectangle(Math.Min(point5.X, point6.X), Math.Min(point5.Y, point6.Y), Math.Abs(point5.X - point6.X), Math.Abs(point5.Y - point6.Y));
+									Point minCorner = ViewManCtoDC(boundingRect2.min);
+									Point maxCorner = ViewManCtoDC(boundingRect2.max);
+									rectangle = new Rectangle(Math.Min(minCorner.X, maxCorner.X), Math.Min(minCorner.Y, maxCorner.Y), Math.Abs(minCorner.X - maxCorner.X), Math.Abs(minCorner.Y - maxCorner.Y));
 								}
 								else
 								{
@@ -756,9 +756,9 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 				if (this.activePlanChild.V2DChild != null)
 				{
 					BBox2 boundingRect3 = this.activePlanChild.V2DChild.GetDrawingRect(this.ViewMan2D, this);
-					Point point7 = ViewManCtoDC(boundingRect3.min);
-					Point point8 = ViewManCtoDC(boundingRect3.max);
-					rectangle2 = new Rectangle(Math.Min(point7.X, point8.X), Math.Min(point7.Y, point8.Y), Math.Abs(point7.X - point8.X), Math.Abs(point7.Y - point8.Y));
+					Point minCorner = ViewManCtoDC(boundingRect3.min);
+					Point maxCorner = ViewManCtoDC(boundingRect3.max);
+					rectangle2 = new Rectangle(Math.Min(minCorner.X, maxCorner.X), Math.Min(minCorner.Y, maxCorner.Y), Math.Abs(minCorner.X - maxCorner.X), Math.Abs(minCorner.Y - maxCorner.Y));
 				}
 				else
 				{
