@@ -10,7 +10,7 @@ namespace Torvolio.CyCore
 	public enum Modifications
 	{
 		None = 0,
-		// 075_TorvolioZenlaFen/src/MDIParent.4.cs starts the selection's flags at 0 where 003's MDIParent.2.cs
+		// 075_TorvolioZenlaFen/src/MDIParent.CategoryToolsAndHowButtons.cs starts the selection's flags at 0 where 003's MDIParent.CategoryToolsAndHowButtons.cs
 		// starts them at NoModification
 		NoModification = None,
 		// The first 16 bits in the order of Document.GetSelectedObjectsModifications' list (056 Document.cs), as
@@ -85,11 +85,11 @@ namespace Torvolio.CyCore
 		TransformationModifications = Move | Rotate | Transform,
 		Orientation = Rotate | RotateInViewPlane,
 		Mirror = MirrorByAxis | MirrorByPlane,
-		// the mirror buttons: MirrorAble in 003 MDIParent.2.cs, CanBeMirrored in its copy 075 MDIParent.4.cs, read
+		// the mirror buttons: MirrorAble in 003 MDIParent.CategoryToolsAndHowButtons.cs, CanBeMirrored in its copy 075 MDIParent.CategoryToolsAndHowButtons.cs, read
 		// from the list of Document.GetSelectedObjectsModifications, whose mirroring is MirrorByAxis | MirrorByPlane
 		MirrorAble = Mirror,
 		CanBeMirrored = Mirror,
-		// the other buttons of 003 MDIParent.2.cs UpdateModificationHowButtons read the same list (056 Document.cs
+		// the other buttons of 003 MDIParent.CategoryToolsAndHowButtons.cs UpdateModificationHowButtons read the same list (056 Document.cs
 		// GetSelectedObjectsModifications sets only these bits): move (MoveSelection), rotate in the view plane and
 		// about x/y/z (its comments), drawing priority, copy (MultiCopySelection), assign properties
 		BasicModifyAble = Move,
@@ -100,8 +100,8 @@ namespace Torvolio.CyCore
 		PriorityAble = ChangeDrawingPriority,
 		CopyAble = Copy,
 		AssignPropertiesAble = AssignProperties,
-		// CopySelectionPoint tests BasicModifyAble && DynamicCutPoint in 003 MDIParent.2.cs where its copy
-		// 002_BrivelinZenlaFen/src/MDIParent.4.cs tests the move flag && the copy flag of MultiCopySelection
+		// CopySelectionPoint tests BasicModifyAble && DynamicCutPoint in 003 MDIParent.CategoryToolsAndHowButtons.cs where its copy
+		// 002_BrivelinZenlaFen/src/MDIParent.CategoryToolsAndHowButtons.cs tests the move flag && the copy flag of MultiCopySelection
 		DynamicCutPoint = CopyAble,
 		// 060 Torvolio/CaltaRa/Elements/Wiring/BaseWire.cs IsMutableBy tests NON_GEOMETRIC where its copy
 		// 060 Brivelin/CyAEC/Elements/Wiring/BaseWire.cs tests TransformMask (the same condition on the wire's ends)

@@ -42,7 +42,7 @@ namespace Torvolio.CyCore
 			SchemaAndDrawing = 8,
 			// named by the symbol converter (053 ReplacementHandler.cs)
 			UnScaled = 16,
-			// the plan frames' names (061 BPlanChild2D.cs): 002 MDIParent.6.cs and 065 MDIParent.5.cs set the same
+			// the plan frames' names (061 BPlanChild2D.cs): 002 MDIParent.ViewsAndUndoLists.cs and 065 MDIParent.ViewsAndUndoLists.cs set the same
 			// view properties (Exact3DObjects, Contour3DObjects, SectionHiddenLine) from the bits 1, 2 and 4
 			Exact3D = MeshObjectsExact,
 			Contour3D = MeshObjectsContour,

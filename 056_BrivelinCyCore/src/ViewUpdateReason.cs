@@ -116,7 +116,7 @@ namespace Torvolio.CyCore
 		structureEdit,
 		tool,
 		urAll,
-		// named by the window (003 MDIParent.10.cs, RefreshView) and solar plants (028 SolarPlants.cs), each its own
+		// named by the window (003 MDIParent.ToolClickCommands.cs, RefreshView) and solar plants (028 SolarPlants.cs), each its own
 		EntireView,
 		BaseObject,
 		// the same as another member, as a caller shows:

@@ -48,7 +48,7 @@ namespace Torvolio.CyMath
       AxisXY = 17,
       z = 18,
       ZX = 19,
-      /// <summary>003 MDIParent.10.cs rotates the selection about AXIS_X, AXIS_Y, AXIS_Z where its twin 002 MDIParent.Events.cs uses X, Y, Z, case for case.</summary>
+      /// <summary>003 MDIParent.ToolClickCommands.cs rotates the selection about AXIS_X, AXIS_Y, AXIS_Z where its twin 002 MDIParent.Events.cs uses X, Y, Z, case for case.</summary>
       AXIS_X = X,
       AXIS_Y = Y,
       AXIS_Z = Z,

@@ -9,8 +9,8 @@ namespace Torvolio.CyPlugIn
 		Disabled,
 		Hidden,
 		Visible,
-		// 003_TorvolioZenlaFen/src/MDIParent.4.cs (EditToolButtonState) switches on these names where its twin
-		// 075_TorvolioZenlaFen/src/MDIParent.5.cs tests Disabled, Enabled, Hidden and Visible, with the same actions.
+		// 003_TorvolioZenlaFen/src/MDIParent.ToolbarTools.cs (EditToolButtonState) switches on these names where its twin
+		// 075_TorvolioZenlaFen/src/MDIParent.ToolbarTools.cs tests Disabled, Enabled, Hidden and Visible, with the same actions.
 		ToolDisabled = Disabled,
 		ToolEnabled = Enabled,
 		ToolHide = Hidden,

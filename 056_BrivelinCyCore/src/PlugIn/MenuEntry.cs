@@ -20,7 +20,7 @@ namespace Torvolio.CyCore.PlugIn
 			Check,
 			/// <summary>a popup menu holding the sub entries</summary>
 			Popup,
-			// the window's names (003 MDIParent.6.cs): its twin 075 mdiparent.7.cs makes the same tools for Check and Popup
+			// the window's names (003 MDIParent.RibbonToolsAndSettings.cs): its twin 075 MDIParent.RibbonToolsAndSettings.cs makes the same tools for Check and Popup
 			StateButton = Check,
 			PopUp = Popup
 		}

@@ -63,7 +63,7 @@ namespace Torvolio.CyCore.PlugIn
 		PlugIns,
 		// named by the AshWeb plug-in (030 AshWeb.cs) beside PlugIns for its help entries, its own
 		TeachingMaterial,
-		// the same as another member: the window's placing of plug-in entries, 003 MDIParent.3.cs, names these where
+		// the same as another member: the window's placing of plug-in entries, 003 MDIParent.PlugInMenus.cs, names these where
 		// its twin 075 MdiParent.Methods.cs names the members they stand for, menu for menu
 		View = ViewForms,
 		ViewSettings = ViewOptions,

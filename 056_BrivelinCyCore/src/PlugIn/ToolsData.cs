@@ -23,16 +23,16 @@ namespace Torvolio.CyCore.PlugIn
 			StateButton = 3,
 			// the thermal bridge plug-in's tools
 			CommandButton = 4,
-			// the same kinds under other names: AddPlugInTool of 075_TorvolioZenlaFen/src/mdiparent.7.cs:35-43 makes a
+			// the same kinds under other names: AddPlugInTool of 075_TorvolioZenlaFen/src/MDIParent.RibbonToolsAndSettings.cs:35-43 makes a
 			// state button of ButtonWithState, a push button of ButtonWithoutState and a popup of Menu where its copy,
-			// AddRibbonTool of 003_TorvolioZenlaFen/src/MDIParent.6.cs:24-28, names StateButton, Button and PopUpMenu
+			// AddRibbonTool of 003_TorvolioZenlaFen/src/MDIParent.RibbonToolsAndSettings.cs:24-28, names StateButton, Button and PopUpMenu
 			ButtonWithState = StateButton,
 			ButtonWithoutState = Button,
 			// a toggle of a toolbar (on/off): the Brivelin window makes a state button of it
 			ToggleSingle = 5,
 			Popup = 9,
-			// one kind under two spellings: InsertPlugInTools of 002_BrivelinZenlaFen/src/MDIParent.6.cs:436 makes a
-			// popup of PopupMenu where its copy, 003's AddRibbonTool (MDIParent.6.cs:28), names PopUpMenu
+			// one kind under two spellings: InsertPlugInTools of 002_BrivelinZenlaFen/src/MDIParent.ViewsAndUndoLists.cs:436 makes a
+			// popup of PopupMenu where its copy, 003's AddRibbonTool (MDIParent.RibbonToolsAndSettings.cs:28), names PopUpMenu
 			PopupMenu = PopUpMenu,
 			PopUpMenu = 11,
 			Menu = PopUpMenu,
@@ -91,11 +91,11 @@ namespace Torvolio.CyCore.PlugIn
 			Sub,
 			/// <summary>The plan composition plug-in's tool of fused plans.</summary>
 			PostFused,
-			/// <summary>A popup holding a control: AddPopupSubTools of 003_TorvolioZenlaFen/src/MDIParent.4.cs:429 makes a
+			/// <summary>A popup holding a control: AddPopupSubTools of 003_TorvolioZenlaFen/src/MDIParent.ToolbarTools.cs:429 makes a
 			/// PopupControlContainerTool of it where its copy, ToolbarAddPopupToolSubTools of
-			/// 075_TorvolioZenlaFen/src/MDIParent.5.cs:362, names CustomContainer.</summary>
+			/// 075_TorvolioZenlaFen/src/MDIParent.ToolbarTools.cs:362, names CustomContainer.</summary>
 			PopupControlContainerTool = CustomContainer,
-			/// <summary>A category tool whose checked state button is its selected sub tool (003 MDIParent.8.cs).</summary>
+			/// <summary>A category tool whose checked state button is its selected sub tool (003 MDIParent.CategoryToolClick.cs).</summary>
 			Category = 45,
 			/// <summary>The converter plug-in's category tools.</summary>
 			CategoryRelated,
@@ -115,8 +115,8 @@ namespace Torvolio.CyCore.PlugIn
 			CheckButton,
 			// named by the roof construction plug-in
 			TticImageOnly,
-			// 002_BrivelinZenlaFen/src/MDIParent.5.cs shows a tool's text beside its image for IconAndText where its
-			// twin 003_TorvolioZenlaFen/src/MDIParent.4.cs does it for ImageAndText.
+			// 002_BrivelinZenlaFen/src/MDIParent.ToolbarTools.cs shows a tool's text beside its image for IconAndText where its
+			// twin 003_TorvolioZenlaFen/src/MDIParent.ToolbarTools.cs does it for ImageAndText.
 			IconAndText = ImageAndText
 		}
 

@@ -212,7 +212,7 @@ namespace Torvolio.CyCore.Tools
 			Commanded, ByType, Both, Active,
 			// named by the free solid tool (068 SolidToolFree.cs), its own
 			SingleExclusive,
-			// 003_TorvolioZenlaFen/src/MDIParent.10.cs places the point-of-view and material editing tools with
+			// 003_TorvolioZenlaFen/src/MDIParent.ToolClickCommands.cs places the point-of-view and material editing tools with
 			// NO_EXCLUSIVE where its twin 002_BrivelinZenlaFen/src/MDIParent.Events.cs places them with Exclusive.
 			NO_EXCLUSIVE = Exclusive,
 			// 013_TorvolioPlugInsStairConstruction/src/StairConstruction.cs starts the stair tools with

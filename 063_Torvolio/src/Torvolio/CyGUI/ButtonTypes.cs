@@ -13,7 +13,7 @@ namespace Torvolio.CyGUI
 		PopupButton,
 		PushButton,
 		CheckButton,
-		// the kinds that the window's temporary how-buttons are made for (003_TorvolioZenlaFen/src/MDIParent.2.cs), each its own
+		// the kinds that the window's temporary how-buttons are made for (003_TorvolioZenlaFen/src/MDIParent.CategoryToolsAndHowButtons.cs), each its own
 		StateButton,
 		Button,
 		PopupMenu

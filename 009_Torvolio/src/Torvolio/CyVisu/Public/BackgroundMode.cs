@@ -24,7 +24,7 @@ namespace Torvolio.CyVisu.Public
     /// </summary>
     GradientColors,			// draw simple color gradient
     NoBackground,			// only clear to the background color, draw nothing over it
-    // The 3D view's background buttons: 003_TorvolioZenlaFen/src/MDIParent.10.cs sets the BACKGROUND_ names
+    // The 3D view's background buttons: 003_TorvolioZenlaFen/src/MDIParent.ToolClickCommands.cs sets the BACKGROUND_ names
     // and 003's MDIParent.cs shows the same buttons (BackColor, BackGradient, BackPic, BackPicTile, BackPicCenter,
     // BackPicEnvironment) checked for Color, Gradient and the Bitmap names; the Brivelin window
     // (002_BrivelinZenlaFen/src/MDIParent.Events.cs) sets Color and Gradient from BackColor and BackGradient.

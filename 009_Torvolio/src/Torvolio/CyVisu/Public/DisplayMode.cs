@@ -27,7 +27,7 @@ namespace Torvolio.CyVisu.Public
     /// Draws the scene with everything switched on.
     /// </summary>
     FullFeatured,			// draw scene in its full complexity
-    // The 3D view's display buttons: 003_TorvolioZenlaFen/src/MDIParent.10.cs sets these names where the Brivelin
+    // The 3D view's display buttons: 003_TorvolioZenlaFen/src/MDIParent.ToolClickCommands.cs sets these names where the Brivelin
     // window's twin handler (002_BrivelinZenlaFen/src/MDIParent.Events.cs) sets Inklined, FullFeatured and
     // HiddenLine, and 003's MDIParent.cs shows the DispWire, DispInklined and DispGTex buttons checked for
     // Wire, Inclined and TextureMapping.

@@ -115,9 +115,9 @@ namespace Torvolio.PrilaZo.IO {
         // Names that the callers show to be the same file type as another: the same statement in two
         // versions of a file, or a value, names one type under both names.
         // The document, symbol, report, report template, library and object group loaders/writers are registered
-        // under one name of each pair by 003_TorvolioZenlaFen/src/MDIParent.5.cs:385-403 and under the other by its
-        // version 075_TorvolioZenlaFen/src/MDIParent.6.cs:457-475 (and 065_BrivelinZenlaFen/src/MDIParent.5.cs:655-662,
-        // 002_BrivelinZenlaFen/src/MDIParent.6.cs:72-93).
+        // under one name of each pair by 003_TorvolioZenlaFen/src/MDIParent.ViewsAndUndoLists.cs:385-403 and under the other by its
+        // version 075_TorvolioZenlaFen/src/MDIParent.ViewsAndUndoLists.cs:457-475 (and 065_BrivelinZenlaFen/src/MDIParent.ViewsAndUndoLists.cs:655-662,
+        // 002_BrivelinZenlaFen/src/MDIParent.ViewsAndUndoLists.cs:72-93).
         CyDocument = Document,
         Ficus2DDocument = Document,
         Cy2DSymbol = Symbol,
@@ -138,7 +138,7 @@ namespace Torvolio.PrilaZo.IO {
         BarRailing = Railings,
         BarFence = Fences,
         // 003_TorvolioZenlaFen/src/MDIParent.cs:356-360 reads the catalog folders from these registers where its
-        // version 075_TorvolioZenlaFen/src/MDIParent.2.cs:294-297 (and 065's, 002's MDIParent.2.cs) reads them from
+        // version 075_TorvolioZenlaFen/src/MDIParent.ToolStatesAndStatusPanels.cs:294-297 (and 065's, 002's MDIParent.ToolStatesAndStatusPanels.cs) reads them from
         // Object (Occ), Texture, Material and Graphics2D (Graphic2D).
         CyObjectFile = Object,
         Occ = Object,
@@ -160,7 +160,7 @@ namespace Torvolio.PrilaZo.IO {
         cySymbol = MacroHandledFile,
         cyUnknown = Other,
         // 003_TorvolioZenlaFen/src/MDIParentForm.cs:120 asks XFLR5 whether the program opens a file passed to it,
-        // its versions 075_TorvolioZenlaFen/src/MDIParent.13.cs:109 CyDoc, 002_BrivelinZenlaFen/src/MDIParent.11.cs:97 Any.
+        // its versions 075_TorvolioZenlaFen/src/MDIParent.FormEvents.cs:109 CyDoc, 002_BrivelinZenlaFen/src/MDIParent.FormEvents.cs:97 Any.
         XFLR5 = Any,
         CyDoc = Any,
         // 060_Torvolio/src/Torvolio/CaltaRa/AECCategory.cs:97 finds a custom category's register by its ID when

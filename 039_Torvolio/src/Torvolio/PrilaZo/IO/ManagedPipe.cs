@@ -20,8 +20,8 @@ namespace Torvolio.PrilaZo.IO
             MessageBased,
             /// <summary>The client end, sending messages.</summary>
             Client,
-            // The same as MessageBased: the viewer pipe of 003_TorvolioZenlaFen/src/MDIParent.5.cs:493 is made with
-            // MessageType where its version 075_TorvolioZenlaFen/src/MDIParent.6.cs:567 has MessageBased.
+            // The same as MessageBased: the viewer pipe of 003_TorvolioZenlaFen/src/MDIParent.ViewsAndUndoLists.cs:493 is made with
+            // MessageType where its version 075_TorvolioZenlaFen/src/MDIParent.ViewsAndUndoLists.cs:567 has MessageBased.
             MessageType = MessageBased
         }
 
@@ -32,8 +32,8 @@ namespace Torvolio.PrilaZo.IO
             ServerBlocking,
             /// <summary>The client fails at once when no server listens.</summary>
             NoBlocking,
-            // The same as ServerBlocking: the viewer pipe of 003_TorvolioZenlaFen/src/MDIParent.5.cs:493 is made with
-            // Wait where its version 075_TorvolioZenlaFen/src/MDIParent.6.cs:567 has ServerBlocking.
+            // The same as ServerBlocking: the viewer pipe of 003_TorvolioZenlaFen/src/MDIParent.ViewsAndUndoLists.cs:493 is made with
+            // Wait where its version 075_TorvolioZenlaFen/src/MDIParent.ViewsAndUndoLists.cs:567 has ServerBlocking.
             Wait = ServerBlocking
         }
 

@@ -173,7 +173,7 @@ namespace Torvolio.CyGUI.Base
 		ClearListButton = 1L << 43,
 		AutoAdd = 1L << 44,
 		All = ~None,
-		/// <summary>The window's settings clicks (003 MDIParent.10.cs) pass HIDE_APPLY_BUTTON where the twin clicks of 002 MDIParent.Events.cs pass Default.</summary>
+		/// <summary>The window's settings clicks (003 MDIParent.ToolClickCommands.cs) pass HIDE_APPLY_BUTTON where the twin clicks of 002 MDIParent.Events.cs pass Default.</summary>
 		HIDE_APPLY_BUTTON = Default,
 		/// <summary>The converter's material and light dialogs (053 ConvControl.cs) pass Ok where the twin dialogs of 041 ConvControl.cs pass OKButton.</summary>
 		Ok = OKButton,
@@ -217,7 +217,7 @@ namespace Torvolio.CyGUI.Base
 		// named by the solar yield pages (028 SolarResultParameterPage.cs, SolarResultPlantPage.cs), each its own
 		Update,
 		PageChanged,
-		// named by the window's settings toggles (003 MDIParent.10.cs) and the window construction page (014), each its own;
+		// named by the window's settings toggles (003 MDIParent.ToolClickCommands.cs) and the window construction page (014), each its own;
 		// the dialog data ignores them, as it ignores every type it does not list
 		UpdateSelectedValuesFromUI,
 		DataChanged
