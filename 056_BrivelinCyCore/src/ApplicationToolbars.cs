@@ -16,7 +16,7 @@ namespace Torvolio.CyCore
 		View,
 		View3D,
 		Type4,
-		// named by the document viewer (035 DocumentViewer.8.cs)
+		// named by the document viewer (035 DocumentViewer.Initialize.cs)
 		FoilToolbar,
 		// named by the constructional parts (014 ConstructionalParts.2.cs, the ceiling on/off button)
 		ViewZoom,
