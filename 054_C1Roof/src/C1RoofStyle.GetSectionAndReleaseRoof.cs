@@ -19,7 +19,7 @@ namespace C1Roof
         /// <summary>
         /// Releases the roof net, if there is one.
         /// </summary>
-        private void gzh()
+        private void ReleaseRoof()
         {
             unsafe
             {

@@ -36,7 +36,7 @@ namespace C1Roof
         {
             if (disposing)
             {
-                this.gzh();
+                this.ReleaseRoof();
             }
             return;
         }
