@@ -1,4 +1,0 @@
-Partial Class Steuerelement
-    Inherits System.Windows.Forms.UserControl
-
-End Class
