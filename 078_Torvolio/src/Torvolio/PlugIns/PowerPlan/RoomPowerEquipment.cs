@@ -936,7 +936,7 @@ namespace Torvolio.PlugIns.PowerPlan
       /// </summary>
       private int ReadItemCount(CyConfigCategory selectedOrDefaultCat, string key1, string key2)
       {
-         int num = 0;
+         int count = 0;
          CyConfigCategory config = selectedOrDefaultCat.Categories[key1];
          if (config == null)
          {
@@ -947,10 +947,10 @@ namespace Torvolio.PlugIns.PowerPlan
          if (cyConfigOption != null && cyConfigOption.ValueType == CyConfigValueType.ValueList)
          {
             // The option value is cast directly to int, so it must be boxed as an int.
-            num = (int)cyConfigOption.Value;
+            count = (int)cyConfigOption.Value;
          }
 
-         return num;
+         return count;
       }
 
       /// <summary>
@@ -1413,37 +1413,37 @@ namespace Torvolio.PlugIns.PowerPlan
       {
          // The 17 * 23 product is a constant computed at compile time. Later multiplications run
          // in the project's overflow context.
-         int num = (unchecked(17 * 23) + CommonDevice.GetHashCode()) * 23 + Lamp.GetHashCode();
-         num = (num * 23 + LampWall.GetHashCode()) * 23 + LUK.GetHashCode();
-         num = (num * 23 + SocketsluK.GetHashCode()) * 23 + RuK.GetHashCode();
-         num = (num * 23 + SocketsRuK.GetHashCode()) * 23 + Freezer.GetHashCode();
-         num = (num * 23 + SocketCookingHood.GetHashCode()) * 23 + SocketFan.GetHashCode();
-         num = (num * 23 + Dim.GetHashCode()) * 23 + DimState.GetHashCode();
-         num = (num * 23 + Scenes.GetHashCode()) * 23 + MotionDetectors.GetHashCode();
-         num = (num * 23 + Presence.GetHashCode()) * 23 + Lock.GetHashCode();
-         num = (num * 23 + SwitchableHeatingDevice.GetHashCode()) * 23 + SwitchableWarmWater.GetHashCode();
-         num = (num * 23 + SwitchableWashingMachine.GetHashCode()) * 23 + SwitchableDishWasher.GetHashCode();
-         num = (num * 23 + SwitchableDryer.GetHashCode()) * 23 + SwitchableFreezer.GetHashCode();
-         num = (num * 23 + SunProtectionMovement.GetHashCode()) * 23 + SunProtectionSetPos.GetHashCode();
-         num = (num * 23 + SunProtectionPos.GetHashCode()) * 23 + SunProtectionLock.GetHashCode();
-         num = (num * 23 + SunProtectionScene.GetHashCode()) * 23 + TemperatureControl.GetHashCode();
-         num = (num * 23 + ValveControl.GetHashCode()) * 23 + CO2Sensor.GetHashCode();
-         num = (num * 23 + ClimateWindowSensor.GetHashCode()) * 23 + FireAlarm.GetHashCode();
-         num = (num * 23 + SecurityPresenceTest.GetHashCode()) * 23 + SecurityPresence.GetHashCode();
-         num = (num * 23 + SecurityMotion.GetHashCode()) * 23 + SecurityWindowSensor.GetHashCode();
-         num = (num * 23 + Socket4.GetHashCode()) * 23 + Socket3.GetHashCode();
-         num = (num * 23 + Socket2.GetHashCode()) * 23 + Socket1.GetHashCode();
-         num = (num * 23 + ClimatePresence.GetHashCode()) * 23 + SocketIroningStation.GetHashCode();
-         num = (num * 23 + Dishwasher.GetHashCode()) * 23 + FridgeFreezer.GetHashCode();
-         num = (num * 23 + CoolingDevice.GetHashCode()) * 23 + Microwave.GetHashCode();
-         num = (num * 23 + WashingMachine.GetHashCode()) * 23 + ClothesDryer.GetHashCode();
-         num = (num * 23 + ElectricCooker.GetHashCode()) * 23 + Oven.GetHashCode();
-         num = (num * 23 + Switch.GetHashCode()) * 23 + Switch2.GetHashCode();
-         num = (num * 23 + Switch3.GetHashCode()) * 23 + SocketWW.GetHashCode();
+         int hash = (unchecked(17 * 23) + CommonDevice.GetHashCode()) * 23 + Lamp.GetHashCode();
+         hash = (hash * 23 + LampWall.GetHashCode()) * 23 + LUK.GetHashCode();
+         hash = (hash * 23 + SocketsluK.GetHashCode()) * 23 + RuK.GetHashCode();
+         hash = (hash * 23 + SocketsRuK.GetHashCode()) * 23 + Freezer.GetHashCode();
+         hash = (hash * 23 + SocketCookingHood.GetHashCode()) * 23 + SocketFan.GetHashCode();
+         hash = (hash * 23 + Dim.GetHashCode()) * 23 + DimState.GetHashCode();
+         hash = (hash * 23 + Scenes.GetHashCode()) * 23 + MotionDetectors.GetHashCode();
+         hash = (hash * 23 + Presence.GetHashCode()) * 23 + Lock.GetHashCode();
+         hash = (hash * 23 + SwitchableHeatingDevice.GetHashCode()) * 23 + SwitchableWarmWater.GetHashCode();
+         hash = (hash * 23 + SwitchableWashingMachine.GetHashCode()) * 23 + SwitchableDishWasher.GetHashCode();
+         hash = (hash * 23 + SwitchableDryer.GetHashCode()) * 23 + SwitchableFreezer.GetHashCode();
+         hash = (hash * 23 + SunProtectionMovement.GetHashCode()) * 23 + SunProtectionSetPos.GetHashCode();
+         hash = (hash * 23 + SunProtectionPos.GetHashCode()) * 23 + SunProtectionLock.GetHashCode();
+         hash = (hash * 23 + SunProtectionScene.GetHashCode()) * 23 + TemperatureControl.GetHashCode();
+         hash = (hash * 23 + ValveControl.GetHashCode()) * 23 + CO2Sensor.GetHashCode();
+         hash = (hash * 23 + ClimateWindowSensor.GetHashCode()) * 23 + FireAlarm.GetHashCode();
+         hash = (hash * 23 + SecurityPresenceTest.GetHashCode()) * 23 + SecurityPresence.GetHashCode();
+         hash = (hash * 23 + SecurityMotion.GetHashCode()) * 23 + SecurityWindowSensor.GetHashCode();
+         hash = (hash * 23 + Socket4.GetHashCode()) * 23 + Socket3.GetHashCode();
+         hash = (hash * 23 + Socket2.GetHashCode()) * 23 + Socket1.GetHashCode();
+         hash = (hash * 23 + ClimatePresence.GetHashCode()) * 23 + SocketIroningStation.GetHashCode();
+         hash = (hash * 23 + Dishwasher.GetHashCode()) * 23 + FridgeFreezer.GetHashCode();
+         hash = (hash * 23 + CoolingDevice.GetHashCode()) * 23 + Microwave.GetHashCode();
+         hash = (hash * 23 + WashingMachine.GetHashCode()) * 23 + ClothesDryer.GetHashCode();
+         hash = (hash * 23 + ElectricCooker.GetHashCode()) * 23 + Oven.GetHashCode();
+         hash = (hash * 23 + Switch.GetHashCode()) * 23 + Switch2.GetHashCode();
+         hash = (hash * 23 + Switch3.GetHashCode()) * 23 + SocketWW.GetHashCode();
          // A null PowerEquipmentType makes the lifted sum null, and GetValueOrDefault then resets
-         // num to 0. This discards all earlier terms.
-         num = (num * 23 + PowerEquipmentType?.GetHashCode()).GetValueOrDefault();
-         return num;
+         // hash to 0. This discards all earlier terms.
+         hash = (hash * 23 + PowerEquipmentType?.GetHashCode()).GetValueOrDefault();
+         return hash;
       }
 
       #endregion

@@ -72,10 +72,10 @@ namespace Torvolio.PlugIns.PowerPlan.Tools
 				throw new BaseArgumentNullException("baseObjects");
 			}
 			CyCore.Tools.ToolPlaceObject toolPlaceObject = tool as CyCore.Tools.ToolPlaceObject;
-			double num = 0.0;
+			double angle = 0.0;
 			if (toolPlaceObject != null)
 			{
-				num = toolPlaceObject.Angle;
+				angle = toolPlaceObject.Angle;
 			}
 			foreach (BaseObject item in baseObjects)
 			{
@@ -84,9 +84,9 @@ namespace Torvolio.PlugIns.PowerPlan.Tools
 				if (toolPlaceObject != null && @object is Torvolio.CyCore.Graphics3D.BMeshObject)
 				{
 					@object = (BaseObject)o.Clone();
-					if (!Util.NearZero(num))
+					if (!Util.NearZero(angle))
 					{
-						@object.Rotate(@object.Transformation.Matrix.Origin, Vector3.unitZ, num, false);
+						@object.Rotate(@object.Transformation.Matrix.Origin, Vector3.unitZ, angle, false);
 					}
 				}
 				this.baseObjects.Add(@object);
@@ -275,14 +275,14 @@ namespace Torvolio.PlugIns.PowerPlan.Tools
 				{
 					visuObject.TransformControl.RotateZ(deltaAngle);
 				}
-				bool flag = false;
+				bool meshRotated = false;
 				foreach (BaseObject item in baseObjects)
 				{
 					var baseObject = (BaseObject)item;
 					if (baseObject is Torvolio.CyCore.Graphics3D.BMeshObject)
 					{
 						baseObject.Rotate(baseObject.Transformation.Matrix.Origin, Vector3.unitZ, deltaAngle, false);
-						flag = true;
+						meshRotated = true;
 					}
 				}
 				var list = new List<ViewMan>();
@@ -293,7 +293,7 @@ namespace Torvolio.PlugIns.PowerPlan.Tools
 					{
 						// Section views cannot be turned by a Z rotation in screen space, so their
 						// cached lines and meshes are dropped and rebuilt on the next draw.
-						if (flag && viewMan is ViewManSection)
+						if (meshRotated && viewMan is ViewManSection)
 						{
 							list.Add(viewMan);
 							if (meshCache != null && meshCache.ContainsKey(viewMan.ViewManGuid.ToString()))
@@ -310,7 +310,7 @@ namespace Torvolio.PlugIns.PowerPlan.Tools
 						{
 							// Cached top-view meshes are rotated in place about the Z axis by the
 							// delta.
-							if (flag && viewMan is ViewManTopView && meshCache != null && meshCache.ContainsKey(viewMan.ViewManGuid.ToString()))
+							if (meshRotated && viewMan is ViewManTopView && meshCache != null && meshCache.ContainsKey(viewMan.ViewManGuid.ToString()))
 							{
 								var stringObjectDictionary = meshCache.GetByKey(viewMan.ViewManGuid.ToString()) as StringObjectDictionary;
 								if (stringObjectDictionary != null)
@@ -362,9 +362,9 @@ namespace Torvolio.PlugIns.PowerPlan.Tools
 				{
 					// Keys are removed only after the enumeration, because changing the Hashtable
 					// while enumerating its keys throws.
-					for (int num = list.Count - 1; num >= 0; num--)
+					for (int i = list.Count - 1; i >= 0; i--)
 					{
-						linesByViewMan.Remove(list[num]);
+						linesByViewMan.Remove(list[i]);
 					}
 				}
 				list.Clear();

@@ -359,10 +359,10 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
                 TypeList typeList             = new TypeList();
                 typeList.Add(typeof(PowerSymbol));
                 ObjectDetectionArgs  types    = new ObjectDetectionArgs(typeList);
-                IBaseObject obj3              = vm.ObjectUnderCursor(new Point(e.X, e.Y), types);
-                if ((vm.ViewMan2D.ViewManDoc.SelectedObjects.Count > 0) && (obj3 != null))
+                IBaseObject clickedObject              = vm.ObjectUnderCursor(new Point(e.X, e.Y), types);
+                if ((vm.ViewMan2D.ViewManDoc.SelectedObjects.Count > 0) && (clickedObject != null))
                 {
-                    vm.ViewMan2D.ViewManDoc.SelectObject(obj3 as PowerSymbol, true);
+                    vm.ViewMan2D.ViewManDoc.SelectObject(clickedObject as PowerSymbol, true);
                     // resetMatrices tells the following mouse-up to skip placement, so a click
                     // that only selects never moves a symbol.
                     resetMatrices                   = true;
@@ -696,12 +696,12 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
                         }
                         // A symbol placed for the first time leaves the waiting grid, so the room
                         // is rebuilt to pack the grid again.
-                        bool flag2 = !symbol0.IsPlaced;
+                        bool firstPlacement = !symbol0.IsPlaced;
                         symbol0.IsPlaced = true;
                         roomInfo.Changed = true;
                         document.ViewManInsert(symbol0, false);
                         document.SelectObjects(new SelectionList(), true);
-                        if (flag2)
+                        if (firstPlacement)
                             showRoom(broom);
                         needNewPowerSymbolRepresentation = false;
                     }
@@ -991,16 +991,16 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
         private V2DObjectList createSymbolGrid()
         {
             V2DBoundingBox boundingBox                  = roomInfo?.Representation.GetBoundingBox();
-            double num                                  = symbolDimForRoom.y + horzMargin * 2.0;
-            double num2                                 = symbolDimForRoom.x + horzMargin * 2.0;
-            double num3                                = boundingBox.max.y;
+            double rowPitch                                  = symbolDimForRoom.y + horzMargin * 2.0;
+            double columnPitch                                 = symbolDimForRoom.x + horzMargin * 2.0;
+            double gridBottom                                = boundingBox.max.y;
             // The grid grows upward from the top of the room's bounding box, one cell pitch per
             // row.
-            double y                                   = boundingBox.max.y + num * (double)rows;
-            double x                                   = boundingBox.min.x + num2 * (double)cols;
+            double y                                   = boundingBox.max.y + rowPitch * (double)rows;
+            double x                                   = boundingBox.min.x + columnPitch * (double)cols;
             Poly2 poly2                                 = new Poly2();
-            poly2.Points.Add(new Vector2(boundingBox.min.x, num3));
-            poly2.Points.Add(new Vector2(x, num3));
+            poly2.Points.Add(new Vector2(boundingBox.min.x, gridBottom));
+            poly2.Points.Add(new Vector2(x, gridBottom));
             poly2.Points.Add(new Vector2(x, y));
             poly2.Points.Add(new Vector2(boundingBox.min.x, y));
             poly2.Closed                                = true;
@@ -1029,8 +1029,8 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
             // rows times the cell pitch.
             for (int j = 0; j < cols; j++)
             {
-                double num9         = boundingBox.min.x + num2 * (double)(j + 1);
-                Line2 line3         = new Line2(new Vector2(num9, y), new Vector2(num9, y - (double)rows * num));
+                double dividerX         = boundingBox.min.x + columnPitch * (double)(j + 1);
+                Line2 line3         = new Line2(new Vector2(dividerX, y), new Vector2(dividerX, y - (double)rows * rowPitch));
                 v2DObjectList.Add(new V2DLine(line3, LineProperties.Default, V2DObjectBehaviorFlags.DrawAsNestedObject));
             }
             return v2DObjectList;
@@ -1388,7 +1388,7 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
                                                     if (data.Rooms.Find(item => item.RoomGuid == room.ObjectGuid) == null)
                                                         addRoomInfo(room);
                                                     PowerRoomInfo roomInfo2 = data.Rooms.Find(item => item.RoomGuid == room.ObjectGuid);
-                                                    V2DObjectList list2 = new V2DObjectList();
+                                                    V2DObjectList copiedObjects = new V2DObjectList();
                                                     foreach (V2DObject p in entry.Value)
                                                     {
                                                         V2DPolygon v2DPolygon2 = p as V2DPolygon;
@@ -1408,10 +1408,10 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
                                                         {
                                                             V2DObject v2DObject2 = p.Clone() as V2DObject;
                                                             v2DObject2.Selectable = false;
-                                                            list2.Add(v2DObject2);
+                                                            copiedObjects.Add(v2DObject2);
                                                         }
                                                     }
-                                                    roomInfo2?.Representation.AddRange(list2);
+                                                    roomInfo2?.Representation.AddRange(copiedObjects);
                                                 }
                                             }
                                         }
@@ -1542,9 +1542,9 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
             // createSymbolGrid draws no cells.
             if (symbolList.Count == 0)
                 return;
-            // num counts symbols that are already placed. They keep their position and take no
+            // placedCount counts symbols that are already placed. They keep their position and take no
             // grid cell.
-            int num             = 0;
+            int placedCount             = 0;
             rows                = 1;
             cols                = 0;
             symbolDimForRoom    = new Vector2();
@@ -1554,7 +1554,7 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
             {
                 PowerSymbol powerSymbol = symbolList[i];
                 if (powerSymbol.IsPlaced)
-                    num++;
+                    placedCount++;
                 else
                 {
                     powerSymbol.V2DObjects.GetBoundingBox();
@@ -1569,25 +1569,25 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
             // The margin is kept on both sides of every cell, so the cell pitch is the symbol size
             // plus twice this value.
             horzMargin          = 0.06;
-            double num5         = symbolDimForRoom.x + horzMargin * 2.0;
+            double columnPitch         = symbolDimForRoom.x + horzMargin * 2.0;
             V2DBoundingBox bBox2 = roomInfo.Representation.GetBoundingBox();
-            double num3         = bBox2.max.x - bBox2.min.x;
+            double roomWidth         = bBox2.max.x - bBox2.min.x;
             // Column count is computed in whole centimetres so integer division can be used.
             // Example: a 4.05 wide room with 0.3 wide symbols and a 0.06 margin gives 405 / 42 = 9
             // columns and a remainder of 27.
-            cols                = Math.DivRem((int)(num3 * 100.0), (int)(num5 * 100.0), out int remainder);
+            cols                = Math.DivRem((int)(roomWidth * 100.0), (int)(columnPitch * 100.0), out int remainder);
             if (cols < 1)
                 cols            = 1;
             // The grid never gets more columns than there are unplaced symbols, so a single short
             // row does not stretch across the whole room.
-            if (cols > symbolList.Count - num)
-                cols            = symbolList.Count - num;
+            if (cols > symbolList.Count - placedCount)
+                cols            = symbolList.Count - placedCount;
             // When every symbol is placed, rows stays at 1 and no division by cols happens.
-            if (symbolList.Count > num)
+            if (symbolList.Count > placedCount)
             {
                 // Rows are the unplaced count divided by columns, rounded up. Example: 11 unplaced
                 // symbols in 4 columns give 2 remainder 3, so 3 rows.
-                rows            = Math.DivRem(symbolList.Count - num, cols, out remainder);
+                rows            = Math.DivRem(symbolList.Count - placedCount, cols, out remainder);
                 if (remainder > 0)
                     rows++;
             }
@@ -1600,7 +1600,7 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
             Vector2 position = new Vector2(start);
             position.x      += horzMargin;
             position.y      -= horzMargin;
-            int num4         = 0;
+            int column         = 0;
             for (int i = 0; i < symbolList.Count; i++)
             {
                 PowerSymbol powerSymbol = symbolList[i];
@@ -1609,14 +1609,14 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
                     Vector3 translate = powerSymbol.Transformation.ExtractTranslate();
                     powerSymbol.Move(new Vector3(position) - translate, false);
                     position.x += symbolDimForRoom.x + 2.0 * horzMargin;
-                    num4++;
+                    column++;
                     // After cols symbols the cursor goes back to the first column and moves down
                     // one cell pitch.
-                    if (num4 == cols)
+                    if (column == cols)
                     {
                         position.x    = start.x + horzMargin;
                         position.y    = position.y - symbolDimForRoom.y - 2.0 * horzMargin;
-                        num4          = 0;
+                        column          = 0;
                     }
                 }
             }
@@ -1687,16 +1687,16 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
             {
                 if (sender == this.numSymbolWidth)
                 {
-                    double num = this.numSymbolWidth.Value / this.curType.PowerSymbolProps.Width;
+                    double scale = this.numSymbolWidth.Value / this.curType.PowerSymbolProps.Width;
                     this.updatingDialogData = true;
-                    this.numSymbolHeight.Value = this.numSymbolHeight.Value * num;
+                    this.numSymbolHeight.Value = this.numSymbolHeight.Value * scale;
                     this.updatingDialogData = false;
                 }
                 else if (sender == this.numSymbolHeight)
                 {
-                    double num = this.numSymbolHeight.Value / this.curType.PowerSymbolProps.Height;
+                    double scale = this.numSymbolHeight.Value / this.curType.PowerSymbolProps.Height;
                     this.updatingDialogData = true;
-                    this.numSymbolWidth.Value = this.numSymbolWidth.Value * num;
+                    this.numSymbolWidth.Value = this.numSymbolWidth.Value * scale;
                     this.updatingDialogData = false;
                 }
             }
