@@ -74,82 +74,82 @@ namespace TorvolioObjectScaling
 					}
 				}
 			}
-			bool flag = false;
+			bool isFlat = false;
 			// A flat object (any extent rounding to zero at four decimals) is forced into
 			// distorted mode and the switch is locked, because uniform scaling would divide by
 			// that zero.
 			if (this.height == 0.0 || this.width == 0.0 || this.depth == 0.0)
 			{
-				flag = true;
+				isFlat = true;
 				this.scaleDistorted = true;
 			}
 			// Shared read-only attribute set, attached to every property that must not be edited,
 			// including sizes and percents whose extent is zero.
-			Attribute[] array = new Attribute[]
+			Attribute[] readOnlyAttributes = new Attribute[]
 			{
 				ReadOnlyAttribute.Yes
 			};
 			PropertyDefinition propertyDefinition = new PropertyDefinition("ScaleDistorted", ResourceHelper.GetString("strDistorted"), typeof(bool), ResourceHelper.GetString("strScale"), "", this.scaleDistorted);
-			if (flag)
+			if (isFlat)
 			{
-				propertyDefinition.Attributes = array;
+				propertyDefinition.Attributes = readOnlyAttributes;
 			}
 			base.Properties.Add(propertyDefinition);
 			propertyDefinition = new PropertyDefinition("PercentX", ResourceHelper.GetString("strPercentX"), typeof(double), ResourceHelper.GetString("strScale"), "", 100.0);
 			if (this.width == 0.0)
 			{
-				propertyDefinition.Attributes = array;
+				propertyDefinition.Attributes = readOnlyAttributes;
 			}
 			base.Properties.Add(propertyDefinition);
 			propertyDefinition = new PropertyDefinition("PercentY", ResourceHelper.GetString("strPercentY"), typeof(double), ResourceHelper.GetString("strScale"), "", 100.0);
 			if (this.depth == 0.0)
 			{
-				propertyDefinition.Attributes = array;
+				propertyDefinition.Attributes = readOnlyAttributes;
 			}
 			base.Properties.Add(propertyDefinition);
 			propertyDefinition = new PropertyDefinition("PercentZ", ResourceHelper.GetString("strPercentZ"), typeof(double), ResourceHelper.GetString("strScale"), "", 100.0);
 			if (this.height == 0.0)
 			{
-				propertyDefinition.Attributes = array;
+				propertyDefinition.Attributes = readOnlyAttributes;
 			}
 			base.Properties.Add(propertyDefinition);
 			propertyDefinition = new PropertyDefinition("Height", ResourceHelper.GetString("strHeight"), typeof(double), ResourceHelper.GetString("strProps"), "", this.height);
 			if (this.height == 0.0)
 			{
-				propertyDefinition.Attributes = array;
+				propertyDefinition.Attributes = readOnlyAttributes;
 			}
 			base.Properties.Add(propertyDefinition);
 			propertyDefinition = new PropertyDefinition("Width", ResourceHelper.GetString("strWidth"), typeof(double), ResourceHelper.GetString("strProps"), "", this.width);
 			if (this.width == 0.0)
 			{
-				propertyDefinition.Attributes = array;
+				propertyDefinition.Attributes = readOnlyAttributes;
 			}
 			base.Properties.Add(propertyDefinition);
 			propertyDefinition = new PropertyDefinition("Depth", ResourceHelper.GetString("strDepth"), typeof(double), ResourceHelper.GetString("strProps"), "", this.depth);
 			if (this.depth == 0.0)
 			{
-				propertyDefinition.Attributes = array;
+				propertyDefinition.Attributes = readOnlyAttributes;
 			}
 			base.Properties.Add(propertyDefinition);
 			base.Properties.Add(new PropertyDefinition("PlaceHeight", ResourceHelper.GetString("strPlaceHeight"), typeof(double), ResourceHelper.GetString("strProps"), "", this.settings.DefaultZ));
 			base.Properties.Add(new PropertyDefinition("Name", ResourceHelper.GetString("strName"), typeof(string), ResourceHelper.GetString("strProps"), "", prev.CurrentObject.Name));
 			propertyDefinition = new PropertyDefinition("FileName", ResourceHelper.GetString("strFileName"), typeof(string), ResourceHelper.GetString("strCategorFile"), "", fileName);
-			propertyDefinition.Attributes = array;
+			propertyDefinition.Attributes = readOnlyAttributes;
 			base.Properties.Add(propertyDefinition);
 			propertyDefinition = new PropertyDefinition("Placing", ResourceHelper.GetString("strPlacing"), typeof(DropMode), ResourceHelper.GetString("strProperties"), "", this.settings.DropMode);
 			base.Properties.Add(propertyDefinition);
 			propertyDefinition = new PropertyDefinition("FileSize", ResourceHelper.GetString("strFileSize"), typeof(long), ResourceHelper.GetString("strCategorFile"), "", this.fileSize);
-			propertyDefinition.Attributes = array;
+			propertyDefinition.Attributes = readOnlyAttributes;
 			base.Properties.Add(propertyDefinition);
-			Attribute[] array2 = new Attribute[]
+			Attribute[] pdfEditorAttributes = new Attribute[]
 			{
 				new EditorAttribute(typeof(PdfFileNameEditor), typeof(UITypeEditor))
 			};
 			propertyDefinition = new PropertyDefinition("Document", ResourceHelper.GetString("strDocument"), typeof(string), "Document", "", this.settings.DocumentName);
-			propertyDefinition.Attributes = array2;
+			propertyDefinition.Attributes = pdfEditorAttributes;
 			base.Properties.Add(propertyDefinition);
 			propertyDefinition = new PropertyDefinition("WithDocument", ResourceHelper.GetString("strWithDocumet"), typeof(bool), "Document", "", this.settings.DocumentName != string.Empty);
-			propertyDefinition.Attributes = array;
+			propertyDefinition.Attributes = readOnlyAttributes;
 			base.Properties.Add(propertyDefinition);
 			base.Properties.Add(new PropertyDefinition("Article", ResourceHelper.GetString("strArticle"), typeof(string), "Information", ResourceHelper.GetString("strInformation"), this.settings.Product));
 			base.Properties.Add(new PropertyDefinition("Manufacturer", ResourceHelper.GetString("strManufacturer"), typeof(string), "Information", ResourceHelper.GetString("strInformation"), this.settings.Company));
@@ -520,12 +520,12 @@ namespace TorvolioObjectScaling
 					// The ratio is taken against the old height before it is overwritten; in
 					// distorted mode only Z is scaled by it, e.g. 2.0 to 3.0 gives ScaleBy(1, 1,
 					// 1.5).
-					double num = value / this.height;
+					double ratio = value / this.height;
 					this.height = Util.Round(value, this.decimals);
 					this.scaleZ = this.height / this.extents.z;
 					if (this.scaleDistorted)
 					{
-						this.preview.CurrentObject.TransformControl.ScaleBy(1.0, 1.0, num);
+						this.preview.CurrentObject.TransformControl.ScaleBy(1.0, 1.0, ratio);
 					}
 					else
 					{
@@ -555,14 +555,14 @@ namespace TorvolioObjectScaling
 			{
 				if (this.preview.CurrentObject != null)
 				{
-					double num = value / this.width;
+					double ratio = value / this.width;
 					this.width = Util.Round(value, this.decimals);
 					// Unlike the height setter, this scale is rounded to four decimals, so reading
 					// the percent back can differ slightly from the width that was typed.
 					this.scaleX = Util.Round(value / this.extents.x, this.decimals);
 					if (this.scaleDistorted)
 					{
-						this.preview.CurrentObject.TransformControl.ScaleBy(num, 1.0, 1.0);
+						this.preview.CurrentObject.TransformControl.ScaleBy(ratio, 1.0, 1.0);
 					}
 					else
 					{
@@ -589,12 +589,12 @@ namespace TorvolioObjectScaling
 			{
 				if (this.preview.CurrentObject != null)
 				{
-					double num = value / this.depth;
+					double ratio = value / this.depth;
 					this.depth = Util.Round(value, this.decimals);
 					this.scaleY = Util.Round(value / this.extents.y, this.decimals);
 					if (this.scaleDistorted)
 					{
-						this.preview.CurrentObject.TransformControl.ScaleBy(1.0, num, 1.0);
+						this.preview.CurrentObject.TransformControl.ScaleBy(1.0, ratio, 1.0);
 					}
 					else
 					{
