@@ -42,11 +42,11 @@ namespace Torvolio.DalbeNia
             UltraTreeNode ultraTreeNode;
             // An existing node with this key is removed and a new one is inserted at the same
             // index. It keeps its place among its siblings but starts with no children.
-            int num = nodeDocContainer.Nodes.IndexOf( text );
-            if ( num >= 0 )
+            int index = nodeDocContainer.Nodes.IndexOf( text );
+            if ( index >= 0 )
             {
-                nodeDocContainer.Nodes.RemoveAt( num );
-                ultraTreeNode = nodeDocContainer.Nodes.Insert( num, text, apartment.Props.ObjectName );
+                nodeDocContainer.Nodes.RemoveAt( index );
+                ultraTreeNode = nodeDocContainer.Nodes.Insert( index, text, apartment.Props.ObjectName );
             }
             else
             {
@@ -64,11 +64,11 @@ namespace Torvolio.DalbeNia
                 text = doc.DocumentGuid.ToString() + text;
             }
             UltraTreeNode ultraTreeNode;
-            int num = nodeBuilding.Nodes.IndexOf( text );
-            if ( num >= 0 )
+            int index = nodeBuilding.Nodes.IndexOf( text );
+            if ( index >= 0 )
             {
-                nodeBuilding.Nodes.RemoveAt( num );
-                ultraTreeNode = nodeBuilding.Nodes.Insert( num, text, story.Props.ObjectName );
+                nodeBuilding.Nodes.RemoveAt( index );
+                ultraTreeNode = nodeBuilding.Nodes.Insert( index, text, story.Props.ObjectName );
             }
             else
             {
@@ -95,12 +95,12 @@ namespace Torvolio.DalbeNia
             {
                 text = doc.DocumentGuid.ToString() + text;
             }
-            int num = nodeDoc.Nodes.IndexOf( text );
+            int index = nodeDoc.Nodes.IndexOf( text );
             UltraTreeNode ultraTreeNode;
-            if ( num >= 0 )
+            if ( index >= 0 )
             {
-                nodeDoc.Nodes.RemoveAt( num );
-                ultraTreeNode = nodeDoc.Nodes.Insert( num, text, building.Props.ObjectName );
+                nodeDoc.Nodes.RemoveAt( index );
+                ultraTreeNode = nodeDoc.Nodes.Insert( index, text, building.Props.ObjectName );
             }
             else
             {

@@ -58,15 +58,15 @@ namespace Torvolio.DalbeNia
             toolbarsManager.Toolbars["Default"].Tools["Delete"].SharedProps.Visible = Algoritm || tree.ActiveNode.Tag is Torvolio.CyCore.BSubFoil;
             toolbarsManager.Toolbars["Default"].Tools["NewFoil"].InstanceProps.Visible = tree.SelectedNodes[0].Tag is BFoilShell ? DefaultableBoolean.True : DefaultableBoolean.False;
 
-            bool flag = false;
+            bool selectionOnFoil = false;
             if (tree.ActiveNode != null)
             {
-                BFoil base2 = tree.ActiveNode.Tag as BFoil;
-                if (base2 != null) {
-                    foreach (IBaseObject base3 in base2.Document.SelectedObjects) {
-                        if (base3.Foil == base2)
+                BFoil foil = tree.ActiveNode.Tag as BFoil;
+                if (foil != null) {
+                    foreach (IBaseObject selectedObject in foil.Document.SelectedObjects) {
+                        if (selectedObject.Foil == foil)
                         {
-                            flag = true;
+                            selectionOnFoil = true;
                             break;
                         }
                     }
@@ -76,7 +76,7 @@ namespace Torvolio.DalbeNia
             toolbarsManager.Toolbars["Default"].Tools["CopyFoilSelected"].SharedProps.Visible = e != null;
             // Enabled only when at least one selected object in the document lies on the active
             // foil.
-            toolbarsManager.Toolbars["Default"].Tools["CopyFoilSelected"].SharedProps.Enabled = (e != null & flag);
+            toolbarsManager.Toolbars["Default"].Tools["CopyFoilSelected"].SharedProps.Enabled = (e != null & selectionOnFoil);
             
             toolbarsManager.Toolbars["Default"].Tools["CopyFoil"].SharedProps.Visible = e != null;
             
