@@ -342,9 +342,9 @@ namespace Torvolio.ZenlaFen
 					BFoilInternal internalFoil = null;
 					// The view points live in the first BFoilInternal of the document group; a
 					// document without one throws.
-					foreach (BaseObject obj1 in document.DocumentGroup.BaseObjectList)
+					foreach (BaseObject groupObject in document.DocumentGroup.BaseObjectList)
 					{
-						internalFoil = obj1 as BFoilInternal;
+						internalFoil = groupObject as BFoilInternal;
 						if (internalFoil != null) break;
 					}
 
