@@ -123,7 +123,7 @@ namespace Torvolio.DalbeNia
                 }
                 UltraTreeNode ultraTreeNode2 = ultraTreeNode.Nodes.Add( text, Torvolio.DalbeNia.Resources.Strings.strApartments );
                 ultraTreeNode2.Override.LabelEdit = DefaultableBoolean.True;
-                ultraTreeNode2.Tag = (object)building.Apartments;
+                ultraTreeNode2.Tag = building.Apartments;
                 foreach ( BApartment apartment in building.Apartments )
                 {
                     AddApartmentNode(nodeDoc, ultraTreeNode2, apartment);
@@ -601,7 +601,7 @@ namespace Torvolio.DalbeNia
                     {
                         foreach ( object item in ((BGroup)foilShell).BaseObjectList )
                         {
-                            if ( item == (object)bFoil )
+                            if ( item == bFoil )
                             {
                                 ultraTreeNode.Expanded = true;
                                 ultraTreeNode2.Expanded = true;

@@ -50,7 +50,7 @@ namespace Torvolio.DalbeNia
                 // name.
                 string buildingName = (building.Props).ObjectName;
                 (building.Props).CopyValuesFrom((CyDialogData) currentBuilding.Props);
-                (building.Props).Parent = (object) document;
+                (building.Props).Parent = document;
                 (building.Props).ObjectName = buildingName;
                 propertiesList.Add((building.Props));
                 global::Torvolio.CyGUI.Base.CyListDialog dialog = new global::Torvolio.CyGUI.Base.CyListDialog(DialogCreateFlags.ResetToDefaults| DialogCreateFlags.Preview)
@@ -207,7 +207,7 @@ namespace Torvolio.DalbeNia
                     ();
                 global::Torvolio.CaltaRa.Model.StoryProperties storyProps = new global::Torvolio.CaltaRa.Model.StoryProperties();
                 (storyProps).CopyValuesFrom((story.Props));
-                (storyProps).Parent = (object) building;
+                (storyProps).Parent = building;
                 storyProps.SetDefaultName(above);
                 // Above places the new story right on top of the template. Below places it one
                 // story height under it, and that height equals the template's because it was
