@@ -79,7 +79,7 @@ namespace Torvolio.PlugIns.PowerPlan.Tools
 			}
 			foreach (BaseObject item in baseObjects)
 			{
-				var o = (BaseObject)item;
+				var o = item;
 				BaseObject @object = o;
 				if (toolPlaceObject != null && @object is Torvolio.CyCore.Graphics3D.BMeshObject)
 				{
@@ -126,7 +126,7 @@ namespace Torvolio.PlugIns.PowerPlan.Tools
 				string text = viewMan2D.ViewManGuid.ToString();
 				foreach (BaseObject item in baseObjects)
 				{
-					var baseObject = (BaseObject)item;
+					var baseObject = item;
 					Line2List itemLines = null;
 					var powerSymbol = baseObject as PowerSymbol;
 					if (powerSymbol != null)
@@ -278,7 +278,7 @@ namespace Torvolio.PlugIns.PowerPlan.Tools
 				bool meshRotated = false;
 				foreach (BaseObject item in baseObjects)
 				{
-					var baseObject = (BaseObject)item;
+					var baseObject = item;
 					if (baseObject is Torvolio.CyCore.Graphics3D.BMeshObject)
 					{
 						baseObject.Rotate(baseObject.Transformation.Matrix.Origin, Vector3.unitZ, deltaAngle, false);
