@@ -110,7 +110,7 @@ namespace Torvolio.ZenlaFen
         private bool isUpdatingToolbars;
         private bool recentMenuEnabled;
         // Key of the main window's own ribbon group, the first entry of ribbonGroups
-        private readonly Guid dw = Guid.NewGuid();
+        private readonly Guid mainRibbonGroupGuid = Guid.NewGuid();
         // Guide family of the last guide click ("GuideLine", "GuideRange", ...), passed on to the guide how tools
         private string _GuideLineOrRange;
 
@@ -627,7 +627,7 @@ namespace Torvolio.ZenlaFen
             m_AppConfigInfos = new AppConfigInfos();
 
             ribbonGroups = new List<Torvolio.CyCore.PlugIn.RibbonGroupData>();
-            ribbonGroups.Add(new Torvolio.CyCore.PlugIn.RibbonGroupData(dw.ToString()));
+            ribbonGroups.Add(new Torvolio.CyCore.PlugIn.RibbonGroupData(mainRibbonGroupGuid.ToString()));
 
             // Toolbars are matched by key. A key that is not present leaves its field null.
             foreach (UltraWinToolbars.UltraToolbar u in toolbarsManager.Toolbars)

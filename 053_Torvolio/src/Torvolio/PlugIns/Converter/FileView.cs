@@ -10,7 +10,7 @@ namespace Torvolio.PlugIns.Converter
 	/// </summary>
 	public class FileView
 	{
-		private TreeNode nd;
+		private TreeNode currentNode;
 		private string path;
 		private int subidx;
 		private int selectedidx;
@@ -26,11 +26,11 @@ namespace Torvolio.PlugIns.Converter
 		{
 			get
 			{
-				return nd;
+				return currentNode;
 			}
 			set
 			{
-				nd = value;
+				currentNode = value;
 			}
 		}
 
