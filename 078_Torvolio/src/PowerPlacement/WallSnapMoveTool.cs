@@ -158,39 +158,39 @@ namespace PowerPlacement
 							for (int i = 0; i < powerSymbol.WallInfo.OtherSymbols.Count; i++)
 							{
 								var id = powerSymbol.WallInfo.OtherSymbols[i];
-								var powerSymbol2 = Document.FindBaseObjectByGuid(id) as PowerSymbol;
-								powerSymbol2?.ChangeWallInfo(powerSymbol, PowerSymbolChangeReason.Delete, powerSymbol.WallInfo.Index);
+								var neighbour = Document.FindBaseObjectByGuid(id) as PowerSymbol;
+								neighbour?.ChangeWallInfo(powerSymbol, PowerSymbolChangeReason.Delete, powerSymbol.WallInfo.Index);
 							}
 						}
 						powerSymbol.IsPlaced = true;
 					}
-					var vector2 = new Vector3();
-					var vector3 = new Vector3();
-					var vector4 = new Vector3();
-					var vector5 = new Vector3();
+					var translate = new Vector3();
+					var scale = new Vector3();
+					var rotation = new Vector3();
+					var shear = new Vector3();
 					// Only the Z rotation is used. Rotating by minus the angle minus the current Z
 					// rotation sets the final orientation from the tool angle rather than adding
 					// to the existing turn.
-					Matrix4.Decompose(mp_moveObject.Transformation.Matrix, vector2, vector3, vector4, vector5);
-					document.RotateObject(transformableObjects[0].TransformableObject, transformableObjects[0].TransformableObject.Transformation.ExtractTranslate(), Vector3.unitZ, 0.0 - angle - vector4.z, true);
+					Matrix4.Decompose(mp_moveObject.Transformation.Matrix, translate, scale, rotation, shear);
+					document.RotateObject(transformableObjects[0].TransformableObject, transformableObjects[0].TransformableObject.Transformation.ExtractTranslate(), Vector3.unitZ, 0.0 - angle - rotation.z, true);
 					document.MoveObject(transformableObjects[0].TransformableObject, translation, undo);
 					return;
 				}
 				var baseObjectCollList = new BaseObjectCollList(transformableObjects.Count);
-				var vector3List3 = new Vector3List(transformableObjects.Count);
+				var offsets = new Vector3List(transformableObjects.Count);
 				// Several objects are each constrained on their own and then moved in one call, so
 				// they share one undo step.
 				foreach (Torvolio.CyCore.Tools.MultiSelection.MultiSelectionModification transformableObject in transformableObjects)
 				{
-					var other2 = new Vector3(translation);
-					var vector7 = transformableObject.MutationOrigin + other2;
+					var offset = new Vector3(translation);
+					var target = transformableObject.MutationOrigin + offset;
 					lastCurrentPoint.CopyValuesFrom(transformableObject.MutationOrigin);
-					transformableObject.ToolConstraintStack.ConstrainPoint(this, ref vector7);
-					other2 = vector7 - transformableObject.MutationOrigin;
+					transformableObject.ToolConstraintStack.ConstrainPoint(this, ref target);
+					offset = target - transformableObject.MutationOrigin;
 					baseObjectCollList.Add(transformableObject.TransformableObject);
-					vector3List3.Add(other2);
+					offsets.Add(offset);
 				}
-				document.MoveObjects(baseObjectCollList, vector3List3, undo);
+				document.MoveObjects(baseObjectCollList, offsets, undo);
 			}
 			finally
 			{
