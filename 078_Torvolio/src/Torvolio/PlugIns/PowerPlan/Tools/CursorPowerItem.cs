@@ -195,7 +195,7 @@ namespace Torvolio.PlugIns.PowerPlan.Tools
 							if (meshCache != null && v2DMeshObject != null)
 							{
 								StringObjectPair stringObjectPair;
-								var value2 = default(StringObjectDictionary);
+								var meshesByFile = default(StringObjectDictionary);
 								if (!meshCache.ContainsKey(text))
 								{
 									stringObjectPair = new StringObjectPair(viewMan2D.ViewManGuid.ToString(), new StringObjectDictionary());
@@ -208,21 +208,21 @@ namespace Torvolio.PlugIns.PowerPlan.Tools
 								}
 								if (stringObjectPair.Value is StringObjectDictionary)
 								{
-									value2 = (StringObjectDictionary)stringObjectPair.Value;
+									meshesByFile = (StringObjectDictionary)stringObjectPair.Value;
 								}
-								if (value2 != null)
+								if (meshesByFile != null)
 								{
-									if (!value2.ContainsKey(bMeshObject.Filename))
+									if (!meshesByFile.ContainsKey(bMeshObject.Filename))
 									{
-										var item2 = new StringObjectPair(bMeshObject.Filename, v2DMeshObject);
-										value2.Add(item2);
+										var meshEntry = new StringObjectPair(bMeshObject.Filename, v2DMeshObject);
+										meshesByFile.Add(meshEntry);
 									}
 									else
 									{
-										int index2 = value2.IndexOfKey(bMeshObject.Filename);
+										int index2 = meshesByFile.IndexOfKey(bMeshObject.Filename);
 										if (index2 >= 0)
 										{
-											StringObjectPair stringObjectPair2 = value2[index2];
+											StringObjectPair stringObjectPair2 = meshesByFile[index2];
 											stringObjectPair2.Value = v2DMeshObject;
 										}
 									}
@@ -320,9 +320,9 @@ namespace Torvolio.PlugIns.PowerPlan.Tools
 										var v2DMeshObject = value as V2DMeshObject;
 										if (v2DMeshObject != null)
 										{
-											var matrix3 = new Matrix4();
-											matrix3.InitAxisRotated(new Vector3(0.0, 0.0, 1.0), deltaAngle);
-											v2DMeshObject.Transform(matrix3);
+											var rotation = new Matrix4();
+											rotation.InitAxisRotated(new Vector3(0.0, 0.0, 1.0), deltaAngle);
+											v2DMeshObject.Transform(rotation);
 										}
 									}
 								}
@@ -344,13 +344,13 @@ namespace Torvolio.PlugIns.PowerPlan.Tools
 										// In other 2D views the lines sit offset by the world
 										// origin, so the rotation is done about that offset:
 										// translate to the origin, rotate, then translate back.
-										var matrix2 = new Matrix4();
-										matrix2.InitAxisRotated(new Vector3(0.0, 0.0, 1.0), -deltaAngle);
-										Vector3 vector3 = viewMan2D.WCtoViewManC(Vector3.zeroVector);
+										var rotation = new Matrix4();
+										rotation.InitAxisRotated(new Vector3(0.0, 0.0, 1.0), -deltaAngle);
+										Vector3 viewOrigin = viewMan2D.WCtoViewManC(Vector3.zeroVector);
 										matrix = new Matrix4();
-										matrix.PostTranslate(vector3.Inverted());
-										matrix.PostConcat(matrix2);
-										matrix.PostTranslate(vector3);
+										matrix.PostTranslate(viewOrigin.Inverted());
+										matrix.PostConcat(rotation);
+										matrix.PostTranslate(viewOrigin);
 									}
 									line2List.Transform(matrix);
 								}
