@@ -504,9 +504,9 @@ namespace Torvolio.ZenlaFen
         {
             Torvolio.CyCore.Application.MDIParent = this;
 
-            var cyFileType1 = IOManager.IORegistry[CyFileType.CyDocument];
-            cyFileType1.Loaders.Add(new DocumentLoader());
-            cyFileType1.Writers.Add(new DocumentWriter());
+            var documentRegister = IOManager.IORegistry[CyFileType.CyDocument];
+            documentRegister.Loaders.Add(new DocumentLoader());
+            documentRegister.Writers.Add(new DocumentWriter());
             // files dropped on the window open when the register of XFLR5 reads them; the start wizard lists the
             // projects of the register of Project
             IOManager.IORegistry[CyFileType.XFLR5].Loaders.Add(new DocumentLoader());
@@ -514,29 +514,29 @@ namespace Torvolio.ZenlaFen
             // the catalog lists its projects by the loaders of cyProject
             IOManager.IORegistry[CyFileType.cyProject].Loaders.Add(new DocumentLoader());
 
-            var cyFileType2 = IOManager.IORegistry[CyFileType.Cy2DSymbol];
-            cyFileType2.Loaders.Add(new SymbolLoader());
-            cyFileType2.Writers.Add(new SymbolWriter());
+            var symbolRegister = IOManager.IORegistry[CyFileType.Cy2DSymbol];
+            symbolRegister.Loaders.Add(new SymbolLoader());
+            symbolRegister.Writers.Add(new SymbolWriter());
             // the chimney and the line pages pick symbols with the loaders of Symbol3D and BinaryFile, the catalog
             // lists and opens them with those of cySymbol, the plan places a dropped symbol with those of Symbol_2D
             foreach (CyFileType symbolFileType in new[] { CyFileType.Symbol3D, CyFileType.BinaryFile, CyFileType.cySymbol, CyFileType.Symbol_2D })
                 IOManager.IORegistry[symbolFileType].Loaders.Add(new SymbolLoader());
 
-            var cyFileType3 = IOManager.IORegistry[CyFileType.CyExport];
-            cyFileType3.Writers.Add(new ReportWriter(new ReportData(), false));
+            var exportRegister = IOManager.IORegistry[CyFileType.CyExport];
+            exportRegister.Writers.Add(new ReportWriter(new ReportData(), false));
             // the report writer's save dialog offers the writers of Export (ReportWriter.GetExportFile)
-            IOManager.IORegistry[CyFileType.Export].Writers.Add(cyFileType3.Writers[0]);
+            IOManager.IORegistry[CyFileType.Export].Writers.Add(exportRegister.Writers[0]);
 
-            var cyFileType4 = IOManager.IORegistry[CyFileType.CyExportTemplate];
-            cyFileType4.Loaders.Add(new ReportTemplateLoader());
+            var exportTemplateRegister = IOManager.IORegistry[CyFileType.CyExportTemplate];
+            exportTemplateRegister.Loaders.Add(new ReportTemplateLoader());
 
-            var cyFileType5 = IOManager.IORegistry[CyFileType.BrasaVelLibrary];
-            cyFileType5.Loaders.Add(new Torvolio.BrasaVelLibrary.Loader());
-            cyFileType5.Writers.Add(new Torvolio.BrasaVelLibrary.Writer());
+            var libraryRegister = IOManager.IORegistry[CyFileType.BrasaVelLibrary];
+            libraryRegister.Loaders.Add(new Torvolio.BrasaVelLibrary.Loader());
+            libraryRegister.Writers.Add(new Torvolio.BrasaVelLibrary.Writer());
 
-            var cyFileType6 = IOManager.IORegistry[CyFileType.CyObjectGroup];
-            cyFileType6.Loaders.Add(new ObjectGroupLoader());
-            cyFileType6.Writers.Add(new ObjectGroupWriter());
+            var objectGroupRegister = IOManager.IORegistry[CyFileType.CyObjectGroup];
+            objectGroupRegister.Loaders.Add(new ObjectGroupLoader());
+            objectGroupRegister.Writers.Add(new ObjectGroupWriter());
             // dropped on a view, object groups are mesh data files placed by their category's tool; the catalog's
             // group pages find their loader in the registers of CyGroup and Group, the catalog lists them by cyObjectGroup
             foreach (CyFileType groupFileType in new[] { CyFileType.MeshData, CyFileType.CyGroup, CyFileType.Group, CyFileType.cyObjectGroup })
