@@ -566,14 +566,14 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
                                     {
                                         foreach (Guid guid in symbol0.WallInfo.OtherSymbols)
                                         {
-                                            var powerSymbol0 =
+                                            var neighbour =
                                                 roomInfo.Symbols.Find(item => item.ObjectGuid == guid);
-                                            if (powerSymbol0 != null)
+                                            if (neighbour != null)
                                             {
-                                                powerSymbol0.WallInfo?.OtherSymbols.Remove(symbol0.ObjectGuid);
-                                                if ((powerSymbol0.WallInfo?.Index > 0) &&
-                                                    (powerSymbol0.WallInfo?.Index > symbol0.WallInfo.Index))
-                                                    powerSymbol0.WallInfo.Index--;
+                                                neighbour.WallInfo?.OtherSymbols.Remove(symbol0.ObjectGuid);
+                                                if ((neighbour.WallInfo?.Index > 0) &&
+                                                    (neighbour.WallInfo?.Index > symbol0.WallInfo.Index))
+                                                    neighbour.WallInfo.Index--;
                                             }
                                         }
                                         symbol0.WallInfo.OtherSymbols.Clear();
@@ -665,9 +665,9 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
                                 if (current.IsIntersecting(poly21))
                                     if (refSeg != (Line2)null)
                                     {
-                                        Vector2 vector2 = refSeg.PerpendicularPoint(current.GetCenter());
-                                        Vector2 vector3 = refSeg.PerpendicularPoint(poly21.GetCenter());
-                                        Line2 line2 = new Line2(vector2, vector3);
+                                        Vector2 currentFoot = refSeg.PerpendicularPoint(current.GetCenter());
+                                        Vector2 symbolFoot = refSeg.PerpendicularPoint(poly21.GetCenter());
+                                        Line2 line2 = new Line2(currentFoot, symbolFoot);
                                         if (current.Tag is PowerSymbol powerSymbol1)
                                         {
                                             var am = symbol0.V2DObjects.GetBoundingBox().Width;
@@ -676,8 +676,8 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
                                             if (dst > 0)
                                             {
                                                 line2.Extend(0, dst);
-                                                symbol0.Move(new Vector3(line2.p2 - vector3), false);
-                                                poly21.Translate(line2.p2 - vector3);
+                                                symbol0.Move(new Vector3(line2.p2 - symbolFoot), false);
+                                                poly21.Translate(line2.p2 - symbolFoot);
                                                 powerSymbol1.ChangeWallInfo(symbol0, PowerSymbolChangeReason.AddHorizontal, -1);
                                             }
                                         }
@@ -875,12 +875,12 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
             }
             roomPreview.Add(roomInfo.Representation, true, false);
             // World x of the preview's left and right edges at the current zoom.
-            Vector2 vector2                         = 
+            Vector2 leftEdge                         = 
                 new Vector2(vm.DCtoWC(new Point(0, 0)));
-            Vector2 vector3                         = new Vector2(vm.DCtoWC(new Point(
+            Vector2 rightEdge                         = new Vector2(vm.DCtoWC(new Point(
                 roomPreview.Size.Width, 0)));
-            scaling[0]                              = vector2.x;
-            scaling[1]                              = vector3.x;
+            scaling[0]                              = leftEdge.x;
+            scaling[1]                              = rightEdge.x;
             if (checkBoxCreate.Checked)
             {
                 create();
