@@ -121,12 +121,12 @@ namespace Torvolio.DalbeNia
                 {
                     text = doc.DocumentGuid.ToString() + text;
                 }
-                UltraTreeNode ultraTreeNode2 = ultraTreeNode.Nodes.Add( text, Torvolio.DalbeNia.Resources.Strings.strApartments );
-                ultraTreeNode2.Override.LabelEdit = DefaultableBoolean.True;
-                ultraTreeNode2.Tag = building.Apartments;
+                UltraTreeNode apartmentsNode = ultraTreeNode.Nodes.Add( text, Torvolio.DalbeNia.Resources.Strings.strApartments );
+                apartmentsNode.Override.LabelEdit = DefaultableBoolean.True;
+                apartmentsNode.Tag = building.Apartments;
                 foreach ( BApartment apartment in building.Apartments )
                 {
-                    AddApartmentNode(nodeDoc, ultraTreeNode2, apartment);
+                    AddApartmentNode(nodeDoc, apartmentsNode, apartment);
                 }
             }
         }
@@ -307,10 +307,10 @@ namespace Torvolio.DalbeNia
                 }
                 if ( bRecursive )
                 {
-                    UltraTreeNode ultraTreeNode2 = DocumentViewer.FindNodeByTagRecursive(ultraTreeNode, obj, true);
-                    if ( ultraTreeNode2 != null )
+                    UltraTreeNode foundNode = DocumentViewer.FindNodeByTagRecursive(ultraTreeNode, obj, true);
+                    if ( foundNode != null )
                     {
-                        return ultraTreeNode2;
+                        return foundNode;
                     }
                 }
             }
@@ -597,14 +597,14 @@ namespace Torvolio.DalbeNia
                     BFoilShell foilShell = ultraTreeNode.Tag as BFoilShell;
                     if ( foilShell == null )
                         continue;
-                    foreach ( UltraTreeNode ultraTreeNode2 in ultraTreeNode.Nodes )
+                    foreach ( UltraTreeNode childNode in ultraTreeNode.Nodes )
                     {
                         foreach ( object item in ((BGroup)foilShell).BaseObjectList )
                         {
                             if ( item == bFoil )
                             {
                                 ultraTreeNode.Expanded = true;
-                                ultraTreeNode2.Expanded = true;
+                                childNode.Expanded = true;
                                 return;
                             }
                         }
