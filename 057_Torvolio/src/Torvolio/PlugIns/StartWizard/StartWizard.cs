@@ -132,24 +132,24 @@ namespace Torvolio.PlugIns.StartWizard
             imageList.ImageSize = new Size(16, 16);
 
             MenuEntryList menuEntryList = new MenuEntryList();
-            MenuEntry widthEntry = new MenuEntry(ResourceHelper.GetGuid("PlugInMenuSelectProjects"));
-            widthEntry.DocumentRelated = false;
-            widthEntry.FirstInGroup = true;
-            widthEntry.Text = VersionResources.ReadValue("strWizardMenuBarProjects",
+            MenuEntry selectProjectsEntry = new MenuEntry(ResourceHelper.GetGuid("PlugInMenuSelectProjects"));
+            selectProjectsEntry.DocumentRelated = false;
+            selectProjectsEntry.FirstInGroup = true;
+            selectProjectsEntry.Text = VersionResources.ReadValue("strWizardMenuBarProjects",
                ResourceHelper.GetString("strStartWizardMenuBarProjects"));
-            widthEntry.ImageIndex = imageList.Images.Add(VersionResources.ReadValue("imgWizardMenuBarMainButton",
+            selectProjectsEntry.ImageIndex = imageList.Images.Add(VersionResources.ReadValue("imgWizardMenuBarMainButton",
                 ResourceHelper.LoadBitmap("imgButtonMenuBar")), Color.Transparent);
-            widthEntry.ClickHandler = new MenuEntryClickEventHandler(this.OnMenuEntrySelectProjectsClick);
-            menuEntryList.Add(widthEntry);
+            selectProjectsEntry.ClickHandler = new MenuEntryClickEventHandler(this.OnMenuEntrySelectProjectsClick);
+            menuEntryList.Add(selectProjectsEntry);
 
-            MenuEntry menuEntryCreateRoomContour = new MenuEntry(ResourceHelper.GetGuid("PlugInMenuLoadProject"));
-            menuEntryCreateRoomContour.DocumentRelated = false;
-            menuEntryCreateRoomContour.FirstInGroup = false;
-            menuEntryCreateRoomContour.Text = VersionResources.ReadValue("strWizardMenuBarNewProject",
+            MenuEntry newProjectEntry = new MenuEntry(ResourceHelper.GetGuid("PlugInMenuLoadProject"));
+            newProjectEntry.DocumentRelated = false;
+            newProjectEntry.FirstInGroup = false;
+            newProjectEntry.Text = VersionResources.ReadValue("strWizardMenuBarNewProject",
                 ResourceHelper.GetString("strStartWizardMenuBarNewProject"));
-            menuEntryCreateRoomContour.ImageIndex = imageList.Images.Add(ResourceHelper.LoadBitmap("imgNewProject16"), Color.Transparent);
-            menuEntryCreateRoomContour.ClickHandler = new MenuEntryClickEventHandler(this.OnMenuEntryNewProjectClick);
-            menuEntryList.Add(menuEntryCreateRoomContour);
+            newProjectEntry.ImageIndex = imageList.Images.Add(ResourceHelper.LoadBitmap("imgNewProject16"), Color.Transparent);
+            newProjectEntry.ClickHandler = new MenuEntryClickEventHandler(this.OnMenuEntryNewProjectClick);
+            menuEntryList.Add(newProjectEntry);
 
             MenuEntry menuEntryWebSite = new MenuEntry(ResourceHelper.GetGuid("PlugInMenuWebside"));
             menuEntryWebSite.DocumentRelated = false;
@@ -165,8 +165,8 @@ namespace Torvolio.PlugIns.StartWizard
 
             RibbonTabData applicationTabData = new RibbonTabData(ApplicationRibbonTabs.Application.ToString(), imageList);
             RibbonGroupData planingGroupData = new RibbonGroupData(BuildingRibbonGroups.BuildingPlaning.ToString());
-            planingGroupData.MenuEntries.Add(widthEntry);
-            planingGroupData.MenuEntries.Add(menuEntryCreateRoomContour);
+            planingGroupData.MenuEntries.Add(selectProjectsEntry);
+            planingGroupData.MenuEntries.Add(newProjectEntry);
             applicationTabData.Groups.Add(planingGroupData);
 
             plugInHost.AddRibbonTabWithGroupsAndTools(applicationTabData);
@@ -235,24 +235,24 @@ namespace Torvolio.PlugIns.StartWizard
             ShowStartWizard();
         }
 
-        private void OnMenuEntrySelectProjectsClick(IView view, Guid caption, bool arg3)
+        private void OnMenuEntrySelectProjectsClick(IView view, Guid entryID, bool state)
         {
             ShowStartWizard();
         }
 
-        private void OnMenuEntryNewProjectClick(IView view, Guid caption, bool arg3)
+        private void OnMenuEntryNewProjectClick(IView view, Guid entryID, bool state)
         {
             try
             {
                 RunProjectWizard();
             }
-            catch (Exception exception1)
+            catch (Exception exception)
             {
-                Logging.Log(null, exception1);
+                Logging.Log(null, exception);
             }
         }
 
-        private void OnMenuEntryTrainingVideosClick(IView view, Guid caption, bool arg3)
+        private void OnMenuEntryTrainingVideosClick(IView view, Guid entryID, bool state)
         {
             OpenTrainingVideos();
         }
