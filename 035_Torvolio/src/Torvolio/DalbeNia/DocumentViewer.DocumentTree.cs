@@ -33,46 +33,46 @@ namespace Torvolio.DalbeNia
         {
             // Prefixing the object GUID with the document GUID keeps keys distinct when two open
             // documents hold objects with the same GUID.
-            string text = apartment.ObjectGuid.ToString();
+            string nodeKey = apartment.ObjectGuid.ToString();
             Document doc = nodeDoc.Tag as Document;
             if ( doc != null )
             {
-                text = doc.DocumentGuid.ToString() + text;
+                nodeKey = doc.DocumentGuid.ToString() + nodeKey;
             }
             UltraTreeNode ultraTreeNode;
             // An existing node with this key is removed and a new one is inserted at the same
             // index. It keeps its place among its siblings but starts with no children.
-            int index = nodeDocContainer.Nodes.IndexOf( text );
+            int index = nodeDocContainer.Nodes.IndexOf( nodeKey );
             if ( index >= 0 )
             {
                 nodeDocContainer.Nodes.RemoveAt( index );
-                ultraTreeNode = nodeDocContainer.Nodes.Insert( index, text, apartment.Props.ObjectName );
+                ultraTreeNode = nodeDocContainer.Nodes.Insert( index, nodeKey, apartment.Props.ObjectName );
             }
             else
             {
-                ultraTreeNode = nodeDocContainer.Nodes.Add( text, apartment.Props.ObjectName );
+                ultraTreeNode = nodeDocContainer.Nodes.Add( nodeKey, apartment.Props.ObjectName );
             }
             ConfigureNode( ultraTreeNode, true, ResourceHelper.LoadBitmap( "Apartment_16x16.bmp" ), apartment, DefaultableBoolean.True );
         }
 
         private void AddStoryNode(UltraTreeNode nodeDoc, UltraTreeNode nodeBuilding, BStory story)
         {
-            string text = story.ObjectGuid.ToString();
+            string nodeKey = story.ObjectGuid.ToString();
             Document doc = nodeDoc.Tag as Document;
             if ( doc != null )
             {
-                text = doc.DocumentGuid.ToString() + text;
+                nodeKey = doc.DocumentGuid.ToString() + nodeKey;
             }
             UltraTreeNode ultraTreeNode;
-            int index = nodeBuilding.Nodes.IndexOf( text );
+            int index = nodeBuilding.Nodes.IndexOf( nodeKey );
             if ( index >= 0 )
             {
                 nodeBuilding.Nodes.RemoveAt( index );
-                ultraTreeNode = nodeBuilding.Nodes.Insert( index, text, story.Props.ObjectName );
+                ultraTreeNode = nodeBuilding.Nodes.Insert( index, nodeKey, story.Props.ObjectName );
             }
             else
             {
-                ultraTreeNode = nodeBuilding.Nodes.Add( text, story.Props.ObjectName );
+                ultraTreeNode = nodeBuilding.Nodes.Add( nodeKey, story.Props.ObjectName );
             }
             ConfigureNode( ultraTreeNode, true, ResourceHelper.LoadBitmap( "Story_16x16.bmp" ), story, DefaultableBoolean.True );
             foreach ( IBaseObject item in story.Foils.BaseObjectList )
@@ -89,22 +89,22 @@ namespace Torvolio.DalbeNia
 
         private void AddBuildingNode(UltraTreeNode nodeDoc, BBuilding building)
         {
-            string text = building.ObjectGuid.ToString();
+            string nodeKey = building.ObjectGuid.ToString();
             Document doc = nodeDoc.Tag as Document;
             if ( doc != null )
             {
-                text = doc.DocumentGuid.ToString() + text;
+                nodeKey = doc.DocumentGuid.ToString() + nodeKey;
             }
-            int index = nodeDoc.Nodes.IndexOf( text );
+            int index = nodeDoc.Nodes.IndexOf( nodeKey );
             UltraTreeNode ultraTreeNode;
             if ( index >= 0 )
             {
                 nodeDoc.Nodes.RemoveAt( index );
-                ultraTreeNode = nodeDoc.Nodes.Insert( index, text, building.Props.ObjectName );
+                ultraTreeNode = nodeDoc.Nodes.Insert( index, nodeKey, building.Props.ObjectName );
             }
             else
             {
-                ultraTreeNode = nodeDoc.Nodes.Add( text, building.Props.ObjectName );
+                ultraTreeNode = nodeDoc.Nodes.Add( nodeKey, building.Props.ObjectName );
             }
             ConfigureNode( ultraTreeNode, true, ResourceHelper.LoadBitmap( "Building_16x16.bmp" ), building, DefaultableBoolean.True );
             foreach ( BStory story in building.Stories )
@@ -116,12 +116,12 @@ namespace Torvolio.DalbeNia
             // Tag is the apartment collection.
             if ( building.Apartments.Count > 0 )
             {
-                text = System.Guid.NewGuid().ToString();
+                nodeKey = System.Guid.NewGuid().ToString();
                 if ( doc != null )
                 {
-                    text = doc.DocumentGuid.ToString() + text;
+                    nodeKey = doc.DocumentGuid.ToString() + nodeKey;
                 }
-                UltraTreeNode apartmentsNode = ultraTreeNode.Nodes.Add( text, Torvolio.DalbeNia.Resources.Strings.strApartments );
+                UltraTreeNode apartmentsNode = ultraTreeNode.Nodes.Add( nodeKey, Torvolio.DalbeNia.Resources.Strings.strApartments );
                 apartmentsNode.Override.LabelEdit = DefaultableBoolean.True;
                 apartmentsNode.Tag = building.Apartments;
                 foreach ( BApartment apartment in building.Apartments )

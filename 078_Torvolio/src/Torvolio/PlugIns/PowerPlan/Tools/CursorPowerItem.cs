@@ -123,7 +123,7 @@ namespace Torvolio.PlugIns.PowerPlan.Tools
 			if (toolPlaceObject != null)
 			{
 				double angle = toolPlaceObject.Angle;
-				string text = viewMan2D.ViewManGuid.ToString();
+				string viewKey = viewMan2D.ViewManGuid.ToString();
 				foreach (BaseObject item in baseObjects)
 				{
 					var baseObject = item;
@@ -196,14 +196,14 @@ namespace Torvolio.PlugIns.PowerPlan.Tools
 							{
 								StringObjectPair stringObjectPair;
 								var meshesByFile = default(StringObjectDictionary);
-								if (!meshCache.ContainsKey(text))
+								if (!meshCache.ContainsKey(viewKey))
 								{
 									stringObjectPair = new StringObjectPair(viewMan2D.ViewManGuid.ToString(), new StringObjectDictionary());
 									meshCache.Add(stringObjectPair);
 								}
 								else
 								{
-									int index = meshCache.IndexOfKey(text);
+									int index = meshCache.IndexOfKey(viewKey);
 									stringObjectPair = meshCache[index];
 								}
 								if (stringObjectPair.Value is StringObjectDictionary)
