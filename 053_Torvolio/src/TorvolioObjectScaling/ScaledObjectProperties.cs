@@ -250,34 +250,34 @@ namespace TorvolioObjectScaling
 					}
 				}
 			}
-			FileChunk fileChunk2 = null;
+			FileChunk pdfChunk = null;
 			try
 			{
-				fileChunk2 = new FileChunk(TorvolioChunkIDs.CYG_CHUNK_ID_PDF);
+				pdfChunk = new FileChunk(TorvolioChunkIDs.CYG_CHUNK_ID_PDF);
 				FileInfo fileInfo = new FileInfo(n);
 				// The whole file is read into one chunk; the length cast to int limits it to files
 				// under 2 GB. Any read failure returns false.
 				using (FileStream fileStream = fileInfo.Open(FileMode.Open))
 				{
 					BinaryReader binaryReader = new BinaryReader(fileStream);
-					fileChunk2.ChunkData = new byte[fileStream.Length];
-					binaryReader.Read(fileChunk2.ChunkData, 0, (int)fileStream.Length);
+					pdfChunk.ChunkData = new byte[fileStream.Length];
+					binaryReader.Read(pdfChunk.ChunkData, 0, (int)fileStream.Length);
 					fileStream.Close();
 				}
 			}
 			catch
 			{
-				if (fileChunk2 != null)
+				if (pdfChunk != null)
 				{
-					fileChunk2.Close();
+					pdfChunk.Close();
 				}
 				return false;
 			}
 			if (e != null)
 			{
-				e.NonVisualChunks.Add(fileChunk2);
+				e.NonVisualChunks.Add(pdfChunk);
 			}
-			fileChunk2.Close();
+			pdfChunk.Close();
 			return true;
 		}
 

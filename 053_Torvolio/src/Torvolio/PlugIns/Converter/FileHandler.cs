@@ -254,17 +254,17 @@ namespace Torvolio.PlugIns.Converter
 						}
 						catch (Exception ex)
 						{
-							DialogResult dr2;
+							DialogResult answer;
 
-							dr2 = MessageBox.Show(ResourceHelper.GetString("strDeletionFailed").Replace("%s", fileNames[i]) + ":\n" + ex.Message, ResourceHelper.GetString("strConverterName"), MessageBoxButtons.AbortRetryIgnore, MessageBoxIcon.Warning);
-							if (dr2 == DialogResult.Retry)
+							answer = MessageBox.Show(ResourceHelper.GetString("strDeletionFailed").Replace("%s", fileNames[i]) + ":\n" + ex.Message, ResourceHelper.GetString("strConverterName"), MessageBoxButtons.AbortRetryIgnore, MessageBoxIcon.Warning);
+							if (answer == DialogResult.Retry)
 							{
 								// Retry calls this method again for the single path with no
 								// prompt, so repeated failures nest further dialogs. Ignore moves
 								// on, and Abort stops the rest of the list.
 								DeleteFiles(new string[] { fileNames[i] }, false);
 							}
-							else if (dr2 == DialogResult.Abort)
+							else if (answer == DialogResult.Abort)
 							{
 								break;
 							}
@@ -280,14 +280,14 @@ namespace Torvolio.PlugIns.Converter
 						}
 						catch (Exception ex)
 						{
-							DialogResult dr2;
+							DialogResult answer;
 
-							dr2 = MessageBox.Show(ResourceHelper.GetString("strDeletionFailed").Replace("%s", fileNames[i]) + ":\n" + ex.Message, ResourceHelper.GetString("strConverterName"), MessageBoxButtons.AbortRetryIgnore, MessageBoxIcon.Warning);
-							if (dr2 == DialogResult.Retry)
+							answer = MessageBox.Show(ResourceHelper.GetString("strDeletionFailed").Replace("%s", fileNames[i]) + ":\n" + ex.Message, ResourceHelper.GetString("strConverterName"), MessageBoxButtons.AbortRetryIgnore, MessageBoxIcon.Warning);
+							if (answer == DialogResult.Retry)
 							{
 								DeleteFiles(new string[] { fileNames[i] }, false);
 							}
-							else if (dr2 == DialogResult.Abort)
+							else if (answer == DialogResult.Abort)
 							{
 								break;
 							}
