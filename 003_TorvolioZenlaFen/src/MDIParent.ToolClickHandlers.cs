@@ -196,11 +196,11 @@ namespace Torvolio.ZenlaFen
                     // Only the "EditWizards" ribbon group maps to a category: the one whose key
                     // equals the localized "strEditingToolbar" string, so the key depends on the
                     // current UI language.
-                    RibbonGroup parentRibbonGroup2 = p_Tool.Owner as RibbonGroup;
+                    RibbonGroup ownerRibbonGroup = p_Tool.Owner as RibbonGroup;
                     
                     foreach (ToolBase menuItem in this.categoryMenu.Tools)
                     {
-                        if (parentRibbonGroup2.Key == "EditWizards" && menuItem.Key == Torvolio.CyCore.ResourceHelper.GetString("strEditingToolbar"))
+                        if (ownerRibbonGroup.Key == "EditWizards" && menuItem.Key == Torvolio.CyCore.ResourceHelper.GetString("strEditingToolbar"))
                         {
                             StateButtonTool sbTool = menuItem as StateButtonTool;
                             if (sbTool != null)
