@@ -15,10 +15,10 @@ namespace Torvolio.DalbeNia {
 	public partial class DocumentViewer : UserControl, ISupportInitialize {
 
 		/// <summary>
-		/// Moves a view node one step up (x true) or down (x false) among its siblings and repeats
+		/// Moves a view node one step up (up true) or down (up false) among its siblings and repeats
 		/// the move in the model, so the tree order and the model order stay in step.
 		/// </summary>
-		void MoveViewNode(UltraTreeNode e, bool x) {
+		void MoveViewNode(UltraTreeNode e, bool up) {
 			var node = e;
 			var view = node.Tag as IView;
 			if (view != null) {
@@ -30,7 +30,7 @@ namespace Torvolio.DalbeNia {
 				if (node.Parent.Tag is ViewCollList) {
 					int count = node.Parent.Nodes.Cast<UltraTreeNode>().Count(item => item.Tag is ViewCategory);
 					int index = node.Parent.Nodes.IndexOf(node);
-					if (x && index > count) {
+					if (up && index > count) {
 						parentNode.Nodes.RemoveAt(index);
 						parentNode.Nodes.Insert(index - 1, node);
 						parentNode.Nodes[index - 1].Selected = true;
@@ -60,7 +60,7 @@ namespace Torvolio.DalbeNia {
 						doc.Views.Insert(d, v);
 					}
 
-					if (!x && index < node.Parent.Nodes.Count - 1) {
+					if (!up && index < node.Parent.Nodes.Count - 1) {
 						parentNode.Nodes.RemoveAt(index);
 						parentNode.Nodes.Insert(index + 1, node);
 						parentNode.Nodes[index + 1].Selected = true;
@@ -95,7 +95,7 @@ namespace Torvolio.DalbeNia {
 					// A view inside a category moves only within that category's ViewGuidList, and
 					// only when the neighbour node is also a view.
 					int index = node.Parent.Nodes.IndexOf(node);
-					if (x && index > 0) {
+					if (up && index > 0) {
 						int i = category.ViewGuidList.IndexOf(view.ViewGuid);
 						var v = node.Parent.Nodes[index - 1].Tag as IView;
 						if (v != null) {
@@ -113,7 +113,7 @@ namespace Torvolio.DalbeNia {
 						}
 					}
 
-					if (!x && index < node.Parent.Nodes.Count - 1) {
+					if (!up && index < node.Parent.Nodes.Count - 1) {
 						int i = category.ViewGuidList.IndexOf(view.ViewGuid);
 						var v = node.Parent.Nodes[index + 1].Tag as IView;
 						if (v != null) {
@@ -139,35 +139,35 @@ namespace Torvolio.DalbeNia {
 		/// move shifts the category by one place both in doc.ViewCategories and among the nodes, so
 		/// the two orders must already match.
 		/// </summary>
-		void MoveCategoryNode(UltraTreeNode e, bool x) {
-			Document doc = e.Parent.Parent.Tag as Document;
+		void MoveCategoryNode(UltraTreeNode node, bool up) {
+			Document doc = node.Parent.Parent.Tag as Document;
 			if (doc == null) {
 				return;
 			}
-			ViewCategory category = e.Tag as ViewCategory;
-			UltraTreeNode parentNode = e.Parent;
+			ViewCategory category = node.Tag as ViewCategory;
+			UltraTreeNode parentNode = node.Parent;
 			int count = parentNode.Nodes.Cast<UltraTreeNode>().Count(item => item.Tag is ViewCategory);
-			int index = parentNode.Nodes.IndexOf(e);
-			if (x && index > 0) {
+			int index = parentNode.Nodes.IndexOf(node);
+			if (up && index > 0) {
 				int i = doc.ViewCategories.IndexOf(category);
 				doc.ViewCategories.RemoveAt(i);
 				doc.ViewCategories.Insert(i - 1, category);
 
 				parentNode.Nodes.RemoveAt(index);
-				parentNode.Nodes.Insert(index - 1, e);
+				parentNode.Nodes.Insert(index - 1, node);
 				tree.ActiveNode = parentNode.Nodes[index - 1];
 				parentNode.Nodes[index - 1].Selected = true;
 			}
 
 			// count limits the move to the category nodes, so a category never moves past them
 			// into the view nodes that follow.
-			if (!x && index < count - 1) {
+			if (!up && index < count - 1) {
 				int i = doc.ViewCategories.IndexOf(category);
 				doc.ViewCategories.RemoveAt(i);
 				doc.ViewCategories.Insert(i + 1, category);
 
 				parentNode.Nodes.RemoveAt(index);
-				parentNode.Nodes.Insert(index + 1, e);
+				parentNode.Nodes.Insert(index + 1, node);
 				tree.ActiveNode = parentNode.Nodes[index + 1];
 				parentNode.Nodes[index + 1].Selected = true;
 			}
@@ -177,30 +177,30 @@ namespace Torvolio.DalbeNia {
 		/// The ApartmentList and the child nodes are each shifted by one place, so both must hold
 		/// the apartments in the same order.
 		/// </summary>
-		void MoveApartmentNode(UltraTreeNode e, bool x) {
-			var apartment = e.Tag as BApartment;
+		void MoveApartmentNode(UltraTreeNode node, bool up) {
+			var apartment = node.Tag as BApartment;
 			if (apartment != null) {
-				var parentNode = e.Parent;
+				var parentNode = node.Parent;
 				var apartments = parentNode.Tag as ApartmentList;
 				if (apartments != null) {
-					int index = parentNode.Nodes.IndexOf(e);
-					if (x && index > 0) {
+					int index = parentNode.Nodes.IndexOf(node);
+					if (up && index > 0) {
 						int i = apartments.IndexOf(apartment);
 						apartments.RemoveAt(i);
 						apartments.Insert(i - 1, apartment);
 
 						parentNode.Nodes.RemoveAt(index);
-						parentNode.Nodes.Insert(index - 1, e);
+						parentNode.Nodes.Insert(index - 1, node);
 						tree.ActiveNode = parentNode.Nodes[index - 1];
 						parentNode.Nodes[index - 1].Selected = true;
 					}
-					if (!x && index < parentNode.Nodes.Count - 1) {
+					if (!up && index < parentNode.Nodes.Count - 1) {
 						int i = apartments.IndexOf(apartment);
 						apartments.RemoveAt(i);
 						apartments.Insert(i + 1, apartment);
 
 						parentNode.Nodes.RemoveAt(index);
-						parentNode.Nodes.Insert(index + 1, e);
+						parentNode.Nodes.Insert(index + 1, node);
 						tree.ActiveNode = parentNode.Nodes[index + 1];
 						parentNode.Nodes[index + 1].Selected = true;
 					}
