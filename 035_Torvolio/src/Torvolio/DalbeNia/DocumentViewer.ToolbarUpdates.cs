@@ -21,10 +21,10 @@ namespace Torvolio.DalbeNia
     public partial class DocumentViewer : UserControl, ISupportInitialize
     {
         /// <summary>
-        /// Sets the toolbars and the "ultraContextFoil" menu for a selected foil; e is the owning
-        /// story or null.
+        /// Sets the toolbars and the "ultraContextFoil" menu for a selected foil; story is the story
+        /// that holds it, or null.
         /// </summary>
-        void UpdateFoilToolbars(BStory e)
+        void UpdateFoilToolbars(BStory story)
         {
             // Cached custom task buttons from earlier selections are hidden first; only those
             // listed by the current provider are shown again below.
@@ -48,14 +48,14 @@ namespace Torvolio.DalbeNia
          
             // True when there is something to reorder: more than one foil on the story, or a sub
             // shell with siblings. It drives Delete and the Foil toolbar.
-            Boolean Algoritm = ((e != null && e.Foils.BaseObjectList.Count > 1) ||
+            Boolean canReorder = ((story != null && story.Foils.BaseObjectList.Count > 1) ||
                 (tree.SelectedNodes[0].Tag is BFoilSubShell && tree.SelectedNodes[0].Parent.Nodes.Count > 1));
 
             toolbarsManager.Toolbars["Default"].DockedColumn = 0;
             toolbarsManager.Toolbars["Default"].DockedRow = 0;
             toolbarsManager.Toolbars["Default"].Tools["SetCurrent"].SharedProps.Visible = isFoilAllowed;
             toolbarsManager.Toolbars["Default"].Tools["Properties"].SharedProps.Visible = true;
-            toolbarsManager.Toolbars["Default"].Tools["Delete"].SharedProps.Visible = Algoritm || tree.ActiveNode.Tag is Torvolio.CyCore.BSubFoil;
+            toolbarsManager.Toolbars["Default"].Tools["Delete"].SharedProps.Visible = canReorder || tree.ActiveNode.Tag is Torvolio.CyCore.BSubFoil;
             toolbarsManager.Toolbars["Default"].Tools["NewFoil"].InstanceProps.Visible = tree.SelectedNodes[0].Tag is BFoilShell ? DefaultableBoolean.True : DefaultableBoolean.False;
 
             bool selectionOnFoil = false;
@@ -73,22 +73,22 @@ namespace Torvolio.DalbeNia
                 }
             }
 
-            toolbarsManager.Toolbars["Default"].Tools["CopyFoilSelected"].SharedProps.Visible = e != null;
+            toolbarsManager.Toolbars["Default"].Tools["CopyFoilSelected"].SharedProps.Visible = story != null;
             // Enabled only when at least one selected object in the document lies on the active
             // foil.
-            toolbarsManager.Toolbars["Default"].Tools["CopyFoilSelected"].SharedProps.Enabled = (e != null & selectionOnFoil);
+            toolbarsManager.Toolbars["Default"].Tools["CopyFoilSelected"].SharedProps.Enabled = (story != null & selectionOnFoil);
             
-            toolbarsManager.Toolbars["Default"].Tools["CopyFoil"].SharedProps.Visible = e != null;
+            toolbarsManager.Toolbars["Default"].Tools["CopyFoil"].SharedProps.Visible = story != null;
             
-            toolbarsManager.Toolbars["Default"].Tools["Color2DRep"].SharedProps.Visible = e != null;
+            toolbarsManager.Toolbars["Default"].Tools["Color2DRep"].SharedProps.Visible = story != null;
             // Colouring the 2D representation is offered only in a top view.
-            toolbarsManager.Toolbars["Default"].Tools["Color2DRep"].SharedProps.Enabled = e != null && Torvolio.CyCore.Application.ActiveViewMan is ViewManTopView;
+            toolbarsManager.Toolbars["Default"].Tools["Color2DRep"].SharedProps.Enabled = story != null && Torvolio.CyCore.Application.ActiveViewMan is ViewManTopView;
 
             toolbarsManager.Toolbars["Default"].Visible = true;
 
             // There is no else branch, so the Foil toolbar stays hidden from the reset in
             // UpdateToolbarsForSelection.
-            if (Algoritm)
+            if (canReorder)
             {
                 toolbarsManager.Toolbars["Foil"].DockedColumn = 1;
                 toolbarsManager.Toolbars["Foil"].DockedRow = 0;
