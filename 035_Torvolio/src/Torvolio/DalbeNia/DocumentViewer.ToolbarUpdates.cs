@@ -184,7 +184,7 @@ namespace Torvolio.DalbeNia
 
             toolbarsManager.SetContextMenuUltra(tree, "ultraContextViews");
         }
-        private void UpdateCategoryToolbars(UltraTreeNode t)
+        private void UpdateCategoryToolbars(UltraTreeNode node)
         {
             toolbarsManager.Toolbars["Default"].DockedColumn = 0;
             toolbarsManager.Toolbars["Default"].DockedRow = 0;
@@ -193,7 +193,7 @@ namespace Torvolio.DalbeNia
             toolbarsManager.Toolbars["Default"].Tools["Delete"].SharedProps.Visible = true;
             // Only siblings with a nonzero width count. For example, three siblings with one of
             // zero width leave two, so the move buttons are shown.
-            if (t.Parent.Nodes.Cast<UltraTreeNode>().Count(i => i.Bounds.Width != 0) > 1)
+            if (node.Parent.Nodes.Cast<UltraTreeNode>().Count(i => i.Bounds.Width != 0) > 1)
             {
                 toolbarsManager.Toolbars["Category"].DockedColumn = 1;
                 toolbarsManager.Toolbars["Category"].DockedRow = 0;
@@ -209,7 +209,7 @@ namespace Torvolio.DalbeNia
             }
             toolbarsManager.SetContextMenuUltra(tree, "ultraContextViewCategory");
         }
-        private void UpdateViewToolbars(UltraTreeNode t)
+        private void UpdateViewToolbars(UltraTreeNode node)
         {
             toolbarsManager.Toolbars["Default"].DockedColumn = 0;
             toolbarsManager.Toolbars["Default"].Visible = true;
@@ -221,8 +221,8 @@ namespace Torvolio.DalbeNia
             toolbarsManager.Toolbars["Default"].Tools["Color2DRep"].SharedProps.Visible = false;
             // document is null when the tag is not an IView, which sends the code to the else
             // branch below.
-            Document document = (t.Tag as IView)?.Document;
-            if (t.Parent.Nodes.Cast<UltraTreeNode>().Count(i => i.Bounds.Width != 0) > 1)
+            Document document = (node.Tag as IView)?.Document;
+            if (node.Parent.Nodes.Cast<UltraTreeNode>().Count(i => i.Bounds.Width != 0) > 1)
             {
                 toolbarsManager.Toolbars["View"].DockedColumn = 1;
                 toolbarsManager.Toolbars["View"].DockedRow = 0;
@@ -246,7 +246,7 @@ namespace Torvolio.DalbeNia
                     int removeTools = toolbarsManager.Tools.IndexOf("RemoveFromCategory");
                     if (removeTools >= 0) 
                         toolbarsManager.Tools.RemoveAt(removeTools);
-                    if (t.Parent.Tag is Torvolio.CyCore.ViewCategories.ViewCategory)
+                    if (node.Parent.Tag is Torvolio.CyCore.ViewCategories.ViewCategory)
                     {
                         var button = new ButtonTool("RemoveFromCategory");
                         button.SharedProps.Caption = Resources.Strings.strRemoveViewFromCategory;
@@ -387,10 +387,10 @@ namespace Torvolio.DalbeNia
         /// Searches only top-level nodes by reference and returns null when no node holds the
         /// document.
         /// </summary>
-        private UltraTreeNode FindDocumentNode(Document t)
+        private UltraTreeNode FindDocumentNode(Document doc)
         {
-            foreach (UltraTreeNode i in tree.Nodes)
-                if (i.Tag == t) return i;
+            foreach (UltraTreeNode node in tree.Nodes)
+                if (node.Tag == doc) return node;
 
             return null;
         }
