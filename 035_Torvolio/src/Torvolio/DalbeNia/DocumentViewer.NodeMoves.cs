@@ -220,28 +220,28 @@ namespace Torvolio.DalbeNia {
 			return building.Stories.Cast<BStory>().Any(item => StoryHasViewFoil(man, item));
 		}
 
-		void RemoveTreeItem(UltraTreeNode e) {
-			if (e.Tag is BBuilding) {
-				var building = e.Tag as BBuilding;
+		void RemoveTreeItem(UltraTreeNode node) {
+			if (node.Tag is BBuilding) {
+				var building = node.Tag as BBuilding;
 				var environment = building.Parent as BEnvironment;
 				// A building whose parent is not a BEnvironment is left in both the tree and the
 				// model.
 				if (environment == null) {
 					return;
 				}
-				e.Parent.Nodes.Remove(e);
+				node.Parent.Nodes.Remove(node);
 				environment.RemoveBuilding(building, Document.UndoMode.Undo);
 				RefreshDocumentNode(environment.Document);
 				return;
 			}
 
-			if (e.Tag is BStory) {
-				var story = e.Tag as BStory;
+			if (node.Tag is BStory) {
+				var story = node.Tag as BStory;
 				var building = story.Parent as BBuilding;
 				if (building == null) {
 					return;
 				}
-				e.Parent.Nodes.Remove(e);
+				node.Parent.Nodes.Remove(node);
 				building.RemoveStory(story, false);
 				building.Document.Remove(story);
 				RefreshDocumentNode(building.Document);
@@ -258,8 +258,8 @@ namespace Torvolio.DalbeNia {
 				return;
 			}
 
-			if (e.Tag is BApartment) {
-				var apt = e.Tag as BApartment;
+			if (node.Tag is BApartment) {
+				var apt = node.Tag as BApartment;
 				var building = apt.Parent as BBuilding;
 				if (building == null) {
 					return;
@@ -280,23 +280,23 @@ namespace Torvolio.DalbeNia {
 				}
 
 				building.Apartments.Remove(apt);
-				e.Parent.Nodes.Remove(e);
+				node.Parent.Nodes.Remove(node);
 				RefreshDocumentNode(building.Document);
 			}
 
-			if (e.Tag is BFoil || e.Tag is BFoilAEC) {
-				var foil = e.Tag as BFoil;
+			if (node.Tag is BFoil || node.Tag is BFoilAEC) {
+				var foil = node.Tag as BFoil;
 				if (foil == null) {
 					return;
 				}
-				var parentNode = e.Parent;
+				var parentNode = node.Parent;
 				// The last layer of a story is never removed unless it is a BFoilSubShell.
 				if (parentNode.Nodes.Count == 1 && !(foil is BFoilSubShell)) {
 					return;
 				}
 				var story = parentNode.Tag as BStory;
 				if (story != null) {
-					parentNode.Nodes.Remove(e);
+					parentNode.Nodes.Remove(node);
 					// This keeps the only layer that remains from being left unchecked.
 					if (parentNode.Nodes.Count == 1 && parentNode.Nodes[0].CheckedState == System.Windows.Forms.CheckState.Unchecked) {
 						parentNode.Nodes[0].CheckedState = System.Windows.Forms.CheckState.Checked;
@@ -308,7 +308,7 @@ namespace Torvolio.DalbeNia {
 				}
 				var foilShell = parentNode.Tag as BFoilShell;
 				if (foilShell != null) {
-					parentNode.Nodes.Remove(e);
+					parentNode.Nodes.Remove(node);
 					foilShell.BaseObjectList.Remove(foil);
 					foilShell.Document.Remove(foil);
 					RefreshDocumentNode(foilShell.Document);
@@ -318,9 +318,9 @@ namespace Torvolio.DalbeNia {
 
 			// The category's node is not removed here; the document node is refreshed and then
 			// activated.
-			if (e.Tag is ViewCategory) {
-				var category = e.Tag as ViewCategory;
-				var doc = e.Parent.Parent.Tag as Document;
+			if (node.Tag is ViewCategory) {
+				var category = node.Tag as ViewCategory;
+				var doc = node.Parent.Parent.Tag as Document;
 				if (doc != null) {
 					doc.ViewCategories.Remove(category);
 					RefreshDocumentNode(doc);
