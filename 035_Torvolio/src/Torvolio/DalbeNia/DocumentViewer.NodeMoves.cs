@@ -324,8 +324,7 @@ namespace Torvolio.DalbeNia {
 				if (doc != null) {
 					doc.ViewCategories.Remove(category);
 					RefreshDocumentNode(doc);
-					var b = FindDocumentNode(doc);
-					ActivateNode(b);
+					ActivateNode(FindDocumentNode(doc));
 				}
 			}
 		}
