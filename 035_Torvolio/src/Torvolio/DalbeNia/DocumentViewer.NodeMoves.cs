@@ -18,8 +18,7 @@ namespace Torvolio.DalbeNia {
 		/// Moves a view node one step up (up true) or down (up false) among its siblings and repeats
 		/// the move in the model, so the tree order and the model order stay in step.
 		/// </summary>
-		void MoveViewNode(UltraTreeNode e, bool up) {
-			var node = e;
+		void MoveViewNode(UltraTreeNode node, bool up) {
 			var view = node.Tag as IView;
 			if (view != null) {
 				var doc = view.Document;
