@@ -388,11 +388,11 @@ namespace TorvolioObjectScaling
 		}
 
 		/// <summary>
-		/// When e is true, a non-distorted object is resized from its loaded extents by
+		/// When rescale is true, a non-distorted object is resized from its loaded extents by
 		/// settings.ScaleFactor. The PDF is embedded again only when the document name changed
 		/// since the last successful embed.
 		/// </summary>
-		private void ApplySettings(bool e)
+		private void ApplySettings(bool rescale)
 		{
 			if (this.lastDocumentName != this.settings.DocumentName)
 			{
@@ -401,7 +401,7 @@ namespace TorvolioObjectScaling
 					this.lastDocumentName = this.settings.DocumentName;
 				}
 			}
-			if (!this.scaleDistorted && e)
+			if (!this.scaleDistorted && rescale)
 			{
 				// Each setter resets and rescales uniformly, so running all three gives the same
 				// result as running one.
@@ -427,24 +427,24 @@ namespace TorvolioObjectScaling
 		/// starting with the old prefix has every occurrence of it replaced, not only the leading
 		/// one.
 		/// </summary>
-		internal void RenameNodes(ISceneNode e, string n, string p)
+		internal void RenameNodes(ISceneNode node, string oldPrefix, string newPrefix)
 		{
-			if (n == null || e.Name == string.Empty)
+			if (oldPrefix == null || node.Name == string.Empty)
 			{
-				if (p != null)
+				if (newPrefix != null)
 				{
-					e.Name = p;
+					node.Name = newPrefix;
 				}
 			}
-			else if (n != string.Empty && e.Name.StartsWith(n))
+			else if (oldPrefix != string.Empty && node.Name.StartsWith(oldPrefix))
 			{
-				// For example, with n "Chair" and p "Seat", "Chair_Leg" becomes "Seat_Leg".
-				e.Name = e.Name.Replace(n, p);
+				// For example, with oldPrefix "Chair" and newPrefix "Seat", "Chair_Leg" becomes "Seat_Leg".
+				node.Name = node.Name.Replace(oldPrefix, newPrefix);
 			}
-			for (int i = 0; i < e.ChildCount; i++)
+			for (int i = 0; i < node.ChildCount; i++)
 			{
-				ISceneNode child = e.GetChild(i);
-				this.RenameNodes(child, n, p);
+				ISceneNode child = node.GetChild(i);
+				this.RenameNodes(child, oldPrefix, newPrefix);
 			}
 			this.IsDirty = true;
 		}
