@@ -169,18 +169,18 @@ namespace TorvolioObjectScaling
 		/// fields empty gets no new chunk; any existing info chunk is always replaced, keeping
 		/// earlier values that the settings leave empty.
 		/// </summary>
-		internal static bool WriteInfoChunk(ISceneNode e, string n, ConverterSettings p)
+		internal static bool WriteInfoChunk(ISceneNode node, string filePath, ConverterSettings settings)
 		{
 			CygFileInfo cygFileInfo = null;
 			bool result = false;
-			for (int i = 0; i < e.NonVisualChunks.Count; i++)
+			for (int i = 0; i < node.NonVisualChunks.Count; i++)
 			{
-				FileChunk fileChunk = e.NonVisualChunks[i];
+				FileChunk fileChunk = node.NonVisualChunks[i];
 				if (fileChunk.ChunkID == TorvolioChunkIDs.CYG_CHUNK_ID_INFO)
 				{
 					cygFileInfo = CygFile.DecodeInfoChunk(fileChunk);
 					// Only the first info chunk is removed and decoded, and the loop stops there.
-					e.NonVisualChunks.Remove(fileChunk);
+					node.NonVisualChunks.Remove(fileChunk);
 					result = true;
 					break;
 				}
@@ -191,39 +191,39 @@ namespace TorvolioObjectScaling
 			}
 			// Empty setting fields never clear a stored value, so a field cannot be blanked
 			// through here.
-			if (!string.IsNullOrEmpty(p.Company))
+			if (!string.IsNullOrEmpty(settings.Company))
 			{
 				result = true;
-				cygFileInfo.Company = p.Company;
+				cygFileInfo.Company = settings.Company;
 			}
-			if (!string.IsNullOrEmpty(p.CompanyUrl))
+			if (!string.IsNullOrEmpty(settings.CompanyUrl))
 			{
 				result = true;
-				cygFileInfo.CompanyLink = p.CompanyUrl;
+				cygFileInfo.CompanyLink = settings.CompanyUrl;
 			}
-			if (!string.IsNullOrEmpty(p.ShownCompanyUrl))
+			if (!string.IsNullOrEmpty(settings.ShownCompanyUrl))
 			{
-				cygFileInfo.CompanyLinkText = p.ShownCompanyUrl;
+				cygFileInfo.CompanyLinkText = settings.ShownCompanyUrl;
 				result = true;
 			}
-			if (!string.IsNullOrEmpty(p.Product))
+			if (!string.IsNullOrEmpty(settings.Product))
 			{
 				result = true;
-				cygFileInfo.Product = p.Product;
+				cygFileInfo.Product = settings.Product;
 			}
-			if (!string.IsNullOrEmpty(p.ProductUrl))
+			if (!string.IsNullOrEmpty(settings.ProductUrl))
 			{
 				result = true;
-				cygFileInfo.ProductLink = p.ProductUrl;
+				cygFileInfo.ProductLink = settings.ProductUrl;
 			}
-			if (!string.IsNullOrEmpty(p.ShownProductUrl))
+			if (!string.IsNullOrEmpty(settings.ShownProductUrl))
 			{
 				result = true;
-				cygFileInfo.ProductLinkText = p.ShownProductUrl;
+				cygFileInfo.ProductLinkText = settings.ShownProductUrl;
 			}
 			if (result)
 			{
-				e.NonVisualChunks.Add(CygFile.CreateInfoChunk(cygFileInfo));
+				node.NonVisualChunks.Add(CygFile.CreateInfoChunk(cygFileInfo));
 			}
 			return true;
 		}
@@ -232,20 +232,20 @@ namespace TorvolioObjectScaling
 		/// An empty document name returns true without touching existing PDF chunks. With a null
 		/// node the file is still read, but the chunk is discarded.
 		/// </summary>
-		internal static bool EmbedPdfChunk(ISceneNode e, string n, string p)
+		internal static bool EmbedPdfChunk(ISceneNode node, string documentName, string filePath)
 		{
-			if (n == string.Empty)
+			if (documentName == string.Empty)
 			{
 				return true;
 			}
-			if (e != null)
+			if (node != null)
 			{
-				for (int i = 0; i < e.NonVisualChunks.Count; i++)
+				for (int i = 0; i < node.NonVisualChunks.Count; i++)
 				{
-					FileChunk fileChunk = e.NonVisualChunks[i];
+					FileChunk fileChunk = node.NonVisualChunks[i];
 					if (fileChunk.ChunkID == TorvolioChunkIDs.CYG_CHUNK_ID_PDF)
 					{
-						e.NonVisualChunks.Remove(fileChunk);
+						node.NonVisualChunks.Remove(fileChunk);
 						i--;
 					}
 				}
@@ -254,7 +254,7 @@ namespace TorvolioObjectScaling
 			try
 			{
 				pdfChunk = new FileChunk(TorvolioChunkIDs.CYG_CHUNK_ID_PDF);
-				FileInfo fileInfo = new FileInfo(n);
+				FileInfo fileInfo = new FileInfo(documentName);
 				// The whole file is read into one chunk; the length cast to int limits it to files
 				// under 2 GB. Any read failure returns false.
 				using (FileStream fileStream = fileInfo.Open(FileMode.Open))
@@ -273,47 +273,47 @@ namespace TorvolioObjectScaling
 				}
 				return false;
 			}
-			if (e != null)
+			if (node != null)
 			{
-				e.NonVisualChunks.Add(pdfChunk);
+				node.NonVisualChunks.Add(pdfChunk);
 			}
 			pdfChunk.Close();
 			return true;
 		}
 
-		internal static void EnableTwoSidedMaterials(ISceneNode e)
+		internal static void EnableTwoSidedMaterials(ISceneNode node)
 		{
-			if (e.Material != null)
+			if (node.Material != null)
 			{
-				e.Material.TwoSided = true;
+				node.Material.TwoSided = true;
 			}
-			for (int i = 0; i < e.ChildCount; i++)
+			for (int i = 0; i < node.ChildCount; i++)
 			{
-				ScaledObjectProperties.EnableTwoSidedMaterials(e.GetChild(i));
+				ScaledObjectProperties.EnableTwoSidedMaterials(node.GetChild(i));
 			}
 		}
 
-		internal static void SetSpecularIntensity(ISceneNode e, double n)
+		internal static void SetSpecularIntensity(ISceneNode node, double intensity)
 		{
-			if (e.Material != null)
+			if (node.Material != null)
 			{
-				e.Material.SpecularIntensity = n;
+				node.Material.SpecularIntensity = intensity;
 			}
-			for (int i = 0; i < e.ChildCount; i++)
+			for (int i = 0; i < node.ChildCount; i++)
 			{
-				ScaledObjectProperties.SetSpecularIntensity(e.GetChild(i), n);
+				ScaledObjectProperties.SetSpecularIntensity(node.GetChild(i), intensity);
 			}
 		}
 
-		internal static void SetShininess(ISceneNode e, double n)
+		internal static void SetShininess(ISceneNode node, double shininess)
 		{
-			if (e.Material != null)
+			if (node.Material != null)
 			{
-				e.Material.Shininess = n;
+				node.Material.Shininess = shininess;
 			}
-			for (int i = 0; i < e.ChildCount; i++)
+			for (int i = 0; i < node.ChildCount; i++)
 			{
-				ScaledObjectProperties.SetShininess(e.GetChild(i), n);
+				ScaledObjectProperties.SetShininess(node.GetChild(i), shininess);
 			}
 		}
 
@@ -322,29 +322,29 @@ namespace TorvolioObjectScaling
 		/// zero would do nothing; nonzero ones are scaled. The result is capped at 100, e.g. 80 *
 		/// 1.5 = 120 becomes 100.
 		/// </summary>
-		internal static void ApplyDiffuseFactor(ISceneNode e, ConverterSettings n)
+		internal static void ApplyDiffuseFactor(ISceneNode node, ConverterSettings settings)
 		{
-			if (e.Material != null)
+			if (node.Material != null)
 			{
-				if (e.Material.DiffuseIntensity == 0.0)
+				if (node.Material.DiffuseIntensity == 0.0)
 				{
-					if (n.ChangeDiffuseRateIfZero)
+					if (settings.ChangeDiffuseRateIfZero)
 					{
-						e.Material.DiffuseIntensity = n.DiffuseRateIfZero;
+						node.Material.DiffuseIntensity = settings.DiffuseRateIfZero;
 					}
 				}
 				else
 				{
-					e.Material.DiffuseIntensity *= n.DiffuseFactor;
+					node.Material.DiffuseIntensity *= settings.DiffuseFactor;
 				}
-				if (e.Material.DiffuseIntensity > 100.0)
+				if (node.Material.DiffuseIntensity > 100.0)
 				{
-					e.Material.DiffuseIntensity = 100.0;
+					node.Material.DiffuseIntensity = 100.0;
 				}
 			}
-			for (int i = 0; i < e.ChildCount; i++)
+			for (int i = 0; i < node.ChildCount; i++)
 			{
-				ScaledObjectProperties.ApplyDiffuseFactor(e.GetChild(i), n);
+				ScaledObjectProperties.ApplyDiffuseFactor(node.GetChild(i), settings);
 			}
 		}
 
