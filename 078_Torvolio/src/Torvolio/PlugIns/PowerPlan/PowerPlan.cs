@@ -142,31 +142,31 @@ namespace Torvolio.PlugIns.PowerPlan
 					XmlNodeList xmlNodes = xDoc.ChildNodes;
 					for (int i = 0; i < xmlNodes.Count; i++)
 					{
-						XmlNode item1 = xDoc.ChildNodes[i];
+						XmlNode topNode = xDoc.ChildNodes[i];
 						// Only the first child of each top-level node is checked for being
 						// "Category". Its children are the items.
-						if (item1.HasChildNodes && item1.ChildNodes[0].Name == "Category")
+						if (topNode.HasChildNodes && topNode.ChildNodes[0].Name == "Category")
 						{
-							XmlNode item2 = item1.ChildNodes[0];
-							if (item2.HasChildNodes)
+							XmlNode categoryNode = topNode.ChildNodes[0];
+							if (categoryNode.HasChildNodes)
 							{
-								XmlNodeList xmlNodes2 = item2.ChildNodes;
-								for (int j = 0; j < xmlNodes2.Count; j++)
+								XmlNodeList itemNodes = categoryNode.ChildNodes;
+								for (int j = 0; j < itemNodes.Count; j++)
 								{
 									PowerItemInfo pwI = new PowerItemInfo();
 									pwI.Country = System.Windows.Forms.Application.CurrentCulture.Name;
 									// Attributes are read by position, not by name: name, file,
 									// description, then the 3D object. A node without attributes
 									// still adds an entry that has only Country set.
-									if (xmlNodes2[j].Attributes?.Count > 0)
+									if (itemNodes[j].Attributes?.Count > 0)
 									{
-										pwI.Name = xmlNodes2[j].Attributes[0].Value;
-										if (xmlNodes2[j].Attributes.Count > 1)
-											pwI.File = xmlNodes2[j].Attributes[1].Value;
-										if (xmlNodes2[j].Attributes.Count > 2)
-											pwI.Description = xmlNodes2[j].Attributes[2].Value;
-										if (xmlNodes2[j].Attributes.Count > 3)
-											pwI.Object3D = xmlNodes2[j].Attributes[3].Value;
+										pwI.Name = itemNodes[j].Attributes[0].Value;
+										if (itemNodes[j].Attributes.Count > 1)
+											pwI.File = itemNodes[j].Attributes[1].Value;
+										if (itemNodes[j].Attributes.Count > 2)
+											pwI.Description = itemNodes[j].Attributes[2].Value;
+										if (itemNodes[j].Attributes.Count > 3)
+											pwI.Object3D = itemNodes[j].Attributes[3].Value;
 									}
 									PowerItemList.Add(pwI);
 								}
