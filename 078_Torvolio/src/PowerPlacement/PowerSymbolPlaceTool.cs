@@ -177,19 +177,19 @@ namespace PowerPlacement
                 {
                     line.SwapPoints();
                 }
-                Line2 line2 = new Line2(contour[1]);
-                if (line2.GetDirection().IsNegative())
+                Line2 otherLine = new Line2(contour[1]);
+                if (otherLine.GetDirection().IsNegative())
                 {
-                    line2.SwapPoints();
+                    otherLine.SwapPoints();
                 }
                 Vector2 pointOnLine;
                 Vector2 pointOnOtherLine;
                 pointOnLine = line.PerpendicularPoint(pointOfObject);
-                pointOnOtherLine = line2.PerpendicularPoint(pointOfObject);
+                pointOnOtherLine = otherLine.PerpendicularPoint(pointOfObject);
                 // A foot point outside the segment counts as infinitely far away, so a wall is
                 // only found when the cursor is level with its length.
                 double distanceToLine = pointOnLine.OnLineSegment(line.p1, line.p2) ? pointOnLine.GetDistanceTo(pointOfObject) : double.MaxValue;
-                double distanceToOtherLine = pointOnOtherLine.OnLineSegment(line2.p1, line2.p2) ? pointOnOtherLine.GetDistanceTo(pointOfObject) : double.MaxValue;
+                double distanceToOtherLine = pointOnOtherLine.OnLineSegment(otherLine.p1, otherLine.p2) ? pointOnOtherLine.GetDistanceTo(pointOfObject) : double.MaxValue;
                 if (distanceToOtherLine > val && distanceToLine > val)
                 {
                     continue;
@@ -206,15 +206,15 @@ namespace PowerPlacement
                 // then the lower one, and IsLower records whether the cursor is closer to that
                 // face.
                 lowerLine.Rotate(line.p1, -slopeAngle);
-                Line2 upperline = new Line2(line2);
+                Line2 upperline = new Line2(otherLine);
                 upperline.Rotate(line.p1, -slopeAngle);
                 Vector2 pointofRotatedObject = new Vector2(pointOfObject);
                 pointofRotatedObject.Rotate(line.p1, -slopeAngle);
                 if (lowerLine.p1.y > upperline.p1.y)
                 {
-                    Line2 line5 = new Line2(lowerLine);
+                    Line2 swapped = new Line2(lowerLine);
                     lowerLine = upperline;
-                    upperline = line5;
+                    upperline = swapped;
                 }
                 Vector2 pointOnLowerLine = lowerLine.PerpendicularPoint(pointofRotatedObject);
                 Vector2 pointOnUpperLine = upperline.PerpendicularPoint(pointofRotatedObject);
@@ -222,7 +222,7 @@ namespace PowerPlacement
                 {
                     isLowerLine = true;
                 }
-                SnapCandidate pd = new SnapCandidate(pointOnLine.OnLineSegment(line.p1, line.p2) ? line : line2, isLowerLine, distanceToLine, pointOnLine);
+                SnapCandidate pd = new SnapCandidate(pointOnLine.OnLineSegment(line.p1, line.p2) ? line : otherLine, isLowerLine, distanceToLine, pointOnLine);
                 // Keeps at most the two nearest candidates, sorted so that pdlist[0] is the closest.
                 if (pdlist.Count == 2)
                 {
