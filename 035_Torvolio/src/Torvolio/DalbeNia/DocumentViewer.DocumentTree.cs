@@ -205,15 +205,15 @@ namespace Torvolio.DalbeNia
             // Collects every view already placed in a category, so the loop below lists only the
             // remaining views directly under the Views node.
             System.Collections.Generic.List<System.Guid> list = new System.Collections.Generic.List<System.Guid>();
-            foreach ( ViewCategory viewCategory2 in doc.ViewCategories )
+            foreach ( ViewCategory category in doc.ViewCategories )
             {
-                if ( viewCategory2.ViewGuidList != null )
+                if ( category.ViewGuidList != null )
                 {
-                    viewCategory2.ViewGuidList.ForEach( delegate( System.Guid v )
+                    category.ViewGuidList.ForEach( delegate( System.Guid v )
                     {
                         list.Add( v );
                     } );
-                    this.InsertViewCategoryNode(nodeDoc, ultraTreeNode, viewCategory2);
+                    this.InsertViewCategoryNode(nodeDoc, ultraTreeNode, category);
                 }
             }
             foreach ( IView view in doc.Views )
@@ -409,10 +409,10 @@ namespace Torvolio.DalbeNia
                     building = storyFromFoil.Building;
                 }
             }
-            BStory bstory2 = node.Tag as BStory;
-            if ( bstory2 != null )
+            BStory story = node.Tag as BStory;
+            if ( story != null )
             {
-                building = bstory2.Building;
+                building = story.Building;
             }
             if ( node.Tag is BBuilding )
             {
