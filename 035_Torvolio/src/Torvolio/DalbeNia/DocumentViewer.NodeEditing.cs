@@ -75,13 +75,13 @@ namespace Torvolio.DalbeNia
                 IView view = e.TreeNode.Tag as IView;
                 if (view != null)
                 {
-                    Document doc1 = view.Document;
+                    Document viewDocument = view.Document;
                     BView view_foil = view.ViewMap.ViewFoil;
 
                     // An undo entry is opened only when none is current, so this rename joins an
                     // edit already in progress instead of starting a second entry.
-                    if (doc1.DocUndoManager.CurrentEntry == null)
-                        doc1.DocUndoManager.AddOneEntry(UndoManager.UndoType.Edit, view_foil);
+                    if (viewDocument.DocUndoManager.CurrentEntry == null)
+                        viewDocument.DocUndoManager.AddOneEntry(UndoManager.UndoType.Edit, view_foil);
 
                     // Get the new view names
                     string newViewName;
@@ -97,7 +97,7 @@ namespace Torvolio.DalbeNia
                         newViewName = e.TreeNode.Text;
 
                         // Create a new name from the document name
-                        e.TreeNode.Text = doc1.DocumentName + Document.docNameViewNameSeperator + newViewName;
+                        e.TreeNode.Text = viewDocument.DocumentName + Document.docNameViewNameSeperator + newViewName;
 
                     }
                     else
@@ -106,7 +106,7 @@ namespace Torvolio.DalbeNia
                         newViewName = e.TreeNode.Text.Substring(charPos + Document.docNameViewNameSeperator.Length);
 
                         // Set document name
-                        doc1.DocumentName = e.TreeNode.Text.Substring(0, charPos);
+                        viewDocument.DocumentName = e.TreeNode.Text.Substring(0, charPos);
                     }
 
                     // SET THE VIEW NAMES
@@ -119,7 +119,7 @@ namespace Torvolio.DalbeNia
                     view.ViewMap.UpdateView(ViewUpdateReason.ViewNameChanged, view.ViewMap);
 
                     //Default view category update
-                    RefreshDocumentNode(doc1);
+                    RefreshDocumentNode(viewDocument);
                 }
 
                 //STORY
@@ -172,10 +172,10 @@ namespace Torvolio.DalbeNia
                 {
                     // The owning document is taken from two levels above the category node. If
                     // that tag is not a Document, nothing is renamed.
-                    Document doc1 = e.TreeNode.Parent.Parent.Tag as Document;
+                    Document categoryDocument = e.TreeNode.Parent.Parent.Tag as Document;
 
-                    if (doc1 != null)
-                        doc1.ViewCategories.Find(delegate(ViewCategory vc) { return vc == viewCategory; }).ViewCategoryName = e.TreeNode.Text;
+                    if (categoryDocument != null)
+                        categoryDocument.ViewCategories.Find(delegate(ViewCategory vc) { return vc == viewCategory; }).ViewCategoryName = e.TreeNode.Text;
                 }
             }
         }
