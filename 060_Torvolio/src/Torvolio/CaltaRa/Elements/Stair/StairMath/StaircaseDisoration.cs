@@ -4,517 +4,382 @@ using Torvolio.CyCore;
 using Torvolio.CyMath;
 using Torvolio.CySolid;
 using Torvolio.CaltaRa.Elements.Stair.StairMath;
+using Torvolio.CaltaRa.Elements.Stair;
 
 namespace Torvolio.CaltaRa.Elements.Stair.StairMath {
-
-    /// <summary>
-    /// One winder zone on the left boundary line; StepDisoration rewrites the left curve's step
-    /// distances and goings around mCenterStepNum, working in walking-line units of the first
-    /// going.
-    /// </summary>
-    internal class StaircaseDisorationElement {
+    // Wichtige Funktionen fuer ein, mehrere Steigverzuege.
+    internal class StaircaseDisoration
+    {
         private const double TOLERANCE = 1E-08;
-        private const double CURVE_TOLERANCE = 0.05;
-        /// <summary>
-        /// Stays -1 until InitParameter assigns the element's index; StepDisoration copies it into
-        /// each step it touches.
-        /// </summary>
-        public int mNumOfDisEle = -1;
-        public int mCenterStepNum;
-        public int mFirstStepNumBottom; // Anfangstufe
-        public int mLastStepNumTop; // Endstufe
-        public double mdStartPos; // Anfang der Verziehung
-        public double mdEndDistance; // Ende der Verziehung
-        public double mdLimStart; // Anfang des Verziehungsbereichs
-        public double mdLimEnd; // Ende des Verziehungsbereichs
-        public int mCntDisoration; // Anzahl Verziehungsstufen
-        public int mCntDisorationPlus; // Anzahl zusaetzlicher Verziehungsstufen
-        public double mMinStepWidth; // Mindeststufenbreite im Bereich verzogener Stufen.
-        public double mMinGoing; // Minimale Stufetiefe im Bereich verzogener Stufen.
-        public double mDeltaGoing; // Verziehung in m im Aut in Aut_BreitenverziehungAusbreitenMath.
-        private StaircaseDisoration mParent;
-        public StaircaseDisorationElement(StaircaseDisoration parent) {
-            this.mParent = parent;
+        private StaircaseDisorationElementCollection mElements;
+        public StairMath.StairCurve mCurveWalk; // zentrumslinie
+        public StairMath.StairCurve mCurveLeft; // Linke Begrenzungslinie von StepnArt
+        public StairMath.StairCurve mCurveRight; // Rechte Begrenzungslinie von StepnArt
+
+        public StaircaseBase mParent;
+
+        public StaircaseDisoration(StaircaseBase parent) {
+            mParent = parent;
+            mCurveWalk = parent.CurveWalkingLine;
+            mCurveLeft = parent.CurveWalkingLineLeft;
+            mCurveRight = parent.CurveWalkingLineRight;
         }
-        public StairMath.StairCurve Walk {
-            get {
-                return mParent.mCurveWalk;
-            }
-        } // Zentrumslinie
-        public StairMath.StairCurve Left {
-            get {
-                return mParent.mCurveLeft;
-            }
-        } // Linke Begrenzungslinie von StepnArt
-        public StairMath.StairCurve Right {
-            get {
-                return mParent.mCurveRight;
-            }
-        } // Rechte Begrenzungslinie von StepnArt
         /// <summary>
-        /// Returns false when a walking-line position cannot be mapped onto the left curve or no
-        /// undivided edge remains. Any exception also yields false, so partial edits to the left
-        /// steps may remain.
+        /// cnt is only range-checked; every call drops all elements.
         /// </summary>
-        public bool StepDisoration() { /* Realisierung z.B:für Steigleitungsverzug*/
+        public bool SetCountEle(int cnt) {
+            if (cnt < 1) {
+                return false;
+            }
+            mElements = new StaircaseDisorationElementCollection();
+            return true;
+        }
+        public bool SetElement(int item, double dStartPos, double dEndDistance) {
             try {
-                StairMath.StairCurve pRW = Walk;
-                StairMath.StairCurve pRL = Left;
-                StairMath.StairCurve pRR = Right;
-                StairMath.StepPointCollection pSW = pRW.Stairs; // Liste _der Stufeninformation.
-                StairMath.StepPointCollection pSL = pRL.Stairs;
-                StairMath.StepPointCollection pSR = pRR.Stairs;
-                int item = mNumOfDisEle;
-                int cntDis = mCntDisoration + mCntDisorationPlus;
-                int iCenter = mCenterStepNum;
-                int iFirst = mFirstStepNumBottom; // Anfangstufe
-                int iLast = mLastStepNumTop; // Endstufe
-                double r = mMinStepWidth;
-                Vector2 A = new Vector2();
-                Vector2 B = new Vector2();
-                Vector2 P = new Vector2();
+                // Elements must be added in index order; a gap makes the indexer return null and
+                // the catch report false.
+                if (item == mElements.Count) {
+                    mElements.Add(new StaircaseDisorationElement(this));
+                }
+                return mElements[item].SetElement(dStartPos, dEndDistance);
+            }
+            catch {
+                return false;
+            }
+        }
+
+        public bool InitParameter(int cntDisorationh, double MinStepWidth) { // Anz. verzogener Stufe
+            int i = 0;
+            foreach (StaircaseDisorationElement aa in mElements) {
+                // Raises each element to at least the given count; a higher count is kept.
+                if (aa.mCntDisoration < cntDisorationh) {
+                    aa.mCntDisoration = cntDisorationh;
+                } // jeder.Elemt braucht verzogenes Stufen, auch wenn die Verziehung nur ein Element trifft.
+                aa.mMinStepWidth = MinStepWidth;
+                aa.mNumOfDisEle = i;
+                i++;
+            }
+            return true;
+        }
+
+        public bool Init() /* notwendig */ {
+            try {
+                double t = this.mParent.mProps.Going;
+                // Resets all three curves to equal steps of one going at the walking line's step
+                // count. Must run before StepDisoration.
+                if (!mCurveWalk.cia(mCurveWalk.CntSteps, t, 0.0)) {
+                    return false;
+                }
+                if (!mCurveLeft.cia(mCurveWalk.CntSteps, t, 0.0)) {
+                    return false;
+                }
+                if (!mCurveRight.cia(mCurveWalk.CntSteps, t, 0.0)) {
+                    return false;
+                }
+                return true;
+            }
+            catch {
+                return false;
+            }
+        } // Init
+
+        /// <summary>
+        /// Returns the element index hit on the curve, or -1. A hit within catchRadius of either
+        /// end of that element snaps to the corner so edges do not end just before it.
+        /// </summary>
+        public static int GetIntersectionPositionWithCatchOnCorner(StairMath.StairCurve pCurve, Vector2 P1, Vector2 P2, ref double dDistance, ref Vector2 S, double catchRadius) {
+            try {
                 int iW = -1;
+                iW = pCurve.cif(P1, P2, ref dDistance, ref S, catchRadius);
+                if (iW >= 0) {
+                    double e2 = 0.0;
+                    Vector2 Q = new Vector2();
+                    if (pCurve.chj(iW, ref e2) && pCurve.chg(e2, ref Q) >= 0) {
+                        if (Q.GetDistanceTo(S) < catchRadius) {
+                            S.x = Q.x;
+                            S.y = Q.y;
+                            dDistance = e2;
+                        }
+                        else {
+                            e2 = e2 + pCurve.chy(iW);
+                            if (pCurve.chg(e2, ref Q) >= 0) {
+                                if (Q.GetDistanceTo(S) < catchRadius) {
+                                    S.x = Q.x;
+                                    S.y = Q.y;
+                                    dDistance = e2;
+                                }
+                            }
+                        }
+                    }
+                }
+                return iW;
+            }
+            catch {
+                return -1;
+            }
+        }//End function
+
+        /// <summary>
+        /// Extends each walking-to-left edge through both boundaries and stores the hit points as
+        /// step corners. Without the on-segment test, a missing hit reuses the previous step or
+        /// skips step 0.
+        /// </summary>
+        public bool ProjectingTheDisorationEdgesToTheBorder(bool withOnSegmentTest, StairMath.StairCurve pRLeft, StairMath.StairCurve pRRight) {
+            try {
                 int i = 0;
-                int cL = -1;
-                int cW = pRW.CntSteps;// Gesamt Anzahl Stufen.
-                int D; // Anzahl _Verziehungsstufen.
-                D = cntDis;
-                double d, eV, v, dCnt, dL;
-                // When the remaining fraction eV is below this, the crossing counts as lying at
-                // the end of the center step, and one fewer step is spread before it.
-                double eps = 0.075;
-                double fT = 0.5;
-                double dRL, eP, dRR, cL_, cP, eR;
-                dRL = eP = dRR = cL_ = cP = eR = 0.0;
-                int jW, jL, jR, jS, jE, nZ, k;
-                // Every step on the walking line is assumed to share this going; positions below
-                // are multiples of it. Example: going 0.26, step 4 starts at 1.04.
-                double eL = pRW.cic(0);
-                /*-----------------------------------------------
-                  finden die Position des Kreuzungsspunktes.
-                -----------------------------------------------*/
-                if (iFirst == iCenter) {
-                    fT = 0.0; // Bugfix Steigleitung
-                    eV = 1.0 - fT; // Bugfix Steigleitung
-                    eP = eL * (iCenter + fT);
+                double p1 = 0.0, p2 = 0.0;
+                double catchRadius1 = 0.020;
+                double catchRadius2 = 0.010;
+                int iSide = -1;
+                Vector2 S1 = new Vector2(), S2 = new Vector2(), V1 = new Vector2(), V2 = new Vector2();
+                BaseStairProperties pProps = mParent.mProps;
+                if (!pRLeft.cia(pProps.StairSteps - 1, pProps.Going, pProps.StepHeight)) {
+                    throw new BaseArgumentException(ResourceHelper.GetString("ErrStairDivisionCurveNotPosible"));
                 }
-                else if (iLast == iCenter) {
-                    fT = 1.0; // Bugfix Steigleitung
-                    eV = 1.0 - fT; // Bugfix Steigleitung
-                    eP = eL * (iCenter + fT);
+                if (!pRRight.cia(pProps.StairSteps - 1, pProps.Going, pProps.StepHeight)) {
+                    throw new BaseArgumentException(ResourceHelper.GetString("ErrStairDivisionCurveNotPosible"));
                 }
-                else
-                {
-                    // Midpoint of the center step on the walking line; the loop picks the
-                    // walking-line element boundary nearest to it. The tolerance lets a later
-                    // equal hit win.
-                    v = pSW[iCenter].mDistance + pSW[iCenter].mGoing / 2.0;
-                    i = 0;
-                    iW = -1;
-                    double e, e0 = 1E30;
-                    while (i < pRW.Elements.Count) { // nach Position finden
-                        e = Util.Abs(v - pRW.cid(i));
-                        if (e < (e0 + TOLERANCE)) {
-                            e0 = e;
-                            iW = i;
-                        }
-                        i++;
-                    }
-                    if (iW < 0) {
+                StairMath.StepPoint pStep = null;
+                StairMath.StepPoint pStep1 = null;
+                StairMath.StepPoint pStep2 = null;
+                for (i = 0; i < this.mCurveWalk.CntSteps; i++) {
+                    pStep = this.mCurveWalk.cih(i);
+                    pStep2 = this.mCurveLeft.cih(i);
+                    if (this.mCurveWalk.chg(pStep.mDistance, ref S1) < 0) {
                         return false;
                     }
-                    if (iW >= pRW.Elements.Count) {
+                    if (this.mCurveLeft.chg(pStep2.mDistance, ref S2) < 0) {
                         return false;
                     }
-                    double T1 = pSW[iCenter].mDistance + pSW[iCenter].mGoing / 2.0;
-                    double T2 = pRW.cid(iW) - T1;
-                    // fT is the crossing position inside the center step as a fraction of the
-                    // going. Example: going 0.26 and boundary 0.05 past the midpoint gives
-                    // (0.13+0.05)/0.26 ≈ 0.69.
-                    fT = (eL / 2.0 + T2) / eL; // Bugfix Steigleitung
-                    eV = 1.0 - fT; // Bugfix Steigleitung
-                    eP = eL * (iCenter + fT);
-                }
-                /* -------------------------------------------------------------- */
-                jL = iCenter - D;
-                if (eV < eps) {
-                    jL++;
-                } // Bugfix Steigleitung
-                // The spread never starts below the first step of the allowed range.
-                if (jL < iFirst) { // Die Anfangsstufe soll niedriger als bzw. gleich wie erste Stufe sein.
-                    jL = iFirst; // Anfangsstufen.
-                }
-
-                /* Die Unveraend. Stufen werden vor der Anfangs. erzeugt */
-                i = 1;
-                while (i <= jL) {
-                    if (!pSL[i].mIsDiv) { // Bugfix1
-                        pSL[i].mDistance = pSL[i - 1].mDistance + pSL[i - 1].mGoing;
-                        if (i < jL) {
-                            pSL[i].mIsDiv = true; // Bugfix1
-                        }
+                    // Left
+                    iSide = GetIntersectionPositionWithCatchOnCorner(pRLeft, S1, S2, ref p1, ref V1, catchRadius2);
+                    // Tries the tighter snap radius first so corners are not caught too early.
+                    if (iSide < 0) {
+                        iSide = GetIntersectionPositionWithCatchOnCorner(pRLeft, S1, S2, ref p1, ref V1, catchRadius1);
                     }
-                    i++;
-                }
-                /*-----------------------------------------------
-                  finden die Position des ersten unveraend. kante
-                -----------------------------------------------*/
-                jW = -1;
-                i = 0;
-                // jW only confirms that an unmarked step exists; without one nothing can be spread
-                // and the method fails.
-                while (i < cW && jW < 0) {
-                    if (!pSL[i].mIsDiv) {
-                        jW = i;
-                    } // Bugfix1
-                    i++;
-                }
-                if (jW < 0) {
-                    return false;
-                }
-                nZ = 1; // Index im Warzel
-
-                // Lower part: steps jL to iCenter narrow on the left side towards the crossing.
-                if (iCenter > jL) {/* Es wird D1 erzeugt, Anfgangstufe nach jL */
-                    double aL = 0.0, aW = 0.0;
-                    jR = iCenter - jL; // Anzahl zu verz. Stufe
-
-                    if (!pSL[jL].mIsDiv) { // A1
-                        dRL = eL * jL; // Anfangsposition
-                        pRW.cie(dRL, 0.0, CURVE_TOLERANCE, ref A, ref B, ref cL);
-                        if (cL < 0) {
+                    if (iSide < 0) {
+                        if (withOnSegmentTest) {
                             return false;
                         }
-                        cL = pRL.cif(A, B, ref cL_, ref P, TOLERANCE);
-                        if (cL < 0) {
-                            return false;
-                        }
-                        aL = cL_;
-                        aW = eL;
-                    }
-                    else { // so ist es auch fuer nicht Gerade.
-                        dRL = eL * jL;
-                        pRW.cie(dRL, 0.0, CURVE_TOLERANCE, ref A, ref B, ref cL);
-                        if (cL < 0) {
-                            return false;
-                        }
-                        cL = pRL.cif(A, B, ref cL_, ref P, TOLERANCE);
-                        if (cL < 0) {
-                            return false;
-                        }
-                        aL = cL_;
-                        aW = eL;
-                    }
-
-                    eP = eL * (iCenter + fT); // Endposition
-                    pRW.cie(eP, 0.0, CURVE_TOLERANCE, ref A, ref B, ref cL);
-                    if (cL < 0) {
-                        return false;
-                    }
-                    cL = pRL.cif(A, B, ref cP, ref P, TOLERANCE);
-                    if (cL < 0) {
-                        return false;
-                    }
-
-                    if (r < TOLERANCE) {
-                        // Keine Angabe Mindeststufenbreite, aber Randbedingung _Stufenbreite muss eingehalten werden.
-                        dL = eP - dRL - (cP - cL_); // Schritt 1: zu verziehende Laenge
-                        i = 1;
-                        nZ = 1;
-                        // Triangular count 1+1+2+…+jR: step i loses i shares, so the left goings
-                        // shrink evenly towards the turn. Example: jR 3 gives 7, plus 3·fT.
-                        while (i <= jR) {
-                            nZ += i;
-                            i++;
-                        }
-                        dCnt = nZ + (jR + 0.0) * fT; // Schritt 2: Anzahl Verz.Stufen
-                    }
-                    else {
-                        double mb;
-                        mb = r;
-                        if (eP - dRL - (cP - cL_) < -TOLERANCE) {
-                            // When the left side is already longer than the walking line, the
-                            // minimum width is mirrored around the going.
-                            mb = eL + (eL - r);
-                        }
-                        if (eV < eps) {
-                            dL = eP - dRL - eL * 1.0 - (cP - cL_ - mb * 1.0);
-                            i = 1;
-                            nZ = 0;
-                            while (i <= jR) {
-                                nZ += i;
-                                i++;
-                            }
-                            dCnt = nZ;
+                        if (i > 0) {
+                            StairMath.StepPoint pStep5 = pRLeft.cih(i - 1);
+                            V1.x = pStep5.X;
+                            V1.y = pStep5.Y;
+                            p1 = pStep5.mDistance;
                         }
                         else {
-                            dL = eP - dRL - (eL * fT) - (cP - cL_ - mb * fT);
-                            i = 1;
-                            nZ = 0;
-                            while (i <= jR) {
-                                nZ += i;
-                                i++;
-                            }
-                            dCnt = nZ;
+                            continue;
                         }
                     }
-
-                    // One share of the reduction. The loop subtracts it cumulatively, so the k-th
-                    // step loses k shares.
-                    dL = dL / dCnt; // Schritt 3: mittlere Stufenbreite
-                    v = aL;
-                    d = aW;
-                    i = 1;
-                    while (i <= jR) { // Distanz neu berechnen.
-                        k = jL + i - 1;
-                        if (!pSL[k].mIsDiv) {
-                            d -= dL;
-                            pSL[k].mDistance = v;
-                            pSL[k].mGoing = d;
-                            v = pSL[k].mDistance + pSL[k].mGoing;
-                            pSL[k].mIsDiv = true; //Bugfix1
+                    // Right
+                    iSide = GetIntersectionPositionWithCatchOnCorner(pRRight, S1, S2, ref p2, ref V2, catchRadius2);
+                    if (iSide < 0) {
+                        iSide = GetIntersectionPositionWithCatchOnCorner(pRRight, S1, S2, ref p2, ref V2, catchRadius1);
+                    }
+                    if (iSide < 0) {
+                        if (withOnSegmentTest) {
+                            return false;
+                        }
+                        if (i > 0) {
+                            StairMath.StepPoint pStep6 = pRRight.cih(i - 1);
+                            V2.x = pStep6.X;
+                            V2.y = pStep6.Y;
+                            p2 = pStep6.mDistance;
                         }
                         else {
-                            d -= dL;
-                            pSL[k].mGoing = d;
-                            v = pSL[k].mDistance + pSL[k].mGoing;
+                            continue;
                         }
-                        i++;
                     }
-                    // The center step closes the sequence; at a near-end crossing it runs exactly
-                    // to the crossing cP.
-                    pSL[iCenter].mDistance = v;
-                    if (eV < eps) {
-                        pSL[iCenter].mGoing = cP - v;
-                    }
-                    else {
-                        pSL[iCenter].mGoing = d - dL;
-                    }
-                    pSL[iCenter].mIsDiv = true; // Bugfix1
-                }
-
-                /*------------------------------------------------------------------
-                  Die Steigleitung wird nach den Endstufe verstellt bzw. D2 erzeugen.
-                  ------------------------------------------------------------------*/
-                jS = iCenter + 1;
-                // Upper part: mirrors the lower part from the step after the center up to jE.
-                jE = jS + D - 1; // Diese Stufe ist stets unveraendert.
-
-                if (jE > iLast) {
-                    jE = iLast;
-                }
-                if (jS <= jE) {
-                    jR = jE - iCenter; // Anzahl zu verz. Stufe
-                    pRW.cie(eP, 0.0, CURVE_TOLERANCE, ref A, ref B, ref cL);
-                    if (cL < 0) {
-                        return false;
-                    }
-                    cL = pRL.cif(A, B, ref cP, ref P, TOLERANCE);
-                    if (cL < 0) {
-                        return false;
-                    }
-                    dRR = eL * (jE + 1.0);
-                    pRW.cie(dRR, 0.0, CURVE_TOLERANCE, ref A, ref B, ref cL);
-                    if (cL < 0) {
-                        return false;
-                    }
-                    cL = pRL.cif(A, B, ref eR, ref P, TOLERANCE);
-                    if (cL < 0) {
-                        return false;
-                    }
-
-                    if (r < TOLERANCE) {
-                        nZ = 1;
-                        if (eV < eps) {
-                            nZ = 0;
-                        } // Bugfix Verziehung
-                        dL = dRR - eP - (eR - cP); // Schritt 1: zu verziehende Laenge.
-                        i = 1;
-                        while (i <= jR) {
-                            nZ += i;
-                            i++;
-                        }
-                        // Same triangular spreading, weighted by the share eV left above the
-                        // crossing.
-                        dCnt = nZ + (jR + 0.0) * eV; // Schritt 2: Anzahl Verz.Stufen
-                    }
-                    else {
-                        double mb;
-                        mb = r;
-                        if (eP - dRL - (cP - cL_) < -TOLERANCE) {
-                            mb = eL + (eL - r);
-                        }
-                        if (eV < eps) {
-                            dL = dRR - eP - (eL * 1.0) - (eR - cP - mb * 1.0);
-                            i = 1;
-                            nZ = 0;
-                            // Uses < here, so jR itself is not added, unlike the matching
-                            // lower-part loop.
-                            while (i < jR) {
-                                nZ += i;
-                                i++;
+                    pStep1 = pRLeft.cih(i);
+                    StairMath.StepPoint pStep3 = pRRight.cih(i);
+                    if (i > 1) {
+                        StairMath.StepPoint pStep7 = pRLeft.cih(i - 1);
+                        StairMath.StepPoint pStep8 = pRRight.cih(i - 1);
+                        double C1 = pStep7.mDistance;
+                        double C2 = pStep8.mDistance;
+                        // Keeps distances rising: a projection behind the previous step is moved
+                        // 0.005 past it, on one side only per step.
+                        if (C1 > p1) {
+                            double d = C1 + (0.005);
+                            if (pRLeft.chg(d, ref S1) >= 0) {
+                                p1 = d;
+                                V1.CopyValuesFrom(S1);
                             }
-                            dCnt = nZ;
-                        }
+                        } // macht die andere test nicht, wenn diese test funktioniert.
                         else {
-                            dL = dRR - eP - (eL * eV) - (eR - cP - mb * eV);
-                            i = 1;
-                            nZ = 0;
-                            while (i <= jR) {
-                                nZ += i;
-                                i++;
+                            if (C2 > p2) {
+                                double d = C2 + (0.005);
+                                if (pRRight.chg(d, ref S2) >= 0) {
+                                    p2 = d;
+                                    V2.CopyValuesFrom(S2);
+                                }
                             }
-                            dCnt = nZ;
                         }
                     }
+                    pStep1.X = V1.x;
+                    pStep1.Y = V1.y; // Projection => Start und Endepunkt der Linie
+                    pStep3.X = V2.x;
+                    pStep3.Y = V2.y;
+                    pStep1.mDistance = p1;
+                    pStep3.mDistance = p2;
+                }// for i
 
-                    dL = dL / dCnt; // Schritt 3: mittlere Stufenbreite.
-                    // Walks back from the zone end on the left curve, so the last step of the zone
-                    // keeps a full going.
-                    v = eL * (jE + 1.0); // Position jE verz.
-                    pRW.cie(v, 0.0, CURVE_TOLERANCE, ref A, ref B, ref cL);
-                    if (cL < 0) {
-                        return false;
-                    }
-                    cL = pRL.cif(A, B, ref v, ref P, TOLERANCE);
-                    if (cL < 0) {
-                        return false;
-                    }
-                    d = eL;
-                    i = 1;
-                    while (i <= jR) {
-                        k = jE - i + 1;
-                        d -= dL;
-                        v -= d;
-                        pSL[k].mDistance = v;
-                        pSL[k].mGoing = d;
-                        pSL[k].mIsDiv = true; //Bugfix1
-                        i++;
-                    }
-
-                    if (eV < eps) {
-                        pSL[jS].mDistance = cP;
-                        pSL[jS].mGoing = pSL[jS + 1].mDistance - pSL[jS].mDistance;
-                    }
-                    else {
-                        pSL[iCenter].mGoing = pSL[iCenter + 1].mDistance - pSL[iCenter].mDistance;
-                    }
+                // Jede Stufebreite selber zu berechneten und setzen lien den funktion verursachen stehende Problemeen
+                // (die Projektierte V1,2 stimmt mit dem Q,S nicht nochmal).
+                int m = mCurveWalk.CntSteps - 1;
+                // Goings are recomputed from the final distances, as the projected points can
+                // differ from the snapped ones.
+                for (i = 0; i < m; i++) {
+                    pRLeft.Stairs[i].mGoing = pRLeft.Stairs[i + 1].mDistance - pRLeft.Stairs[i].mDistance;
+                    pRRight.Stairs[i].mGoing = pRRight.Stairs[i + 1].mDistance - pRRight.Stairs[i].mDistance;
                 }
-                // Die nicht veraendert Stufen am Ende:
-                v = pSL[jE].mDistance + pSL[jE].mGoing; // Bugfix1
-                i = jE + 1;
-                while (i < cW) {
-                    pSL[i].mDistance = v;
-                    v += eL;
-                    i++;
-                }
-
-                i = 0;
-                while (i <= jE) {
-                    pSL[i].mIsDiv = true;
-                    i++;
-                }
-                // Only steps jL to jE belong to this element; dGetMinGoing selects them by this
-                // index.
-                i = jL;
-                while (i <= jE) {
-                    pSL[i].mNumOfDisEle = item;
-                    i++;
-                }
-
+                // The last step runs to the curve end.
+                pRLeft.Stairs[i].mGoing = pRLeft.Lenght - pRLeft.Stairs[i].mDistance;
+                pRRight.Stairs[i].mGoing = pRRight.Lenght - pRRight.Stairs[i].mDistance;
                 return true;
             }
             catch {
                 return false;
             }
-        } // Step Disoration
+        }//endfunction
 
         /// <summary>
-        /// Sets the center step and step count from a start and end position on the walking line.
-        /// Fails when the first going is zero.
+        /// Projects each walk-to-left edge onto the right curve and copies the element index, so
+        /// both sides share zones.
         /// </summary>
-        public bool SetElement(double dStartPos, double dEndDistance) {
+        public bool SetDisoStepnRight() {
             try {
-                double eT = Walk.cic(0); // Tiefe=Going
-                if (eT < TOLERANCE) {
-                    return false;
+                double a = 0.0;
+                int i = 0;
+                Vector2 P = new Vector2();
+                Vector2 S = new Vector2();
+                Vector2 V = new Vector2();
+                StairMath.StepPoint pStep = null;
+                StairMath.StepPoint pStep1 = null;
+                StairMath.StepPoint pStep2 = null;
+                for (i = 0; i < mCurveWalk.CntSteps; i++) {
+                    pStep = mCurveWalk.cih(i);
+                    pStep1 = mCurveLeft.cih(i);
+                    pStep2 = mCurveRight.cih(i);
+                    if (mCurveWalk.chg(pStep.mDistance, ref P) < 0) {
+                        return false;
+                    }
+                    if (mCurveLeft.chg(pStep1.mDistance, ref S) < 0) {
+                        return false;
+                    }
+                    if (mCurveRight.cif(P, S, ref a, ref V, TOLERANCE) < 0) {
+                        return false;
+                    }
+                    pStep2.mDistance = a;
+                    pStep2.mNumOfDisEle = pStep1.mNumOfDisEle;
+                }// for i
+                int m = this.mCurveWalk.CntSteps - 1;
+                StairMath.StepPoint pStep3 = null;
+                StairMath.StepPoint pStep4 = null;
+                if (m > 0) {
+                    // SetGoing aller Stufen, hat keine Optik aber notwendig:
+                    for (i = 0; i < m; i++) {
+                        pStep3 = mCurveRight.cih(i);
+                        pStep4 = mCurveRight.cih(i + 1);
+                        pStep3.mGoing = pStep4.mDistance - pStep3.mDistance;
+                    }
+                    pStep4.mGoing = mCurveRight.Lenght - pStep4.mDistance;
                 }
-                // Moves slightly below the midpoint so a midpoint exactly on a step edge counts
-                // with the lower step.
-                double pos = (dStartPos + dEndDistance) / 2.0 - 0.0001 * eT;
-
-                // Half the span in goings, rounded up when only slightly short. Example: span
-                // 1.04, going 0.26 gives 2.
-                int n = (int)((0.5 * (double)Util.Abs(dEndDistance - dStartPos) / eT) + 0.0051); // Anz.Verz.St.	Wird aber erst beim Disoration berechnet.
-                mCenterStepNum = (int)((pos / eT) - TOLERANCE);
-                mFirstStepNumBottom = 0;
-                mLastStepNumTop = Walk.CntSteps;
-                mCntDisoration = n;
-                mdStartPos = dStartPos;
-                mdEndDistance = dEndDistance;
                 return true;
             }
             catch {
                 return false;
-            }
-        } // Set Element
-
-        /// <summary>
-        /// Sets the allowed step range, unless the center is the last step, which keeps its range.
-        /// </summary>
-        public bool SetElementLimits(double dLimStart, double dLimEnd) {
-            try {
-                double eT = Walk.cic(0); // Tiefe = Going
-                if (eT < TOLERANCE) {
-                    return false;
-                }
-                mdLimStart = dLimStart;
-                mdLimEnd = dLimEnd;
-                if (mCenterStepNum == Walk.CntSteps - 1) { // laesst den letzten welche Step zu wie im Handlauf vorkommt.
-                    return true;
-                }
-                mFirstStepNumBottom = (int)((dLimStart / eT) + TOLERANCE);
-                mLastStepNumTop = (int)((dLimEnd / eT) + TOLERANCE);
-                mCntDisorationPlus = 0;
-                // A center fewer than two steps from a limit is moved to, or widened against, that
-                // limit so the winders still fit.
-                if ((mCenterStepNum - mFirstStepNumBottom) < 2) {
-                    mCntDisorationPlus = mCenterStepNum - mFirstStepNumBottom + 1;
-                    mCenterStepNum = mFirstStepNumBottom;
-                }
-                else if ((mLastStepNumTop - mCenterStepNum) < 2) {
-                    mCntDisorationPlus = mLastStepNumTop - mCenterStepNum + 1;
-                }
-                return true;
-
-            }
-            catch {
-                return false;
-            }
-        } // set element limits
-    } // A_SteigLVerziehungsElement
-
-
-    internal class StaircaseDisorationElementCollection : System.Collections.CollectionBase {
-        public int Add(StaircaseDisorationElement p) { return List.Add(p); }
-        public void AddRange(StaircaseDisorationElementCollection pcol) {
-            foreach (StaircaseDisorationElement element in pcol) {
-                List.Add(element);
             }
         }
-        public StaircaseDisorationElement this[int i] {
+
+        public double dGetMinGoing() {
+            double d = 1E99;
+            foreach (StaircaseDisorationElement aa in mElements) {
+                d = Util.Min(d, aa.mMinGoing);
+            }
+            return d;
+        }
+
+        /// <summary>
+        /// Smallest going on either side among steps of this element. mDeltaGoing keeps the change
+        /// from the previous minimum. Returns 1E99 when none match.
+        /// </summary>
+        public double dGetMinGoing(int item) {
+            try {
+                double d = 1E99;
+                StairMath.StepPoint pStep = null;
+                StairMath.StepPoint pStep1 = null;
+                for (int i = 0; i < mCurveWalk.CntSteps; i++) {
+                    pStep = mCurveLeft.cih(i);
+                    pStep1 = mCurveRight.cih(i);
+                    if (pStep.mNumOfDisEle == item) {
+                        d = Util.Min(d, pStep.mGoing);
+                        d = Util.Min(d, pStep1.mGoing);
+                    }
+                }
+                StaircaseDisorationElement pEle = mElements[item];
+                if (pEle != null) {
+                    pEle.mDeltaGoing = d - pEle.mMinGoing;
+                    pEle.mMinGoing = d;
+                }
+                return d;
+            }
+            catch {
+                return 1E99;
+            }
+        } // dGetMinGoing
+        public void SetCountVerziehungsStepnPlusPlus() {
+            try {
+                foreach (StaircaseDisorationElement aa in mElements) {
+                    aa.mCntDisorationPlus++;
+                }
+            }
+            catch {
+            }
+        }
+        public void SetCountVerziehungsStepnPlusPlus(int item) {
+            try {
+                mElements[item].mCntDisorationPlus++;
+            }
+            catch {
+            }
+        }
+
+        public bool SetMindestStepnBreite(int item, double Width) {
+            try {
+                mElements[item].mMinStepWidth = Width;
+                return true;
+            }
+            catch {
+                return false;
+            }
+        }
+
+        public double dGetDeltaGoing() {
+            for (int i = 0; i < mElements.Count; i++) {
+                double b = this.dGetDeltaGoing(i);
+                // Returns the first element whose change exceeds 0.1, else 0.
+                if (b > 0.1) {
+                    return b;
+                }
+            }
+            return 0.0;
+        }
+
+        public double dGetDeltaGoing(int item) {
+            try {
+                return mElements[item].mDeltaGoing;
+            }
+            catch {
+                return 0.0;
+            }
+        }
+
+        public StaircaseDisorationElementCollection Elements {
             get {
-                // Returns null out of range instead of throwing; the setter ignores such indexes.
-                if (i >= List.Count) {
-                    return null;
-                }
-                return (StaircaseDisorationElement)List[i];
-            }
-            set {
-                if (i < List.Count) {
-                    List[i] = value;
-                }
+                return mElements;
             }
         }
-    } // A_SteigLVerziehungsElements
+
+    }
 }
