@@ -162,7 +162,7 @@ namespace Torvolio.CyMath
       On = 0,
       Left = 1,
       Right = 2,
-      // on the line, as Line2.GetLocation(Vector2) tells its caller (060 BaseWall.4.cs:861)
+      // on the line, as Line2.GetLocation(Vector2) tells its caller (060 BaseWall.SegmentsAndLayerSolids.cs:861)
       None = 3,
     }
 

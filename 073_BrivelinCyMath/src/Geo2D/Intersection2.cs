@@ -66,13 +66,13 @@ namespace Torvolio.CyMath.Geo2D
     public enum PolyRelationType
     {
       /// <summary>Apart, neither overlapping nor inside each other.</summary>
-      // 0: 060 Wall/WallIntersector.18.cs:886-898, "Polygons with no relation give None", tests
+      // 0: 060 Wall/WallIntersector.WallPairsAndChains.cs:886-898, "Polygons with no relation give None", tests
       // RelationTwoPolygons(..) == default(Intersection2.PolyRelationType).
       None = 0,
       /// <summary>Not apart: one polygon lies inside the other or their outlines cross.</summary>
       PolyInsidePoly = 1,
       // RelationTwoPolygons answers apart outlines to every caller with one value: PolyOutPoly to
-      // WallIntersector.cs:78, None to WallIntersector.2.cs:982, NonOverLap to WallIntersector.4.cs:309.
+      // WallIntersector.cs:78, None to WallIntersector.OverlapsAndSegmentLinks.cs:982, NonOverLap to WallIntersector.ConvexPolygonsAndLocation.cs:309.
       PolyOutPoly = None,
       NonOverLap = None,
     }
@@ -129,7 +129,7 @@ namespace Torvolio.CyMath.Geo2D
             // On both segments, at an end of one.
             return outcome == LineIntersectionType.InsideBoth && atEnd;
           case LineIntersectionType.PointOnOne:
-            // On one of the segments, not only on the extended lines (WallIntersector.6.cs).
+            // On one of the segments, not only on the extended lines (WallIntersector.SegmentSplitsAndSideClearing.cs).
             return outcome == LineIntersectionType.InsideBoth || outcome == LineIntersectionType.InsideLine1 ||
                    outcome == LineIntersectionType.InsideLine2;
           case LineIntersectionType.Point:
@@ -137,7 +137,7 @@ namespace Torvolio.CyMath.Geo2D
           case LineIntersectionType.IntersectionPoint:
           case LineIntersectionType.LinesIntersect:
           case LineIntersectionType.NoneParallel:
-            // A single crossing point of the full lines, neither parallel nor on one line (WallIntersector.14.cs,
+            // A single crossing point of the full lines, neither parallel nor on one line (WallIntersector.CornerAndEdgeJoins.cs,
             // .cs, .8.cs, "not parallel" in .4.cs; .7.cs moves a segment's end out to it).
             return outcome != LineIntersectionType.None && outcome != LineIntersectionType.Collinear;
           case LineIntersectionType.LinesIntersectInfinitely:

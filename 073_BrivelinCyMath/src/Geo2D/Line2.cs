@@ -30,7 +30,7 @@ namespace Torvolio.CyMath.Geo2D
       // ab/UsefulFormulas.cs:136; No_Intersection: 036 EavesCap.cs:395; eReturnNone: TiePiece.cs:456; ilr_Null:
       // 029 RafterPage.cs:651; eNotFound: 036 Section.cs:275; eLinesParallel: Crease.cs:1156), and the overload
       // with a tolerance the same to 056 ToolIntersectionPoint.cs:103 (NoIntersection) and StairCurve.cs:130 (None).
-      // Also ILR_PARALELL: 013 CursorStair.cs:138; Parallel: 060 BaseWall.3.cs:230; Undefined: Stair/StairMath/
+      // Also ILR_PARALELL: 013 CursorStair.cs:138; Parallel: 060 BaseWall.ConstructorsAndProperties.cs:230; Undefined: Stair/StairMath/
       // Line2Dl.cs:104; Outside: StaircaseBase.cs:606; NoIntersect: ab/ArcCurveEle.cs:369, ab/LineCurveEle.cs:145;
       // Coincident (overload with a tolerance): 056 ViewMap2D.cs:1512. Each of these callers goes on to use the
       // point for any other answer, so none can take a value the routine never gives.
@@ -42,8 +42,8 @@ namespace Torvolio.CyMath.Geo2D
       eNotFound = Failed,
       eLinesParallel = Failed,
       // IntersectLine(line, point) answers meeting lines with one value, tested as Completed by 060
-      // BMeasureMulti.cs:341 and as Intersecting by BaseWall.2.cs:394 and ad/B.cs:1284.
-      // Also as Intersection by 060 BaseWall.3.cs:229, 297 (IntersectLineOnBothSegments) and as IntersectAtPoint by
+      // BMeasureMulti.cs:341 and as Intersecting by BaseWall.MeasureButtonsAndRepresentation.cs:394 and ad/B.cs:1284.
+      // Also as Intersection by 060 BaseWall.ConstructorsAndProperties.cs:229, 297 (IntersectLineOnBothSegments) and as IntersectAtPoint by
       // Roof/AECRoofElement.cs:1976, which take the point only for this answer.
       Intersecting = Completed,
       Intersection = Completed,
