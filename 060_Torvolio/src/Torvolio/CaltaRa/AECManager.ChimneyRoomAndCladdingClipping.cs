@@ -101,7 +101,7 @@ public sealed partial class AECManager
     // Without this removal the chimney would be listed among the chimneys that are subtracted.
     objects.Remove((IBaseObject) chimney);
     BaseObjectCollList baseObjectCollList1 = AECManager.PrivGetCeilingsCollList(environment, ObjectSearchScope.Document, null, true);
-    BaseObjectCollList baseObjectCollList2 = AECManager.fp(environment, ObjectSearchScope.Document, null, WallType.UpstandBeam);
+    BaseObjectCollList baseObjectCollList2 = AECManager.GetBearersOfType(environment, ObjectSearchScope.Document, null, WallType.UpstandBeam);
     BaseObjectCollList objects1 = environment.GetObjects(ObjectSearchScope.Document, (BaseObject) null, typeof (BaseSupport));
     BaseObjectCollList baseObjectCollList3 = environment.GetObjects(ObjectSearchScope.Document, (BaseObject) null, typeof (BaseRoof), true);
     BaseObjectCollList objects2 = environment.GetObjects(ObjectSearchScope.Document, (BaseObject) null, typeof (BaseRoofWindow));

@@ -391,7 +391,7 @@ namespace Torvolio.CaltaRa
 
             BaseObjectCollList clippingSupports = env.GetObjects(ObjectSearchScope.GivenObject, story, typeof(BaseSupport));
             BaseObjectCollList clippingChimneys = env.GetObjects(ObjectSearchScope.Document, null, typeof(BaseChimney));
-            BaseObjectCollList clippingUpstandBeams = fp(env, ObjectSearchScope.GivenObject, story, WallType.UpstandBeam);
+            BaseObjectCollList clippingUpstandBeams = GetBearersOfType(env, ObjectSearchScope.GivenObject, story, WallType.UpstandBeam);
 
             // Roofs are not passed here, so this path does not clip the floor against roofs,
             // unlike UpdateIntersectionElementsOfFloor.
@@ -423,7 +423,7 @@ namespace Torvolio.CaltaRa
 
                 BaseObjectCollList ceilings = PrivGetCeilingsCollList(env, ObjectSearchScope.GivenObject, story, true);
                 BaseObjectCollList roofs = env.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoof), true);
-                BaseObjectCollList upstandBeams = fp(env, ObjectSearchScope.GivenObject, story, WallType.UpstandBeam);
+                BaseObjectCollList upstandBeams = GetBearersOfType(env, ObjectSearchScope.GivenObject, story, WallType.UpstandBeam);
                 BaseObjectCollList chimneys = env.GetObjects(ObjectSearchScope.Document, null, typeof(BaseChimney));
                 BaseObjectCollList supports = env.GetObjects(ObjectSearchScope.GivenObject, story, typeof(BaseSupport));
                 BaseObjectCollList roofWindows = env.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoofWindow));
@@ -692,7 +692,7 @@ namespace Torvolio.CaltaRa
             BaseObjectCollList clippingElements3 = new BaseObjectCollList();
             ClipRoom(env, ObjectSearchScope.GivenObject, story, ClipObjectType.Support, clippingElements1, clippingElements3);
 
-            BaseObjectCollList clippingElements4 = fp(env, ObjectSearchScope.GivenObject, story, WallType.UpstandBeam);
+            BaseObjectCollList clippingElements4 = GetBearersOfType(env, ObjectSearchScope.GivenObject, story, WallType.UpstandBeam);
             BaseObjectCollList clippingElements5 = env.GetObjects(ObjectSearchScope.Document, null, typeof(BaseChimney));
 
             BaseObjectCollList clippingElements6 = new BaseObjectCollList();

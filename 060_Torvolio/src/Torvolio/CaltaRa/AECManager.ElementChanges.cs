@@ -90,20 +90,20 @@ namespace Torvolio.CaltaRa
                     // PostProcessWall.
                     if (mutationUpdate)
                     {
-                        fh(args, element as BaseWall, transformed, reactive, false);
+                        RejoinWall(args, element as BaseWall, transformed, reactive, false);
                     }
                     else
                     {
-                        fh(args, element as BaseWall, transformed, reactive);
+                        RejoinWall(args, element as BaseWall, transformed, reactive);
                     }
                 }
                 else if (element is BaseBearer)
                 {
-                    ft(args, element as BaseBearer);
+                    UpdateBearerIntersections(args, element as BaseBearer);
                 }
                 else if (element is BaseStripFoundation)
                 {
-                    fo(args, element as BaseStripFoundation, transformed, reactive);
+                    RejoinMovedStripFoundation(args, element as BaseStripFoundation, transformed, reactive);
                 }
                 else if (element is BaseCeiling)
                 {

@@ -779,7 +779,7 @@ namespace Torvolio.CaltaRa
             ClipWalls(args, allWalls, allCeilings, roofsInDoc, true);
             PrivUpdateCeilingIntersections(args, allCeilings, null, roofsInDoc, chimneyInDoc, true);
             UpdateCeilingIntersection(args, allFloors, allBearers, chimneyInDoc, allSupports, roofsInDoc, true, true);
-            fq(args, allBearers, roofsInDoc, true);
+            ClipBearersAgainstRoofs(args, allBearers, roofsInDoc, true);
             UpdateSupportIntersection(args, allSupports, roofsInDoc, allCeilings, true);
             ClipRoom(args, allRooms, allCeilings, roofsInDoc, allSupports, chimneyInDoc, true);
 

@@ -462,7 +462,7 @@ namespace Torvolio.CaltaRa {
             if (!args.IsValid)
                 return;
 
-            fh(args, wall, transformed, reactive);
+            RejoinWall(args, wall, transformed, reactive);
         }
 
         public static void UpdateOneWall(CaltaRa.Elements.BaseWall wall, bool reactive) {
@@ -548,13 +548,13 @@ namespace Torvolio.CaltaRa {
                 else if(element is BaseFloor)
                     UpdateIntersectionOfFloor(args, element as BaseFloor);
                 else if (element is BaseBearer)
-                    fr(args, element as BaseBearer);
+                    AddBearerIntersections(args, element as BaseBearer);
                 else if (element is CyCore.IMutatorObject)
                     InitUpdate(args, element as IMutatorObject);                    
                 else if (element is BaseStripFoundation)                    
-                    fm(args, element as BaseStripFoundation, true);
+                    RejoinStripFoundation(args, element as BaseStripFoundation, true);
                 else if (element is BaseFoundation)
-                    fu(args, element as BaseFoundation);
+                    ClipPointFoundation(args, element as BaseFoundation);
 
             } finally {
                 EndIntersectionUpdate(args, isLoading);
@@ -578,7 +578,7 @@ namespace Torvolio.CaltaRa {
                 if (element is BaseWall && !(element is BaseBearer) && !(element is BaseStripFoundation))
                     RemoveWallIntersections(args, element as BaseWall, foil);
                 else if (element is BaseBearer)
-                    fs(args, element as BaseBearer, foil);
+                    RemoveBearerIntersections(args, element as BaseBearer, foil);
                 else if (element is BaseRoof || element is BaseDormer)
                     PrivUpdateRoofRootedIntersections(args, element as BaseRoof);
                 else if (element is BaseOpening)
@@ -594,7 +594,7 @@ namespace Torvolio.CaltaRa {
                 else if (element is BaseFoundation)
                     PrivUpdateFoilIntersections(args, element as BaseFoundation, foil, true);
                 else if (element is BaseStripFoundation)
-                    fn(args, element as BaseStripFoundation, foil, true);
+                    RemoveStripFoundationJoins(args, element as BaseStripFoundation, foil, true);
                 else if (element is CyCore.IMutatorObject)
                     FinalizeUpdate(args, element as IMutatorObject);
 

@@ -121,7 +121,7 @@ namespace Torvolio.CaltaRa
             args.Document.ViewManRemove(o, false);
             o.Rebuild(false);
             PrivUpdateFoilIntersections(args, o, o.Foil, false);
-            fu(args, o);
+            ClipPointFoundation(args, o);
             args.Document.ViewManInsert(o, false);
         }
         private static void PrivUpdateRailingIntersections(UpdateIntersectionArgs args, BaseRailing o)
@@ -480,8 +480,8 @@ namespace Torvolio.CaltaRa
 
             BaseObjectCollList floors = GetAndUpdateClipFloors(env, ObjectSearchScope.Document, null, ClipObjectType.Roof, bearers);
 
-            BaseObjectCollList upstanding_beams = fp(env, ObjectSearchScope.Document, null, WallType.UpstandBeam);
-            BaseObjectCollList underbeams = fp(env, ObjectSearchScope.Document, null, WallType.UnderBeam);
+            BaseObjectCollList upstanding_beams = GetBearersOfType(env, ObjectSearchScope.Document, null, WallType.UpstandBeam);
+            BaseObjectCollList underbeams = GetBearersOfType(env, ObjectSearchScope.Document, null, WallType.UnderBeam);
 
             BaseObjectCollList beams = new BaseObjectCollList { };
             GetAndUpdateClipSupports(env, ObjectSearchScope.Document, null, ClipObjectType.Roof, bearers, beams);
@@ -499,7 +499,7 @@ namespace Torvolio.CaltaRa
             // Roofs are updated first, before the elements that are clipped against the roof
             // solids.
             PrivUpdateRoofIntersections(args, bearers, false);
-            fq(args, underbeams, bearers, true);
+            ClipBearersAgainstRoofs(args, underbeams, bearers, true);
             PrivUpdateCeilingIntersections(args, ceilings, null, bearers, chimneys, true);
             UpdateCeilingIntersection(args, floors, upstanding_beams, chimneys, beams, bearers, true, true);
             ClipWalls(args, walls, ceilings, bearers, true);
@@ -595,7 +595,7 @@ namespace Torvolio.CaltaRa
             BaseObjectCollList beams = new BaseObjectCollList { };
             GetAndUpdateClipSupports(env, ObjectSearchScope.Document, null, ClipObjectType.Roof, roofs, beams);
 
-            BaseObjectCollList underbeams = fp(env, ObjectSearchScope.Document, null, WallType.UnderBeam);
+            BaseObjectCollList underbeams = GetBearersOfType(env, ObjectSearchScope.Document, null, WallType.UnderBeam);
             BaseObjectCollList wallsets = new BaseObjectCollList { };
             ClipRoom(env, ObjectSearchScope.Document, null, ClipObjectType.Roof, roofs, wallsets);
 
@@ -610,7 +610,7 @@ namespace Torvolio.CaltaRa
             UpdateSupportIntersection(args, beams, roofs, null, false);
             UpdateCeilingIntersection(args, floors, null, null, null, roofs, false, true);
             ClipWalls(args, walls, null, roofs, false);
-            fq(args, underbeams, roofs, false);
+            ClipBearersAgainstRoofs(args, underbeams, roofs, false);
         }
         private static void PrivUpdateRoofRootedIntersections(UpdateIntersectionArgs args, BaseRoof roof)
         {
@@ -654,7 +654,7 @@ namespace Torvolio.CaltaRa
                 if (w == null)
                     continue;
 
-                fh(args, w, false, false);
+                RejoinWall(args, w, false, false);
             }
         }
 

@@ -29,7 +29,7 @@ namespace Torvolio.CaltaRa
 		/// taken out of and put back into the wall join network of its foil. Interim walls are
 		/// skipped.
 		/// </summary>
-		private static void fh(UpdateIntersectionArgs args, BaseWall wall, bool updateNeighbours, bool adjustItselfOnly, bool rebuildRooms)
+		private static void RejoinWall(UpdateIntersectionArgs args, BaseWall wall, bool updateNeighbours, bool adjustItselfOnly, bool rebuildRooms)
 		{
 			if (wall == null || wall.IsInterim) return;
 			BEnvironment environment = args.Environment;
@@ -125,12 +125,12 @@ namespace Torvolio.CaltaRa
 		/// <summary>
 		/// Overload that always rebuilds rooms.
 		/// </summary>
-		private static void fh(UpdateIntersectionArgs args, BaseWall wall, bool updateNeighbours, bool adjustItselfOnly) {fh(args, wall, updateNeighbours, adjustItselfOnly, true);}
+		private static void RejoinWall(UpdateIntersectionArgs args, BaseWall wall, bool updateNeighbours, bool adjustItselfOnly) {RejoinWall(args, wall, updateNeighbours, adjustItselfOnly, true);}
 		/// <summary>
 		/// After rejoining, the story's wall sides are given the segments of the matching side of
 		/// the same owner, matched by direction. Null lists leave the sides unchanged.
 		/// </summary>
-		private static void fj(ArrayList wallSides, BaseObjectCollList affected)
+		private static void ReassignWallSideSegments(ArrayList wallSides, BaseObjectCollList affected)
 		{
 			if (wallSides == null || affected == null) return;
 			foreach (WallSide side in wallSides)
@@ -159,7 +159,7 @@ namespace Torvolio.CaltaRa
 		/// Adds to result the strip foundations that need clipping against the given roofs or
 		/// ceilings. A null clip list or no foundations in scope adds nothing.
 		/// </summary>
-		private static void fk(BEnvironment environment, ObjectSearchScope scope, BaseObject owner, ClipObjectType clipType, BaseObjectCollList clipObjects, BaseObjectCollList result)
+		private static void CollectStripFoundationsToClip(BEnvironment environment, ObjectSearchScope scope, BaseObject owner, ClipObjectType clipType, BaseObjectCollList clipObjects, BaseObjectCollList result)
 		{
 			if (clipObjects == null) return;
 			BaseObjectCollList foundations = environment.GetObjects(scope, owner, typeof(BaseStripFoundation), true);
@@ -236,7 +236,7 @@ namespace Torvolio.CaltaRa
 					break;
 			}
 		}
-		private static void fl(UpdateIntersectionArgs args, BaseObjectCollList foundations, BaseObjectCollList ceilings, BaseObjectCollList roofs, bool rebuild)
+		private static void ClipStripFoundations(UpdateIntersectionArgs args, BaseObjectCollList foundations, BaseObjectCollList ceilings, BaseObjectCollList roofs, bool rebuild)
 		{
 			if (foundations == null || foundations.Count == 0) return;
 			args.ProgressNewSequence(ProgressTextType.ClippingElement, Strings.strStripFoundationPlural, foundations.Count);
@@ -306,7 +306,7 @@ namespace Torvolio.CaltaRa
 		/// <summary>
 		/// Rejoins a strip foundation with its neighbours and rebuilds every affected foundation.
 		/// </summary>
-		private static void fm(UpdateIntersectionArgs args, BaseStripFoundation foundation, bool updateNeighbours, bool adjustItselfOnly, bool updateCeiling)
+		private static void RejoinStripFoundation(UpdateIntersectionArgs args, BaseStripFoundation foundation, bool updateNeighbours, bool adjustItselfOnly, bool updateCeiling)
 		{
 			if (foundation == null || foundation.IsInterim) return;
 			BEnvironment environment = args.Environment;
@@ -331,17 +331,17 @@ namespace Torvolio.CaltaRa
 				BaseObjectCollList pointFoundations = environment.GetObjects(ObjectSearchScope.GivenObject, story, typeof(BaseFoundation));
 				// Affected strip foundations are clipped against the point foundations of the
 				// story.
-				fl(args, affected, pointFoundations, false);
+				ClipStripFoundations(args, affected, pointFoundations, false);
 				environment.Document.UpdateAllViews(ViewUpdateReason.GeometryChanged, null);
 				environment.Document.ViewManInsert(foundation, false);
 			}
 		}
-		private static void fm(UpdateIntersectionArgs args, BaseStripFoundation foundation, bool updateNeighbours) { fm(args, foundation, updateNeighbours, true, true); }
+		private static void RejoinStripFoundation(UpdateIntersectionArgs args, BaseStripFoundation foundation, bool updateNeighbours) { RejoinStripFoundation(args, foundation, updateNeighbours, true, true); }
 		/// <summary>
 		/// Removes a strip foundation from its story's join network and re-clips what it touched.
 		/// Dormer, interim and adjust-itself-only foundations are skipped.
 		/// </summary>
-		private static void fn(UpdateIntersectionArgs args, BaseStripFoundation foundation, BFoil foil, bool updateNeighbours)
+		private static void RemoveStripFoundationJoins(UpdateIntersectionArgs args, BaseStripFoundation foundation, BFoil foil, bool updateNeighbours)
 		{
 			if (foundation == null || foundation.IsDormerWall || foundation.IsInterim || foundation.IntersectionMode == IntersectionMode.AdjustItselfOnly) return;
 			if (foil == null) return;
@@ -355,7 +355,7 @@ namespace Torvolio.CaltaRa
 			BaseObjectCollList affected = new BaseObjectCollList();
 			WallIntersector.RemoveOneWallEx(foundation, story.CurrentFoil, story, true, affected);
 			// The freed sides of neighbours take back the segments computed by RemoveOneWallEx.
-			fj(wallSides, affected);
+			ReassignWallSideSegments(wallSides, affected);
 			WallLayoutIntersector.RemoveOneWall(foundation, foil, false, false, affected);
 			story.UpdateCeiling();
 			foreach (IBaseObject item in affected)
@@ -376,12 +376,12 @@ namespace Torvolio.CaltaRa
 			// After a removal the terrain is always rebuilt, with no level check.
 			if (environment.Terrain.TerrainObject != null) environment.Terrain.TerrainObject.Rebuild(false);
 		}
-		private static void fn(UpdateIntersectionArgs args, BaseStripFoundation foundation, BFoil foil) { fn(args, foundation, foil, true); }
+		private static void RemoveStripFoundationJoins(UpdateIntersectionArgs args, BaseStripFoundation foundation, BFoil foil) { RemoveStripFoundationJoins(args, foundation, foil, true); }
 		/// <summary>
 		/// Rejoins a moved strip foundation, then clips it against every other strip foundation in
 		/// the document.
 		/// </summary>
-		private static void fo(UpdateIntersectionArgs args, BaseStripFoundation foundation, bool updateNeighbours, bool adjustItselfOnly, bool deleteFromStory)
+		private static void RejoinMovedStripFoundation(UpdateIntersectionArgs args, BaseStripFoundation foundation, bool updateNeighbours, bool adjustItselfOnly, bool deleteFromStory)
 		{
 			if (foundation == null || foundation.IsInterim) return;
 			BEnvironment environment = args.Environment;
@@ -397,7 +397,7 @@ namespace Torvolio.CaltaRa
 				{
 					BaseObjectCollList ceilings = PrivGetCeilingsCollList(environment, ObjectSearchScope.GivenObject, foundation.ParentStory, true);
 					BaseObjectCollList roofs = environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoof), true);
-					fl(args, foundations, ceilings, roofs, true);
+					ClipStripFoundations(args, foundations, ceilings, roofs, true);
 					BaseObjectCollList floors = GetAndUpdateClipFloors(environment, ObjectSearchScope.GivenObject, foundation.ParentStory, ClipObjectType.Wall, foundations);
 					UpdateCeilingIntersection(args, floors, null, null, null, null, false, true);
 				}
@@ -414,21 +414,21 @@ namespace Torvolio.CaltaRa
 				foundation.Reset();
 				WallIntersector.RemoveOneWallEx(foundation, foil, story, updateNeighbours, affected);
 				WallIntersector.AddOneWall(foundation, foil, IntersectionMode.Always, false, true, affected, true);
-				fj(wallSides, affected);
+				ReassignWallSideSegments(wallSides, affected);
 				WallLayoutIntersector.IntersectAll(foil, affected);
 				if (!affected.Contains(foundation)) affected.Add(foundation);
 				for (int i = 0; i < affected.Count; i++) (affected[i] as BaseStripFoundation)?.UpdateInnerSegmentData();
 				if (environment.Terrain.TerrainObject != null) environment.Terrain.TerrainObject.Rebuild(false);
 			}
 			// This runs in both branches, after the rejoin.
-			fl(args, foundations, otherFoundations, true);
+			ClipStripFoundations(args, foundations, otherFoundations, true);
 			foundation.Document.ViewManInsert(foundation, true);
 		}
-		private static void fo(UpdateIntersectionArgs args, BaseStripFoundation foundation, bool updateNeighbours, bool adjustItselfOnly) {fo(args, foundation, updateNeighbours, adjustItselfOnly, true);}
+		private static void RejoinMovedStripFoundation(UpdateIntersectionArgs args, BaseStripFoundation foundation, bool updateNeighbours, bool adjustItselfOnly) {RejoinMovedStripFoundation(args, foundation, updateNeighbours, adjustItselfOnly, true);}
 		/// <summary>
 		/// Returns the bearers in scope whose WallType equals the given type.
 		/// </summary>
-		private static BaseObjectCollList fp(BEnvironment environment, ObjectSearchScope scope, BaseObject owner, WallType wallType)
+		private static BaseObjectCollList GetBearersOfType(BEnvironment environment, ObjectSearchScope scope, BaseObject owner, WallType wallType)
 		{
 			BaseObjectCollList result = new BaseObjectCollList();
 			foreach (IBaseObject item in environment.GetObjects(scope, owner, typeof(BaseBearer)))
@@ -438,7 +438,7 @@ namespace Torvolio.CaltaRa
 			}
 			return result;
 		}
-		private static void fq(UpdateIntersectionArgs args, BaseObjectCollList bearers, BaseObjectCollList roofs, bool rebuild)
+		private static void ClipBearersAgainstRoofs(UpdateIntersectionArgs args, BaseObjectCollList bearers, BaseObjectCollList roofs, bool rebuild)
 		{
 			if (bearers == null || bearers.Count == 0) return;
 			args.ProgressNewSequence(ProgressTextType.ClippingElement, Strings.strBearers, bearers.Count);
@@ -479,7 +479,7 @@ namespace Torvolio.CaltaRa
 				roofSolids.ClearAndDispose();
 			}
 		}
-		private static void fr(UpdateIntersectionArgs args, BaseBearer bearer)
+		private static void AddBearerIntersections(UpdateIntersectionArgs args, BaseBearer bearer)
 		{
 			if (bearer == null) return;
 			if (!ep) return;
@@ -494,7 +494,7 @@ namespace Torvolio.CaltaRa
 				UpdateCeilingIntersection(args, floors, bearers, null, null, null, false, true);
 			}
 			BaseObjectCollList roofs = args.Environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoof), true);
-			fq(args, bearers, roofs, false);
+			ClipBearersAgainstRoofs(args, bearers, roofs, false);
 			foreach (IBaseObject item in affected)
 			{
 				// Every affected entry must be a BaseBearer, or the cast throws.
@@ -508,7 +508,7 @@ namespace Torvolio.CaltaRa
 		/// Recomputes the story's floors against all other bearers, chimneys, supports and roofs
 		/// after a bearer leaves the foil.
 		/// </summary>
-		private static void fs(UpdateIntersectionArgs args, BaseBearer bearer, BFoil foil)
+		private static void RemoveBearerIntersections(UpdateIntersectionArgs args, BaseBearer bearer, BFoil foil)
 		{
 			// Nothing happens when ep is not set.
 			if (bearer == null) return;
@@ -525,7 +525,7 @@ namespace Torvolio.CaltaRa
 			BaseObjectCollList floors = environment.GetObjects(ObjectSearchScope.GivenObject, story, typeof(BaseFloor));
 			UpdateCeilingIntersection(args, floors, bearers, chimneys, supports, roofs, true, true);
 		}
-		private static void ft(UpdateIntersectionArgs args, BaseBearer bearer)
+		private static void UpdateBearerIntersections(UpdateIntersectionArgs args, BaseBearer bearer)
 		{
 			if (bearer == null) return;
 			if (!ep) return;
@@ -534,15 +534,15 @@ namespace Torvolio.CaltaRa
 			// next, and then it is joined again.
 			bearer.Reset();
 			bearer.Rebuild(false, false);
-			fs(args, bearer, bearer.Foil);
-			fr(args, bearer);
+			RemoveBearerIntersections(args, bearer, bearer.Foil);
+			AddBearerIntersections(args, bearer);
 			args.Document.ViewManInsert(bearer, false);
 		}
 		/// <summary>
 		/// Clips strip foundations against the solids of the given strip or point foundations.
 		/// Other object types add no solids. With no clip objects, nothing is clipped.
 		/// </summary>
-		private static void fl(UpdateIntersectionArgs args, BaseObjectCollList foundations, BaseObjectCollList clipObjects, bool rebuild)
+		private static void ClipStripFoundations(UpdateIntersectionArgs args, BaseObjectCollList foundations, BaseObjectCollList clipObjects, bool rebuild)
 		{
 			if (foundations == null || foundations.Count == 0) return;
 			args.ProgressNewSequence(ProgressTextType.ClippingElement, Strings.strStripFoundationPlural, foundations.Count);
@@ -582,7 +582,7 @@ namespace Torvolio.CaltaRa
 		/// Clips a point foundation against all other point foundations, then against all strip
 		/// foundations, and finally rebuilds the terrain if there is one.
 		/// </summary>
-		private static void fu(UpdateIntersectionArgs args, BaseFoundation foundation)
+		private static void ClipPointFoundation(UpdateIntersectionArgs args, BaseFoundation foundation)
 		{
 			if (foundation == null) return;
 			if (!ep) return;
