@@ -66,7 +66,7 @@ public sealed partial class AECManager
   /// </summary>
   private static void ClipChimneyToHoleInRoof(UpdateIntersectionArgs args, BaseChimney chimney)
   {
-    if (chimney == null || !ep)
+    if (chimney == null || !clippingOn)
       return;
     BEnvironment environment = args.Environment;
     AECManager.GetStoryFromFoil(((BaseObject) chimney).Document, ((BaseObject) chimney).Foil);
@@ -94,7 +94,7 @@ public sealed partial class AECManager
   /// </summary>
   private static void ClipUponChimney(UpdateIntersectionArgs args, BaseChimney chimney)
   {
-    if (chimney == null || !ep)
+    if (chimney == null || !clippingOn)
       return;
     BEnvironment environment = args.Environment;
     BaseObjectCollList objects = environment.GetObjects(ObjectSearchScope.Document, (BaseObject) null, typeof (BaseChimney));
@@ -126,7 +126,7 @@ public sealed partial class AECManager
   /// </summary>
   private static void ClipOverChimney(UpdateIntersectionArgs args, BaseChimney chimney)
   {
-    if (chimney == null || !ep)
+    if (chimney == null || !clippingOn)
       return;
     ClipUponChimney(args, chimney);
     ClipChimneyToHoleInRoof(args, chimney);
@@ -580,7 +580,7 @@ public sealed partial class AECManager
   /// </summary>
   private static void ClipInternalCladding(UpdateIntersectionArgs args, BaseInternalCladding cladding)
   {
-    if (cladding == null || !ep)
+    if (cladding == null || !clippingOn)
       return;
     BEnvironment environment = args.Environment;
     BStory storyFromFoil = AECManager.GetStoryFromFoil(((BaseObject) cladding).Document, ((BaseObject) cladding).Foil);
@@ -604,7 +604,7 @@ public sealed partial class AECManager
   /// </summary>
   private static void InitUpdate(UpdateIntersectionArgs args, IMutatorObject m)
   {
-    if (!ep || !(m is BaseSolidSubtraction baseSolidSubtraction))
+    if (!clippingOn || !(m is BaseSolidSubtraction baseSolidSubtraction))
       return;
     // References must be added before the targets are collected, because the collection follows
     // those references.
@@ -621,7 +621,7 @@ public sealed partial class AECManager
   /// </summary>
   private static void FinalizeUpdate(UpdateIntersectionArgs args, IMutatorObject m)
   {
-    if (!ep || !(m is BaseSolidSubtraction baseSolidSubtraction))
+    if (!clippingOn || !(m is BaseSolidSubtraction baseSolidSubtraction))
       return;
     // The targets are collected before the references are removed. Collecting afterwards would
     // find none.

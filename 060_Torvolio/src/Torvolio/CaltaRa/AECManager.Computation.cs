@@ -30,7 +30,7 @@ namespace Torvolio.CaltaRa
                 return;
 
             // only active if progress flag is on...
-            if (!ep)
+            if (!clippingOn)
                 return;
 
             BEnvironment env = args.Environment;
@@ -379,7 +379,7 @@ namespace Torvolio.CaltaRa
                 return;
 
             // only active if progress flag is on...
-            if (!ep)
+            if (!clippingOn)
                 return;
 
             BEnvironment env = args.Environment;
@@ -414,7 +414,7 @@ namespace Torvolio.CaltaRa
 
             BEnvironment env = args.Environment;
 
-            if (ep)
+            if (clippingOn)
             {
                 BStory story = GetStoryFromFoil(floor.Document, floor.Foil);
 
@@ -451,7 +451,7 @@ namespace Torvolio.CaltaRa
                 return;
 
             // only active if update-flag is on
-            if (AECManager.ep == true)
+            if (AECManager.clippingOn == true)
             {
                 // update stairwell-contour in the corresponding story, if available
                 BStory story = GetStoryFromFoil(stair.Document, stair.Foil);
@@ -630,7 +630,7 @@ namespace Torvolio.CaltaRa
         {
             if (support == null)
                 return;
-            if (!ep)
+            if (!clippingOn)
                 return;
 
             BEnvironment env = args.Environment;
@@ -666,7 +666,7 @@ namespace Torvolio.CaltaRa
             if (support == null)
                 return;
 
-            if (!ep)
+            if (!clippingOn)
                 return;
 
             if (f == null)
@@ -718,7 +718,7 @@ namespace Torvolio.CaltaRa
             if (support == null)
                 return;
 
-            if (!ep)
+            if (!clippingOn)
                 return;
 
             // The support's foil is handled first and its apertures second, so the support is

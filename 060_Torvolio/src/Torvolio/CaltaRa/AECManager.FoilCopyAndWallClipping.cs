@@ -625,7 +625,7 @@ public sealed partial class AECManager
     /// <summary>
     /// Intersects a newly added wall with its neighbours and rebuilds them. Interim walls are
     /// skipped. Dormer walls are not reset, so they keep their current geometry. Slab and roof
-    /// clipping runs only when ep is set.
+    /// clipping runs only when clippingOn is set.
     /// </summary>
     private static void AddWallIntersections(UpdateIntersectionArgs arg, BaseWall wall, bool doInternals, bool adjustItself, bool checkSlabsRoofs)
     {
@@ -662,7 +662,7 @@ public sealed partial class AECManager
         {
             story.UpdateCeiling();
         }
-        if (!AECManager.ep)
+        if (!AECManager.clippingOn)
         {
             return;
         }
@@ -744,7 +744,7 @@ public sealed partial class AECManager
         {
             ((BaseWall)wallObject).UpdateInnerSegmentData();
         }
-        if (!AECManager.ep)
+        if (!AECManager.clippingOn)
         {
             return;
         }

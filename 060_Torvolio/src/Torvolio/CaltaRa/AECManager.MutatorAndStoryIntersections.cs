@@ -4,7 +4,7 @@ namespace Torvolio.CaltaRa
     {
         private static void UpdateSubtractionElementsClipping(UpdateIntersectionArgs args, global::Torvolio.CyCore.IMutatorObject mutator)
         {
-            if (!ep)
+            if (!clippingOn)
             {
                 return;
             }
@@ -752,7 +752,7 @@ namespace Torvolio.CaltaRa
         /// </summary>
         private static void UpdateIntersection(UpdateIntersectionArgs args, global::Torvolio.CaltaRa.Model.BStory forStory)
         {
-            if (!ep)
+            if (!clippingOn)
             {
                 return;
             }
@@ -822,7 +822,7 @@ namespace Torvolio.CaltaRa
         /// </summary>
         private static void UpdateIntersection(UpdateIntersectionArgs args, global::Torvolio.CyCore.Collections.BaseObjectCollList allWalls, global::Torvolio.CaltaRa.Model.ObjectSearchScope scope, global::Torvolio.CaltaRa.Elements.AECElement startElement)
         {
-            if (!ep)
+            if (!clippingOn)
             {
                 return;
             }

@@ -115,7 +115,7 @@ namespace Torvolio.CaltaRa
             if (o == null)
                 return;
 
-            if (!ep)
+            if (!clippingOn)
                 return;
 
             args.Document.ViewManRemove(o, false);
@@ -129,7 +129,7 @@ namespace Torvolio.CaltaRa
             if (o == null)
                 return;
 
-            if (!ep)
+            if (!clippingOn)
                 return;
 
             args.Document.ViewManRemove(o, false);
@@ -146,7 +146,7 @@ namespace Torvolio.CaltaRa
             if (o == null)
                 return;
 
-            if (!ep)
+            if (!clippingOn)
                 return;
 
             if (foil == null)
@@ -580,7 +580,7 @@ namespace Torvolio.CaltaRa
 
             BEnvironment env = args.Environment;
 
-            if (!ep)
+            if (!clippingOn)
                 return;
 
             BaseObjectCollList roofs = env.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoof), true);
@@ -617,7 +617,7 @@ namespace Torvolio.CaltaRa
             if (roof == null)
                 return;
 
-            if (!ep)
+            if (!clippingOn)
                 return;
 
             // The given roof is appended to the document roofs and passed on as overroof, so it is
@@ -631,7 +631,7 @@ namespace Torvolio.CaltaRa
             if (roof == null)
                 return;
 
-            if (!ep)
+            if (!clippingOn)
                 return;
 
             // Reclips against all document roofs. The roof argument serves only the null check.
@@ -643,7 +643,7 @@ namespace Torvolio.CaltaRa
             if (dormer == null)
                 return;
 
-            if (!ep)
+            if (!clippingOn)
                 return;
 
             // Only the dormer's direct children that are walls are updated; other children are
@@ -725,7 +725,7 @@ namespace Torvolio.CaltaRa
             if (ceiling == null)
                 return;
 
-            if (!ep)
+            if (!clippingOn)
                 return;
 
             BEnvironment env = args.Environment;
@@ -775,7 +775,7 @@ namespace Torvolio.CaltaRa
             if (ceiling == null || ceiling.Automatic)
                 return;
 
-            if (!ep)
+            if (!clippingOn)
                 return;
 
             BEnvironment env = args.Environment;

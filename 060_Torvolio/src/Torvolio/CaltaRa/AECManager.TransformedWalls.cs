@@ -21,7 +21,7 @@ namespace Torvolio.CaltaRa
             BaseObjectCollList walls = environment.GetObjects(scope, story, typeof(BaseWall), true);
             if (walls.Count == 0)
                 return;
-            if (!ep)
+            if (!clippingOn)
             {
                 foreach (IBaseObject item in walls)
                 {
@@ -74,7 +74,7 @@ namespace Torvolio.CaltaRa
                 ((BaseWall)item).UpdateInnerSegmentData();
             if (!(wall is BaseBearer))
                 UpdateRoomFloors(environment, affected);
-            if (!ep)
+            if (!clippingOn)
                 return;
             BaseObjectCollList ceilings = PrivGetCeilingsCollList(environment, ObjectSearchScope.GivenObject, story, true);
             BaseObjectCollList roofs = environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoof), true);

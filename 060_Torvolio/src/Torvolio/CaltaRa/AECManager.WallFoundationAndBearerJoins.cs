@@ -40,7 +40,7 @@ namespace Torvolio.CaltaRa
 				// Bearers are excluded here and at the ceiling update below, so beams never take
 				// part in room building.
 				if (!(wall is BaseBearer)) UpdateRooms(wall);
-				if (ep)
+				if (clippingOn)
 				{
 					BaseObjectCollList walls = new BaseObjectCollList();
 					walls.Add(wall as IBaseObject);
@@ -100,7 +100,7 @@ namespace Torvolio.CaltaRa
 				}
 				// Every entry in affected must be a BaseWall here, or the cast throws.
 				foreach (IBaseObject item in affected) ((BaseWall)item).UpdateInnerSegmentData();
-				if (ep)
+				if (clippingOn)
 				{
 					BaseObjectCollList ceilings = PrivGetCeilingsCollList(environment, ObjectSearchScope.GivenObject, story, true);
 					BaseObjectCollList roofs = environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoof), true);
@@ -326,7 +326,7 @@ namespace Torvolio.CaltaRa
 				other.Rebuild(false, false);
 			}
 			if (updateCeiling && story != null) story.UpdateCeiling();
-			if (ep)
+			if (clippingOn)
 			{
 				BaseObjectCollList pointFoundations = environment.GetObjects(ObjectSearchScope.GivenObject, story, typeof(BaseFoundation));
 				// Affected strip foundations are clipped against the point foundations of the
@@ -363,7 +363,7 @@ namespace Torvolio.CaltaRa
 				BaseStripFoundation other = item as BaseStripFoundation;
 				if (other != null) other.UpdateInnerSegmentData();
 			}
-			if (ep)
+			if (clippingOn)
 			{
 				BaseObjectCollList ceilings = PrivGetCeilingsCollList(environment, ObjectSearchScope.GivenObject, story, true);
 				BaseObjectCollList roofs = environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoof), true);
@@ -393,7 +393,7 @@ namespace Torvolio.CaltaRa
 			otherFoundations.Remove(foundation);
 			if (adjustItselfOnly || foundation.IntersectionMode == IntersectionMode.AdjustItselfOnly)
 			{
-				if (ep)
+				if (clippingOn)
 				{
 					BaseObjectCollList ceilings = PrivGetCeilingsCollList(environment, ObjectSearchScope.GivenObject, foundation.ParentStory, true);
 					BaseObjectCollList roofs = environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoof), true);
@@ -482,7 +482,7 @@ namespace Torvolio.CaltaRa
 		private static void AddBearerIntersections(UpdateIntersectionArgs args, BaseBearer bearer)
 		{
 			if (bearer == null) return;
-			if (!ep) return;
+			if (!clippingOn) return;
 			BStory story = GetStoryFromFoil(bearer.Document, bearer.Foil);
 			BaseObjectCollList affected = new BaseObjectCollList();
 			WallIntersector.AddOneWall(bearer, bearer.Foil, IntersectionMode.Always, true, false, affected);
@@ -510,9 +510,9 @@ namespace Torvolio.CaltaRa
 		/// </summary>
 		private static void RemoveBearerIntersections(UpdateIntersectionArgs args, BaseBearer bearer, BFoil foil)
 		{
-			// Nothing happens when ep is not set.
+			// Nothing happens when clippingOn is not set.
 			if (bearer == null) return;
-			if (!ep) return;
+			if (!clippingOn) return;
 			if (foil == null) return;
 			BStory story = GetStoryFromFoil(bearer.Document, foil);
 			if (story == null) return;
@@ -528,7 +528,7 @@ namespace Torvolio.CaltaRa
 		private static void UpdateBearerIntersections(UpdateIntersectionArgs args, BaseBearer bearer)
 		{
 			if (bearer == null) return;
-			if (!ep) return;
+			if (!clippingOn) return;
 			args.Document.ViewManRemove(bearer, false);
 			// The bearer is reset and rebuilt first. Its removal effects on floors are applied
 			// next, and then it is joined again.
@@ -585,7 +585,7 @@ namespace Torvolio.CaltaRa
 		private static void ClipPointFoundation(UpdateIntersectionArgs args, BaseFoundation foundation)
 		{
 			if (foundation == null) return;
-			if (!ep) return;
+			if (!clippingOn) return;
 			BaseObjectCollList foundations = new BaseObjectCollList();
 			foundations.Add(foundation as IBaseObject);
 			BaseObjectCollList otherFoundations = args.Environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseFoundation), true);

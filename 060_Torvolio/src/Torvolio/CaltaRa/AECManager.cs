@@ -33,7 +33,7 @@ public sealed partial class AECManager
 	/// <summary>
 	/// Whether the elements are clipped against each other; on until DisableClipping turns it off.
 	/// </summary>
-	private static bool ep = true;
+	private static bool clippingOn = true;
 
 	public static AECMaterial RowMarkerMaterial;
 
@@ -73,9 +73,9 @@ public sealed partial class AECManager
 	/// </summary>
 	public static bool DisableClipping()
 	{
-		if (AECManager.ep)
+		if (AECManager.clippingOn)
 		{
-			AECManager.ep = false;
+			AECManager.clippingOn = false;
 			return true;
 		}
 		return false;
@@ -83,15 +83,15 @@ public sealed partial class AECManager
 
 	public static void EnableClipping()
 	{
-		if (!AECManager.ep)
+		if (!AECManager.clippingOn)
 		{
-			AECManager.ep = true;
+			AECManager.clippingOn = true;
 		}
 	}
 
 	public static bool ClippingEnabled()
 	{
-		return AECManager.ep;
+		return AECManager.clippingOn;
 	}
 
 	/// <summary>
