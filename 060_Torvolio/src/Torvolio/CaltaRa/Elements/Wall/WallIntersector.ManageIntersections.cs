@@ -296,7 +296,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 		#region Finding the walls to join
 
 		/// <summary>
-		/// The walls of the foil that w joins, without those dmb rules out.
+		/// The walls of the foil that w joins, without those DropNonJoiningWalls rules out.
 		/// </summary>
 		private static BaseObjectCollList ReportIntersections(BaseWall w, BFoil foil, BStory story, bool breakNewWall)
 		{
@@ -306,8 +306,8 @@ namespace Torvolio.CaltaRa.Elements.Wall
 			}
 			// With breakNewWall only the walls listed before w are looked at, so a wall being
 			// re-added is joined to the ones already in place.
-			BaseObjectCollList found = dma(w, foil, story, breakNewWall);
-			dmb(w, found);
+			BaseObjectCollList found = CollectJoiningWalls(w, foil, story, breakNewWall);
+			DropNonJoiningWalls(w, found);
 			return found;
 		}
 

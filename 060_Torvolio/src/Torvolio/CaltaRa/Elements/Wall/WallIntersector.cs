@@ -19,7 +19,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 		/// true, only walls listed before the wall itself are examined; otherwise the wall itself
 		/// is skipped and the whole list is scanned.
 		/// </summary>
-		private static BaseObjectCollList dma(BaseWall wall, BFoil foil, BStory story, bool stopAtSelf)
+		private static BaseObjectCollList CollectJoiningWalls(BaseWall wall, BFoil foil, BStory story, bool stopAtSelf)
 		{
 			BaseObjectCollList baseObjectCollList = new BaseObjectCollList();
 			if ((object)wall == null)
@@ -278,7 +278,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 		/// candidate. Candidates that are removed also take out any of their own recorded
 		/// intersections that are in the list. Does nothing for a null or empty list.
 		/// </summary>
-		private static void dmb(BaseWall wall, BaseObjectCollList walls)
+		private static void DropNonJoiningWalls(BaseWall wall, BaseObjectCollList walls)
 		{
 			if (walls == null || walls.Count == 0)
 			{
