@@ -21,7 +21,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
         /// For example, a segment from (0,0) to (10,0) hit at (4,0) yields pieces (0,0)-(4,0) and
         /// (4,0)-(10,0).
         /// </summary>
-        private static bool dng(WallSegmentList b, WallSegment c)
+        private static bool SplitSegmentsAtLine(WallSegmentList b, WallSegment c)
         {
             bool d = false;
             Vector2 e = new Vector2(c.WallSide.Owner.Direction);
@@ -157,7 +157,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
         /// touches d. The Front/Rear pairing is mirrored: Front's end meets Left's start, and
         /// Rear's end meets Right's start. Any other value of c does nothing.
         /// </summary>
-        private static void dnh(BaseWall b, int c, WallSegment d)
+        private static void ClearCoveredSides(BaseWall b, int c, WallSegment d)
         {
             if (c == (int)WallFaceLocation.Front)
             {
@@ -206,7 +206,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
         /// Each of the four corner-pair tests describes one way two end faces can coincide, and any
         /// match resets the result to false.
         /// </summary>
-        private static bool dni(BaseWall b, BaseWall c)
+        private static bool AreParallelNotButting(BaseWall b, BaseWall c)
         {
             bool d = false;
             Vector2 e = new Vector2(b.Direction);
@@ -239,7 +239,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
         /// the first segment on a side onto the other wall's corner, so walls running in line meet
         /// flush. Only Segments[0] is adjusted.
         /// </summary>
-        private static void dnj(BaseWall b, BaseWall c)
+        private static void SnapInLineEnds(BaseWall b, BaseWall c)
         {
             if (b.TopViewEdges[3].OnLineSegment(c.TopViewEdges[1], c.TopViewEdges[2]))
             {
@@ -346,7 +346,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
         /// Stepping by 2 visits the Left side and then the Right side. A side is cleared when both
         /// end points of its first segment fall inside other walls' outlines.
         /// </summary>
-        private static void dnh(BaseWall b, BaseObjectCollList c)
+        private static void ClearCoveredSides(BaseWall b, BaseObjectCollList c)
         {
             int d = (int)WallFaceLocation.Left;
             while (d <= (int)WallFaceLocation.Right)
@@ -389,11 +389,11 @@ namespace Torvolio.CaltaRa.Elements.Wall
         /// Otherwise, each wall's side 1 and side 3 are cleared if any segment end point lies
         /// inside the other wall's outline.
         /// </summary>
-        private static void dnh(BaseWall b, BaseWall c)
+        private static void ClearCoveredSides(BaseWall b, BaseWall c)
         {
-            if (dni(b, c))
+            if (AreParallelNotButting(b, c))
             {
-                dnj(b, c);
+                SnapInLineEnds(b, c);
             }
             else
             {
@@ -445,7 +445,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
         /// Returns true only when the point lies outside every wall in c, boundary included. Walls
         /// passed in c are therefore also tested against their own outlines.
         /// </summary>
-        private static bool dnk(Vector2 b, BaseObjectCollList c)
+        private static bool IsOutsideAllWalls(Vector2 b, BaseObjectCollList c)
         {
             foreach (IBaseObject g in c)
             {
@@ -464,7 +464,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
         /// inner sides. The first block that succeeds returns, so the order of the blocks sets the
         /// priority.
         /// </summary>
-        private static void dnl(BaseWall b, BaseWall c, BaseObjectCollList d)
+        private static void CloseCorner(BaseWall b, BaseWall c, BaseObjectCollList d)
         {
             Vector2 w = new Vector2(b.CenterLine.p1);
             Vector2 e = new Vector2(b.CenterLine.p2);
@@ -523,7 +523,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                     l = Intersection2.IntersectionTwoLines(r, s);
                     // The crossing must also lie outside every wall in d. Otherwise the corner
                     // would be drawn inside another wall.
-                    if (l.Hit && l.Type == Intersection2.LineIntersectionType.Intersect && dnk(l.IntersectionPoint, d) && l.IntersectionPoint.SubtractNormalized(r.p1).NearEqual(t, dlz) && l.IntersectionPoint.SubtractNormalized(s.p1).NearEqual(v, dlz))
+                    if (l.Hit && l.Type == Intersection2.LineIntersectionType.Intersect && IsOutsideAllWalls(l.IntersectionPoint, d) && l.IntersectionPoint.SubtractNormalized(r.p1).NearEqual(t, dlz) && l.IntersectionPoint.SubtractNormalized(s.p1).NearEqual(v, dlz))
                     {
                         r.p1.CopyValuesFrom(l.IntersectionPoint);
                         s.p2.CopyValuesFrom(l.IntersectionPoint);
@@ -543,7 +543,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 if (o && !i && !j || p && i && j)
                 {
                     l = Intersection2.IntersectionTwoLines(r, s);
-                    if (l.Hit && l.Type == Intersection2.LineIntersectionType.Intersect && dnk(l.IntersectionPoint, d) && l.IntersectionPoint.SubtractNormalized(r.p1).NearEqual(t, dlz) && l.IntersectionPoint.SubtractNormalized(s.p1).NearEqual(v, dlz))
+                    if (l.Hit && l.Type == Intersection2.LineIntersectionType.Intersect && IsOutsideAllWalls(l.IntersectionPoint, d) && l.IntersectionPoint.SubtractNormalized(r.p1).NearEqual(t, dlz) && l.IntersectionPoint.SubtractNormalized(s.p1).NearEqual(v, dlz))
                     {
                         r.p1.CopyValuesFrom(l.IntersectionPoint);
                         s.p2.CopyValuesFrom(l.IntersectionPoint);
@@ -563,7 +563,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 if (m && i && j || n && !i && !j)
                 {
                     l = Intersection2.IntersectionTwoLines(r, s);
-                    if (l.Hit && l.Type == Intersection2.LineIntersectionType.Intersect && dnk(l.IntersectionPoint, d) && l.IntersectionPoint.SubtractNormalized(r.p1).NearEqual(t, dlz) && l.IntersectionPoint.SubtractNormalized(s.p1).NearEqual(v, dlz))
+                    if (l.Hit && l.Type == Intersection2.LineIntersectionType.Intersect && IsOutsideAllWalls(l.IntersectionPoint, d) && l.IntersectionPoint.SubtractNormalized(r.p1).NearEqual(t, dlz) && l.IntersectionPoint.SubtractNormalized(s.p1).NearEqual(v, dlz))
                     {
                         r.p1.CopyValuesFrom(l.IntersectionPoint);
                         s.p2.CopyValuesFrom(l.IntersectionPoint);
@@ -581,7 +581,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 if (m && i && j == false || n && i == false && j)
                 {
                     l = Intersection2.IntersectionTwoLines(r, s);
-                    if (l.Hit && l.Type == Intersection2.LineIntersectionType.Intersect && dnk(l.IntersectionPoint, d) && l.IntersectionPoint.SubtractNormalized(r.p1).NearEqual(t, dlz) && l.IntersectionPoint.SubtractNormalized(s.p1).NearEqual(v, dlz))
+                    if (l.Hit && l.Type == Intersection2.LineIntersectionType.Intersect && IsOutsideAllWalls(l.IntersectionPoint, d) && l.IntersectionPoint.SubtractNormalized(r.p1).NearEqual(t, dlz) && l.IntersectionPoint.SubtractNormalized(s.p1).NearEqual(v, dlz))
                     {
                         r.p1.CopyValuesFrom(l.IntersectionPoint);
                         s.p2.CopyValuesFrom(l.IntersectionPoint);
@@ -603,7 +603,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 if (o && !i && j || p && i && !j)
                 {
                     l = Intersection2.IntersectionTwoLines(r, s);
-                    if (l.Hit && l.Type == Intersection2.LineIntersectionType.Intersect && dnk(l.IntersectionPoint, d) && l.IntersectionPoint.SubtractNormalized(r.p1).NearEqual(t, dlz) && l.IntersectionPoint.SubtractNormalized(s.p1).NearEqual(v, dlz))
+                    if (l.Hit && l.Type == Intersection2.LineIntersectionType.Intersect && IsOutsideAllWalls(l.IntersectionPoint, d) && l.IntersectionPoint.SubtractNormalized(r.p1).NearEqual(t, dlz) && l.IntersectionPoint.SubtractNormalized(s.p1).NearEqual(v, dlz))
                     {
                         r.p2.CopyValuesFrom(l.IntersectionPoint);
                         s.p1.CopyValuesFrom(l.IntersectionPoint);
@@ -621,7 +621,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 if (o && !i && !j || p && i && j)
                 {
                     l = Intersection2.IntersectionTwoLines(r, s);
-                    if (l.Hit && l.Type == Intersection2.LineIntersectionType.Intersect && dnk(l.IntersectionPoint, d) && l.IntersectionPoint.SubtractNormalized(r.p1).NearEqual(t, dlz) && l.IntersectionPoint.SubtractNormalized(s.p1).NearEqual(v, dlz))
+                    if (l.Hit && l.Type == Intersection2.LineIntersectionType.Intersect && IsOutsideAllWalls(l.IntersectionPoint, d) && l.IntersectionPoint.SubtractNormalized(r.p1).NearEqual(t, dlz) && l.IntersectionPoint.SubtractNormalized(s.p1).NearEqual(v, dlz))
                     {
                         r.p2.CopyValuesFrom(l.IntersectionPoint);
                         s.p1.CopyValuesFrom(l.IntersectionPoint);
@@ -641,7 +641,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 if (m && i && j || n && !i && !j)
                 {
                     l = Intersection2.IntersectionTwoLines(r, s);
-                    if (l.Hit && l.Type == Intersection2.LineIntersectionType.Intersect && dnk(l.IntersectionPoint, d) && l.IntersectionPoint.SubtractNormalized(r.p1).NearEqual(t, dlz) && l.IntersectionPoint.SubtractNormalized(s.p1).NearEqual(v, dlz))
+                    if (l.Hit && l.Type == Intersection2.LineIntersectionType.Intersect && IsOutsideAllWalls(l.IntersectionPoint, d) && l.IntersectionPoint.SubtractNormalized(r.p1).NearEqual(t, dlz) && l.IntersectionPoint.SubtractNormalized(s.p1).NearEqual(v, dlz))
                     {
                         r.p2.CopyValuesFrom(l.IntersectionPoint);
                         s.p1.CopyValuesFrom(l.IntersectionPoint);
@@ -659,7 +659,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 if (m && i && j == false || n && i == false && j)
                 {
                     l = Intersection2.IntersectionTwoLines(r, s);
-                    if (l.Hit && l.Type == Intersection2.LineIntersectionType.Intersect && dnk(l.IntersectionPoint, d) && l.IntersectionPoint.SubtractNormalized(r.p1).NearEqual(t, dlz) && l.IntersectionPoint.SubtractNormalized(s.p1).NearEqual(v, dlz))
+                    if (l.Hit && l.Type == Intersection2.LineIntersectionType.Intersect && IsOutsideAllWalls(l.IntersectionPoint, d) && l.IntersectionPoint.SubtractNormalized(r.p1).NearEqual(t, dlz) && l.IntersectionPoint.SubtractNormalized(s.p1).NearEqual(v, dlz))
                     {
                         r.p2.CopyValuesFrom(l.IntersectionPoint);
                         s.p1.CopyValuesFrom(l.IntersectionPoint);
@@ -677,7 +677,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
         /// T-junction. It returns true if any segment was trimmed. Parallel or opposite walls are
         /// never handled here.
         /// </summary>
-        private static bool dnm(BaseWall b, BaseWall c, int d, int e, bool f)
+        private static bool JoinSidesAtTJunction(BaseWall b, BaseWall c, int d, int e, bool f)
         {
             bool g = false;
             Vector2 i = new Vector2(b.Direction);
@@ -824,7 +824,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
         /// Returns true when point d lies strictly inside segment e, not at either end, and no
         /// corner of b's outline lies on e.
         /// </summary>
-        private static bool dnn(BaseWall b, BaseWall c, Vector2 d, WallSegment e)
+        private static bool LiesInsideSegment(BaseWall b, BaseWall c, Vector2 d, WallSegment e)
         {
             bool f = false;
             if (d.OnLineSegment(e.p1, e.p2) && !d.NearEqual(e.p1) && !d.NearEqual(e.p2))

@@ -73,7 +73,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                         removedSegments.Clear();
                         WallSegment segment;
                         segment = otherWall.WallSides[otherSide].Segments[segmentIndex];
-                        if (dnn(wall, otherWall, startSegment.p1, segment))
+                        if (LiesInsideSegment(wall, otherWall, startSegment.p1, segment))
                         {
                             // The head keeps the part of the other segment up to the start point
                             // of this wall's side. If that part has zero length, nothing is added
@@ -369,7 +369,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                         removedSegments.Clear();
                         WallSegment segment;
                         segment = otherWall.WallSides[otherSide].Segments[segmentIndex];
-                        if (dnn(wall, otherWall, endSegment.p2, segment))
+                        if (LiesInsideSegment(wall, otherWall, endSegment.p2, segment))
                         {
                             // The tail keeps the part of the other segment from the end point of
                             // this wall's side onward.
@@ -612,27 +612,27 @@ namespace Torvolio.CaltaRa.Elements.Wall
 
         /// <summary>
         /// Tries the join strategies in a fixed order and stops at the first that succeeds. First
-        /// `dnm` is tried for each side and end, then the side end joins. The order decides which
+        /// `JoinSidesAtTJunction` is tried for each side and end, then the side end joins. The order decides which
         /// join wins when more than one could apply.
         /// </summary>
         private static Boolean TryJoinWalls(BaseWall wall, BaseWall otherWall)
         {
-            if (dnm(wall, otherWall, 0, 2, true))
+            if (JoinSidesAtTJunction(wall, otherWall, 0, 2, true))
             {
                 return true;
             }
 
-            if (dnm(wall, otherWall, 2, 0, true))
+            if (JoinSidesAtTJunction(wall, otherWall, 2, 0, true))
             {
                 return true;
             }
 
-            if (dnm(wall, otherWall, 0, 2, false))
+            if (JoinSidesAtTJunction(wall, otherWall, 0, 2, false))
             {
                 return true;
             }
 
-            if (dnm(wall, otherWall, 2, 0, false))
+            if (JoinSidesAtTJunction(wall, otherWall, 2, 0, false))
             {
                 return true;
             }
