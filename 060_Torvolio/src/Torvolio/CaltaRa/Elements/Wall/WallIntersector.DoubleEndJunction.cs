@@ -10,7 +10,7 @@ public sealed partial class WallIntersector {
 		/// wall. It returns true only when it has trimmed and joined side segments and cleared one
 		/// side of wall. Nothing is changed when it returns false.
 		/// </summary>
-		private static bool doi(BaseWall wall, BaseWall firstWall, BaseWall secondWall) 
+		private static bool JoinDoubleEndJunction(BaseWall wall, BaseWall firstWall, BaseWall secondWall) 
 		{
 			bool result = false;
 			Line2 endLine = null;
