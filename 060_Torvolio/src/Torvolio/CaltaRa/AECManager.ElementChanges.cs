@@ -51,7 +51,7 @@ namespace Torvolio.CaltaRa
                     }
                     // Only re-enable the view managers if this call was the one that disabled
                     // them. A caller that had already disabled them keeps them disabled.
-                    var flag = element.Document.DisableAllViewMans(element.ViewManUpdateFlags);
+                    var elementViewMansDisabled = element.Document.DisableAllViewMans(element.ViewManUpdateFlags);
                     try
                     {
                         // The element leaves the view managers before it rebuilds and goes back in
@@ -63,7 +63,7 @@ namespace Torvolio.CaltaRa
                     }
                     finally
                     {
-                        if (flag)
+                        if (elementViewMansDisabled)
                         {
                             element.Document.EnableAllViewMans(true);
                         }
@@ -79,7 +79,7 @@ namespace Torvolio.CaltaRa
             }
             // The environment flag must be handed back to RestorePlanIntersectionEnvironment in
             // the finally block. That restores the state even when a post-process throws.
-            var flag4 = BeginIntersectionUpdate(args);
+            var viewMansDisabled = BeginIntersectionUpdate(args);
             try
             {
                 // Bearers and strip foundations are excluded here so that they fall through to
@@ -166,7 +166,7 @@ namespace Torvolio.CaltaRa
             }
             finally
             {
-                EndIntersectionUpdate(args, flag4);
+                EndIntersectionUpdate(args, viewMansDisabled);
             }
         }
 
@@ -190,7 +190,7 @@ namespace Torvolio.CaltaRa
             {
                 return;
             }
-            var flag = BeginIntersectionUpdate(args);
+            var viewMansDisabled = BeginIntersectionUpdate(args);
             try
             {
                 var forFoil = GetStoryFromFoil(args.Document, foil);
@@ -198,7 +198,7 @@ namespace Torvolio.CaltaRa
             }
             finally
             {
-                EndIntersectionUpdate(args, flag);
+                EndIntersectionUpdate(args, viewMansDisabled);
             }
         }
 
@@ -219,7 +219,7 @@ namespace Torvolio.CaltaRa
             {
                 return;
             }
-            var flag = BeginIntersectionUpdate(args);
+            var viewMansDisabled = BeginIntersectionUpdate(args);
             try
             {
                 var forFoil = GetStoryFromFoil(args.Document, foil);
@@ -227,7 +227,7 @@ namespace Torvolio.CaltaRa
             }
             finally
             {
-                EndIntersectionUpdate(args, flag);
+                EndIntersectionUpdate(args, viewMansDisabled);
             }
         }
 
@@ -310,12 +310,12 @@ namespace Torvolio.CaltaRa
             }
             else
             {
-                var flag = BeginIntersectionUpdate(args);
+                var viewMansDisabled = BeginIntersectionUpdate(args);
                 try
                 {
                     var baseObjectCollList2 = new BaseObjectCollList();
                     var storyList = new StoryList();
-                    var list2 = new RoomList();
+                    var savedDeletedRooms = new RoomList();
                     foreach (var baseObject in baseObjectCollList)
                     {
                         if (baseObject is BaseWall baseWall2)
@@ -334,18 +334,18 @@ namespace Torvolio.CaltaRa
                         // Deleting each wall refills DeletedRooms. The rooms are collected across
                         // all deletions in this story and then written back, so DeletedRooms ends
                         // up holding every room lost on the story, not just the last one.
-                        list2.Clear();
+                        savedDeletedRooms.Clear();
                         foreach (var baseObject2 in baseObjectCollList2)
                         {
                             var wall = (BaseWall)baseObject2;
                             if (bstory == wall.ParentStory)
                             {
                                 bstory.DeleteWall(wall);
-                                list2.AddRange(bstory.DeletedRooms);
+                                savedDeletedRooms.AddRange(bstory.DeletedRooms);
                             }
                         }
                         bstory.DeletedRooms.Clear();
-                        bstory.DeletedRooms.AddRange(list2);
+                        bstory.DeletedRooms.AddRange(savedDeletedRooms);
                         var isMirrored = false;
                         // Rotation and mirroring are both treated as mirroring, because either one
                         // can reverse wall orientation. Translation is not.
@@ -366,7 +366,7 @@ namespace Torvolio.CaltaRa
                         // the assets of the old room whose contour, shifted by the first
                         // translation vector, matches it point for point. For example, an old room
                         // at (0,0)-(4,3) moved by (2,0) matches a new room at (2,0)-(6,3).
-                        if (bstory.Rooms.Count == list2.Count)
+                        if (bstory.Rooms.Count == savedDeletedRooms.Count)
                         {
                             if (transformData is Vector3List translateData)
                             {
@@ -374,7 +374,7 @@ namespace Torvolio.CaltaRa
                                 var vec = new Vector2(translateData[0]);
                                 foreach (var broom in bstory.Rooms)
                                 {
-                                    foreach (var broom2 in list2)
+                                    foreach (var broom2 in savedDeletedRooms)
                                     {
                                         entity.Points.Clear();
                                         entity.CopyValuesFrom(broom2.Contour);
@@ -430,14 +430,14 @@ namespace Torvolio.CaltaRa
                     }
                     if (baseObjectCollList2.Count > 0)
                     {
-                        var list3 = PrivGetCeilingsCollList(args.Environment, ObjectSearchScope.GivenObject, story, true);
-                        var list4 = args.Environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoof), true);
-                        ClipWalls(args, baseObjectCollList2, list3, list4, false);
+                        var ceilings = PrivGetCeilingsCollList(args.Environment, ObjectSearchScope.GivenObject, story, true);
+                        var roofs = args.Environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoof), true);
+                        ClipWalls(args, baseObjectCollList2, ceilings, roofs, false);
                     }
                 }
                 finally
                 {
-                    EndIntersectionUpdate(args, flag);
+                    EndIntersectionUpdate(args, viewMansDisabled);
                 }
             }
         }
@@ -459,14 +459,14 @@ namespace Torvolio.CaltaRa
             {
                 return;
             }
-            var flag = BeginIntersectionUpdate(args);
+            var viewMansDisabled = BeginIntersectionUpdate(args);
             try
             {
                 UpdateIntersection(args, story);
                 if (args.Environment.Terrain.TerrainObject != null)
                 {
-                    var num = story.Level + story.Height;
-                    if (story.Level < args.Environment.Terrain.TopLevel && num >= args.Environment.Terrain.TopLevel)
+                    var storyTop = story.Level + story.Height;
+                    if (story.Level < args.Environment.Terrain.TopLevel && storyTop >= args.Environment.Terrain.TopLevel)
                     {
                         args.Environment.Terrain.TerrainObject.Rebuild(false);
                     }
@@ -474,7 +474,7 @@ namespace Torvolio.CaltaRa
             }
             finally
             {
-                EndIntersectionUpdate(args, flag);
+                EndIntersectionUpdate(args, viewMansDisabled);
             }
         }
 
@@ -489,7 +489,7 @@ namespace Torvolio.CaltaRa
             {
                 return;
             }
-            var flag = BeginIntersectionUpdate(args);
+            var viewMansDisabled = BeginIntersectionUpdate(args);
             try
             {
                 var baseObjectCollList = new BaseObjectCollList();
@@ -524,7 +524,7 @@ namespace Torvolio.CaltaRa
             }
             finally
             {
-                EndIntersectionUpdate(args, flag);
+                EndIntersectionUpdate(args, viewMansDisabled);
             }
         }
 
