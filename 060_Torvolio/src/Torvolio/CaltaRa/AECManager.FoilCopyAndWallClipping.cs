@@ -31,7 +31,7 @@ public sealed partial class AECManager
     {
         // View updates stay off for the whole copy so intermediate states are not redrawn. They
         // are turned back on in finally only if this call was the one that disabled them.
-        var num=document.DisableAllViewMans((ViewManEnableToggleFlags)2);
+        var viewMansDisabled=document.DisableAllViewMans((ViewManEnableToggleFlags)2);
         try
         {
             document.DocUndoManager.OpenEntry((UndoManager.UndoType)0, Strings.strFoil);
@@ -163,7 +163,7 @@ public sealed partial class AECManager
         }
         finally
         {
-            if (num)
+            if (viewMansDisabled)
             {
                 document.EnableAllViewMans(true);
             }
@@ -379,10 +379,10 @@ public sealed partial class AECManager
         }
         foreach (WallSide clipSide in clipSides)
         {
-            var num=objectsBeforeNew.IndexOf((IBaseObject)clipSide.Owner);
-            if (num>=0)
+            var ownerIndex=objectsBeforeNew.IndexOf((IBaseObject)clipSide.Owner);
+            if (ownerIndex>=0)
             {
-                var baseWall=(BaseWall)objectsBeforeNew[num];
+                var baseWall=(BaseWall)objectsBeforeNew[ownerIndex];
                 for (var index=0;index<4;++index)
                 {
                     if (baseWall.WallSides[index].Direction.NearEqual(clipSide.Direction))
