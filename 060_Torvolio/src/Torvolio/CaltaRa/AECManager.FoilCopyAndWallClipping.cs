@@ -31,7 +31,7 @@ public sealed partial class AECManager
     {
         // View updates stay off for the whole copy so intermediate states are not redrawn. They
         // are turned back on in finally only if this call was the one that disabled them.
-        var viewMansDisabled=document.DisableAllViewMans((ViewManEnableToggleFlags)2);
+        var viewMansDisabled=document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
         try
         {
             document.DocUndoManager.OpenEntry((UndoManager.UndoType)0, Strings.strFoil);
@@ -85,7 +85,7 @@ public sealed partial class AECManager
                 var measure=resultObject as BMeasure;
                 if (measure!=null)
                 {
-                    measure.InsertLines((Document.UndoMode)0);
+                    measure.InsertLines(Document.UndoMode.None);
                 }
             }
             // The undo entry is closed before the move and reference fix-up. The steps after this
@@ -155,9 +155,9 @@ public sealed partial class AECManager
                 {
                     // Dimension lines are built again after the move and the reference fix-up, so
                     // they measure the final geometry.
-                    measure.RemoveLines((Document.UndoMode)0);
+                    measure.RemoveLines(Document.UndoMode.None);
                     measure.CreateLines((ViewMan2D)null);
-                    measure.InsertLines((Document.UndoMode)0);
+                    measure.InsertLines(Document.UndoMode.None);
                 }
             }
         }
