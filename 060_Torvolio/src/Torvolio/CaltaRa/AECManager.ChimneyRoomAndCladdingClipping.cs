@@ -306,10 +306,10 @@ public sealed partial class AECManager
         room.VolumeSolid.SubtractSolids(solidCollList3);
       if (room.VolumeSolid != null)
       {
-        double num = room.VolumeSolid.Volume();
+        double newVolume = room.VolumeSolid.Volume();
         // This is an exact comparison. Any change in volume, however small, fires the event, and
         // an unchanged volume fires nothing.
-        if (volume != num)
+        if (volume != newVolume)
           room.FireChangedEvent(false);
       }
     }
