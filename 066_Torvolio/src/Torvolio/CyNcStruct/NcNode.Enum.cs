@@ -105,9 +105,9 @@ namespace Torvolio.CyNcStruct
 		eZHorizEdge=28,
 		eXHorizEdgeInv=29,
 		eYHorizEdgeInv=30,
-		/// <summary>eZHorizEdge: the roof structure's replacement beam is made with Vertical in 036 MelvaTix/IxreTia/RoofStaticalStructure.7.cs (MakeNcNode) and with eZHorizEdge in its copy in 060 ad/B.cs (CreateReplacementBeam).</summary>
+		/// <summary>eZHorizEdge: the roof structure's replacement beam is made with Vertical in 036 MelvaTix/IxreTia/RoofStaticalStructure.RoofSides.cs (MakeNcNode) and with eZHorizEdge in its copy in 060 ad/B.cs (CreateReplacementBeam).</summary>
 		Vertical=eZHorizEdge,
-		/// <summary>eZHorizEdge: the rafters are made with VERTICAL_SIDE in 036 MelvaTix/IxreTia/RoofStaticalStructure.2.cs and with eZHorizEdge in the same code of 060 ad/B.cs (both typed 10006).</summary>
+		/// <summary>eZHorizEdge: the rafters are made with VERTICAL_SIDE in 036 MelvaTix/IxreTia/RoofStaticalStructure.PurlinsAndRafterNodes.cs and with eZHorizEdge in the same code of 060 ad/B.cs (both typed 10006).</summary>
 		VERTICAL_SIDE=eZHorizEdge
 	}
 
