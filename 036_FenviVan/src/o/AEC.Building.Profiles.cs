@@ -11,7 +11,7 @@ namespace o
     partial class ac
     {
         // Whr structural table.
-        private void eh()
+        private void AddTableWHR()
         {
             System.Xml.XmlNode a = this.mDocument.CreateElement("Table");
             this.AddAttribute(a, "series", "wHR");

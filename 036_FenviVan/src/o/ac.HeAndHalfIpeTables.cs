@@ -2,7 +2,7 @@ using System.Xml;
 
 namespace o {
     internal partial class ac {
-        private void dr() {
+        private void AddTableHEA() {
             XmlNode xmlNode = mDocument.CreateElement("Table");
             AddAttribute(xmlNode, "series", "HEA");
             AddAttribute(xmlNode, "title", FenviVan.MelvaTix.ResourceHelper.GetString("strSectional_HEA"));
@@ -33,7 +33,7 @@ namespace o {
             mRoot.AppendChild(xmlNode);
         }
 
-        private void ds() {
+        private void AddTableHEB() {
             XmlNode xmlNode = mDocument.CreateElement("Table");
             AddAttribute(xmlNode, "series", "HEB");
             AddAttribute(xmlNode, "title", FenviVan.MelvaTix.ResourceHelper.GetString("strSectional_HEB"));
@@ -64,7 +64,7 @@ namespace o {
             mRoot.AppendChild(xmlNode);
         }
 
-        private void dt() {
+        private void AddTableHEM() {
             XmlNode xmlNode = mDocument.CreateElement("Table");
             AddAttribute(xmlNode, "series", "HEM");
             AddAttribute(xmlNode, "title", FenviVan.MelvaTix.ResourceHelper.GetString("strSectional_HEM"));
@@ -95,7 +95,7 @@ namespace o {
             mRoot.AppendChild(xmlNode);
         }
 
-        private void du() {
+        private void AddTableHalfIPE() {
             XmlNode xmlNode = mDocument.CreateElement("Table");
             AddAttribute(xmlNode, "series", "1/2 IPE");
             AddAttribute(xmlNode, "title", FenviVan.MelvaTix.ResourceHelper.GetString("strSectional_halfIPE"));
@@ -117,7 +117,7 @@ namespace o {
             mRoot.AppendChild(xmlNode);
         }
 
-        private void dv() {
+        private void AddTableHalfIPEo() {
             XmlNode xmlNode = mDocument.CreateElement("Table");
             AddAttribute(xmlNode, "series", "1/2 IPEo");
             AddAttribute(xmlNode, "title", FenviVan.MelvaTix.ResourceHelper.GetString("strSectional_halfIPEo"));

@@ -6,7 +6,7 @@ using Infragistics.Win.UltraWinListView;
 namespace o {
 	internal partial class ac {
 
-		private void ee() {
+		private void AddTableHK() {
 			var tNode = mDocument.CreateElement("Table");
 			AddAttribute(tNode, "series", "HK" );
 			AddAttribute(tNode, "title", FenviVan.MelvaTix.ResourceHelper.GetString("strSectional_HK"));
@@ -100,7 +100,7 @@ namespace o {
 			mRoot.AppendChild(tNode);
 		}
 
-		private void ef() {
+		private void AddTableWHQ() {
 			var tNode = mDocument.CreateElement("Table");
 			AddAttribute(tNode, "series", "wHQ" );
 			AddAttribute(tNode, "title", FenviVan.MelvaTix.ResourceHelper.GetString("strSectional_wHQ"));

@@ -34,11 +34,11 @@ namespace o
             AddTableIPEo();
             AddTableIPEv();
             AddTableHEAA();
-            dr();
-            ds();
-            dt();
-            du();
-            dv();
+            AddTableHEA();
+            AddTableHEB();
+            AddTableHEM();
+            AddTableHalfIPE();
+            AddTableHalfIPEo();
             AddHalfHeaTable();
             AddHalfHebTable();
             AddHalfHemTable();
@@ -47,10 +47,10 @@ namespace o
             AddZTable();
             ReadCatalogSECSS2();
             ReadCatalogSECPE();
-            ee();
-            ef();
+            AddTableHK();
+            AddTableWHQ();
             AppendKhqSectionTable();
-            eh();
+            AddTableWHR();
             CreateInMemoryStructure();
         }
         //------------------------------------------------------
