@@ -15,7 +15,7 @@ namespace o
     partial class ac
     {
 
-        private void  CreateInMemoryStructure()
+        private void  AddTableKHR()
         {
             XmlNode series= mDocument.CreateElement("Table");
             AddAttribute(series, "series", "kHR");

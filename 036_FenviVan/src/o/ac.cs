@@ -51,14 +51,14 @@ namespace o
             AddTableWHQ();
             AppendKhqSectionTable();
             AddTableWHR();
-            CreateInMemoryStructure();
+            AddTableKHR();
         }
         //------------------------------------------------------
-        double ParseDouble(string a)
+        double ParseDouble(string text)
         {
             try
             {
-                return Convert.ToDouble((string) a, (IFormatProvider) mNumberFormat);
+                return Convert.ToDouble(text, mNumberFormat);
             }
             catch
             {
@@ -66,96 +66,96 @@ namespace o
             }
         }
         //------------------------------------------------------
-        void AddRow(XmlNode a, string b)
+        void AddRow(XmlNode table, string rowText)
         {
             try
             {
-                NcAttributeCollection c = new NcAttributeCollection();
+                NcAttributeCollection attributes = new NcAttributeCollection();
                 
-                int d = b.IndexOf('<');
-                if (d < 0)
+                int pos = rowText.IndexOf('<');
+                if (pos < 0)
                 {
                     return;
                 }
                 
-                string e = "";
+                string elementName = "";
                 
-                for (int i = d + 1; i < b.Length; i++)
+                for (int i = pos + 1; i < rowText.Length; i++)
                 {
-                    if (b[i] == ' ' || b[i] == '/')
+                    if (rowText[i] == ' ' || rowText[i] == '/')
                     {
                         break;
                     }
                     
-                    e += b[i];
+                    elementName += rowText[i];
                 }
                 
-                if (e.Length < 1)
+                if (elementName.Length < 1)
                 {
                     return;
                 }
-                d += (e.Length + 1);
+                pos += (elementName.Length + 1);
                 
-                StringCollection f = new StringCollection();
+                StringCollection parts = new StringCollection();
                 
-                string g = "";
+                string part = "";
                 
-                for (int i = d; i < b.Length; i++)
+                for (int i = pos; i < rowText.Length; i++)
                 {
-                    switch (b[i])
+                    switch (rowText[i])
                     {
                         case ' ':
                         case '/':
                         case '>':
-                            if (g.Length > 0)
+                            if (part.Length > 0)
                             {
-                                f.Add(g);
+                                parts.Add(part);
                             }
-                            g = "";
+                            part = "";
                             break;
                         
                         default:
-                            g += b[i];
+                            part += rowText[i];
                             break;
                     }
                 }
                 
-                foreach (string h in f)
+                foreach (string pair in parts)
                 {
-                    d = h.LastIndexOf('=');
-                    if (d >= 1 && d + 1 < h.Length)
+                    pos = pair.LastIndexOf('=');
+                    if (pos >= 1 && pos + 1 < pair.Length)
                     {
-                        NcAttribute k = new NcAttribute(h.Substring(0, d), h.Substring(d + 1), false);
-                        c.Add(k);
+                        NcAttribute attribute = new NcAttribute(pair.Substring(0, pos), pair.Substring(pos + 1), false);
+                        attributes.Add(attribute);
                     }
                 }
                 
-                if (c.Count < 1)
+                if (attributes.Count < 1)
                 {
                     return;
                 }
-                XmlNode l = mDocument.CreateElement(e);
+                XmlNode row = mDocument.CreateElement(elementName);
                 
-                foreach (NcAttribute m in c)
+                foreach (NcAttribute ncAttribute in attributes)
                 {
-                    XmlAttribute n = mDocument.CreateAttribute(m.mName);
-                    n.Value = m.mVal;
-                    l.Attributes.Append(n);
+                    XmlAttribute xmlAttribute = mDocument.CreateAttribute(ncAttribute.mName);
+                    xmlAttribute.Value = ncAttribute.mVal;
+                    row.Attributes.Append(xmlAttribute);
                 }
                 
-                a.AppendChild(l);
+                table.AppendChild(row);
             }
             catch (Exception ee)
             {
-                Trace.WriteLine((string) ee.Message);
+                Trace.WriteLine(ee.Message);
             }
         }
         //------------------------------------------------------
-        void AddAttribute(XmlNode a, string b, string c)
+        void AddAttribute(XmlNode node, string name, string value)
         {
-            XmlAttribute d = mDocument.CreateAttribute(b);
-            d.Value = c;
-            a.Attributes.Append(d);
+            XmlAttribute attribute = mDocument.CreateAttribute(name);
+            attribute.Value = value;
+            node.Attributes.Append(attribute);
         }
         //------------------------------------------------------
         //HACIENDO TABLA DE ESTRUCTURALES
