@@ -476,17 +476,17 @@ namespace FenviVan.MelvaTix.Elements.Roof {
       /// Ties round down, for example 2.5 gives 2. Negative values truncate toward zero first.
       /// </summary>
       private static int RoundToNearest(double value) {
-         int num = (int)value;
-         int num2 = num + 1;
-         double num3 = Util.Abs(num - value);
-         double num4 = Util.Abs(num2 - value);
-         if (num3 < num4) {
-            return num;
+         int lower = (int)value;
+         int upper = lower + 1;
+         double lowerDistance = Util.Abs(lower - value);
+         double upperDistance = Util.Abs(upper - value);
+         if (lowerDistance < upperDistance) {
+            return lower;
          }
-         if (num3 > num4) {
-            return num2;
+         if (lowerDistance > upperDistance) {
+            return upper;
          }
-         return num;
+         return lower;
       }
 
       /// <summary>
