@@ -288,37 +288,37 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				{
 					return false;
 				}
-				double num = 1E+99;
-				double num2 = -1E+99;
-				double num3 = 1E+99;
-				double num4 = -1E+99;
-				double num5 = 0.0;
+				double minLambda = 1E+99;
+				double maxLambda = -1E+99;
+				double minZ = 1E+99;
+				double maxZ = -1E+99;
+				double lambda = 0.0;
 				Vector3 vector = Vector3.Normalize(interRay.Dir);
 				// Projects each point onto the cut line to get its extent along it, and tracks the
 				// surface's z range at the same time.
 				foreach (Vector3 point in surface.Points)
 				{
-					num5 = RayXYZ.GetLambdaPlumb(interRay, point);
-					if (num5 < num)
+					lambda = RayXYZ.GetLambdaPlumb(interRay, point);
+					if (lambda < minLambda)
 					{
-						num = num5;
+						minLambda = lambda;
 					}
-					if (num5 > num2)
+					if (lambda > maxLambda)
 					{
-						num2 = num5;
+						maxLambda = lambda;
 					}
-					num3 = Util.Min(num3, point.z);
-					num4 = Util.Max(num4, point.z);
+					minZ = Util.Min(minZ, point.z);
+					maxZ = Util.Max(maxZ, point.z);
 				}
-				double num6 = 0.0001;
+				double minArea = 0.0001;
 				// Entirely at or under the cut height (within 1E-05), so the whole surface goes
 				// below and no clipping is done.
-				if (num4 < height + 1E-05)
+				if (maxZ < height + 1E-05)
 				{
 					Poly3Ex poly3Ex = CreatePoly3ExWithDormerHoles(surface);
 					// Degenerate results (under 3 points or area not above 0.0001) are dropped,
 					// but the call still reports success.
-					if (poly3Ex != null && poly3Ex.Contours.Count > 0 && poly3Ex.Contours[0].PointCount > 2 && poly3Ex.Contours[0].Area > num6)
+					if (poly3Ex != null && poly3Ex.Contours.Count > 0 && poly3Ex.Contours[0].PointCount > 2 && poly3Ex.Contours[0].Area > minArea)
 					{
 						poly3Ex.Tag = owner;
 						below.Add(poly3Ex);
@@ -326,10 +326,10 @@ namespace FenviVan.MelvaTix.Elements.Roof
 					return true;
 				}
 				// Entirely above the cut height, so the whole surface goes above.
-				if (num3 > height)
+				if (minZ > height)
 				{
 					Poly3Ex poly3Ex2 = CreatePoly3ExWithDormerHoles(surface);
-					if (poly3Ex2 != null && poly3Ex2.Contours.Count > 0 && poly3Ex2.Contours[0].PointCount > 2 && poly3Ex2.Contours[0].Area > num6)
+					if (poly3Ex2 != null && poly3Ex2.Contours.Count > 0 && poly3Ex2.Contours[0].PointCount > 2 && poly3Ex2.Contours[0].Area > minArea)
 					{
 						poly3Ex2.Tag = owner;
 						above.Add(poly3Ex2);
@@ -338,16 +338,16 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				}
 				// All points project to nearly the same spot on the cut line, so no clip band can
 				// be built.
-				if (num2 - num < 1E-05)
+				if (maxLambda - minLambda < 1E-05)
 				{
 					return false;
 				}
 				// Widens the band by 10 units at each end so the clip strip fully covers the
 				// surface along the cut line.
-				num -= 10.0;
-				num2 += 10.0;
-				Vector2 vector2 = new Vector2(interRay.Org + vector * num);
-				Vector2 vector3 = new Vector2(interRay.Org + vector * num2);
+				minLambda -= 10.0;
+				maxLambda += 10.0;
+				Vector2 bandStart = new Vector2(interRay.Org + vector * minLambda);
+				Vector2 bandEnd = new Vector2(interRay.Org + vector * maxLambda);
 				// Perpendicular to the cut line in plan, scaled to 200 units, so the strip reaches
 				// past the surface on one side. For a direction of (1, 0) this gives (0, 200).
 				Vector2 scr = new Vector2(0.0 - vector.y, vector.x) * -200.0;
@@ -355,16 +355,16 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				// leaving the part that goes to below. The mirrored strip built next, using -scr,
 				// leaves the above part.
 				Poly2 poly = new Poly2();
-				poly.AddPoint(vector2);
-				poly.AddPoint(vector3);
-				poly.AddPoint(vector3 + scr);
-				poly.AddPoint(vector2 + scr);
+				poly.AddPoint(bandStart);
+				poly.AddPoint(bandEnd);
+				poly.AddPoint(bandEnd + scr);
+				poly.AddPoint(bandStart + scr);
 				AddClippedPolys(below, owner, surface, poly);
 				poly = new Poly2();
-				poly.AddPoint(vector3);
-				poly.AddPoint(vector2);
-				poly.AddPoint(vector3 - scr);
-				poly.AddPoint(vector2 - scr);
+				poly.AddPoint(bandEnd);
+				poly.AddPoint(bandStart);
+				poly.AddPoint(bandEnd - scr);
+				poly.AddPoint(bandStart - scr);
 				AddClippedPolys(above, owner, surface, poly);
 				return true;
 			}
