@@ -267,12 +267,12 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 
         protected bool InsertRafter()
         {
-            bool flag = false;
+            bool viewMansDisabled = false;
 
             bool result;
             try
             {
-                flag = base.Document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
+                viewMansDisabled = base.Document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
                 Line3 axis = new Line3(this.P1, this.P2);
                 Matrix34 beamMatrix = this.GetBeamMatrix(axis);
                 BaseNcBeamProperties baseNcBeamProperties = new BaseNcBeamProperties(this.mBeamProperties);
@@ -379,7 +379,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
             finally
             {
                 // View managers are re-enabled only if this call disabled them.
-                if (flag)
+                if (viewMansDisabled)
                 {
                     base.Document.EnableAllViewMans(true);
                 }
@@ -479,24 +479,24 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
                 this.referencePlaneMatrix = Matrix34.FromTwoPoints(axis.p1, axis.p2);
                 this.referencePlaneMatrixInvers = Matrix34.Invert(this.referencePlaneMatrix);
             }
-            double num = 0.0;
-            double num2 = 0.0;
+            double beginOffset = 0.0;
+            double endOffset = 0.0;
             switch (ToolBeamBase.mPlacePosBegin)
             {
                 case ePlacePosTyp.left:
-                    num = -this.CrossSectionWidth / 2.0;
+                    beginOffset = -this.CrossSectionWidth / 2.0;
                     break;
                 case ePlacePosTyp.right:
-                    num = this.CrossSectionWidth / 2.0;
+                    beginOffset = this.CrossSectionWidth / 2.0;
                     break;
             }
             switch (ToolBeamBase.mPlacePosEnd)
             {
                 case ePlacePosTyp.left:
-                    num2 = -this.CrossSectionWidth / 2.0;
+                    endOffset = -this.CrossSectionWidth / 2.0;
                     break;
                 case ePlacePosTyp.right:
-                    num2 = this.CrossSectionWidth / 2.0;
+                    endOffset = this.CrossSectionWidth / 2.0;
                     break;
             }
             Matrix34 matrix = null;
@@ -512,40 +512,40 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
                 // applied.
                 v.z = 0.0;
                 v2.z = 0.0;
-                double num4 = 0.0;
+                double tiltAngle = 0.0;
                 if (ToolBeamBase.mPlacePosBegin != ToolBeamBase.mPlacePosEnd)
                 {
                     // Tilt that lets the axis join different edge positions at its two ends. For
                     // example, width 0.1 with begin left (-0.05), end right (+0.05) and horizontal
                     // length 2.0 gives a ratio of 0.05 and an angle of about 0.05 rad.
-                    double num3 = (num2 - num) / value;
+                    double tiltRatio = (endOffset - beginOffset) / value;
                     // Outside ASin's domain (ends closer than their offset difference) a fixed
                     // angle is used instead.
-                    if (Util.Abs(num3) < 1.0)
+                    if (Util.Abs(tiltRatio) < 1.0)
                     {
-                        num4 = Util.ASin(num3);
+                        tiltAngle = Util.ASin(tiltRatio);
                     }
                     else
                     {
-                        num4 = 1.5707963267948966;
+                        tiltAngle = 1.5707963267948966;
                     }
                 }
                 else
                 {
-                    num4 = 0.0;
+                    tiltAngle = 0.0;
                 }
-                double num5 = Util.Atan2(vector.y, vector.x);
-                Matrix34 a = Matrix34.RotationZ(Math.Cos(-num5), Math.Sin(-num5));
-                double num6 = Util.Cos(num4);
-                double num7 = Util.Sin(num4);
+                double axisAngle = Util.Atan2(vector.y, vector.x);
+                Matrix34 a = Matrix34.RotationZ(Math.Cos(-axisAngle), Math.Sin(-axisAngle));
+                double cosTilt = Util.Cos(tiltAngle);
+                double sinTilt = Util.Sin(tiltAngle);
                 // Begin and end offsets are rotated by the tilt angle and then by the axis
                 // heading. The end offset is subtracted, so both ends shift toward their chosen
                 // edge.
-                Vector3 vector2 = new Vector3(num * -num7, num * num6, 0.0);
-                Vector3 vector3 = new Vector3(-num2 * -num7, -num2 * num6, 0.0);
-                vector2 = a.MultNormalNotNormalize(vector2);
-                vector3 = a.MultNormalNotNormalize(vector3);
-                Line3 axis2 = new Line3(v + vector2, v2 - vector3);
+                Vector3 beginShift = new Vector3(beginOffset * -sinTilt, beginOffset * cosTilt, 0.0);
+                Vector3 endShift = new Vector3(-endOffset * -sinTilt, -endOffset * cosTilt, 0.0);
+                beginShift = a.MultNormalNotNormalize(beginShift);
+                endShift = a.MultNormalNotNormalize(endShift);
+                Line3 axis2 = new Line3(v + beginShift, v2 - endShift);
                 matrix = Matrix34.FromTwoPoints(axis2.p1, axis2.p2);
                 this.axisLenght = axis2.Length;
             }
@@ -575,30 +575,30 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 
         public override bool ChangeCursorStyle(Keys keyCode)
         {
-            bool flag = false;
+            bool changed = false;
             Trace.WriteLine("Crtl - " + keyCode.ToString());
             switch (keyCode)
             {
                 case Keys.Q:
-                    flag = this.ChangePlacePoint(ref ToolBeamBase.mPlacePosBegin);
+                    changed = this.ChangePlacePoint(ref ToolBeamBase.mPlacePosBegin);
                     break;
                 case Keys.E:
-                    flag = this.ChangePlacePoint(ref ToolBeamBase.mPlacePosEnd);
+                    changed = this.ChangePlacePoint(ref ToolBeamBase.mPlacePosEnd);
                     break;
                 // Sets the begin position and copies it to the end, so both ends share one edge
                 // position.
                 case Keys.W:
-                    flag = this.ChangePlacePoint(ref ToolBeamBase.mPlacePosBegin);
+                    changed = this.ChangePlacePoint(ref ToolBeamBase.mPlacePosBegin);
                     ToolBeamBase.mPlacePosEnd = ToolBeamBase.mPlacePosBegin;
                     break;
                 case Keys.U:
-                    flag = this.Canting(90.0);
+                    changed = this.Canting(90.0);
                     break;
                 case Keys.Z:
-                    flag = this.MoveZ();
+                    changed = this.MoveZ();
                     break;
             }
-            return flag;
+            return changed;
         }
         public override void Menu_CancelClick(object sender, EventArgs e)
         {
