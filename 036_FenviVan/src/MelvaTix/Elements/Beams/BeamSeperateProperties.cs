@@ -88,16 +88,16 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 // Picks, among the crossing beam's END, RIGHT, LEFT and START pages, the one whose
                 // reversed normal is closest to this page's normal. That gives the pair of faces
                 // lying across the cut beam.
-                double num1 = 1E+99;
+                double bestDeviation = 1E+99;
                 NcPage ncPage = (NcPage)null;
                 for (int index = 0; index < 4; ++index)
                 {
                     Vector3 vector = ncPageArray[index].matrix.MultNormalNotNormalize(new Vector3(0.0, 0.0, -1.0));
-                    double num2 = Math.Abs(1.0 - Vector3.DotProduct(vector3, vector));
-                    if (num2 < num1)
+                    double deviation = Math.Abs(1.0 - Vector3.DotProduct(vector3, vector));
+                    if (deviation < bestDeviation)
                     {
                         ncPage = ncPageArray[index];
-                        num1 = num2;
+                        bestDeviation = deviation;
                     }
                 }
                 // The two candidate planes are the near and far sides of that page, at 0 and
@@ -144,15 +144,15 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 // Positions of the trimmed ends are measured along the span from sp1 to sp2. An
                 // inverted pair, where the crossing beam is thicker than the span, or a piece
                 // shorter than 0.01 yields no beam.
-                double num1 = RayXYZ.GetLambdaPlumb(rayXyz, p1);
-                double num2 = RayXYZ.GetLambdaPlumb(rayXyz, p2);
-                if (num1 > num2)
+                double startLambda = RayXYZ.GetLambdaPlumb(rayXyz, p1);
+                double endLambda = RayXYZ.GetLambdaPlumb(rayXyz, p2);
+                if (startLambda > endLambda)
                 {
                     return (NcNode)null;
                 }
                 else
                 {
-                    if (num2 - num1 < 0.01)
+                    if (endLambda - startLambda < 0.01)
                     {
                         return (NcNode)null;
                     }
@@ -188,11 +188,11 @@ namespace FenviVan.MelvaTix.Elements.Beams
             {
                 // Tolerance for dropping end spans: a cut closer than 0.0001 to either end of the
                 // beam axis adds no extra piece at that end.
-                double num1 = 0.0001;
+                double tolerance = 0.0001;
                 NcPage tag = ray.Tag as NcPage;
                 RayXYZ ray1 = tag.GetRay(-0.5 * tag.sizeY, 0.0);
                 RayXYZ ray2 = tag.GetRay(0.5 * tag.sizeY, 0.0);
-                ArrayList arrayList1 = new ArrayList();
+                ArrayList cutPoints = new ArrayList();
                 // Only separators that cross at least one of the two side lines (offset by half of
                 // sizeY) count, so a line passing beside the beam is ignored even if its infinite
                 // extension would meet the axis.
@@ -206,14 +206,14 @@ namespace FenviVan.MelvaTix.Elements.Beams
 
                         if (interSection != (Vector3)null)
                         {
-                            double num2 = RayXYZ.GetLambdaPlumb(ray, interSection);
-                            arrayList1.Add(new cutPlaneInfo(interSection, sectionTwoLines, num2));
+                            double cutLambda = RayXYZ.GetLambdaPlumb(ray, interSection);
+                            cutPoints.Add(new cutPlaneInfo(interSection, sectionTwoLines, cutLambda));
                         }
                     }
                 }
-                if (arrayList1.Count < 1)
+                if (cutPoints.Count < 1)
                     return;
-                int length = arrayList1.Count;
+                int length = cutPoints.Count;
                 // Shell sort on lambda, swapping contents through copyFrom rather than swapping
                 // list slots. The CutPoint objects keep their identity, so any other reference to
                 // them sees the swapped values.
@@ -221,10 +221,10 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 {
                     for (int index1 = count; index1 < length; ++index1)
                     {
-                        for (int index2 = index1 - count; index2 >= 0 && (((cutPlaneInfo)arrayList1[index2]).lambda > ((cutPlaneInfo)arrayList1[index2 + count]).lambda); index2 -= count)
+                        for (int index2 = index1 - count; index2 >= 0 && (((cutPlaneInfo)cutPoints[index2]).lambda > ((cutPlaneInfo)cutPoints[index2 + count]).lambda); index2 -= count)
                         {
-                            cutPlaneInfo a1 = arrayList1[index2] as cutPlaneInfo;
-                            cutPlaneInfo b1 = arrayList1[index2 + count] as cutPlaneInfo;
+                            cutPlaneInfo a1 = cutPoints[index2] as cutPlaneInfo;
+                            cutPlaneInfo b1 = cutPoints[index2 + count] as cutPlaneInfo;
                             cutPlaneInfo temp = new cutPlaneInfo(a1);
                             a1.copyFrom(b1);
                             b1.copyFrom(temp);
@@ -235,43 +235,43 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 // previous kept point by the running index, and a point is added only if its lambda is
                 // above that point's lambda plus 0.0001. Of two points closer than that, a crossing
                 // beam's point replaces a guide line's, so the piece ends keep the beam's face cut.
-                ArrayList arrayList2 = new ArrayList();
-                arrayList2.Add(arrayList1[0]);
+                ArrayList mergedCutPoints = new ArrayList();
+                mergedCutPoints.Add(cutPoints[0]);
                 int index = 0;
-                for (int count = 1; count < arrayList1.Count; ++count)
+                for (int count = 1; count < cutPoints.Count; ++count)
                 {
-                    cutPlaneInfo p1 = arrayList1[index] as cutPlaneInfo;
-                    cutPlaneInfo p2 = arrayList1[count] as cutPlaneInfo;
+                    cutPlaneInfo p1 = cutPoints[index] as cutPlaneInfo;
+                    cutPlaneInfo p2 = cutPoints[count] as cutPlaneInfo;
                     if (p2.lambda > p1.lambda + 0.0001)
                     {
-                        arrayList2.Add(p2);
+                        mergedCutPoints.Add(p2);
                         index = count;
                     }
                     else if (!(p1.crossRay.Tag is NcPage) && p2.crossRay.Tag is NcPage)
                     {
-                        arrayList2[arrayList2.Count - 1] = p2;
+                        mergedCutPoints[mergedCutPoints.Count - 1] = p2;
                         index = count;
                     }
                 }
-                arrayList1.Clear();
+                cutPoints.Clear();
                 // Adds a start point at lambda 0 unless the first cut already lies at the beam
                 // origin, so the first span starts at the beam start. For example, cuts at 1.2 and
                 // 3.0 on a 5.0 long axis give spans 0 to 1.2, 1.2 to 3.0 and 3.0 to 5.0.
-                if (((cutPlaneInfo)arrayList2[0]).lambda > num1)
-                    arrayList1.Add(new cutPlaneInfo(ray.Org, (RayXYZ)null, 0.0));
-                foreach (cutPlaneInfo point in arrayList2)
-                    arrayList1.Add(point);
-                int index3 = arrayList1.Count - 1;
+                if (((cutPlaneInfo)mergedCutPoints[0]).lambda > tolerance)
+                    cutPoints.Add(new cutPlaneInfo(ray.Org, (RayXYZ)null, 0.0));
+                foreach (cutPlaneInfo point in mergedCutPoints)
+                    cutPoints.Add(point);
+                int lastIndex = cutPoints.Count - 1;
                 // Adds the end point at lambda equal to the axis length unless the last cut
-                // already lies at the end, within num1.
-                if (((cutPlaneInfo)arrayList1[index3]).lambda < ray.Dir.Length - num1)
-                    arrayList1.Add(new cutPlaneInfo(ray.End, (RayXYZ)null, ray.Dir.Length));
-                ArrayList arrayList3 = new ArrayList();
+                // already lies at the end, within tolerance.
+                if (((cutPlaneInfo)cutPoints[lastIndex]).lambda < ray.Dir.Length - tolerance)
+                    cutPoints.Add(new cutPlaneInfo(ray.End, (RayXYZ)null, ray.Dir.Length));
+                ArrayList spans = new ArrayList();
                 // N sorted points give N-1 spans. Each span becomes a candidate piece for
                 // CreateSeperatedBough.
-                for (int index1 = 0; index1 < arrayList1.Count - 1; ++index1)
-                    arrayList3.Add(new CutSpan(arrayList1[index1] as cutPlaneInfo, arrayList1[index1 + 1] as cutPlaneInfo));
-                foreach (CutSpan b1 in arrayList3)
+                for (int index1 = 0; index1 < cutPoints.Count - 1; ++index1)
+                    spans.Add(new CutSpan(cutPoints[index1] as cutPlaneInfo, cutPoints[index1 + 1] as cutPlaneInfo));
+                foreach (CutSpan b1 in spans)
                 {
                     NcNode Bough = this.CreateSeperatedBough(ray, b1);
                     if (Bough != null)
