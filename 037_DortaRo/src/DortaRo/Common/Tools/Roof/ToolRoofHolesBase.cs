@@ -571,17 +571,17 @@ namespace DortaRo.Common.Tools.Roof
                 // A section supplies the length of the reference edge. Without a section the edge
                 // is 1.0 long along the local x axis of the crease, which only gives it a
                 // direction.
-                double num = 1.0;
+                double refEdgeLength = 1.0;
                 BaseRoofSection baseRoofSection = ((AECElement) baseRoofCrease).FindParent(typeof (BaseRoofSection)) as BaseRoofSection;
                 if (baseRoofSection != null)
                 {
-                  num = ((RoofSection) baseRoofSection.SectionProperties.Data).ReferenceEdge.Length;
+                  refEdgeLength = ((RoofSection) baseRoofSection.SectionProperties.Data).ReferenceEdge.Length;
                 }
                 Matrix34 globalMatrix = baseRoofCrease.GetGlobalMatrix();
                 // The reference edge starts at the origin of the crease and runs along its local x
                 // axis. For example, a section edge of length 8.5 gives a line from the origin to
                 // the point 8.5 along x.
-                this.refEdge = new Line3(globalMatrix.Origin, globalMatrix.MultPointX(num));
+                this.refEdge = new Line3(globalMatrix.Origin, globalMatrix.MultPointX(refEdgeLength));
               }
             }
             else
@@ -675,15 +675,15 @@ namespace DortaRo.Common.Tools.Roof
               // Line2.GetDistanceTo is negated here, so a point on the side that makes that value
               // negative gives a positive offset. An offset below 0.1, including any point on the
               // other side, falls back to 1.0 so the preview always shows some width.
-              double num = -line.GetDistanceTo(point);
-              if (num < 0.1)
+              double offset = -line.GetDistanceTo(point);
+              if (offset < 0.1)
               {
-                num = 1.0;
+                offset = 1.0;
               }
               Vector3 vector3 = Vector3.Normalize(this.refEdge.GetDirection());
               // (y, -x, 0) is the edge direction turned 90 degrees in plan. Multiplied by the
               // offset, it moves the edge sideways to where the preview overhang line is drawn.
-              Vector3 vector4 = new Vector3(vector3.y, -vector3.x, 0.0) * num;
+              Vector3 vector4 = new Vector3(vector3.y, -vector3.x, 0.0) * offset;
               if (vector4.Length > 0.001)
               {
                 Line3 line2 = new Line3(this.refEdge.p1 + vector4, this.refEdge.p2 + vector4);
@@ -718,12 +718,12 @@ namespace DortaRo.Common.Tools.Roof
             {
               Line2 line3 = new Line2(this.refEdge);
               Vector2 point2 = new Vector2(this.TargetPoint);
-              double num2 = -line3.GetDistanceTo(point2);
+              double offset = -line3.GetDistanceTo(point2);
               // Unlike step 3, a negative or tiny offset in step 4 becomes 0, not 1.0. The
               // rectangle is then skipped, and P3 ends up on P1.
-              if (num2 < 0.001)
+              if (offset < 0.001)
               {
-                num2 = 0.0;
+                offset = 0.0;
               }
               this._cursorLines.Add(new Line3(this.refEdge.p1, this.refEdge.p2));
               if (this._surface != null && this._CurrPoly != null)
@@ -731,7 +731,7 @@ namespace DortaRo.Common.Tools.Roof
                 this._cursorPolyList.Add(this._CurrPoly);
               }
               Vector3 vector8 = Vector3.Normalize(this.refEdge.GetDirection());
-              Vector3 vector9 = new Vector3(vector8.y, -vector8.x, 0.0) * num2;
+              Vector3 vector9 = new Vector3(vector8.y, -vector8.x, 0.0) * offset;
               if (vector9.Length > 0.001)
               {
                 Line3 line4 = new Line3(this.refEdge.p1 + vector9, this.refEdge.p2 + vector9);
@@ -756,7 +756,7 @@ namespace DortaRo.Common.Tools.Roof
                   // The fill rectangle P1, P2, then the two moved points, is only added when the
                   // offset and the P1 to P2 length are both above 0.001, so it never has zero
                   // area.
-                  if (num2 > 0.001 && this.P1.GetDistanceTo(this.P2) > 0.001)
+                  if (offset > 0.001 && this.P1.GetDistanceTo(this.P2) > 0.001)
                   {
                     Poly3 poly = new Poly3();
                     poly.Points.Add(this.P1);
