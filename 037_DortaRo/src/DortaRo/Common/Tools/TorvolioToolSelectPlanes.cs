@@ -103,7 +103,7 @@ public class TorvolioToolSelectPlanes : TorvolioToolNestable
 
 	protected Result AddSelectedObject(bool multiSelect, PlanePN pln)
 	{
-		int num = -1;
+		int existingIndex = -1;
 		for (int i = 0; i < selectedPln.Count; i++)
 		{
 			// Two planes count as the same when the new plane's point lies within 0.0001 of the
@@ -111,14 +111,14 @@ public class TorvolioToolSelectPlanes : TorvolioToolNestable
 			// Opposite normals therefore count as different planes.
 			if (selectedPln[i].DistanceToPointAbs(pln.Point) < 0.0001 && Util.Abs(Vector3.DotProduct(selectedPln[i].Normal, pln.Normal) - 1.0) < 0.0001)
 			{
-				num = i;
+				existingIndex = i;
 				break;
 			}
 		}
 		// Picking a plane that is already selected removes it, even when Shift is held.
-		if (num >= 0)
+		if (existingIndex >= 0)
 		{
-			selectedPln.RemoveAt(num);
+			selectedPln.RemoveAt(existingIndex);
 		}
 		else if (selectedPln.Count >= SelectionCount && multiSelect)
 		{
