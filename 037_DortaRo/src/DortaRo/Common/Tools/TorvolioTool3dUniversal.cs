@@ -379,30 +379,29 @@ namespace DortaRo.Common.Tools
                 List<RayXYZ> edges;
                 foreach (IBaseObject obj in foil.BaseObjectList)
                 {
-                    BaseObject obj2 = obj as BaseObject;
-                    if (obj2 is NcElement)
+                    BaseObject baseObj = obj as BaseObject;
+                    if (baseObj is NcElement)
                     {
-                        if (!((NcElement)obj2).IsHide)
+                        if (!((NcElement)baseObj).IsHide)
                         {
-                            edges = GetEdges(obj2 as BConstructionalElement);
+                            edges = GetEdges(baseObj as BConstructionalElement);
                             if (edges != null)
                                 this.tempElementEdgeList.AddRange(edges);
                         }
                     }
-                    else if (obj2 is AECElement)
+                    else if (baseObj is AECElement)
                     {
-                        edges = GetEdges(obj2 as BConstructionalElement);
+                        edges = GetEdges(baseObj as BConstructionalElement);
                         if (edges != null)
                             this.tempElementEdgeList.AddRange(edges);
                     }
-                    else if (obj2 is BGuide3D)
+                    else if (baseObj is BGuide3D)
                     {
-                        BGuide3D obj3 = obj2 as BGuide3D;
-                        this.tempGuideList.Add(this.GetGuideRay(obj3));
+                        this.tempGuideList.Add(this.GetGuideRay(baseObj as BGuide3D));
                     }
-                    else if (obj2 is BGuide)
+                    else if (baseObj is BGuide)
                     {
-                        this.tempGuideList.Add(this.GetGuideRay((BGuide)obj2));
+                        this.tempGuideList.Add(this.GetGuideRay((BGuide)baseObj));
                     }
                 }
                 if (OnAddElementEdges != null)
@@ -715,11 +714,11 @@ namespace DortaRo.Common.Tools
                 foreach (IBaseObject obj in selectedObj)
                 {
 
-                    BaseObject obj2 = obj as BaseObject;
+                    BaseObject baseObj = obj as BaseObject;
                     foreach (ViewMan vm in doc.ViewManContainer)
                     {
-                        obj2.IsSelected = false;
-                        obj2.Deselect(vm);
+                        baseObj.IsSelected = false;
+                        baseObj.Deselect(vm);
                     }
                 }
             }
