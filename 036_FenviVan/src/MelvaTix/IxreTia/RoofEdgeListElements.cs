@@ -31,19 +31,19 @@ namespace FenviVan.MelvaTix.IxreTia
         {
             List<StoryWithRoofElements> list = new List<StoryWithRoofElements>();
             ArrayList objectList = new ArrayList();
-            int num = 1;
-            foreach (IBaseObject obj2 in this.mRoofColl)
+            int roofNumber = 1;
+            foreach (IBaseObject roofObject in this.mRoofColl)
             {
-                BaseRoofShape roofShape = (BaseRoofShape) obj2;
+                BaseRoofShape roofShape = (BaseRoofShape) roofObject;
                 string storyName = "";
                 if (roofShape.ParentStory != null)
                 {
                     storyName = roofShape.ParentStory.DialogTitle;
                 }
-                RoofValues values = new RoofValues(((ResourceHelper.GetString("strRoof") + " ") + num.ToString()).ToString(), storyName);
-                foreach (IBaseObject obj3 in roofShape.FindChildren(typeof(BaseRoofSurface), true))
+                RoofValues values = new RoofValues(((ResourceHelper.GetString("strRoof") + " ") + roofNumber.ToString()).ToString(), storyName);
+                foreach (IBaseObject surfaceObject in roofShape.FindChildren(typeof(BaseRoofSurface), true))
                 {
-                    BaseRoofSurface roofSurface = (BaseRoofSurface) obj3;
+                    BaseRoofSurface roofSurface = (BaseRoofSurface) surfaceObject;
                     // Surfaces belonging to dormers are skipped here so their edges are counted
                     // only in the dormer totals.
                     if ((roofSurface.FindParent(typeof(BaseDormerShape)) == null) && (roofSurface.RoofSurface != null))
@@ -54,16 +54,16 @@ namespace FenviVan.MelvaTix.IxreTia
                         }
                     }
                 }
-                int num2 = 1;
-                foreach (IBaseObject obj4 in roofShape.FindChildren(typeof(BaseDormerShape), true))
+                int dormerNumber = 1;
+                foreach (IBaseObject dormerObject in roofShape.FindChildren(typeof(BaseDormerShape), true))
                 {
-                    BaseDormerShape shape2 = (BaseDormerShape) obj4;
+                    BaseDormerShape shape2 = (BaseDormerShape) dormerObject;
                     string item = ResourceHelper.GetString("strDormer");
                     // Dormer numbering restarts at 1 for each roof.
-                    DormerValues values2 = new DormerValues((" " + item) + " " + num2.ToString(), storyName);
-                    foreach (IBaseObject obj5 in shape2.FindChildren(typeof(BaseRoofSurface), true))
+                    DormerValues values2 = new DormerValues((" " + item) + " " + dormerNumber.ToString(), storyName);
+                    foreach (IBaseObject dormerSurfaceObject in shape2.FindChildren(typeof(BaseRoofSurface), true))
                     {
-                        BaseRoofSurface surface = (BaseRoofSurface) obj5;
+                        BaseRoofSurface surface = (BaseRoofSurface) dormerSurfaceObject;
                         if (surface.RoofSurface != null)
                         {
                             foreach (RayXYZ gxyz in surface.RoofSurface.GetEdges(true).Rays)
@@ -73,10 +73,10 @@ namespace FenviVan.MelvaTix.IxreTia
                         }
                     }
                     values.dormers.Add(values2);
-                    num2++;
+                    dormerNumber++;
                 }
                 objectList.Add(values);
-                num++;
+                roofNumber++;
             }
             foreach (RoofValues values3 in objectList)
             {
@@ -118,29 +118,29 @@ namespace FenviVan.MelvaTix.IxreTia
         private void Tread(RayXYZ ray, CommonValues obj)
         {
             CyRoofEdge tag = ray.Tag as CyRoofEdge;
-            int num2 = tag.Info.TypeID;
+            int typeId = tag.Info.TypeID;
             double distanceTo;
-            switch (num2)
+            switch (typeId)
             {
                 case 4:
                 {
                     // The rise from the edge start to P2 decides the side. A level or falling
                     // verge counts as left, and a rising verge counts as right.
-                    double num = tag.P2.z - tag.z;
+                    double rise = tag.P2.z - tag.z;
                     distanceTo = tag.GetDistanceTo(tag.P2);
-                    if (num < 1E-08)
+                    if (rise < 1E-08)
                     {
-                        obj.vergeLeft += (double) distanceTo;
+                        obj.vergeLeft += distanceTo;
                     }
                     else
                     {
-                        obj.vergeRight += (double) distanceTo;
+                        obj.vergeRight += distanceTo;
                     }
                     return;
                 }
                 case 1:
                     distanceTo = tag.GetDistanceTo(tag.P2);
-                    obj.eaves += (double) distanceTo;
+                    obj.eaves += distanceTo;
                     return;
 
                 case 2:
@@ -149,13 +149,13 @@ namespace FenviVan.MelvaTix.IxreTia
                     if (tag.Info.IsActive)
                     {
                         distanceTo = tag.GetDistanceTo(tag.P2);
-                        obj.ridge += (double) distanceTo;
+                        obj.ridge += distanceTo;
                     }
                     return;
 
                 case 3:
                     distanceTo = tag.GetDistanceTo(tag.P2);
-                    obj.halfRidge += (double) distanceTo;
+                    obj.halfRidge += distanceTo;
                     return;
 
                 case 6:
@@ -163,26 +163,26 @@ namespace FenviVan.MelvaTix.IxreTia
                     if (tag.Info.IsActive)
                     {
                         distanceTo = tag.GetDistanceTo(tag.P2);
-                        obj.angle += (double) distanceTo;
+                        obj.angle += distanceTo;
                     }
                     return;
 
                 case 9:
                     distanceTo = tag.GetDistanceTo(tag.P2);
-                    obj.valley += (double) distanceTo;
+                    obj.valley += distanceTo;
                     return;
 
                 case 8:
                     if (tag.Info.IsActive)
                     {
                         distanceTo = tag.GetDistanceTo(tag.P2);
-                        obj.valley += (double) distanceTo;
+                        obj.valley += distanceTo;
                     }
                     break;
 
                 case 11:
                     distanceTo = tag.GetDistanceTo(tag.P2);
-                    obj.hole += (double) distanceTo;
+                    obj.hole += distanceTo;
                     break;
             }
         }
