@@ -1145,15 +1145,15 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 else if (tempSurfaceList.Count > 1)
                 {
                     AECRoofSurface selectSurface = null;
-                    double num = 1e+100;
+                    double nearestLambda = 1e+100;
                     // The smallest lambda is the surface closest to the ray origin; equal
                     // distances keep the first one.
                     for (int index = 0; index < tempSurfaceList.Count; ++index)
                     {
-                        if (interList[index].Value < num)
+                        if (interList[index].Value < nearestLambda)
                         {
-                            num = interList[index].Value;
-                            outInterPt = interRay.Org + interRay.Dir * num;
+                            nearestLambda = interList[index].Value;
+                            outInterPt = interRay.Org + interRay.Dir * nearestLambda;
                             selectSurface = tempSurfaceList[index];
                         }
                     }
@@ -1217,13 +1217,13 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 else if (tempSurfaceList.Count > 1)
                 {
                     AECRoofSurface selectSurface = null;
-                    double num = 1e+100;
+                    double nearestLambda = 1e+100;
                     for (int index = 0; index < tempSurfaceList.Count; ++index)
                     {
-                        if (interList[index].Value < num)
+                        if (interList[index].Value < nearestLambda)
                         {
-                            num = interList[index].Value;
-                            outInterPt = interRay.Org + interRay.Dir * num;
+                            nearestLambda = interList[index].Value;
+                            outInterPt = interRay.Org + interRay.Dir * nearestLambda;
                             selectSurface = (tempSurfaceList[index]).Tag as AECRoofSurface;
                         }
                     }
