@@ -855,40 +855,40 @@ namespace FenviVan.MelvaTix.Elements.Roof
 					timberReplacementProperties2 = new TimberReplacementProperties(typeof(BaseChimney), eReplacementTypes.Rafter, 0);
 					chimney.Properties.Add(timberReplacementProperties2);
 				}
-				double num = 0.05;
+				double sideDistance = 0.05;
 				double trimmerJoistDistance = 0.05;
-				double num2 = data.Rafter.Width;
-				double num3 = data.Rafter.Height;
+				double trimmerWidth = data.Rafter.Width;
+				double trimmerHeight = data.Rafter.Height;
 				// TiePiece sizes are used only when the type is TiePiece. The type found or
 				// created above is always Rafter, however, and the properties block then overrides
 				// the width and height.
 				if (timberReplacementProperties2.Type == eReplacementTypes.TiePiece && data.TiePieces.Count > 0)
 				{
-					num2 = data.TiePieces[0].Width;
-					num3 = data.TiePieces[0].Height;
+					trimmerWidth = data.TiePieces[0].Width;
+					trimmerHeight = data.TiePieces[0].Height;
 				}
 				if (timberReplacementProperties2 != null)
 				{
-					num = timberReplacementProperties2.PackedPieceDistanceSides;
+					sideDistance = timberReplacementProperties2.PackedPieceDistanceSides;
 					trimmerJoistDistance = timberReplacementProperties2.TrimmerJoistDistance;
-					num2 = timberReplacementProperties2.TrimmerJoistWidth;
+					trimmerWidth = timberReplacementProperties2.TrimmerJoistWidth;
 					if (!timberReplacementProperties2.TrimmerJoistRafterHeight)
 					{
-						num3 = timberReplacementProperties2.TrimmerJoistHeight;
+						trimmerHeight = timberReplacementProperties2.TrimmerJoistHeight;
 					}
 				}
 				// The trimmer width is projected by the pitch. For example, a distance of 0.05, a
 				// width of 0.08 and a pitch of 60° give 0.05 + 0.08 × 0.5 = 0.09 on the max-y
 				// side. The min-y side also adds height × sin(pitch).
-				double num6 = trimmerJoistDistance + num2 * Util.Cos(pitch);
-				double num7 = trimmerJoistDistance + num3 * Util.Sin(pitch) + num2 * Util.Cos(pitch);
-				double num8 = num;
-				double num9 = num;
+				double maxYMargin = trimmerJoistDistance + trimmerWidth * Util.Cos(pitch);
+				double minYMargin = trimmerJoistDistance + trimmerHeight * Util.Sin(pitch) + trimmerWidth * Util.Cos(pitch);
+				double leftMargin = sideDistance;
+				double rightMargin = sideDistance;
 				Poly3 poly2 = new Poly3();
-				poly2.Points.Add(new Vector3(bBox.min.x - num8, bBox.min.y - num7, 0.0));
-				poly2.Points.Add(new Vector3(bBox.max.x + num9, bBox.min.y - num7, 0.0));
-				poly2.Points.Add(new Vector3(bBox.max.x + num9, bBox.max.y + num6, 0.0));
-				poly2.Points.Add(new Vector3(bBox.min.x - num8, bBox.max.y + num6, 0.0));
+				poly2.Points.Add(new Vector3(bBox.min.x - leftMargin, bBox.min.y - minYMargin, 0.0));
+				poly2.Points.Add(new Vector3(bBox.max.x + rightMargin, bBox.min.y - minYMargin, 0.0));
+				poly2.Points.Add(new Vector3(bBox.max.x + rightMargin, bBox.max.y + maxYMargin, 0.0));
+				poly2.Points.Add(new Vector3(bBox.min.x - leftMargin, bBox.max.y + maxYMargin, 0.0));
 				poly2.Transform(new Matrix4(matrix));
 				return CreateChimneyHole(poly2, chimney);
 			}
