@@ -101,102 +101,102 @@ namespace FenviVan.MelvaTix.IxreTia
 
         /// <summary>
         /// Builds a closed outline of CntSegments identical ribs. The top edge runs left to right
-        /// along the profile midline at y = num, and the bottom edge returns along the same lines
-        /// offset by thickness num.
+        /// along the profile midline at y = thickness, and the bottom edge returns along the same lines
+        /// offset by that thickness.
         /// </summary>
         public virtual Poly2 CreateCrossSectionPoly()
         {
             try
             {
                 Poly2 poly = new Poly2();
-                double num = 0.002;
-                double num2 = Math.Max((double) (2.0 * num), this._LedgeHeight);
+                double thickness = 0.002;
+                double profileHeight = Math.Max(2.0 * thickness, this._LedgeHeight);
                 // Flat run on each side of one rib. For example, with the defaults 0.2, 0.06 and
                 // 0.04, this gives 0.5 * (0.2 - 0.12 - 0.04) = 0.02.
-                double num3 = 0.5 * (((this._SegmentWidth - (2.0 * this._LedgeWidthSlope)) - this._LedgeWidthTop));
-                if (num3 < 0.001)
+                double flatWidth = 0.5 * (((this._SegmentWidth - (2.0 * this._LedgeWidthSlope)) - this._LedgeWidthTop));
+                if (flatWidth < 0.001)
                 {
                     throw new Exception("segmentWidth is to short");
                 }
                 System.Collections.Generic.List<Vector2> pointList = new System.Collections.Generic.List<Vector2>();
-                pointList.Add(new Vector2(0.0, num));
-                pointList.Add(new Vector2(num3, num));
-                pointList.Add(new Vector2(num3 + this._LedgeWidthSlope, num2));
+                pointList.Add(new Vector2(0.0, thickness));
+                pointList.Add(new Vector2(flatWidth, thickness));
+                pointList.Add(new Vector2(flatWidth + this._LedgeWidthSlope, profileHeight));
                 // With a near-zero top width the rib becomes a triangle, so no duplicate top point
                 // is added.
                 if (this._LedgeWidthTop > 0.001)
                 {
-                    pointList.Add(new Vector2((num3 + this._LedgeWidthSlope) + this._LedgeWidthTop, num2));
+                    pointList.Add(new Vector2((flatWidth + this._LedgeWidthSlope) + this._LedgeWidthTop, profileHeight));
                 }
-                pointList.Add(new Vector2(((num3 + (this._LedgeWidthSlope * 2.0)) + this._LedgeWidthTop), num));
-                pointList.Add(new Vector2(this._SegmentWidth, num));
+                pointList.Add(new Vector2(((flatWidth + (this._LedgeWidthSlope * 2.0)) + this._LedgeWidthTop), thickness));
+                pointList.Add(new Vector2(this._SegmentWidth, thickness));
 
-                System.Collections.Generic.List<Line2> list2 = new System.Collections.Generic.List<Line2>();
+                System.Collections.Generic.List<Line2> midLines = new System.Collections.Generic.List<Line2>();
                 for (int i = 1; i < pointList.Count; i++)
                 {
-                    list2.Add(new Line2((Vector2) pointList[i - 1], (Vector2) pointList[i]));
+                    midLines.Add(new Line2((Vector2) pointList[i - 1], (Vector2) pointList[i]));
                 }
 
-                System.Collections.Generic.List<Line2> list3 = new System.Collections.Generic.List<Line2>();
-                foreach (Line2 line2 in list2)
+                System.Collections.Generic.List<Line2> offsetLines = new System.Collections.Generic.List<Line2>();
+                foreach (Line2 line2 in midLines)
                 {
                     // Offsets each segment by the wall thickness. The corners of the lower outline
                     // are where neighboring offset lines intersect.
-                    list3.Add(line2.CreateParallel(num));
+                    offsetLines.Add(line2.CreateParallel(thickness));
                 }
                 System.Collections.Generic.List<Vector2> points2 = new System.Collections.Generic.List<Vector2>();
                 points2.Add(new Vector2(0.0, 0.0));
-                for (int i = 1; i < list3.Count; i++)
+                for (int i = 1; i < offsetLines.Count; i++)
                 {
-                    points2.Add(Inter2Lines((Line2) list3[i - 1], (Line2) list3[i]));
+                    points2.Add(Inter2Lines((Line2) offsetLines[i - 1], (Line2) offsetLines[i]));
                 }
                 points2.Add(new Vector2(this._SegmentWidth, 0.0));
-                double num5 = 0.0;
-                poly.Points.Add(new Vector2(num5, ((Vector2) pointList[0]).y));
+                double xOffset = 0.0;
+                poly.Points.Add(new Vector2(xOffset, ((Vector2) pointList[0]).y));
                 // The first and last points of each segment are left out so the joints between
                 // segments do not duplicate points.
                 for (int j = 0; j < this._CntSegments; j++)
                 {
                     for (int i = 1; i < (pointList.Count - 1); i++)
                     {
-                        poly.Points.Add(new Vector2(((Vector2) pointList[i]).x + num5, ((Vector2) pointList[i]).y));
+                        poly.Points.Add(new Vector2(((Vector2) pointList[i]).x + xOffset, ((Vector2) pointList[i]).y));
                     }
-                    num5 += this._SegmentWidth;
+                    xOffset += this._SegmentWidth;
                 }
-                poly.Points.Add(new Vector2(num5, ((Vector2) pointList[pointList.Count - 1]).y));
-                poly.Points.Add(new Vector2(num5, ((Vector2) points2[points2.Count - 1]).y));
+                poly.Points.Add(new Vector2(xOffset, ((Vector2) pointList[pointList.Count - 1]).y));
+                poly.Points.Add(new Vector2(xOffset, ((Vector2) points2[points2.Count - 1]).y));
                 // Walks the lower edge backward, right to left, so the polygon closes without
                 // crossing itself.
                 for (int j = 0; j < this._CntSegments; j++)
                 {
-                    num5 -= this._SegmentWidth;
+                    xOffset -= this._SegmentWidth;
                     for (int i = points2.Count - 2; i > 0; i--)
                     {
-                        poly.Points.Add(new Vector2(((Vector2) points2[i]).x + num5, ((Vector2) points2[i]).y));
+                        poly.Points.Add(new Vector2(((Vector2) points2[i]).x + xOffset, ((Vector2) points2[i]).y));
                     }
                 }
-                poly.Points.Add(new Vector2(num5, ((Vector2) points2[0]).y));
+                poly.Points.Add(new Vector2(xOffset, ((Vector2) points2[0]).y));
                 if (!poly.IsValid)
                 {
                     throw new Exception("wrong cross section polygon");
                 }
-                double num6 = this._CntSegments * this._SegmentWidth;
+                double totalWidth = this._CntSegments * this._SegmentWidth;
                 // Centers the outline on the origin. It uses the full element width horizontally
                 // and the ledge height vertically.
-                poly.Translate((double) (0.5 * -num6), (double) (0.5 * -num2));
+                poly.Translate(0.5 * -totalWidth, 0.5 * -profileHeight);
                 poly.Closed = true;
                 return poly;
             }
             catch
             {
                 Poly2 poly = new Poly2();
-                double num8 = Math.Max(0.001, this._LedgeHeight);
-                double num9 = Math.Max(0.001, this._SegmentWidth);
+                double height = Math.Max(0.001, this._LedgeHeight);
+                double width = Math.Max(0.001, this._SegmentWidth);
                 poly.AddPoint(new Vector2(0.0, 0.0));
-                poly.AddPoint(new Vector2(num9, 0.0));
-                poly.AddPoint(new Vector2(num9, num8));
-                poly.AddPoint(new Vector2(0.0, num8));
-                poly.Translate((double) (0.5 * -num9), (double) (0.5 * -num8));
+                poly.AddPoint(new Vector2(width, 0.0));
+                poly.AddPoint(new Vector2(width, height));
+                poly.AddPoint(new Vector2(0.0, height));
+                poly.Translate(0.5 * -width, 0.5 * -height);
                 poly.Closed = true;
                 return poly;
             }
@@ -232,7 +232,7 @@ namespace FenviVan.MelvaTix.IxreTia
         public bool ReadDefaults(CyDialogDefaultsEventArgs eventArgs)
         {
             var configCategory = eventArgs.ConfigCategory;
-            bool flag = true;
+            bool hasConfig = true;
             if (configCategory != null)
             {
                 if (configCategory.FindCategory("BattensProperties") != null)
@@ -241,9 +241,9 @@ namespace FenviVan.MelvaTix.IxreTia
             }
             else
             {
-                flag = false;
+                hasConfig = false;
             }
-            return flag;
+            return hasConfig;
         }
 
         public bool WriteDefaults(CyDialogDefaultsEventArgs eventArgs)
