@@ -444,7 +444,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 			{
 				poly3List = Poly3W.Union(surface.Holes);
 			}
-			double num = 0.0001;
+			double minArea = 0.0001;
 			Poly3List poly3List2 = new Poly3List();
 			poly3List2.Add(new Poly3(clipPoly));
 			// Difference removes the clip strip, so what remains is the side opposite the strip.
@@ -455,7 +455,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 			}
 			foreach (Poly3 item in poly3List3)
 			{
-				if (item.PointCount < 3 || item.Area < num)
+				if (item.PointCount < 3 || item.Area < minArea)
 				{
 					continue;
 				}
@@ -470,7 +470,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				{
 					item2.RemoveDuplicates();
 					item2.RemoveUnnecessaryPoints();
-					if (item2.PointCount >= 3 && !(item2.Area < num))
+					if (item2.PointCount >= 3 && !(item2.Area < minArea))
 					{
 						Poly3Ex poly3Ex = new Poly3Ex(new Poly3(item2));
 						poly3Ex.Tag = owner;
@@ -481,7 +481,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 						{
 							item3.RemoveDuplicates();
 							item3.RemoveUnnecessaryPoints();
-							if (item3.PointCount >= 3 && !(item3.Area < num) && ContainsHole(item2, item3))
+							if (item3.PointCount >= 3 && !(item3.Area < minArea) && ContainsHole(item2, item3))
 							{
 								poly3Ex.AddHole(item3);
 							}
@@ -593,11 +593,11 @@ namespace FenviVan.MelvaTix.Elements.Roof
 					DisposeVisualizationObject(false);
 				}
 				ClearSolidGeometry();
-				double num = 0.0;
+				double levelZ = 0.0;
 				AECRoofElement aECRoofElement = FindParent(typeof(AECRoofElement)) as AECRoofElement;
 				if (aECRoofElement != null)
 				{
-					num = aECRoofElement.GetLevelZ();
+					levelZ = aECRoofElement.GetLevelZ();
 				}
 				if (mCyRoofSurface != null)
 				{
@@ -626,7 +626,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 					solid.Construct(faces, num2);
 					solid.Tag = null;
 					solid.TextureMatrixInverted = null;
-					solid.Translate(0.0, 0.0, num);
+					solid.Translate(0.0, 0.0, levelZ);
 					mSolid = solid;
 					return;
 				}
@@ -653,7 +653,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 							// mSolid as cleared.
 							if (Math.Abs(solid2.Area()) > 1E-05)
 							{
-								solid2.Translate(0.0, 0.0, num);
+								solid2.Translate(0.0, 0.0, levelZ);
 								mSolid = solid2;
 							}
 						}
@@ -780,13 +780,13 @@ namespace FenviVan.MelvaTix.Elements.Roof
 		/// </summary>
 		internal static Poly2 GetChimneyOutline(BaseChimney chimney)
 		{
-			double num = chimney.Width / 2.0;
-			double num2 = chimney.Depth / 2.0;
+			double halfWidth = chimney.Width / 2.0;
+			double halfDepth = chimney.Depth / 2.0;
 			Poly2 poly = new Poly2();
-			poly.Points.Add(new Vector2(0.0 - num, 0.0 - num2));
-			poly.Points.Add(new Vector2(num, 0.0 - num2));
-			poly.Points.Add(new Vector2(num, num2));
-			poly.Points.Add(new Vector2(0.0 - num, num2));
+			poly.Points.Add(new Vector2(0.0 - halfWidth, 0.0 - halfDepth));
+			poly.Points.Add(new Vector2(halfWidth, 0.0 - halfDepth));
+			poly.Points.Add(new Vector2(halfWidth, halfDepth));
+			poly.Points.Add(new Vector2(0.0 - halfWidth, halfDepth));
 			poly.Transform(chimney.Transformation.Matrix);
 			return poly;
 		}
