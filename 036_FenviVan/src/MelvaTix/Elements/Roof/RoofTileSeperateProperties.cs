@@ -136,7 +136,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
 		public bool AddDialogPages(CyDialogPageArgs args)
 		{
-			bool flag;
+			bool added;
 			try
 			{
 				AddDialogPagesEventArgs addDialogPagesEventArg = new AddDialogPagesEventArgs(args);
@@ -144,23 +144,23 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				// reported as false.
 				this.FireAddingDialogPages(addDialogPagesEventArg);
 				this.FireAddedDialogPages(addDialogPagesEventArg);
-				flag = true;
+				added = true;
 			}
 			catch (Exception exception)
 			{
 				Logging.Log(this, exception.StackTrace, LoggingType.Error);
-				flag = false;
+				added = false;
 			}
-			return flag;
+			return added;
 		}
 
 		public bool ReadDefaults(CyDialogDefaultsEventArgs eventArgs)
 		{
 			CyConfigCategory configCategory = eventArgs.ConfigCategory;
-			bool flag = true;
+			bool hasConfig = true;
 			if (configCategory == null)
 			{
-				flag = false;
+				hasConfig = false;
 			}
 			else
 			{
@@ -262,12 +262,12 @@ namespace FenviVan.MelvaTix.Elements.Roof
 			{
 				this.CreateDefaultMaterials();
 			}
-			return flag;
+			return hasConfig;
 		}
 
 		public bool WriteDefaults(CyDialogDefaultsEventArgs eventArgs)
 		{
-			bool flag = true;
+			bool hasConfig = true;
 			CyConfigCategory configCategory = eventArgs.ConfigCategory;
 			if (configCategory != null)
 			{
@@ -326,9 +326,9 @@ namespace FenviVan.MelvaTix.Elements.Roof
 			}
 			else
 			{
-				flag = false;
+				hasConfig = false;
 			}
-			return flag;
+			return hasConfig;
 		}
 
 		public override object Clone()
@@ -354,7 +354,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
 		public bool InitLayerDistances(BaseRoofSurface surfaceElement)
 		{
-			bool flag;
+			bool initialized;
 			try
 			{
 				// The surface must have a crease parent inside a section. A missing parent throws,
@@ -365,27 +365,27 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				CyRoofSurface roofSurface = surfaceElement.RoofSurface;
 				if (roofSurface == null)
 				{
-					flag = false;
+					initialized = false;
 				}
 				else
 				{
 					// Sentinels for the min/max search. With no points, RefPointLeft stays 1E+99.
-					double item = 1E+99;
-					double item1 = -1E+99;
+					double minX = 1E+99;
+					double maxX = -1E+99;
 					foreach (CyRoofEdge point in roofSurface.Points)
 					{
 						// Points are taken into the crease's local frame, so x runs along the
 						// crease.
 						Vector3 localPoint = matrix34.MultPoint(point);
-						item = Util.Min(localPoint.x, item);
-						item1 = Util.Max(localPoint.x, item1);
+						minX = Util.Min(localPoint.x, minX);
+						maxX = Util.Max(localPoint.x, maxX);
 					}
 					// AreaLength comes from the section's reference edge, not from the surface
 					// extent. RefPointRight becomes the overshoot past that length.
 					AreaLength = baseRoofSection.SectionProperties.Data.ReferenceEdge.Length;
-					RefPointLeft = item;
-					RefPointRight = item1 - AreaLength;
-					flag = true;
+					RefPointLeft = minX;
+					RefPointRight = maxX - AreaLength;
+					initialized = true;
 				}
 			}
 			catch (Exception exception)
@@ -393,7 +393,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				Logging.Log(this, exception.StackTrace, LoggingType.Error);
 				return false;
 			}
-			return flag;
+			return initialized;
 		}
 
 		public DoubleCollection GetAxisDists()
@@ -439,16 +439,16 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				// truncated. Example: span 2.0, min 0.298, max 0.302 gives a mean of 0.3 and 6
 				// tiles. A span shorter than the mean gives 0, and the division below then yields
 				// infinity.
-				int num2 = (int)(widthMin / widthMin1);
-				double widthHalf = widthMin / (double)num2;
-				double widthHalf1 = widthMin / (double)(num2 + 1);
+				int tileCount = (int)(widthMin / widthMin1);
+				double widthHalf = widthMin / (double)tileCount;
+				double widthHalf1 = widthMin / (double)(tileCount + 1);
 				// Choose n or n+1 tiles, whichever gives a width closer to the mean. In the
 				// example, 2.0/6 = 0.333 and 2.0/7 = 0.286; 7 is closer, so the width is 0.286
 				// with 7 tiles.
 				if (Util.Abs(widthHalf1 - widthMin1) < Util.Abs(widthHalf - widthMin1))
 				{
 					widthHalf = widthHalf1;
-					num2++;
+					tileCount++;
 				}
 				// The outer edge of the left half tile sits at the original fixed-width line.
 				if (HalfTile && HTileSideLeft)
@@ -459,9 +459,9 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				// Keeps the width actually used so it can be saved and shown. This method
 				// therefore changes state as a side effect.
 				this.widthCurrend = widthHalf;
-				// Starts at 1 and stops before num2 because the two end lines are added
+				// Starts at 1 and stops before tileCount because the two end lines are added
 				// separately.
-				for (int i = 1; i < num2; i++)
+				for (int i = 1; i < tileCount; i++)
 				{
 					doubleCollection1.Add(fixWidthLeft + (double)i * widthHalf);
 				}
