@@ -849,9 +849,9 @@ namespace FenviVan.MelvaTix.IxreTia
 					BaseRoofSection section = (BaseRoofSection) obj;
 					section.ConstructSolidGeometry ();
 
-					foreach (BaseObject obj2 in section.FindChildren (typeof (BaseDormerShape), false))
+					foreach (BaseObject dormerObject in section.FindChildren (typeof (BaseDormerShape), false))
 					{
-						BaseDormerShape dormerShape = (BaseDormerShape)obj2;
+						BaseDormerShape dormerShape = (BaseDormerShape)dormerObject;
 						// Dormers are built with free timber-work switched on and then switched
 						// straight back off, so only the dormer construction sees it.
 						bd.IsFreeTimberWork = true;

@@ -225,11 +225,11 @@ namespace FenviVan.MelvaTix.Tools
 				return true;
 			
 			Type type = obj.GetType();
-			foreach(object obj2 in arTypeList)
+			foreach(object listEntry in arTypeList)
 			{
-				Type type2 = obj2 as Type;
-				if ( type2 != null )
-					if ( type2 == type )
+				Type listedType = listEntry as Type;
+				if ( listedType != null )
+					if ( listedType == type )
 						return true;
 			}
 			return false;

@@ -1063,8 +1063,8 @@ namespace FenviVan.MelvaTix.Elements.Roof
                     {
                         // The copied wall is found by the same index the source wall has among the
                         // source walls, so both wall lists must keep the same order.
-                        var num = baseObjectCollList4.IndexOf(baseObjectCollList4[baseRoofSection2.SectionProperties.Data.WallInfo.WallGuid]);
-                        if (num >= 0 && num < baseObjectCollList3.Count && baseObjectCollList3[num] is BaseWall baseWall)
+                        var wallIndex = baseObjectCollList4.IndexOf(baseObjectCollList4[baseRoofSection2.SectionProperties.Data.WallInfo.WallGuid]);
+                        if (wallIndex >= 0 && wallIndex < baseObjectCollList3.Count && baseObjectCollList3[wallIndex] is BaseWall baseWall)
                         {
                             baseRoofSection.SectionProperties.Data.WallInfo.WallGuid = baseWall.ObjectGuid;
                         }
