@@ -18,7 +18,7 @@ namespace Torvolio.CyCore
 		Type4,
 		// named by the document viewer (035 DocumentViewer.Initialize.cs)
 		FoilToolbar,
-		// named by the constructional parts (014 ConstructionalParts.2.cs, the ceiling on/off button)
+		// named by the constructional parts (014 ConstructionalParts.Initialize.cs, the ceiling on/off button)
 		ViewZoom,
 	}
 }

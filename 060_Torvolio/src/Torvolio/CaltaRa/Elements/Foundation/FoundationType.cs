@@ -10,7 +10,7 @@ namespace Torvolio.CaltaRa.Elements.Foundation
         BucketFoundation,
         // The first commit's callers name these; each has its own value.
         BaseSlab = 3, Slab = 5, StripFoundation,
-        // 014 ConstructionalParts.2.cs registers the foundation properties under SingleFoundation; the foundation
+        // 014 ConstructionalParts.Initialize.cs registers the foundation properties under SingleFoundation; the foundation
         // tools find them with subtype 0.
         SingleFoundation = Foundation,
     }

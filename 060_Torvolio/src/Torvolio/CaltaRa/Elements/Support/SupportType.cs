@@ -19,13 +19,13 @@ namespace Torvolio.CaltaRa.Elements.Support
 		Elliptical,
 		// The first commit's callers name these; each has its own value.
 		Beam, Profile, Rect,
-		// 014 ConstructionalParts.2.cs registers the elliptical support properties under elliptical, and the
+		// 014 ConstructionalParts.Initialize.cs registers the elliptical support properties under elliptical, and the
 		// elliptical support tool gives its supports that type: the supports read it as Elliptical.
 		elliptical = Elliptical,
-		// 014 ConstructionalParts.2.cs registers the support properties under rectangle and SupportRectToolOnePoint.cs
+		// 014 ConstructionalParts.Initialize.cs registers the support properties under rectangle and SupportRectToolOnePoint.cs
 		// finds them with subtype 0.
 		rectangle = Rectangular,
-		// SupportEllipticalToolOnePoint.cs looks up under Ellipsoidal the properties ConstructionalParts.2.cs registers
+		// SupportEllipticalToolOnePoint.cs looks up under Ellipsoidal the properties ConstructionalParts.Initialize.cs registers
 		// under elliptical.
 		Ellipsoidal = elliptical,
 	}
