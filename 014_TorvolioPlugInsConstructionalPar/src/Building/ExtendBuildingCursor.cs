@@ -33,11 +33,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
         private void AddRoofLineCursor(Line3 roofLine, IGeometryNode node)
         {
             // A null edge adds nothing to the node.
-            var flag = roofLine == null;
-            if (!flag)
+            if (roofLine != null)
             {
-                const double num = 0.02;
-                const double num2 = 0.04;
+                const double halfWidth = 0.02;
+                const double boxHeight = 0.04;
                 double z = roofLine.p1.z;
                 var vector = roofLine.p1;
                 var vector2 = roofLine.p2;
@@ -50,41 +49,41 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                 var vector6 = new Vector2(vector2);
                 var vector7 = vector3.Perpendiculared();
                 var vector8 = vector3.PerpendicularedRight();
-                var vector9 = vector5.AddedToPoint(num, vector8);
-                var vector10 = vector6.AddedToPoint(num, vector8);
-                var vector11 = vector6.AddedToPoint(num, vector7);
-                var vector12 = vector5.AddedToPoint(num, vector7);
+                var vector9 = vector5.AddedToPoint(halfWidth, vector8);
+                var vector10 = vector6.AddedToPoint(halfWidth, vector8);
+                var vector11 = vector6.AddedToPoint(halfWidth, vector7);
+                var vector12 = vector5.AddedToPoint(halfWidth, vector7);
                 // Four side faces walk the corners 9-10-11-12 in a loop, then the bottom and top
                 // faces close the box.
                 node.AddVertex(vector9.x, vector9.y, z, vector4.x, vector4.y);
                 node.AddVertex(vector10.x, vector10.y, z, vector4.x, vector4.y);
-                node.AddVertex(vector10.x, vector10.y, z + num2, vector4.x, vector4.y);
-                node.AddVertex(vector9.x, vector9.y, z + num2, vector4.x, vector4.y);
+                node.AddVertex(vector10.x, vector10.y, z + boxHeight, vector4.x, vector4.y);
+                node.AddVertex(vector9.x, vector9.y, z + boxHeight, vector4.x, vector4.y);
                 node.AddFace();
                 node.AddVertex(vector10.x, vector10.y, z, vector4.x, vector4.y);
                 node.AddVertex(vector11.x, vector11.y, z, vector4.x, vector4.y);
-                node.AddVertex(vector11.x, vector11.y, z + num2, vector4.x, vector4.y);
-                node.AddVertex(vector10.x, vector10.y, z + num2, vector4.x, vector4.y);
+                node.AddVertex(vector11.x, vector11.y, z + boxHeight, vector4.x, vector4.y);
+                node.AddVertex(vector10.x, vector10.y, z + boxHeight, vector4.x, vector4.y);
                 node.AddFace();
                 node.AddVertex(vector11.x, vector11.y, z, vector4.x, vector4.y);
                 node.AddVertex(vector12.x, vector12.y, z, vector4.x, vector4.y);
-                node.AddVertex(vector12.x, vector12.y, z + num2, vector4.x, vector4.y);
-                node.AddVertex(vector11.x, vector11.y, z + num2, vector4.x, vector4.y);
+                node.AddVertex(vector12.x, vector12.y, z + boxHeight, vector4.x, vector4.y);
+                node.AddVertex(vector11.x, vector11.y, z + boxHeight, vector4.x, vector4.y);
                 node.AddFace();
                 node.AddVertex(vector12.x, vector12.y, z, vector4.x, vector4.y);
                 node.AddVertex(vector9.x, vector9.y, z, vector4.x, vector4.y);
-                node.AddVertex(vector9.x, vector9.y, z + num2, vector4.x, vector4.y);
-                node.AddVertex(vector12.x, vector12.y, z + num2, vector4.x, vector4.y);
+                node.AddVertex(vector9.x, vector9.y, z + boxHeight, vector4.x, vector4.y);
+                node.AddVertex(vector12.x, vector12.y, z + boxHeight, vector4.x, vector4.y);
                 node.AddFace();
                 node.AddVertex(vector9.x, vector9.y, z, vector4.x, vector4.y);
                 node.AddVertex(vector10.x, vector10.y, z, vector4.x, vector4.y);
                 node.AddVertex(vector11.x, vector11.y, z, vector4.x, vector4.y);
                 node.AddVertex(vector12.x, vector12.y, z, vector4.x, vector4.y);
                 node.AddFace();
-                node.AddVertex(vector9.x, vector9.y, z + num2, vector4.x, vector4.y);
-                node.AddVertex(vector10.x, vector10.y, z + num2, vector4.x, vector4.y);
-                node.AddVertex(vector11.x, vector11.y, z + num2, vector4.x, vector4.y);
-                node.AddVertex(vector12.x, vector12.y, z + num2, vector4.x, vector4.y);
+                node.AddVertex(vector9.x, vector9.y, z + boxHeight, vector4.x, vector4.y);
+                node.AddVertex(vector10.x, vector10.y, z + boxHeight, vector4.x, vector4.y);
+                node.AddVertex(vector11.x, vector11.y, z + boxHeight, vector4.x, vector4.y);
+                node.AddVertex(vector12.x, vector12.y, z + boxHeight, vector4.x, vector4.y);
                 node.AddFace();
             }
         }
@@ -101,8 +100,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             if (tool != null && tool.HittedObjects != null && tool.ChooseRect != null)
             {
                 IGeometryNode geometryNode;
-                var flag2 = Cursor3D == null;
-                if (flag2)
+                if (Cursor3D == null)
                 {
                     // The first call makes the node and gives it this cursor's GUID; later calls
                     // empty and reuse the same node.
@@ -112,8 +110,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                 else
                 {
                     geometryNode = Cursor3D as IGeometryNode;
-                    var flag3 = geometryNode == null;
-                    if (flag3)
+                    if (geometryNode == null)
                     {
                         // An existing cursor that is not a geometry node stops the update and is
                         // left as it was.
@@ -132,20 +129,17 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                         var line = new Line3(baseWall.CenterLine);
                         // Each end of the centre line moves only if it lies in the rectangle, so a
                         // wall with one end inside is stretched, not moved.
-                        var flag4 = tool.ChooseRect.IsPointInside(line.p1, true, true);
-                        if (flag4)
+                        if (tool.ChooseRect.IsPointInside(line.p1, true, true))
                         {
                             line.p1.Translate(tool.Translation);
                         }
 
-                        var flag5 = tool.ChooseRect.IsPointInside(line.p2, true, true);
-                        if (flag5)
+                        if (tool.ChooseRect.IsPointInside(line.p2, true, true))
                         {
                             line.p2.Translate(tool.Translation);
                         }
 
-                        var flag6 = baseWall.AddCursor3D(line, geometryNode);
-                        if (flag6)
+                        if (baseWall.AddCursor3D(line, geometryNode))
                         {
                             // When the wall adds its own preview, the object is done; otherwise it
                             // falls through to the checks below.
@@ -203,24 +197,22 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                                 var baseObject4 = (BaseObject) baseObject3;
                                 if (baseObject4 is BaseRoofSection baseRoofSection)
                                 {
-                                    var flag7 = false;
+                                    var edgeMoved = false;
                                     var referenceEdge = ((CaltaRa.Elements.Roof.RoofSection) baseRoofSection.SectionProperties.Data).ReferenceEdge;
                                     var line2 = new Line3(referenceEdge);
-                                    var flag8 = tool.ChooseRect.IsPointInside(referenceEdge.p1, true, true);
-                                    if (flag8)
+                                    if (tool.ChooseRect.IsPointInside(referenceEdge.p1, true, true))
                                     {
-                                        flag7 = true;
+                                        edgeMoved = true;
                                         line2.p1.Translate(tool.Translation);
                                     }
 
-                                    var flag9 = tool.ChooseRect.IsPointInside(referenceEdge.p2, true, true);
-                                    if (flag9)
+                                    if (tool.ChooseRect.IsPointInside(referenceEdge.p2, true, true))
                                     {
-                                        flag7 = true;
+                                        edgeMoved = true;
                                         line2.p2.Translate(tool.Translation);
                                     }
 
-                                    if (flag7)
+                                    if (edgeMoved)
                                     {
                                         AddRoofLineCursor(line2, geometryNode);
                                     }
@@ -260,14 +252,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                             if (baseObject2 is BaseWall baseWall)
                             {
                                 var line = new Line3(baseWall.CenterLine);
-                                var flag = tool.ChooseRect.IsPointInside(line.p1, true, true);
-                                if (flag)
+                                if (tool.ChooseRect.IsPointInside(line.p1, true, true))
                                 {
                                     line.p1.Translate(tool.Translation);
                                 }
 
-                                var flag2 = tool.ChooseRect.IsPointInside(line.p2, true, true);
-                                if (flag2)
+                                if (tool.ChooseRect.IsPointInside(line.p2, true, true))
                                 {
                                     line.p2.Translate(tool.Translation);
                                 }
@@ -284,8 +274,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                             {
                                 // Supports and chimneys move as a whole: their face polygons are
                                 // copied and translated, so the stored faces stay untouched.
-                                var flag3 = baseSupport.FacesPolys.Count != 0;
-                                if (flag3)
+                                if (baseSupport.FacesPolys.Count != 0)
                                 {
                                     var poly3List2 = new Poly3ExList();
                                     foreach (Poly3Ex poly3Ex in baseSupport.FacesPolys)
@@ -300,8 +289,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                             }
                             else if (baseObject2 is BaseChimney baseChimney)
                             {
-                                var flag4 = baseChimney.FacesPolys.Count != 0;
-                                if (flag4)
+                                if (baseChimney.FacesPolys.Count != 0)
                                 {
                                     var poly3List3 = new Poly3ExList();
                                     foreach (Poly3Ex poly3Ex2 in baseChimney.FacesPolys)
@@ -325,24 +313,22 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                                         var baseObject4 = (BaseObject) baseObject3;
                                         if (baseObject4 is BaseRoofSection baseRoofSection)
                                         {
-                                            var flag5 = false;
+                                            var edgeMoved = false;
                                             var referenceEdge = ((CaltaRa.Elements.Roof.RoofSection) baseRoofSection.SectionProperties.Data).ReferenceEdge;
                                             var line2 = new Line3(referenceEdge);
-                                            var flag6 = tool.ChooseRect.IsPointInside(referenceEdge.p1, true, true);
-                                            if (flag6)
+                                            if (tool.ChooseRect.IsPointInside(referenceEdge.p1, true, true))
                                             {
-                                                flag5 = true;
+                                                edgeMoved = true;
                                                 line2.p1.Translate(tool.Translation);
                                             }
 
-                                            var flag7 = tool.ChooseRect.IsPointInside(referenceEdge.p2, true, true);
-                                            if (flag7)
+                                            if (tool.ChooseRect.IsPointInside(referenceEdge.p2, true, true))
                                             {
-                                                flag5 = true;
+                                                edgeMoved = true;
                                                 line2.p2.Translate(tool.Translation);
                                             }
 
-                                            if (flag5)
+                                            if (edgeMoved)
                                             {
                                                 Lines3DAddLine(line2);
                                             }
@@ -370,12 +356,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
         public override void Draw3D(IViewMapGeo viewMap, Vector3 point)
         {
             var tool = Tool as ExtendBuildingTool;
-            var flag = tool != null;
-            if (flag)
+            if (tool != null)
             {
                 UpdateCursor3D(point, viewMap, tool);
-                var flag2 = Cursor3D != null;
-                if (flag2)
+                if (Cursor3D != null)
                 {
                     var worldPosition = Cursor3D.GetWorldPosition();
                     worldPosition.z = baseLevel;

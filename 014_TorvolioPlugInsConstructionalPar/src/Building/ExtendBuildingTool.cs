@@ -71,8 +71,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             reshapeableTypes.Add(typeof(BaseCeiling));
             showOptions = showOptionsControl;
             objectChooseType = chooseType;
-            var flag = cursor == null;
-            if (flag)
+            if (cursor == null)
             {
                 CreateDefaultCursor(false);
             }
@@ -84,8 +83,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
         {
             // Once the rectangle is done the status bar shows the reference point, rounded to 2
             // decimals.
-            var flag = Count > 2;
-            if (flag)
+            if (Count > 2)
             {
                 CyCore.Application.StatusbarText = string.Format("{0} x: {1,6:F2}, y: {2,6:F2}, z: {3,6:F2}", ResourceHelper.GetString("strExtendBuildingReferencePoint"), Util.Round(CurrentPoint.x, 2), Util.Round(CurrentPoint.y, 2), Util.Round(CurrentPoint.z, 2));
             }
@@ -98,15 +96,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
         protected override Result TransferPoint(Vector3 point)
         {
             // Points only count in a top view; anywhere else the click is accepted and ignored.
-            var flag = startViewMap.ViewMan is ViewManTopView;
+            var isTopView = startViewMap.ViewMan is ViewManTopView;
             Result result;
-            if (flag)
+            if (isTopView)
             {
                 result = base.TransferPoint(point);
                 try
                 {
-                    var flag2 = Count == 3;
-                    if (flag2)
+                    if (Count == 3)
                     {
                         chooseRect.Points.Clear();
                         chooseRect.Points.AddRange(Points);
@@ -120,21 +117,18 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                         chooseRect.Points.Add(new Vector3(value2, Points[2].z));
                         result = Result.rOK;
                         CollectHittedObjects();
-                        var flag3 = hittedObjects.Count == 0;
-                        if (flag3)
+                        if (hittedObjects.Count == 0)
                         {
                             // An empty pick ends the tool at once, since there is nothing to move.
                             result = Result.rFinish;
                         }
                     }
 
-                    var flag4 = Count == 4;
-                    if (flag4)
+                    if (Count == 4)
                     {
                         // Picked objects are shown transparent while the new position is chosen.
                         SetTransparency(true);
-                        var flag5 = showOptions;
-                        if (flag5)
+                        if (showOptions)
                         {
                             optionsControl = new ToolExtendBuildingOptionsControl(this, false, false, true);
                         }
@@ -145,8 +139,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                         translation.CopyValuesFrom(new Vector3());
                     }
 
-                    var flag6 = Count == 5;
-                    if (flag6)
+                    if (Count == 5)
                     {
                         ApplyTranslation();
                         result = Result.rFinish;
@@ -173,12 +166,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             var result = base.OnMouseMove(sender, e, viewMap);
             // Only after the reference point exists is the live delta shown in the options
             // control.
-            var flag = Count > 3 && Points[3] != null;
-            if (flag)
+            if (Count > 3 && Points[3] != null)
             {
                 UpdateTranslation(CurrentPoint);
-                var flag2 = optionsControl != null;
-                if (flag2)
+                if (optionsControl != null)
                 {
                     var toolExtendBuildingOptionsControl = optionsControl as ToolExtendBuildingOptionsControl;
                     if (toolExtendBuildingOptionsControl != null)
@@ -196,14 +187,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
         public override Result Finish(bool aborted)
         {
             var result = base.Finish(aborted);
-            var flag = !aborted && ToolStack.Kind(result) == ToolStack.Kind(Result.rFinish);
-            if (flag)
+            if (!aborted && ToolStack.Kind(result) == ToolStack.Kind(Result.rFinish))
             {
                 ApplyTranslation();
             }
 
-            var flag2 = aborted;
-            if (flag2)
+            if (aborted)
             {
                 SetTransparency(false);
             }
@@ -215,8 +204,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
         {
             // The check covers 3 points but reads index 3, so it needs a fourth point to be
             // present.
-            var flag = chooseRect == null || Points.Count <= 2 || Points[3] == null;
-            if (!flag)
+            if (!(chooseRect == null || Points.Count <= 2 || Points[3] == null))
             {
                 // Delta is mouse point minus reference point plus the toggle offset, with z forced
                 // to 0, so moves stay in plan. E.g. reference (2,1,0), mouse (5,3,1), zero offset
@@ -229,8 +217,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
         private void ApplyTranslation()
         {
             // While an undo entry is open the move is not applied; the tool only resets.
-            var flag = document.DocUndoManager.CurrentEntry != null;
-            if (flag)
+            if (document.DocUndoManager.CurrentEntry != null)
             {
                 SetTransparency(false);
                 hittedObjects.Clear();
@@ -241,7 +228,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             else
             {
                 // Views are only re-enabled in finally if this call disabled them.
-                bool flag2 = document.DisableAllViewMans(ViewManToggleFlags);
+                bool viewMansDisabled = document.DisableAllViewMans(ViewManToggleFlags);
                 try
                 {
                     var baseObjectCollList = new BaseObjectCollList();
@@ -262,22 +249,19 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                                     var line3 = new Line3(line2);
                                     // Both ends inside moves the line whole; else only the inside
                                     // end moves, so the line stretches.
-                                    var flag3 = chooseRect.IsPointInside(line2.p1, true, true) && chooseRect.IsPointInside(line2.p2, true, true);
-                                    if (flag3)
+                                    if (chooseRect.IsPointInside(line2.p1, true, true) && chooseRect.IsPointInside(line2.p2, true, true))
                                     {
                                         line3.Translate(translation);
                                     }
                                     else
                                     {
-                                        var flag4 = chooseRect.IsPointInside(line2.p1, true, true);
-                                        if (flag4)
+                                        if (chooseRect.IsPointInside(line2.p1, true, true))
                                         {
                                             line3.p1.Translate(translation);
                                         }
                                         else
                                         {
-                                            var flag5 = chooseRect.IsPointInside(line2.p2, true, true);
-                                            if (flag5)
+                                            if (chooseRect.IsPointInside(line2.p2, true, true))
                                             {
                                                 line3.p2.Translate(translation);
                                             }
@@ -298,13 +282,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                                         var poly3 = new Poly3(poly2);
                                         // Poly points move one by one, only those inside the
                                         // rectangle, so shapes can be stretched.
-                                        for (var num = 0; num < poly2.PointCount; num++)
+                                        for (var pointIndex = 0; pointIndex < poly2.PointCount; pointIndex++)
                                         {
-                                            var vector = poly2.Points[num];
-                                            var flag6 = chooseRect.IsPointInside(vector, true, true);
-                                            if (flag6)
+                                            var vector = poly2.Points[pointIndex];
+                                            if (chooseRect.IsPointInside(vector, true, true))
                                             {
-                                                poly3.Points[num].Translate(translation);
+                                                poly3.Points[pointIndex].Translate(translation);
                                             }
                                         }
 
@@ -342,7 +325,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                     Points.Clear();
                     Count = 0;
                     UpdateCursor();
-                    if (flag2)
+                    if (viewMansDisabled)
                     {
                         document.EnableAllViewMans(true);
                     }
@@ -356,13 +339,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
         /// </summary>
         private void CollectHittedObjects()
         {
-            var flag = chooseRect == null || chooseRect.PointCount <= 2;
-            if (!flag)
+            if (!(chooseRect == null || chooseRect.PointCount <= 2))
             {
                 hittedObjects.Clear();
                 var baseEnvironment = AECManager.GetEnvironment(document);
-                var flag2 = baseEnvironment == null;
-                if (!flag2)
+                if (baseEnvironment != null)
                 {
                     // 10000 is the starting value; it stays there if no story passes the filter.
                     minLevel = 10000.0;
@@ -370,15 +351,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                     {
                         // AllBuildings takes every building; the other two options keep only the
                         // current building.
-                        var flag3 = objectChooseType == ChooseType.AllBuildings || baseBuilding == baseEnvironment.CurrentBuilding;
-                        if (flag3)
+                        if (objectChooseType == ChooseType.AllBuildings || baseBuilding == baseEnvironment.CurrentBuilding)
                         {
                             foreach (BStory baseStory in baseBuilding.Stories)
                             {
                                 // CurrentStory limits to the current story; CurrentBuilding and
                                 // AllBuildings take all stories.
-                                var flag4 = objectChooseType != ChooseType.CurrentStory || baseStory == baseBuilding.CurrentStory;
-                                if (flag4)
+                                if (objectChooseType != ChooseType.CurrentStory || baseStory == baseBuilding.CurrentStory)
                                 {
                                     minLevel = Util.Min(minLevel, ((AECModelNode) baseStory).Level);
                                     foreach (IBaseObject baseObject in baseStory.Foils.BaseObjectList)
@@ -388,23 +367,19 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                                         foreach (IBaseObject baseObject2 in ((BGroup) bfoil).BaseObjectList)
                                         {
                                             var baseObject3 = (BaseObject) baseObject2;
-                                            var flag5 = !reshapeableTypes.Contains(baseObject3.GetType());
-                                            if (!flag5)
+                                            if (reshapeableTypes.Contains(baseObject3.GetType()))
                                             {
                                                 var reshapeable = baseObject3 as IReshapeable;
-                                                var flag6 = reshapeable != null;
                                                 // Objects that refuse translation are never picked.
-                                                if (flag6 && reshapeable.IsModifiableBy(ReshapeModifications.Translation))
+                                                if (reshapeable != null && reshapeable.IsModifiableBy(ReshapeModifications.Translation))
                                                 {
                                                     var geometricData = reshapeable.GeometricData;
-                                                    var flag7 = geometricData != null;
-                                                    if (flag7)
+                                                    if (geometricData != null)
                                                     {
                                                         var line = geometricData as Line3;
                                                         if (line != null)
                                                         {
-                                                            var flag8 = chooseRect.IsPointInside(line.p1, true, true) || chooseRect.IsPointInside(line.p2, true, true);
-                                                            if (flag8)
+                                                            if (chooseRect.IsPointInside(line.p1, true, true) || chooseRect.IsPointInside(line.p2, true, true))
                                                             {
                                                                 hittedObjects.Add(baseObject3);
                                                             }
@@ -416,8 +391,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                                                             {
                                                                 foreach (Vector3 point in poly.Points)
                                                                 {
-                                                                    var flag9 = chooseRect.IsPointInside(point, true, true);
-                                                                    if (flag9)
+                                                                    if (chooseRect.IsPointInside(point, true, true))
                                                                     {
                                                                         hittedObjects.Add(baseObject3);
                                                                         // One point inside is enough; break keeps a poly
@@ -431,8 +405,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                                                                 var vector = geometricData as Vector3;
                                                                 if (vector != null)
                                                                 {
-                                                                    var flag10 = chooseRect.IsPointInside(vector, true, true);
-                                                                    if (flag10)
+                                                                    if (chooseRect.IsPointInside(vector, true, true))
                                                                     {
                                                                         hittedObjects.Add(baseObject3);
                                                                     }
@@ -458,7 +431,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
         /// </summary>
         private void SetTransparency(bool toggle)
         {
-            var flag = document.DisableAllViewMans(ViewManToggleFlags);
+            var viewMansDisabled = document.DisableAllViewMans(ViewManToggleFlags);
             try
             {
                 foreach (IBaseObject baseObject in hittedObjects)
@@ -475,7 +448,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             }
             finally
             {
-                if (flag)
+                if (viewMansDisabled)
                 {
                     document.EnableAllViewMans(true);
                 }
@@ -485,8 +458,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
         private void UpdateCursor()
         {
             // Below four points or with no hits, the default cursor is used.
-            var flag = Points.Count <= 3 || hittedObjects == null || hittedObjects.Count <= 0;
-            if (flag)
+            if (Points.Count <= 3 || hittedObjects == null || hittedObjects.Count <= 0)
             {
                 CreateDefaultCursor(false);
             }

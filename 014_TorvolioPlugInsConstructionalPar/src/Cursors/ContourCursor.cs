@@ -30,8 +30,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Cursors
         public ContourCursor(Tool tool, BaseObjectCollList objects, Vector3 startPoint, Poly2 contour, double offsetZ) : base(tool, new BaseObjectCollList(objects), startPoint)
         {
             OffsetZ = offsetZ;
-            bool flag = contour != null;
-            if (flag)
+            if (contour != null)
             {
                 // A null contour leaves contourPoly null, which selects the base drawing path in
                 // Draw.
@@ -44,8 +43,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Cursors
         public override void Draw(Graphics graphics, IViewMapGeo viewMap, Vector3 point)
         {
             var point2 = viewMap.WCtoDC(point);
-            var flag = contourPoly == null;
-            if (flag)
+            if (contourPoly == null)
             {
                 base.Draw(graphics, viewMap, point);
             }
