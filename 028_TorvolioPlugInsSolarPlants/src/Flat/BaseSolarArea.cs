@@ -239,8 +239,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
       {
         // Only the root of the tree updates the whole tree; an area lower in the tree updates just
         // its own branch.
-        bool flag = !ReferenceEquals((object) this, (object) this.GetRoot());
-        if (!flag)
+        if (ReferenceEquals(this, this.GetRoot()))
         {
           object updateData = this.GetUpdateData(TreeMutationReason.Move);
           this.UpdateTree(Document.UndoMode.Previous, updateData, false, true, false);
