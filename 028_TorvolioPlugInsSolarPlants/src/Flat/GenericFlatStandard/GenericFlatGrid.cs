@@ -284,33 +284,33 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
             var gridRow = this.gridRows[rowIndex];
             gridRow.AxisCoords = null;
             gridRow.StandCoords = null;
-            bool flag2 = false;
-            for (int i = 0; i < fieldCountX && !flag2; i++)
+            bool rowHasModule = false;
+            for (int i = 0; i < fieldCountX && !rowHasModule; i++)
             {
                 if (this.fields[i, rowIndex].PlaceModule)
                 {
-                    flag2 = true;
+                    rowHasModule = true;
                 }
             }
             // A row with no modules keeps null AxisCoords and StandCoords, which RebuildVisuObject
             // then has to deal with.
-            if (!flag2)
+            if (!rowHasModule)
             {
                 return;
             }
             var collection = new Line3List();
             var vector2List = new Vector2List();
-            bool flag3 = false;
-            double num = 0.0;
-            int num2 = 1;
-            // num2 is 1 here, so the step equals the full field width.
-            double num3 = gridProps.FieldSize.x/(double)num2;
+            bool runStarted = false;
+            double runStartX = 0.0;
+            int standCount = 1;
+            // standCount is 1 here, so the step equals the full field width.
+            double fieldStep = gridProps.FieldSize.x/standCount;
             // Old version stretches each axis line by 4 mm at both ends; the stand layout later
             // takes this back off.
-            double num4 = gridProps.IsNewVersion ? 0.0 : 0.004;
-            Line3[] array = new Line3[2];
-            array[0] = new Line3();
-            array[1] = new Line3();
+            double axisExtension = gridProps.IsNewVersion ? 0.0 : 0.004;
+            Line3[] edgeLines = new Line3[2];
+            edgeLines[0] = new Line3();
+            edgeLines[1] = new Line3();
             for (int columnIndex = 0; columnIndex < fieldCountX; columnIndex++)
             {
                 if (this.fields[columnIndex, rowIndex].PlaceModule)
@@ -318,50 +318,50 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
                     var gridFieldPoint2 = this.GetGridFieldPoint(columnIndex, rowIndex);
                     // Moves from the field centre to its left edge.
                     gridFieldPoint2.x -= gridProps.FieldSize.x * 0.5;
-                    if (!flag3)
+                    if (!runStarted)
                     {
-                        var num14 = columnIndex - 1;
-                        if (num14 >= 0)
+                        var previousColumn = columnIndex - 1;
+                        if (previousColumn >= 0)
                         {
-                            if (!this.fields[num14, rowIndex].PlaceModule)
+                            if (!this.fields[previousColumn, rowIndex].PlaceModule)
                             {
-                                num = gridFieldPoint2.x;
-                                flag3 = true;
+                                runStartX = gridFieldPoint2.x;
+                                runStarted = true;
                             }
-                            array[0].p1.x = gridFieldPoint2.x;
-                            array[0].p1.y = gridFieldPoint2.y - gridProps.FieldSize.y / 2;
-                            array[1].p1.x = gridFieldPoint2.x;
+                            edgeLines[0].p1.x = gridFieldPoint2.x;
+                            edgeLines[0].p1.y = gridFieldPoint2.y - gridProps.FieldSize.y / 2;
+                            edgeLines[1].p1.x = gridFieldPoint2.x;
                             // Back edge line sits one field depth behind the front one, less one
                             // profile width.
-                            array[1].p1.y = array[0].p1.y + gridProps.FieldSize.y - gridProps.ProfileWidthH;
+                            edgeLines[1].p1.y = edgeLines[0].p1.y + gridProps.FieldSize.y - gridProps.ProfileWidthH;
                         }
                         else
                         {
-                            flag3 = true;
-                            num = gridFieldPoint2.x;
-                            array[0].p1.x = gridFieldPoint2.x;
-                            array[0].p1.y = gridFieldPoint2.y - gridProps.FieldSize.y / 2d;
-                            array[1].p1.x = gridFieldPoint2.x;
-                            array[1].p1.y = array[0].p1.y + gridProps.FieldSize.y - gridProps.ProfileWidthH;
+                            runStarted = true;
+                            runStartX = gridFieldPoint2.x;
+                            edgeLines[0].p1.x = gridFieldPoint2.x;
+                            edgeLines[0].p1.y = gridFieldPoint2.y - gridProps.FieldSize.y / 2d;
+                            edgeLines[1].p1.x = gridFieldPoint2.x;
+                            edgeLines[1].p1.y = edgeLines[0].p1.y + gridProps.FieldSize.y - gridProps.ProfileWidthH;
                         }
                     }
-                    bool flag4 = false;
-                    var num15 = columnIndex + 1;
-                    if (num15 < fieldCountX)
+                    bool runEnds = false;
+                    var nextColumn = columnIndex + 1;
+                    if (nextColumn < fieldCountX)
                     {
                         // A run ends at the grid's last column or before a field with no module.
-                        flag4 = !this.fields[num15, rowIndex].PlaceModule;
+                        runEnds = !this.fields[nextColumn, rowIndex].PlaceModule;
                     }
                     else
                     {
-                        flag4 = true;
+                        runEnds = true;
                     }
                     if (gridProps.StandOnTheEnds)
                     {
                         vector2List.Add(new Vector2(gridFieldPoint2.x, gridFieldPoint2.y));
                     }
-                    gridFieldPoint2.x += num3;
-                    if (flag4)
+                    gridFieldPoint2.x += fieldStep;
+                    if (runEnds)
                     {
                         if (gridProps.StandOnTheEnds)
                         {
@@ -369,14 +369,14 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
                         }
                         // Old-version axis lines sit half a stand length in front of the field
                         // centre line.
-                        double num16 = gridFieldPoint2.y + (!gridProps.IsNewVersion ? (-gridProps.StandLengthY) * 0.5d : 0.0);
-                        array[0].p2.x = gridFieldPoint2.x;
-                        array[0].p2.y = gridFieldPoint2.y - gridProps.FieldSize.y / 2;
-                        array[1].p2.x = gridFieldPoint2.x;
-                        array[1].p2.y = array[0].p1.y + gridProps.FieldSize.y - gridProps.ProfileWidthH;
-                        gridRow.EdgeAxisCoords = array;
-                        collection.Add(new Line3(new Vector3(num - num4, num16, 0.0), new Vector3(gridFieldPoint2.x + num4, num16, 0.0)));
-                        flag3 = false;
+                        double axisY = gridFieldPoint2.y + (!gridProps.IsNewVersion ? (-gridProps.StandLengthY) * 0.5d : 0.0);
+                        edgeLines[0].p2.x = gridFieldPoint2.x;
+                        edgeLines[0].p2.y = gridFieldPoint2.y - gridProps.FieldSize.y / 2;
+                        edgeLines[1].p2.x = gridFieldPoint2.x;
+                        edgeLines[1].p2.y = edgeLines[0].p1.y + gridProps.FieldSize.y - gridProps.ProfileWidthH;
+                        gridRow.EdgeAxisCoords = edgeLines;
+                        collection.Add(new Line3(new Vector3(runStartX - axisExtension, axisY, 0.0), new Vector3(gridFieldPoint2.x + axisExtension, axisY, 0.0)));
+                        runStarted = false;
                     }
                 }
             }
@@ -385,60 +385,60 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
             { 
                 foreach (Line3 item in collection)
                 {
-                    double num17 = item.Length - (!gridProps.IsNewVersion ? 2 * num4 : 0.0);
-                    if (num17 < 0.001)
+                    double runLength = item.Length - (!gridProps.IsNewVersion ? 2 * axisExtension : 0.0);
+                    if (runLength < 0.001)
                     {
                         continue;
                     }
                     // Whole stand spacings that fit in the run. For example, a length of 5.3 with
                     // a spacing of 2.0 gives 2 spacings and 1.3 left over.
-                    int numerator = (int)(num17 / (!gridProps.IsNewVersion ? gridProps.StandDistance : this.SizeX));
-                    var num18 = (!gridProps.IsNewVersion ? gridProps.StandDistance : this.SizeX) * numerator;
-                     num2 = numerator;
-                    var val = num17 - num18;
-                    double num19 = item.p1.y + gridProps.StandLengthY * 0.5;
-                    var num20 = item.p1.x + num4;
+                    int numerator = (int)(runLength / (!gridProps.IsNewVersion ? gridProps.StandDistance : this.SizeX));
+                    var spacingsLength = (!gridProps.IsNewVersion ? gridProps.StandDistance : this.SizeX) * numerator;
+                     standCount = numerator;
+                    var val = runLength - spacingsLength;
+                    double standY = item.p1.y + gridProps.StandLengthY * 0.5;
+                    var standX = item.p1.x + axisExtension;
                     // A leftover of up to 0.6 is split evenly between both ends in the old
                     // version; a larger one adds one more stand at the run's end.
                     if (val <= 0.6)
                     {
-                        num20 += (!gridProps.IsNewVersion) ? (val / 2.0) : 0.0;
+                        standX += (!gridProps.IsNewVersion) ? (val / 2.0) : 0.0;
                     }
                     else
                     {
-                        num2++;
+                        standCount++;
                     }
-                    for (int j = 0; j <= num2; j++)
+                    for (int j = 0; j <= standCount; j++)
                     {
                         // The extra stand is set at the end of the run.
                         if (j > numerator)
                         {
-                            num20 = item.p1.x + num17;
+                            standX = item.p1.x + runLength;
                         }
                         if (gridProps.IsNewVersion)
                         {
                             // In the new version the first stand is moved in by half a profile
                             // depth, the one before last back by half a profile width, and the
                             // final pass adds nothing.
-                            if (j == 0) num20 += gridProps.ProfileDepthH / 2;
-                            else if (j == num2 - 1) num20 -= gridProps.ProfileWidthH / 2;
-                            else if (j == num2) break;
+                            if (j == 0) standX += gridProps.ProfileDepthH / 2;
+                            else if (j == standCount - 1) standX -= gridProps.ProfileWidthH / 2;
+                            else if (j == standCount) break;
                         }
                         else
                         {
-                            num20 += num4;
+                            standX += axisExtension;
                         }
-                        vector2List.Add(new Vector2(num20, num19));
+                        vector2List.Add(new Vector2(standX, standY));
                         if (gridProps.IsNewVersion)
                         {
                             // A second stand one module width further on is added when the module
                             // gap exceeds half a profile width.
                             if (gridProps.ModuleDistance > gridProps.ProfileWidthH/2.0)
                             {
-                                vector2List.Add(new Vector2(vector2List[vector2List.Count-1].x + ((BaseRoofPanelProperties)gridProps).Width, num19));
+                                vector2List.Add(new Vector2(vector2List[vector2List.Count-1].x + ((BaseRoofPanelProperties)gridProps).Width, standY));
                             }
                         }
-                        num20 += gridProps.IsNewVersion ? this.SizeX : gridProps.StandDistance;
+                        standX += gridProps.IsNewVersion ? this.SizeX : gridProps.StandDistance;
                     }
                 }
             }
