@@ -606,32 +606,32 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
         Type rowElementType = this.RowElementType;
         int fieldCountX = props.Grid.FieldCountX;
         int fieldCountY = props.Grid.FieldCountY;
-        int num1 = 0;
+        int occupiedRowIndex = 0;
         for (int index1 = 0; index1 < fieldCountY; ++index1)
         {
-          bool flag = false;
+          bool rowOccupied = false;
           for (int index2 = 0; index2 < fieldCountX; ++index2)
           {
             if (grid.Fields[index2, index1].PlaceModule)
             {
               // Leaving at the first field that places a module: a row counts as occupied if any
               // one of its fields places a module, and rows with no module get no row element.
-              flag = true;
+              rowOccupied = true;
               break;
             }
           }
-          if (flag)
+          if (rowOccupied)
           {
-            // Existing row children are reused in order, so num1 counts only occupied rows while
+            // Existing row children are reused in order, so occupiedRowIndex counts only occupied rows while
             // index1 counts all grid rows; a new row element is made once the old ones run out or
             // the plant type changed.
-            if (num1 >= baseObjectCollList1.Count)
+            if (occupiedRowIndex >= baseObjectCollList1.Count)
             {
               SolarModulRowElement rowElement = this.CreateRowElement(rowElementType, rowProps, index1, gridLayout);
               this.AddChildElement((IAECElement) rowElement, false);
               rowElement.Rebuild(true);
             }
-            else if (baseObjectCollList1[num1].GetType() != rowElementType)
+            else if (baseObjectCollList1[occupiedRowIndex].GetType() != rowElementType)
             {
               SolarModulRowElement rowElement = this.CreateRowElement(rowElementType, rowProps, index1, gridLayout);
               this.AddChildElement((IAECElement) rowElement, false);
@@ -641,17 +641,17 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
             {
               // Taking the reused row out of the removal copy keeps it alive; whatever is left in
               // that copy after the loop is removed as stale.
-              baseObjectCollList2.Remove(baseObjectCollList1[num1]);
-              if (baseObjectCollList1[num1] is SolarModulRowElement baseObject)
+              baseObjectCollList2.Remove(baseObjectCollList1[occupiedRowIndex]);
+              if (baseObjectCollList1[occupiedRowIndex] is SolarModulRowElement baseObject)
               {
                 baseObject.RowProps.DistanceToNext = gridLayout[index1];
                 baseObject.RowProps.RowIndex = index1;
                 baseObject.Rebuild(true);
               }
             }
-            // num1 moves on only for occupied rows, so it indexes the existing row children, not
+            // occupiedRowIndex moves on only for occupied rows, so it indexes the existing row children, not
             // the grid rows.
-            ++num1;
+            ++occupiedRowIndex;
           }
         }
         foreach (IBaseObject iBaseObject in baseObjectCollList2)
@@ -689,16 +689,16 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
         return;
       // Offsets add up over the areas in foil order, so numbering runs on across areas. For
       // example, with 3 systems in the first area, the second area's first system shows as 4.
-      int num1 = 0;
-      int num2 = 0;
+      int systemOffset = 0;
+      int systemSetOffset = 0;
       foreach (IBaseObject baseObject in ((BGroup) this.objectFoil).BaseObjectList)
       {
         if (baseObject is BaseSolarArea baseSolarArea && baseSolarArea.Props != null)
         {
-          baseSolarArea.DisplaySystemIndexOffset = num1;
-          baseSolarArea.DisplaySystemSetIndexOffset = num2;
-          num1 += baseSolarArea.Props.Grid.Systems.Count;
-          num2 += baseSolarArea.Props.Grid.SystemSets.Count;
+          baseSolarArea.DisplaySystemIndexOffset = systemOffset;
+          baseSolarArea.DisplaySystemSetIndexOffset = systemSetOffset;
+          systemOffset += baseSolarArea.Props.Grid.Systems.Count;
+          systemSetOffset += baseSolarArea.Props.Grid.SystemSets.Count;
         }
       }
     }
@@ -958,10 +958,10 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
               ISceneNode sceneNode = solid.VisualizationObject((IMaterialList) this.VisualizationMaterials);
               if (sceneNode.Material != null)
               {
-                double num1 = (double) Color.Blue.R / (double) byte.MaxValue;
-                double num2 = (double) Color.Blue.G / (double) byte.MaxValue;
-                double num3 = (double) Color.Blue.B / (double) byte.MaxValue;
-                sceneNode.Material.BaseColor = new Color4(num1, num2, num3);
+                double red = (double) Color.Blue.R / (double) byte.MaxValue;
+                double green = (double) Color.Blue.G / (double) byte.MaxValue;
+                double blue = (double) Color.Blue.B / (double) byte.MaxValue;
+                sceneNode.Material.BaseColor = new Color4(red, green, blue);
                 sceneNode.Material.BaseTexture = (ITexture) null;
                 sceneNode.Material.Transparency = 0.0;
               }
@@ -1000,10 +1000,10 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
       ISceneNode sceneNode = solid.VisualizationObject((IMaterialList) this.VisualizationMaterials);
       if (sceneNode.Material != null)
       {
-        double num1 = (double) Color.Blue.R / (double) byte.MaxValue;
-        double num2 = (double) Color.Blue.G / (double) byte.MaxValue;
-        double num3 = (double) Color.Blue.B / (double) byte.MaxValue;
-        sceneNode.Material.BaseColor = new Color4(num1, num2, num3);
+        double red = (double) Color.Blue.R / (double) byte.MaxValue;
+        double green = (double) Color.Blue.G / (double) byte.MaxValue;
+        double blue = (double) Color.Blue.B / (double) byte.MaxValue;
+        sceneNode.Material.BaseColor = new Color4(red, green, blue);
         sceneNode.Material.BaseTexture = (ITexture) null;
         sceneNode.Material.Transparency = 0.0;
       }
@@ -1045,10 +1045,10 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
         ISceneNode sceneNode = solid.VisualizationObject((IMaterialList) this.visualizationMaterials);
         if (sceneNode.Material != null)
         {
-          double num1 = (double) gray.R / (double) byte.MaxValue;
-          double num2 = (double) gray.G / (double) byte.MaxValue;
-          double num3 = (double) gray.B / (double) byte.MaxValue;
-          sceneNode.Material.BaseColor = new Color4(num1, num2, num3);
+          double red = (double) gray.R / (double) byte.MaxValue;
+          double green = (double) gray.G / (double) byte.MaxValue;
+          double blue = (double) gray.B / (double) byte.MaxValue;
+          sceneNode.Material.BaseColor = new Color4(red, green, blue);
           sceneNode.Material.BaseTexture = (ITexture) null;
           sceneNode.Material.Transparency = 0.0;
         }
@@ -1082,14 +1082,14 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
 
     internal double GetNorthEastAngle()
     {
-      double num = 0.0;
+      double northArrowRotation = 0.0;
       foreach (IBaseObject baseObject in ((BGroup) this.Document.FoilShell).BaseObjectList)
       {
         if (baseObject is BNorthArrow)
         {
           if (baseObject.Properties.GetTypedObject(typeof (NorthArrowProperties)) is NorthArrowProperties typedObject)
           {
-            num = typedObject.Rotation;
+            northArrowRotation = typedObject.Rotation;
             break;
           }
         }
@@ -1097,7 +1097,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
       // The local -X direction is turned into world space, and its angle is added to the north
       // arrow's rotation; 0 rounded degrees means south.
       Vector3 normal = this.Transformation.Matrix.GetMatrix34().MultNormal(new Vector3(-1.0, 0.0, 0.0));
-      return Math.Atan2(normal.y, normal.x) + num;
+      return Math.Atan2(normal.y, normal.x) + northArrowRotation;
     }
 
     internal string GetOrientation()
