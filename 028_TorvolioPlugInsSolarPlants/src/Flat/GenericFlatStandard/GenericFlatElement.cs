@@ -173,11 +173,11 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
                 Vector3 coord = new Vector3(0.0, vector.y + props.AxisDistance, 0.0);
                 Vector3 coord2 = matrix.MultNormalNotNormalize(vector);
                 Vector3 coord3 = matrix.MultNormalNotNormalize(coord);
-                Line3[] array = axisCoords;
-                for (int i = 0; i < array.Length; i++)
+                Line3[] axisLines = axisCoords;
+                for (int i = 0; i < axisLines.Length; i++)
                 {
                     Line3List line3List = new Line3List();
-                    Line3 line = array[i];
+                    Line3 line = axisLines[i];
                     Vector3 direction = line.p2 - line.p1;
                     Vector3 value = new Vector3(line.p1.x, line.p1.y, props.StandHeight1) + coord2;
                     Vector3 vector2 = value + direction;
@@ -253,11 +253,11 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
             {
                 // New version expects EdgeAxisCoords to hold two lines, the front and back edge of
                 // the row, as set by GenericFlatGrid.DoGridRowComputation.
-                Line3[] array = gridRow.EdgeAxisCoords;
-                double length = array[0].Length;
-                double y = array[0].p1.y;
-                double y2 = array[1].p1.y;
-                double x = array[0].p1.x;
+                Line3[] edgeLines = gridRow.EdgeAxisCoords;
+                double length = edgeLines[0].Length;
+                double y = edgeLines[0].p1.y;
+                double y2 = edgeLines[1].p1.y;
+                double x = edgeLines[0].p1.x;
                 // Module extent along and across the row swaps with orientation.
                 double num9 = (genericFlatProperties.ModuleOrientation == eModulOrientation.vertical) ? panelProperties.Height : panelProperties.Width;
                 double num10 = (genericFlatProperties.ModuleOrientation == eModulOrientation.vertical) ? panelProperties.Width : panelProperties.Height;
@@ -269,10 +269,10 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
                     double profileWidthH = genericFlatProperties.ProfileWidthH;
                     double profileHeightH = genericFlatProperties.ProfileHeightH;
                     Solid solid = new Torvolio.CySolid.Solid();
-                    double num12 = -genericFlatProperties.ModuleDistance / 2;
+                    double standOffsetX = -genericFlatProperties.ModuleDistance / 2;
                     solid.Box(new Vector3(profileWidthH, profileHeightH, genericFlatProperties.StandHeight1));
                     solid.Rotate(new Vector3(), Torvolio.CyMath.Vector3.unitX, -genericFlatProperties.ParentSlope);
-                    solid.Translate(x - num12, y + profileHeightH / 2.0, genericFlatProperties.ProfileHeightH);
+                    solid.Translate(x - standOffsetX, y + profileHeightH / 2.0, genericFlatProperties.ProfileHeightH);
                     visualizationObject.AddChild(solid.VisualizationObject(null));
                     // Second box of the pair, moved by the module extent less one profile height
                     // so it ends flush with the far module edge.
@@ -304,7 +304,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
                     };
                     // The slanted stands go on the back edge line (y2), while the boxes above sit
                     // on the front edge line (y).
-                    solid.Translate(x - num12, y2 + profileHeightH / 2.0, genericFlatProperties.ProfileHeightH);
+                    solid.Translate(x - standOffsetX, y2 + profileHeightH / 2.0, genericFlatProperties.ProfileHeightH);
                     visualizationObject.AddChild(solid.VisualizationObject(null));
                     solid.Translate(num10 - profileHeightH, 0.0, 0.0);
                     visualizationObject.AddChild(solid.VisualizationObject(null));
@@ -335,10 +335,10 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
                     Solid solid = new Torvolio.CySolid.Solid();
                     // The first stand is offset by half a profile width, later ones by a full
                     // width.
-                    double num12 = standIndex > 0 ? profileWidthH : profileWidthH / 2.0;
+                    double standOffsetX = standIndex > 0 ? profileWidthH : profileWidthH / 2.0;
                     solid.Box(new Vector3(profileWidthH, profileHeightH, genericFlatProperties.StandHeight1));
                     solid.Rotate(new Vector3(), Torvolio.CyMath.Vector3.unitX, -genericFlatProperties.ParentSlope);
-                    solid.Translate(standCoord.x - num12, standCoord.y + profileHeightH / 2.0, genericFlatProperties.ProfileHeightH);
+                    solid.Translate(standCoord.x - standOffsetX, standCoord.y + profileHeightH / 2.0, genericFlatProperties.ProfileHeightH);
                     visualizationObject.AddChild(solid.VisualizationObject(null));
                     solid = new Solid();
                     double height = genericFlatProperties.StandHeight2;
@@ -363,7 +363,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
                     };
                     // Back stand sits one field depth behind the front edge, less one profile
                     // height.
-                    solid.Translate(standCoord.x - num12, standCoord.y + gridFlex.SizeY - profileHeightH, genericFlatProperties.ProfileHeightH);
+                    solid.Translate(standCoord.x - standOffsetX, standCoord.y + gridFlex.SizeY - profileHeightH, genericFlatProperties.ProfileHeightH);
                     visualizationObject.AddChild(solid.VisualizationObject(null));
                 }
             }
@@ -372,19 +372,19 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
             {
                 Torvolio.CyMath.Matrix4.RotationZ(1.5707963267948966);
             }
-            double num13 = 0.0;
+            double moduleRotation = 0.0;
             if (genericFlatProperties.ModuleOrientation == eModulOrientation.vertical)
-                num13 = 1.5707963267948966;
+                moduleRotation = 1.5707963267948966;
             // Old-version modules sit at mid stand height; new-version ones are raised to the top
             // of StandHeight1 plus half the panel depth.
-            double num14 = genericFlatProperties.IsNewVersion ? 0.0 : (genericFlatProperties.StandHeight1 + genericFlatProperties.StandHeight2) / 2.0;
+            double moduleHeight = genericFlatProperties.IsNewVersion ? 0.0 : (genericFlatProperties.StandHeight1 + genericFlatProperties.StandHeight2) / 2.0;
             ISceneNode solarModule = genericFlatProperties.SolarModule;
             // Order matters: the module is lifted, turned to its orientation, then tilted by the
             // slope, before the per-field translation is applied.
-            var matrix4 = Matrix4.Translation(0.0, 0.0, (genericFlatProperties.IsNewVersion) ? 0.0 : (0.5 * solarModule.WorldBounds.BoxHeight + genericFlatProperties.ProfileHeightH)) * Matrix4.RotationZ(num13) * Matrix4.RotationX(-Util.DegreesToRadians((double)genericFlatProperties.ModuleSlope));
+            var matrix4 = Matrix4.Translation(0.0, 0.0, (genericFlatProperties.IsNewVersion) ? 0.0 : (0.5 * solarModule.WorldBounds.BoxHeight + genericFlatProperties.ProfileHeightH)) * Matrix4.RotationZ(moduleRotation) * Matrix4.RotationX(-Util.DegreesToRadians((double)genericFlatProperties.ModuleSlope));
             if (genericFlatProperties.IsNewVersion)
             {
-                num14 += genericFlatProperties.StandHeight1 + panelProperties.Depth / 2.0;
+                moduleHeight += genericFlatProperties.StandHeight1 + panelProperties.Depth / 2.0;
             }
             for (int l = 0; l < fieldCountX; l++)
             {
@@ -401,7 +401,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
                 solarModule = (ISceneNode)((ICloneable)genericFlatProperties.SolarModule).Clone();
                 if (!genericFlatProperties.IsNewVersion)
                 {
-                    Matrix4 matrix = matrix4 * Matrix4.Translation(gridFieldPoint.x, gridFieldPoint.y, num14);
+                    Matrix4 matrix = matrix4 * Matrix4.Translation(gridFieldPoint.x, gridFieldPoint.y, moduleHeight);
                     solarModule.LocalTransform.Transform(matrix);
                     list.Transform(matrix);
                 }
@@ -417,7 +417,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
                     // Pulls the rotated module back so its world y matches the field point, then
                     // raises it onto the stands.
                     solarModule.TransformControl.MoveBy(0.0, gridFieldPoint.y - value2, genericFlatProperties.ProfileDepthH + genericFlatProperties.StandHeight2);
-                    var matrix5 = matrix4 * Matrix4.Translation(gridFieldPoint.x, gridFieldPoint.y, num14);
+                    var matrix5 = matrix4 * Matrix4.Translation(gridFieldPoint.x, gridFieldPoint.y, moduleHeight);
                     list.Transform(matrix5);
                 }
                 foreach (V2DObject item in list)
