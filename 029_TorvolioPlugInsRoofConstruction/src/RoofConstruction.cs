@@ -624,7 +624,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				// Each section index goes through DormerShowPage1, which handles only indices 0 to
 				// 2; further sections get no page.
 				int count = a.RoofSections.Count;
-				for (int num = 0; num < count; num++)
+				for (int sectionIndex = 0; sectionIndex < count; sectionIndex++)
 				{
 					switch (a.Typ)
 					{
@@ -637,7 +637,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 						{
 							RoofSectionType.Triangle
 						};
-						RoofConstruction.DormerShowPage1(a, e, a_rstAcceptN, a_rstAcceptUR, num);
+						RoofConstruction.DormerShowPage1(a, e, a_rstAcceptN, a_rstAcceptUR, sectionIndex);
 						break;
 					}
 					case eDormerTypes.Gable:
@@ -652,7 +652,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 							RoofSectionType.Quad,
 							RoofSectionType.Quad2
 						};
-						RoofConstruction.DormerShowPage1(a, e, a_rstAcceptN, a_rstAcceptUR, num);
+						RoofConstruction.DormerShowPage1(a, e, a_rstAcceptN, a_rstAcceptUR, sectionIndex);
 						break;
 					}
 					case eDormerTypes.Hip:
@@ -669,7 +669,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 							RoofSectionType.Quad,
 							RoofSectionType.Quad2
 						};
-						RoofConstruction.DormerShowPage1(a, e, a_rstAcceptN, a_rstAcceptUR, num);
+						RoofConstruction.DormerShowPage1(a, e, a_rstAcceptN, a_rstAcceptUR, sectionIndex);
 						break;
 					}
 					}
@@ -891,18 +891,18 @@ namespace Torvolio.PlugIns.RoofConstruction
 		{
 			// The two flags record what was actually opened, so the finally block only closes the
 			// undo entry and re-enables view managers it started itself.
-			bool flag = false;
-			bool flag2 = false;
+			bool viewMansDisabled = false;
+			bool undoEntryOpened = false;
 			Document document = a_iView.Document;
 			BFoil activeFoil = a_iView.ActiveFoil;
 			try
 			{
-				flag = document.DisableAllViewMans(ViewManEnableToggleFlags.Layout);
+				viewMansDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.Layout);
 				XMLRoofImport xmlroofImport = new XMLRoofImport(a_iView.Document, a_iView.ActiveFoil);
 				if (xmlroofImport.OpenAndCreate())
 				{
 					string strText = ResourceHelper.GetString("strXML_Import_SDS");
-					flag2 = document.DocUndoManager.OpenEntry(UndoManager.UndoType.AddObject, strText);
+					undoEntryOpened = document.DocUndoManager.OpenEntry(UndoManager.UndoType.AddObject, strText);
 					List<BaseWall> wallList = xmlroofImport.WallList;
 					if (wallList != null && wallList.Count > 0)
 					{
@@ -945,11 +945,11 @@ namespace Torvolio.PlugIns.RoofConstruction
 			}
 			finally
 			{
-				if (flag2)
+				if (undoEntryOpened)
 				{
 					document.DocUndoManager.CloseEntry();
 				}
-				if (flag)
+				if (viewMansDisabled)
 				{
 					document.EnableAllViewMans(true);
 				}
@@ -966,20 +966,20 @@ namespace Torvolio.PlugIns.RoofConstruction
 				objects.AddRange(objects2);
 				// Only beams without a parent are collected; beams owned by a roof are presumably
 				// reported through the roof collection.
-				List<BeamPurlin> list = (from a in environment.GetObjects(ObjectSearchScope.AllCategories, null, typeof(BeamPurlin)).OfType<BeamPurlin>()
+				List<BeamPurlin> freePurlins = (from a in environment.GetObjects(ObjectSearchScope.AllCategories, null, typeof(BeamPurlin)).OfType<BeamPurlin>()
 				where a.Parent == null
 				select a).ToList<BeamPurlin>();
-				List<BeamTiePiece> list2 = (from a in environment.GetObjects(ObjectSearchScope.AllCategories, null, typeof(BeamTiePiece)).OfType<BeamTiePiece>()
+				List<BeamTiePiece> freeTiePieces = (from a in environment.GetObjects(ObjectSearchScope.AllCategories, null, typeof(BeamTiePiece)).OfType<BeamTiePiece>()
 				where a.Parent == null
 				select a).ToList<BeamTiePiece>();
-				List<BeamRafter> list3 = (from a in environment.GetObjects(ObjectSearchScope.AllCategories, null, typeof(BeamRafter)).OfType<BeamRafter>()
+				List<BeamRafter> freeRafters = (from a in environment.GetObjects(ObjectSearchScope.AllCategories, null, typeof(BeamRafter)).OfType<BeamRafter>()
 				where a.Parent == null
 				select a).ToList<BeamRafter>();
-				List<BeamAngleValley> list4 = (from a in environment.GetObjects(ObjectSearchScope.AllCategories, null, typeof(BeamAngleValley)).OfType<BeamAngleValley>()
+				List<BeamAngleValley> freeAngleValleys = (from a in environment.GetObjects(ObjectSearchScope.AllCategories, null, typeof(BeamAngleValley)).OfType<BeamAngleValley>()
 				where a.Parent == null
 				select a).ToList<BeamAngleValley>();
 				// Nothing is shown when the document contains no roofs or free beams.
-				if (objects.Count > 0 || list.Count > 0 || list2.Count > 0 || list3.Count > 0 || list4.Count > 0)
+				if (objects.Count > 0 || freePurlins.Count > 0 || freeTiePieces.Count > 0 || freeRafters.Count > 0 || freeAngleValleys.Count > 0)
 				{
 					// An existing TimberListData stored in the document is reused and its lists
 					// are appended to, so collected objects add to whatever it already holds.
@@ -992,21 +992,21 @@ namespace Torvolio.PlugIns.RoofConstruction
 					{
 						timberListData.RoofCollection.AddRange(objects);
 					}
-					if (list.Count > 0)
+					if (freePurlins.Count > 0)
 					{
-						timberListData.BeamPurlins.AddRange(list);
+						timberListData.BeamPurlins.AddRange(freePurlins);
 					}
-					if (list2.Count > 0)
+					if (freeTiePieces.Count > 0)
 					{
-						timberListData.BeamTiePieces.AddRange(list2);
+						timberListData.BeamTiePieces.AddRange(freeTiePieces);
 					}
-					if (list3.Count > 0)
+					if (freeRafters.Count > 0)
 					{
-						timberListData.BeamRafters.AddRange(list3);
+						timberListData.BeamRafters.AddRange(freeRafters);
 					}
-					if (list4.Count > 0)
+					if (freeAngleValleys.Count > 0)
 					{
-						timberListData.BeamAngleValleys.AddRange(list4);
+						timberListData.BeamAngleValleys.AddRange(freeAngleValleys);
 					}
 					// The writer is created before the dialog but writes only if the user confirms
 					// with OK.
