@@ -46,7 +46,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             double Z = aFromPoint.z;
             // Height is measured from the given z up to story level plus story height. With level
             // 0, height 2.5 and z 0.5 the block is 2.0 high and its top sits at 2.5.
-            double num = (double)aWallTool.StoryLevel + aWallTool.StoryHeight - Z;
+            double blockHeight = (double)aWallTool.StoryLevel + aWallTool.StoryHeight - Z;
             Torvolio.CyVisu.Public.IGeometryNode geometryNode;
             if (this.Cursor3D == null)
             {
@@ -88,23 +88,23 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 // side, the bottom and the top. Each face is closed by AddFace after its four
                 // vertices.
                 geometryNode.AddVertex(vector2_5.x, vector2_5.y, Z, vector2.x, vector2.y);
-                geometryNode.AddVertex(vector2_5.x, vector2_5.y, Z + num, vector2.x, vector2.y);
-                geometryNode.AddVertex(vector2_4.x, vector2_4.y, Z + num, vector2.x, vector2.y);
+                geometryNode.AddVertex(vector2_5.x, vector2_5.y, Z + blockHeight, vector2.x, vector2.y);
+                geometryNode.AddVertex(vector2_4.x, vector2_4.y, Z + blockHeight, vector2.x, vector2.y);
                 geometryNode.AddVertex(vector2_4.x, vector2_4.y, Z, vector2.x, vector2.y);
                 geometryNode.AddFace();
                 geometryNode.AddVertex(vector2_7.x, vector2_7.y, Z, vector2.x, vector2.y);
-                geometryNode.AddVertex(vector2_7.x, vector2_7.y, Z + num, vector2.x, vector2.y);
-                geometryNode.AddVertex(vector2_5.x, vector2_5.y, Z + num, vector2.x, vector2.y);
+                geometryNode.AddVertex(vector2_7.x, vector2_7.y, Z + blockHeight, vector2.x, vector2.y);
+                geometryNode.AddVertex(vector2_5.x, vector2_5.y, Z + blockHeight, vector2.x, vector2.y);
                 geometryNode.AddVertex(vector2_5.x, vector2_5.y, Z, vector2.x, vector2.y);
                 geometryNode.AddFace();
                 geometryNode.AddVertex(vector2_6.x, vector2_6.y, Z, vector2.x, vector2.y);
-                geometryNode.AddVertex(vector2_6.x, vector2_6.y, Z + num, vector2.x, vector2.y);
-                geometryNode.AddVertex(vector2_7.x, vector2_7.y, Z + num, vector2.x, vector2.y);
+                geometryNode.AddVertex(vector2_6.x, vector2_6.y, Z + blockHeight, vector2.x, vector2.y);
+                geometryNode.AddVertex(vector2_7.x, vector2_7.y, Z + blockHeight, vector2.x, vector2.y);
                 geometryNode.AddVertex(vector2_7.x, vector2_7.y, Z, vector2.x, vector2.y);
                 geometryNode.AddFace();
                 geometryNode.AddVertex(vector2_4.x, vector2_4.y, Z, vector2.x, vector2.y);
-                geometryNode.AddVertex(vector2_4.x, vector2_4.y, Z + num, vector2.x, vector2.y);
-                geometryNode.AddVertex(vector2_6.x, vector2_6.y, Z + num, vector2.x, vector2.y);
+                geometryNode.AddVertex(vector2_4.x, vector2_4.y, Z + blockHeight, vector2.x, vector2.y);
+                geometryNode.AddVertex(vector2_6.x, vector2_6.y, Z + blockHeight, vector2.x, vector2.y);
                 geometryNode.AddVertex(vector2_6.x, vector2_6.y, Z, vector2.x, vector2.y);
                 geometryNode.AddFace();
                 geometryNode.AddVertex(vector2_5.x, vector2_5.y, Z, vector2.x, vector2.y);
@@ -112,10 +112,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 geometryNode.AddVertex(vector2_6.x, vector2_6.y, Z, vector2.x, vector2.y);
                 geometryNode.AddVertex(vector2_7.x, vector2_7.y, Z, vector2.x, vector2.y);
                 geometryNode.AddFace();
-                geometryNode.AddVertex(vector2_5.x, vector2_5.y, Z + num, vector2.x, vector2.y);
-                geometryNode.AddVertex(vector2_7.x, vector2_7.y, Z + num, vector2.x, vector2.y);
-                geometryNode.AddVertex(vector2_6.x, vector2_6.y, Z + num, vector2.x, vector2.y);
-                geometryNode.AddVertex(vector2_4.x, vector2_4.y, Z + num, vector2.x, vector2.y);
+                geometryNode.AddVertex(vector2_5.x, vector2_5.y, Z + blockHeight, vector2.x, vector2.y);
+                geometryNode.AddVertex(vector2_7.x, vector2_7.y, Z + blockHeight, vector2.x, vector2.y);
+                geometryNode.AddVertex(vector2_6.x, vector2_6.y, Z + blockHeight, vector2.x, vector2.y);
+                geometryNode.AddVertex(vector2_4.x, vector2_4.y, Z + blockHeight, vector2.x, vector2.y);
                 geometryNode.AddFace();
                 this.Cursor3D = (Torvolio.CyVisu.Public.ISceneNode)geometryNode;
             }
@@ -313,7 +313,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             Line2 line2_1 = new Line2(p2_6, point2_4);
             Line2 line2_2 = new Line2(p2_5, point2_3);
             double a = double.MaxValue;
-            bool flag = false;
+            bool touchingWallFound = false;
             // Looks for walls on the tool's foil. The first wall becomes AffectedWall only until
             // the proximity search decides otherwise.
             List<BaseWall> baseWallList = tool.Document.FindBaseObjectsByType<BaseWall>(false, ((Torvolio.CyCore.Tools.Tool)tool).Foil);
@@ -322,7 +322,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 tool.AffectedWall = baseWallList[0];
                 foreach (BaseWall baseWall in baseWallList)
                 {
-                    if (flag)
+                    if (touchingWallFound)
                         break;
                     CyMath.Geo2D.Poly2 poly2 = ((BaseObject)baseWall).GetPoly2D(viewMap2D == null ? (ViewMan2D)null : viewMap2D.ViewMan2D);
                     if (poly2 != null)
@@ -344,15 +344,15 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                                 {
                                     a = distanceTo;
                                     tool.AffectedWall = baseWall;
-                                    flag = true;
+                                    touchingWallFound = true;
                                     break;
                                 }
-                                if (flag)
+                                if (touchingWallFound)
                                     break;
                             }
                         }
                         // Marks a match on this wall so the outer loop stops at it.
-                        flag = a < tool.WallProps.Thickness + 0.00001;
+                        touchingWallFound = a < tool.WallProps.Thickness + 0.00001;
                     }
                 }
                 if (Util.Abs(a) < tool.WallProps.Thickness + 0.00001)
@@ -428,7 +428,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             }
             // With no wall inside the threshold, no wall is affected, even though one was picked
             // earlier.
-            if (!flag)
+            if (!touchingWallFound)
                 tool.AffectedWall = (Torvolio.CaltaRa.Elements.BaseWall)null;
             Pen window1LengthLinePen = new Pen(Color.DarkViolet);
             Line3 line3_1;
