@@ -14,7 +14,7 @@ namespace Torvolio.CyCore
 		// starts them at NoModification
 		NoModification = None,
 		// The first 16 bits in the order of Document.GetSelectedObjectsModifications' list (056 Document.cs), as
-		// the callers' numbers read them: 060 AECManager.4.cs asks (Modifications)4 or 8 and the parent of
+		// the callers' numbers read them: 060 AECManager.FoilCopyAndWallClipping.cs asks (Modifications)4 or 8 and the parent of
 		// 12 for the objects that can be moved (MoveX, MoveY: the copies are moved in the plan, as the same filter
 		// in 014 CopyStoryTool.CreateList), 060 WallElementTool.cs passes 28 (Move) to AddToggleOffsets, as
 		// 060 ToolPlaceProfile.cs passes Move.
@@ -60,13 +60,13 @@ namespace Torvolio.CyCore
 		CopyPaste = MoveX,
 		Duplicate = MoveY,
 		// 014 CopyBuildingTool.cs filters its objects to copy the same way with IsMutableBy(eTransform | ePaste) ||
-		// IsMutableBy(eCreation | eDeletion) and the parent of all four (4, 8 and 12 in AECManager.4.cs)
+		// IsMutableBy(eCreation | eDeletion) and the parent of all four (4, 8 and 12 in AECManager.FoilCopyAndWallClipping.cs)
 		eTransform = MoveX,
 		ePaste = MoveX,
 		eCreation = MoveY,
 		eDeletion = MoveY,
 		// 014 MoveBuildingTool.CollectObjects, the same filter of the building's objects, asks IsMutableBy(MovedByPoints)
-		// || IsMutableBy(MovedByVectors) and their parent of Move (4 and 8 with the parent of 12 in AECManager.4.cs)
+		// || IsMutableBy(MovedByVectors) and their parent of Move (4 and 8 with the parent of 12 in AECManager.FoilCopyAndWallClipping.cs)
 		MovedByPoints = MoveX,
 		MovedByVectors = MoveY,
 		Move = MoveX | MoveY | MoveZ,

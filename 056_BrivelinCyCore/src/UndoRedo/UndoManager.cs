@@ -91,7 +91,7 @@ namespace Torvolio.CyCore.UndoRedo
 			Normal, NormalUndo, normalUndoEntry, Object, ObjectCreation, ObjectRedim, PropertyChange, Remove, Replay, Reshape,
 			SingleCommand, Standard, Transform, treeList, TreeMutation, UndoRedo, Update, User, UserData,
 			UTUpdateObjects, WriteAccessOpened, CHANGE,
-			/// <summary>The wall removal (060 CaltaRa/AECManager.4.cs:699) tests the current entry for (UndoType)4, Changed, where its twin for strip foundations (AECManager.5.cs:354) tests Modify, before the same DeleteWall(wall, !flag).</summary>
+			/// <summary>The wall removal (060 CaltaRa/AECManager.FoilCopyAndWallClipping.cs:699) tests the current entry for (UndoType)4, Changed, where its twin for strip foundations (AECManager.WallFoundationAndBearerJoins.cs:354) tests Modify, before the same DeleteWall(wall, !isUndoing).</summary>
 			Modify = Changed,
 			/// <summary>The twin copies of ToolPlaceProfile (060 Torvolio/CaltaRa/Elements/Profile/ToolPlaceProfile.cs:83 and Brivelin/CyAEC/Elements/Profile/ToolPlaceProfile.cs:109) open the same entry before inserting the placed profile, one as SingleCommand, the other as Undo.</summary>
 			Undo = SingleCommand,
