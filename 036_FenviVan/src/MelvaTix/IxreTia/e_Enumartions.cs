@@ -179,7 +179,7 @@ namespace FenviVan.MelvaTix.IxreTia
 		/// Latten stehen im Spererenquerschnitt auf der Sparerenachse.
 		/// </summary>
 		eOnEdge,
-		/// <summary>Named by the first commit's battens form (037 RoofConsEx/RoofProfile/RoofBattensForm.cs); each has its own value.</summary>
+		/// <summary>Named by the battens form (037 RoofConsEx/RoofProfile/RoofBattensForm.cs); each has its own value.</summary>
 		Outside,
 		Inside
 	}
@@ -223,11 +223,11 @@ namespace FenviVan.MelvaTix.IxreTia
 		eAbove,
 		eBetween,
 		eFree,
-		/// <summary>Locations the first commit's crease pieces and section pair name; each has its own value.</summary>
+		/// <summary>Locations the crease pieces and section pair name; each has its own value.</summary>
 		eDefault,
 		eOnRafter,
 		eBesideRafter,
-		/// <summary>eAbove and eDefault: the first commit's roof profile preview (037 RoofConsEx/RoofProfile/Preview/ProfileDrawManager.cs) clips the ridge strap and the tie pieces to the purlin for BeforePurlin or InterIfFound where its copy, 036 IxreTia/SectionPair/SectionPairCalculator.cs, tests eAbove or eDefault.</summary>
+		/// <summary>eAbove and eDefault: the roof profile preview (037 RoofConsEx/RoofProfile/Preview/ProfileDrawManager.cs) clips the ridge strap and the tie pieces to the purlin for BeforePurlin or InterIfFound where its copy, 036 IxreTia/SectionPair/SectionPairCalculator.cs, tests eAbove or eDefault.</summary>
 		BeforePurlin = eAbove,
 		InterIfFound = eDefault
 	}
@@ -251,7 +251,7 @@ namespace FenviVan.MelvaTix.IxreTia
 		eParallel,
 		eVertikal,
 		eVertikalTop,
-		/// <summary>The first commit's battens form (037 RoofConsEx/RoofProfile/RoofBattensForm.cs) casts its eaves type combo index to eEavesType and back; FillEavesTypes adds the items Parallel, Vertical, VerticalTop in that order.</summary>
+		/// <summary>The battens form (037 RoofConsEx/RoofProfile/RoofBattensForm.cs) casts its eaves type combo index to eEavesType and back; FillEavesTypes adds the items Parallel, Vertical, VerticalTop in that order.</summary>
 		Parallel = eParallel,
 		Vertical = eVertikal,
 		VerticalTop = eVertikalTop

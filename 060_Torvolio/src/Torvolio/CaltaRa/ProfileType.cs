@@ -11,7 +11,7 @@ namespace Torvolio.CaltaRa
 		Circle,
 		Profile2,
 		Object3D,
-		// The first commit's callers name these; each has its own value.
+		// The callers name these; each has its own value.
 		Bar, Basic, Circular, Complex, CustomProfile, Default, Ellipse, Elliptic, Extruded, File, FromObjectFile, Hexagonal, Image, Load, Normal, Object, Polygon, Rectangle, Rectangular, Rotated,
 	}
 }

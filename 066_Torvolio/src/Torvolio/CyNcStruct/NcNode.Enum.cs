@@ -23,14 +23,14 @@ namespace Torvolio.CyNcStruct
 		eFront		= 5, 
 		/// <summary>(6) back</summary>
 		eBack		= 6,
-		/// <summary>Pages the first commit's beam page, panels, CAM parameters and roof bill of quantities name; each has its own value.</summary>
+		/// <summary>Pages the beam page, panels, CAM parameters and roof bill of quantities name; each has its own value.</summary>
 		eLoc_Pkt	= 7,
 		ePageZ		= 8,
 		ePage4Side	= 9,
 		Front		= 10,
 		Cross		= 11,
 		none		= 12,
-		/// <summary>Pages the first commit's beam, roof, bar and CAM classes name; each has its own value.</summary>
+		/// <summary>Pages the beam, roof, bar and CAM classes name; each has its own value.</summary>
 		Auto		= 13,
 		Begin		= 14,
 		None		= 15,
@@ -55,7 +55,7 @@ namespace Torvolio.CyNcStruct
 		TopLeftBack	= 34,
 		NC_PAGE_XY	= 35,
 		NC_PAGE_XZ	= 36,
-		/// <summary>The bottom page: the first commit's house lap joints (036 MiviLio/NcStruct/CAM/HouseLapJoints/ParaBeamEndLap.cs) copy their default BOTTOM page with "//bottum referenced construction element".</summary>
+		/// <summary>The bottom page: the house lap joints (036 MiviLio/NcStruct/CAM/HouseLapJoints/ParaBeamEndLap.cs) copy their default BOTTOM page with "//bottum referenced construction element".</summary>
 		BOTTOM		= eBottom
 	}
 
@@ -82,9 +82,9 @@ namespace Torvolio.CyNcStruct
 		eLeftMiddle=7,
 		/// <summary>(8) Right midlle</summary>
 		eRightMiddle=8,
-		/// <summary>(9) named by the first commit's steel girder tool; its own value</summary>
+		/// <summary>(9) named by the steel girder tool; its own value</summary>
 		calcLine=9,
-		/// <summary>Postures the first commit's beam, bar, roof structure and cornice classes name; each has its own value.</summary>
+		/// <summary>Postures the beam, bar, roof structure and cornice classes name; each has its own value.</summary>
 		EndHead3=10,
 		CENTER=11,
 		PositivX=12,
@@ -125,7 +125,7 @@ namespace Torvolio.CyNcStruct
 		/// </summary>
 		eChangeParameter,
 		/// <summary>
-		/// (2) named by the first commit's roof shape (restricted generation levels); its own value
+		/// (2) named by the roof shape (restricted generation levels); its own value
 		/// </summary>
 		eNcGenLevelNone
 	}
@@ -170,7 +170,7 @@ namespace Torvolio.CyNcStruct
 		/// (4) additions to the current branch
 		/// </summary>
   	eAddNode		=4,
-		/// <summary>Names the first commit's CAM parameter classes set; each has its own value.</summary>
+		/// <summary>Names the CAM parameter classes set; each has its own value.</summary>
 		Difference	= 5,
 		eDiff	= 6,
 		Minus	= 7,

@@ -75,7 +75,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
 		/// </summary>
 		between_variable,
 		between_invariable,
-		/// <summary>The first commit's beam area divide page (037 RoofConsEx/Pages/BeamAreaDividePage.cs) shows tab 0 for a ParamDivideInvariable divider and tab 1 otherwise ("Tab 0 is the invariable divider and tab 1 the variable one"), and switches tab 0 to Invariable, tab 1 to VarFree.</summary>
+		/// <summary>The beam area divide page (037 RoofConsEx/Pages/BeamAreaDividePage.cs) shows tab 0 for a ParamDivideInvariable divider and tab 1 otherwise ("Tab 0 is the invariable divider and tab 1 the variable one"), and switches tab 0 to Invariable, tab 1 to VarFree.</summary>
 		Invariable = between_invariable,
 		VarFree = between_variable,
 		/// <summary>The kind the start wizard's special cladding data (057 SpecialCladdingData.cs) makes its beam division with; the divide properties make a divider for the two between kinds only.</summary>
@@ -104,7 +104,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
 		Start,
 		Middle,
 		End,
-		/// <summary>Named by the first commit's beam area divide page (037 RoofConsEx/Pages/BeamAreaDividePage.cs); each has its own value.</summary>
+		/// <summary>Named by the beam area divide page (037 RoofConsEx/Pages/BeamAreaDividePage.cs); each has its own value.</summary>
 		Pa,
 		Pe,
 		Pm

@@ -20,14 +20,14 @@ namespace FenviVan.MelvaTix.Elements.Common
 		roofAutoPlaced = 64,
 		ManuelDivide_NotFloor = 128,
 		Manual = 256,
-		/// <summary>Flags the first commit's bar elements and beam areas name; each has its own bit.</summary>
+		/// <summary>Flags the bar elements and beam areas name; each has its own bit.</summary>
 		AreaNetPolyAdaptAll = 512,
 		DividePosAdaptAll = 1024,
 		BManualDefined = 2048,
 		BManualDefinedCutAxis = 4096,
 		BManualDefinedCutLargeAngle = 8192,
 		ManuelGeom = 16384,
-		/// <summary>The geometrical flag: the first commit's beam area divide page (037 RoofConsEx/Pages/BeamAreaDividePage.cs) clears "all geometrical flags, not only the Truss bit" with RemoveAllGeometricalFlags, and enables its override box only while the Truss flag is set, which the beam area's beams set as geometrical when they are changed.</summary>
+		/// <summary>The geometrical flag: the beam area divide page (037 RoofConsEx/Pages/BeamAreaDividePage.cs) clears "all geometrical flags, not only the Truss bit" with RemoveAllGeometricalFlags, and enables its override box only while the Truss flag is set, which the beam area's beams set as geometrical when they are changed.</summary>
 		ManuelDivide_Truss = geometrical
 	}
 

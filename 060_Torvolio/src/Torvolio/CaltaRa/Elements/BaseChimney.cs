@@ -50,7 +50,7 @@ namespace Torvolio.CaltaRa.Elements
         {
             ContactArea,
             SurfaceArea,
-            // The first commit's callers name these; each has its own value.
+            // The callers name these; each has its own value.
             Contact, Surface, CrossSection, Lateral,
         }
 

@@ -3838,7 +3838,7 @@ namespace Torvolio.CaltaRa.Elements
 			Inside = 0,
 			Outside = 1,
 			Element = 2,
-			// The first commit's callers name these; each has its own value.
+			// The callers name these; each has its own value.
 			ExtRec, Outer, Structural, World,
 		}
 

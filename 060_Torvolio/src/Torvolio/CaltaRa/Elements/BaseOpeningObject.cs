@@ -40,7 +40,7 @@ namespace Torvolio.CaltaRa.Elements
             /// A double leaf door.
             /// </summary>
             DoubleLeaf,
-            // The first commit's callers name these; each has its own value.
+            // The callers name these; each has its own value.
             OpeningSingleLock, Window,
         }
         #endregion

@@ -41,7 +41,7 @@ namespace Torvolio.CaltaRa.Elements {
             /// The total surface of the support element => Q_AEC
             /// </summary>
             SurfaceArea,
-            // The first commit's callers name these; each has its own value.
+            // The callers name these; each has its own value.
             ContactAreaWithRoom, Support,
             // 021 Quantities/QuantitiesVisualizerProperties.cs builds a support's two area kinds from these;
             // Visibilities/SupportVisibility.cs takes only ContactAreaWithRoom (kind 0) and SurfaceArea (kind 1).

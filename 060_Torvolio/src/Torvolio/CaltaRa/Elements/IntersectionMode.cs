@@ -36,7 +36,7 @@ namespace Torvolio.CaltaRa.Elements
         Fillet,
         Normal,
         SingleIntersection,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         NO_INTERSECTION,
     };
 }

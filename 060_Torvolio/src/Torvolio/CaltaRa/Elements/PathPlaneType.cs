@@ -9,7 +9,7 @@ namespace Torvolio.CaltaRa.Elements
         Horizontal,
         FollowTerrain,
         FollowTerrainTopPlanar,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         HORIZONTAL, Inclined, Location, PathPlaneType3D, Plane, TERRAIN, Terrain, WallAxis,
         // 050 Terrain.cs registers the fence properties under PLANE and FenceToolPolygon.cs finds them with
         // subtype 1.

@@ -13,7 +13,7 @@ namespace Torvolio.CaltaRa.Elements
         Inside,
         LastInRow,
         LastInPath,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         EndSegment, FirstSegment, LastSegment, Normal, Regular,
     }
 }

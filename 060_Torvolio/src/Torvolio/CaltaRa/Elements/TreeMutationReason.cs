@@ -11,7 +11,7 @@ namespace Torvolio.CaltaRa.Elements
         Changed,
         ExChanged,
         Transformed,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         Building3D, CopyElement, ElementInserted, Fill, Insert, Model, Move, MutationInit, NOMUTATION, REQUEST_FROM_BEAM, Replacement, Transformation, USERACTION, Undo, Update, add, eStandAloneNew, posture,
     }
 }

@@ -7,7 +7,7 @@ namespace Torvolio.CaltaRa.Elements
 	{
 		ContactArea,
 		SurfaceArea,
-		// The first commit's callers name these; each has its own value.
+		// The callers name these; each has its own value.
 		ContactAreaWithRoom,
 		// 021 Quantities/QuantitiesVisualizerProperties.cs builds a wall's and a strip foundation's two area kinds
 		// from these; their Visibilities/*Visibility.cs take only ContactAreaWithRoom (kind 0) and SurfaceArea (kind 1).

@@ -19,7 +19,7 @@ namespace Torvolio.CaltaRa.Elements
         Front,
         Top,
         Bottom,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         Inner, Outer, Outside, Inside, InsideLastSegment,
     }
 }

@@ -26,7 +26,7 @@ namespace Torvolio.CaltaRa.Elements
         Left,
         Axis,
         Right,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         Center, NULL,
     }
 }

@@ -30,7 +30,7 @@ namespace Torvolio.CaltaRa.Elements
         Default,
         Exterior,
         Interior,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         BearerBottomBoard, Column, Corner, Curtain, DivideRoomWall, DoubleInclined, Lightweight, Normal, Skew, Solid,
         // 014 ConstructionalParts.BearerBuildingAndFoundationTools.cs starts the under beam's tool (its guid and text "BearerUnderBeam") with Bearer and
         // the upstand beam's ("BearerUpstandBeam") with BearerUpstand.

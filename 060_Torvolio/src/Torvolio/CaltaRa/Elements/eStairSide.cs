@@ -10,7 +10,7 @@ namespace Torvolio.CaltaRa.Elements
 		Right,
 		// named by the ACP loader
 		OnPerpendicular,
-		// The first commit's callers name these; each has its own value.
+		// The callers name these; each has its own value.
 		MIDDLE, NONE, RIGHT,
 	}
 }

@@ -11,7 +11,7 @@ namespace Torvolio.CaltaRa.Materials
 		None = 0,
 		NoDialogPage2D = 1,
 		NoDialogPage3D = 2,
-		// The first commit's callers name these; each has its own value.
+		// The callers name these; each has its own value.
 		Edited = 1 << 2,
 	}
 }

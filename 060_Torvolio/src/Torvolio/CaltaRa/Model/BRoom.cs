@@ -125,7 +125,7 @@ namespace Torvolio.CaltaRa.Model
 			/// Polygons from room's volume solid representing jamb wall contour.
 			/// </summary>
 			VolumeSolidJambWallArea,
-			// The first commit's callers name these; each has its own value.
+			// The callers name these; each has its own value.
 			Floor, Total, Ceiling, Walls, UsedSpace, BetweenFloors, WoRoofs, Net,
 			// named by the room book (021 RoomInfo, RoomBookDIN277Report)
 			Usable, Din277, WoFlV,
@@ -145,7 +145,7 @@ namespace Torvolio.CaltaRa.Model
 			/// DIN277 net volume below inside of ceiling cladding.
 			/// </summary>
 			Din277NetVolume,
-			// The first commit's callers name these; each has its own value.
+			// The callers name these; each has its own value.
 			Total, UsedSpace,
 			// named by the room book (021 RoomInfo)
 			Contour, Din277,

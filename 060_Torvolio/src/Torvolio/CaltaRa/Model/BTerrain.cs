@@ -355,7 +355,7 @@ namespace Torvolio.CaltaRa.Model
         public enum TerrainOp
         {
             Add, Replace, Insert,
-            // The first commit's callers name these; each has its own value.
+            // The callers name these; each has its own value.
             Combine, CutAway, Graded, OrReplace, topOpReplace,
         }
 

@@ -20,7 +20,7 @@ namespace Torvolio.CaltaRa.Model
 		// named by the bearer cursor and the foil's level queries, each its own
 		BelowNext_NonStructural,
 		BottomLevel,
-		// The first commit's callers name these; each has its own value.
+		// The callers name these; each has its own value.
 		Current, Structure, TopLevel,
 	}
 }

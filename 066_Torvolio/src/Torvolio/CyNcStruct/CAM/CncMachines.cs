@@ -367,7 +367,7 @@ namespace Torvolio.CyNcStruct.CAM
 			concave, 
 			/// <summary>convex</summary>
 			convex,
-			/// <summary>named by the first commit's roof cladder; its own value</summary>
+			/// <summary>named by the roof cladder; its own value</summary>
 			VT_Left
 		}
 

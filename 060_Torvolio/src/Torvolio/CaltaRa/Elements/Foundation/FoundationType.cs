@@ -8,7 +8,7 @@ namespace Torvolio.CaltaRa.Elements.Foundation
         Foundation,
         BasePlate,
         BucketFoundation,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         BaseSlab = 3, Slab = 5, StripFoundation,
         // 014 ConstructionalParts.Initialize.cs registers the foundation properties under SingleFoundation; the foundation
         // tools find them with subtype 0.

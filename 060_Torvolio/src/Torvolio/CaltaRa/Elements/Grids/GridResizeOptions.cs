@@ -13,7 +13,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
         ResizeNothing,
         // named by the grid elements, its own
         Width,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         All,
     }
 }

@@ -10,7 +10,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
 		Enclosing,
 		// named by the ACP loader
 		InnerFrame,
-		// The first commit's callers name these; each has its own value.
+		// The callers name these; each has its own value.
 		NoFrame,
 	}
 }

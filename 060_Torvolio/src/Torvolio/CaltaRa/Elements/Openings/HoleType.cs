@@ -11,7 +11,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
         Ceiling,
         // named by the ACP loader
         Openable,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         ClassicHole, Standard,
     }
 }

@@ -1202,7 +1202,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
             ShowUnit = 0x00000002,
             UseMeasureProps = 0x00000004,
             GlobalUnit = 0x00000008,
-            // The first commit's callers name these; each has its own value.
+            // The callers name these; each has its own value.
             MeasureRepresentationDisplayOnlyNominalDimension = 1 << 4,
         }
 
@@ -1262,7 +1262,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
             /// The measurement line is positioned inside the element.
             /// </summary>
             Inside = 2,
-            // The first commit's callers name these; each stands for the position it names.
+            // The callers name these; each stands for the position it names.
             MeasureLineRepresentationHalfOverlappingOpening = Overlapping, MeasureLineRepresentationInsideOfOpening = Inside, MeasureLineRepresentationOutsideOfOpening = Outside,
         }
     }

@@ -8,7 +8,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
         Default,
         SlidingDoor,
         FoldingDoor,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         None,
     }
 }

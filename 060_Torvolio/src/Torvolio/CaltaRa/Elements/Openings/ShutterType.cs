@@ -9,7 +9,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
 		Support,
 		Lintel,
 		Porch,
-		// The first commit's callers name these; each has its own value.
+		// The callers name these; each has its own value.
 		BlindShutter, RollerShutter, RollingShutter, Simple, Slewing,
 	}
 }

@@ -11,7 +11,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
 		// named by the ACP loader
 		Invisible,
 		PhysicalObjectOnly,
-		// The first commit's callers name this one; it has its own value.
+		// The callers name this one; it has its own value.
 		BoxWithPointedEnd,
 		// The sill page writes "no sill" as None (its option index 0) and reads it under this name.
 		Nonexisting = None,

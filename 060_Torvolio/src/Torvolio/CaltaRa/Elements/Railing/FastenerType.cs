@@ -8,7 +8,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
 		None,
 		Vertical,
 		Horizontal,
-		// The first commit's callers name these; each has its own value.
+		// The callers name these; each has its own value.
 		NoFastener, Standard,
 	}
 }

@@ -13,7 +13,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
         Solid,
         Object,
         None,
-        // The first commit's callers name these; each has its own value (after None).
+        // The callers name these; each has its own value (after None).
         Tube, Bar, FrameFill, Panel, VerticalBars, HorizontalBars, Matrix,
     }
 }

@@ -8,9 +8,9 @@ namespace Torvolio.CaltaRa.Elements.Railing
 		Simple,
 		Default,
 		Frame,
-		// The first commit's callers name these; each has its own value.
+		// The callers name these; each has its own value.
 		Inside, NoFrame, Outside, Mirrored, Standard, Upright, Void,
-		// named by the first commit's solid filling (060 Railing/SolidFilling.cs); its own value
+		// named by the solid filling (060 Railing/SolidFilling.cs); its own value
 		None,
 	}
 }

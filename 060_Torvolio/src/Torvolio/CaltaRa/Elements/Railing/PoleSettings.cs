@@ -13,7 +13,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
 		AtEnd = 1 << 2,
 		// poles set diagonally (the railing tool then reads the pole's depth as the railing's thickness)
 		Diagonal = 1 << 3,
-		// The first commit's callers name these; each has its own value.
+		// The callers name these; each has its own value.
 		Bounding = 1 << 4, Hexagonal = 1 << 5, Left = 1 << 6, PoleOnly = 1 << 7, Protruding = 1 << 8, Right = 1 << 9,
 		Normal = 1 << 10, None = 1 << 11, NoPoles = 1 << 12,
 	}

@@ -9,7 +9,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
         Ellipse,
         CrossBars,
         Object3D,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         Panel,
     }
 }

@@ -19,7 +19,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
         DistancetoKerv_r,
         Distance_a,
         SupportHeight_h,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         Distance, EavesHeight, SupportHeight, Wood,
     }
 }

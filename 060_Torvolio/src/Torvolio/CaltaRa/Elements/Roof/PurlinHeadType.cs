@@ -8,7 +8,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
         Default,
         AngledCut,
         Circle1,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         Circle, OneCut,
     }
 }

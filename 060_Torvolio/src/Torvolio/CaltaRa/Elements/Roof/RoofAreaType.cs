@@ -9,7 +9,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 	public enum RoofAreaType
 	{
 		RoofCladdingArea,
-		// The first commit's callers name these; each has its own value.
+		// The callers name these; each has its own value.
 		Total,
 	}
 }

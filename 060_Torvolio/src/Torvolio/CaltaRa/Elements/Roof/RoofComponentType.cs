@@ -18,7 +18,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
         RidgePurlin = 4,
         HipValleyRafter = 5,
         CollarBoard = 6,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         Eaves = 10, HallPurlin, MiddlePurlin, RidgeBeam = 14, RidgeValleyRafter, eCut = 17, ePurlin,
         // The same parts: the wood construction page (029 WoodConstructionPage.Brivelin.cs:102-110) shows the common
         // purlin's height from CentrePurlinHeightBE and the collar blocks' from CollarBeamHeightBE and CollarBeamOpt; the

@@ -13,7 +13,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 		VergeLength,
 		AngleLength,
 		ValleyLength,
-		// The first commit's callers name these; each has its own value.
+		// The callers name these; each has its own value.
 		BaseLevelPlusGradientLength, First, Grat, Hips, Kehle, KneewallLength, Ortgang, Ridges, RoofLength, Traufe, ValleyCarrier, Valleys, VaulterHips, WallPlinthLength,
 	}
 }

@@ -22,7 +22,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
         True,
         Unknown,
         VerticalSide,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         AsymmetricalDoublePitch, Flat, GableShed, MonoPitch, MonoPitchReverse, Quad, Quad2, Roof, Straight, Symmetrical, Trapez, Triangle,
     }
 }

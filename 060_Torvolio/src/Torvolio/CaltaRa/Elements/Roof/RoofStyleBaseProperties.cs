@@ -49,7 +49,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
             /// Global coordinates
             /// </summary>
             GlobalCoordinates = 0x02,
-            // The first commit's callers name these; each has its own value.
+            // The callers name these; each has its own value.
             SkipDormers = 1 << 2, UseGlobalCoordinates = 1 << 3,
         }
 

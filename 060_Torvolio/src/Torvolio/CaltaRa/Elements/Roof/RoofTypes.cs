@@ -9,7 +9,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
         Central,
         Left,
         Right,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         eBeamLeft, eBeamRight, eDoubleSided, eLeft, eMiddle, eRight, eTwoBeamSides,
     }
 
@@ -24,7 +24,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
         WingTrapezoidal = 3,
         WingTriangle = 4,
         Shed = 5,  // always planar (e.g. dormer shed) rafters from intersecting gable roof gets cut
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         Cheek, GratterSupport, Insulation, Top, eBarge, eVerg,
     }
     /// <summary>
@@ -46,7 +46,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
         Hipped = 10,
         Simple = 11,
         Trapez = 12,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         A, B, Vogen, Wall, Z,
     }
     /// <summary>
@@ -58,7 +58,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
         Typ1 = 1,
         Typ2 = 2,
         Typ3 = 3,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         Cornice, Cornice2, Cornice3, Head, None, brickwork, double_brickwork, double_brickwork_inverted,
     }
     /// <summary>
@@ -68,7 +68,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
     {
         eMiddle = 0,
         eFixPlumbDistance = 1,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         Axis, eCentred,
     }
     public enum ePurlinBurrType
@@ -76,7 +76,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
         eNothing = 0,
         eTopSide = 1,
         eDoubleSide = 2,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         InnerBurr, InnerChalk, LeftBurr, RightBurr, eAbove, eBelow, eNone,
     }
     public enum ePurlinLocationType
@@ -84,7 +84,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
         eVertical = 0,
         eRotatedLocal = 1,
         eRotatedGlobal = 2,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         CrossToSurface, VerticalToGround, eAbove, eAbsolut, eDefault, eInferior, eNormal, eOverPitch, eOverPurlin, pltLongitudinal, plt_Suppressed,
     }
     /// <summary>
@@ -98,14 +98,14 @@ namespace Torvolio.CaltaRa.Elements.Roof
         eHorizontal = 3,
         eAngleGlobal = 4,
         eAngleLocal = 5,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         ByAngle, Cutted, First3, HeadSoffitCut, Layer1Dach2First, NoCut, RebateNotch, ToCenter, TransverseToAxes, Vertical, double_parallel_to_plumb, eCutNone, eCutParallelAxis, eCutParallelRafter, eCutPerpAxis, eCutPerpPitch, ect_Angle, ect_AngleOfProjectedUpperEdge, ect_Horizontal, ect_None, ect_RightAngle, ect_Verticel, none,
     }
     public enum eRafterRidgeType
     {
         eVertial = 0,
         eLapJoint = 1,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         Dach1OnFirst2, Dach1OnPitch, RRT_Cut, RRT_Flying, RafterPlusHeight, Tan, aligned, eOnePlumb, eRidgeBeamAboveMiddle, eRidgeBeamFlush, flat_vertical, rrt_Normal,
     }
     /// <summary>
@@ -120,14 +120,14 @@ namespace Torvolio.CaltaRa.Elements.Roof
         couplingPurlinDivideAxis = 4,
         NONE = 5,
         BOTH = 6,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         Rafter, eHorizontal, eLathing, eRafterEdgeLower, eRafterEdgeUpper, eWall,
     }
     public enum eSupportingPoint
     {
         OnCeiling = 0,
         OnRafters = 1,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         InnerCorner, OuterCorner,
     }
 
@@ -145,7 +145,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
         Nothing = 5,
         AboveRafters = 6,
         AboveCladding = 7,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         ConstructionLayerSolid,
     }
 
@@ -157,7 +157,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
         withDormers = 0,
         onlyDormers = 1,
         onlyRoofSurfaces = 2,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         eRoofSolidOnlyDormer, eRoofSolidWithoutDormer,
     }
 

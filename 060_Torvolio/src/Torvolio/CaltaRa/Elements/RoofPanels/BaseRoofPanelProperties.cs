@@ -29,7 +29,7 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
         {
             OnCladding = 0,
             OnConstruction = 1,
-            // The first commit's callers name these; each has its own value.
+            // The callers name these; each has its own value.
             OnRoof,
         }
 
@@ -40,7 +40,7 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
         {
             SolarModule = 0,
             SolarCollector = 1,
-            // The first commit's callers name these; each has its own value.
+            // The callers name these; each has its own value.
             PV, SolarPanel, Standard,
         }
 

@@ -22,7 +22,7 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
         /// These modules shouldn't be ordered, no user action for changes
         /// </summary>
         UserNoElement = 1 << 2,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         AllyByRule = 1 << 3, IsSolarPanel = 1 << 4,
     }
 }

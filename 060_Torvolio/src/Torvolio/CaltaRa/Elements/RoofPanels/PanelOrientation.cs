@@ -19,7 +19,7 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
         /// The orientation that fits the roof best
         /// </summary>
         Fit = 3,
-        // The first commit's callers name these; each has its own value.
+        // The callers name these; each has its own value.
         Horizontal, Landscape2, Vertical,
     }
 }

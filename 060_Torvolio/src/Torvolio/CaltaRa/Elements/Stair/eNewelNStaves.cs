@@ -8,7 +8,7 @@ namespace Torvolio.CaltaRa.Elements.Stair
 		Round,
 		Square,
 		Freeform,
-		// The first commit's callers name these; each has its own value.
+		// The callers name these; each has its own value.
 		eNsCylinder, eNsFreeForm, eNsSquare, elnsRound,
 	}
 }

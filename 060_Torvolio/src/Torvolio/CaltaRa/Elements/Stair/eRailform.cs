@@ -9,7 +9,7 @@ namespace Torvolio.CaltaRa.Elements.Stair
 		Type01,
 		Type02,
 		Type03,
-		// The first commit's callers name these; each has its own value.
+		// The callers name these; each has its own value.
 		eRfType1, eRfType2, eRfType3,
 	}
 }

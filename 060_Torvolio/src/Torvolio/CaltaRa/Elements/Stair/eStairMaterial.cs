@@ -12,7 +12,7 @@ namespace Torvolio.CaltaRa.Elements.Stair
 		Steps,
 		Stringboard,
 		Flightpanel,
-		// The first commit's callers name these; each has its own value.
+		// The callers name these; each has its own value.
 		FlightPanel, HandrailPlates, StepHandrail, StepPlates, StringPlates,
 	}
 }

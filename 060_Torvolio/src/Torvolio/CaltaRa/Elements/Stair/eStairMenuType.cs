@@ -8,7 +8,7 @@ namespace Torvolio.CaltaRa.Elements.Stair
 		StraightStairCase,
 		AngleStairCase,
 		LandingStairCase,
-		// The first commit's callers name these; each has its own value.
+		// The callers name these; each has its own value.
 		StairMenu2Points, StairMenuLanding, StairMenuPolyward,
 	}
 }

@@ -17,7 +17,7 @@ namespace Torvolio.CaltaRa.Elements.Support
 	{
 		Rectangular,
 		Elliptical,
-		// The first commit's callers name these; each has its own value.
+		// The callers name these; each has its own value.
 		Beam, Profile, Rect,
 		// 014 ConstructionalParts.Initialize.cs registers the elliptical support properties under elliptical, and the
 		// elliptical support tool gives its supports that type: the supports read it as Elliptical.

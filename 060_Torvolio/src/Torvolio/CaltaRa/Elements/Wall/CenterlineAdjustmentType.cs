@@ -9,7 +9,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 		Outside,
 		Inside,
 		Layer,
-		// The first commit's callers name these for the same lines.
+		// The callers name these for the same lines.
 		Adhere = Layer, Center = Axis, Inner = Inside, None = Axis, Outer = Outside,
 	}
 }

@@ -12,7 +12,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 		Along,
 		Nearest,
 		right,
-		// The first commit's callers name these; each has its own value.
+		// The callers name these; each has its own value.
 		BothSides, Outside,
 	}
 }

@@ -9,7 +9,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 		Beginning,
 		End,
 		Between,
-		// The first commit's callers name these; each has its own value.
+		// The callers name these; each has its own value.
 		Finish, Inside, PointP1, PointP2, Start, w1_w2, w2_w1,
 	}
 }

@@ -7,7 +7,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 	{
 		eSolidFlight,
 		eInvertFlight,
-		// The first commit's callers name these; each has its own value.
+		// The callers name these; each has its own value.
 		eNormal,
 	}
 }
