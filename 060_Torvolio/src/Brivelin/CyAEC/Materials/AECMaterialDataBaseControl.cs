@@ -33,7 +33,8 @@ namespace Brivelin.CyAEC.Materials
 
         static string messageMaterialBitmap = ResourceHelper.GetString("Messages.MaterialBitmap.MatAdoptBitmapToolTip");
         static string messageNoMaterialBitmap = ResourceHelper.GetString("Messages.MaterialBitmap.MatNoAdoptBitmapToolTip");
-        private const string messageAdminPassword = "Material123456";
+        // SHA-256 of the admin password, so that the password itself is not kept in the program.
+        private const string adminPasswordHash = "570F8EECF5D5FFCC9B885D2F48CC37049EF73105989CBCEA231314A540DA4BEB";
 
         private AECMaterial m_CopyMaterial;
         private UltraTreeNode m_rootNode;
@@ -1277,7 +1278,7 @@ namespace Brivelin.CyAEC.Materials
 
             if (result == DialogResult.OK)
             {
-                if (currentValue.Equals(messageAdminPassword))
+                if (adminPasswordHash.Equals(BitConverter.ToString(System.Security.Cryptography.SHA256.Create().ComputeHash(System.Text.Encoding.UTF8.GetBytes(currentValue))).Replace("-", "")))
                 {
                     isAdmin = true;
                     this.m_AdminButton.Click -= new System.EventHandler(this.OnAdminClicked);
