@@ -49,7 +49,7 @@ namespace Brivelin.ZenlaFen
 					popupTool = ViewToolbar.Tools["DisplayMode"] as PopupMenuTool;
 					if (popupTool != null)
 					{
-						if (view.DisplayMode == Brivelin.CyVisu.Public.DisplayMode.Shade)
+						if (view.DisplayMode == Brivelin.CyVisu.Public.DisplayMode.Wireframe)
 						{
 							subTool = popupTool.Tools["DispWire"] as StateButtonTool;
 							if (subTool != null)
@@ -89,7 +89,7 @@ namespace Brivelin.ZenlaFen
 									subTool.SharedProps.AppearancesSmall.Appearance.Image;
 							}
 						}
-						else if (view.DisplayMode == Brivelin.CyVisu.Public.DisplayMode.Wireframe)
+						else if (view.DisplayMode == Brivelin.CyVisu.Public.DisplayMode.HiddenLine)
 						{
 							subTool = popupTool.Tools["DispHiddenLine"] as StateButtonTool;
 							if (subTool != null)
