@@ -23,12 +23,16 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.PartsList
         public FacadeMountingArticle( DataRow dataRow, ArticleType articleType )
             : base( dataRow, articleType ) { }
 
-        public FacadeMountingArticle( SerializationInfo info, StreamingContext context ) : base( info, context ) { }
+        public FacadeMountingArticle( SerializationInfo info, StreamingContext context ) : base( info, context )
+        {
+            // An article saved without this entry keeps it null.
+            this.MountingSystem = Torvolio.PrilaZo.Serialization.Util.Deserialize<String>( info, "mountingSystem", null );
+        }
 
         public FacadeMountingArticle( FacadeMountingArticle source ) : base( source )
         {
-            // Only this constructor sets MountingSystem; after the other constructors here it
-            // stays null until assigned.
+            // Only this and the deserializing constructor set MountingSystem; after the other
+            // constructors here it stays null until assigned.
             this.MountingSystem = source.MountingSystem;
         }
 
@@ -44,6 +48,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.PartsList
         public override void GetObjectData( SerializationInfo info, StreamingContext context )
         {
             base.GetObjectData( info, context );
+            info.AddValue( "mountingSystem", this.MountingSystem );
         } //GetObjectData
 
 
