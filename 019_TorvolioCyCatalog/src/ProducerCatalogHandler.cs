@@ -471,9 +471,9 @@ namespace Torvolio.CyCatalog
 						}
 
 						//One of both type was ok
-						if(theCatalogTreeNode != null && theFilter != null)
+						if(theCatalogTreeNode != null)
 						{
-							if(theFilter.Type == CatalogFilterEnum.Textphrase)
+							if(theFilter != null && theFilter.Type == CatalogFilterEnum.Textphrase)
 							{
 								//Not synonym search, check title compare with indirect search
 
@@ -620,9 +620,9 @@ namespace Torvolio.CyCatalog
 						}
 
 						//One of both type was ok
-						if(theCatalogTreeNode != null && theFilter != null)
+						if(theCatalogTreeNode != null)
 						{
-							if(theFilter.Type == CatalogFilterEnum.Textphrase)
+							if(theFilter != null && theFilter.Type == CatalogFilterEnum.Textphrase)
 							{
 								//Not synonym search, check title compare with indirect search
 

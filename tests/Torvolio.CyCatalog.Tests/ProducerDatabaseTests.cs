@@ -64,6 +64,20 @@ namespace Torvolio.CyCatalog.Tests
             Assert.Equal(Path.Combine(producer.RootDirectory, "media\\wardrobe.cyg"), products[1].AssemblyDrawingPath);
         }
 
+        /// <summary>Without a filter a producer lists its category and the category its products.</summary>
+        [Fact]
+        public void WithoutAFilterTheProducerAndItsCategoryListTheirItems()
+        {
+            var handler = new ProducerCatalogHandler(Database);
+            var producer = Assert.Single(handler.GetProducerAscending().Cast<CatalogTreeNodeProducerInfo>());
+
+            var category = Assert.Single(handler.GetItemsForProducer(producer, null).Cast<CatalogTreeNodeCategory>());
+            var products = handler.GetItemsForCategory(category, null).Cast<CatalogTreeNodeProduct>();
+
+            Assert.Equal("Cupboards", category.PreviewDescription);
+            Assert.Equal(new[] { "Shelf", "Wardrobe" }, products.Select(p => p.PreviewDescription));
+        }
+
         [Theory]
         [InlineData(CatalogFilterEnum.Textphrase, "", "WARD", new[] { "Wardrobe" })]
         [InlineData(CatalogFilterEnum.Category, "110", "", new[] { "Cupboards", "Wardrobe", "Shelf" })]
