@@ -43,5 +43,26 @@ namespace Torvolio.PlugIns.Diagnostics.Tests
                 }
             });
         }
+
+        /// <summary>The program check dialog's "delete unused sections" clicked while no document is open does
+        /// nothing.</summary>
+        [Fact]
+        public void DeletingUnusedSectionsWithNoDocumentOpenDoesNothing()
+        {
+            ProgramWindow.Run(window =>
+            {
+                foreach (Document open in Application.DocList.Cast<Document>().ToList())
+                    ProgramWindow.Answering("No", () => window.InvokeToolClickEvent("Close"));
+                Assert.Null(Application.ActiveDocument);
+                using (TestDialog dialog = new TestDialog())
+                {
+                    dialog.Show(window);
+                    TabControl tabs = ProgramWindow.AllControls(dialog).OfType<TabControl>().Single();
+                    tabs.SelectedTab = tabs.TabPages["tabPageTest"];
+                    ((Button)ProgramWindow.AllControls(dialog).Single(c => c.Name == "btnDeleteUnusedSections")).PerformClick();
+                    Assert.True(dialog.Visible);
+                }
+            });
+        }
     }
 }

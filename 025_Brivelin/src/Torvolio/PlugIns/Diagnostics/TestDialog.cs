@@ -957,6 +957,7 @@ namespace Torvolio.PlugIns.Diagnostics
         /// </summary>
         private void OnDeleteSections(object sender, EventArgs e)
         {
+            if (Application.ActiveDocument == null) return;
             List<BSection> sections = Application.ActiveDocument.FindBaseObjectsByType<BSection>();
             List<BSection> delSections = new List<BSection>();
             for (int i = 0; i < sections.Count; i++)
