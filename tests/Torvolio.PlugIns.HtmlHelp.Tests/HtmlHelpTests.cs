@@ -4,6 +4,7 @@ using System.Reflection;
 using System.Windows.Forms;
 using Torvolio.CyCore;
 using Torvolio.CyCore.PlugIn;
+using Torvolio.CyGUI.Base;
 using Torvolio.PrilaZo.Configuration;
 using Torvolio.Tests;
 using Xunit;
@@ -84,6 +85,24 @@ namespace Torvolio.PlugIns.HtmlHelp.Tests
                 AddEntry(PlugIn(), buttonId, link, hidden);
                 CyApp.ShowHtmlHelp(buttonId, true);
                 Assert.Empty(HelpDialogs(buttonId + " help"));
+            });
+        }
+
+        /// <summary>The help entries and their checked states that the help settings write (as the help window does
+        /// when it closes) are read back as the plug-in reads them at start.</summary>
+        [Fact]
+        public void SavedHelpEntriesAreReadBack()
+        {
+            ProgramWindow.Run(window =>
+            {
+                HtmlHelpSettings saved = new HtmlHelpSettings();
+                saved.DisplayHelpList.Add(new CheckableHtmlHelpEntry("InsertStairHelp", "https://help.example.com/stairs.html", "Stairs", null, true, "InsertStair"));
+                saved.DisplayHelpList.Add(new CheckableHtmlHelpEntry("RoofToolHelp", "https://help.example.com/roofs.html", "Roofs", null, false, "RoofTool"));
+                Assert.True(saved.WriteDefaults(new CyDialogDefaultsEventArgs(saved, true)));
+
+                HtmlHelpSettings read = new HtmlHelpSettings();
+                Assert.True(read.ReadDefaults(new CyDialogDefaultsEventArgs(read, true)));
+                Assert.Equal(new[] { ("InsertStairHelp", true), ("RoofToolHelp", false) }, read.DisplayHelpList.Select(e => (e.Id, e.Checked)));
             });
         }
     }

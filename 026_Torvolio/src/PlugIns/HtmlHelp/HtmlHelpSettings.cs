@@ -159,7 +159,7 @@ namespace Torvolio.PlugIns.HtmlHelp
             }
             
             // This reads options "ToolType" plus the separator plus 0, 1, 2 and so on until the
-            // first gap. The id read here is not added to the list.
+            // first gap. Each id is added to the list with its "ToolState" as checked state.
             while(option != null && option.Value != null)
             {
                 try
@@ -167,7 +167,11 @@ namespace Torvolio.PlugIns.HtmlHelp
                     string id = null;
                     try
                     {
-                        id = category.GetValue<string>("id", string.Empty);
+                        id = category.GetValue<string>(string.Format("ToolType{0}{1}",
+                            CyConfig.DefaultTypeSubTypeSeparator, i), string.Empty);
+                        this.displayHelpList.Add(new CheckableHtmlHelpEntry(id, null, null, null,
+                            category.GetValue<bool>(string.Format("ToolState{0}{1}",
+                            CyConfig.DefaultTypeSubTypeSeparator, i), false), null));
                     }
                     catch(System.Exception e)
                     {
