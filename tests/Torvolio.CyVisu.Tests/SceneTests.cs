@@ -1,8 +1,13 @@
+using System;
+using System.IO;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyVisu;
+using Torvolio.CyVisu.Collections;
+using Torvolio.CyVisu.Files;
 using Torvolio.CyVisu.Public;
+using Torvolio.PrilaZo.IO;
 using Xunit;
 
 namespace Torvolio.CyVisu.Tests
@@ -138,6 +143,34 @@ namespace Torvolio.CyVisu.Tests
             Assert.True(box.IntersectsRay(new Ray(new Vector3(0, -5, 0), new Vector3(0, 1, 0))));
             box.TransformControl.MoveBy(10, 0, 0);
             Assert.True(box.IntersectsRay(new Ray(new Vector3(10, -5, 0), new Vector3(0, 1, 0))));
+        }
+
+        /// <summary>An object file that lists a child before its parent loads as the parent, with the child below it.</summary>
+        [Fact]
+        public void AnObjectFileListingAChildFirstLoadsAsItsRoot()
+        {
+            ISceneNode root = SceneManager.CreateSceneNode("BoxNode");
+            SceneManager.CreateSceneNode("BoxNode").Parent = root;
+            MemoryStream written = new MemoryStream();
+            Assert.True(SceneManager.WriteSceneNode(root, written, ".cyg"));
+
+            TorvolioFile file = new TorvolioFile();
+            written.Position = 0;
+            Assert.True(file.Read(written));
+            // the writer puts the parent's geometry right before its child's
+            int first = 0;
+            while (file.Chunks[first].ChunkID != TorvolioChunkIDs.CYG_CHUNK_ID_GEODATA)
+                first++;
+            FileChunk parent = file.Chunks[first];
+            file.Chunks[first] = file.Chunks[first + 1];
+            file.Chunks[first + 1] = parent;
+            MemoryStream reordered = new MemoryStream();
+            Assert.True(file.Write(reordered));
+            reordered.Position = 0;
+
+            ISceneNode loaded = SceneManager.LoadSceneNode(reordered, ".cyg");
+            Assert.Null(loaded.Parent);
+            Assert.Equal(1, loaded.ChildCount);
         }
 
         private static Poly3 Square(double x, double y, double size)

@@ -650,11 +650,13 @@ namespace Torvolio.CyVisu.Files
                 }
                 // objectCount should not be null here please
                 int nRoots = 0;
+                int rootIndex = 0;
                 for(int i = 0; i < data.objectCount; i++)
                 {
                     if(data.objects[i].obj.Parent == null)
                     {
                         nRoots++;
+                        rootIndex = i;
                     }
                 }
                 // nRoots should not be 0 here please
@@ -667,39 +669,39 @@ namespace Torvolio.CyVisu.Files
                 // root.Count > 1 indicates a group node
                 if(nRoots == 1)
                 {
-                    data.objects[0].obj.DefaultZ = data.defaultZ;
+                    data.objects[rootIndex].obj.DefaultZ = data.defaultZ;
                     // featureFlags bits are checked in priority order: 1 Fixed, 2 Floor, 4
                     // Ceiling, 8 None. With none of these set, DropMode is left as it was. For
                     // example, 3 gives Fixed.
                     if((data.featureFlags & 1u) == 1u)
                     {
-                        data.objects[0].obj.DropMode = DropMode.Fixed;
+                        data.objects[rootIndex].obj.DropMode = DropMode.Fixed;
                     }
                     else if((data.featureFlags & 2u) == 2u)
                     {
-                        data.objects[0].obj.DropMode = DropMode.Floor;
+                        data.objects[rootIndex].obj.DropMode = DropMode.Floor;
                     }
                     else if((data.featureFlags & 4u) == 4u)
                     {
-                        data.objects[0].obj.DropMode = DropMode.Ceiling;
+                        data.objects[rootIndex].obj.DropMode = DropMode.Ceiling;
                     }
                     else if((data.featureFlags & 8u) == 8u)
                     {
-                        data.objects[0].obj.DropMode = DropMode.None;
+                        data.objects[rootIndex].obj.DropMode = DropMode.None;
                     }
                     if(data.NonVisualChunks != null)
                     {
                         foreach(FileChunk c in data.NonVisualChunks)
                         {
                             // The clones are cloned again, so each node gets its own copies.
-                            data.objects[0].obj.NonVisualChunks.Add((FileChunk)(c.Clone()));
+                            data.objects[rootIndex].obj.NonVisualChunks.Add((FileChunk)(c.Clone()));
                         }
                     }
                     if(bOpenedLocal)
                     {
                         inStream.Close();
                     }
-                    Data.Scene = data.objects[0].obj;
+                    Data.Scene = data.objects[rootIndex].obj;
                     return Data.Scene;
                 }
                 else
