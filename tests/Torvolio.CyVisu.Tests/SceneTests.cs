@@ -145,6 +145,18 @@ namespace Torvolio.CyVisu.Tests
             Assert.True(box.IntersectsRay(new Ray(new Vector3(10, -5, 0), new Vector3(0, 1, 0))));
         }
 
+        /// <summary>A material saved with a negative normal map gain reads back with that gain.</summary>
+        [Fact]
+        public void AMaterialKeepsANegativeNormalMapGain()
+        {
+            IMaterial saved = SceneManager.CreateBaseMaterial();
+            saved.NormalMapGain = -0.5;
+            Guid matID, texID, nrmID, nameID;
+            bool loaded;
+            IMaterial read = CygFile.DecodeMaterialChunk(CygFile.CreateMaterialChunk(saved), out matID, out texID, out nrmID, out nameID, false, out loaded);
+            Assert.Equal(-0.5, read.NormalMapGain, 6);
+        }
+
         /// <summary>An object file that lists a child before its parent loads as the parent, with the child below it.</summary>
         [Fact]
         public void AnObjectFileListingAChildFirstLoadsAsItsRoot()

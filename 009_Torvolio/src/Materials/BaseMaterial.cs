@@ -840,8 +840,10 @@ namespace Materials
 			bWriter.Write( ( byte )( textureMix * 255.0 ) );
 			bWriter.Write( ( byte )( normalMapGain * 255.0 ) );
 			bWriter.Write( ( float ) specularIntensity );
-			// The return value is the byte count: two bytes plus one 4-byte float.
-			return( 1+1+4 );
+			// The byte above cannot hold a negative gain, so the gain follows with its sign.
+			bWriter.Write( ( float ) normalMapGain );
+			// The return value is the byte count: two bytes plus two 4-byte floats.
+			return( 1+1+4+4 );
 		}
 
 		/// <summary>
@@ -860,8 +862,9 @@ namespace Materials
 				{
 					BinaryReader bReader = new BinaryReader( inStream, enc );
 					// Chunks are read according to their length: 1 byte gives only the mix, 2
-					// bytes also give the gain, and more also give the specular float. Fields not
-					// read keep their current values. For example, 153 reads back as 0.6.
+					// bytes also give the gain, more also give the specular float, and more again
+					// the gain with its sign. Fields not read keep their current values. For
+					// example, 153 reads back as 0.6.
 					textureMix = bReader.ReadByte() / 255.0;
 					if ( dataLen > 1 )
 					{
@@ -869,6 +872,10 @@ namespace Materials
 						if ( dataLen > 2 )
 						{
 							specularIntensity = bReader.ReadSingle();
+							if ( dataLen > 6 )
+							{
+								normalMapGain = bReader.ReadSingle();
+							}
 						}
 					}
 				}
