@@ -145,6 +145,33 @@ namespace Torvolio.CyVisu.Tests
             Assert.True(box.IntersectsRay(new Ray(new Vector3(10, -5, 0), new Vector3(0, 1, 0))));
         }
 
+        /// <summary>A unique list refuses a range that holds the same element twice, as it refuses one already in the list,
+        /// and stays unchanged; it takes a list with spare room while it holds a null.</summary>
+        [Fact]
+        public void AUniqueListRefusesARangeThatHoldsAnElementTwice()
+        {
+            IMaterial material = SceneManager.CreateBaseMaterial();
+            MaterialList materials = new MaterialList();
+            materials.IsUnique = true;
+            Assert.Throws<NotSupportedException>(() => materials.AddRange(new IMaterial[] { material, material }));
+            Assert.Equal(0, materials.Count);
+
+            materials.Add(null);
+            MaterialList more = new MaterialList();
+            more.Add(material);
+            materials.AddRange(more);
+            Assert.Equal(2, materials.Count);
+
+            ISceneGraph scene = SceneManager.CreateSceneGraph();
+            SceneGraphList twice = new SceneGraphList();
+            twice.Add(scene);
+            twice.Add(scene);
+            SceneGraphList scenes = new SceneGraphList();
+            scenes.IsUnique = true;
+            Assert.Throws<NotSupportedException>(() => scenes.AddRange(twice));
+            Assert.Equal(0, scenes.Count);
+        }
+
         /// <summary>A material saved with a negative normal map gain reads back with that gain.</summary>
         [Fact]
         public void AMaterialKeepsANegativeNormalMapGain()

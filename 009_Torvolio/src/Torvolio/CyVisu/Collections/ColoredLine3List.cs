@@ -519,6 +519,12 @@ namespace Torvolio.CyVisu.Collections
 				for (int index = 0; index < count; index++)
 				{
 					this.EnsureUnique(values[index]);
+					// A value met earlier in the same range is a duplicate as well.
+					if (Array.IndexOf(values, values[index], 0, index) >= 0)
+					{
+						throw new NotSupportedException(
+							"Unique collections cannot contain duplicate elements.");
+					}
 				}
 			}
 			// The capacity check and the copy use only the first count slots of values. Callers

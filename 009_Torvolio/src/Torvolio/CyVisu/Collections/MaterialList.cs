@@ -906,10 +906,16 @@ namespace Torvolio.CyVisu.Collections
 
 			if (this._data.IsUnique)
 			{
-				// On a unique list each source element is checked against the existing contents
-				// before anything is copied, so a failed check leaves the list unchanged.
-				foreach (IMaterial material in array)
-					CheckDuplicate(material);
+				// On a unique list each of the count source elements is checked against the
+				// existing contents and against the elements before it in the range, before
+				// anything is copied, so a failed check leaves the list unchanged.
+				for (int i = 0; i < count; i++)
+				{
+					CheckDuplicate(array[i]);
+					if (Array.IndexOf(array, array[i], 0, i) >= 0)
+						throw new NotSupportedException(
+							"Unique collections cannot contain duplicate elements.");
+				}
 			}
 			// Growth happens once for the whole range rather than once per element.
 			if (this._data.Count + count > this._data.Items.Length)

@@ -1286,12 +1286,16 @@ namespace Torvolio.CyVisu.Collections
 			// Checks for duplicate elements.
 			if (this._data.IsUnique)
 			{
-				// Each incoming item is checked only against items already in the list, never
-				// against the other incoming items. Duplicates within the same array or list are
-				// therefore not detected here. The whole check runs before any copying, so a throw
-				// leaves the list unchanged.
+				// Each incoming item is checked against items already in the list and against
+				// the incoming items before it. The whole check runs before any copying, so a
+				// throw leaves the list unchanged.
 				for (int i = 0; i < length; i++)
+				{
 					this.EnsureUniqueness(array[i]);
+					if (Array.IndexOf(array, array[i], 0, i) >= 0)
+						throw new NotSupportedException("Unique collections " 
+							+ "cannot contain duplicate elements.");
+				}
 			}
 				
 			// Resizes if needed.

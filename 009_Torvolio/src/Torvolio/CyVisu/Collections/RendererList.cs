@@ -470,12 +470,17 @@ namespace Torvolio.CyVisu.Collections
 		void AddRange(IRenderer[] items, int count)
 		{
 			if (count == 0) return;
-			// Each item is checked only against elements already in this list. Nothing is added
-			// until every check passes, so a duplicate leaves the list unchanged.
+			// Each item is checked against elements already in this list and against the items
+			// before it in the range. Nothing is added until every check passes, so a duplicate
+			// leaves the list unchanged.
 			if (this._data.IsUnique)
 			{
 				for (var i = 0; i < count; ++i)
+				{
 					CheckUnique(items[i]);
+					if (Array.IndexOf(items, items[i], 0, i) >= 0)
+						throw new NotSupportedException("Unique collections cannot contain duplicate elements.");
+				}
 			}
 			// The capacity is raised only when the new total does not fit. Example: with 16 slots,
 			// 10 used and 8 added, EnsureCapacity(18) is called and the array grows to 32.

@@ -1118,10 +1118,15 @@ namespace Torvolio.CyVisu.Collections
 
 		if( this._data.IsUnique)
 		{
-			// Need to set unique, check for duplicates
-			foreach( Torvolio.CyVisu.Public.ISceneGraph value in collection)
+			// Need to set unique, check for duplicates, also within the added range
+			for( int i = 0; i < count; i++)
 			{
-				ValidateUniqueInternal( value); // Throws if fails
+				ValidateUniqueInternal( collection[ i]); // Throws if fails
+				if( System.Array.IndexOf( collection, collection[ i], 0, i) >= 0)
+				{
+					throw new System.NotSupportedException(
+						"Unique collections cannot contain duplicate elements.");
+				}
 			}
 		}
 

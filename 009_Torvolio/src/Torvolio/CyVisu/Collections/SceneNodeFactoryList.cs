@@ -531,9 +531,14 @@ namespace Torvolio.CyVisu.Collections
 			}
 			if (_data.IsUnique)
 			{
-				foreach (ISceneNodeFactory value in values)
+				for (int i = 0; i < count; i++)
 				{
-					VerifyValue(value);
+					VerifyValue(values[i]);
+					// A value met earlier in the same range is a duplicate as well.
+					if (Array.IndexOf(values, values[i], 0, i) >= 0)
+					{
+						throw new NotSupportedException("Unique collections cannot contain duplicate elements.");
+					}
 				}
 			}
 			if (_data.Count + count > _data.Items.Length)

@@ -692,10 +692,15 @@ namespace Torvolio.CyVisu.Collections {
             // All elements are checked before any is copied, so a rejected batch adds nothing.
             if( _data.IsUnique )
                 {
-                    // Each element is compared only with what the list already holds, not with the
-                    // others in the same batch.
-                    for( int i = 0; i < count; i++ )
+                    // Each element is compared with what the list already holds and with the
+                    // ones before it in the same batch.
+                    for( int i = 0; i < count; i++ ) {
                         CheckUnique(array[i]);
+                        if( Array.IndexOf(array, array[i], 0, i) >= 0 )
+                            throw new NotSupportedException(
+                                "Unique collections cannot contain "
+                                    + "duplicate elements.");
+                    }
                 }
             
             // Growth reaches at least Count + count in one step. For example, Count 10, adding 30
