@@ -6,6 +6,7 @@ using Torvolio.CaltaRa.Elements;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyGUI.Base;
+using Torvolio.CyGUI.Controls;
 using Torvolio.PlugIns.SolarPlants.Flat;
 using Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard;
 using Torvolio.CyMath;
@@ -477,6 +478,53 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
                 area = Assert.Single(doc.FindBaseObjectsByType<BaseSolarArea>(false, null));
                 Assert.Single(area.Props.Contour.Contours);
                 Assert.Equal(modules, area.Props.Grid.ModuleCntCommon);
+            });
+        }
+
+        /// <summary>A new document with a flat roof solar area of about 10 m x 6 m (the solar category's area drop-down,
+        /// its rectangle entry), in a plan view zoomed out to show it.</summary>
+        static BaseSolarArea NewFlatRoofArea(MDIParent window, out View2D view)
+        {
+            ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+            window.InvokeToolClickEvent("New2DView");
+            view = (View2D)window.ActiveMdiChild;
+            for (int i = 0; i < 6; i++)
+                window.InvokeToolClickEvent("ZoomOut");
+            window.InvokeToolClickEvent(SolarCategory);
+            window.InvokeToolClickEvent(AreaRectangle);
+            ClickAt(view, 3, 3);
+            ClickAt(view, 3, 3);
+            ClickAt(view, 13, 9);
+            return Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseSolarArea>(false, null));
+        }
+
+        /// <summary>On a flat roof area's module grid dialog the user chooses vertical mounting, ticks the stands between
+        /// the modules and types a module slope of 12.5°: the grid takes them, with the vertical stand (the mounting box
+        /// and the stands box reached nothing).</summary>
+        [Fact]
+        public void MountingAndSlopeSetOnTheGridDialogReachTheGridAndAreReadBack()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseSolarArea area = NewFlatRoofArea(window, out View2D view);
+                window.InvokeToolClickEvent(GridStandard);
+                ClickAt(view, 6, area.Props.Contour.Contours[0].GetBBox().min.y);
+                ProgramWindow.Answering(form =>
+                {
+                    ProgramWindow.AllControls(form).OfType<ComboBox>().Single(c => c.Name == "cboMounting").SelectedIndex = 1;
+                    ProgramWindow.AllControls(form).OfType<CheckBox>().Single(c => c.Name == "cBStandBetweenModul").Checked = true;
+                    TextBoxBase box = ProgramWindow.AllControls(ProgramWindow.AllControls(form).OfType<NumericEditor>()
+                        .Single(c => c.Name == "numModuleSlope")).OfType<TextBoxBase>().First();
+                    box.Focus();
+                    box.Text = "12.5";
+                    Button ok = ProgramWindow.Confirm(form);
+                    ok.Focus();
+                    return ok;
+                }, () => ClickAt(view, 3.5, 3.5));
+                GenericFlatProperties grid = (GenericFlatProperties)area.Properties.GetTypedObject(typeof(GenericFlatProperties));
+                Assert.Equal(12.5, grid.ModuleSlope, 6);
+                Assert.Equal("VerticalPedestal.cyg", grid.StandFile);
+                Assert.True(grid.StandOnTheEnds);
             });
         }
     }

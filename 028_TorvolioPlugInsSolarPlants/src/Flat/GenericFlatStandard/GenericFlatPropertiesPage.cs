@@ -853,6 +853,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 			resources.GetString("cboMounting.Items1")});
 			resources.ApplyResources(this.cboMounting, "cboMounting");
 			this.cboMounting.Name = "cboMounting";
+			this.cboMounting.SelectedIndexChanged += new System.EventHandler(this.OnMountingComboSelectionChanged);
 			// 
 			// label1
 			// 
@@ -905,6 +906,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 			// 
 			resources.ApplyResources(this.cBStandBetweenModul, "cBStandBetweenModul");
 			this.cBStandBetweenModul.Name = "cBStandBetweenModul";
+			this.cBStandBetweenModul.CheckedChanged += new System.EventHandler(this.OnStandBetweenChanged);
 			this.cBStandBetweenModul.UseVisualStyleBackColor = true;
 			// 
 			// numStandDistance
