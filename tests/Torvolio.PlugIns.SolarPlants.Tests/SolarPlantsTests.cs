@@ -1,6 +1,8 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using System.Reflection;
+using System.Runtime.Serialization;
 using System.Windows.Forms;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CyCore;
@@ -498,9 +500,20 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
             return Assert.Single(CyApp.ActiveDocument.FindBaseObjectsByType<BaseSolarArea>(false, null));
         }
 
+        /// <summary>The object written as a document writes it (GetObjectData) and read back by its serialization
+        /// constructor.</summary>
+        static T ReadBack<T>(T stored) where T : ISerializable
+        {
+            var context = new StreamingContext(StreamingContextStates.File);
+            var info = new SerializationInfo(typeof(T), new FormatterConverter());
+            stored.GetObjectData(info, context);
+            return (T)Activator.CreateInstance(typeof(T), BindingFlags.NonPublic | BindingFlags.Instance, null, new object[] { info, context }, null);
+        }
+
         /// <summary>On a flat roof area's module grid dialog the user chooses vertical mounting, ticks the stands between
         /// the modules and types a module slope of 12.5°: the grid takes them, with the vertical stand (the mounting box
-        /// and the stands box reached nothing).</summary>
+        /// and the stands box reached nothing). Written and read back as a document does, the grid keeps its slope and
+        /// orientation and so its field size (it came back at 20° and horizontal).</summary>
         [Fact]
         public void MountingAndSlopeSetOnTheGridDialogReachTheGridAndAreReadBack()
         {
@@ -525,6 +538,12 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
                 Assert.Equal(12.5, grid.ModuleSlope, 6);
                 Assert.Equal("VerticalPedestal.cyg", grid.StandFile);
                 Assert.True(grid.StandOnTheEnds);
+
+                GenericFlatProperties read = ReadBack(grid);
+                read.OnReconstructReferences();
+                Assert.Equal(12.5, read.ModuleSlope, 6);
+                Assert.Equal(grid.FieldSize.x, read.FieldSize.x, 6);
+                Assert.Equal(grid.FieldSize.y, read.FieldSize.y, 6);
             });
         }
     }

@@ -27,7 +27,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
     [ClassVersion(GenericFlatProperties.CurrentDataVersion)]
     public class GenericFlatProperties : FlatRoofBaseProperties, ICyDialogPageProvider
     {
-        private const int CurrentDataVersion = 105;
+        private const int CurrentDataVersion = 106;
 
         private const double _profileHeightH = 0.04;
 
@@ -216,9 +216,9 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
                 _standDist = info.GetDouble("standDistance");
                 _shadowDistAuto = info.GetBoolean("shadowDistAuto");
 
-                // Clamp ids exist only from data version 103 on, and isOneTurn from 104 on. Older
-                // data keeps the field defaults. Any read failure is logged, and the remaining
-                // fields also keep their defaults.
+                // Clamp ids exist only from data version 103 on, isOneTurn from 104 on, and the
+                // module slope and orientation from 106 on. Older data keeps the field defaults.
+                // Any read failure is logged, and the remaining fields also keep their defaults.
                 if (base.DataVersion > 102)
                 {
                     _clampId = info.GetString("clampId");
@@ -226,6 +226,11 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
                 }
                 if (base.DataVersion > 103)
                     _isOneTurn = info.GetBoolean("isOneTurn");
+                if (base.DataVersion > 105)
+                {
+                    _edgeSlopeDegree = info.GetDouble("moduleSlope");
+                    _moduleOrientation = (eModulOrientation)info.GetValue("moduleOrientation", typeof(eModulOrientation));
+                }
             }
             catch (Exception ex)
             {
@@ -337,6 +342,8 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
             info.AddValue("clampId", _clampId);
             info.AddValue("midClampId", _midClampId);
             info.AddValue("isOneTurn", _isOneTurn);
+            info.AddValue("moduleSlope", _edgeSlopeDegree);
+            info.AddValue("moduleOrientation", _moduleOrientation);
         }
 
         #region Overrided
