@@ -10,6 +10,7 @@ using Torvolio.CyCore.Tools;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
 using Torvolio.PlugIns.SolarPlants.Flat;
+using Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed;
 using Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard;
 using Torvolio.CyMath;
 using Torvolio.Tests;
@@ -513,7 +514,8 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
         /// <summary>On a flat roof area's module grid dialog the user chooses vertical mounting, ticks the stands between
         /// the modules and types a module slope of 12.5°: the grid takes them, with the vertical stand (the mounting box
         /// and the stands box reached nothing). Written and read back as a document does, the grid keeps its slope and
-        /// orientation and so its field size (it came back at 20° and horizontal).</summary>
+        /// orientation and so its field size (it came back at 20° and horizontal). A back-to-back grid's slope of 12.5°
+        /// is read back as 12.5°, not rounded to 12°.</summary>
         [Fact]
         public void MountingAndSlopeSetOnTheGridDialogReachTheGridAndAreReadBack()
         {
@@ -544,6 +546,8 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
                 Assert.Equal(12.5, read.ModuleSlope, 6);
                 Assert.Equal(grid.FieldSize.x, read.FieldSize.x, 6);
                 Assert.Equal(grid.FieldSize.y, read.FieldSize.y, 6);
+
+                Assert.Equal(12.5, ReadBack(new GenericFlatOpposedProperties { ModuleSlope = 12.5 }).ModuleSlope);
             });
         }
     }

@@ -152,7 +152,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
 				m_ridgeDistance             = info.GetDouble("ridgeDistance");
 				m_standDistance             = info.GetDouble("standDistance");
 				m_bShadowDistAuto           = info.GetBoolean("shadowDistAuto");
-				m_moduleSlopeRad					= info.GetInt16("moduleSlope");
+				m_moduleSlopeRad					= info.GetDouble("moduleSlope");
 
 				// The orientation is stored as an enum value and cast back. Adding enum members
 				// changes nothing for stored data only if existing numeric values stay put.
