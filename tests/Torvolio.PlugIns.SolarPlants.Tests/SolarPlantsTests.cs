@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Runtime.Serialization;
@@ -9,6 +10,7 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
+using Torvolio.CyVisu.Public;
 using Torvolio.PlugIns.SolarPlants.Flat;
 using Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed;
 using Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard;
@@ -549,6 +551,46 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
 
                 Assert.Equal(12.5, ReadBack(new GenericFlatOpposedProperties { ModuleSlope = 12.5 }).ModuleSlope);
             });
+        }
+
+        /// <summary>On a flat roof area's module grid dialog the user picks another module with the module selector (a
+        /// module of 350 Wp in a folder of its own): the grid takes that module (the pick reached nothing).</summary>
+        [Fact]
+        public void AModulePickedOnTheGridDialogReachesTheGrid()
+        {
+            string folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName;
+            string file = Path.Combine(folder, "Module 350.cyg");
+            try
+            {
+                ProgramWindow.Run(window =>
+                {
+                    BaseSolarArea area = NewFlatRoofArea(window, out View2D view);
+                    ISceneNode module = SceneManager.LoadSceneNode(Path.Combine(Path.GetDirectoryName(typeof(SolarPlantsTests).Assembly.Location),
+                        "AEC", "Solar", "Flat", "Solar_vertikal", "SV-235-2.cyg"));
+                    module.NonVisualChunks.Add(BaseRoofPanel.WriteRoofPanelChunk(new BaseRoofPanelContour { PeakPower = 350 }));
+                    Assert.True(SceneManager.WriteSceneNode(module, file));
+
+                    window.InvokeToolClickEvent(GridStandard);
+                    ClickAt(view, 6, area.Props.Contour.Contours[0].GetBBox().min.y);
+                    ProgramWindow.Answering(form =>
+                    {
+                        CatalogFileSelector chooser = ProgramWindow.AllControls(form).OfType<CatalogFileSelector>().Single(c => c.Name == "catalogFileSelector");
+                        ProgramWindow.Key(chooser, Keys.F4);
+                        // the file as a double-click on it in the drop-down's list sets it (the list here shows no
+                        // module: no object loader is registered for its file types)
+                        chooser.File = file;
+                        return ProgramWindow.Confirm(form);
+                    }, () => ClickAt(view, 3.5, 3.5));
+
+                    GenericFlatProperties grid = (GenericFlatProperties)area.Properties.GetTypedObject(typeof(GenericFlatProperties));
+                    Assert.Equal(file, Path.GetFullPath(grid.ObjectFile));
+                    Assert.True(area.Props.Grid.ModuleCntCommon > 0);
+                });
+            }
+            finally
+            {
+                Directory.Delete(folder, true);
+            }
         }
     }
 }

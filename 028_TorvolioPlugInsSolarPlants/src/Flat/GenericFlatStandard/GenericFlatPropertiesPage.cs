@@ -737,6 +737,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 			this.catalogFileSelector.DisplayFilter = null;
 			resources.ApplyResources(this.catalogFileSelector, "catalogFileSelector");
 			this.catalogFileSelector.Name = "catalogFileSelector";
+			this.catalogFileSelector.FileChanged += new Torvolio.CyGUI.Controls.FileChangedEventHandler(this.OnFileChanged);
 			this.catalogFileSelector.SplitButton = false;
 			// 
 			// lblFile
