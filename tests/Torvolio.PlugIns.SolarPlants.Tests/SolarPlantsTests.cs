@@ -554,7 +554,8 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
         }
 
         /// <summary>On a flat roof area's module grid dialog the user picks another module with the module selector (a
-        /// module of 350 Wp in a folder of its own): the grid takes that module (the pick reached nothing).</summary>
+        /// module of 350 Wp in a folder of its own): the grid takes that module and its peak power (the pick reached
+        /// nothing, and the page then read the power of the module the grid had before).</summary>
         [Fact]
         public void AModulePickedOnTheGridDialogReachesTheGrid()
         {
@@ -584,6 +585,7 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
 
                     GenericFlatProperties grid = (GenericFlatProperties)area.Properties.GetTypedObject(typeof(GenericFlatProperties));
                     Assert.Equal(file, Path.GetFullPath(grid.ObjectFile));
+                    Assert.Equal(350, grid.PeakPower);
                     Assert.True(area.Props.Grid.ModuleCntCommon > 0);
                 });
             }

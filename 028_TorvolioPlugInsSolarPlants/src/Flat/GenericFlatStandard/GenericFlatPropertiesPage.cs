@@ -550,11 +550,11 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 				prop.ModuleName = sender.ToString();
 			}
 
-			// The scene node is taken before ReLoadModule(true) runs. What follows reads panel
-			// data and article sizes from that node.
+			// The scene node is taken after CalcStandDistance(true) has loaded the selected module.
+			// What follows reads panel data and article sizes from that node.
+			prop.CalcStandDistance(true);
 			ISceneNode newObject = prop.SolarModule;
 
-			prop.CalcStandDistance(true);
 			UpdateDialogData( false );
 
 			if (newObject != null)
