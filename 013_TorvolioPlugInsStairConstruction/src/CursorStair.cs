@@ -244,9 +244,6 @@ namespace Torvolio.PlugIns.StairConstruction
       if (!computed)
         return false;
       Poly3List polyList = new Poly3List();
-      // The box is taken while the list is still empty, so the cursor hull does not grow with the
-      // polygons added below.
-      this.oBBox = new Poly2List(polyList).GetBBox();
       for (CurveBaseEle curveBaseEle = stair.CurveWalkingLine.Elements[0]; curveBaseEle != null; curveBaseEle = curveBaseEle.NextChainLink)
       {
         if (curveBaseEle.Tag is LandingElement)
@@ -275,6 +272,8 @@ namespace Torvolio.PlugIns.StairConstruction
           polyList.Add(po);
         }
       }
+      // The cursor hull is the box round the landings and steps drawn above.
+      this.oBBox = new Poly2List(polyList).GetBBox();
       Poly2 pointsXy = stair.CurveWalkingLine.GetPointsXY();
       for (int index = 1; index < pointsXy.Points.Count; ++index)
       {

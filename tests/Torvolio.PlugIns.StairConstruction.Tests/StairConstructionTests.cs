@@ -612,6 +612,32 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
             });
         }
 
+        /// <summary>The straight stair's first point (0,0) taken, then the mouse moved to (3.5,0) in the plan: the stair
+        /// previewed there and the cursor's hull, by which its outline snaps, spans the previewed steps from the first
+        /// point to the mouse across the stair's width.</summary>
+        [Fact]
+        public void TheStairCursorsHullSpansThePreviewedStair()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                View2D view = (View2D)CyApp.ActiveView;
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("StairConstruction").ToString());
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("StairConObject").ToString());
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("StairConObjectHow1").ToString());
+                ProgramWindow.Point(0, 0);
+                System.Drawing.Point at = ((ViewMap2D)view.ViewMap).WCtoDC(new Vector3(3.5, 0, 0));
+                ProgramWindow.Mouse(view, "MouseMove", at.X, at.Y, MouseButtons.None);
+                Tool tool = doc.ToolStack.Peek();
+                CyMath.Geo3D.Poly3 hull = (CyMath.Geo3D.Poly3)((CursorStair)tool.Cursor).GetCursorHull(tool.CurrentPoint, (ViewMapGeo)view.ViewMap);
+                double width = ((BaseStairProperties)CyApp.BaseProps.FindBaseProperties(typeof(BaseStair), 0)).StairWidth;
+                Assert.Equal(0, hull.Points.Min(p => p.x), 6);
+                Assert.Equal(tool.CurrentPoint.x, hull.Points.Max(p => p.x), 6);
+                Assert.Equal(width, hull.Points.Max(p => p.y) - hull.Points.Min(p => p.y), 6);
+                doc.ToolStack.AbortAllTools();
+            });
+        }
+
         /// <summary>A field of a dialog page entered or left, as the window system raises it.</summary>
         static void Focus(Control control, string what) =>
             typeof(Control).GetMethod(what, System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic, null, new[] { typeof(EventArgs) }, null)
