@@ -2044,6 +2044,38 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>The single foundation's circle tools: "two points, diameter" on (0,0) and (6,0) shows and puts a round
+        /// footing of diameter 6 between its points; "two points, radius" on (10,0) and (13,4) one round (10,0) of radius
+        /// 5.</summary>
+        [Fact]
+        public void TheFoundationCircleToolsPutTheFootingOnTheirDiameterOrRadius()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                Action<double, double, double, Torvolio.CyVisu.Public.IBounds> round = (x, y, r, box) =>
+                {
+                    Assert.True(Math.Abs(box.BoxMin.x - (x - r)) < 0.01 && Math.Abs(box.BoxMax.x - (x + r)) < 0.01, "x " + box.BoxMin.x + " to " + box.BoxMax.x);
+                    Assert.True(Math.Abs(box.BoxMin.y - (y - r)) < 0.01 && Math.Abs(box.BoxMax.y - (y + r)) < 0.01, "y " + box.BoxMin.y + " to " + box.BoxMax.y);
+                };
+                ClickPlugInTool(window, view, "FoundationToolData", "FoundationCircleTwoPointsDiameter");
+                ProgramWindow.Point(0, 0);
+                CyCore.Tools.Tool tool = CyApp.ActiveDocument.ToolStack.Peek();
+                CyMath.Geo3D.Poly3 shown = (CyMath.Geo3D.Poly3)typeof(CyCore.Cursors.CursorPolygon).GetMethod("GetCursorPoly", BindingFlags.Instance | BindingFlags.NonPublic)
+                    .Invoke(tool.Cursor, new object[] { new Vector3(6, 0, 0) });
+                Assert.Equal(0, shown.Points.Min(p => p.x), 6);
+                Assert.Equal(6, shown.Points.Max(p => p.x), 6);
+                ProgramWindow.Point(6, 0);
+                round(3, 0, 3, Assert.Single(Inserted<BaseFoundation>(view)).Solids.GetBounds());
+                CyApp.ActiveDocument.ToolStack.AbortAllTools();
+
+                ClickPlugInTool(window, view, "FoundationToolData", "FoundationCircleTwoPointsRadius");
+                ProgramWindow.Point(10, 0);
+                ProgramWindow.Point(13, 4);
+                round(10, 0, 5, Assert.Single(Inserted<BaseFoundation>(view), f => f.Solids.GetBounds().BoxMax.x > 7).Solids.GetBounds());
+            });
+        }
+
         /// <summary>A ceiling drawn with its rectangle tool gets a hole from the ceiling hole tool ("free") at a click
         /// on it in the plan: the hole is one of the ceiling's openings and cuts the ceiling's solid, and the ceiling's area
         /// is its top face's, round the hole.</summary>

@@ -98,8 +98,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
       
       switch (Type)
       {
-        case CircleType.CIRCLE_2P_DIAMETER:
-        case CircleType.Diameter2Points:
+        case CircleType.CIRCLE_2P_RADIUS:
+        case CircleType.Radius2Points:
           {
             // The first point is the centre here and the distance to the second is the radius;
             // with points (0,0) and (3,4) the radius is 5.
@@ -111,8 +111,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
             document.Insert(foundation, foil, undoText);
             break;
           }
-        case CircleType.CIRCLE_2P_RADIUS:
-        case CircleType.Radius2Points:
+        case CircleType.CIRCLE_2P_DIAMETER:
+        case CircleType.Diameter2Points:
           {
             // The two points span a diameter: with (0,0) and (6,0) the centre is (3,0) and the
             // radius 3.

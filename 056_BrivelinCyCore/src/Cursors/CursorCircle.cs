@@ -43,7 +43,7 @@ namespace Torvolio.CyCore.Cursors
 				center = new Vector3(c.x, c.y, first.z);
 			}
 			else if (circleTool.Type == ToolCircle.CircleType.CenterDiameter || circleTool.Type == ToolCircle.CircleType.ThreePointsToCircle
-				|| circleTool.Type == ToolCircle.CircleType.Radius2Points || circleTool.Type == ToolCircle.CircleType.Radius3Points)
+				|| circleTool.Type == ToolCircle.CircleType.Diameter2Points || circleTool.Type == ToolCircle.CircleType.Radius3Points)
 			{
 				center = new Vector3((first.x + point.x) / 2.0, (first.y + point.y) / 2.0, first.z);
 			}
