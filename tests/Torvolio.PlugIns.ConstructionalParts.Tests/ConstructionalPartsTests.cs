@@ -2076,6 +2076,34 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
             });
         }
 
+        /// <summary>The single foundation's polygon, rectangle and circle tools on the storey of a new document: the point
+        /// each takes from the mouse in the plan lies on one working plane, the storey's height less the foundation's
+        /// thickness.</summary>
+        [Fact]
+        public void TheFoundationToolsTakeTheirPointsOnOneWorkingPlane()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                Point at = ((ViewMapGeo)view.ViewMap).WCtoDC(new Vector3(1, 1, 0));
+                Func<string, double> z = how =>
+                {
+                    ClickPlugInTool(window, view, "FoundationToolData", how);
+                    ProgramWindow.Mouse(view, "MouseMove", at.X, at.Y, MouseButtons.None);
+                    double taken = CyApp.ActiveDocument.ToolStack.Peek().CurrentPoint.z;
+                    CyApp.ActiveDocument.ToolStack.AbortAllTools();
+                    return taken;
+                };
+                double thickness = ((CaltaRa.Elements.Foundation.BaseFoundationProperties)CyApp.BaseProps.FindBasePropertiesList(typeof(BaseFoundation), 0)
+                    .GetTypedObject(typeof(CaltaRa.Elements.Foundation.BaseFoundationProperties))).Thickness;
+                Assert.True(thickness > 0);
+                double plane = view.ActiveFoil.WorkingPlane.PlanePoint.z + CaltaRa.AECManager.GetStoryFromFoil(CyApp.ActiveDocument, view.ActiveFoil).Height - thickness;
+                Assert.Equal(plane, z("FoundationToolPoly"), 6);
+                Assert.Equal(plane, z("FoundationToolRect"), 6);
+                Assert.Equal(plane, z("FoundationCircleTwoPointsRadius"), 6);
+            });
+        }
+
         /// <summary>A ceiling drawn with its rectangle tool gets a hole from the ceiling hole tool ("free") at a click
         /// on it in the plan: the hole is one of the ceiling's openings and cuts the ceiling's solid, and the ceiling's area
         /// is its top face's, round the hole.</summary>

@@ -69,13 +69,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
         (prop as AECProperties)?.Materials.InstantiateVisuMaterials(true);
       }
       
-      // Lifts the working plane to the storey height, so picked points and preview sit at the top
-      // of the storey, not at its floor.
+      // Lifts the working plane to the storey height less the foundation thickness, so picked
+      // points sit where the footing's underside lies, as with the polygon tool.
       BStory story = AECManager.GetStoryFromFoil(document, this.foil);
 
       if (story != null && foundationProps != null)
       {
-        workingPlaneOffset = story.Height;
+        workingPlaneOffset = story.Height - foundationProps.Thickness;
       }
 
       // Replaces the cursor passed to the base constructor so the 3D preview is raised by the

@@ -44,7 +44,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
         (baseProperties as AECProperties).Materials.InstantiateVisuMaterials(true);
       BStory storyFromFoil = AECManager.GetStoryFromFoil(this.document, this.foil);
       if (storyFromFoil != null && data != null)
-        this.workingPlaneOffset = storyFromFoil.Height;
+        this.workingPlaneOffset = storyFromFoil.Height - data.Thickness;
       this.cursor = new Torvolio.CyCore.Cursors.CursorRectangle(this, true);
     }
 
