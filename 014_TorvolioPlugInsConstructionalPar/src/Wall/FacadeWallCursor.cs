@@ -184,8 +184,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                         {
                             Point dcs1 = viewMap2D.ViewManCtoDC(inters.IntersectionPoint);
                             DrawSnapLine(graphics, dcs1);
-                            return;
                         }
+                        return;
                     }
 
                     firstPoint = new Vector3(wallTool.StartPoint);
