@@ -312,11 +312,12 @@ namespace Brivelin.Plugins.Export3D
                         }
                         else
                         {
-                            // A lone node is descended through chains of single children, so for A
-                            // → B → C (each with one child) the root becomes C. A and B then leave
-                            // the exported tree but are still released below through the list.
+                            // A lone node is descended through chains of single children without
+                            // geometry of their own, so for A → B → C (A and B each with one child
+                            // and nothing to draw) the root becomes C. A and B then leave the
+                            // exported tree but are still released below through the list.
                             rootNode = exportNodes[0];
-                            while (rootNode.ChildCount == 1)
+                            while (rootNode.ChildCount == 1 && !rootNode.Drawable)
                                 rootNode = rootNode.GetChild(0);
                         }
                         // The root is renamed after the file, which may be the group node or the
