@@ -1039,8 +1039,8 @@ namespace Torvolio.PrilaZo
                 Logging.Log(null, "InitializeUnits", ex.ToString(), LoggingType.ExceptionCaught);
             }
 
-            // If the unit configuration could not be created, m_Units stays filled with null. The
-            // description check below then dereferences those null entries.
+            // If the unit configuration could not be created, m_Units stays filled with null; the
+            // loop below then creates each unit with its built-in description.
             if (cfg != null)
             {
                 foreach (UnitType unitType in unitValues)
@@ -1056,6 +1056,8 @@ namespace Torvolio.PrilaZo
             // description at index 0. This ensures every unit has at least one description.
             foreach (UnitType unitType in unitValues)
             {
+                if (m_Units[(int)unitType] == null)
+                    m_Units[(int)unitType] = new Unit(unitType);
                 if (m_Units[(int)unitType].Descriptions.Count == 0)
                 {
                     UnitDescription desc = null;
