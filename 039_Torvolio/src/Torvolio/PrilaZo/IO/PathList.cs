@@ -1054,9 +1054,11 @@ namespace Torvolio.PrilaZo.IO
 				return;
 			if (_data.IsUnique)
             {
-                foreach (var entry in c)
+                for (int i = 0; i < itemCount; i++)
                 {
-                    CheckUnique(entry);
+                    CheckUnique(c[i]);
+                    if (Array.IndexOf(c, c[i], 0, i) >= 0)
+                        throw new NotSupportedException("Unique collections cannot contain duplicate elements.");
                 }
             }
 			// The array grows once for the whole batch rather than once per item.

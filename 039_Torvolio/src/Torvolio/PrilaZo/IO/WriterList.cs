@@ -1103,10 +1103,15 @@ namespace Torvolio.PrilaZo.IO
         {
             if (arrayCount == 0)
                 return;
-            // The uniqueness check walks the whole array, including any slots beyond arrayCount.
+            // The uniqueness check walks the first arrayCount items, each against the list and
+            // against the items before it in the range.
             if (_data.IsUnique)
-                foreach (IWriter v in array)
-                    ValidateUninqueness(v);
+                for (int i = 0; i < arrayCount; i++)
+                {
+                    ValidateUninqueness(array[i]);
+                    if (Array.IndexOf(array, array[i], 0, i) >= 0)
+                        throw new NotSupportedException("Unique collections cannot contain duplicate elements.");
+                }
             // Grows once for the whole range rather than once per item.
             if (_data.Count + arrayCount > _data.Items.Length)
                 _data.EnsureCapacity(_data.Count + arrayCount);

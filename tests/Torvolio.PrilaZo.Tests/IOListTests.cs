@@ -1,0 +1,28 @@
+using System;
+using System.Linq;
+using Torvolio.PrilaZo.IO;
+using Xunit;
+
+namespace Torvolio.PrilaZo.Tests
+{
+    public class IOListTests
+    {
+        /// <summary>A unique writer or path list refuses a range that holds the same item twice, as it refuses one already
+        /// in the list, and stays unchanged.</summary>
+        [Fact]
+        public void AUniqueWriterOrPathListRefusesARangeThatHoldsAnItemTwice()
+        {
+            IWriter writer = new Torvolio.PrilaZo.IO.TextWriter();
+            WriterList writers = new WriterList();
+            writers.IsUnique = true;
+            Assert.Throws<NotSupportedException>(() => writers.AddRange(new IWriter[] { writer, writer }));
+            Assert.Equal(0, writers.Count);
+
+            PathListItem path = new PathListItem("Objects", null);
+            PathList paths = new PathList();
+            paths.IsUnique = true;
+            Assert.Throws<NotSupportedException>(() => paths.AddRange(new[] { path, path }));
+            Assert.Equal(0, paths.Count);
+        }
+    }
+}
