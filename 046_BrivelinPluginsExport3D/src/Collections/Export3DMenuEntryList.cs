@@ -724,12 +724,16 @@ namespace Brivelin.Plugins.Export3D.Collections
             if (count == 0)
                 return;
 
-            // All duplicates are checked before anything is copied, so a rejected range adds none
-            // of its items.
+            // All duplicates, also within the range, are checked before anything is copied, so a
+            // rejected range adds none of its items.
             if (_data.IsUnique)
                 // pre-verify duplicates
-                foreach (Export3DMenuEntry v in array)
-                    Private_ValidateUnique(v);
+                for (int i = 0; i < count; i++)
+                {
+                    Private_ValidateUnique(array[i]);
+                    if (System.Array.IndexOf(array, array[i], 0, i) >= 0)
+                        throw new NotSupportedException("Unique collections cannot contain duplicate elements.");
+                }
 
             // resize the list
             if (_data.Count + count > _data.Items.Length)
