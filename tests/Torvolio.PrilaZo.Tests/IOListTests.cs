@@ -7,6 +7,18 @@ namespace Torvolio.PrilaZo.Tests
 {
     public class IOListTests
     {
+        /// <summary>A path list sorts its entries by their paths, ignoring case.</summary>
+        [Fact]
+        public void APathListSortsItsEntriesByTheirPaths()
+        {
+            PathList paths = new PathList();
+            paths.AddPath("Textures");
+            paths.AddPath("materials");
+            paths.AddPath("Objects");
+            paths.Sort();
+            Assert.Equal(new[] { "materials", "Objects", "Textures" }, paths.Cast<PathListItem>().Select(p => p.Path));
+        }
+
         /// <summary>A unique writer or path list refuses a range that holds the same item twice, as it refuses one already
         /// in the list, and stays unchanged.</summary>
         [Fact]

@@ -702,12 +702,12 @@ namespace Torvolio.PrilaZo.IO
         }
 
         /// <summary>
-        /// Sorts the elements in the entire <see cref="PathList"/>.
+        /// Sorts the elements in the entire <see cref="PathList"/> by their paths, ignoring case.
         /// </summary>
         public virtual void Sort()
 		{
 			if (_data.Count > 1)
-				Array.Sort(_data.Items, 0, _data.Count);
+				Array.Sort(_data.Items.Take(_data.Count).Select(item => item.Path).ToArray(), _data.Items, 0, _data.Count, StringComparer.CurrentCultureIgnoreCase);
         }
 
         /// <summary>
