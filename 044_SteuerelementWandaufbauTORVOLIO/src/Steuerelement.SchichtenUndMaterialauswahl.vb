@@ -238,8 +238,9 @@ Partial Public Class Steuerelement
     Private Sub TreeView_Hersteller_Key(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TreeView_Hersteller.KeyDown, TreeView_Hersteller.KeyUp
         Dim E0, material As Single
         ' Name and Tag must convert to numbers; unlike the click handler nothing catches a
-        ' failure, and no selected node also throws. The handler runs on both KeyDown and KeyUp,
-        ' so one keystroke selects twice.
+        ' failure. With no node selected the key selects nothing. The handler runs on both KeyDown
+        ' and KeyUp, so one keystroke selects twice.
+        If TreeView_Hersteller.SelectedNode Is Nothing Then Exit Sub
         E0 = CSng(TreeView_Hersteller.SelectedNode.Name)
         material = CSng(TreeView_Hersteller.SelectedNode.Tag)
         TreeView_Hersteller_Selektieren(E0, material)
@@ -262,8 +263,9 @@ Partial Public Class Steuerelement
 
     Private Sub TreeView_DIN_Key(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TreeView_DIN.KeyDown, TreeView_DIN.KeyUp
         Dim E0, material As Single
-        ' Same rules as the manufacturer tree's key handler: uncaught conversion errors, and two
-        ' selections per keystroke.
+        ' Same rules as the manufacturer tree's key handler: uncaught conversion errors, nothing
+        ' selected without a selected node, and two selections per keystroke.
+        If TreeView_DIN.SelectedNode Is Nothing Then Exit Sub
         E0 = CSng(TreeView_DIN.SelectedNode.Name)
         material = CSng(TreeView_DIN.SelectedNode.Tag)
         TreeView_DIN_Selektieren(E0, material)

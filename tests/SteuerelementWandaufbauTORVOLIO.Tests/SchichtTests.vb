@@ -86,4 +86,25 @@ Public Class SchichtTests
         End Using
     End Sub
 
+    ' A key pressed in a material tree while none of its entries is selected (here no catalogue is
+    ' there, so the trees are empty) selects nothing and leaves the control running.
+    <Fact>
+    Public Sub AKeyInAMaterialTreeWithNoEntrySelectedSelectsNothing()
+        Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture
+        Using f As New Form With {.Size = New Size(1100, 800)}
+            Dim s As New Steuerelement With {.Dock = DockStyle.Fill}
+            f.Controls.Add(s)
+            f.Show()
+            s.Werte_sind_geladen()
+            Feld(s, "Button_1_1").PerformClick()
+            Dim taste As Reflection.MethodInfo = GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+            For Each baum As String In {"TreeView_Hersteller", "TreeView_DIN"}
+                Dim t As TreeView = Feld(s, baum)
+                Assert.Null(t.SelectedNode)
+                taste.Invoke(t, New Object() {New KeyEventArgs(Keys.Down)})
+            Next
+            Assert.Equal("", Feld(s, "TextBox_Schichtauswahl_Bezeichnung").Text)
+        End Using
+    End Sub
+
 End Class
