@@ -168,12 +168,12 @@ Partial Public Class Steuerelement
             Summe_4 = CInt(Summe_4 * 10000)
             ' When every area is empty there is nothing to compare or compute.
             If Summe_1 + Summe_2 + Summe_3 + Summe_4 = 0 Then Exit Sub
-            ' Neighbouring areas are compared in the order 1-2, 2-3, 3-4. A pair only has to match
-            ' when the later area has a non-zero share. On any mismatch nothing happens: the
-            ' U-value keeps its last value and no message is shown.
+            ' Areas 2, 3 and 4 are compared with area 1 in that order. An area only has to match
+            ' when it has a non-zero share. On any mismatch nothing happens: the U-value keeps its
+            ' last value and no message is shown.
             If Summe_1 = Summe_2 Or a.Prozent(2) = 0 Then
-                If Summe_2 = Summe_3 Or a.Prozent(3) = 0 Then
-                    If Summe_3 = Summe_4 Or a.Prozent(4) = 0 Then
+                If Summe_1 = Summe_3 Or a.Prozent(3) = 0 Then
+                    If Summe_1 = Summe_4 Or a.Prozent(4) = 0 Then
                         U_Wert_Aktualisieren()
                     Else
                     End If

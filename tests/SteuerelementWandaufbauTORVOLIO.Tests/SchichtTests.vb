@@ -107,4 +107,29 @@ Public Class SchichtTests
         End Using
     End Sub
 
+    ' Area 2 unused (no share, no layers) and area 3 as thick as area 1 with a share of 20 %: the U
+    ' value is worked out over areas 1 and 3, as the U value class gives it for them.
+    <Fact>
+    Public Sub AnAreaAsThickAsAreaOneBeyondAnUnusedAreaGetsItsUValue()
+        Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture
+        Using f As New Form With {.Size = New Size(1100, 800)}
+            Dim s As New Steuerelement With {.Dock = DockStyle.Fill}
+            f.Controls.Add(s)
+            f.Show()
+            s.Schicht_Material(1, 1) = "Beton" : s.Schicht_Dicke(1, 1) = 0.2 : s.Schicht_Lambda(1, 1) = 2.1
+            s.Schicht_Material(3, 1) = "Mineralwolle" : s.Schicht_Dicke(3, 1) = 0.2 : s.Schicht_Lambda(3, 1) = 0.04
+            s.Prozent(3) = 20
+            s.Werte_sind_geladen()
+
+            Dim rw As New DLL_6946.Class_UWert
+            rw.VB_Class_RSI = 0.13 : rw.VB_Class_RSE = 0.04
+            rw.VB_Class_Anteil(3) = 20
+            rw.VB_Class_BT_Dicke(1, 1) = 0.2 : rw.VB_Class_BT_Lambda(1, 1) = 2.1
+            rw.VB_Class_BT_Dicke(3, 1) = 0.2 : rw.VB_Class_BT_Lambda(3, 1) = 0.04
+            rw.UWert_Berechnen()
+            Assert.True(rw.VB_UWert > 0 AndAlso rw.VB_UWert < 1 / (0.13 + 0.04 + 0.2 / 2.1))
+            Assert.Equal(rw.VB_UWert, s.UWert, 2)
+        End Using
+    End Sub
+
 End Class
