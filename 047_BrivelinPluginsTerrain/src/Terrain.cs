@@ -78,13 +78,11 @@ public class TerrainFormHeightLineToolPolygon : ToolPolygon
 
 			document.Insert(tfhl, env.Terrain.TerrainObject.Foil, 
 							ResourceHelper.GetString("strInsertHill"));
-			// The drawn line is cleared only when the hill was inserted; after a cancelled dialog
-			// the points stay in the tool.
-			Poly.Points.Clear();
 		}
-		// The shared properties object is reused for the next line, so its points are cleared
-		// whether the dialog was confirmed or not; otherwise the next hill would also hold this
-		// line's points.
+		// The drawn line and the shared properties object, which is reused for the next line,
+		// are cleared whether the dialog was confirmed or not; otherwise the next hill would also
+		// hold this line's points.
+		Poly.Points.Clear();
 		_props.Points.Clear();
 	}
 	#endregion

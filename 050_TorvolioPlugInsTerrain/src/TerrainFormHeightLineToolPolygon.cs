@@ -50,10 +50,10 @@ namespace Torvolio.Plugins.Terrain
                 hill.Transformation.MoveTo(Poly.GetCenter());
                 BEnvironment environment = AECManager.GetEnvironment(document);
                 document.Insert(hill, ((BGroup)environment.Terrain.TerrainObject.Foil).BaseObjectList.Contains(Foil) ? Foil : environment.Terrain.TerrainObject.Foil, ResourceHelper.GetString("strInsertHill"));
-                // The drawn points are cleared only on OK; on cancel the polygon stays.
-                Poly.Points.Clear();
             }
-            // Always cleared so the shared properties never carry points into the next spline.
+            // Both always cleared, on OK and on cancel, so neither the drawn points nor the shared
+            // properties carry points into the next spline.
+            Poly.Points.Clear();
             props.Points.Clear();
         }
 

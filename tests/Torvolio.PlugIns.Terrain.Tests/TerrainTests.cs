@@ -390,6 +390,32 @@ namespace Torvolio.PlugIns.Terrain.Tests
             });
         }
 
+        /// <summary>The height line button, a line of three points ended with a double-click and the hill's dialog
+        /// cancelled; with the tool still on, a line of two points ended so and OK: the hill holds the two points of
+        /// its own line (it held the cancelled line's three points before them).</summary>
+        [Fact]
+        public void AHeightLineDrawnAfterACancelledOneHoldsOnlyItsOwnPoints()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("TerrainContoursHow2").ToString());
+                foreach (var (answer, points) in new[] { ("Cancel", new[] { new Vector2(10, 10), new Vector2(20, 30), new Vector2(30, 10) }),
+                    ("OK", new[] { new Vector2(50, 50), new Vector2(70, 50) }) })
+                    Assert.Single(ProgramWindow.Answering(answer, () =>
+                    {
+                        foreach (Vector2 point in points)
+                            ProgramWindow.Point(point.x, point.y);
+                        typeof(Control).GetMethod("OnDoubleClick", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)
+                            .Invoke((Control)CyApp.ActiveView, new object[] { EventArgs.Empty });
+                    }));
+
+                TerrainFormHeightLine line = doc.FindBaseObjectsByType<TerrainFormHeightLine>(false).Single();
+                Assert.Equal(2, line.Props.Points.Count);
+                Assert.Equal(new Vector2(50, 50), new Vector2(line.Props.Points[0]));
+            });
+        }
+
         /// <summary>The outer wall spline button, three points clicked and a double-click on the plan: the wall's path
         /// runs from the first click to the last one (it stopped an eighth of the last span short of it).</summary>
         [Fact]
