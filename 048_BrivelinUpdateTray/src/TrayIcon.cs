@@ -93,7 +93,7 @@ namespace Brivelin.UpdateTray
       // above returns here, so this check still runs.
       if (oldDownloads)
       {
-        var infoDialog = new CyCore.Update.CommonInfoDialog(CyCore.Update.CommonInfoDialog.DialogScenario.OldDownloadsInstallable);
+        var infoDialog = new CyCore.Update.CommonInfoDialog(CyCore.Update.CommonInfoDialog.DialogScenario.ShowUpdateStatus);
         if (infoDialog.ShowDialog(CyCore.Application.MDIWindow) == DialogResult.OK &&
             !string.IsNullOrEmpty(infoDialog.InstallNowId))
         {

@@ -70,6 +70,20 @@ namespace Brivelin.UpdateTray.Tests
                 Directory.Delete(updates, true);
         }
 
+        /// <summary>Ends the update trays that the program started for a download; they must not outlive the test run
+        /// (Mono names the process after itself, so the program's own search by name does not find them).</summary>
+        static void StopTrays()
+        {
+            string trayExe = Path.Combine(Application.StartupPath, "UpdateTray.exe");
+            foreach (System.Diagnostics.Process process in System.Diagnostics.Process.GetProcesses())
+                try
+                {
+                    if (File.ReadAllText("/proc/" + process.Id + "/cmdline").Split('\0').Contains(trayExe))
+                        process.Kill();
+                }
+                catch (Exception) { }
+        }
+
         static IEnumerable<Control> All(Control parent) =>
             parent.Controls.Cast<Control>().SelectMany(c => new[] { c }.Concat(All(c)));
 
@@ -184,21 +198,54 @@ namespace Brivelin.UpdateTray.Tests
             }
             finally
             {
-                // the program started its update tray for the download; it must not outlive the test run (Mono names the
-                // process after itself, so the program's own search by name does not find it)
-                string trayExe = Path.Combine(Application.StartupPath, "UpdateTray.exe");
-                foreach (System.Diagnostics.Process process in System.Diagnostics.Process.GetProcesses())
-                    try
-                    {
-                        if (File.ReadAllText("/proc/" + process.Id + "/cmdline").Split('\0').Contains(trayExe))
-                            process.Kill();
-                    }
-                    catch (Exception) { }
+                StopTrays();
                 Microsoft.Win32.Registry.CurrentUser.DeleteSubKey(installed, false);
                 foreach (string state in new[] { "latest.info", "status.xml", "Setup.exe" })
                     File.Delete(Path.Combine(GlobalConfig.UpdatePath, state));
                 if (Directory.Exists(updates))
                     Directory.Delete(updates, true);
+            }
+        }
+
+        /// <summary>The update folder offers an update whose download the user confirmed and that is still running (its
+        /// file is a pipe that nothing has written yet): "Update status..." shows the update status with the download
+        /// (it showed the dialog of no scenario of its own, under its bare title "Update manager", listing nothing).</summary>
+        [Fact]
+        public void UpdateStatusShowsADownloadStillRunning()
+        {
+            TrayIcon tray = new TrayIcon();
+            string source = Path.Combine(updates, "Setup.exe");
+            try
+            {
+                tray.Show();
+                Application.DoEvents();
+                Arrange();
+                System.Diagnostics.Process.Start("mkfifo", "\"" + source + "\"").WaitForExit();
+                File.WriteAllText(Path.Combine(updates, "UpdateInfo.xml"),
+                    "<UpdateInformation><Category Type=\"Updates\">" +
+                    "<Info Guid=\"{6b3c9f0e-8a51-4a57-9c2e-2f0d1e7a4b10}\" Identifier=\"Torvolio\" Version=\"99.0.0.0\" Name=\"Service pack 99\"" +
+                    " Url=\"" + source + "\" Size=\"9\"><Description>Fixes</Description></Info>" +
+                    "</Category></UpdateInformation>");
+
+                UpdateManager.CheckForUpdates(false);
+                UpdateInfo update = UpdateManager.UpdateInformation.Categories.Single().Infos.Single();
+                update.Status.UpdateStatus = UpdateStatusType.Confirmed;
+                UpdateManager.DownloadConfirmedComponents();
+
+                List<string> shown = UpdateStatus(tray);
+                Assert.Equal("Update status: Service pack 99", Assert.Single(shown));
+                Assert.Equal(UpdateStatusType.DownloadInProgress,
+                    UpdateManager.UpdateInformation.Categories.Single().Infos.Single().Status.UpdateStatus);
+            }
+            finally
+            {
+                // the download's copy waits for a writer of the pipe: one opens it (without waiting for a reader) and
+                // closes it, so the copy ends
+                if (File.Exists(source))
+                    using (FileStream writer = new FileStream(source, FileMode.Open, FileAccess.ReadWrite))
+                        writer.Write(new byte[] { 83 }, 0, 1);
+                StopTrays();
+                Quit(tray);
             }
         }
 

@@ -30,7 +30,7 @@ namespace Torvolio.CyCore.Update
 			NewPlugInsAvailable = 2,
 			ShowUpdateStatus = 3,
 			NewDownloadsInstallable = 4,
-			// named by the update tray for the downloads in progress (048 TrayIcon.cs)
+			// no dialog of its own: the update tray shows the downloads in progress as ShowUpdateStatus
 			OldDownloadsInstallable = 5
 		}
 		#endregion
