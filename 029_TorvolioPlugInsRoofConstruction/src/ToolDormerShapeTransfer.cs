@@ -296,9 +296,9 @@ namespace Torvolio.PlugIns.RoofConstruction
         }
 
         /// <summary>
-        /// For each of the three sections the new dormer is shifted by the absolute gap between its
-        /// first crease height and the old one's, and the collar beam height gets the same amount.
-        /// Both branches move up: with 3.0 against 2.5, either way the move is +0.5.
+        /// For each of the three sections the new dormer is shifted by the gap between its first
+        /// crease height and the old one's, and the collar beam height gets the same amount: a
+        /// lower section moves up, a higher one down, so its first crease takes the old height.
         /// </summary>
         private void AdjustSectionHeights(Torvolio.CaltaRa.Elements.BaseDormer baseDormer)
         {
@@ -312,7 +312,7 @@ namespace Torvolio.PlugIns.RoofConstruction
                 }
                 if (baseDormer.RoofProps.RoofSections[i].RoofCreases[0].Height > oldDormer.RoofProps.RoofSections[i].RoofCreases[0].Height)
                 {
-                    double value2 = baseDormer.RoofProps.RoofSections[i].RoofCreases[0].Height - oldDormer.RoofProps.RoofSections[i].RoofCreases[0].Height;
+                    double value2 = oldDormer.RoofProps.RoofSections[i].RoofCreases[0].Height - baseDormer.RoofProps.RoofSections[i].RoofCreases[0].Height;
                     baseDormer.RoofProps.RoofSections[i].MoveZ(value2);
                     baseDormer.RoofProps.RoofSections[i].RoofCreases[0].CollarBeamHeightBE += value2;
                 }

@@ -325,6 +325,54 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
             });
         }
 
+        /// <summary>A gable dormer placed by a click on the drawn roof's front surface, its second and third sections
+        /// lowered to 2 m on its dialog, then moved with the move tool the dormer gives (as Move on it asks) by a click
+        /// higher up the same surface, its dialog confirmed: the moved dormer's sections stay at 2 m. (The new dormer's
+        /// sections start at 2.4 m; being higher than the source's, they were raised by the gap instead of lowered, to
+        /// 2.8 m. The dialog itself takes the heights it loads down by under 2 cm, so they are compared to the
+        /// decimetre.)</summary>
+        [Fact]
+        public void ADormerMovedUpTheRoofKeepsTheSectionHeightsSetOnItsDialog()
+        {
+            ProgramWindow.Run(window =>
+            {
+                DrawRoof(window, out int pages);
+                Document doc = CyApp.ActiveDocument;
+                var view = (Torvolio.ZenlaFen.View2D)CyApp.ActiveView;
+                var map = (Torvolio.CyCore.ViewMap2D)view.ViewMap;
+                ProgramWindow.Key(view, Keys.Escape);
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(10, 8, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                window.InvokeToolClickEvent("2ebceb20-911f-47da-9609-7f086902417a");
+                window.InvokeToolClickEvent("36ae329d-a416-4464-9ea2-f6d5412a7838");
+                System.Drawing.Point at = map.WCtoDC(new Vector3(5, 1.5, 0));
+                Assert.Single(ProgramWindow.Answering(form =>
+                {
+                    for (int i = 1; i < 3; i++)
+                        EditPage((CyPageDialog)form, i, page => Type(page, "numHeight", 2.0));
+                    return ProgramWindow.Confirm(form);
+                }, () =>
+                {
+                    ProgramWindow.Mouse(view, "MouseMove", at.X, at.Y, MouseButtons.None);
+                    ProgramWindow.Click(view, at.X, at.Y);
+                }));
+                BaseDormerShape source = (BaseDormerShape)Assert.Single(doc.FindBaseObjectsByType<BaseDormer>(false, null));
+                Assert.Equal(2.0, source.RoofProps.RoofSections[1].RoofCreases[0].Height, 6);
+
+                doc.ToolStack.Push(source.GetMutationTool(Modifications.MoveX | Modifications.MoveY | Modifications.MoveZ), true);
+                System.Drawing.Point higher = map.WCtoDC(new Vector3(5, 2.5, 0));
+                Assert.Single(ProgramWindow.Answering(form => ProgramWindow.Confirm(form), () =>
+                {
+                    ProgramWindow.Mouse(view, "MouseMove", higher.X, higher.Y, MouseButtons.None);
+                    ProgramWindow.Click(view, higher.X, higher.Y);
+                }));
+                BaseDormer moved = Assert.Single(doc.FindBaseObjectsByType<BaseDormer>(false, null).Cast<BaseDormer>());
+                Assert.NotSame(source, moved);
+                for (int i = 1; i < 3; i++)
+                    Assert.Equal(2.0, moved.RoofProps.RoofSections[i].RoofCreases[0].Height, 1);
+            });
+        }
+
         /// <summary>The roof's properties (Edit/Properties on the selected roof) cancelled, then the gable dormer placed by a
         /// click on the roof's front surface and its dialog confirmed: the dormer goes into the roof section under the click.
         /// (After the Cancel the dialog's OK inserted nothing and said nothing.)</summary>
