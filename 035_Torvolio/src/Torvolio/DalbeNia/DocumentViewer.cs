@@ -759,12 +759,12 @@ namespace Torvolio.DalbeNia
 						// Check ViewMoveToCategory
 						IView view = currentNode.Tag as IView;
 
-						if (view != null)
+						if (view != null && Application.ActiveDocument.ViewCategories.Exists(t => t.ViewCategoryName == e.Tool.Key))
 						{
                             // Remove View from old ViewCategory
                             ViewCategory removeViewCat = Application.ActiveDocument.ViewCategories.Find(t => t.ViewGuidList.Contains(view.ViewGuid));
-                            // A view is taken out of the first category holding it; if no category
-                            // has the tool key as text, it ends up in none.
+                            // A view is taken out of the first category holding it only when a
+                            // category has the tool key as text; other keys leave it where it is.
                             removeViewCat?.ViewGuidList.Remove(view.ViewGuid);
                             // Add View to new ViewCategory
 							ViewCategory newViewCat = Application.ActiveDocument.ViewCategories.Find(t => t.ViewCategoryName == e.Tool.Key);
