@@ -1347,8 +1347,8 @@ namespace A
 				WM partner = null;
 				List<WM> unpaired = new List<WM>(edges);
 				int processed = 0;
-				// step is edges.Count / 10, which is 0 for fewer than 10 edges. The modulo in the
-				// detail branch then divides by zero.
+				// step is edges.Count / 10, which is 0 for fewer than 10 edges; the detail branch
+				// below takes at least 1, so its modulo never divides by zero.
 				int step = edges.Count / 10;
 				foreach (WM edge in edges)
 				{
@@ -1383,7 +1383,7 @@ namespace A
 			else
 			{
 				int processed = 0;
-				int step = edges.Count / 10;
+				int step = Math.Max(edges.Count / 10, 1);
 				int total = edges.Count;
 				for (int i = 0; i < total; i++)
 				{
@@ -1770,7 +1770,7 @@ namespace A
 			else
 			{
 				int processed = 0;
-				int step = this.ij.Count / 10;
+				int step = Math.Max(this.ij.Count / 10, 1);
 				foreach (ForeignRegion region in this.ii)
 				{
 					// The region node lists are filled again during this pass, so they are emptied
