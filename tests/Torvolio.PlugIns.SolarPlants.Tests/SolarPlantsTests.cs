@@ -372,6 +372,31 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
             });
         }
 
+        /// <summary>The solar category's area rectangle started in a plan view, that view closed while another plan view
+        /// of the document stays open, and the area's plane and corners typed as points: the plane is the story's
+        /// working plane and the area of about 10 m x 6 m is placed. (With no view left to the tool the typed point
+        /// failed on the missing view's plane.)</summary>
+        [Fact]
+        public void AFlatRoofAreaTakesTypedPointsAfterTheViewItWasStartedInIsClosed()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                Document doc = CyApp.ActiveDocument;
+                window.InvokeToolClickEvent("New2DView");
+                window.InvokeToolClickEvent("New2DView");
+                View2D view = (View2D)window.ActiveMdiChild;
+                window.InvokeToolClickEvent(SolarCategory);
+                window.InvokeToolClickEvent(AreaRectangle);
+                view.Close();
+                Assert.Equal(Tool.Result.JobOverWithResult, ProgramWindow.Point(3, 3));
+                ProgramWindow.Point(3, 3);
+                ProgramWindow.Point(13, 9);
+                BaseSolarArea area = Assert.Single(doc.FindBaseObjectsByType<BaseSolarArea>(false, null));
+                Assert.InRange(area.Props.Contour.Contours[0].Area, 58.0, 62.0);
+            });
+        }
+
         /// <summary>A flat roof solar area of about 10 m x 6 m with a module grid; the module grid drop-down's remove
         /// entry: a click beside the area takes nothing and the tool goes on; a click on a module in the middle of the
         /// area takes it off, and it stays off when the tool is ended with Escape; Undo gives it back.</summary>

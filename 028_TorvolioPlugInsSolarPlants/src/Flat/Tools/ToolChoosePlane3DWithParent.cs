@@ -153,9 +153,11 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                 }
             }
             // dieser Sonderfall kÃ¶nnte bei falschen Constraintsets auf 2D auftreten
+            // With no 2D view (the tool's view was closed) the foil's working plane stands in for
+            // the view plane.
             else
             {
-                chosenPlane = new Plane((currentViewMap as ViewMap2D).ViewMan2D.ViewPlane);
+                chosenPlane = new Plane(foil.WorkingPlane.Plane);
                 chosenPlane.Tag = chosenPlane.Project(currentPoint);
                 base.ResultingObject = chosenPlane;
                 return Result.JobOverWithResult;
