@@ -119,8 +119,8 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 if( bprops == null )
                     return;
                 
-                // The rafter made here is only used to show the dialog; nothing in this method
-                // inserts it into the document.
+                // The rafter made here is only used to show the dialog; after OK a new one is
+                // built from the confirmed properties and inserted into the document.
                 BeamRafter sparren = new BeamRafter( doc, bprops, true );
                 if( sparren != null )
                 {
@@ -128,6 +128,8 @@ namespace FenviVan.MelvaTix.Elements.Beams
                     {
                         // Die Kopie erstellen, damit nicht die Eigenschaften des ersten Sparrens fuer alle anderen verwendet werden.                        
                         sparren = new BeamRafter( doc, bprops, true );
+                        sparren.ConstructSolidGeometry();
+                        doc.Insert( sparren, _refBFoil, _refUndotxt );
                     }
                 }
             }
