@@ -207,9 +207,17 @@ namespace FenviVan.MelvaTix.Elements.Common
                                             {
                                                 purlin.Tag = crease.CreaseProperties.Data.Purlins[tIndex];
                                                 // Removing shifts later templates down by one, so
-                                                // index 4 becomes 3; stored TempIndex values of
-                                                // other purlins are left as they were.
+                                                // index 4 becomes 3; the stored TempIndex values
+                                                // of the other purlins above it follow them.
                                                 crease.CreaseProperties.Data.Purlins.RemoveAt(tIndex);
+                                                foreach (BeamPurlin other in children)
+                                                {
+                                                    string oVal = "";
+                                                    int oIndex = -1;
+                                                    if (other != purlin && other.Bough.Attributes.GetValue("Purlin", ref oVal) && oVal == "TypPurlin"
+                                                        && other.Bough.Attributes.GetValue("TempIndex", ref oIndex) && oIndex > tIndex)
+                                                        other.Bough.Attributes.Set(new NcAttribute("TempIndex", (oIndex - 1).ToString(), false));
+                                                }
                                                 continue;
                                             }
                                         }
