@@ -498,8 +498,8 @@ namespace FenviVan.MelvaTix.Tools
 
           // tr3 and tr4 together cover the same rectangle as tr1 and tr2 with the other diagonal
           // and winding.
-          tr3.p1 = new Vector3(-2,0,-0.25);
-          tr3.p2 = new Vector3(2, 0, 0.25);
+          tr3.p1 = new Vector3(2, 0, 0.25);
+          tr3.p2 = new Vector3(2, 0, -0.25);
           tr3.p3 = new Vector3(-2, 0, 0.25);
           
           tr4.p1 = new Vector3(-2, 0, 0.25);

@@ -443,7 +443,7 @@ namespace DortaRo.Common.Tools
           // transformation.
           Triangle3 t1 = new Triangle3(new Vector3(-2, 0, -0.25), new Vector3(2, 0, -0.25), new Vector3(2, 0, 0.25));
           Triangle3 t2 = new Triangle3(new Vector3(2, 0, 0.25), new Vector3(-2, 0, 0.25), new Vector3(-2, 0, -0.25));
-          Triangle3 t3 = new Triangle3(new Vector3(-2, 0, -0.25), new Vector3(2, 0, 0.25), new Vector3(-2, 0, 0.25));
+          Triangle3 t3 = new Triangle3(new Vector3(2, 0, 0.25), new Vector3(2, 0, -0.25), new Vector3(-2, 0, 0.25));
           Triangle3 t4 = new Triangle3(new Vector3(-2, 0, 0.25), new Vector3(2, 0, -0.25), new Vector3(-2, 0, -0.25));
           t1.Transform(arrowTransMatrix);
           t2.Transform(arrowTransMatrix);
