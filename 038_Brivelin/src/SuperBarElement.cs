@@ -90,7 +90,7 @@ public SuperBarElement(Document doc, Matrix34 globalMatrix, double axisLen, BarB
 {
 NcTree tree = new NcTree();
 
-properties.CreateCrossSection(tree, globalMatrix, axisLen);
+Bough = tree.Root.CreateBeamNode(true, properties.Name, globalMatrix, properties.AxisPosture, axisLen, properties.Width, properties.Height, 1);
 
 if ((properties.Name as string).Length < 1)
 BarProperties.Name = ResourceHelper.GetString("strSuperBarElement");
