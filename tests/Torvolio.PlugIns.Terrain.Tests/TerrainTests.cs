@@ -857,5 +857,28 @@ namespace Torvolio.PlugIns.Terrain.Tests
                 Assert.Equal(2, doc.FindBaseObjectsByType<BaseFence>(true).Single().FenceProps.Path.Count);
             });
         }
+
+        /// <summary>A fence drawn with the fence polygon button by its points alone: three points given and Enter pressed
+        /// with the mouse not moved over the plan; its dialog is confirmed with OK and the fence stands along the two edges
+        /// (the outline that only the cursor's drawing had made was missing, and finishing the fence threw).</summary>
+        [Fact]
+        public void AFenceIsFinishedWithoutTheMouseOverThePlan()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("FencePolyHorizontal").ToString());
+                var answered = ProgramWindow.Answering(dialog => ProgramWindow.Confirm(dialog), () =>
+                {
+                    ProgramWindow.Point(10, 10);
+                    ProgramWindow.Point(30, 10);
+                    ProgramWindow.Point(30, 20);
+                    ProgramWindow.Key((Control)CyApp.ActiveView, Keys.Enter);
+                });
+
+                Assert.Single(answered);
+                Assert.Equal(2, doc.FindBaseObjectsByType<BaseFence>(true).Single().FenceProps.Path.Count);
+            });
+        }
     }
 }

@@ -461,7 +461,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 
           // Move edges by depth /2 so the drawn line is in the middle
           // In case of multiple layers the drawn line should display the torrain line and not the outline
-          m_projectedPoly.MoveEdgesParallel(props.Depth / 2);
+          m_projectedPoly?.MoveEdgesParallel(props.Depth / 2);
 
           // In case the distance is changed this variable can be used to calculate the correct distance for creation of the final object
           props.Distance = distance;
