@@ -91,7 +91,7 @@ namespace Torvolio.Plugins.Terrain
 				// empty list leaves it as built.
 				if (props.Materials.Count > 0)
 				{
-					this.aecMaterialSelector.InitializeSelection(props.Materials, 1);
+					this.aecMaterialSelector.InitializeSelection(props.Materials, 0);
 				}
 				textureTransformSelector.TextureTransform = props.TextureTransform;
 

@@ -858,6 +858,30 @@ namespace Torvolio.PlugIns.Terrain.Tests
             });
         }
 
+        /// <summary>A bed's properties as the next start registers them, read from the defaults this start saved (the
+        /// bed's one saved material): their dialog opens with the material field naming that material (the second entry
+        /// of the list was picked, past its end, and the page threw).</summary>
+        [Fact]
+        public void ABedsDialogShowsItsOneMaterial()
+        {
+            ProgramWindow.Run(window =>
+            {
+                NewDocument(window);
+                var props = new TerrainElementBedProperties();
+                props.ReadDefaults(new CyDialogDefaultsEventArgs(props, false));
+                Assert.Single(props.Materials);
+                string material = null;
+                var answered = ProgramWindow.Answering(dialog =>
+                {
+                    material = ProgramWindow.AllControls(dialog).OfType<Torvolio.CaltaRa.Materials.AECMaterialSelector>().Single().Text;
+                    return ProgramWindow.Confirm(dialog);
+                }, () => props.ShowDialog());
+
+                Assert.Single(answered);
+                Assert.Equal(props.Material.Name, material);
+            });
+        }
+
         /// <summary>A fence drawn with the fence polygon button by its points alone: three points given and Enter pressed
         /// with the mouse not moved over the plan; its dialog is confirmed with OK and the fence stands along the two edges
         /// (the outline that only the cursor's drawing had made was missing, and finishing the fence threw).</summary>
