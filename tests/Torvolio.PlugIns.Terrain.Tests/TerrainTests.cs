@@ -904,5 +904,63 @@ namespace Torvolio.PlugIns.Terrain.Tests
                 Assert.Equal(2, doc.FindBaseObjectsByType<BaseFence>(true).Single().FenceProps.Path.Count);
             });
         }
+
+        /// <summary>A fence drawn with the fence polygon button, selected and Edit/Properties; on its page "Use object 3D"
+        /// ticked: the object file's browse button and Cancel in its file dialog leave the final file as it was, and the
+        /// final file's browse button and a file chosen in its file dialog make that file the final file (the final file
+        /// was set at once to the value its field had had from the start, the object file's).</summary>
+        [Fact]
+        public void TheFencesFinalFileIsTheFileChosen()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                string chosen = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "Gate.cyg");
+                System.IO.File.Copy(System.IO.Path.Combine(Torvolio.PrilaZo.GlobalConfig.CatalogPath, "Objects", "Aussen", "Haus", "Balkon", "Typ01", "gel01.cyg"), chosen, true);
+                window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid("FencePolyHorizontal").ToString());
+                ProgramWindow.Answering(dialog => ProgramWindow.Confirm(dialog), () =>
+                {
+                    ProgramWindow.Point(10, 10);
+                    ProgramWindow.Point(30, 10);
+                    ProgramWindow.Mouse((Control)CyApp.ActiveView, "MouseMove", 200, 200, MouseButtons.None);
+                    ProgramWindow.Key((Control)CyApp.ActiveView, Keys.Enter);
+                });
+                doc.ToolStack.AbortAllTools();
+                doc.SelectObject(doc.FindBaseObjectsByType<BaseFence>(true).Single(), true);
+                var finalFiles = new List<string>();
+                int step = 0;
+                ProgramWindow.Answering(form =>
+                {
+                    var page = ProgramWindow.AllControls(form).OfType<Torvolio.PlugIns.Terrain.PathConstruction.BaseFencePropertiesPage>().SingleOrDefault();
+                    if (page == null)
+                    {
+                        // the file dialog: cancelled the first time, the file chosen the second time
+                        if (step == 1)
+                            return form.CancelButton as Button;
+                        return ProgramWindow.Confirm(form, System.IO.Path.GetDirectoryName(chosen), System.IO.Path.GetFileName(chosen));
+                    }
+                    if (System.Windows.Forms.Application.OpenForms.Cast<Form>().Count(f => f.Modal && f.Visible) > 1)
+                        return null;
+                    finalFiles.Add(((Torvolio.CaltaRa.Elements.Fence.BaseFenceProperties)page.Data).FinalFile);
+                    if (step == 2)
+                        return ProgramWindow.Confirm(form);
+                    step++;
+                    if (step == 1)
+                    {
+                        // the user opens the tab of all segments and ticks "Use object 3D" there
+                        TabPage all = ProgramWindow.AllControls(page).OfType<TabPage>().Single(t => t.Name == "pageAllSegments");
+                        ((TabControl)all.Parent).SelectedTab = all;
+                        ProgramWindow.AllControls(all).OfType<CheckBox>().Single(c => c.Name == "chkUseObject3D").Checked = true;
+                    }
+                    Button browse = ProgramWindow.AllControls(page).OfType<Button>().Single(b => b.Name == (step == 1 ? "btnBrowse2" : "btnBrowse"));
+                    form.BeginInvoke((MethodInvoker)browse.PerformClick);
+                    return null;
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+
+                Assert.Equal(3, finalFiles.Count);
+                Assert.Equal(finalFiles[0], finalFiles[1]);
+                Assert.Equal(chosen, finalFiles[2]);
+            });
+        }
     }
 }

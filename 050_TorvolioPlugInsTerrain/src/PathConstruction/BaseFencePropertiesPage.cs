@@ -1244,7 +1244,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         this.pvwRender.ShowAll();
       }
 
-      this.renderPostProperties.FinalFile = IOManager.IORegistry[CyFileType.ObjectsD3D].DefaultPaths.GetRelativePath(this.cfsFinalFile.File);
+      this.cfsFinalFile.File = this.renderPostProperties.FinalFile;
     }
   }
 }
