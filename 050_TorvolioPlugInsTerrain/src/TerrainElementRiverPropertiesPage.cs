@@ -114,6 +114,7 @@ namespace Torvolio.Plugins.Terrain
             this.prvFillProperties.FillProperties = null;
             resources.ApplyResources(this.prvFillProperties, "prvFillProperties");
             this.prvFillProperties.Name = "prvFillProperties";
+            this.prvFillProperties.PropertiesChanged += this.OnFillChanged;
             // 
             // lblFill
             // 
@@ -130,6 +131,7 @@ namespace Torvolio.Plugins.Terrain
             this.prvLineProperties.Cursor = System.Windows.Forms.Cursors.Hand;
             resources.ApplyResources(this.prvLineProperties, "prvLineProperties");
             this.prvLineProperties.Name = "prvLineProperties";
+            this.prvLineProperties.PropertiesChanged += this.OnLineChanged;
             // 
             // grpProperties
             // 

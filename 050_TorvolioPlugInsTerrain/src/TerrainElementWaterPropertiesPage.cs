@@ -104,6 +104,7 @@ namespace Torvolio.Plugins.Terrain
             this.prvFillProperties.FillProperties = null;
             manager.ApplyResources(this.prvFillProperties, "prvFillProperties");
             this.prvFillProperties.Name = "prvFillProperties";
+            this.prvFillProperties.PropertiesChanged += this.prvFillProperties_PropertiesChanged;
             manager.ApplyResources(this.lblFill, "lblFill");
             this.lblFill.Name = "lblFill";
             manager.ApplyResources(this.lblLineProperties, "lblLineProperties");
@@ -111,6 +112,7 @@ namespace Torvolio.Plugins.Terrain
             this.prvLineProperties.Cursor = Cursors.Hand;
             manager.ApplyResources(this.prvLineProperties, "prvLineProperties");
             this.prvLineProperties.Name = "prvLineProperties";
+            this.prvLineProperties.PropertiesChanged += this.prvLineProperties_PropertiesChanged;
             this.grpProperties.Controls.Add(this.txtName);
             this.grpProperties.Controls.Add(this.lblName);
             this.grpProperties.Controls.Add(this.lblVolume);

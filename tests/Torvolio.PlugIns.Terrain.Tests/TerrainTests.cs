@@ -882,6 +882,52 @@ namespace Torvolio.PlugIns.Terrain.Tests
             });
         }
 
+        /// <summary>A river drawn with the river polygon button and a pond with the water polygon button (three points
+        /// clicked, Enter pressed), each selected and Edit/Properties: a click on the page's line sample and OK in the
+        /// line dialog enable the dialog's Apply button (the line and fill samples' changes reached no handler, so the
+        /// page's data stayed unchanged and Apply off).</summary>
+        [Fact]
+        public void ALineChangedOnAWatersPageEnablesApply()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                var applyEnabled = new List<bool>();
+                foreach (string tool in new[] { "TerrainElementRiverToolPolygon", "TerrainElementWaterToolPolygon" })
+                {
+                    window.InvokeToolClickEvent(Torvolio.Plugins.Terrain.ResourceHelper.GetGuid(tool).ToString());
+                    ProgramWindow.Point(10, 10);
+                    ProgramWindow.Point(30, 10);
+                    ProgramWindow.Point(30, 20);
+                    ProgramWindow.Mouse((Control)CyApp.ActiveView, "MouseMove", 200, 200, MouseButtons.None);
+                    ProgramWindow.Key((Control)CyApp.ActiveView, Keys.Enter);
+                    doc.ToolStack.AbortAllTools();
+                    doc.SelectObject(doc.FindBaseObjectsByType<TerrainElementWater>(false).Last(), true);
+                    bool clicked = false;
+                    ProgramWindow.Answering(form =>
+                    {
+                        if (form is Torvolio.CyGUI.Drawing.LinePropertiesDialog)
+                            return ProgramWindow.Confirm(form);
+                        if (!clicked)
+                        {
+                            // the user clicks the line sample, which opens the line dialog over the page
+                            clicked = true;
+                            Control sample = ProgramWindow.AllControls(form).OfType<Torvolio.CyGUI.Drawing.LinePropertiesPreview>().Single();
+                            form.BeginInvoke((MethodInvoker)(() => typeof(Control).GetMethod("OnClick", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)
+                                .Invoke(sample, new object[] { EventArgs.Empty })));
+                            return null;
+                        }
+                        if (System.Windows.Forms.Application.OpenForms.Cast<Form>().Count(f => f.Modal && f.Visible) > 1)
+                            return null;
+                        applyEnabled.Add(ProgramWindow.AllControls(form).Single(c => c.Name == "btnApply").Enabled);
+                        return ProgramWindow.Confirm(form);
+                    }, () => window.InvokeToolClickEvent("EditProperties"));
+                }
+
+                Assert.Equal(new[] { true, true }, applyEnabled);
+            });
+        }
+
         /// <summary>A fence drawn with the fence polygon button by its points alone: three points given and Enter pressed
         /// with the mouse not moved over the plan; its dialog is confirmed with OK and the fence stands along the two edges
         /// (the outline that only the cursor's drawing had made was missing, and finishing the fence threw).</summary>
