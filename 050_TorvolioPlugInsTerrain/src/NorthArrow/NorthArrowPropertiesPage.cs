@@ -312,7 +312,7 @@ namespace Torvolio.PlugIns.Terrain.NorthArrow
     }
 
     /// <summary>
-    /// Rebuilds the preview: the old arrow transformation is removed, then rotation, scale and
+    /// Rebuilds the preview: the old arrow transformation is removed, then scale, rotation and
     /// translation are applied afresh. Does nothing before the load handler has filled the
     /// background.
     /// </summary>
@@ -336,8 +336,8 @@ namespace Torvolio.PlugIns.Terrain.NorthArrow
         // Get new transformation data.
         transformation.InitIdentity();
 
-        // Order matters: rotate about the origin, then scale, then move to the position. Swapping
-        // rotation and scale would skew the arrow for unequal scales.
+        // Order matters: scale in the arrow's own axes, then rotate about the origin, then move to
+        // the position. Rotating before the scale would skew the arrow for unequal scales.
         Matrix4 matrix5 = new Matrix4();
         matrix5.InitZRotated(northArrowProperties.Rotation);
 
@@ -348,7 +348,7 @@ namespace Torvolio.PlugIns.Terrain.NorthArrow
           northArrowProperties.Scale.y,
           1);
 
-        transformation.PostConcat(matrix6);
+        transformation.PreConcat(matrix6);
 
         transformation.PostTranslate(new Vector3(northArrowProperties.Position));
 
