@@ -6,6 +6,8 @@ using System.Reflection;
 using System.Windows.Forms;
 using Torvolio.CyCore.PlugIn;
 using Torvolio.CyVisu.Public;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Configuration;
 using Torvolio.PrilaZo.IO;
 using Torvolio.Tests;
 using Xunit;
@@ -90,6 +92,24 @@ namespace Torvolio.PlugIns.Converter.Tests
             finally
             {
                 File.Delete(pdf);
+            }
+        }
+
+        /// <summary>The object conversion settings start with the diffuse factor saved in their configuration.</summary>
+        [Fact]
+        public void ConversionSettingsStartWithTheSavedDiffuseFactor()
+        {
+            Type type = typeof(Converter).Assembly.GetType("TorvolioObjectScaling.ConverterSettings");
+            CyConfigCategory category = GlobalConfig.Categories[type.FullName, true];
+            category.Options["DiffuseFactor", true].Value = 1.5;
+            try
+            {
+                object settings = Activator.CreateInstance(type, BindingFlags.NonPublic | BindingFlags.Instance, null, new object[] { true }, null);
+                Assert.Equal(1.5, type.GetProperty("DiffuseFactor").GetValue(settings));
+            }
+            finally
+            {
+                GlobalConfig.Categories.Remove(category);
             }
         }
 

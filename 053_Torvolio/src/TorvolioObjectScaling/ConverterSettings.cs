@@ -270,11 +270,11 @@ namespace TorvolioObjectScaling
 			if (initWithDefaults) {
 				CyDialogDefaultsEventArgs ev = new CyDialogDefaultsEventArgs();
 				ev.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.ObjectConvert, this)];
-				ReadDefaults(ev);
-				// This runs after ReadDefaults, so a stored DiffuseFactor is always replaced by
-				// 1.0 here. With 1.0, convertObject skips the diffuse change even when
+				// This runs before ReadDefaults, so 1.0 is kept only when no DiffuseFactor is
+				// stored. With 1.0, convertObject skips the diffuse change even when
 				// ChangeDiffuseRate is set.
 				diffuseFactor = 1.0;
+				ReadDefaults(ev);
 			}
 		}
 		
