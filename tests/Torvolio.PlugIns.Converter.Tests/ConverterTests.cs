@@ -113,6 +113,18 @@ namespace Torvolio.PlugIns.Converter.Tests
             }
         }
 
+        /// <summary>With the aspect ratio kept the width is left to the image: the real height is the height entered.</summary>
+        [Fact]
+        public void RealHeightWithAspectRatioIsTheHeightEntered()
+        {
+            Type type = typeof(Converter).Assembly.GetType("TorvolioObjectScaling.ObjSettings");
+            object settings = Activator.CreateInstance(type, true);
+            type.GetProperty("UseAspectRatio").SetValue(settings, true);
+            type.GetProperty("Width").SetValue(settings, 0.0);
+            type.GetProperty("Height").SetValue(settings, 2.0);
+            Assert.Equal(2.0, type.GetProperty("RealHeight").GetValue(settings));
+        }
+
         /// <summary>The converter's browser, opened from the plug-in object the host created (its host check refuses
         /// this application; its settings are registered as its start-up registers them behind that check): the
         /// user's objects folder lists an object file, which is picked, shown and converted with the "Convert file"

@@ -93,8 +93,8 @@ namespace TorvolioObjectScaling {
 			get {
 				// if apect ratio is used
 				if (m_useAspectRatio) {
-					// calculate _height
-					return m_width * (m_height / m_width);
+					// the height is entered and the width follows the image, so it is the height
+					return m_height;
 				}
 				// else return _height
 				return m_height;
