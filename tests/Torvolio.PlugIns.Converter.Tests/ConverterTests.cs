@@ -95,12 +95,12 @@ namespace Torvolio.PlugIns.Converter.Tests
             }
         }
 
-        /// <summary>The object conversion settings start with the diffuse factor saved in their configuration.</summary>
+        /// <summary>The object conversion settings start with the diffuse factor saved as their dialog's defaults.</summary>
         [Fact]
         public void ConversionSettingsStartWithTheSavedDiffuseFactor()
         {
             Type type = typeof(Converter).Assembly.GetType("TorvolioObjectScaling.ConverterSettings");
-            CyConfigCategory category = GlobalConfig.Categories[type.FullName, true];
+            CyConfigCategory category = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.DefaultDialogData, null, 0, type), true];
             category.Options["DiffuseFactor", true].Value = 1.5;
             try
             {

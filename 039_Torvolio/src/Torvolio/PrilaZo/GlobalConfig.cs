@@ -841,6 +841,7 @@ namespace Torvolio.PrilaZo
                 case CyConfigCategoryType.storyElementPropertiesDefaults: case CyConfigCategoryType.AEC: case CyConfigCategoryType.User:
                 case CyConfigCategoryType.UserConfig: case CyConfigCategoryType.SolarPlants: case CyConfigCategoryType.SettingType:
                 case CyConfigCategoryType.LIST_PROTOTYPE: case CyConfigCategoryType.InAppType:
+                case CyConfigCategoryType.ObjectConvert: case CyConfigCategoryType.GlobalPlugInSettings:
                     // Without an object type the name is "DefaultDialogData<sep><data type full
                     // name>". With one, the object type and subtype are inserted between them. For
                     // example, subtype 3 gives "...<sep>ObjType<subsep>3<sep>DataType".

@@ -33,10 +33,10 @@ namespace Torvolio.PrilaZo.Configuration
         TorvolioTool,
         UNDEFINED,
         UserClient,
-        GlobalPlugInSettings,
-        ObjectConvert,
         // named by the dialog defaults that pages and tools read and write; GlobalConfig.GetCategoryName
         // keeps them in the DefaultDialogData categories, where these defaults are stored
+        GlobalPlugInSettings,
+        ObjectConvert,
         Dialog,
         DefaultDialogValues,
         Properties,
