@@ -209,5 +209,28 @@ namespace Torvolio.CaltaRa.Tests
                 Assert.Equal(FoldOutline(fold), FoldOutline(read));
             });
         }
+
+        /// <summary>The half-and-half plan view of a straight 3.5 m flight: its second part, the steps drawn as hidden,
+        /// runs from the cut to the flight's end instead of repeating the first part from the flight's start.</summary>
+        [Fact]
+        public void AHalfAndHalfStairsSecondPartRunsFromTheCutToTheEnd()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BStory story = Model.NewDocument(window);
+                BaseStairProperties props = new BaseStairProperties(typeof(BaseStair), 0);
+                props.InputPolygon = new Poly3();
+                props.InputPolygon.Points.Add(new Vector3(0, 0, 0));
+                props.InputPolygon.Points.Add(new Vector3(3.5, 0, 0));
+                BaseStair stair = new BaseStair(story.Document, story, props);
+                var draw = new StairReplacementDraw(new ViewMan2D(story.Document, null), stair, stair.StairModel);
+                var parts = (Poly3List)typeof(StairReplacementDraw).GetMethod("GetStairReplacementPolyByType", BindingFlags.NonPublic | BindingFlags.Instance)
+                    .Invoke(draw, new object[] { eReplacementViewType.viewHalfHalf });
+                Assert.Equal(2, parts.Count);
+                double cut = parts[0].Points.Cast<Vector3>().Max(p => p.x);
+                Assert.Equal(3.5, parts[1].Points.Cast<Vector3>().Max(p => p.x), 6);
+                Assert.True(parts[1].Points.Cast<Vector3>().Min(p => p.x) > cut - 0.5);
+            });
+        }
     }
 }

@@ -629,10 +629,9 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                                 double middleLeftBottom = 0;
                                 double middleRightBottom = 0;
                                 GetDistanceOnBorders(middleLineBottom, ref middleLeftBottom, ref middleRightBottom);
-                                // Both start and end are swapped by GetPoly2 when needed, so
-                                // passing 0 and a distance in either order describes the same
-                                // border stretch.
-                                Poly2 polyBottom = StairStepBase.GetPoly2(0, 0, middleLeftBottom, cit.CurveBorderLeft, 0, middleRightBottom, cit.CurveBorderRight);
+                                // Runs from where the other shifted cut line meets each border
+                                // to the border's end.
+                                Poly2 polyBottom = StairStepBase.GetPoly2(0, middleLeftBottom, cit.CurveBorderLeft.Lenght, cit.CurveBorderLeft, middleRightBottom, cit.CurveBorderRight.Lenght, cit.CurveBorderRight);
                                 if (polyBottom != null && polyBottom.PointCount > 2)
                                 {
                                     Poly2 polyBottomLimited = GetIntersectionPoly(polyBottom);
@@ -667,7 +666,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                                 double middleLeftBottom = 0;
                                 double middleRightBottom = 0;
                                 GetDistanceOnBorders(middleLineBottom, ref middleLeftBottom, ref middleRightBottom);
-                                Poly2 polyBottom = StairStepBase.GetPoly2(0, 0, middleLeftBottom, cit.CurveBorderLeft, 0, middleRightBottom, cit.CurveBorderRight);
+                                Poly2 polyBottom = StairStepBase.GetPoly2(0, middleLeftBottom, cit.CurveBorderLeft.Lenght, cit.CurveBorderLeft, middleRightBottom, cit.CurveBorderRight.Lenght, cit.CurveBorderRight);
                                 if (polyBottom != null && polyBottom.PointCount > 2)
                                 {
                                     Poly2 polyBottomLimited = GetIntersectionPoly(polyBottom);
