@@ -232,5 +232,38 @@ namespace Torvolio.CaltaRa.Tests
                 Assert.True(parts[1].Points.Cast<Vector3>().Min(p => p.x) > cut - 0.5);
             });
         }
+
+        /// <summary>A solid stair of three flights round two landings: the space it takes up, as a room cuts it, has
+        /// nothing of the second flight below the first landing where that flight starts, as it has nothing of the last
+        /// flight below the second landing.</summary>
+        [Fact]
+        public void AStairsSpaceHasNoFlightBelowEitherLanding()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BStory story = Model.NewDocument(window);
+                BaseStairProperties props = new BaseStairProperties(typeof(BaseStair), 0) { StairType = eStairType.SolidLanding };
+                props.InputPolygon = new Poly3();
+                foreach (var (x, y) in new[] { (0, 0), (3, 0), (3, 3), (6, 3) })
+                    props.InputPolygon.Points.Add(new Vector3(x, y, 0));
+                StaircaseBase model = new BaseStair(story.Document, story, props).StairModel;
+                CySolid.Solid space = model.ReplacementSolid(props.FlightpanelThickness, 11, true, out _);
+                LandingElement[] landings = model.ArcElements.Cast<CurveBaseEle>().Select(e => (LandingElement)e.Tag).ToArray();
+                BBox2 first = landings[0].GetPoly2(model).GetBBox(), second = landings[1].GetPoly2(model).GetBBox();
+                double w = props.StairWidth;
+                // 0.3 of the flight after the landing, 0.5 deep under the landing's panel: the second flight runs along y,
+                // the third along x
+                double Below(LandingElement landing, double x, double y, double dx, double dy)
+                {
+                    var probe = new CySolid.Solid();
+                    probe.Box(new Vector3(dx, dy, 0.5));
+                    probe.Translate(x, y, landing.mLevelZ - props.FlightpanelThickness - props.StepThickness - 0.5);
+                    probe.Intersection(space);
+                    return probe.Volume();
+                }
+                Assert.Equal(0, Below(landings[0], first.max.x - w, first.max.y, w, 0.3), 6);
+                Assert.Equal(0, Below(landings[1], second.max.x, second.max.y - w, 0.3, w), 6);
+            });
+        }
     }
 }

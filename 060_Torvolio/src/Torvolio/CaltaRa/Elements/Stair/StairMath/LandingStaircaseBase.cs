@@ -890,12 +890,11 @@ double len, out int cntSteps, out double heightStep, out double going)
                                     CyMath.Vector2 v1 = new CyMath.Vector2();
                                     nextElem.GetPositionXY(nextElem.StartX, ref v1);
 
-                                    // A 1.0 high box just below the landing trims the flight
-                                    // before it where the next flight starts.
+                                    // A 1.0 high box just below the landing trims the next
+                                    // flight where it starts below the landing.
                                     border.Translate(v1.x - 0.5 * l, v1.y - 0.5 * l, levelZ - h);
-                                    // cnt equals the number of flights here, so this always
-                                    // targets the last flight, not the one before this landing.
-                                    ssList[cnt - 1].Difference(border);
+                                    // The flights lead ssList in the order of Flights.
+                                    ssList[Array.IndexOf(Flights, nextStair)].Difference(border);
                                 }
                             }
                         }
