@@ -265,5 +265,24 @@ namespace Torvolio.CaltaRa.Tests
                 Assert.Equal(0, Below(landings[1], second.max.x, second.max.y - w, 0.3, w), 6);
             });
         }
+
+        /// <summary>A wall whose beginning lies in the end of another wall, turned by 45 degrees: joined end to end, the
+        /// outline of each face goes on in the same face of the other wall.</summary>
+        [Fact]
+        public void WallsJoinedBeginningToEndLinkEachFaceToTheSameFace()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BStory story = Model.NewDocument(window);
+                BasePropertiesCollList props = Application.BaseProps.FindBasePropertiesList(typeof(BaseWall), (int)WallType.Outer);
+                BaseWall other = new BaseWall(story.Document, story, new Vector3(0, 0, 0), new Vector3(5, 0, 0), 0, 0, props);
+                double t = other.Thickness;
+                BaseWall wall = new BaseWall(story.Document, story, new Vector3(5 - t / 2, 0, 0), new Vector3(8 - t / 2, 3, 0), 0, 0, props);
+                MethodInfo join = typeof(WallIntersector).GetMethod("JoinWallEnds", BindingFlags.NonPublic | BindingFlags.Static);
+                Assert.True((bool)join.Invoke(null, new object[] { wall, IntersectionLocation.Beginning, other, IntersectionLocation.End }));
+                Assert.Same(wall.WallSides[0].Segments[0], other.WallSides[0].Segments.Cast<WallSegment>().Last().Next);
+                Assert.Same(other.WallSides[2].Segments[0], wall.WallSides[2].Segments.Cast<WallSegment>().Last().Next);
+            });
+        }
     }
 }

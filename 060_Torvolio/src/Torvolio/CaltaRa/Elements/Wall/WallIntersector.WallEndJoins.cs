@@ -741,7 +741,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                     wallSecondSide.p1, wallSecondSide.p2, otherSecondSide.p1, otherSecondSide.p2);
                                 wallSecondSide.p2.CopyValuesFrom(secondResult.IntersectionPoint);
                                 otherSecondSide.p1.CopyValuesFrom(secondResult.IntersectionPoint);
-                                dme(wallSecondSide, otherFirstSide);
+                                dme(wallSecondSide, otherSecondSide);
                                 wall.WallSides[3].Segments.Clear();
                                 otherWall.WallSides[1].Segments.Clear();
                                 return true;
