@@ -515,6 +515,16 @@ namespace Torvolio.PlugIns.SolarPlants
 			}
 			if (!add.Contains(Util.Round(rafters[rafters.Count - 1])))
 				add.Add(Util.Round(rafters[rafters.Count - 1]));
+			// The gap between the middle anchor rafters sets the overhang and the vertical anchor
+			// spacing.
+			if (add.Count > 1 && roofSolarProps is RoofMountingProfileSystemProperties)
+			{
+				int mid = add.Count == 2 ? 0 : (int)Math.Floor(add.Count / 2.0M);
+				double gap = add[mid + 1] - add[mid];
+				mountingData.MaxExtensionHori = gap <= 1.0 ? gap * 0.15 : gap <= 2.0 ? gap * 0.25 : gap * 0.5;
+				if (gap > 0)
+					mountingData.MaxAnchorDistanceVert = gap;
+			}
 
 			double lastAnchorPos = 0;
 			for (int i = minX; i <= maxX; i++)

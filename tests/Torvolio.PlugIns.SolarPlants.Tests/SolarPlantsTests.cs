@@ -6,6 +6,7 @@ using System.Reflection;
 using System.Runtime.Serialization;
 using System.Windows.Forms;
 using Torvolio.CaltaRa.Elements;
+using Torvolio.CaltaRa.Elements.Profile;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyGUI.Base;
@@ -14,7 +15,9 @@ using Torvolio.CyVisu.Public;
 using Torvolio.PlugIns.SolarPlants.Flat;
 using Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed;
 using Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard;
+using Torvolio.PlugIns.SolarPlants.Plants;
 using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
 using Torvolio.Tests;
 using Torvolio.ZenlaFen;
 using Xunit;
@@ -172,6 +175,49 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
                 Assert.Single(plant.UserPlantHoles);
                 Assert.InRange(plant.PlantProps.GetNumberOfModules(), 1, modules - 1);
             });
+        }
+
+        /// <summary>Modules on a roof ("On roof") laid on vertical rails along the rafters with horizontal cross rails (a
+        /// profile system with both profiles) and at most 2 m between anchor rafters: every second rafter carries
+        /// anchors, and the gap of the middle ones (2 m in the layout's rafter positions) becomes the anchor spacing along
+        /// the vertical rails and sets the horizontal overhang to a quarter of it (they stayed at 1 m and 0.2 m).</summary>
+        [Fact]
+        public void CrossRailsOnTheRaftersTakeTheirSpacingFromTheAnchorRafters()
+        {
+            string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".profile");
+            Assert.True(new ProfileWriter().Write(new Profile2(new Poly2(new BBox2(0, 0, 0.04, 0.04))), file));
+            RoofMountingProfileSystem system = null;
+            MountingProfileItem h = new MountingProfileItem("h") { ItemFile = file }, v = new MountingProfileItem("v") { ItemFile = file };
+            try
+            {
+                ProgramWindow.Run(window =>
+                {
+                    Document doc = NewDocumentWithRoof(window);
+                    window.InvokeToolClickEvent(OnRoof);
+                    window.InvokeToolClickEvent(OnRoofHow);
+                    ProgramWindow.Point(5, 1.5);
+                    doc.ToolStack.AbortAllTools();
+                    BaseSolarPlant plant = Assert.Single(doc.FindBaseObjectsByType<BaseSolarPlant>(false, null));
+                    RoofMountingProfileSystemProperties props = (RoofMountingProfileSystemProperties)plant.ExtendedProps;
+                    system = (RoofMountingProfileSystem)props.MountingSystem;
+                    system.HorizontalProfiles.Add(h);
+                    system.VerticalProfiles.Add(v);
+                    props.ProfileDirection = MountingDirection.Vertical;
+                    props.CrossProfileDirection = MountingDirection.Horizontal;
+                    plant.PlantProps.MountingData.MaxAnchorDistanceHori = 2;
+                    plant.Rebuild();
+
+                    Assert.NotEmpty(plant.PlantProps.MountingResult.ProfileAxesH);
+                    Assert.Equal(2, plant.PlantProps.MountingData.MaxAnchorDistanceVert, 6);
+                    Assert.Equal(0.5, plant.PlantProps.MountingData.MaxExtensionHori, 6);
+                });
+            }
+            finally
+            {
+                system?.HorizontalProfiles.Remove(h);
+                system?.VerticalProfiles.Remove(v);
+                File.Delete(file);
+            }
         }
 
         /// <summary>A new document with a hipped roof over a 10 m x 8 m plan (the roof category's "Insert roof shape", its

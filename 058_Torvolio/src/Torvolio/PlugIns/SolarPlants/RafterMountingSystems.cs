@@ -526,21 +526,6 @@ namespace Torvolio.PlugIns.SolarPlants
 			if (plantProps.CountX == 0 || plantProps.CountY == 0)
 				return;
 			
-			// tempPositions was only just created, so this block can only run once it has been
-			// filled.
-			if ((tempPositions.Count > 1) && (roofSolarPlantProps is RoofMountingProfileSystemProperties))
-			{
-				int midIdx = tempPositions.Count == 2 ? 0 : (int)System.Math.Floor(tempPositions.Count / 2.0M);
-
-				double tempDistance = tempPositions[midIdx + 1] - tempPositions[midIdx];
-
-                mountingData.MaxExtensionHori = tempDistance <= 1.0 ? tempDistance * 0.15 : tempDistance <= 2.0 ? 
-                    tempDistance * 0.25 : tempDistance * 0.5;
-
-				if (tempDistance > 0)
-					mountingData.MaxAnchorDistanceVert = tempDistance;
-			}
-			
 			//compute y - axes
 			int indexXstart = plantProps.CountX;
 			int indexYstart = plantProps.CountY;
@@ -608,6 +593,21 @@ namespace Torvolio.PlugIns.SolarPlants
 			
 			if (!tempPositions.Contains(Math.Round(rafterPositions[rafterPositions.Count - 1])))
 				tempPositions.Add(Math.Round(rafterPositions[rafterPositions.Count - 1]));
+			
+			// The gap between the middle anchor rafters sets the overhang and the vertical anchor
+			// spacing.
+			if ((tempPositions.Count > 1) && (roofSolarPlantProps is RoofMountingProfileSystemProperties))
+			{
+				int midIdx = tempPositions.Count == 2 ? 0 : (int)System.Math.Floor(tempPositions.Count / 2.0M);
+
+				double tempDistance = tempPositions[midIdx + 1] - tempPositions[midIdx];
+
+                mountingData.MaxExtensionHori = tempDistance <= 1.0 ? tempDistance * 0.15 : tempDistance <= 2.0 ? 
+                    tempDistance * 0.25 : tempDistance * 0.5;
+
+				if (tempDistance > 0)
+					mountingData.MaxAnchorDistanceVert = tempDistance;
+			}
 			
 			double tempAxisXpos = 0;
 
