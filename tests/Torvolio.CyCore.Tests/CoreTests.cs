@@ -5,7 +5,11 @@ using System.Linq;
 using Torvolio.CyCore.Graphics2D;
 using Torvolio.CyCore.PlugIn;
 using Torvolio.CyCore.Serialization;
+using Torvolio.CyCore.V2D;
+using Torvolio.CyGUI.Drawing;
 using Torvolio.CyMath;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyMath.Geo2D;
 using Torvolio.CyPlugIn;
 using Torvolio.Tests;
 using Xunit;
@@ -138,6 +142,20 @@ namespace Torvolio.CyCore.Tests
             {
                 File.Delete(file);
             }
+        }
+
+        /// <summary>A multi-line view object's drawing rect is its box widened by the line width on each side, the
+        /// same on every redraw; its box stays.</summary>
+        [Fact]
+        public void MultiLinesDrawingRectWidensTheBoxOnce()
+        {
+            var multi = new V2DMultiLines(new Line2List { new Line2(0, 0, 4, 3) }, new LineProperties(2f, System.Drawing.Color.Black), V2DObjectBehaviorFlags.Default);
+            for (int redraw = 0; redraw < 2; redraw++)
+            {
+                V2DBoundingBox rect = multi.GetDrawingRect(null, null);
+                Assert.Equal(new[] { -0.002, -0.002, 4.002, 3.002 }, new[] { rect.min.x, rect.min.y, rect.max.x, rect.max.y }.Select(v => Math.Round(v, 9)));
+            }
+            Assert.Equal(0.0, multi.GetBoundingBox(null, null).min.x);
         }
     }
 }

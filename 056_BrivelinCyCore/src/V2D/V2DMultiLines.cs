@@ -135,9 +135,8 @@ namespace Torvolio.CyCore.V2D
 		/// <returns>the drawing rect</returns>
 		public override V2DBoundingBox GetDrawingRect(ViewMan2D viewMan, ViewMap2D viewMap)
 		{
-			// The box returned here is the cached field, so the Inflate below also grows the
-			// stored bounding box, and it grows again on every call.
-			V2DBoundingBox drawingRect = GetBoundingBox(viewMan, viewMap);
+			// The box returned here is the cached field, so it is copied before the Inflate below.
+			V2DBoundingBox drawingRect = new V2DBoundingBox(GetBoundingBox(viewMan, viewMap));
 			// inflate by line width
 			drawingRect.Inflate(lineProperties.Width / 1000.0);
 			
