@@ -527,7 +527,7 @@ namespace Torvolio.CyCore
             {
                // The first loader that supports the extension is tried and the search stops there,
                // even if opening fails.
-               bool handled = TryOpen(fileName, loader);
+               bool handled = TryOpen(absFileName, loader);
                return;
             }
          }

@@ -11,6 +11,8 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyPlugIn;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.IO;
 using Torvolio.Tests;
 using Xunit;
 
@@ -142,6 +144,32 @@ namespace Torvolio.CyCore.Tests
             {
                 File.Delete(file);
             }
+        }
+
+        /// <summary>A document written into the documents' folder and closed opens again by its name given relative to
+        /// that folder.</summary>
+        [Fact]
+        public void DocumentOpensByItsNameInTheDocumentsFolder()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = Docs.New(window, out _);
+                IORegister reg = IOManager.IORegistry[CyFileType.Document];
+                IDocumentWriter writer = (IDocumentWriter)reg.Writers[0];
+                string name = Guid.NewGuid().ToString("N") + writer.SupportedFileTypes[0].DefaultExtension;
+                string file = Path.Combine(reg.DefaultPaths[0].Path, name);
+                try
+                {
+                    Assert.True(writer.Write(doc, file, true));
+                    ProgramWindow.Answering("No", () => window.InvokeToolClickEvent("Close"));
+                    ProgramWindow.Answering("OK", () => Application.DocManager.OpenDocument(GlobalConfig.RelativePathAsteriskChar + name));
+                    Assert.Same(Application.ActiveDocument, Assert.Single(Application.DocList.Cast<Document>(), d => d.DocumentFileName == file));
+                }
+                finally
+                {
+                    File.Delete(file);
+                }
+            });
         }
 
         /// <summary>A multi-line view object's drawing rect is its box widened by the line width on each side, the
