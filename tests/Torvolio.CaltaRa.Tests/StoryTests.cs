@@ -2,8 +2,10 @@ using System;
 using System.Linq;
 using System.Reflection;
 using System.Runtime.Serialization;
+using Torvolio.CaltaRa.Elements.Terrain;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyMath;
+using Torvolio.CyMath.Geo3D;
 using Torvolio.Tests;
 using Xunit;
 
@@ -120,6 +122,22 @@ namespace Torvolio.CaltaRa.Tests
             var read = (BaseSnowLoadData)Activator.CreateInstance(typeof(BaseSnowLoadData), BindingFlags.NonPublic | BindingFlags.Instance,
                 null, new object[] { info, context }, null);
             Assert.Equal(116.5, read.Altitude);
+        }
+
+        /// <summary>A copy of a river keeps the river's path, which it widens as the river does.</summary>
+        [Fact]
+        public void ACopiedRiverKeepsItsPath()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BStory story = Model.NewDocument(window);
+                var props = new TerrainElementWaterProperties(true) { Style = TerrainElementWater.Style.River, Width = 2 };
+                props.Poly.Points.AddRange(new[] { new Vector3(0, 0, 0), new Vector3(10, 0, 0) });
+                var river = new TerrainElementWater(story.Document, props);
+                var copy = (TerrainElementWater)river.Clone();
+                Assert.Equal(2, copy.Props.Poly.PointCount);
+                Assert.Equal(river.ElementPolygon.PointCount, copy.ElementPolygon.PointCount);
+            });
         }
     }
 }

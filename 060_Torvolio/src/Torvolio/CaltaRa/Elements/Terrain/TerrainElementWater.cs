@@ -88,12 +88,14 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 		}
 
 		/// <summary>
-		/// The copy gets its own outline polygon, which is also assigned as its properties polygon.
-		/// The two then share one instance, so Move and Rotate do not translate it a second time.
+		/// The copy gets its own outline polygon. Where the source's outline is its properties
+		/// polygon (a lake), the copy's outline is assigned as its properties polygon too, so Move
+		/// and Rotate do not translate it a second time; a river keeps its copied path.
 		/// </summary>
 		public				TerrainElementWater(TerrainElementWater source) : base(source) {
 			this.elementPolygon		= new Poly3(source.elementPolygon);
-			this.Props.Poly			= this.elementPolygon;
+			if (ReferenceEquals(source.elementPolygon, source.Props.Poly))
+				this.Props.Poly		= this.elementPolygon;
 			Props.Material.UpdateVisuMaterials(this.visualizationMaterials);
 		}
 
