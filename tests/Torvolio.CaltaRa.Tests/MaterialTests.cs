@@ -135,5 +135,16 @@ namespace Torvolio.CaltaRa.Tests
             read.ReadDefaults(args);
             Assert.Equal(0.05, read.RoofCladdingThickness, 9);
         }
+
+        /// <summary>A copy of a roof style has a cladding of its own, which it edits without changing the
+        /// source's.</summary>
+        [Fact]
+        public void ACopiedRoofStyleHasItsOwnCladding()
+        {
+            Model.Start();
+            var source = new RoofStyleProperties();
+            new RoofStyleProperties(source).CladdingProps.CladdingThickness = 0.2;
+            Assert.Equal(0.08, source.CladdingProps.CladdingThickness, 9);
+        }
     }
 }

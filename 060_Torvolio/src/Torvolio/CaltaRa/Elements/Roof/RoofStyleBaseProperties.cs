@@ -852,9 +852,8 @@ namespace Torvolio.CaltaRa.Elements.Roof
             destination.DefaultKerfDepth = source.DefaultKerfDepth;
             destination._defaultRafterDivideType = source._defaultRafterDivideType;
             
-            // The cladding properties are assigned by reference, not cloned, so afterwards source
-            // and destination share one cladding object.
-            destination._claddingProperties = source._claddingProperties;
+            destination._claddingProperties =
+                                    source._claddingProperties.Clone() as RoofCladdingProperties;
             // The transform values are copied into the destination's existing list, so that list
             // must not be null.
             destination._trans3DColl.CopyValuesFrom(source._trans3DColl);
