@@ -136,13 +136,17 @@ namespace Torvolio.CaltaRa.Tests
             Assert.Equal(0.05, read.RoofCladdingThickness, 9);
         }
 
-        /// <summary>A copy of a roof style has a cladding of its own, which it edits without changing the
-        /// source's.</summary>
+        /// <summary>A roof style copied into a style that has no outline yet gives it the outline; a copy of a style
+        /// has a cladding of its own, which it edits without changing the source's.</summary>
         [Fact]
-        public void ACopiedRoofStyleHasItsOwnCladding()
+        public void ACopiedRoofStyleHasItsOwnOutlineAndCladding()
         {
             Model.Start();
             var source = new RoofStyleProperties();
+            var target = new RoofStyleProperties(typeof(BaseRoof));
+            source.CopyValuesTo(target);
+            Assert.Equal(source.BasePolygon.PointCount, target.BasePolygon.PointCount);
+
             new RoofStyleProperties(source).CladdingProps.CladdingThickness = 0.2;
             Assert.Equal(0.08, source.CladdingProps.CladdingThickness, 9);
         }

@@ -92,10 +92,12 @@ namespace Torvolio.CaltaRa.Elements.Roof
 				return;
 			}
 
-			// Copies into the destination's existing polygon; if the destination has no polygon
-			// yet, this call receives null.
+			// Copies into the destination's existing polygon; a destination without a polygon yet
+			// gets a new one.
 			if (basePolygon != null)
 			{
+				if (roofProperties.basePolygon == null)
+					roofProperties.basePolygon = new Poly3();
 				basePolygon.CopyValuesTo(roofProperties.basePolygon);
 			}            
 
