@@ -3,6 +3,7 @@ using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Foundation;
 using Torvolio.CaltaRa.Elements.Layer;
 using Torvolio.CaltaRa.Elements.Roof;
+using Torvolio.CaltaRa.Elements.Wiring;
 using Torvolio.CaltaRa.Materials;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore.Collections;
@@ -149,6 +150,16 @@ namespace Torvolio.CaltaRa.Tests
 
             new RoofStyleProperties(source).CladdingProps.CladdingThickness = 0.2;
             Assert.Equal(0.08, source.CladdingProps.CladdingThickness, 9);
+        }
+
+        /// <summary>A wire's cloned properties keep its line width.</summary>
+        [Fact]
+        public void AWiresClonedPropertiesKeepItsLine()
+        {
+            Model.Start();
+            var wire = new WireProperties();
+            wire.LineProps.Width = 0.5f;
+            Assert.Equal(0.5f, ((WireProperties)wire.Clone()).LineProps.Width);
         }
     }
 }

@@ -33,7 +33,7 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 
 		/// <summary>
 		/// Copy ctor: the line properties get a fresh instance before copying, and copyAll=true
-		/// skips copying them, so the clone gets new default line properties, not the source's.
+		/// replaces it with a clone of the source's line properties.
 		/// </summary>
 		public WireProperties(WireProperties source) : base(source)
 		{
@@ -218,8 +218,8 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 		}
 
 		/// <summary>
-		/// copyAll=true leaves destination.LineProps untouched; only copyAll=false copies the line
-		/// properties.
+		/// copyAll=true gives the destination a clone of the line properties; copyAll=false copies
+		/// them into the destination's existing LineProps.
 		/// </summary>
 		private void CopyValuesTo(WireProperties destination, bool copyAll)
 		{
@@ -230,6 +230,10 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 			if (!copyAll)
 			{
 				((CyDialogData)m_lineProps).CopyValuesTo(destination.LineProps);
+			}
+			else if (m_lineProps != null)
+			{
+				destination.m_lineProps = (LineProperties)m_lineProps.Clone();
 			}
 		}
 
