@@ -579,8 +579,10 @@ namespace Torvolio.CaltaRa {
                     RemoveWallIntersections(args, element as BaseWall, foil);
                 else if (element is BaseBearer)
                     RemoveBearerIntersections(args, element as BaseBearer, foil);
-                else if (element is BaseRoof || element is BaseDormer)
+                else if (element is BaseRoof)
                     PrivUpdateRoofRootedIntersections(args, element as BaseRoof);
+                else if (element is BaseDormer)
+                    PrivUpdateRoofElementIntersections(args, element as BaseDormer);
                 else if (element is BaseOpening)
                     HandleOpeningRemoved(args, element as BaseOpening);
                 else if (element is BaseCeiling)
