@@ -132,11 +132,14 @@ namespace Brivelin.CyAEC.Controls.OpeningConstruction
 		#region Methods
 
 		/// <summary>
-		/// Copies the casement's filling into the controls. _casement must not be null here, unlike
-		/// in the handlers.
+		/// Copies the casement's filling into the controls. Without a casement the controls stay
+		/// as they are.
 		/// </summary>
 		internal void InitializeUI()
 		{
+			if (null == _casement)
+				return;
+
 			try
 			{
 				_bInitializing = true;
