@@ -1092,10 +1092,17 @@ namespace Torvolio.CaltaRa.Collections
 			if (count == 0)
 				return;
 			// All uniqueness checks run before anything is copied, so a rejected range leaves the
-			// list unchanged.
+			// list unchanged. Each of the count elements is checked against the list and against
+			// the elements before it in the range.
 			if (_data.IsUnique)
-				for (int n=0; n<array.Length; n++)
+				for (int n=0; n<count; n++)
+				{
 					EnsureUniquePrecondition(array[n]);
+					for (int m=0; m<n; m++)
+						if (array[m] == array[n])
+							throw new System.NotSupportedException(
+								"Unique collections cannot contain duplicate elements.");
+				}
 			// The list grows once to fit the whole range instead of growing element by element.
 			if (_data.Count + count > _data.Items.Length)
 				_data.EnsureCapacity(_data.Count+count);
