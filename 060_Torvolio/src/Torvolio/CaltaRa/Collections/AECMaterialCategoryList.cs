@@ -582,12 +582,20 @@ public class AECMaterialCategoryList : IAECMaterialCategoryList, IAECMaterialCat
         {
             return;
         }
+        // On a unique list each of the count values is checked against the list and against the
+        // values before it in the range.
         if (_data.IsUnique)
         {
-            AECMaterialCategory[] array = values;
-            foreach (AECMaterialCategory value in array)
+            for (int i = 0; i < count; i++)
             {
-                EnforceUnique(value);
+                EnforceUnique(values[i]);
+                for (int j = 0; j < i; j++)
+                {
+                    if (ReferenceEquals(values[j], values[i]))
+                    {
+                        throw new NotSupportedException("Unique collections cannot contain duplicate elements.");
+                    }
+                }
             }
         }
         // The array grows at most once per call, to at least Count + count, so a large range does
