@@ -853,7 +853,8 @@ namespace Torvolio.CaltaRa.Collections
 
 		/// <summary>
 		/// Every uniqueness check runs before anything is copied, so a duplicate leaves the list
-		/// unchanged. count limits how many items are taken from the start of array.
+		/// unchanged. count limits how many items are taken from the start of array. Each item is
+		/// checked against the list and against the items before it in the range.
 		/// </summary>
 		private void				AddRange				(IAECMaterial[]			array,int			count				)
 											{
@@ -866,6 +867,9 @@ namespace Torvolio.CaltaRa.Collections
 												for(int i=0;i<count;i++)
 													{
 													CheckUnique(array[i]);
+													for(int j=0;j<i;j++)
+														if(array[j]==array[i])
+															throw new NotSupportedException("Unique collections cannot contain duplicate elements.");
 													}
 												}
 											if(_data.Count+count>_data.Items.Length)
