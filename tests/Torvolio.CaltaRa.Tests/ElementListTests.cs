@@ -39,6 +39,7 @@ namespace Torvolio.CaltaRa.Tests
                 BasePropertiesCollList props = Application.BaseProps.FindBasePropertiesList(typeof(BaseWall), (int)WallType.Outer);
                 var wall = new BaseWall(doc, story, new Vector3(0, 0, 0), new Vector3(5, 0, 0), 0, 0, props);
                 RefusesAnItemTwice(new AECElementList { IsUnique = true }, new AECElementList(), (IAECElement)wall, (l, a) => l.AddRange(a), (l, m) => l.AddRange(m));
+                RefusesAnItemTwice(new AECModelNodeList { IsUnique = true }, new AECModelNodeList(), (IAECModelNode)story, (l, a) => l.AddRange(a), (l, m) => l.AddRange(m));
                 RefusesAnItemTwice(new AECMaterialList { IsUnique = true }, new AECMaterialList(), (IAECMaterial)new AECMaterial("Brick"), (l, a) => l.AddRange(a), (l, m) => l.AddRange(m));
                 RefusesAnItemTwice(new AECMaterialCategoryList { IsUnique = true }, new AECMaterialCategoryList(), new AECMaterialCategory("Walls"), (l, a) => l.AddRange(a), (l, m) => l.AddRange(m));
             });

@@ -776,11 +776,20 @@ namespace Torvolio.CaltaRa.Collections
                 return;
             }
 
+            // Each of the count items is checked against the list and against the items before it
+            // in the range.
             if (_data.IsUnique)
             {
-                foreach (IAECModelNode obj in items)
+                for (int i = 0; i < count; i++)
                 {
-                    VerifyUnique(obj);
+                    VerifyUnique(items[i]);
+                    for (int j = 0; j < i; j++)
+                    {
+                        if (items[j] == items[i])
+                        {
+                            throw new NotSupportedException("Unique collections cannot contain duplicate elements.");
+                        }
+                    }
                 }
             }
 
