@@ -38,7 +38,9 @@ namespace Torvolio.CaltaRa.Tests
                 Document doc = story.Document;
                 BasePropertiesCollList props = Application.BaseProps.FindBasePropertiesList(typeof(BaseWall), (int)WallType.Outer);
                 var wall = new BaseWall(doc, story, new Vector3(0, 0, 0), new Vector3(5, 0, 0), 0, 0, props);
+                var point = new TerrainFormHeightPoint(doc, new TerrainFormHeightPointProperties());
                 RefusesAnItemTwice(new AECElementList { IsUnique = true }, new AECElementList(), (IAECElement)wall, (l, a) => l.AddRange(a), (l, m) => l.AddRange(m));
+                RefusesAnItemTwice(new BaseTerrainShaperList { IsUnique = true }, new BaseTerrainShaperList(), (BaseTerrainShaper)point, (l, a) => l.AddRange(a), (l, m) => l.AddRange(m));
                 RefusesAnItemTwice(new AECModelNodeList { IsUnique = true }, new AECModelNodeList(), (IAECModelNode)story, (l, a) => l.AddRange(a), (l, m) => l.AddRange(m));
                 RefusesAnItemTwice(new AECMaterialList { IsUnique = true }, new AECMaterialList(), (IAECMaterial)new AECMaterial("Brick"), (l, a) => l.AddRange(a), (l, m) => l.AddRange(m));
                 RefusesAnItemTwice(new AECMaterialCategoryList { IsUnique = true }, new AECMaterialCategoryList(), new AECMaterialCategory("Walls"), (l, a) => l.AddRange(a), (l, m) => l.AddRange(m));

@@ -840,10 +840,19 @@ namespace Torvolio.CaltaRa.Collections
 			// An empty source returns before the unique check, and before any growth is done.
 			if (sourceCount == 0)
 				return;
+			// Each of the sourceCount elements is checked against the list and against the elements
+			// before it in the source.
 			if (_data.IsUnique)
 			{
-				foreach (BaseTerrainShaper element in sourceArray)
-					ValidateUnique(element);
+				for (int i = 0; i < sourceCount; i++)
+				{
+					ValidateUnique(sourceArray[i]);
+					for (int j = 0; j < i; j++)
+					{
+						if (sourceArray[j] == sourceArray[i])
+							throw new System.NotSupportedException("Unique collections cannot contain duplicate elements.");
+					}
+				}
 			}
 			// For example, with Count 10, Capacity 16 and 50 new elements, the minimum is 60;
 			// doubling gives 32, so the capacity becomes 60.
