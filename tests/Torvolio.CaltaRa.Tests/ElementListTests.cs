@@ -40,6 +40,7 @@ namespace Torvolio.CaltaRa.Tests
                 var wall = new BaseWall(doc, story, new Vector3(0, 0, 0), new Vector3(5, 0, 0), 0, 0, props);
                 var point = new TerrainFormHeightPoint(doc, new TerrainFormHeightPointProperties());
                 RefusesAnItemTwice(new AECElementList { IsUnique = true }, new AECElementList(), (IAECElement)wall, (l, a) => l.AddRange(a), (l, m) => l.AddRange(m));
+                RefusesAnItemTwice(new BaseWallList { IsUnique = true }, new BaseWallList(), wall, (l, a) => l.AddRange(a), (l, m) => l.AddRange(m));
                 RefusesAnItemTwice(new BaseTerrainShaperList { IsUnique = true }, new BaseTerrainShaperList(), (BaseTerrainShaper)point, (l, a) => l.AddRange(a), (l, m) => l.AddRange(m));
                 RefusesAnItemTwice(new AECModelNodeList { IsUnique = true }, new AECModelNodeList(), (IAECModelNode)story, (l, a) => l.AddRange(a), (l, m) => l.AddRange(m));
                 RefusesAnItemTwice(new AECMaterialList { IsUnique = true }, new AECMaterialList(), (IAECMaterial)new AECMaterial("Brick"), (l, a) => l.AddRange(a), (l, m) => l.AddRange(m));
