@@ -45,6 +45,7 @@ namespace Torvolio.CaltaRa.Tests
                 RefusesAnItemTwice(new AECModelNodeList { IsUnique = true }, new AECModelNodeList(), (IAECModelNode)story, (l, a) => l.AddRange(a), (l, m) => l.AddRange(m));
                 RefusesAnItemTwice(new AECMaterialList { IsUnique = true }, new AECMaterialList(), (IAECMaterial)new AECMaterial("Brick"), (l, a) => l.AddRange(a), (l, m) => l.AddRange(m));
                 RefusesAnItemTwice(new AECMaterialCategoryList { IsUnique = true }, new AECMaterialCategoryList(), new AECMaterialCategory("Walls"), (l, a) => l.AddRange(a), (l, m) => l.AddRange(m));
+                RefusesAnItemTwice(new StoryList { IsUnique = true }, new StoryList(), story, (l, a) => l.AddRange(a), (l, m) => l.AddRange(m));
             });
         }
     }
