@@ -28,7 +28,7 @@ namespace Torvolio.CaltaRa.Tests
             Assert.Equal(2, list.Count);
         }
 
-        /// <summary>The unique element, wall, terrain form, story, building and material lists.</summary>
+        /// <summary>The unique element, wall, terrain form, story, building, apartment and material lists.</summary>
         [Fact]
         public void AUniqueListRefusesARangeThatHoldsAnItemTwice()
         {
@@ -47,6 +47,7 @@ namespace Torvolio.CaltaRa.Tests
                 RefusesAnItemTwice(new AECMaterialCategoryList { IsUnique = true }, new AECMaterialCategoryList(), new AECMaterialCategory("Walls"), (l, a) => l.AddRange(a), (l, m) => l.AddRange(m));
                 RefusesAnItemTwice(new StoryList { IsUnique = true }, new StoryList(), story, (l, a) => l.AddRange(a), (l, m) => l.AddRange(m));
                 RefusesAnItemTwice(new BuildingList { IsUnique = true }, new BuildingList(), story.Building, (l, a) => l.AddRange(a), (l, m) => l.AddRange(m));
+                RefusesAnItemTwice(new ApartmentList { IsUnique = true }, new ApartmentList(), new BApartment(doc, new ApartmentProperties(), story.Building), (l, a) => l.AddRange(a), (l, m) => l.AddRange(m));
             });
         }
     }

@@ -476,9 +476,16 @@ namespace Torvolio.CaltaRa.Collections
 
 			if (_data.IsUnique)
 			{
-				// Checks the whole array, not just the first count slots, and only against entries
-				// already present, so duplicates inside the incoming range are not caught.
-				foreach (Model.BApartment value in itarray) { EnsureUnique(value); }
+				// Checks the first count slots against entries already present and against the
+				// apartments before them in the incoming range.
+				for (int i = 0; i < count; i++)
+				{
+					EnsureUnique(itarray[i]);
+					for (int j = 0; j < i; j++)
+					{
+						if (ReferenceEquals(itarray[j], itarray[i])) { throw new NotSupportedException("Unique collections cannot contain duplicate elements."); }
+					}
+				}
 			}
 
 			// Grows before copying so the copy never writes past the buffer.
