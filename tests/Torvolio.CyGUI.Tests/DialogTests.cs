@@ -35,6 +35,19 @@ namespace Torvolio.CyGUI.Tests
             Assert.Equal("other", second.Name);
         }
 
+        /// <summary>An object that gives the dialog no data: OK closes the dialog.</summary>
+        [Fact]
+        public void OkWithoutDataClosesTheDialog()
+        {
+            using (CyDialog dialog = new CyDialog())
+            {
+                dialog.Shown += (s, e) => dialog.BeginInvoke((Action)(() => dialog.DialogResult = DialogResult.OK));
+                Assert.Equal(DialogResult.OK, dialog.ShowDialog(null, new NoDataObject()));
+            }
+        }
+
+        private class NoDataObject : CyDialogObject { }
+
         [Theory]
         [InlineData(false, "B")]
         [InlineData(true, "A")]

@@ -562,8 +562,9 @@ namespace Torvolio.CyGUI.Base
                 bool updating = dialogObject.InitializeUpdate();
                 dialogObject.ApplyDataToObject(this.data, null);
                 // This uses the field, not the list; if no item was picked at the index the field
-                // may be null here.
-                this.data.UpdateDialogData(dialogObject);
+                // may be null here, and there is nothing to notify.
+                if (this.data != null)
+                    this.data.UpdateDialogData(dialogObject);
                 dialogObject.FinalizeUpdate(updating);
             }
             OnFinishedDialog();
