@@ -35,8 +35,8 @@ namespace Torvolio.CyGUI.Controls
 		{
 			if ( this.image != null )
 			{
-				// A cached image is also kept on material.Tag and used by other items.
-				this.image.Dispose();
+				// The image is the one cached on the previous material's Tag and used by other
+				// items, so it is only let go here, not disposed.
 				this.image = null;
 			}
 
