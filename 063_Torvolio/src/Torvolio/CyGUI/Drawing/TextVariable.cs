@@ -876,12 +876,14 @@ namespace Torvolio.CyGUI.Drawing
 				return;
 			if (_data.IsUnique)
 			{
-				// Items are checked against the existing contents only, never against each other.
-				// Only the first collectionCount slots are checked, so the unused slots of a
-				// list's backing array are skipped.
+				// Items are checked against the existing contents and against the items before
+				// them in the range. Only the first collectionCount slots are checked, so the
+				// unused slots of a list's backing array are skipped.
 				for (int i = 0; i < collectionCount; i++)
 				{
 					CheckUnique(collection[i]);
+					if (System.Array.IndexOf(collection, collection[i], 0, i) >= 0)
+						throw new System.NotSupportedException("Unique collections cannot contain duplicate elements.");
 				}
 			}
 			// Capacity grows once for the whole range and not per item.
