@@ -32,10 +32,6 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 		/// <param name="psea">Event parameters</param>
 		public override void OnPageActivated(CyDialogPageContainer sender, CyPageSelectionEventArgs psea)
 		{
-			// The base call comes first, as the documented contract requires, before the node is
-			// marked selected.
-			base.OnPageActivated (sender, psea);
-
 			if (solidProps != null)
 			{
 				solidProps.SelectedNode = treeNode;
@@ -43,6 +39,10 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 				(changes as CyDialogChangeEventArgs).Data		= treeNode;
 				OnDialogPageChanged(this, changes);
 			}
+
+			// The base call comes last, as the documented contract requires, after the node is
+			// marked selected.
+			base.OnPageActivated (sender, psea);
 		}
 
 
