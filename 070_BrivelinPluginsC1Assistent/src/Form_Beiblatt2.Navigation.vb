@@ -589,8 +589,8 @@ Partial Public Class Form_Beiblatt2
                     Case "Referenz2"
                     Case "Kategorie" : .Kategorie = XML_Wert
                     Case "Randbedingung" : .Randbedingung = XML_Wert
-                    Case "Bereich" : .Bauteil = XML_Wert
-                    Case "Bauteil" : .Bereich = XML_Wert
+                    Case "Bereich" : .Bereich = XML_Wert
+                    Case "Bauteil" : .Bauteil = XML_Wert
                     Case "Art" : .Art = XML_Wert
                     ' Aktiv and Anzahl are converted from text. Only an Aktiv value of 1 is
                     ' counted in Nav_XML_Laden, and non-numeric text throws and is reported below.
