@@ -223,7 +223,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(32))
                 .AddPoint(Punkt(33))
             End With
-            detail.CreateHeatArea(Poly2_Material_5, Material_5, False, PlugIns.PsiTherm.eMeshDensity.Sparse, False)
+            detail.CreateHeatArea(Poly2_Material_5, Material_7, False, PlugIns.PsiTherm.eMeshDensity.Sparse, False)
 
             Dim Poly2_Material_7 As New CyMath.Geo2D.Poly2
             With Poly2_Material_7
@@ -232,7 +232,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(37))
                 .AddPoint(Punkt(38))
             End With
-            detail.CreateHeatArea(Poly2_Material_7, Material_7, False, PlugIns.PsiTherm.eMeshDensity.Sparse, False)
+            detail.CreateHeatArea(Poly2_Material_7, Material_5, False, PlugIns.PsiTherm.eMeshDensity.Sparse, False)
 
             Dim Poly2_Material_6 As New CyMath.Geo2D.Poly2
             With Poly2_Material_6

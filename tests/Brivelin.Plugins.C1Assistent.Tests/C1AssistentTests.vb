@@ -66,6 +66,9 @@ Public Class C1AssistentTests
         Return toolbars.Toolbars("What").Tools.Cast(Of ToolBase)().Single(Function(t) t.SharedProps.Caption = caption AndAlso TypeOf t Is ButtonTool).Key
     End Function
 
+    ''' <summary>What the user chooses in the builder after the template (materials...), if set.</summary>
+    Private Shared Choosing As Action(Of Form)
+
     ''' <summary>The catalogue tool, the area (basement unless given), the template at the given place, calculation on,
     ''' "build"; returns the messages answered.</summary>
     Private Shared Function BuildTemplate(window As MDIParent, toolbars As UltraToolbarsManager, template As Integer, Optional area As String = "Button_Keller") As List(Of String)
@@ -80,6 +83,7 @@ Public Class C1AssistentTests
                     stage = 2
                     CType(Find(f, "Auswahl_Berechnung_Starten"), CheckBox).Checked = True
                     CType(Find(f, "Auswahl_Vorlage"), ComboBox).SelectedIndex = template
+                    If Choosing IsNot Nothing Then Choosing(f)
                     f.BeginInvoke(New Action(AddressOf CType(Find(f, "Button_WB_erstellen"), Button).PerformClick))
                 ElseIf stage = 2 AndAlso f.Name = "Form_Waermebruecke_bauen" Then
                     If f Is TopModal() Then f.Close()
@@ -181,6 +185,35 @@ Public Class C1AssistentTests
                 Assert.Contains(areas, Function(a) a.SuperProps.Lambda = 0.14)
                 Assert.True(detail.IsCalculated())
                 Assert.True(Result(detail, "Value_L2D") > 0)
+            End Sub)
+    End Sub
+
+    ''' <summary>The points (x, y) of a detail's element's outline.</summary>
+    Private Shared Function Outline(element As Torvolio.CyCore.Graphics2D.BasePoly) As List(Of Double())
+        Return element.Polygon.Points.Select(Function(p) {p.x, p.y}).ToList()
+    End Function
+
+    ''' <summary>The inside insulation template (116 003) gives the wall's innermost layer (x -0.01 to 0) the material
+    ''' chosen for layer 4, here the concrete of layer 3, and layer 6 the plaster chosen for it (layers 4 and 6 had
+    ''' each other's materials).</summary>
+    <Fact>
+    Public Sub TheInsideInsulationTemplateGivesEachWallLayerItsMaterial()
+        ProgramWindow.Run(
+            Sub(window)
+                Choosing = Sub(f)
+                               Dim selectors = ProgramWindow.AllControls(f).OfType(Of UserMaterialSelector)().Where(Function(s) s.Top >= 0).OrderBy(Function(s) s.Top).ToList()
+                               selectors(3).InitMaterialSelector(selectors(2).AecMaterial)
+                           End Sub
+                Try
+                    BuildTemplate(window, Start(window), 0, "Button_Innendaemmung_YTONG")
+                Finally
+                    Choosing = Nothing
+                End Try
+                Dim detail = CType(PsiThermPlugIn.PsiThermObject.GetCurrentDetail(CyApp.ActiveView), PsiDetailElement)
+                Dim areas = detail.Foil.BaseObjectList.Cast(Of Object)().OfType(Of SuperElementPoly)().ToList()
+                Dim layer = Function(x As Double) areas.Single(Function(a) Math.Abs(Outline(a).Max(Function(p) p(0)) - x) < 0.0001 AndAlso Outline(a).Min(Function(p) p(0)) > x - 0.011).SuperProps.Lambda
+                Assert.Equal(2.3, layer(0))
+                Assert.NotEqual(2.3, layer(-0.11))
             End Sub)
     End Sub
 
