@@ -229,13 +229,12 @@ Partial Public Class Form_Waermebruecke_bauen
             'Randbedingung definieren
             poly = New Poly2
             ' The surface boundary is one open chain along the outer side, from the wall top,
-            ' around the lower end, to the bottom at Punkt(17).
+            ' down the strip's exposed face and along the soil's top to its far end at Punkt(15).
             poly.AddPoint(Punkt(4))
             poly.AddPoint(Punkt(8))
             poly.AddPoint(Punkt(9))
-            poly.AddPoint(Punkt(21))
-            poly.AddPoint(Punkt(12))
-            poly.AddPoint(Punkt(17))
+            poly.AddPoint(Punkt(14))
+            poly.AddPoint(Punkt(15))
             psi.CreateHeatBoundary(PsiTherm.BoundaryType.outside, poly, Me.RB_Aussen_1_Farbe, Me.RB_Aussen_1_Text, Me.RB_Aussen_1_Psi_Temp, Me.RB_Aussen_1_Psi_Rs, Me.RB_Aussen_1_f_Temp, Me.RB_Aussen_1_f_Rs)
 
             ' This inside segment runs down the inner wall face from the top to the floor

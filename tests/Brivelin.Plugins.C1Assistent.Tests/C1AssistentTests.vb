@@ -2,6 +2,7 @@ Imports System.IO
 Imports System.Windows.Forms
 Imports Brivelin.PlugIns.PsiTherm
 Imports Brivelin.PlugIns.PsiTherm.Elements
+Imports Brivelin.PlugIns.PsiTherm.Elements.Boundarys
 Imports Brivelin.PlugIns.PsiTherm.Elements.SuperElements
 Imports Brivelin.PlugIns.PsiTherm.Forms
 Imports DevComponents.AdvTree
@@ -192,6 +193,22 @@ Public Class C1AssistentTests
     Private Shared Function Outline(element As Torvolio.CyCore.Graphics2D.BasePoly) As List(Of Double())
         Return element.Polygon.Points.Select(Function(p) {p.x, p.y}).ToList()
     End Function
+
+    ''' <summary>The basement ceiling on soil template (21) bounds its outside along the outer wall face and on along
+    ''' the soil's top (y -0.28) to its far end (x -1.31); it ran through the soil's edges with the wall and the
+    ''' foundation down to the bottom (y -1.31) and left the soil's top without a boundary.</summary>
+    <Fact>
+    Public Sub TheBasementCeilingOnSoilTemplateBoundsTheSoilsTopOutside()
+        ProgramWindow.Run(
+            Sub(window)
+                BuildTemplate(window, Start(window), 1, "Button_Kellerdecke")
+                Dim detail = CType(PsiThermPlugIn.PsiThermObject.GetCurrentDetail(CyApp.ActiveView), PsiDetailElement)
+                Dim outside = Outline(detail.Foil.BaseObjectList.Cast(Of Object)().OfType(Of BoundaryElement)().Single(Function(b) b.BoundProps.BoundType = BoundaryType.outsideFree))
+                Assert.Equal(-0.28, outside.Min(Function(p) p(1)), 4)
+                Assert.Equal(-1.31, outside.Min(Function(p) p(0)), 4)
+                Assert.True(detail.IsCalculated())
+            End Sub)
+    End Sub
 
     ''' <summary>The inside insulation template (116 003) gives the wall's innermost layer (x -0.01 to 0) the material
     ''' chosen for layer 4, here the concrete of layer 3, and layer 6 the plaster chosen for it (layers 4 and 6 had
