@@ -114,8 +114,8 @@ Partial Public Class Form_Waermebruecke_bauen
         ' für Irreguläre 3D Berechnung
         Punkt(96) = New Vector2(0, 0 + (Gesamthoehe / 2))
         Punkt(97) = New Vector2(0 - RSI, 0 + (Gesamthoehe / 2))
-        Punkt(98) = New Vector2(0 - RSI + CSng(Me.Dicke_Material_2.Text) + CSng(Me.Dicke_Material_1.Text), 0 - (Gesamthoehe / 2))
-        Punkt(99) = New Vector2(0 - RSI - CSng(Me.Dicke_Material_3.Text) - CSng(Me.Dicke_Material_4.Text), 0 - (Gesamthoehe / 2))
+        Punkt(98) = New Vector2(0 - RSI + CSng(Me.Dicke_Material_3.Text) + CSng(Me.Dicke_Material_2.Text) + CSng(Me.Dicke_Material_1.Text), 0 - (Gesamthoehe / 2))
+        Punkt(99) = New Vector2(0 - RSI - CSng(Me.Dicke_Material_4.Text), 0 - (Gesamthoehe / 2))
 
         ' The title anchor sits 0.3 above the top left corner of the upper area.
         Punkt(100) = New Vector2(Punkt(6).x, Punkt(6).y + 0.3)

@@ -1,0 +1,38 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports Brivelin.PlugIns.PsiTherm
+Imports Brivelin.PlugIns.PsiTherm.Elements
+Imports Brivelin.PlugIns.PsiTherm.Elements.SuperElements
+Imports Brivelin.PlugIns.PsiTherm.Forms
+Imports DevComponents.AdvTree
+Imports Infragistics.Win.UltraWinToolbars
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.Tests
+Imports Torvolio.ZenlaFen
+Imports Xunit
+Imports CyApp = Torvolio.CyCore.Application
+Imports PsiThermPlugIn = Brivelin.PlugIns.PsiTherm.PsiTherm
+Imports Torvolio.CyMath
+
+Partial Public Class C1AssistentTests
+
+    ''' <summary>The elements of one kind in the detail of the active view.</summary>
+    Private Shared Function Built(Of T)() As List(Of T)
+        Dim detail = CType(PsiThermPlugIn.PsiThermObject.GetCurrentDetail(CyApp.ActiveView), PsiDetailElement)
+        Return detail.Foil.BaseObjectList.Cast(Of Object)().OfType(Of T)().ToList()
+    End Function
+
+    ''' <summary>Two templates built with their default thicknesses lay their layers where they belong: the parapet
+    ''' template 44's lower U-value section runs from the inner face to the window's outer face, so the layers it
+    ''' crosses fill its length (it started beyond the outer face and stopped short of the inner one).</summary>
+    <Fact>
+    Public Sub TwoTemplatesLayTheirLayersWhereTheyBelong()
+        ProgramWindow.Run(
+            Sub(window)
+                Dim toolbars = Start(window)
+                BuildTemplate(window, toolbars, 4, "Button_Bruestung")
+                Dim u2 = Built(Of UValueSectionElement)().Single(Function(s) s.UValProps.Lettering = "U2")
+                Assert.Equal((u2.EndPoint - u2.StartPoint).Length, u2.UValProps.LayerList.Sum(Function(l) l.Thickness), 4)
+            End Sub)
+    End Sub
+End Class
