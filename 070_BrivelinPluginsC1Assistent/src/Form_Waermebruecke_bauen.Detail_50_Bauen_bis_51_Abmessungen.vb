@@ -426,7 +426,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Punkt(21) = New Vector2(0 + Beton + Kleber + CSng(Dicke_Material_4.Text), 0 + maue + Fenster + CSng(Dicke_Material_3.Text) + CSng(Dicke_Material_4.Text))
         Punkt(22) = New Vector2(0 - Wandbreite, 0 + maue + Fenster + CSng(Dicke_Material_3.Text) + CSng(Dicke_Material_4.Text))
         Punkt(23) = New Vector2(0 - Wandbreite, 0 + maue + Fenster + CSng(Dicke_Material_3.Text))
-        Punkt(24) = New Vector2(0 + Beton + Kleber + CSng(Dicke_Material_4.Text), 0 + maue + Fenster + CSng(Dicke_Material_3.Text))
+        Punkt(24) = New Vector2(0 + Beton + Kleber, 0 + maue + Fenster + CSng(Dicke_Material_3.Text))
 
         '-----Wand innen-----
         Punkt(25) = New Vector2(0 - Wandbreite, 0 + maue + Fenster - CSng(Dicke_Material_2.Text) - CSng(Dicke_Material_1.Text))
