@@ -1,5 +1,6 @@
 using System.Globalization;
 using System.Linq;
+using System.Reflection;
 using System.Windows.Forms;
 using Infragistics.Win.UltraWinToolbars;
 using Torvolio.CaltaRa;
@@ -72,6 +73,36 @@ namespace Torvolio.PlugIns.QuantitySurvey.Tests
             // the first Escape ends the chain of walls, the second the wall tool
             ProgramWindow.Key((View2D)window.ActiveMdiChild, Keys.Escape);
             ProgramWindow.Key((View2D)window.ActiveMdiChild, Keys.Escape);
+        }
+
+        /// <summary>A 5 m wall drawn and selected, its facade areas asked for (the plan's context menu entry) and the
+        /// opening-area dialog confirmed with its box ticked: the survey deducts openings above the size shown. Asked
+        /// again and cancelled, the dialog leaves that setting as it was and opens no facade.</summary>
+        [Fact]
+        public void CancelledOpeningAreaDialogKeepsTheOpeningSetting()
+        {
+            ProgramWindow.Run(window =>
+            {
+                DrawWalls(window, 0, 0, 5, 0);
+                Application.ActiveDocument.SelectObject(Application.ActiveDocument.FindBaseObjectsByType<BaseWall>(false).Single(), true);
+                var selection = (Export.PrintSelection)typeof(QuantitySurvey).GetProperty("PrintSelection", BindingFlags.NonPublic | BindingFlags.Static).GetValue(null);
+                MethodInfo facadeAreas = typeof(QuantitySurvey).GetMethod("CalculateFacadeAreas_Click", BindingFlags.NonPublic | BindingFlags.Static);
+                double size = 0;
+                ProgramWindow.Answering(form =>
+                {
+                    if (!(form is Dialogs.CheckForDisregardedOpeningAreas))
+                        return form.CancelButton as Button;
+                    ProgramWindow.AllControls(form).OfType<CheckBox>().Single(c => c.Name == "cbPartialDifference").Checked = true;
+                    size = ProgramWindow.AllControls(form).OfType<Torvolio.CyGUI.Controls.NumericEditor>().Single().Value;
+                    return ProgramWindow.Confirm(form);
+                }, () => facadeAreas.Invoke(null, new object[] { null, System.EventArgs.Empty }));
+                Assert.False(selection.IsOpeningDisregarded);
+                Assert.Equal(size, selection.DisregardedOpeningSize);
+
+                Assert.Single(ProgramWindow.Answering("Cancel", () => facadeAreas.Invoke(null, new object[] { null, System.EventArgs.Empty })));
+                Assert.False(selection.IsOpeningDisregarded);
+                Assert.Equal(size, selection.DisregardedOpeningSize);
+            });
         }
 
         /// <summary>The survey's list (the dock window the plug-in makes behind its host check) on the active document,

@@ -27,10 +27,13 @@ namespace Torvolio.PlugIns.QuantitySurvey.Dialogs
 
 		/// <summary>
 		/// When checked, the flag is cleared and the entered size is passed on. When unchecked, the
-		/// flag is set and the size is reset to 0, so no earlier size is kept.
+		/// flag is set and the size is reset to 0, so no earlier size is kept. Cancel changes neither.
 		/// </summary>
 		protected override void OnFinishingDialog(object sender, CyFinishDialogEventArgs e)
 		{
+			base.OnFinishingDialog(sender, e);
+			if (e.Result != DialogResult.OK)
+				return;
 			if (true == cbPartialDifference.Checked)
 			{
 				QuantitySurvey.PrintSelection.IsOpeningDisregarded = false;
