@@ -500,8 +500,7 @@ namespace Brivelin.PlugIns.OpeningConstruction {
                                               FrameBase frame) {
             int i = 1;
             string key = string.Format("Z{0}", i);
-            // The counter only advances when a value could be read. A key that exists but yields
-            // null would keep the loop on the same key.
+            // The counter advances for every key, so a key whose value cannot be read is skipped.
             while(afmfile.KeyExists(section, key)) {
                 double[] curKey = afmfile.GetValues(section, key, (double[])null);
                 if (curKey != null) {
@@ -542,9 +541,9 @@ namespace Brivelin.PlugIns.OpeningConstruction {
                         frame.Elements.Add(newElem);
 
                     }
-                    i++;
-                    key = string.Format("Z{0}", i);
                 }
+                i++;
+                key = string.Format("Z{0}", i);
             }
 
         }

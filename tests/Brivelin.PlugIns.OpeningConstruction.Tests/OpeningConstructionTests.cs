@@ -141,7 +141,8 @@ namespace Brivelin.PlugIns.OpeningConstruction.Tests
         }
 
         /// <summary>Open: a construction file (.afm) of 120 by 120 cm (its width and height dimensions) with two raster
-        /// fields of 60 cm and a turn-tilt casement over the left field is read by the plug-in's loader and placed as the open tool places it after its file
+        /// fields of 60 cm, a blank first bar and a mullion between the fields in its frame and a turn-tilt casement over the
+        /// left field is read by the plug-in's loader and placed as the open tool places it after its file
         /// dialog: a construction view with the raster, the frame and the casement.</summary>
         [Fact]
         public void AnOpenedConstructionFilePlacesItsCasement()
@@ -153,7 +154,7 @@ namespace Brivelin.PlugIns.OpeningConstruction.Tests
                 "[Achsen]", "X1=60", "X2=60", "Y1=120",
                 "[Masz1]", "Name=Breite", "Laenge=120,40", "Knoten1=0,0", "Knoten2=2,0",
                 "[Masz2]", "Name=Hoehe", "Laenge=120,40", "Knoten1=0,0", "Knoten2=0,1",
-                "[Rahmen]", "Rahmendicke=6", "RahmenDefaults=7,0,0,0,0,0",
+                "[Rahmen]", "Rahmendicke=6", "RahmenDefaults=7,0,0,0,0,0", "Z1=", "Z2=1,0,1,1,7,6,0,0,0,0,0",
                 "[Fluegel1]", "Name=Left", "Typ=1,1", "Knoten1=0,0", "Knoten2=1,1", "Gangart=DK",
             });
             try
@@ -166,6 +167,7 @@ namespace Brivelin.PlugIns.OpeningConstruction.Tests
                     object loader = Activator.CreateInstance(plugIn.Assembly.GetType("Brivelin.PlugIns.OpeningConstruction.AfmFileLoader"));
                     Construction construction = (Construction)Call(loader.GetType(), loader, "Load", file);
                     Assert.Equal("Window 60", construction.Name);
+                    Assert.IsType<ElementFrameMullion>(Assert.Single(construction.Frame.Elements.Cast<object>()));
 
                     IView view = (IView)Call(plugIn, null, "CreateConstructionView", doc, construction);
                     object foil = Call(plugIn, null, "GetConstructionViewFoil", view);
