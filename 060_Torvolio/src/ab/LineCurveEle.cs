@@ -159,7 +159,7 @@ namespace ab
 		internal override bool ptlx_ptlyIsOnElement_finite(double ptlx, double ptly, double dFitTolerance, ref double absPos)
 		{
 			Line2 axis = new Line2(dStartY, dZValue, dStartY + (Util.Cos(dBeginAng) * mLenght), dZValue + (Util.Sin(dBeginAng) * mLenght));
-			if (UsefulFormulas.IsOnLine(new Vector2(ptlx, ptly), axis, 0.00000001))
+			if (UsefulFormulas.IsOnLine(new Vector2(ptlx, ptly), axis, dFitTolerance))
 			{
 				double dx = ptlx - dStartY;
 				double dy = ptly - dZValue;
