@@ -1,11 +1,16 @@
 using System;
+using System.ComponentModel;
+using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Runtime.Serialization;
 using Torvolio.CaltaRa.Elements.Terrain;
 using Torvolio.CaltaRa.Model;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Serialization;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
+using Torvolio.PrilaZo.IO;
 using Torvolio.Tests;
 using Xunit;
 
@@ -122,6 +127,29 @@ namespace Torvolio.CaltaRa.Tests
             var read = (BaseSnowLoadData)Activator.CreateInstance(typeof(BaseSnowLoadData), BindingFlags.NonPublic | BindingFlags.Instance,
                 null, new object[] { info, context }, null);
             Assert.Equal(116.5, read.Altitude);
+        }
+
+        /// <summary>A document's project owner, written and read back, keeps its customer number and discount, as a
+        /// copy of it does.</summary>
+        [Fact]
+        public void AProjectOwnersCustomerNumberAndDiscountAreReadBack()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = Model.NewDocument(window).Document;
+                var owner = (ProjectOwnerAdressData)doc.DataObjects.GetTypedObject(typeof(ProjectOwnerAdressData));
+                owner.CustomerNumber = "K-17";
+                owner.Discount = 3;
+                Assert.Equal("K-17", ((ProjectOwnerAdressData)owner.Clone()).CustomerNumber);
+                IDocumentWriter writer = (IDocumentWriter)IOManager.IORegistry[CyFileType.Document].Writers[0];
+                string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + writer.SupportedFileTypes[0].DefaultExtension);
+                Assert.True(writer.Write(doc, file, true));
+                Document back = ((IDocumentLoader)IOManager.IORegistry[CyFileType.Document].Loaders[0]).Load(file, new EventHandlerList());
+                File.Delete(file);
+                owner = (ProjectOwnerAdressData)back.DataObjects.GetTypedObject(typeof(ProjectOwnerAdressData));
+                Assert.Equal("K-17", owner.CustomerNumber);
+                Assert.Equal(3, owner.Discount);
+            });
         }
 
         /// <summary>A copy of a river keeps the river's path, which it widens as the river does.</summary>

@@ -34,6 +34,7 @@ namespace Torvolio.CaltaRa
 		/// The exception that is thrown when the source argument is a <i>null</i>-reference.</exception>
 		public ProjectOwnerAdressData(ProjectOwnerAdressData source) : base(source)
 		{
+			source.AssignTo(this);
 		}
 
 		/// <summary>
@@ -43,6 +44,15 @@ namespace Torvolio.CaltaRa
 		/// <param name="context">The streaming context object.</param>
 		protected ProjectOwnerAdressData(SerializationInfo info, StreamingContext context) : base(info, context)
 		{
+			// Data saved without the customer number and discount keeps both at their defaults.
+			try
+			{
+				customerNumber	= info.GetString("CustomerNumber");
+				discount		= info.GetDouble("Discount");
+			}
+			catch (SerializationException)
+			{
+			}
 		}
 
 		#endregion
@@ -115,13 +125,23 @@ namespace Torvolio.CaltaRa
 			return new ProjectOwnerAdressData(this);
 		}
 
+		/// <summary>
+		/// Writes the address and the owner's customer number and discount.
+		/// </summary>
+		public override void GetObjectData(SerializationInfo info, StreamingContext context)
+		{
+			base.GetObjectData(info, context);
+
+			info.AddValue("CustomerNumber", customerNumber);
+			info.AddValue("Discount", discount);
+		}
+
 		#endregion
 
 		#region Private methods
 
 		/// <summary>
-		/// Customer number and discount are not serialized, so they survive cloning and copying but
-		/// not a save and load.
+		/// Copies the owner's own fields, the customer number and discount.
 		/// </summary>
 		private void AssignTo(ProjectOwnerAdressData destination)
 		{
