@@ -1,4 +1,5 @@
 using System;
+using System.Linq;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Foundation;
 using Torvolio.CaltaRa.Elements.Layer;
@@ -39,6 +40,23 @@ namespace Torvolio.CaltaRa.Tests
             Assert.NotSame(deep, db.CreateMaterial("B1", false, false));
             Assert.Null(db.CreateMaterial("Glass", false, false));
             Assert.NotNull(db.CreateMaterial("Glass", false, true));
+        }
+
+        /// <summary>A material's dialog, as its selector button opens it, shows the material's page: a name typed in it
+        /// and confirmed renames the material.</summary>
+        [Fact]
+        public void AMaterialsDialogRenamesItByItsPage()
+        {
+            ProgramWindow.Run(window =>
+            {
+                var brick = new AECMaterial("Brick", "B1");
+                ProgramWindow.Answering(form =>
+                {
+                    ProgramWindow.AllControls(form).Single(c => c.Name == "edtName").Text = "Clinker";
+                    return ProgramWindow.Confirm(form);
+                }, () => brick.ShowDialog(window));
+                Assert.Equal("Clinker", brick.Name);
+            });
         }
 
         static BaseLayoutProperties Floor()

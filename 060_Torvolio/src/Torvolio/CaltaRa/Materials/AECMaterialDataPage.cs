@@ -57,9 +57,7 @@ namespace Torvolio.CaltaRa.Materials
         public AECMaterialDataPage()
             : this(false)
         {
-            // The parameterless constructor chains to this(false), so PostInitialize runs before
-            // InitializeComponent creates the controls.
-            InitializeComponent();
+            // PostInitialize, called by this(false), creates the controls.
         }
 
         ///<summary>
@@ -103,6 +101,16 @@ namespace Torvolio.CaltaRa.Materials
         #endregion
 
         #region Methods
+        /// <summary>
+        ///     Creates the controls of a pre-initialized page.
+        /// </summary>
+        public override void PostInitialize()
+        {
+            base.PostInitialize();
+
+            InitializeComponent();
+        }
+
         /// <summary>
         /// This is the two-way bridge between the page controls and AECMaterialData. Each field
         /// pair must appear in both branches, or a value is shown but never saved, or saved but
