@@ -1,14 +1,19 @@
 using System;
+using System.Collections.Generic;
 using System.ComponentModel;
 using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Runtime.Serialization;
+using System.Windows.Forms;
 using Torvolio.CaltaRa.Elements.Terrain;
+using Torvolio.CaltaRa.Collections;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Serialization;
+using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.PrilaZo.IO;
 using Torvolio.Tests;
@@ -149,6 +154,46 @@ namespace Torvolio.CaltaRa.Tests
                 owner = (ProjectOwnerAdressData)back.DataObjects.GetTypedObject(typeof(ProjectOwnerAdressData));
                 Assert.Equal("K-17", owner.CustomerNumber);
                 Assert.Equal(3, owner.Discount);
+            });
+        }
+
+        /// <summary>In a room's dialog, an area type picked in the area page's list, then another set by the page, is
+        /// highlighted as set when the list opens again, and picking the first once more sets it again.</summary>
+        [Fact]
+        public void ARoomsAreaTypePickedAgainAfterTheTypeWasSetIsTaken()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BStory story = Model.NewDocument(window);
+                var contour = new Poly2(4, true);
+                contour.Points.AddRange(new[] { new Vector2(0, 0), new Vector2(0, 4), new Vector2(5, 4), new Vector2(5, 0) });
+                var room = new BRoom(story.Document, story, contour, new WallSegmentList());
+                story.AddRoom(room, story.CurrentFoil, Document.UndoMode.None);
+                story.Document.SelectObject(room, true);
+                string picked = null, set = null, highlighted = null, entry = null;
+                ProgramWindow.Answering(form =>
+                {
+                    CyDialogPageContainer pages = ProgramWindow.AllControls(form).OfType<CyDialogPageContainer>().First();
+                    IEnumerable<CyPageNode> Nodes(CyPageNodeCollection nodes) => nodes.Cast<CyPageNode>().SelectMany(n => new[] { n }.Concat(Nodes(n.PageNodes)));
+                    pages.SelectedPageNode = Nodes(pages.PageNodes).First(n => n.DialogPage is RoomAreaPropertiesPage);
+                    RoomAreaTypeSelector selector = ProgramWindow.AllControls(form).OfType<RoomAreaTypeSelector>().Single();
+                    var button = ProgramWindow.AllControls(selector).OfType<Infragistics.Win.Misc.UltraDropDownButton>().Single();
+                    var tree = (TreeView)((Infragistics.Win.Misc.UltraPopupControlContainer)button.PopupItem).PopupControl;
+                    TreeNode[] leaves = tree.Nodes.Cast<TreeNode>().SelectMany(r => r.Nodes.Cast<TreeNode>()).SelectMany(g => g.Nodes.Cast<TreeNode>()).Take(2).ToArray();
+                    button.DropDown();
+                    leaves[0].Parent.Expand();
+                    ProgramWindow.Click(tree, leaves[0].Bounds.X + 5, leaves[0].Bounds.Y + 5);
+                    picked = selector.Entry;
+                    selector.Entry = set = (string)leaves[1].Tag;
+                    button.DropDown();
+                    highlighted = (string)tree.SelectedNode.Tag;
+                    ProgramWindow.Click(tree, leaves[0].Bounds.X + 5, leaves[0].Bounds.Y + 5);
+                    entry = selector.Entry;
+                    return (Button)form.CancelButton;
+                }, () => window.InvokeToolClickEvent("EditProperties"));
+                Assert.NotNull(picked);
+                Assert.Equal(set, highlighted);
+                Assert.Equal(picked, entry);
             });
         }
 

@@ -120,9 +120,10 @@ namespace Torvolio.CaltaRa.Model
 			set
 			{
 				// Setting null keeps the previous button text. A path that is not found in the
-				// tables also leaves the text unchanged. The cached selectedNode is not reset, so
-				// the next popup may still highlight the earlier node.
+				// tables also leaves the text unchanged. The node picked before is forgotten, so
+				// the next popup highlights the node of the new entry.
 				entryPath = value;
+				selectedNode = null;
 				if ((entryPath != null))
 				{
 					UpdateDropDownButtonText ();
