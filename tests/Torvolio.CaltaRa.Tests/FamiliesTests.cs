@@ -233,6 +233,29 @@ namespace Torvolio.CaltaRa.Tests
             });
         }
 
+        /// <summary>A straight 3.5 m flight's solid, drawn either way, is the whole flight between its borders, the same
+        /// volume both ways (its sides were missing: 0.65 drawn forward, 0.36 backward).</summary>
+        [Fact]
+        public void AStraightFlightsSolidIsTheSameDrawnEitherWay()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BStory story = Model.NewDocument(window);
+                double[] volumes = new[] { 0.0, 3.5 }.Select(start =>
+                {
+                    BaseStairProperties props = new BaseStairProperties(typeof(BaseStair), 0);
+                    props.InputPolygon = new Poly3();
+                    props.InputPolygon.Points.Add(new Vector3(start, 0, 0));
+                    props.InputPolygon.Points.Add(new Vector3(3.5 - start, 0, 0));
+                    CySolid.Solid flight = new BaseStair(story.Document, story, props).StairModel.CreateSolids()[0];
+                    Assert.Equal(-props.StairWidth / 2, flight.GetBounds().BoxMin.y, 6);
+                    return flight.Volume();
+                }).ToArray();
+                Assert.Equal(volumes[0], volumes[1], 6);
+                Assert.True(volumes[0] > 1.3);
+            });
+        }
+
         /// <summary>A solid stair of three flights round two landings: the space it takes up, as a room cuts it, has
         /// nothing of the second flight below the first landing where that flight starts, as it has nothing of the last
         /// flight below the second landing.</summary>

@@ -7,7 +7,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 	{
 		eSolidFlight,
 		eInvertFlight,
-		// The callers name these; each has its own value.
-		eNormal,
+		// The border polygon's reader names the closed outline that eSolidFlight asks for.
+		eNormal = eSolidFlight,
 	}
 }
