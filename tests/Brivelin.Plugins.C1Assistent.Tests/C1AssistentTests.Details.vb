@@ -1,14 +1,7 @@
-Imports System.IO
-Imports System.Windows.Forms
 Imports Brivelin.PlugIns.PsiTherm
 Imports Brivelin.PlugIns.PsiTherm.Elements
 Imports Brivelin.PlugIns.PsiTherm.Elements.SuperElements
-Imports Brivelin.PlugIns.PsiTherm.Forms
-Imports DevComponents.AdvTree
-Imports Infragistics.Win.UltraWinToolbars
-Imports Torvolio.CaltaRa.Materials
 Imports Torvolio.Tests
-Imports Torvolio.ZenlaFen
 Imports Xunit
 Imports CyApp = Torvolio.CyCore.Application
 Imports PsiThermPlugIn = Brivelin.PlugIns.PsiTherm.PsiTherm
