@@ -29,6 +29,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
     {
         internal static View2D NewDocument(MDIParent window)
         {
+            // The documents of the tests before are closed unsaved, as a user closes what is done: each open view
+            // slows the later ones down.
+            ProgramWindow.Answering(form => ProgramWindow.AllControls(form).OfType<Button>().OrderBy(b => b.Text.Replace("&", "") == "No" ? 0 : 1).First(),
+                () => { foreach (Form each in window.MdiChildren) each.Close(); });
             ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
             // The user draws building elements in a plan view of the new document (Window/New 2D view): its own
             // view is a thermal bridge detail.
